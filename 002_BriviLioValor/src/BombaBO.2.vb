@@ -1,0 +1,180 @@
+Partial Class BombaBO
+
+    ''' <summary>
+    ''' Each tracked setter raises the change flag only when the value really differs. Assigning the
+    ''' same value leaves FoiAtualizado as it was.
+    ''' </summary>
+    Private _cdBomba As Integer
+    Public Property CdBomba() As Integer
+        Get
+            Return _cdBomba
+        End Get
+        Set(ByVal value As Integer)
+            If _cdBomba <> value Then
+                _cdBomba = value
+                _icFoiAtualizado = True
+            End If
+        End Set
+    End Property
+
+    Private _cdModeloBomba As Integer
+    Public Property CdModeloBomba() As Integer
+        Get
+            Return _cdModeloBomba
+        End Get
+        Set(ByVal value As Integer)
+            If _cdModeloBomba <> value Then
+                _cdModeloBomba = value
+                _icFoiAtualizado = True
+            End If
+        End Set
+    End Property
+
+    Private _cdPessoaUsuaria As Integer
+    Public Property CdPessoaUsuaria() As Integer
+        Get
+            Return _cdPessoaUsuaria
+        End Get
+        Set(ByVal value As Integer)
+            If _cdPessoaUsuaria <> value Then
+                _cdPessoaUsuaria = value
+                _icFoiAtualizado = True
+            End If
+        End Set
+    End Property
+
+    Private _dsSerieBomba As String
+    Public Property DsSerieBomba() As String
+        Get
+            Return _dsSerieBomba
+        End Get
+        Set(ByVal value As String)
+            ' Nothing and an empty string compare equal here, so swapping one for the other is not
+            ' counted as a change.
+            If _dsSerieBomba <> value Then
+                _dsSerieBomba = value
+                _icFoiAtualizado = True
+            End If
+        End Set
+    End Property
+
+    Private _icSincronizado As Boolean
+    Public Property IcSincronizado() As Boolean
+        Get
+            Return _icSincronizado
+        End Get
+        Set(ByVal value As Boolean)
+            If _icSincronizado <> value Then
+                _icSincronizado = value
+                _icFoiAtualizado = True
+            End If
+        End Set
+    End Property
+
+    Private _noChecksumPAF As Integer
+    Public Property NoChecksumPAF() As Integer
+        Get
+            Return _noChecksumPAF
+        End Get
+        Set(ByVal value As Integer)
+            If _noChecksumPAF <> value Then
+                _noChecksumPAF = value
+                _icFoiAtualizado = True
+            End If
+        End Set
+    End Property
+
+    Private _dsModeloBomba As String
+    Public Property DsModeloBomba() As String
+        Get
+            Return _dsModeloBomba
+        End Get
+        Set(ByVal value As String)
+            If _dsModeloBomba <> value Then
+                _dsModeloBomba = value
+                _icFoiAtualizado = True
+            End If
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Not tracked, so loading or assigning the checksum never marks the object as changed.
+    ''' </summary>
+    Private _noCheckSum As Integer
+    Public Property NoCheckSum() As Integer
+        Get
+            Return _noCheckSum
+        End Get
+        Set(ByVal value As Integer)
+            _noCheckSum = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Chooses the path taken by _salvar and whether _validar runs the stale check.
+    ''' </summary>
+    Private _noEdicaoObjeto As Comum.Enumerador.TipoEdicao
+    Public Property NoEdicaoObjeto() As Comum.Enumerador.TipoEdicao
+        Get
+            Return _noEdicaoObjeto
+        End Get
+        Set(ByVal value As Comum.Enumerador.TipoEdicao)
+            _noEdicaoObjeto = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' While True, _validar returns without checking anything.
+    ''' </summary>
+    Private _icSincronizando As Boolean
+    Public Property IcSincronizando() As Boolean
+        Get
+            Return _icSincronizando
+        End Get
+        Set(ByVal value As Boolean)
+            _icSincronizando = value
+        End Set
+    End Property
+
+    Private _BDados As BancoDeDados
+    Public ReadOnly Property BDados() As BancoDeDados
+        Get
+            Return _BDados
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Writes the backing fields directly, so the change flag is left as it was. Nothing gives 0
+    ''' for numbers and False for flags. NoEdicaoObjeto, IcSincronizando and the connection are
+    ''' kept.
+    ''' </summary>
+    Public Sub Limpar()
+        Me._cdBomba = Nothing
+        Me._cdModeloBomba = Nothing
+        Me._cdPessoaUsuaria = Nothing
+        Me._dsSerieBomba = String.Empty
+        Me._icSincronizado = Nothing
+        Me._noChecksumPAF = Nothing
+        Me._dsModeloBomba = String.Empty
+        Me._noCheckSum = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' False on construction and after each _consultar that completes. Set by any tracked setter
+    ''' that changes a value.
+    ''' </summary>
+    Private _icFoiAtualizado As Boolean = False
+    Public Function FoiAtualizado() As Boolean
+        Return _icFoiAtualizado
+    End Function
+
+    ''' <summary>
+    ''' Later DAL calls and clones use the new connection. Loaded values are kept.
+    ''' </summary>
+    Public Sub DefinirBDados(ByRef BDados As BancoDeDados)
+        Me._BDados = BDados
+    End Sub
+
+    Private _idConexaoCarregada As Integer
+
+End Class

@@ -1,0 +1,7 @@
+Public Partial Class Controle
+
+#Region " Salvar e Excluir "
+
+#End Region
+
+End Class

@@ -1,0 +1,5 @@
+''' <summary>
+''' Declares no members, so implementing it adds no obligation to a class.
+''' </summary>
+Public Interface IFechamentoDAL
+End Interface

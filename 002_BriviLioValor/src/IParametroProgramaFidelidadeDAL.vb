@@ -1,0 +1,26 @@
+''' <summary>
+''' Loyalty programme settings data access, keyed by CdPessoaUsuaria alone.
+''' </summary>
+Public Interface IParametroProgramaFidelidadeDAL
+    Function _consultarIdentificador(ByRef BDados As BancoDeDados) As Integer
+    ''' <summary>
+    ''' CdPessoaUsuaria defaults to 0. The returned reader stays with the caller, who must close it.
+    ''' </summary>
+    Function _consultar(ByRef BDados As BancoDeDados, _
+                               Optional ByVal CdPessoaUsuaria As Integer = 0) As System.Data.Common.DbDataReader
+    Function _obter(ByRef BDados As BancoDeDados, _
+                           ByRef CdPessoaUsuaria As Integer) As System.Data.Common.DbDataReader
+
+    Sub _incluir(ByRef BDados As BancoDeDados, ByRef ParametroProgramaFidelidadeBO As ParametroProgramaFidelidadeBO)
+    Sub _alterar(ByRef BDados As BancoDeDados, ByRef ParametroProgramaFidelidadeBO As ParametroProgramaFidelidadeBO)
+    Sub _excluir(ByRef BDados As BancoDeDados, _
+                      ByRef CdPessoaUsuaria As Integer)
+    ''' <summary>
+    ''' Verifica se o registro existe na tabela
+    ''' </summary>       
+    Function _existe(ByRef BDados As BancoDeDados, _
+                         ByRef CdPessoaUsuaria As Integer) As Boolean
+    Function _obterNoCheckSum(ByRef BDados As BancoDeDados, _
+                             ByRef CdPessoaUsuaria As Integer) As Integer
+    
+End Interface

@@ -1,0 +1,450 @@
+Imports System.Text
+
+Partial Class ParametroDALSQL
+
+    Friend Shared Function _obterComandoAtualizarEstruturaDoBancoParaVersao1373Parte2Sql() As String
+
+        '### DESCRIÇÃO ###
+        ' Criar a procedure que efetua as correções necessárias
+        Dim lsb As New StringBuilder
+        lsb.AppendLine("-- ============================================================")
+        lsb.AppendLine("-- Author:		Joao Exemplo")
+        lsb.AppendLine("-- Create date: 22/04/2019")
+        lsb.AppendLine("-- Description:	Corrigir a transação TEF de POS-SITEF")
+        lsb.AppendLine("--              com base no ExtratoTEF")
+        lsb.AppendLine("-- ============================================================")
+        lsb.AppendLine("CREATE PROCEDURE [dbo].[TransacaoTEF_DeCupomFiscal_DePOSSITEF_AjustarAPartirDeExtratoTEF]")
+        lsb.AppendLine("   @Cd_PessoaUsuaria As Integer,")
+        lsb.AppendLine("   @No_Retorno as integer OUTPUT,")
+        lsb.AppendLine("   @Ds_Erro as Varchar(300) OUTPUT")
+        lsb.AppendLine("AS")
+        lsb.AppendLine("BEGIN")
+        ' One transaction wraps the whole run, so receipts, links, counter bumps, transaction
+        ' changes and register changes are kept or undone together.
+        lsb.AppendLine("   BEGIN TRAN")
+        lsb.AppendLine("")
+        lsb.AppendLine("   DECLARE @No_TransacaoTEF  As Integer")
+        lsb.AppendLine("   DECLARE @Cd_Abastecimento As Integer")
+        lsb.AppendLine("   DECLARE @No_Recebimento   As Integer")
+        lsb.AppendLine("   DECLARE @Cd_Caixa         As Integer")
+        lsb.AppendLine("   DECLARE @No_Impressora    As Integer")
+        lsb.AppendLine("   DECLARE @No_CupomFiscal   As Integer")
+        lsb.AppendLine("   DECLARE @Dt_Emissao       As Date")
+        lsb.AppendLine("   DECLARE @Cd_ExtratoTef    As Integer")
+        lsb.AppendLine("")
+        lsb.AppendLine("   --1) Identificar quais transações estão com problema")
+        lsb.AppendLine("   BEGIN TRY")
+        lsb.AppendLine("      DECLARE Db_Cursor01 CURSOR FOR")
+        lsb.AppendLine("              SELECT  TransacaoTEF.No_TransacaoTEF,")
+        lsb.AppendLine("					  Abastecimento.Cd_Abastecimento,")
+        lsb.AppendLine("			          IsNull(Abastecimento.No_Recebimento,0) As No_Recebimento,")
+        lsb.AppendLine("					  Abastecimento.Cd_Caixa,")
+        lsb.AppendLine("                      ItemCupomFiscal.No_Impressora, ")
+        lsb.AppendLine("                      ItemCupomFiscal.No_CupomFiscal, ")
+        lsb.AppendLine("              	      ItemCupomFiscal.Dt_Emissao,")
+        lsb.AppendLine("					  ExtratoTEF.Cd_ExtratoTef")
+        lsb.AppendLine("              FROM    TransacaoTEF")
+        ' A statement line is matched on the fueling code held in No_DocumentoFiscal and on the
+        ' exact amount. A transaction whose amount differs from the statement is never picked up.
+        lsb.AppendLine("                      INNER JOIN ExtratoTEF ON ExtratoTEF.Cd_PessoaUsuaria = TransacaoTEF.Cd_PessoaUsuaria ")
+        lsb.AppendLine("	                             And ExtratoTEF.No_DocumentoFiscal = TransacaoTEF.Cd_Abastecimento")
+        lsb.AppendLine("              		 	         And ExtratoTEF.Vl_Transacao = TransacaoTEF.Vl_Transacao")
+        lsb.AppendLine("                      INNER JOIN Abastecimento ON Abastecimento.Cd_PessoaUsuaria = TransacaoTEF.Cd_PessoaUsuaria")
+        lsb.AppendLine("                                 And Abastecimento.Cd_Abastecimento = TransacaoTEF.Cd_Abastecimento")
+        lsb.AppendLine("                      INNER JOIN ItemCupomFiscal ON ItemCupomFiscal.Cd_PessoaUsuaria = Abastecimento.Cd_PessoaUsuaria")
+        lsb.AppendLine("                                 And ItemCupomFiscal.Cd_Abastecimento = Abastecimento.Cd_Abastecimento")
+        ' Excluded coupon items do not count.
+        lsb.AppendLine("                                 And ItemCupomFiscal.Ic_Excluido = 0")
+        lsb.AppendLine("              WHERE   TransacaoTEF.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
+        lsb.AppendLine("                      And TransacaoTEF.No_OrigemTransacao = 4 -- POS-SITEF")
+        ' Rows with no acquirer number are the ones to repair. Once step 1.2 copies
+        ' No_TransacaoAdquirente in, the row drops out of this filter, so a later run skips it
+        ' unless the statement line itself had no number.
+        lsb.AppendLine("              	      And IsNull(TransacaoTEF.No_Transacao,0) = 0 -- Sem informação nesse campo é indicativo que está com problema")
+        ' Statement lines flagged as duplicates are left out.
+        lsb.AppendLine("              	      And ExtratoTEF.Ic_Duplicado = 0")
+        lsb.AppendLine("              OPEN Db_Cursor01")
+        lsb.AppendLine("")
+        lsb.AppendLine("      FETCH NEXT FROM Db_Cursor01 INTO @No_TransacaoTEF, @Cd_Abastecimento, @No_Recebimento, @Cd_Caixa, @No_Impressora, @No_CupomFiscal, @Dt_Emissao,@Cd_ExtratoTef")
+        lsb.AppendLine("      WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS")
+        lsb.AppendLine("         BEGIN")
+        lsb.AppendLine("		    --1.1) Insere o Recebimento")
+        ' A fueling that already has a receipt keeps it. Only a zero, which the cursor also yields
+        ' for a null, leads to a new receipt, a coupon link and a counter bump.
+        lsb.AppendLine("			If @No_Recebimento = 0")
+        lsb.AppendLine("			   BEGIN")
+        lsb.AppendLine("			      --1.1.1) Obtem o próximo No_Recebimento")
+        ' The new number is the current counter value followed by the digits of Parametro.No_BD,
+        ' joined as text and then stored in an Integer. For example, a counter of 1234 with No_BD
+        ' 5 gives '12345', so 12345. The cross join expects Parametro to hold a single row, and
+        ' the joined digits must fit in an Integer or the step fails into the catch block.
+        lsb.AppendLine("				  SET @No_Recebimento = (SELECT Convert(Varchar,No_Sequencial) + Convert(Varchar,Parametro.No_BD) FROM SequenciadorGeral,Parametro WHERE Nm_Atributo = 'No_Recebimento')")
+        lsb.AppendLine("")
+        lsb.AppendLine("				  --1.1.1) Obtem o próximo No_Recebimento")
+        ' The counter is read before it is bumped, so the number just built is the one in use and
+        ' the next one starts one higher. Both steps sit inside the procedure's transaction and
+        ' are undone with it on error.
+        lsb.AppendLine("                  UPDATE SequenciadorGeral ")
+        lsb.AppendLine("                  SET    No_Sequencial = No_Sequencial + 1")
+        lsb.AppendLine("                  WHERE  Nm_Atributo = 'No_Recebimento'")
+        lsb.AppendLine("")
+        lsb.AppendLine("				  --1.1.2) Insere o recebimento")
+        lsb.AppendLine("				  INSERT INTO Recebimento(Cd_PessoaUsuaria,No_Recebimento,Tp_DocDebito,Cd_TipoRecebimento,Cd_BancoRec,Cd_AgenciaRec,Tp_Operacao,")
+        lsb.AppendLine("                                          Cd_Tipo0,Cd_Tipo1,Dt_Recebimento,Vl_Recebimento,Qt_DiasAtraso,Vl_Amortizacao,Vl_JurosRec,Tx_MoraRec,")
+        lsb.AppendLine("                                          Dt_Lancamento,Cd_Caixa,No_Sangria,Ic_Suprimento,Ic_AjusteTipoRecebimento,Ic_Recebido,Ic_Depositado,Ic_Sincronizado)")
+        lsb.AppendLine("                  SELECT Cd_PessoaUsuaria")
+        lsb.AppendLine("                        ,@No_Recebimento As No_Recebimento")
+        lsb.AppendLine("                        ,20 As Tp_DocDebito")
+        lsb.AppendLine("                        ,197 As Cd_TipoRecebimento")
+        lsb.AppendLine("                        ,0 As Cd_BancoRec")
+        lsb.AppendLine("                        ,0 As Cd_AgenciaRec")
+        lsb.AppendLine("                        ,0 As Tp_Operacao")
+        lsb.AppendLine("                        ,0 As Cd_Tipo0")
+        lsb.AppendLine("                        ,0 AS Cd_Tipo1")
+        lsb.AppendLine("                        ,Convert(Date,Dt_Transacao) As Dt_Recebimento")
+        lsb.AppendLine("                        ,Vl_Transacao As Vl_Recebimento")
+        lsb.AppendLine("                        ,0 As Qt_DiasAtraso")
+        lsb.AppendLine("                        ,Vl_Transacao As Vl_Amortizacao")
+        lsb.AppendLine("                        ,0 As Vl_JurosRec")
+        lsb.AppendLine("                        ,0 As Tx_MoraRec")
+        lsb.AppendLine("                        ,GetDate() As Dt_Lancamento")
+        lsb.AppendLine("                        ,@Cd_Caixa As Cd_Caixa")
+        lsb.AppendLine("                        ,0 As No_Sangria")
+        lsb.AppendLine("                        ,0 As Ic_Suprimento")
+        lsb.AppendLine("                        ,0 As Ic_AjusteTipoRecebimento")
+        lsb.AppendLine("                        ,0 As Ic_Recebido")
+        lsb.AppendLine("                        ,0 As Ic_Depositado")
+        lsb.AppendLine("                        ,0 As Ic_Sincronizado")
+        ' The receipt takes its date and amount from the transaction itself, since the cursor
+        ' match already requires that amount to equal the statement's. The date is cut to the day.
+        lsb.AppendLine("                  FROM   TransacaoTEF")
+        lsb.AppendLine("                  WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
+        lsb.AppendLine("                         And No_TransacaoTEF = @No_TransacaoTEF")
+        lsb.AppendLine("")
+        lsb.AppendLine("				  --1.1.3) Insere o recebimento cupom")
+        lsb.AppendLine("                  INSERT INTO RecebimentoCupom(Cd_PessoaUsuaria,No_Impressora,No_CupomFiscal,Dt_Emissao,No_Recebimento)")
+        lsb.AppendLine("                  SELECT Cd_PessoaUsuaria,")
+        lsb.AppendLine("                         @No_Impressora As No_Impressora,")
+        lsb.AppendLine("                         @No_CupomFiscal As No_CupomFiscal,")
+        lsb.AppendLine("                         @Dt_Emissao As Dt_Emissao,")
+        lsb.AppendLine("                         No_Recebimento")
+        ' Reading back from Recebimento ties the link row to the receipt just inserted, with the
+        ' printer, coupon and issue date taken from the cursor row.
+        lsb.AppendLine("                  FROM   Recebimento")
+        lsb.AppendLine("                  WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
+        lsb.AppendLine("				         And No_Recebimento = @No_Recebimento")
+        lsb.AppendLine("			   END")
+        lsb.AppendLine("			")
+        lsb.AppendLine("			--1.2) Atualiza a transação")
+        ' The join repeats the cursor's match and is narrowed to the fetched statement line. The
+        ' transaction gets the acquirer's number, authorization, dates, installments and card
+        ' brand, plus the receipt number from step 1.1 or from the fueling.
+        lsb.AppendLine("		    UPDATE TransacaoTEF")
+        ' Network names other than the two listed become an empty string.
+        lsb.AppendLine("            SET    Nm_Rede = (Case ExtratoTEF.Nm_Rede ")
+        lsb.AppendLine("                                   When 'Rede' Then 'Redecard'")
+        lsb.AppendLine("            					   When 'Cielo' Then 'Visanet'")
+        lsb.AppendLine("            					   Else ''")
+        lsb.AppendLine("            				    End),")
+        lsb.AppendLine("                   No_OrigemTransacao = 4,")
+        lsb.AppendLine("                   No_Transacao = ExtratoTEF.No_TransacaoAdquirente,")
+        ' An authorization text that is not numeric stores 0 here, while Ds_Autorizacao keeps the
+        ' text as given.
+        lsb.AppendLine("                   No_Autorizacao = (Case When IsNumeric(ExtratoTEF.Ds_Autorizacao) <> 0 Then Convert(Integer,ExtratoTEF.Ds_Autorizacao)")
+        lsb.AppendLine("            	                          Else 0")
+        lsb.AppendLine("            						 End),")
+        lsb.AppendLine("            	   Ds_Autorizacao = ExtratoTEF.Ds_Autorizacao,")
+        lsb.AppendLine("                   Hr_TransacaoHost = ExtratoTEF.Dt_Transacao,")
+        lsb.AppendLine("                   Hr_TransacaoLocal = ExtratoTEF.Dt_Transacao,")
+        lsb.AppendLine("                   No_TipoParcelamento = 0,")
+        lsb.AppendLine("                   Qt_Parcelas = ExtratoTEF.No_Parcela,")
+        lsb.AppendLine("                   Dt_Transacao = ExtratoTEF.Dt_Transacao,")
+        lsb.AppendLine("                   No_Recebimento = @No_Recebimento,")
+        lsb.AppendLine("                   Vl_Transacao = ExtratoTEF.Vl_Transacao,")
+        lsb.AppendLine("                   No_TipoTransacao = 1,")
+        lsb.AppendLine("                   Nm_Bandeira = ExtratoTEF.Nm_Bandeira,")
+        lsb.AppendLine("                   No_Identificacao = 0,")
+        lsb.AppendLine("                   No_AndamentoTransacaoTEF = 11")
+        lsb.AppendLine("            FROM   TransacaoTEF")
+        lsb.AppendLine("                   INNER JOIN ExtratoTEF ON ExtratoTEF.Cd_PessoaUsuaria = TransacaoTEF.Cd_PessoaUsuaria ")
+        lsb.AppendLine("                              And ExtratoTEF.No_DocumentoFiscal = TransacaoTEF.Cd_Abastecimento")
+        lsb.AppendLine("             		 	      And ExtratoTEF.Vl_Transacao = TransacaoTEF.Vl_Transacao")
+        lsb.AppendLine("            WHERE  TransacaoTEF.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
+        lsb.AppendLine("             	   And ExtratoTEF.Cd_ExtratoTef = @Cd_ExtratoTef")
+        lsb.AppendLine("")
+        lsb.AppendLine("			--1.3) Altera o caixa para finalizado")
+        ' Only registers above state 2 are moved to 2, and one already at 2 or below is left as it
+        ' is. Several rows on the same register therefore change it once.
+        lsb.AppendLine("            Update Caixa")
+        lsb.AppendLine("            SET    Cd_Situacao = 2")
+        lsb.AppendLine("            WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
+        lsb.AppendLine("			       And Cd_Caixa = @Cd_Caixa")
+        lsb.AppendLine("                   And Cd_Situacao > 2")
+        lsb.AppendLine("")
+        ' This fetch has to stay the last statement of the loop, since the WHILE tests
+        ' @@FETCH_STATUS of the latest fetch.
+        lsb.AppendLine("         FETCH NEXT FROM Db_Cursor01 INTO @No_TransacaoTEF, @Cd_Abastecimento, @No_Recebimento, @Cd_Caixa, @No_Impressora, @No_CupomFiscal, @Dt_Emissao,@Cd_ExtratoTef")
+        lsb.AppendLine("		 END")
+        lsb.AppendLine("")
+        lsb.AppendLine("   END TRY")
+        ' Any error while opening or walking the cursor ends the loop. It keeps the SQL Server
+        ' message in @Ds_Erro, cut to its 300 characters, and rolls back every change of the run.
+        lsb.AppendLine("   BEGIN CATCH")
+        lsb.AppendLine("      SET @Ds_Erro = 'Erro ao consulta as transações a ajustar (' + ERROR_MESSAGE() + ')'")
+        lsb.AppendLine("      GOTO Erros")
+        lsb.AppendLine("   END CATCH")
+        lsb.AppendLine("")
+        ' On success the caller gets 0 and an empty message, and on the error path 1 and the
+        ' message.
+        lsb.AppendLine("   COMMIT")
+        lsb.AppendLine("   SET @Ds_Erro = ''")
+        lsb.AppendLine("   SET @No_Retorno = 0")
+        lsb.AppendLine("   GOTO FIM")
+        lsb.AppendLine("ERROS:")
+        lsb.AppendLine("   ROLLBACK")
+        lsb.AppendLine("   SET @No_Retorno = 1")
+        lsb.AppendLine("")
+        lsb.AppendLine("FIM:")
+        ' Closing and freeing run on both paths. The empty catch blocks keep an error here, such
+        ' as a cursor that was never opened, from changing the result already set.
+        lsb.AppendLine("   BEGIN TRY")
+        lsb.AppendLine("      CLOSE Db_Cursor01 --FECHA E LIMPA O CURSOR.")
+        lsb.AppendLine("   END TRY")
+        lsb.AppendLine("   BEGIN CATCH")
+        lsb.AppendLine("      ")
+        lsb.AppendLine("   END CATCH")
+        lsb.AppendLine("")
+        lsb.AppendLine("   BEGIN TRY")
+        lsb.AppendLine("      DEALLOCATE Db_Cursor01")
+        lsb.AppendLine("   END TRY")
+        lsb.AppendLine("   BEGIN CATCH")
+        lsb.AppendLine("      ")
+        lsb.AppendLine("   END CATCH ")
+        lsb.AppendLine("")
+        lsb.AppendLine("END")
+
+        Return lsb.ToString()
+
+    End Function
+
+    ''' <summary>
+    ''' Same flow as the coupon procedure, but the fueling is tied to an output note through
+    ''' ItemNotaSaida and NotaSaida, and the receipt is linked through RecebimentoNotaSaida. It also
+    ''' filters on the statement state and the note status.
+    ''' </summary>
+    Friend Shared Function _obterComandoAtualizarEstruturaDoBancoParaVersao1377Parte1Sql() As String
+
+        '### DESCRIÇÃO ###
+        ' Criar a procedure que efetua as correções necessárias
+        Dim lsb As New StringBuilder
+        lsb.AppendLine("-- ============================================================")
+        lsb.AppendLine("-- Author:		Pedro Modelo")
+        lsb.AppendLine("-- Create date: 25/04/2019")
+        lsb.AppendLine("-- Description:	Corrigir a transação TEF de POS-SITEF")
+        lsb.AppendLine("--              com base no ExtratoTEF")
+        lsb.AppendLine("-- ============================================================")
+        lsb.AppendLine("CREATE PROCEDURE [dbo].[TransacaoTEF_DeNFCe_DePOSSITEF_AjustarAPartirDeExtratoTEF]")
+        lsb.AppendLine("   @Cd_PessoaUsuaria As Integer,")
+        lsb.AppendLine("   @No_Retorno as integer OUTPUT,")
+        lsb.AppendLine("   @Ds_Erro as Varchar(300) OUTPUT")
+        lsb.AppendLine("AS")
+        lsb.AppendLine("BEGIN")
+        lsb.AppendLine("   BEGIN TRAN")
+        lsb.AppendLine("")
+        lsb.AppendLine("   DECLARE @No_TransacaoTEF  As Integer")
+        lsb.AppendLine("   DECLARE @Cd_Abastecimento As Integer")
+        lsb.AppendLine("   DECLARE @No_Recebimento   As Integer")
+        lsb.AppendLine("   DECLARE @Cd_Caixa         As Integer")
+        lsb.AppendLine("   DECLARE @Cd_TipoNF        As tinyint")
+        lsb.AppendLine("   DECLARE @No_Nota          As Integer")
+        lsb.AppendLine("   DECLARE @Dt_Emissao       As Date")
+        lsb.AppendLine("   DECLARE @Cd_ExtratoTef    As Integer")
+        lsb.AppendLine("")
+        lsb.AppendLine("   --1) Identificar quais transações estão com problema")
+        lsb.AppendLine("   BEGIN TRY")
+        lsb.AppendLine("      DECLARE Db_Cursor01 CURSOR FOR")
+        lsb.AppendLine("              SELECT  TransacaoTEF.No_TransacaoTEF,")
+        lsb.AppendLine("					  Abastecimento.Cd_Abastecimento,")
+        lsb.AppendLine("			          IsNull(Abastecimento.No_Recebimento,0) As No_Recebimento,")
+        lsb.AppendLine("					  Abastecimento.Cd_Caixa,")
+        lsb.AppendLine("                      ItemNotaSaida.Cd_TipoNF,")
+        lsb.AppendLine("                      ItemNotaSaida.No_Nota,")
+        ' The issue date is cut to the day to match the Date variable it is fetched into.
+        lsb.AppendLine("              	      Convert(Date,NotaSaida.Dt_Emissao) As Dt_Emissao,")
+        lsb.AppendLine("					  ExtratoTEF.Cd_ExtratoTef")
+        lsb.AppendLine("              FROM    TransacaoTEF")
+        lsb.AppendLine("                      INNER JOIN ExtratoTEF ON ExtratoTEF.Cd_PessoaUsuaria = TransacaoTEF.Cd_PessoaUsuaria ")
+        lsb.AppendLine("	                             And ExtratoTEF.No_DocumentoFiscal = TransacaoTEF.Cd_Abastecimento")
+        lsb.AppendLine("              		 	         And ExtratoTEF.Vl_Transacao = TransacaoTEF.Vl_Transacao")
+        lsb.AppendLine("                      INNER JOIN Abastecimento ON Abastecimento.Cd_PessoaUsuaria = TransacaoTEF.Cd_PessoaUsuaria")
+        lsb.AppendLine("                                 And Abastecimento.Cd_Abastecimento = TransacaoTEF.Cd_Abastecimento")
+        lsb.AppendLine("                      INNER JOIN ItemNotaSaida ON ItemNotaSaida.Cd_PessoaUsuaria = Abastecimento.Cd_PessoaUsuaria")
+        lsb.AppendLine("                                 And ItemNotaSaida.Cd_Abastecimento = Abastecimento.Cd_Abastecimento")
+        lsb.AppendLine("					  INNER JOIN NotaSaida ON NotaSaida.Cd_PessoaUsuaria = ItemNotaSaida.Cd_PessoaUsuaria")
+        lsb.AppendLine("                                 And NotaSaida.Cd_TipoNF = ItemNotaSaida.Cd_TipoNF")
+        lsb.AppendLine("								 And NotaSaida.No_Nota = ItemNotaSaida.No_Nota")
+        lsb.AppendLine("              WHERE   TransacaoTEF.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
+        lsb.AppendLine("                      And TransacaoTEF.No_OrigemTransacao = 4 -- POS-SITEF")
+        lsb.AppendLine("              	      And IsNull(TransacaoTEF.No_Transacao,0) = 0 -- Sem informação nesse campo é indicativo que está com problema")
+        lsb.AppendLine("              	      And ExtratoTEF.Ic_Duplicado = 0")
+        ' Only statement lines in one of the two listed states, and only notes whose No_StatusNFe
+        ' is 0, 1 or 4, are repaired.
+        lsb.AppendLine("					  And ExtratoTEF.Ds_EstadoTransacao IN ('Efetuada Local', 'Efetuada PDV')")
+        lsb.AppendLine("					  And NotaSaida.No_StatusNFe IN (0,1,4)")
+        lsb.AppendLine("              OPEN Db_Cursor01")
+        lsb.AppendLine("")
+        lsb.AppendLine("      FETCH NEXT FROM Db_Cursor01 INTO @No_TransacaoTEF, @Cd_Abastecimento, @No_Recebimento, @Cd_Caixa, @Cd_TipoNF, @No_Nota, @Dt_Emissao,@Cd_ExtratoTef")
+        lsb.AppendLine("      WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS")
+        lsb.AppendLine("         BEGIN")
+        lsb.AppendLine("		    --1.1) Insere o Recebimento")
+        ' A fueling that already has a receipt keeps it; only a zero, which the cursor also yields
+        ' for a null, leads to a new receipt and note link.
+        lsb.AppendLine("			If @No_Recebimento = 0")
+        lsb.AppendLine("			   BEGIN")
+        lsb.AppendLine("			      --1.1.1) Obtem o próximo No_Recebimento")
+        ' The number is the counter followed by the digits of Parametro.No_BD, stored as an
+        ' Integer, so a counter of 1234 with No_BD 5 gives 12345. Parametro must hold a single row
+        ' and the result must fit in an Integer.
+        lsb.AppendLine("				  SET @No_Recebimento = (SELECT Convert(Varchar,No_Sequencial) + Convert(Varchar,Parametro.No_BD) FROM SequenciadorGeral,Parametro WHERE Nm_Atributo = 'No_Recebimento')")
+        lsb.AppendLine("")
+        lsb.AppendLine("				  --1.1.2) Atualiza sequenciador geral")
+        ' The increment comes after the read, so the number just built is the one in use; both
+        ' steps are rolled back together on error.
+        lsb.AppendLine("                  UPDATE SequenciadorGeral ")
+        lsb.AppendLine("                  SET    No_Sequencial = No_Sequencial + 1")
+        lsb.AppendLine("                  WHERE  Nm_Atributo = 'No_Recebimento'")
+        lsb.AppendLine("")
+        lsb.AppendLine("				  --1.1.3) Insere o recebimento")
+        lsb.AppendLine("				  INSERT INTO Recebimento(Cd_PessoaUsuaria,No_Recebimento,Tp_DocDebito,Cd_TipoRecebimento,Cd_BancoRec,Cd_AgenciaRec,Tp_Operacao,")
+        lsb.AppendLine("                                          Cd_Tipo0,Cd_Tipo1,Dt_Recebimento,Vl_Recebimento,Qt_DiasAtraso,Vl_Amortizacao,Vl_JurosRec,Tx_MoraRec,")
+        lsb.AppendLine("                                          Dt_Lancamento,Cd_Caixa,No_Sangria,Ic_Suprimento,Ic_AjusteTipoRecebimento,Ic_Recebido,Ic_Depositado,Ic_Sincronizado)")
+        lsb.AppendLine("                  SELECT Cd_PessoaUsuaria")
+        lsb.AppendLine("                        ,@No_Recebimento As No_Recebimento")
+        lsb.AppendLine("                        ,20 As Tp_DocDebito")
+        lsb.AppendLine("                        ,197 As Cd_TipoRecebimento")
+        lsb.AppendLine("                        ,0 As Cd_BancoRec")
+        lsb.AppendLine("        ,0 As Cd_AgenciaRec")
+        lsb.AppendLine("                        ,0 As Tp_Operacao")
+        lsb.AppendLine("                        ,0 As Cd_Tipo0")
+        lsb.AppendLine("                        ,0 AS Cd_Tipo1")
+        lsb.AppendLine("                        ,Convert(Date,Dt_Transacao) As Dt_Recebimento")
+        lsb.AppendLine("                        ,Vl_Transacao As Vl_Recebimento")
+        lsb.AppendLine("                        ,0 As Qt_DiasAtraso")
+        lsb.AppendLine("                        ,Vl_Transacao As Vl_Amortizacao")
+        lsb.AppendLine("                        ,0 As Vl_JurosRec")
+        lsb.AppendLine("                        ,0 As Tx_MoraRec")
+        lsb.AppendLine("                        ,GetDate() As Dt_Lancamento")
+        lsb.AppendLine("                        ,@Cd_Caixa As Cd_Caixa")
+        lsb.AppendLine("                        ,0 As No_Sangria")
+        lsb.AppendLine("                        ,0 As Ic_Suprimento")
+        lsb.AppendLine("                        ,0 As Ic_AjusteTipoRecebimento")
+        lsb.AppendLine("                        ,0 As Ic_Recebido")
+        lsb.AppendLine("                        ,0 As Ic_Depositado")
+        lsb.AppendLine("                        ,0 As Ic_Sincronizado")
+        lsb.AppendLine("                  FROM   TransacaoTEF")
+        lsb.AppendLine("                  WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
+        lsb.AppendLine("                         And No_TransacaoTEF = @No_TransacaoTEF")
+        lsb.AppendLine("")
+        lsb.AppendLine("				  --1.1.4) Insere o recebimento NotaSaida")
+        ' The note link is keyed by note type and number rather than by printer, coupon and issue
+        ' date, and starts with Ic_Sincronizado 0 like the receipt.
+        lsb.AppendLine("				  INSERT INTO RecebimentoNotaSaida(Cd_PessoaUsuaria,Cd_TipoNF,No_Nota,No_Recebimento,Ic_Sincronizado)")
+        lsb.AppendLine("				  SELECT Cd_PessoaUsuaria,")
+        lsb.AppendLine("                         @Cd_TipoNF As Cd_TipoNF,")
+        lsb.AppendLine("                         @No_Nota As No_Nota,")
+        lsb.AppendLine("                         No_Recebimento,")
+        lsb.AppendLine("                         0 As Ic_Sincronizado")
+        lsb.AppendLine("                  FROM Recebimento")
+        lsb.AppendLine("				  WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
+        lsb.AppendLine("				         And No_Recebimento = @No_Recebimento")
+        lsb.AppendLine("                  ")
+        lsb.AppendLine("			   END")
+        lsb.AppendLine("			")
+        lsb.AppendLine("			--1.2) Atualiza a transação")
+        ' The join repeats the cursor's match and is narrowed to the fetched statement line;
+        ' unknown network names become an empty string and non-numeric authorizations store 0
+        ' while Ds_Autorizacao keeps the text.
+        lsb.AppendLine("		    UPDATE TransacaoTEF")
+        lsb.AppendLine("            SET    Nm_Rede = (Case ExtratoTEF.Nm_Rede ")
+        lsb.AppendLine("                                   When 'Rede' Then 'Redecard'")
+        lsb.AppendLine("            					   When 'Cielo' Then 'Visanet'")
+        lsb.AppendLine("            					   Else ''")
+        lsb.AppendLine("            				    End),")
+        lsb.AppendLine("                   No_OrigemTransacao = 4,")
+        lsb.AppendLine("                   No_Transacao = ExtratoTEF.No_TransacaoAdquirente,")
+        lsb.AppendLine("                   No_Autorizacao = (Case When IsNumeric(ExtratoTEF.Ds_Autorizacao) <> 0 Then Convert(Integer,ExtratoTEF.Ds_Autorizacao)")
+        lsb.AppendLine("            	                          Else 0")
+        lsb.AppendLine("            						 End),")
+        lsb.AppendLine("            	   Ds_Autorizacao = ExtratoTEF.Ds_Autorizacao,")
+        lsb.AppendLine("                   Hr_TransacaoHost = ExtratoTEF.Dt_Transacao,")
+        lsb.AppendLine("                   Hr_TransacaoLocal = ExtratoTEF.Dt_Transacao,")
+        lsb.AppendLine("                   No_TipoParcelamento = 0,")
+        lsb.AppendLine("                   Qt_Parcelas = ExtratoTEF.No_Parcela,")
+        lsb.AppendLine("                   Dt_Transacao = ExtratoTEF.Dt_Transacao,")
+        lsb.AppendLine("                   No_Recebimento = @No_Recebimento,")
+        lsb.AppendLine("                   Vl_Transacao = ExtratoTEF.Vl_Transacao,")
+        lsb.AppendLine("                   No_TipoTransacao = 1,")
+        lsb.AppendLine("                   Nm_Bandeira = ExtratoTEF.Nm_Bandeira,")
+        lsb.AppendLine("                   No_Identificacao = 0,")
+        lsb.AppendLine("                   No_AndamentoTransacaoTEF = 11")
+        lsb.AppendLine("            FROM   TransacaoTEF")
+        lsb.AppendLine("                   INNER JOIN ExtratoTEF ON ExtratoTEF.Cd_PessoaUsuaria = TransacaoTEF.Cd_PessoaUsuaria ")
+        lsb.AppendLine("                              And ExtratoTEF.No_DocumentoFiscal = TransacaoTEF.Cd_Abastecimento")
+        lsb.AppendLine("             		 	      And ExtratoTEF.Vl_Transacao = TransacaoTEF.Vl_Transacao")
+        lsb.AppendLine("            WHERE  TransacaoTEF.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
+        lsb.AppendLine("             	   And ExtratoTEF.Cd_ExtratoTef = @Cd_ExtratoTef")
+        lsb.AppendLine("")
+        lsb.AppendLine("			--1.3) Altera o caixa para finalizado")
+        ' Only registers above state 2 are moved to 2, so repeated rows on one register change it
+        ' once.
+        lsb.AppendLine("            Update Caixa")
+        lsb.AppendLine("            SET    Cd_Situacao = 2")
+        lsb.AppendLine("            WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
+        lsb.AppendLine("			       And Cd_Caixa = @Cd_Caixa")
+        lsb.AppendLine("                   And Cd_Situacao > 2")
+        lsb.AppendLine("		 ")
+        ' This fetch must stay last in the loop, since the WHILE tests @@FETCH_STATUS of the
+        ' latest fetch.
+        lsb.AppendLine("         FETCH NEXT FROM Db_Cursor01 INTO @No_TransacaoTEF, @Cd_Abastecimento, @No_Recebimento, @Cd_Caixa, @Cd_TipoNF, @No_Nota, @Dt_Emissao,@Cd_ExtratoTef")
+        lsb.AppendLine("		 END")
+        lsb.AppendLine("")
+        lsb.AppendLine("   END TRY")
+        ' Any error ends the loop, keeps the message in @Ds_Erro cut to 300 characters, and rolls
+        ' back the whole run.
+        lsb.AppendLine("   BEGIN CATCH")
+        lsb.AppendLine("      SET @Ds_Erro = 'Erro ao consulta as transações a ajustar (' + ERROR_MESSAGE() + ')'")
+        lsb.AppendLine("      GOTO Erros")
+        lsb.AppendLine("   END CATCH")
+        lsb.AppendLine("")
+        lsb.AppendLine("   COMMIT")
+        lsb.AppendLine("   SET @Ds_Erro = ''")
+        lsb.AppendLine("   SET @No_Retorno = 0")
+        lsb.AppendLine("   GOTO FIM")
+        lsb.AppendLine("ERROS:")
+        lsb.AppendLine("   ROLLBACK")
+        lsb.AppendLine("   SET @No_Retorno = 1")
+        lsb.AppendLine("")
+        lsb.AppendLine("FIM:")
+        ' Closing and freeing run on both paths, and their empty catch blocks keep a cursor that
+        ' was never opened from changing the result.
+        lsb.AppendLine("   BEGIN TRY")
+        lsb.AppendLine("      CLOSE Db_Cursor01 --FECHA E LIMPA O CURSOR.")
+        lsb.AppendLine("   END TRY")
+        lsb.AppendLine("   BEGIN CATCH")
+        lsb.AppendLine("      ")
+        lsb.AppendLine("   END CATCH")
+        lsb.AppendLine("")
+        lsb.AppendLine("   BEGIN TRY")
+        lsb.AppendLine("      DEALLOCATE Db_Cursor01")
+        lsb.AppendLine("   END TRY")
+        lsb.AppendLine("   BEGIN CATCH")
+        lsb.AppendLine("      ")
+        lsb.AppendLine("   END CATCH ")
+        lsb.AppendLine("")
+        lsb.AppendLine("END")
+
+        Return lsb.ToString()
+
+    End Function
+
+End Class

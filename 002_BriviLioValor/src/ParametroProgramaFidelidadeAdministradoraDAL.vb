@@ -1,0 +1,5 @@
+Partial Class ParametroProgramaFidelidadeAdministradoraDAL
+
+#Region "CRUD"    
+#End Region
+End Class

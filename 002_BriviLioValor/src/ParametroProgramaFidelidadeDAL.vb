@@ -1,0 +1,5 @@
+Partial Class ParametroProgramaFidelidadeDAL
+
+#Region "CRUD"    
+#End Region
+End Class

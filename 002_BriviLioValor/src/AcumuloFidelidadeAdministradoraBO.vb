@@ -363,7 +363,7 @@ Public Class AcumuloFidelidadeAdministradoraBO
         End Set
     End Property
 
-    ReadOnly Property BDados As BriviLio.Valor.BancoDeDados
+    ReadOnly Property BDados As BriviLio.Valor.Comum.BancoDeDados
         Get
             Return _BDados
         End Get

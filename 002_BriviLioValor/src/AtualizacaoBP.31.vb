@@ -1,5 +1,5 @@
 Imports BriviLio.Valor.Comum
-Imports BriviLio.Valor.BancoDeDados
+Imports BriviLio.Valor.Comum.BancoDeDados
 Imports System.Transactions
 Imports BriviLio.Valor.Comum.Enumerador
 Imports DFe.Classes.Entidades

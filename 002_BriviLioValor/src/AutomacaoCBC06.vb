@@ -27,7 +27,7 @@ Public Class AutomacaoCBC06
     Private serverStream As NetworkStream = Nothing
     Private _boAutomacaobombaBO As AutomacaoBombaBO
     Private _noTipoPorta As TipoPortaAutomacao
-    Private _BDados As BriviLio.Valor.BancoDeDados
+    Private _BDados As BriviLio.Valor.Comum.BancoDeDados
 
 
     Private _bicoBO As BicoBO

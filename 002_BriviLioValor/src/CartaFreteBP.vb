@@ -17,27 +17,27 @@ Public Class CartaFreteBP
     Public Sub New(ByRef NoModuloSistema As Enumerador.ModuloSistema, ByRef UsuarioVO As Comum.UsuarioVO)
         Select Case NoModuloSistema
             Case 1
-                _BDados = New BriviLio.Valor.BancoDeDados(Enumerador.ModuloSistema.Valor_Motorista)
+                _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.Valor_Motorista)
             Case 2
-                _BDados = New BriviLio.Valor.BancoDeDados(Enumerador.ModuloSistema.Valor_Comercial)
+                _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.Valor_Comercial)
             Case 3
-                _BDados = New BriviLio.Valor.BancoDeDados(Enumerador.ModuloSistema.Valor_Financeiro)
+                _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.Valor_Financeiro)
             Case 4
-                _BDados = New BriviLio.Valor.BancoDeDados(Enumerador.ModuloSistema.ValorPos)
+                _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.ValorPos)
             Case 5
-                _BDados = New BriviLio.Valor.BancoDeDados(Enumerador.ModuloSistema.ValorAdm)
+                _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.ValorAdm)
             Case 11
-                _BDados = New BriviLio.Valor.BancoDeDados(Enumerador.ModuloSistema.Valor_Comum)
+                _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.Valor_Comum)
             Case 12
-                _BDados = New BriviLio.Valor.BancoDeDados(Enumerador.ModuloSistema.CTe)
+                _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.CTe)
             Case 16
-                _BDados = New BriviLio.Valor.BancoDeDados(Enumerador.ModuloSistema.SAT)
+                _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.SAT)
             Case 17
-                _BDados = New BriviLio.Valor.BancoDeDados(Enumerador.ModuloSistema.ValorWebAdm)
+                _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.ValorWebAdm)
             Case 18
-                _BDados = New BriviLio.Valor.BancoDeDados(Enumerador.ModuloSistema.Valor_Controlador)
+                _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.Valor_Controlador)
             Case 19
-                _BDados = New BriviLio.Valor.BancoDeDados(Enumerador.ModuloSistema.BriviLio_Balcao)
+                _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.BriviLio_Balcao)
         End Select
         Me._usuarioVO = UsuarioVO
     End Sub

@@ -260,7 +260,7 @@ Partial Public Class CartaoBO
     ''' <summary>
     ''' Later DAL calls go through the handle set here.
     ''' </summary>
-    Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.BancoDeDados)
+    Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados)
         _BDados = BDados
     End Sub
 

@@ -404,7 +404,7 @@ Public Class CartaoDALSqlServer
     ''' Runs the per-record PAF checksum update for the record named by its three keys; a zero key
     ''' is sent as NULL.
     ''' </summary>
-    Private Sub _atualizarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CartaoBO As BriviLio.Valor.CartaoBO) Implements ICartaoDAL._atualizarCheckSumDeRegistroPAF
+    Private Sub _atualizarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CartaoBO As BriviLio.Valor.CartaoBO) Implements ICartaoDAL._atualizarCheckSumDeRegistroPAF
 
 
         With BDados

@@ -161,7 +161,7 @@ Partial Public Class CartaoFidelidadeBO
 
 #End Region
 
-    Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.BancoDeDados)
+    Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados)
         _BDados = BDados
     End Sub
 

@@ -454,10 +454,10 @@ Public Class ChequeTrocoBO
     End Property
 
     ''' <summary>
-    '''  Define ou retorna uma instancia de BriviLio.Valor.BancoDeDados.
+    '''  Define ou retorna uma instancia de BriviLio.Valor.Comum.BancoDeDados.
     ''' </summary>
-    ''' <value>Valor BriviLio.Valor.BancoDeDados.</value>
-    ''' <returns>Uma instancia de BriviLio.Valor.BancoDeDados.</returns>
+    ''' <value>Valor BriviLio.Valor.Comum.BancoDeDados.</value>
+    ''' <returns>Uma instancia de BriviLio.Valor.Comum.BancoDeDados.</returns>
     Public ReadOnly Property BDados() As BancoDeDados
         Get
             Return _BDados

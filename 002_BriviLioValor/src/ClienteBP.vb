@@ -2,7 +2,7 @@ Imports BriviLio.Valor.Comum
 
 Partial Public Class ClienteBP
 
-    Private _BDados As BriviLio.Valor.BancoDeDados
+    Private _BDados As BriviLio.Valor.Comum.BancoDeDados
     Private _usuarioVO As BriviLio.Valor.Comum.UsuarioVO
     Private _usuarioSistemaVO As BriviLio.Valor.Comum.UsuarioVO
 

@@ -12,7 +12,7 @@ Public Class ConciliadoraCartaoDALSqlServer
     ''' The open reader is returned to the caller, who must close it. Until then it keeps the
     ''' connection busy for other commands.
     ''' </summary>
-    Private Function _consultar(ByRef BDados As BriviLio.Valor.BancoDeDados, Optional ByVal CdConciliadoraCartao as Integer = 0) as System.Data.Common.DbDataReader Implements IConciliadoraCartaoDAL._consultar
+    Private Function _consultar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, Optional ByVal CdConciliadoraCartao as Integer = 0) as System.Data.Common.DbDataReader Implements IConciliadoraCartaoDAL._consultar
 
         Dim SQL As String
         SQL = ConciliadoraCartaoDALSQL._consultarSQLSelect(CdConciliadoraCartao)
@@ -41,7 +41,7 @@ Public Class ConciliadoraCartaoDALSqlServer
 
     End Function
 
-    Private Function _obter(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CdConciliadoraCartao as Integer) as System.Data.Common.DbDataReader Implements IConciliadoraCartaoDAL._obter
+    Private Function _obter(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CdConciliadoraCartao as Integer) as System.Data.Common.DbDataReader Implements IConciliadoraCartaoDAL._obter
 
         Dim SQL As String
         SQL = ConciliadoraCartaoDALSQL._obterSQLSelect(CdConciliadoraCartao)
@@ -67,7 +67,7 @@ Public Class ConciliadoraCartaoDALSqlServer
 
     End Function
 
-    Private Sub _incluir(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef ConciliadoraCartaoBO As ConciliadoraCartaoBO) Implements IConciliadoraCartaoDAL._incluir
+    Private Sub _incluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef ConciliadoraCartaoBO As ConciliadoraCartaoBO) Implements IConciliadoraCartaoDAL._incluir
 
         With BDados
             Dim cmd As Data.Common.DbCommand = _consultarComandoIncluir(.Conexao)
@@ -101,7 +101,7 @@ Public Class ConciliadoraCartaoDALSqlServer
 
     End Sub
 
-    Private Sub _alterar(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef ConciliadoraCartaoBO As ConciliadoraCartaoBO) Implements IConciliadoraCartaoDAL._alterar
+    Private Sub _alterar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef ConciliadoraCartaoBO As ConciliadoraCartaoBO) Implements IConciliadoraCartaoDAL._alterar
 
          With BDados
             Dim cmd As Data.Common.DbCommand = _consultarComandoAtualizar(.Conexao)
@@ -133,7 +133,7 @@ Public Class ConciliadoraCartaoDALSqlServer
 
     End Sub
 
-    Private Sub _excluir(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CdConciliadoraCartao as Integer) Implements IConciliadoraCartaoDAL._excluir
+    Private Sub _excluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CdConciliadoraCartao as Integer) Implements IConciliadoraCartaoDAL._excluir
 
         With BDados
             ' The command builder only declares the parameter. Its value is assigned here.
@@ -153,7 +153,7 @@ Public Class ConciliadoraCartaoDALSqlServer
 
     End Sub
 
-    Private Function _existe(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CdConciliadoraCartao as Integer) as Boolean Implements IConciliadoraCartaoDAL._existe
+    Private Function _existe(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CdConciliadoraCartao as Integer) as Boolean Implements IConciliadoraCartaoDAL._existe
 
         Dim SQL As String
         SQL = ConciliadoraCartaoDALSQL._existeSQLSelect(CdConciliadoraCartao)
@@ -186,7 +186,7 @@ Public Class ConciliadoraCartaoDALSqlServer
 
     End Function
 
-    Private Function _consultarIdentificador(ByRef BDados As BriviLio.Valor.BancoDeDados) as Integer Implements IConciliadoraCartaoDAL._consultarIdentificador
+    Private Function _consultarIdentificador(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) as Integer Implements IConciliadoraCartaoDAL._consultarIdentificador
 
         Dim SQL As String
         SQL = ConciliadoraCartaoDALSQL._consultarSQLSelectIdentificador
@@ -204,7 +204,7 @@ Public Class ConciliadoraCartaoDALSqlServer
 
     End Function
 
-    Private Function _obterNoCheckSum(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CdConciliadoraCartao as Integer) as Integer Implements IConciliadoraCartaoDAL._obterNoCheckSum
+    Private Function _obterNoCheckSum(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CdConciliadoraCartao as Integer) as Integer Implements IConciliadoraCartaoDAL._obterNoCheckSum
 
         Dim SQL As String
         SQL = ConciliadoraCartaoDALSQL._obterNoCheckSumSQLSelect(CdConciliadoraCartao)

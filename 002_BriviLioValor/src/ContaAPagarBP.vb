@@ -5,7 +5,7 @@ Imports BriviLio.Valor.OFX
 
 Public Class ContaAPagarBP
 
-    Private _BDados As BriviLio.Valor.BancoDeDados
+    Private _BDados As BriviLio.Valor.Comum.BancoDeDados
     Private _usuarioVO As UsuarioVO
 
     Public Delegate Sub AndamentoContaAPagarEventHandler(ByVal DsAndamento As String)

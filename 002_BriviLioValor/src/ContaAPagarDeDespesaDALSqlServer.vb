@@ -115,7 +115,7 @@ Public Class ContaAPagarDeDespesaDALSqlServer
         End Try
     End Function
 
-    Private Sub IContaAPagarDeDespesaDAL_Incluir(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef ContaAPagarDeDespesaBO As BriviLio.Valor.ContaAPagarDeDespesaBO) Implements IContaAPagarDeDespesaDAL._incluir
+    Private Sub IContaAPagarDeDespesaDAL_Incluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef ContaAPagarDeDespesaBO As BriviLio.Valor.ContaAPagarDeDespesaBO) Implements IContaAPagarDeDespesaDAL._incluir
 
         Dim comando As DbCommand = _consultarComandoIncluir(BDados.Conexao)
         With ContaAPagarDeDespesaBO
@@ -159,7 +159,7 @@ Public Class ContaAPagarDeDespesaDALSqlServer
         End Try
     End Sub
 
-    Private Sub IContaAPagarDeDespesaDAL_Alterar(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef ContaAPagarDeDespesaBO As BriviLio.Valor.ContaAPagarDeDespesaBO) Implements IContaAPagarDeDespesaDAL._alterar
+    Private Sub IContaAPagarDeDespesaDAL_Alterar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef ContaAPagarDeDespesaBO As BriviLio.Valor.ContaAPagarDeDespesaBO) Implements IContaAPagarDeDespesaDAL._alterar
 
         ' The update command carries the same four parameters as the insert; which columns act
         ' as the key is decided by the SQL text.
@@ -199,7 +199,7 @@ Public Class ContaAPagarDeDespesaDALSqlServer
         End Try
     End Sub
 
-    Private Sub IContaAPagarDeDespesaDAL_Excluir(ByRef BDados As BriviLio.Valor.BancoDeDados, _
+    Private Sub IContaAPagarDeDespesaDAL_Excluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, _
                                                ByRef CdPessoaUsuaria As Int32, _
                                                ByRef NoContasAPagar As Int32, _
                                                ByRef NoDespesa As Int32) Implements IContaAPagarDeDespesaDAL._excluir
@@ -224,7 +224,7 @@ Public Class ContaAPagarDeDespesaDALSqlServer
     ''' This reports whether a matching row exists. Keys passed as zero are left out of the
     ''' filter by the same rule as _consultar.
     ''' </summary>
-    Private Function IContaAPagarDeDespesaDAL_existe(ByRef BDados As BriviLio.Valor.BancoDeDados, _
+    Private Function IContaAPagarDeDespesaDAL_existe(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, _
                                                    ByRef CdPessoaUsuaria As Int32, _
                                                    ByRef NoContasAPagar As Int32, _
                                                    ByRef NoDespesa As Int32) As Boolean Implements IContaAPagarDeDespesaDAL._existe
@@ -278,7 +278,7 @@ Public Class ContaAPagarDeDespesaDALSqlServer
     ''' The single value from _consultarSQLSelectIdentificador is converted to Int32. When no
     ''' row is returned, ExecuteScalar gives Nothing and the result is 0.
     ''' </summary>
-    Private Function IContaAPagarDeDespesaDAL_ConsultarIdentificador(ByRef BDados As BriviLio.Valor.BancoDeDados) As Int32 Implements IContaAPagarDeDespesaDAL._consultarIdentificador
+    Private Function IContaAPagarDeDespesaDAL_ConsultarIdentificador(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Int32 Implements IContaAPagarDeDespesaDAL._consultarIdentificador
         Dim queryString As String = ContaAPagarDeDespesaDALSQL._consultarSQLSelectIdentificador()
 
         Dim comando As New SqlCommand(queryString, BDados.Conexao)
@@ -349,7 +349,7 @@ Public Class ContaAPagarDeDespesaDALSqlServer
     ''' This stores the checksum of one record, identified by its three keys. Zero keys are sent
     ''' as NULL and then match no row by equality.
     ''' </summary>
-    Private Sub IContaAPagarDeDespesaDAL_AtualizarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef ContaAPagarDeDespesaBO As BriviLio.Valor.ContaAPagarDeDespesaBO) Implements IContaAPagarDeDespesaDAL._atualizarCheckSumDeRegistroPAF
+    Private Sub IContaAPagarDeDespesaDAL_AtualizarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef ContaAPagarDeDespesaBO As BriviLio.Valor.ContaAPagarDeDespesaBO) Implements IContaAPagarDeDespesaDAL._atualizarCheckSumDeRegistroPAF
         Dim comando As DbCommand = _obterComandoCheckSumDeRegistroPAF(BDados.Conexao)
 
         With ContaAPagarDeDespesaBO
@@ -385,7 +385,7 @@ Public Class ContaAPagarDeDespesaDALSqlServer
     ''' <summary>
     ''' This runs with no parameters, so it acts on the table checksum as a whole.
     ''' </summary>
-    Private Sub IContaAPagarDeDespesaDAL_AtualizarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.BancoDeDados) Implements IContaAPagarDeDespesaDAL._atualizarCheckSumDeTabelaPAF
+    Private Sub IContaAPagarDeDespesaDAL_AtualizarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) Implements IContaAPagarDeDespesaDAL._atualizarCheckSumDeTabelaPAF
         Dim comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
 
         Try
@@ -397,7 +397,7 @@ Public Class ContaAPagarDeDespesaDALSqlServer
         End Try
     End Sub
 
-    Private Function IContaAPagarDeDespesaDAL_ValidarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.BancoDeDados) As Boolean Implements IContaAPagarDeDespesaDAL._validarCheckSumDeTabelaPAF
+    Private Function IContaAPagarDeDespesaDAL_ValidarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Boolean Implements IContaAPagarDeDespesaDAL._validarCheckSumDeTabelaPAF
 
         ' The validation query takes no parameters; the table is valid only when it returns 0.
         Dim queryString As String = ContaAPagarDeDespesaDALSQL._selectValidarCheckSumDeTabelaPAFSQL()
@@ -425,7 +425,7 @@ Public Class ContaAPagarDeDespesaDALSqlServer
     ''' The parameters are declared here, not in a helper. Their names must match the text from
     ''' _selectValidarCheckSumDeRegistroPAFSQL.
     ''' </summary>
-    Private Function IContaAPagarDeDespesaDAL_ValidarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef ContaAPagarDeDespesaBO As BriviLio.Valor.ContaAPagarDeDespesaBO) As Boolean Implements IContaAPagarDeDespesaDAL._validarCheckSumDeRegistroPAF
+    Private Function IContaAPagarDeDespesaDAL_ValidarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef ContaAPagarDeDespesaBO As BriviLio.Valor.ContaAPagarDeDespesaBO) As Boolean Implements IContaAPagarDeDespesaDAL._validarCheckSumDeRegistroPAF
 
         Dim queryString As String = ContaAPagarDeDespesaDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
 

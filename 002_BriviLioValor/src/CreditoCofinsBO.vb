@@ -29,7 +29,7 @@ Public Class CreditoCofinsBO
     Private _noEdicaoObjeto As TipoEdicao
     Private _icSincronizando As Boolean
 
-    Private _BDados As BriviLio.Valor.BancoDeDados
+    Private _BDados As BriviLio.Valor.Comum.BancoDeDados
     ''' <summary>
     ''' Starts False, since Nothing for a Boolean is False. Setters raise it only when the value
     ''' really differs, so assigning the same value again leaves it alone.
@@ -40,7 +40,7 @@ Public Class CreditoCofinsBO
     ''' Friend, so instances are created only inside this assembly. The database object is only
     ''' stored here.
     ''' </summary>
-    Friend Sub New(ByRef BDados As BriviLio.Valor.BancoDeDados)
+    Friend Sub New(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados)
         MyBase.New()
         _BDados = BDados
     End Sub
@@ -239,7 +239,7 @@ Public Class CreditoCofinsBO
         End Set
     End Property
 
-    Public ReadOnly Property BDados() As BriviLio.Valor.BancoDeDados
+    Public ReadOnly Property BDados() As BriviLio.Valor.Comum.BancoDeDados
         Get
             Return _BDados
         End Get
@@ -273,7 +273,7 @@ Public Class CreditoCofinsBO
     ''' <summary>
     ''' Later DAL calls on this object use the database given here.
     ''' </summary>
-    Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.BancoDeDados)
+    Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados)
         _BDados = BDados
     End Sub
 

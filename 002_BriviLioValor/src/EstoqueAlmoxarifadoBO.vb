@@ -251,7 +251,7 @@ End Function
 ''' Altera o objeto de banco de dados da classe
 '''</summary>
 '''<param name="BDados"> objeto de conexão com banco de dados </param>
-Public Sub DefinirBDados (ByRef BDados As BriviLio.Valor.BancoDeDados )
+Public Sub DefinirBDados (ByRef BDados As BriviLio.Valor.Comum.BancoDeDados )
 	_BDados = BDados
 End Sub
 

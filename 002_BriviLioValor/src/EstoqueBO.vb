@@ -45,7 +45,7 @@ Public Class EstoqueBO
 
 	Private _icSincronizando As Boolean
 
-	Private _BDados As BriviLio.Valor.BancoDeDados
+	Private _BDados As BriviLio.Valor.Comum.BancoDeDados
 	''' <summary>
 	''' Starts False. Only the tracked property setters raise it, and only when the new value
 	''' differs, so assigning the same value leaves the object unchanged.
@@ -57,7 +57,7 @@ Public Class EstoqueBO
 	''' Instances can only be created inside this assembly. The data context given here is
 	''' shared with every clone made by _clonarObjeto.
 	''' </summary>
-	Friend Sub New(ByRef BDados As BriviLio.Valor.BancoDeDados)
+	Friend Sub New(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados)
 		_BDados = BDados
 	End Sub
 	#End Region
@@ -285,7 +285,7 @@ Public Class EstoqueBO
 			_icSincronizando = value
 		End Set
 	End Property
-	Public ReadOnly Property BDados() As BriviLio.Valor.BancoDeDados
+	Public ReadOnly Property BDados() As BriviLio.Valor.Comum.BancoDeDados
 		Get
 			Return _BDados
 		End Get
@@ -324,7 +324,7 @@ Public Class EstoqueBO
 		Return _icFoiAtualizado
 	End Function
 
-	Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.BancoDeDados)
+	Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados)
 		_BDados = BDados
 	End Sub
 	#End Region

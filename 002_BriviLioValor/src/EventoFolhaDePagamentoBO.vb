@@ -2,7 +2,7 @@ Option Explicit On
 
 Imports BriviLio.Valor.Comum
 
-Imports BriviLio.Valor.BancoDeDados
+Imports BriviLio.Valor.Comum.BancoDeDados
 Imports BriviLio.Valor.Comum.Enumerador
 Imports System.Data.Common
 

@@ -24,7 +24,7 @@ Public Class FolhaDePagamentoBO
     ''' </summary>
     Private _noEdicaoObjeto As BriviLio.Valor.Comum.Enumerador.TipoEdicao
     Private _icSincronizando As Boolean
-    Private _BDados As Controladora.BancoDeDados
+    Private _BDados As Comum.BancoDeDados
     ''' <summary>
     ''' Nothing on a Boolean is False, so a new object starts as unchanged. Only a setter that
     ''' receives a different value sets this flag, and _consultar clears it after loading.
@@ -35,7 +35,7 @@ Public Class FolhaDePagamentoBO
     ''' The connection object is kept as given and handed to every child object and expense built
     ''' here, so they all run on it.
     ''' </summary>
-    Friend Sub New(ByRef BDados As Controladora.BancoDeDados)
+    Friend Sub New(ByRef BDados As Comum.BancoDeDados)
         _BDados = BDados
     End Sub
 
@@ -158,7 +158,7 @@ Public Class FolhaDePagamentoBO
             _icSincronizando = value
         End Set
     End Property
-    Public ReadOnly Property BDados As Controladora.BancoDeDados
+    Public ReadOnly Property BDados As Comum.BancoDeDados
         Get
             Return _BDados
         End Get
@@ -185,7 +185,7 @@ Public Class FolhaDePagamentoBO
         Return _icFoiAtualizado
     End Function
 
-    Public Sub DefinirBDados(ByRef BDados As Controladora.BancoDeDados)
+    Public Sub DefinirBDados(ByRef BDados As Comum.BancoDeDados)
         _BDados = BDados
     End Sub
 

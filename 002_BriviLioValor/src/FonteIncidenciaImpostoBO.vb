@@ -17,7 +17,7 @@ Private _noPrioridade As Integer
 Private _noCheckSum As Integer
 Private _noEdicaoObjeto As Valor.Comum.Enumerador.TipoEdicao
 Private _icSincronizando As Boolean
-Private _BDados As Valor.BancoDeDados
+Private _BDados As Valor.Comum.BancoDeDados
 Private _icFoiAtualizado As Boolean = False
 
 #End Region
@@ -91,7 +91,7 @@ Public Property IcSincronizando As Boolean
         Me._icSincronizando = value
     End Set
 End Property
-Public ReadOnly Property BDados As Valor.BancoDeDados
+Public ReadOnly Property BDados As Valor.Comum.BancoDeDados
     Get
         Return _BDados
     End Get

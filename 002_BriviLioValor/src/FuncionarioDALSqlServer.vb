@@ -865,7 +865,7 @@ Public Class FuncionarioDALSqlServer
 	''' <summary>
 	''' Returns the stored checksum for one employee.
 	''' </summary>
-	Private Function _obterNoCheckSum(ByRef BDados As Global.BriviLio.Valor.BancoDeDados, ByRef CdFuncionario As Integer, ByRef CdPessoaUsuaria As Integer) As Integer Implements Global.BriviLio.Valor.IFuncionarioDAL._obterNoCheckSum
+	Private Function _obterNoCheckSum(ByRef BDados As Global.BriviLio.Valor.Comum.BancoDeDados, ByRef CdFuncionario As Integer, ByRef CdPessoaUsuaria As Integer) As Integer Implements Global.BriviLio.Valor.IFuncionarioDAL._obterNoCheckSum
 		' Declara a consulta.
 		Dim _Sql As String = FuncionarioDALSQL._obterNoCheckSumSQLSelect(CdFuncionario, CdPessoaUsuaria)
 
@@ -913,7 +913,7 @@ Public Class FuncionarioDALSqlServer
 	''' <summary>
 	''' Runs the record checksum update for one employee, keyed by person code.
 	''' </summary>
-	Private Sub _atualizarCheckSumDeRegistroPAF(ByRef BDados As Global.BriviLio.Valor.BancoDeDados, ByRef FuncionarioBO As Global.BriviLio.Valor.FuncionarioBO) Implements Global.BriviLio.Valor.IFuncionarioDAL._atualizarCheckSumDeRegistroPAF
+	Private Sub _atualizarCheckSumDeRegistroPAF(ByRef BDados As Global.BriviLio.Valor.Comum.BancoDeDados, ByRef FuncionarioBO As Global.BriviLio.Valor.FuncionarioBO) Implements Global.BriviLio.Valor.IFuncionarioDAL._atualizarCheckSumDeRegistroPAF
 		Dim _Comando As System.Data.Common.DbCommand
 		_Comando = Me._obterComandoCheckSumDeRegistroPAF(BDados.Conexao)
 
@@ -950,7 +950,7 @@ Public Class FuncionarioDALSqlServer
 	''' <summary>
 	''' Runs the table-level checksum update, which takes no key.
 	''' </summary>
-	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As Global.BriviLio.Valor.BancoDeDados) Implements Global.BriviLio.Valor.IFuncionarioDAL._atualizarCheckSumDeTabelaPAF
+	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As Global.BriviLio.Valor.Comum.BancoDeDados) Implements Global.BriviLio.Valor.IFuncionarioDAL._atualizarCheckSumDeTabelaPAF
 
 		Dim _Comando As System.Data.Common.DbCommand
 		' The command from this builder declares no parameters, so nothing is assigned before
@@ -978,7 +978,7 @@ Public Class FuncionarioDALSqlServer
 	''' <summary>
 	''' True only when the validation query returns zero.
 	''' </summary>
-	Private Function _validarCheckSumDeTabelaPAF(ByRef BDados As Global.BriviLio.Valor.BancoDeDados) As Boolean Implements Global.BriviLio.Valor.IFuncionarioDAL._validarCheckSumDeTabelaPAF
+	Private Function _validarCheckSumDeTabelaPAF(ByRef BDados As Global.BriviLio.Valor.Comum.BancoDeDados) As Boolean Implements Global.BriviLio.Valor.IFuncionarioDAL._validarCheckSumDeTabelaPAF
 		' Declara a consulta.
 		Dim _Sql As String = FuncionarioDALSQL._selectValidarCheckSumDeTabelaPAFSQL()
 
@@ -1007,7 +1007,7 @@ Public Class FuncionarioDALSqlServer
 	''' <summary>
 	''' Checks the stored checksum of one employee, keyed by person code.
 	''' </summary>
-	Private Function _validarCheckSumDeRegistroPAF(ByRef BDados As Global.BriviLio.Valor.BancoDeDados, ByRef FuncionarioBO As Global.BriviLio.Valor.FuncionarioBO) As Boolean Implements Global.BriviLio.Valor.IFuncionarioDAL._validarCheckSumDeRegistroPAF
+	Private Function _validarCheckSumDeRegistroPAF(ByRef BDados As Global.BriviLio.Valor.Comum.BancoDeDados, ByRef FuncionarioBO As Global.BriviLio.Valor.FuncionarioBO) As Boolean Implements Global.BriviLio.Valor.IFuncionarioDAL._validarCheckSumDeRegistroPAF
 		' Declara a consulta.
 		Dim _Sql As String = FuncionarioDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
 

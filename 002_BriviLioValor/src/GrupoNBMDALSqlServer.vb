@@ -13,7 +13,7 @@ Public Class GrupoNBMDALSqlServer
     Public Sub New()
         ' NOP
     End Sub
-    Private Function _consultar(ByRef BDados As BriviLio.Valor.BancoDeDados, Optional ByVal CdGrupoNBM As Integer = 0) As Data.Common.DbDataReader Implements IGrupoNBMDAL._consultar
+    Private Function _consultar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, Optional ByVal CdGrupoNBM As Integer = 0) As Data.Common.DbDataReader Implements IGrupoNBMDAL._consultar
 
         Dim comandoSQL As String = Nothing ' Inicializando a instrução SQL
         comandoSql = GrupoNBMDALSQL._consultarSQLSelect(CdGrupoNBM)
@@ -41,7 +41,7 @@ Public Class GrupoNBMDALSqlServer
     ''' <summary>
     ''' The returned reader stays open and belongs to the caller, as in _consultar.
     ''' </summary>
-    Private Function _obter(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CdGrupoNBM As Integer) As Data.Common.DbDataReader Implements IGrupoNBMDAL._obter
+    Private Function _obter(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CdGrupoNBM As Integer) As Data.Common.DbDataReader Implements IGrupoNBMDAL._obter
         Dim comandoSQL As String = Nothing ' Inicializando a instrução SQL
         comandoSql = GrupoNBMDALSQL._obterSQLSelect(CdGrupoNBM)
         Dim cmdGrupoNBM As New SqlCommand(comandoSql, BDados.Conexao)
@@ -63,7 +63,7 @@ Public Class GrupoNBMDALSqlServer
 
     End Function
 
-    Private Sub _incluir(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef GrupoNBMBO As BriviLio.Valor.GrupoNBMBO) Implements IGrupoNBMDAL._incluir
+    Private Sub _incluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef GrupoNBMBO As BriviLio.Valor.GrupoNBMBO) Implements IGrupoNBMDAL._incluir
 
         ' The command only declares the parameters; their values are filled in below from the
         ' business object.
@@ -101,7 +101,7 @@ Public Class GrupoNBMDALSqlServer
         End Try
     End Sub
 
-    Private Sub _alterar(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef GrupoNBMBO As BriviLio.Valor.GrupoNBMBO) Implements IGrupoNBMDAL._alterar
+    Private Sub _alterar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef GrupoNBMBO As BriviLio.Valor.GrupoNBMBO) Implements IGrupoNBMDAL._alterar
 
         Dim GrupoNBMCommand As Data.Common.DbCommand = _consultarComandoAtualizar(BDados.Conexao)
         With GrupoNBMBO
@@ -134,7 +134,7 @@ Public Class GrupoNBMDALSqlServer
         End Try
     End Sub
 
-    Private Sub _excluir(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CdGrupoNBM As Integer) Implements IGrupoNBMDAL._excluir
+    Private Sub _excluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CdGrupoNBM As Integer) Implements IGrupoNBMDAL._excluir
 
         Dim GrupoNBMMCommand As Data.Common.DbCommand = _consultarComandoExcluir(BDados.Conexao, CdGrupoNBM)
         ' _consultarComandoExcluir only declares @Cd_GrupoNBM, so the value must be assigned here
@@ -153,7 +153,7 @@ Public Class GrupoNBMDALSqlServer
     ''' <summary>
     ''' The result depends only on the first column of the first row, read as text.
     ''' </summary>
-    Private Function _existe(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CdGrupoNBM As Integer) As Boolean Implements IGrupoNBMDAL._existe
+    Private Function _existe(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CdGrupoNBM As Integer) As Boolean Implements IGrupoNBMDAL._existe
         Dim result As String ' Vou utilizar para carregar o resultado do Executar Consulta antes de comparar. Ficou mais legível.
         Dim comandoSQL As String = Nothing ' Inicializando a instrução SQL
 
@@ -190,7 +190,7 @@ Public Class GrupoNBMDALSqlServer
     ''' CInt(Nothing) is 0, so an empty result returns 0. A NULL (DBNull) result makes CInt throw
     ''' InvalidCastException.
     ''' </summary>
-    Private Function _consultarIdentificador(ByRef BDados As BriviLio.Valor.BancoDeDados) As Integer Implements IGrupoNBMDAL._consultarIdentificador
+    Private Function _consultarIdentificador(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Integer Implements IGrupoNBMDAL._consultarIdentificador
 
         Dim sqlScript As String
 
@@ -211,7 +211,7 @@ Public Class GrupoNBMDALSqlServer
     ''' <summary>
     ''' A NULL result returns 0 instead of failing in CInt.
     ''' </summary>
-    Private Function _obterNoCheckSum(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CdGrupoNBM As Integer) As Integer Implements IGrupoNBMDAL._obterNoCheckSum
+    Private Function _obterNoCheckSum(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CdGrupoNBM As Integer) As Integer Implements IGrupoNBMDAL._obterNoCheckSum
         Dim comandoSQL As String = Nothing ' Inicializando a instrução SQL
         comandoSQL = GrupoNBMDALSQL._obterNoCheckSumSQLSelect(CdGrupoNBM)
         Dim cmdGrupoNBM As New SqlCommand(comandoSQL, BDados.Conexao)
@@ -243,7 +243,7 @@ Public Class GrupoNBMDALSqlServer
     ''' Only the record's code is sent; the checksum for that record is worked out by the SQL from
     ''' _selectUpDateCheckSumDeRegistroPAFSQL.
     ''' </summary>
-    Private Sub _atualizarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef GrupoNBMBO As BriviLio.Valor.GrupoNBMBO) Implements IGrupoNBMDAL._atualizarCheckSumDeRegistroPAF
+    Private Sub _atualizarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef GrupoNBMBO As BriviLio.Valor.GrupoNBMBO) Implements IGrupoNBMDAL._atualizarCheckSumDeRegistroPAF
 
         Dim SqlCmmand As Data.Common.DbCommand = _obterComandoCheckSumDeRegistroPAF(BDados.Conexao)
 
@@ -266,7 +266,7 @@ Public Class GrupoNBMDALSqlServer
     ''' <summary>
     ''' No parameters are used; the whole table's checksum is refreshed by the SQL text alone.
     ''' </summary>
-    Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.BancoDeDados) Implements IGrupoNBMDAL._atualizarCheckSumDeTabelaPAF
+    Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) Implements IGrupoNBMDAL._atualizarCheckSumDeTabelaPAF
 
         Dim SqlCmmand As Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
 
@@ -285,7 +285,7 @@ Public Class GrupoNBMDALSqlServer
     ''' The table counts as valid only when the query's first value equals 0; any other value
     ''' returns False.
     ''' </summary>
-    Private Function _validarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.BancoDeDados) As Boolean Implements IGrupoNBMDAL._validarCheckSumDeTabelaPAF
+    Private Function _validarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Boolean Implements IGrupoNBMDAL._validarCheckSumDeTabelaPAF
 
 
         Dim sqlScript As String
@@ -311,7 +311,7 @@ Public Class GrupoNBMDALSqlServer
     ''' The record is valid only when the query returns 0 for this code. icValido starts False,
     ''' which is a Boolean's default.
     ''' </summary>
-    Private Function _validarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef GrupoNBMBO As BriviLio.Valor.GrupoNBMBO) As Boolean Implements IGrupoNBMDAL._validarCheckSumDeRegistroPAF
+    Private Function _validarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef GrupoNBMBO As BriviLio.Valor.GrupoNBMBO) As Boolean Implements IGrupoNBMDAL._validarCheckSumDeRegistroPAF
 
         Dim sqlScript As String
         sqlScript = GrupoNBMDALSQL._selectValidarCheckSumDeRegistroPAFSQL()

@@ -23,6 +23,6 @@ Public Interface IItemTransferenciaAlmoxarifadoDAL
     ''' BancoDeDados is written with its full namespace, but inside BriviLio.Valor it names the same
     ''' type used elsewhere.
     ''' </summary>
-    Function _obterNoItemTransferenciaAlmoxarifado(ByRef BDados As BriviLio.Valor.BancoDeDados, ByVal CdPessoaUsuaria As Integer, ByVal CdTransferenciaAlmoxarifado As Integer) As Integer
+    Function _obterNoItemTransferenciaAlmoxarifado(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByVal CdPessoaUsuaria As Integer, ByVal CdTransferenciaAlmoxarifado As Integer) As Integer
 
 End Interface

@@ -23,27 +23,27 @@ Public Class IdentificacaoECFBP
     Public Sub New(ByRef NoModuloSistema As Comum.Enumerador.ModuloSistema, ByRef UsuarioVO As Comum.UsuarioVO)
         Select Case NoModuloSistema
             Case Valor.Comum.Enumerador.ModuloSistema.BD_CMS
-                Me._BDados = New Valor.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.BD_CMS, "")
+                Me._BDados = New Valor.Comum.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.BD_CMS, "")
             Case Valor.Comum.Enumerador.ModuloSistema.BD_Controle
-                Me._BDados = New Valor.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.BD_Controle, "")
+                Me._BDados = New Valor.Comum.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.BD_Controle, "")
             Case Valor.Comum.Enumerador.ModuloSistema.Moar
-                Me._BDados = New Valor.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.Moar, "")
+                Me._BDados = New Valor.Comum.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.Moar, "")
             Case Valor.Comum.Enumerador.ModuloSistema.SICTF
-                Me._BDados = New Valor.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.SICTF, "")
+                Me._BDados = New Valor.Comum.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.SICTF, "")
             Case Valor.Comum.Enumerador.ModuloSistema.Financeiro
-                Me._BDados = New Valor.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.Financeiro, "")
+                Me._BDados = New Valor.Comum.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.Financeiro, "")
             Case Valor.Comum.Enumerador.ModuloSistema.LogisticaReversa
-                Me._BDados = New Valor.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.LogisticaReversa, "")
+                Me._BDados = New Valor.Comum.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.LogisticaReversa, "")
             Case Valor.Comum.Enumerador.ModuloSistema.SNCMS
-                Me._BDados = New Valor.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.SNCMS, "")
+                Me._BDados = New Valor.Comum.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.SNCMS, "")
             Case Valor.Comum.Enumerador.ModuloSistema.Nimbi
-                Me._BDados = New Valor.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.Nimbi, "")
+                Me._BDados = New Valor.Comum.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.Nimbi, "")
             Case Valor.Comum.Enumerador.ModuloSistema.Nimbi2
-                Me._BDados = New Valor.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.Nimbi2, "")
+                Me._BDados = New Valor.Comum.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.Nimbi2, "")
             Case Valor.Comum.Enumerador.ModuloSistema.Valor
-                Me._BDados = New Valor.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.Valor, "")
+                Me._BDados = New Valor.Comum.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.Valor, "")
             Case Valor.Comum.Enumerador.ModuloSistema.Variás
-                Me._BDados = New Valor.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.Variás, "")
+                Me._BDados = New Valor.Comum.BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.Variás, "")
         End Select
         Me._usuarioVO = UsuarioVO
     End Sub

@@ -66,10 +66,10 @@ Public Class ImpostoBP
 #End Region
 
 #Region "Propriedades"
-    Private _BDados As BriviLio.Valor.BancoDeDados
+    Private _BDados As BriviLio.Valor.Comum.BancoDeDados
     Private _usuarioVO As BriviLio.Valor.Comum.UsuarioVO
 
-    Public ReadOnly Property BDados As BriviLio.Valor.BancoDeDados
+    Public ReadOnly Property BDados As BriviLio.Valor.Comum.BancoDeDados
         Get
             Return _BDados
         End Get

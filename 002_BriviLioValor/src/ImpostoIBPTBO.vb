@@ -248,7 +248,7 @@ Public Class ImpostoIBPTBO
     ''' <summary>
     ''' Definição da base de dados
     ''' </summary>
-    ''' <returns>BriviLio.Valor.BancoDeDados</returns>
+    ''' <returns>BriviLio.Valor.Comum.BancoDeDados</returns>
     Public ReadOnly Property BDados() As BancoDeDados
         Get
             Return _BDados

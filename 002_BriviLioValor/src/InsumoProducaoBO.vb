@@ -218,7 +218,7 @@ Public Class InsumoProducaoBO
     ''' <summary>
     ''' Definição da base de dados
     ''' </summary>
-    ''' <returns>BriviLio.Valor.BancoDeDados</returns>
+    ''' <returns>BriviLio.Valor.Comum.BancoDeDados</returns>
     Public ReadOnly Property BDados() As BancoDeDados
         Get
             Return _BDados

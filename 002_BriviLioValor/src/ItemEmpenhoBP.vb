@@ -50,7 +50,7 @@ Public Class ItemEmpenhoBP
     End Property
 #End Region
 
-    Friend Sub New(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef UsuarioVO As BriviLio.Valor.Comum.UsuarioVO)
+    Friend Sub New(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef UsuarioVO As BriviLio.Valor.Comum.UsuarioVO)
         _BDados = BDados
         _usuarioVO = UsuarioVO
     End Sub

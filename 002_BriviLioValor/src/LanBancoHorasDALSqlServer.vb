@@ -20,7 +20,7 @@ Public Class LanBancoHorasDALSqlServer
     ''' Returns a reader over the entries matching the filters given. Each filter left at zero
     ''' or Nothing is left out of the parameter list.
     ''' </summary>
-    Private Function _consultar(ByRef BDados As BriviLio.Valor.BancoDeDados _
+    Private Function _consultar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados _
                                 , Optional ByVal CdFuncionario As Int32 = Nothing _
                                 , Optional ByVal CdPessoaUsuaria As Int32 = Nothing _
                                 , Optional ByVal DtLancamento As DateTime = Nothing _
@@ -94,7 +94,7 @@ Public Class LanBancoHorasDALSqlServer
     ''' Takes the full key, but a key part equal to zero or Nothing is still left out of the
     ''' parameters, as in _consultar.
     ''' </summary>
-    Private Function _obter(ByRef BDados As BriviLio.Valor.BancoDeDados _
+    Private Function _obter(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados _
                     , ByRef CdFuncionario As Int32 _
                     , ByRef CdPessoaUsuaria As Int32 _
                     , ByRef DtLancamento As DateTime _
@@ -153,7 +153,7 @@ Public Class LanBancoHorasDALSqlServer
     ''' Inserts one entry. Every column parameter is always set, either to the BO value or to
     ''' NULL.
     ''' </summary>
-    Private Sub _incluir(ByRef BDados As BriviLio.Valor.BancoDeDados _
+    Private Sub _incluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados _
                     , ByRef LanBancoHorasBO As BriviLio.Valor.LanBancoHorasBO _
                    ) Implements ILanBancoHorasDAL._incluir
 
@@ -229,7 +229,7 @@ Public Class LanBancoHorasDALSqlServer
     ''' <summary>
     ''' Updates one entry. All ten parameters are always set, key columns included.
     ''' </summary>
-    Private Sub _alterar(ByRef BDados As BriviLio.Valor.BancoDeDados _
+    Private Sub _alterar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados _
                     , ByRef LanBancoHorasBO As BriviLio.Valor.LanBancoHorasBO _
                    ) Implements ILanBancoHorasDAL._alterar
 
@@ -303,7 +303,7 @@ Public Class LanBancoHorasDALSqlServer
     ''' <summary>
     ''' Deletes the entry with the given key.
     ''' </summary>
-    Private Sub _excluir(ByRef BDados As BriviLio.Valor.BancoDeDados _
+    Private Sub _excluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados _
                     , ByRef CdFuncionario As Int32 _
                     , ByRef CdPessoaUsuaria As Int32 _
                     , ByRef DtLancamento As DateTime _
@@ -345,7 +345,7 @@ Public Class LanBancoHorasDALSqlServer
     ''' True when the query returns a first column with text. The key parts follow the same
     ''' zero-means-absent rule as the lookups.
     ''' </summary>
-    Private Function _existe(ByRef BDados As BriviLio.Valor.BancoDeDados _
+    Private Function _existe(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados _
                     , ByRef CdFuncionario As Int32 _
                     , ByRef CdPessoaUsuaria As Int32 _
                     , ByRef DtLancamento As DateTime _
@@ -409,7 +409,7 @@ Public Class LanBancoHorasDALSqlServer
     ''' <summary>
     ''' Returns the scalar from the identifier query as an Int32. No parameters are sent.
     ''' </summary>
-    Private Function _consultarIdentificador(ByRef BDados As BriviLio.Valor.BancoDeDados _
+    Private Function _consultarIdentificador(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados _
                    ) As Int32 Implements BriviLio.Valor.ILanBancoHorasDAL._consultarIdentificador
         Dim strSQL As String = LanBancoHorasDALSQL._consultarSQLSelectIdentificador()
         Dim comando As New SqlCommand(strSQL, BDados.Conexao)
@@ -434,7 +434,7 @@ Public Class LanBancoHorasDALSqlServer
     ''' Reads the stored record checksum for one key. A NULL checksum or a missing row both come
     ''' back as 0.
     ''' </summary>
-    Private Function _obterNoCheckSum(ByRef BDados As BriviLio.Valor.BancoDeDados _
+    Private Function _obterNoCheckSum(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados _
                     , ByRef CdFuncionario As Int32 _
                     , ByRef CdPessoaUsuaria As Int32 _
                     , ByRef DtLancamento As DateTime _
@@ -497,7 +497,7 @@ Public Class LanBancoHorasDALSqlServer
     ''' Recomputes the record checksum for the BO's key. Key parts at zero or Nothing are sent
     ''' as NULL.
     ''' </summary>
-    Private Sub _atualizarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.BancoDeDados _
+    Private Sub _atualizarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados _
                      , ByRef LanBancoHorasBO As BriviLio.Valor.LanBancoHorasBO _
                     ) Implements BriviLio.Valor.ILanBancoHorasDAL._atualizarCheckSumDeRegistroPAF
         ' Only the four key values are sent, so the checksum can only be derived from what is
@@ -538,7 +538,7 @@ Public Class LanBancoHorasDALSqlServer
 #End Region
 
 #Region "Atualizar o CheckSum da TabelaPAF"
-    Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.BancoDeDados _
+    Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados _
                     ) Implements BriviLio.Valor.ILanBancoHorasDAL._atualizarCheckSumDeTabelaPAF
         ' No parameters are sent, so the result depends only on the table's current contents.
         ' Run it after the rows it should cover have been written.
@@ -559,7 +559,7 @@ Public Class LanBancoHorasDALSqlServer
     ''' <summary>
     ''' Runs the table-level check with no parameters and reports whether it returned 0.
     ''' </summary>
-    Private Function _validarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.BancoDeDados _
+    Private Function _validarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados _
                     ) As Boolean Implements BriviLio.Valor.ILanBancoHorasDAL._validarCheckSumDeTabelaPAF
         Dim strSQL As String = LanBancoHorasDALSQL._selectValidarCheckSumDeTabelaPAFSQL
         Dim comando As New SqlCommand(strSQL, BDados.Conexao)
@@ -586,7 +586,7 @@ Public Class LanBancoHorasDALSqlServer
     ''' <summary>
     ''' Checks one record's checksum by its key. Unset key parts are sent as NULL.
     ''' </summary>
-    Private Function _validarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.BancoDeDados _
+    Private Function _validarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados _
                            , ByRef LanBancoHorasBO As BriviLio.Valor.LanBancoHorasBO _
                           ) As Boolean Implements BriviLio.Valor.ILanBancoHorasDAL._validarCheckSumDeRegistroPAF
         Dim strSQL As String = LanBancoHorasDALSQL._selectValidarCheckSumDeRegistroPAFSQL

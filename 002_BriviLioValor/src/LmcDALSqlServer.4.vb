@@ -11,7 +11,7 @@ Partial Public Class LmcDALSqlServer
     ''' Deletes the book entry for one user, product and date. All three parameters are always set,
     ''' with no zero or unset-date check.
     ''' </summary>
-    Private Sub ILmcDAL_excluir(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CdPessoaUsuaria As Integer, ByRef CdProduto As Integer, ByRef DtLmc As Date) Implements BriviLio.Valor.ILmcDAL._excluir
+    Private Sub ILmcDAL_excluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CdPessoaUsuaria As Integer, ByRef CdProduto As Integer, ByRef DtLmc As Date) Implements BriviLio.Valor.ILmcDAL._excluir
         Dim _DbCommand As DbCommand = _consultarComandoExcluir(BDados.Conexao, CdPessoaUsuaria, CdProduto, DtLmc)
         With _DbCommand
             .Parameters.Item("@Cd_PessoaUsuaria").Value = CdPessoaUsuaria
@@ -40,7 +40,7 @@ Partial Public Class LmcDALSqlServer
     ''' unset date add no parameter.
     ''' </summary>
     Private Function ILmcDAL_existe(ByRef _
-      BDados As BriviLio.Valor.BancoDeDados, _
+      BDados As BriviLio.Valor.Comum.BancoDeDados, _
     ByRef CdPessoaUsuaria As Integer, _
     ByRef CdProduto As Integer, _
     ByRef DtLmc As Date) As Boolean Implements BriviLio.Valor.ILmcDAL._existe
@@ -98,7 +98,7 @@ Partial Public Class LmcDALSqlServer
     ''' <summary>
     ''' Reads a single identifier value from the book table.
     ''' </summary>
-    Private Function ILmcDAL_consultarIdentificador(ByRef BDados As BriviLio.Valor.BancoDeDados) As Integer Implements BriviLio.Valor.ILmcDAL._consultarIdentificador
+    Private Function ILmcDAL_consultarIdentificador(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Integer Implements BriviLio.Valor.ILmcDAL._consultarIdentificador
         Dim strSQL As String
 
         strSQL = LmcDALSQL._consultarSQLSelectIdentificador()
@@ -121,7 +121,7 @@ Partial Public Class LmcDALSqlServer
     ''' <summary>
     ''' Reads the checksum number stored for one book entry.
     ''' </summary>
-    Private Function ILmcDAL_obterNoCheckSum(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CdPessoaUsuaria As Integer, _
+    Private Function ILmcDAL_obterNoCheckSum(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CdPessoaUsuaria As Integer, _
                            ByRef CdProduto As Integer, ByRef DtLmc As Date) As Integer Implements BriviLio.Valor.ILmcDAL._obterNoCheckSum
         Dim strSQL As String
 
@@ -170,7 +170,7 @@ Partial Public Class LmcDALSqlServer
     ''' Recomputes the fiscal checksum of one book row, identified by the user, product and date in
     ''' LmcBO.
     ''' </summary>
-    Private Sub ILmcDAL_atualizarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef LmcBO As BriviLio.Valor.LmcBO) Implements BriviLio.Valor.ILmcDAL._atualizarCheckSumDeRegistroPAF
+    Private Sub ILmcDAL_atualizarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef LmcBO As BriviLio.Valor.LmcBO) Implements BriviLio.Valor.ILmcDAL._atualizarCheckSumDeRegistroPAF
         Dim _DbCommand As DbCommand = _obterComandoCheckSumDeRegistroPAF(BDados.Conexao)
         With _DbCommand
             With LmcBO
@@ -207,7 +207,7 @@ Partial Public Class LmcDALSqlServer
     ''' <summary>
     ''' Recomputes the checksum over the whole book table. The command takes no parameters.
     ''' </summary>
-    Private Sub ILmcDAL_atualizarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.BancoDeDados) Implements BriviLio.Valor.ILmcDAL._atualizarCheckSumDeTabelaPAF
+    Private Sub ILmcDAL_atualizarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) Implements BriviLio.Valor.ILmcDAL._atualizarCheckSumDeTabelaPAF
         Dim _DbCommand As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
         With _DbCommand
 
@@ -225,7 +225,7 @@ Partial Public Class LmcDALSqlServer
     ''' <summary>
     ''' Checks the whole-table checksum for fiscal certification.
     ''' </summary>
-    Private Function ILmcDAL_validarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.BancoDeDados) As Boolean Implements BriviLio.Valor.ILmcDAL._validarCheckSumDeTabelaPAF
+    Private Function ILmcDAL_validarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Boolean Implements BriviLio.Valor.ILmcDAL._validarCheckSumDeTabelaPAF
         Dim strSQL As String
         Dim objExecute As Boolean
 
@@ -256,7 +256,7 @@ Partial Public Class LmcDALSqlServer
     ''' <summary>
     ''' Checks the checksum of the single row named by LmcBO.
     ''' </summary>
-    Private Function ILmcDAL_validarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef LmcBO As BriviLio.Valor.LmcBO) As Boolean Implements BriviLio.Valor.ILmcDAL._validarCheckSumDeRegistroPAF
+    Private Function ILmcDAL_validarCheckSumDeRegistroPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef LmcBO As BriviLio.Valor.LmcBO) As Boolean Implements BriviLio.Valor.ILmcDAL._validarCheckSumDeRegistroPAF
         Dim strSQL As String
 
         strSQL = LmcDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
@@ -298,7 +298,7 @@ Partial Public Class LmcDALSqlServer
     ''' Records the opening term of the book. Empty, Nothing or zero arguments are written as NULL,
     ''' and text is cut to its column width.
     ''' </summary>
-    Private Sub ILmcDAL_incluirTermoLMC(ByRef BDados As BriviLio.Valor.BancoDeDados, ByVal NoLivro As Integer, _
+    Private Sub ILmcDAL_incluirTermoLMC(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByVal NoLivro As Integer, _
                                         ByVal QtPaginas As Integer, ByVal NoPaginaInicial As Integer, _
                                         ByVal NoPaginaFinal As Integer, ByVal NmCombustivel As String, _
                                         ByVal NmPessoa As String, ByVal DsEndereco As String, _
@@ -434,7 +434,7 @@ Partial Public Class LmcDALSqlServer
     ''' <summary>
     ''' Returns the date of the user's most recent book entry. A zero user code adds no parameter.
     ''' </summary>
-    Private Function ILmcDAL_obterDataUltimoLmc(ByRef BDados As BriviLio.Valor.BancoDeDados, ByVal CdPessoaUsuaria As Integer) As Date Implements BriviLio.Valor.ILmcDAL._obterDataUltimoLmc
+    Private Function ILmcDAL_obterDataUltimoLmc(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByVal CdPessoaUsuaria As Integer) As Date Implements BriviLio.Valor.ILmcDAL._obterDataUltimoLmc
         Dim objExecute As Date
         Dim strSQL As String
 
@@ -468,7 +468,7 @@ Partial Public Class LmcDALSqlServer
     ''' <summary>
     ''' Reads book stock against tank readings for a user and day, as a forward-only reader.
     ''' </summary>
-    Private Function ILmcDAL_estoqueLmcXSisTubulacao(ByRef BDados As BriviLio.Valor.BancoDeDados, ByVal CdPessoaUsuaria As Integer, _
+    Private Function ILmcDAL_estoqueLmcXSisTubulacao(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByVal CdPessoaUsuaria As Integer, _
                                                      ByVal DtLmc As Date) As DbDataReader Implements BriviLio.Valor.ILmcDAL._estoqueLmcXSisTubulacao
         Dim objReader As SqlDataReader
         Dim strSQL As String
@@ -505,7 +505,7 @@ Partial Public Class LmcDALSqlServer
     ''' <summary>
     ''' Counts the user's book entries for one day.
     ''' </summary>
-    Private Function ILmcDAL_obterQuantidadeDeRegistro(ByRef BDados As BriviLio.Valor.BancoDeDados, ByVal CdPessoaUsuaria As Integer, _
+    Private Function ILmcDAL_obterQuantidadeDeRegistro(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByVal CdPessoaUsuaria As Integer, _
                                                        ByVal DtLmc As Date) As Integer Implements BriviLio.Valor.ILmcDAL._obterQuantidadeDeRegistro
         Dim strSQL As String
 

@@ -3,7 +3,7 @@ Imports System.Transactions
 Public Class LogFechamentoDiarioBP 
 
 #Region "Declarações"
-	Private _BDados As BriviLio.Valor.BancoDeDados
+	Private _BDados As BriviLio.Valor.Comum.BancoDeDados
 	Private _usuarioVO As UsuarioVO
 #End Region
 

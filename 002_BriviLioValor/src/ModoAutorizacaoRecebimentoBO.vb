@@ -13,10 +13,10 @@ Public Class ModoAutorizacaoRecebimentoBO
    Private _noEdicaoObjeto As BriviLio.Valor.Comum.Enumerador.TipoEdicao
    Private _icSincronizando As Boolean
 
-   Private _BDados As BriviLio.Valor.BancoDeDados
+   Private _BDados As BriviLio.Valor.Comum.BancoDeDados
    Private _icFoiAtualizado As Boolean = Nothing
 
-   Friend Sub New(ByRef BDados As BriviLio.Valor.BancoDeDados)
+   Friend Sub New(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados)
       _BDados = BDados
    End Sub
 
@@ -115,7 +115,7 @@ Public Class ModoAutorizacaoRecebimentoBO
       End Set
    End Property
 
-   Public ReadOnly Property BDados() As BriviLio.Valor.BancoDeDados
+   Public ReadOnly Property BDados() As BriviLio.Valor.Comum.BancoDeDados
       Get
          Return _BDados
       End Get
@@ -139,7 +139,7 @@ Public Class ModoAutorizacaoRecebimentoBO
       Return _icFoiAtualizado
    End Function
 
-   Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.BancoDeDados)
+   Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados)
       _BDados = BDados
    End Sub
 

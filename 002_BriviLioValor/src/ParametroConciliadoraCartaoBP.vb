@@ -898,7 +898,7 @@ Public Class ParametroConciliadoraCartaoBP
     ''' Set once, either by a constructor or by the caller through the Friend constructor, and
     ''' never replaced afterwards.
     ''' </summary>
-    Dim _BDados As BriviLio.Valor.BancoDeDados
+    Dim _BDados As BriviLio.Valor.Comum.BancoDeDados
 
     Private _usuarioVO As Comum.UsuarioVO
 

@@ -10,7 +10,7 @@ Partial Public Class ParametroDALSqlServer
     ''' Returns the reader still open. The caller owns it and must close it. Until it is closed,
     ''' the connection stays busy with this reader and usually can't run another command.
     ''' </summary>
-    Private Function _consultar(ByRef BDados As BriviLio.Valor.BancoDeDados) As System.Data.Common.DbDataReader Implements BriviLio.Valor.IParametroDAL._consultar
+    Private Function _consultar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As System.Data.Common.DbDataReader Implements BriviLio.Valor.IParametroDAL._consultar
 
         Dim sSql As String
 
@@ -39,7 +39,7 @@ Partial Public Class ParametroDALSqlServer
     ''' Same contract as _consultar, but with the text from _obterSQLSelect. The caller must
     ''' close the returned reader.
     ''' </summary>
-    Private Function _obter(ByRef BDados As BriviLio.Valor.BancoDeDados) As System.Data.Common.DbDataReader Implements BriviLio.Valor.IParametroDAL._obter
+    Private Function _obter(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As System.Data.Common.DbDataReader Implements BriviLio.Valor.IParametroDAL._obter
 
         Dim sSql As String
 
@@ -65,7 +65,7 @@ Partial Public Class ParametroDALSqlServer
     ''' _consultarComandoIncluir, so every name set below must exist there. A name that isn't in
     ''' the collection throws before anything is sent.
     ''' </summary>
-    Private Sub _incluir(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef ParametroBO As BriviLio.Valor.ParametroBO) Implements BriviLio.Valor.IParametroDAL._incluir
+    Private Sub _incluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef ParametroBO As BriviLio.Valor.ParametroBO) Implements BriviLio.Valor.IParametroDAL._incluir
 
         Dim comando As DbCommand
 
@@ -230,7 +230,7 @@ Partial Public Class ParametroDALSqlServer
     ''' Updates the settings record. Callers get no key or filter from it, so which rows change
     ''' depends only on the command built by _consultarComandoAtualizar.
     ''' </summary>
-    Private Sub _alterar(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef ParametroBO As BriviLio.Valor.ParametroBO) Implements BriviLio.Valor.IParametroDAL._alterar
+    Private Sub _alterar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef ParametroBO As BriviLio.Valor.ParametroBO) Implements BriviLio.Valor.IParametroDAL._alterar
 
         Dim comando As DbCommand
 
@@ -383,7 +383,7 @@ Partial Public Class ParametroDALSqlServer
     ''' <summary>
     ''' Takes no key, so the delete command alone decides which rows are removed.
     ''' </summary>
-    Private Sub _excluir(ByRef BDados As BriviLio.Valor.BancoDeDados) Implements BriviLio.Valor.IParametroDAL._excluir
+    Private Sub _excluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) Implements BriviLio.Valor.IParametroDAL._excluir
 
         Dim comando As DbCommand
         comando = _consultarComandoExcluir(BDados.Conexao)
@@ -400,7 +400,7 @@ Partial Public Class ParametroDALSqlServer
     ''' <summary>
     ''' True only when the query's first value, converted to a string, is not empty.
     ''' </summary>
-    Private Function _existe(ByRef BDados As BriviLio.Valor.BancoDeDados) As Boolean Implements BriviLio.Valor.IParametroDAL._existe
+    Private Function _existe(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Boolean Implements BriviLio.Valor.IParametroDAL._existe
 
         Dim sSql As String
 
@@ -432,7 +432,7 @@ Partial Public Class ParametroDALSqlServer
     ''' The scalar is converted to Integer implicitly. No row gives Nothing, which becomes 0. A
     ''' NULL value throws InvalidCastException.
     ''' </summary>
-    Private Function _consultarIdentificador(ByRef BDados As BriviLio.Valor.BancoDeDados) As Integer Implements BriviLio.Valor.IParametroDAL._consultarIdentificador
+    Private Function _consultarIdentificador(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Integer Implements BriviLio.Valor.IParametroDAL._consultarIdentificador
 
         Dim sSql As String
         sSql = _consultarSQLSelectIdentificador()
@@ -454,7 +454,7 @@ Partial Public Class ParametroDALSqlServer
     ''' <summary>
     ''' Returns 0 when the checksum column is NULL or the query returns no row.
     ''' </summary>
-    Private Function _obterNoCheckSum(ByRef BDados As BriviLio.Valor.BancoDeDados) As Integer Implements BriviLio.Valor.IParametroDAL._obterNoCheckSum
+    Private Function _obterNoCheckSum(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Integer Implements BriviLio.Valor.IParametroDAL._obterNoCheckSum
 
         Dim sSql As String
         sSql = _obterNoCheckSumSQLSelect()
@@ -510,7 +510,7 @@ Partial Public Class ParametroDALSqlServer
     ''' <summary>
     ''' Implicit conversion to Integer. No row gives 0, and NULL throws.
     ''' </summary>
-    Private Function _obterNoUltimaAtualizacao(ByRef BDados As BriviLio.Valor.BancoDeDados) As Integer Implements BriviLio.Valor.IParametroDAL._obterNoUltimaAtualizacao
+    Private Function _obterNoUltimaAtualizacao(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Integer Implements BriviLio.Valor.IParametroDAL._obterNoUltimaAtualizacao
         Dim sql As String
 
         sql = ParametroDALSQL.ObterNoUltimaAtualizacao()

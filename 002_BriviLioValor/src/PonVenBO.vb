@@ -180,7 +180,7 @@ Public Class PonVenBO
 
     Private _idConexaoCarregada As Integer
 
-    Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.BancoDeDados)
+    Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados)
         _BDados = BDados
     End Sub
 

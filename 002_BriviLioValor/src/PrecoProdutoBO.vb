@@ -148,7 +148,7 @@ Public Class PrecoProdutoBO
         Return _icFoiAtualizado
     End Function
 
-    Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.BancoDeDados)
+    Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados)
         _BDados = BDados
     End Sub
 

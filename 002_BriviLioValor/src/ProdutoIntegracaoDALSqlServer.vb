@@ -14,7 +14,7 @@ Public Class ProdutoIntegracaoDALSqlServer
     ''' Zero in either key means that filter is absent. The reader is returned open and the caller
     ''' must close it. Until then the connection is busy with it.
     ''' </summary>
-    Private Function _consultar(ByRef BDados As BriviLio.Valor.BancoDeDados, Optional ByVal CdPessoaUsuaria As Integer = 0, Optional ByVal CdProduto As Integer = 0) As System.Data.Common.DbDataReader Implements IProdutoIntegracaoDAL._consultar
+    Private Function _consultar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, Optional ByVal CdPessoaUsuaria As Integer = 0, Optional ByVal CdProduto As Integer = 0) As System.Data.Common.DbDataReader Implements IProdutoIntegracaoDAL._consultar
         Dim sqlTexto As String = ProdutoIntegracaoDALSQL._consultarSQLSelect(CdPessoaUsuaria, CdProduto)
         Dim sqlComando As New SqlClient.SqlCommand(sqlTexto, BDados.Conexao)
 
@@ -48,7 +48,7 @@ Public Class ProdutoIntegracaoDALSqlServer
     ''' <summary>
     ''' Same zero-means-absent rule as _consultar. The open reader passes to the caller.
     ''' </summary>
-    Private Function _obter(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CdPessoaUsuaria As Integer, ByRef CdProduto As Integer) As System.Data.Common.DbDataReader Implements IProdutoIntegracaoDAL._obter
+    Private Function _obter(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CdPessoaUsuaria As Integer, ByRef CdProduto As Integer) As System.Data.Common.DbDataReader Implements IProdutoIntegracaoDAL._obter
         Dim sqlTexto As String = ProdutoIntegracaoDALSQL._obterSQLSelect(CdPessoaUsuaria, CdProduto)
         Dim sqlComando As New SqlClient.SqlCommand(sqlTexto, BDados.Conexao)
 
@@ -75,7 +75,7 @@ Public Class ProdutoIntegracaoDALSqlServer
         End Try
     End Function
 
-    Private Sub _incluir(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef ProdutoIntegracaoBO As ProdutoIntegracaoBO) Implements IProdutoIntegracaoDAL._incluir
+    Private Sub _incluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef ProdutoIntegracaoBO As ProdutoIntegracaoBO) Implements IProdutoIntegracaoDAL._incluir
         Dim sqlComando As DbCommand = _consultarComandoIncluir(BDados.Conexao)
 
         With ProdutoIntegracaoBO
@@ -116,7 +116,7 @@ Public Class ProdutoIntegracaoDALSqlServer
     ''' <summary>
     ''' Uses the same value mapping as _incluir: zero keys and DBNull fields become SQL NULL.
     ''' </summary>
-    Private Sub _alterar(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef ProdutoIntegracaoBO As ProdutoIntegracaoBO) Implements IProdutoIntegracaoDAL._alterar
+    Private Sub _alterar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef ProdutoIntegracaoBO As ProdutoIntegracaoBO) Implements IProdutoIntegracaoDAL._alterar
         Dim sqlComando As DbCommand = _consultarComandoAtualizar(BDados.Conexao)
 
         With ProdutoIntegracaoBO
@@ -155,7 +155,7 @@ Public Class ProdutoIntegracaoDALSqlServer
     ''' <summary>
     ''' Unlike insert and update, zero keys are sent as 0 here, not as NULL.
     ''' </summary>
-    Private Sub _excluir(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CdPessoaUsuaria As Integer, ByRef CdProduto As Integer) Implements IProdutoIntegracaoDAL._excluir
+    Private Sub _excluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CdPessoaUsuaria As Integer, ByRef CdProduto As Integer) Implements IProdutoIntegracaoDAL._excluir
         Dim sqlComando As DbCommand = _consultarComandoExcluir(BDados.Conexao, CdPessoaUsuaria, CdProduto)
 
         sqlComando.Parameters("@Cd_PessoaUsuaria").Value = CdPessoaUsuaria
@@ -174,7 +174,7 @@ Public Class ProdutoIntegracaoDALSqlServer
     ''' True when the query returns a non-empty first column. Zero keys follow the same filter rule
     ''' as _consultar.
     ''' </summary>
-    Private Function _existe(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CdPessoaUsuaria As Integer, ByRef CdProduto As Integer) As Boolean Implements IProdutoIntegracaoDAL._existe
+    Private Function _existe(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CdPessoaUsuaria As Integer, ByRef CdProduto As Integer) As Boolean Implements IProdutoIntegracaoDAL._existe
         Dim sqlTexto As String = ProdutoIntegracaoDALSQL._existeSQLSelect(CdPessoaUsuaria, CdProduto)
         Dim sqlComando As New SqlClient.SqlCommand(sqlTexto, BDados.Conexao)
 
@@ -260,7 +260,7 @@ Public Class ProdutoIntegracaoDALSqlServer
         Return sqlCmd
     End Function
 
-    Private Function _consultarIdentificador(ByRef BDados As BriviLio.Valor.BancoDeDados) As Integer Implements IProdutoIntegracaoDAL._consultarIdentificador
+    Private Function _consultarIdentificador(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Integer Implements IProdutoIntegracaoDAL._consultarIdentificador
         Dim sqlTexto As String = ProdutoIntegracaoDALSQL._consultarSQLSelectIdentificador()
         Dim sqlComando As New SqlClient.SqlCommand(sqlTexto, BDados.Conexao)
 
@@ -279,7 +279,7 @@ Public Class ProdutoIntegracaoDALSqlServer
     ''' Returns the checksum for the given keys, or 0 when the query yields NULL. Zero keys follow
     ''' the same filter rule as _consultar.
     ''' </summary>
-    Private Function _obterNoCheckSum(ByRef BDados As BriviLio.Valor.BancoDeDados, ByRef CdPessoaUsuaria As Integer, ByRef CdProduto As Integer) As Integer Implements IProdutoIntegracaoDAL._obterNoCheckSum
+    Private Function _obterNoCheckSum(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef CdPessoaUsuaria As Integer, ByRef CdProduto As Integer) As Integer Implements IProdutoIntegracaoDAL._obterNoCheckSum
         Dim sqlTexto As String = ProdutoIntegracaoDALSQL._obterNoCheckSumSQLSelect(CdPessoaUsuaria, CdProduto)
         Dim sqlComando As New SqlClient.SqlCommand(sqlTexto, BDados.Conexao)
 

@@ -110,8 +110,8 @@ Public Class ProdutoTerminalBO
         End Set
     End Property
 
-    Private _BDados As BriviLio.Valor.BancoDeDados 'ID da conexão de onde carregou esse objeto
-    Public ReadOnly Property BDados As BriviLio.Valor.BancoDeDados
+    Private _BDados As BriviLio.Valor.Comum.BancoDeDados 'ID da conexão de onde carregou esse objeto
+    Public ReadOnly Property BDados As BriviLio.Valor.Comum.BancoDeDados
         Get
             Return _BDados
         End Get
@@ -136,7 +136,7 @@ Public Class ProdutoTerminalBO
         Return Me._icFoiAtualizado
     End Function
 
-    Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.BancoDeDados)
+    Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados)
         Me._BDados = BDados
     End Sub
 
@@ -151,7 +151,7 @@ Public Class ProdutoTerminalBO
     '''' Classe que realiza ação de consultar 
     '''' </summary>
     '''' <remarks></remarks>
-    Friend Sub New(ByRef BDados As BriviLio.Valor.BancoDeDados)
+    Friend Sub New(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados)
         Me._BDados = BDados
     End Sub
 

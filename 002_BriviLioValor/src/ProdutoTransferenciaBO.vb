@@ -138,8 +138,8 @@ Public Class ProdutoTransferenciaBO
         End Set
     End Property
 
-    Private _BDados As BriviLio.Valor.BancoDeDados 'ID da conexão de onde carregou esse objeto
-    Public ReadOnly Property BDados As BriviLio.Valor.BancoDeDados
+    Private _BDados As BriviLio.Valor.Comum.BancoDeDados 'ID da conexão de onde carregou esse objeto
+    Public ReadOnly Property BDados As BriviLio.Valor.Comum.BancoDeDados
         Get
             Return _BDados
         End Get
@@ -166,7 +166,7 @@ Public Class ProdutoTransferenciaBO
         Return Me._icFoiAtualizado
     End Function
 
-    Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.BancoDeDados)
+    Public Sub DefinirBDados(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados)
         Me._BDados = BDados
     End Sub
 
@@ -181,7 +181,7 @@ Public Class ProdutoTransferenciaBO
     '''' Classe que realiza ação de consultar 
     '''' </summary>
     '''' <remarks></remarks>
-    Friend Sub New(ByRef BDados As BriviLio.Valor.BancoDeDados)
+    Friend Sub New(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados)
         Me._BDados = BDados
     End Sub
 

@@ -57,7 +57,7 @@ Public Class RecebimentoNotaSaidaBP
 
 #Region " Propriedades "
 
-    Public ReadOnly Property BDados() As BriviLio.Valor.BancoDeDados
+    Public ReadOnly Property BDados() As BriviLio.Valor.Comum.BancoDeDados
         Get
             Return Me._BDados
         End Get

@@ -207,7 +207,7 @@ Public Class SincronizacaoAdministradoraFidelidadeDALSqlServer
 
     Private Function _consultarIdentificador(
                         ByRef BDados As _
-                            BriviLio.Valor.BancoDeDados) As Integer Implements ISincronizacaoAdministradoraFidelidadeDAL._consultarIdentificador
+                            BriviLio.Valor.Comum.BancoDeDados) As Integer Implements ISincronizacaoAdministradoraFidelidadeDAL._consultarIdentificador
         Dim SQL As String
         SQL = SincronizacaoAdministradoraFidelidadeDALSQL._consultarSQLSelectIdentificador()
         Dim cmd As New SqlCommand(SQL, DirectCast(BDados.Conexao, SqlConnection))

@@ -9,7 +9,7 @@ Imports System.Transactions
 ''' members reuse whatever connection state the caller has set up.
 ''' </summary>
 Public Class SincronizacaoBP
-    Private _BDados As Controlador.BancoDeDados
+    Private _BDados As Comum.BancoDeDados
     Private _usuarioVO As Comum.UsuarioVO
     Public Event AndamentoSincronizacao(ByVal DsAndamento As String)
     Public Sub New()
@@ -22,27 +22,27 @@ Public Class SincronizacaoBP
         ' Nothing, and every later call that touches BDados fails.
         Select Case NoModuloSistema
             Case ModuloSistema.CTe
-                _BDados = New Controlador.BancoDeDados(ModuloSistema.CTe, "")
+                _BDados = New BancoDeDados(ModuloSistema.CTe, "")
             Case ModuloSistema.AdministradoraCobranca
-                _BDados = New Controlador.BancoDeDados(ModuloSistema.AdministradoraCobranca, "")
+                _BDados = New BancoDeDados(ModuloSistema.AdministradoraCobranca, "")
             Case ModuloSistema.NFe
-                _BDados = New Controlador.BancoDeDados(ModuloSistema.NFe, "")
+                _BDados = New BancoDeDados(ModuloSistema.NFe, "")
             Case ModuloSistema.Valor
-                _BDados = New Controlador.BancoDeDados(ModuloSistema.Valor, "")
+                _BDados = New BancoDeDados(ModuloSistema.Valor, "")
             Case ModuloSistema.Farmacia
-                _BDados = New Controlador.BancoDeDados(ModuloSistema.Farmacia, "")
+                _BDados = New BancoDeDados(ModuloSistema.Farmacia, "")
             Case ModuloSistema.Teleatendimento
-                _BDados = New Controlador.BancoDeDados(ModuloSistema.Teleatendimento, "")
+                _BDados = New BancoDeDados(ModuloSistema.Teleatendimento, "")
             Case ModuloSistema.SPED
-                _BDados = New Controlador.BancoDeDados(ModuloSistema.SPED, "")
+                _BDados = New BancoDeDados(ModuloSistema.SPED, "")
             Case ModuloSistema.MDFe
-                _BDados = New Controlador.BancoDeDados(ModuloSistema.MDFe, "")
+                _BDados = New BancoDeDados(ModuloSistema.MDFe, "")
             Case ModuloSistema.GuiaRecolhimento
-                _BDados = New Controlador.BancoDeDados(ModuloSistema.GuiaRecolhimento, "")
+                _BDados = New BancoDeDados(ModuloSistema.GuiaRecolhimento, "")
             Case ModuloSistema.Cadastros
-                _BDados = New Controlador.BancoDeDados(ModuloSistema.Cadastros, "")
+                _BDados = New BancoDeDados(ModuloSistema.Cadastros, "")
             Case ModuloSistema.NFCe
-                _BDados = New Controlador.BancoDeDados(ModuloSistema.NFCe, "")
+                _BDados = New BancoDeDados(ModuloSistema.NFCe, "")
         End Select
         _usuarioVO = UsuarioVO
     End Sub
@@ -50,11 +50,11 @@ Public Class SincronizacaoBP
     ''' Shares the caller's BancoDeDados instead of creating one, so work done through this instance
     ''' runs on the caller's connection and any transaction the caller has open.
     ''' </summary>
-    Friend Sub New(ByRef BDados As Controlador.BancoDeDados, ByRef UsuarioVO As UsuarioVO)
+    Friend Sub New(ByRef BDados As Comum.BancoDeDados, ByRef UsuarioVO As UsuarioVO)
         _BDados = BDados
         _usuarioVO = UsuarioVO
     End Sub
-    Public ReadOnly Property BDados As Controlador.BancoDeDados
+    Public ReadOnly Property BDados As Comum.BancoDeDados
         Get
             Return _BDados
         End Get

@@ -134,8 +134,8 @@ Public Class TipoCTeBO
     End Property
 
 
-    Private _BDados As BLL.BancoDeDados
-    Public ReadOnly Property BDados() As BLL.BancoDeDados
+    Private _BDados As Comum.BancoDeDados
+    Public ReadOnly Property BDados() As Comum.BancoDeDados
         Get
             Return _BDados
         End Get

@@ -89,8 +89,8 @@ Public Class TipoCorrecaoNotaSaidaBO
     End Property
 
 
-    Private _BDados As BLL.BancoDeDados
-    Public ReadOnly Property BDados() As BLL.BancoDeDados
+    Private _BDados As Comum.BancoDeDados
+    Public ReadOnly Property BDados() As Comum.BancoDeDados
         Get
             Return _BDados
         End Get

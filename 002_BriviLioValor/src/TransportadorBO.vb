@@ -41,7 +41,7 @@ Public Class TransportadorBO
     Private _noCheckSum As Int32
     Private _noEdicaoObjeto As Valor.Comum.Enumerador.TipoEdicao
     Private _icSincronizando As Boolean
-    Private _BDados As Valor.BancoDeDados
+    Private _BDados As Valor.Comum.BancoDeDados
     Private _icFoiAtualizado As Boolean = False
     Private _idConexaoCarregada As Integer
     Friend _cidadeBO As BriviLio.Valor.CidadeBO
@@ -51,7 +51,7 @@ Public Class TransportadorBO
     ''' Friend, so instances are created only inside this assembly, always bound to a database
     ''' access object.
     ''' </summary>
-    Friend Sub New(ByRef BDados As Valor.BancoDeDados)
+    Friend Sub New(ByRef BDados As Valor.Comum.BancoDeDados)
         _BDados = BDados
     End Sub
 #End Region
@@ -391,7 +391,7 @@ Public Class TransportadorBO
             _icSincronizando = value
         End Set
     End Property
-    Public ReadOnly Property BDados() As BriviLio.Valor.BancoDeDados
+    Public ReadOnly Property BDados() As BriviLio.Valor.Comum.BancoDeDados
         Get
             Return _BDados
         End Get
@@ -442,7 +442,7 @@ Public Class TransportadorBO
     ''' Replaces the database access used by later queries and saves. A CidadeBO already cached
     ''' keeps the BDados it was built with.
     ''' </summary>
-    Public Sub DefinirBDados(ByRef BDados As Valor.BancoDeDados)
+    Public Sub DefinirBDados(ByRef BDados As Valor.Comum.BancoDeDados)
         _BDados = BDados
     End Sub
 #End Region

@@ -60,7 +60,7 @@ Public Class LogBackupDALSqlServer
     ''' Parses the fallback file into entries, keeps those with IdBackup set and dated today,
     ''' and sends them to the database.
     ''' </summary>
-    Private Sub _obterListaFazerLogBackup(ByRef BDados As Comum.Util.BancoDeDados)
+    Private Sub _obterListaFazerLogBackup(ByRef BDados As Comum.BancoDeDados)
         Dim pListLogBackup As New List(Of LogBackupBO)
         Dim Caminho As String = Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS
         Dim Arquivo As String = "LogBackup.Config"
@@ -226,7 +226,7 @@ Public Class LogBackupDALSqlServer
 
 #Region "ILogBackupDAL"
 
-    Function _consultar(ByRef BDados As Comum.Util.BancoDeDados, Optional IdLogBackup As Integer = 0, Optional DsHashMD5 As String = "", Optional IcFoiConferidoBackupNuvem As Integer = -1, Optional IdBackup As Integer = 0, Optional NmApelido As String = "", Optional IdCliente As Integer = 0) As Common.DbDataReader Implements ILogBackupDAL._consultar
+    Function _consultar(ByRef BDados As Comum.BancoDeDados, Optional IdLogBackup As Integer = 0, Optional DsHashMD5 As String = "", Optional IcFoiConferidoBackupNuvem As Integer = -1, Optional IdBackup As Integer = 0, Optional NmApelido As String = "", Optional IdCliente As Integer = 0) As Common.DbDataReader Implements ILogBackupDAL._consultar
         Dim SQL As String = LogBackupDALSQL._consultarSQLSelect(IdLogBackup, DsHashMD5, IcFoiConferidoBackupNuvem, IdBackup, NmApelido, IdCliente)
         Dim cmd As New SqlClient.SqlCommand(SQL, DirectCast(BDados.Conexao, SqlClient.SqlConnection))
 

@@ -5,7 +5,7 @@ Public Class MotivoRejeicaoEDIDALSqlServer
 
 #Region "+ Membros de IMotivoRejeicaoEDIDAL"
 
-    Private Function _consultar(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados, Optional ByVal DsMotivoRejeicao As String = "", Optional ByVal IdMotivoRejeicao As Integer = 0) As Common.DbDataReader Implements IMotivoRejeicaoEDIDAL._consultar
+    Private Function _consultar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, Optional ByVal DsMotivoRejeicao As String = "", Optional ByVal IdMotivoRejeicao As Integer = 0) As Common.DbDataReader Implements IMotivoRejeicaoEDIDAL._consultar
         ' Stays in step with _consultarSQLSelect, which gets the same arguments. A parameter
         ' is added only for a filter that is set, so the SQL must hold a placeholder for
         ' exactly those filters. A placeholder with no matching parameter makes SQL Server
@@ -59,7 +59,7 @@ Public Class MotivoRejeicaoEDIDALSqlServer
 
     End Function
 
-    Private Function _obter(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados) As Common.DbDataReader Implements IMotivoRejeicaoEDIDAL._obter
+    Private Function _obter(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Common.DbDataReader Implements IMotivoRejeicaoEDIDAL._obter
 
         Dim SQLSelect As String = MotivoRejeicaoEDIDALSQL._obterSQLSelect()
 
@@ -80,7 +80,7 @@ Public Class MotivoRejeicaoEDIDALSqlServer
 
     End Function
 
-    Private Sub _incluir(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados, ByRef MotivoRejeicaoEDIBO As BriviLio.Valor.Controlador.MotivoRejeicaoEDIBO) Implements IMotivoRejeicaoEDIDAL._incluir
+    Private Sub _incluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef MotivoRejeicaoEDIBO As BriviLio.Valor.Controlador.MotivoRejeicaoEDIBO) Implements IMotivoRejeicaoEDIDAL._incluir
 
         ' The parameters already exist on the command, so only their values are set here.
         Dim comando As System.Data.Common.DbCommand = _consultarComandoIncluir(BDados.Conexao)
@@ -111,7 +111,7 @@ Public Class MotivoRejeicaoEDIDALSqlServer
 
     End Sub
 
-    Private Sub _alterar(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados, ByRef MotivoRejeicaoEDIBO As BriviLio.Valor.Controlador.MotivoRejeicaoEDIBO) Implements IMotivoRejeicaoEDIDAL._alterar
+    Private Sub _alterar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef MotivoRejeicaoEDIBO As BriviLio.Valor.Controlador.MotivoRejeicaoEDIBO) Implements IMotivoRejeicaoEDIDAL._alterar
 
         Dim comando As System.Data.Common.DbCommand = _consultarComandoAtualizar(BDados.Conexao)
 
@@ -140,7 +140,7 @@ Public Class MotivoRejeicaoEDIDALSqlServer
 
     End Sub
 
-    Private Sub _excluir(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados) Implements IMotivoRejeicaoEDIDAL._excluir
+    Private Sub _excluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) Implements IMotivoRejeicaoEDIDAL._excluir
 
         Dim comando As System.Data.Common.DbCommand = _consultarComandoExcluir(BDados.Conexao)
 
@@ -159,7 +159,7 @@ Public Class MotivoRejeicaoEDIDALSqlServer
     ''' row, ExecuteScalar gives Nothing, which VB compares as equal to String.Empty, so the
     ''' result is False.
     ''' </summary>
-    Private Function _existe(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados) As Boolean Implements IMotivoRejeicaoEDIDAL._existe
+    Private Function _existe(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Boolean Implements IMotivoRejeicaoEDIDAL._existe
         Dim SQLSelect As String = MotivoRejeicaoEDIDALSQL._existeSQLSelect()
 
         Dim comando As New SqlCommand(SQLSelect, CType(BDados.Conexao, SqlConnection))
@@ -178,7 +178,7 @@ Public Class MotivoRejeicaoEDIDALSqlServer
         End Try
     End Function
 
-    Private Function _consultarIdentificador(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados) As Integer Implements IMotivoRejeicaoEDIDAL._consultarIdentificador
+    Private Function _consultarIdentificador(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Integer Implements IMotivoRejeicaoEDIDAL._consultarIdentificador
 
         Dim SQLSelect As String = MotivoRejeicaoEDIDALSQL._consultarSQLSelectIdentificador()
 
@@ -198,7 +198,7 @@ Public Class MotivoRejeicaoEDIDALSqlServer
 
     End Function
 
-    Private Function _obterNoCheckSum(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados) As Integer Implements IMotivoRejeicaoEDIDAL._obterNoCheckSum
+    Private Function _obterNoCheckSum(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Integer Implements IMotivoRejeicaoEDIDAL._obterNoCheckSum
         Dim SQLSelect As String = MotivoRejeicaoEDIDALSQL._obterNoCheckSumSQLSelect()
         Dim comando As New SqlCommand(SQLSelect, CType(BDados.Conexao, SqlConnection))
 

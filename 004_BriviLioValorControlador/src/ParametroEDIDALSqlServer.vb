@@ -11,7 +11,7 @@ Public Class ParametroEDIDALSqlServer
     ''' the three filters can be passed, and _consultarSQLSelect must emit placeholders for
     ''' exactly the filters that are non-zero.
     ''' </summary>
-    Private Function _consultar(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados, Optional ByVal IdAdministradoraCartao As Integer = Nothing, Optional ByVal IdCliente As Integer = Nothing, Optional ByVal NoEstabelecimento As Integer = Nothing) As Common.DbDataReader Implements IParametroEDIDAL._consultar
+    Private Function _consultar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, Optional ByVal IdAdministradoraCartao As Integer = Nothing, Optional ByVal IdCliente As Integer = Nothing, Optional ByVal NoEstabelecimento As Integer = Nothing) As Common.DbDataReader Implements IParametroEDIDAL._consultar
         Dim SQLSelect As String = ParametroEDIDALSQL._consultarSQLSelect(IdAdministradoraCartao, IdCliente, NoEstabelecimento)
 
         ' Parameters are added only for non-zero filters, so they must match the SQL built
@@ -77,7 +77,7 @@ Public Class ParametroEDIDALSqlServer
 
     End Function
 
-    Private Function _obter(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados, ByVal IdAdministradoraCartao As Integer, ByVal NoEstabelecimento As Integer) As Common.DbDataReader Implements IParametroEDIDAL._obter
+    Private Function _obter(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByVal IdAdministradoraCartao As Integer, ByVal NoEstabelecimento As Integer) As Common.DbDataReader Implements IParametroEDIDAL._obter
         ' A 0 for either argument leaves it out as a filter, matching what _obterSQLSelect
         ' builds.
         Dim SQLSelect As String = ParametroEDIDALSQL._obterSQLSelect(IdAdministradoraCartao, NoEstabelecimento)
@@ -109,7 +109,7 @@ Public Class ParametroEDIDALSqlServer
         End Try
     End Function
 
-    Private Sub _incluir(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados, ByRef ParametroEDIBO As BriviLio.Valor.Controlador.ParametroEDIBO) Implements IParametroEDIDAL._incluir
+    Private Sub _incluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef ParametroEDIBO As BriviLio.Valor.Controlador.ParametroEDIBO) Implements IParametroEDIDAL._incluir
 
         ' The command already holds all four parameters, and this block only fills in their
         ' values.
@@ -152,7 +152,7 @@ Public Class ParametroEDIDALSqlServer
 
     End Sub
 
-    Private Sub _alterar(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados, ByRef ParametroEDIBO As BriviLio.Valor.Controlador.ParametroEDIBO) Implements IParametroEDIDAL._alterar
+    Private Sub _alterar(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef ParametroEDIBO As BriviLio.Valor.Controlador.ParametroEDIBO) Implements IParametroEDIDAL._alterar
 
         Dim comando As System.Data.Common.DbCommand = _consultarComandoAtualizar(BDados.Conexao)
 
@@ -192,7 +192,7 @@ Public Class ParametroEDIDALSqlServer
 
     End Sub
 
-    Private Sub _excluir(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados) Implements IParametroEDIDAL._excluir
+    Private Sub _excluir(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) Implements IParametroEDIDAL._excluir
 
         ' The delete runs with no key parameters, so the SQL from _consultarSQLDelete must not
         ' reference any.
@@ -208,7 +208,7 @@ Public Class ParametroEDIDALSqlServer
 
     End Sub
 
-    Private Function _existe(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados, ByVal IdAdministradoraCartao As Integer, ByVal NoEstabelecimento As Integer) As Boolean Implements IParametroEDIDAL._existe
+    Private Function _existe(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByVal IdAdministradoraCartao As Integer, ByVal NoEstabelecimento As Integer) As Boolean Implements IParametroEDIDAL._existe
         ' The placeholders come from the same arguments as the parameters below, and 0 leaves
         ' a filter out.
         Dim SQLSelect As String = ParametroEDIDALSQL._existeSQLSelect(IdAdministradoraCartao, NoEstabelecimento)
@@ -244,7 +244,7 @@ Public Class ParametroEDIDALSqlServer
         End Try
     End Function
 
-    Private Function _consultarIdentificador(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados) As Integer Implements IParametroEDIDAL._consultarIdentificador
+    Private Function _consultarIdentificador(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Integer Implements IParametroEDIDAL._consultarIdentificador
 
         Dim SQLSelect As String = ParametroEDIDALSQL._consultarSQLSelectIdentificador()
 
@@ -264,7 +264,7 @@ Public Class ParametroEDIDALSqlServer
 
     End Function
 
-    Private Function _obterNoCheckSum(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados) As Integer Implements IParametroEDIDAL._obterNoCheckSum
+    Private Function _obterNoCheckSum(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) As Integer Implements IParametroEDIDAL._obterNoCheckSum
 
     End Function
 
@@ -272,7 +272,7 @@ Public Class ParametroEDIDALSqlServer
     ''' Looks up the folder complement by card acquirer name and merchant number. The ByRef
     ''' arguments are only read here.
     ''' </summary>
-    Friend Function _obterPastaArquivos(ByRef BDados As BriviLio.Valor.Controlador.BancoDeDados, ByRef NmAdministradoraCartao As String, ByRef NoEstabelecimento As Integer) As String Implements IParametroEDIDAL._obterPastaArquivos
+    Friend Function _obterPastaArquivos(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados, ByRef NmAdministradoraCartao As String, ByRef NoEstabelecimento As Integer) As String Implements IParametroEDIDAL._obterPastaArquivos
         Dim SQLSelect As String = ParametroEDIDALSQL._obterPastaArquivos(NmAdministradoraCartao, NoEstabelecimento)
         ' A Nothing or empty name compares equal to "", so it adds no name filter. The same
         ' holds for a merchant number of 0.

@@ -52,6 +52,29 @@ namespace BriviLio.Valor.OFX {
         public string DTASOF { get; set; }
     }
 
+    public class STMTTRN {
+        public string TRNTYPE { get; set; }
+        public string DTPOSTED { get; set; }
+        public string TRNAMT { get; set; }
+        public string FITID { get; set; }
+        public string CHECKNUM { get; set; }
+        public string REFNUM { get; set; }
+        public string MEMO { get; set; }
+    }
+
+    public class BANKACCTFROM {
+        public string BANKID { get; set; }
+        public string ACCTID { get; set; }
+        public string ACCTTYPE { get; set; }
+    }
+
+    public class STMTRS {
+        public string CURDEF { get; set; }
+        public BANKACCTFROM BANKACCTFROM { get; set; }
+        public BANKTRANLIST BANKTRANLIST { get; set; }
+        public LEDGERBAL LEDGERBAL { get; set; }
+    }
+
     public class STMTTRNRS {
         public string TRNUID { get; set; }
         public STATUS2 STATUS { get; set; }

@@ -1,4 +1,3 @@
-Namespace Data
 Public Class CompararData
     Public Shared Function ObterMenorData(ByVal Data1 As DateTime, ByVal Data2 As DateTime) As DateTime
         ' When both dates are equal, Data2 is returned.
@@ -10,4 +9,3 @@ Public Class CompararData
     End Function
 
 End Class
-End Namespace

@@ -1,0 +1,8098 @@
+-- Database schema of the tables the DAL code (002_BriviLioValor, 004_BriviLioValorControlador) reads and writes,
+-- at database version 1674 (Parametro.No_VersaoBD). T-SQL for SQL Server; first rows are in DadosIniciais.sql.
+
+CREATE TABLE Abastecimento (
+    Cd_Abastecimento int NOT NULL,
+    Cd_Agencia int NULL,
+    Cd_Banco int NULL,
+    Cd_Bico int NULL,
+    Cd_Caixa int NULL,
+    Cd_Cmc7 varchar(30) NULL,
+    Cd_Conta varchar(20) NULL,
+    Cd_FuncionarioAbasteceu int NULL,
+    Cd_FuncionarioFezAfericao int NULL,
+    Cd_Kardex int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_SisTubulacao int NULL,
+    Cd_Veiculo varchar(8) NULL,
+    De_EnderecoLogicoBico varchar(2) NULL,
+    Ds_IdentificadorCartao varchar(16) NULL,
+    Ds_PosicaoDosDadosDeIdentificacao varchar(4) NULL,
+    Dt_Termino datetime NULL,
+    Fl_TipoPedidoFeitoAutomacao int NULL,
+    Ic_Afericao bit NULL,
+    Ic_BaixaAutomatica bit NULL,
+    Ic_Baixado int NULL,
+    Ic_Marcado bit NULL,
+    Ic_Acertado int NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_IdDocumento varchar(20) NULL,
+    No_AcertoAbastecimento int NULL,
+    No_Bomba int NULL,
+    No_ChecksumPAF int NULL,
+    No_Contador int NULL,
+    No_EncerranteFechamento float NULL,
+    No_EncerranteInicial float NULL,
+    No_Hodometro int NULL,
+    No_Mangueira int NULL,
+    No_SequenciaDeEncerrante int NULL,
+    No_Tanque int NULL,
+    No_TipoPagamento int NULL,
+    No_TipoVencimento int NULL,
+    Qt_Litros float NULL,
+    Qt_LitrosAutomacao float NULL,
+    Qt_TempoSegundos int NULL,
+    Tp_OrigemRegistro int NULL,
+    Tx_DescontoAbastecimento decimal(18,4) NULL,
+    Vl_Preco decimal(18,4) NULL,
+    Vl_Total decimal(18,4) NULL,
+    Cd_CaixaOrigem int NULL,
+    Ic_MarcadoPOS bit NULL,
+    Dt_TimeOutMarcadoPOS datetime NULL,
+    Cd_FuncionarioRecebeu int NULL,
+    Ds_IdentificadorTerminalTEF varchar(20) NULL,
+    No_Recebimento int NULL,
+    Nm_ComputadorMarcou varchar(50) NULL,
+    Dt_Afericao datetime NULL,
+    Cd_DesbloqueioBico bigint NULL,
+    Ds_IdentificadorRfidCliente varchar(16) NULL,
+    Cd_ClienteFidelidade int NULL,
+    Vl_UnitTabela money NULL,
+    PRIMARY KEY (Cd_Abastecimento, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE AcertoAbastecimento (
+    Cd_Funcionario int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Hr_AcertoAbastecimento datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_AcertoAbastecimento int NOT NULL,
+    Vl_AcertoAbastecimento decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_AcertoAbastecimento)
+);
+
+CREATE TABLE AcumuloFidelidadeAdministradora (
+    Cd_AcumuloFidelidadeAdministradora int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ProgramaFidelidadeAdministradora int NULL,
+    Ds_CPFCliente varchar(11) NULL,
+    Ds_IdentificacaoVenda varchar(200) NULL,
+    Dt_AcumuloFidelidadeAdministradora datetime NULL,
+    Dt_Fechamento datetime NULL,
+    Dt_Vencimento datetime NULL,
+    Ic_Fechada bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_Andamento int NULL,
+    No_BDFezAtualizacao int NULL,
+    No_ContasAPagar int NULL,
+    Vl_Compra decimal(18,4) NULL,
+    Vl_CustoAcumuloFidelidadeAdministradora decimal(18,4) NULL,
+    Nm_Usuario varchar(20) NULL,
+    Ds_Json varchar(max) NULL,
+    PRIMARY KEY (Cd_AcumuloFidelidadeAdministradora, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE AcumuloFidelidadeAdministradoraAbastecimento (
+    Cd_Abastecimento int NOT NULL,
+    Cd_AcumuloFidelidadeAdministradora int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    PRIMARY KEY (Cd_Abastecimento, Cd_AcumuloFidelidadeAdministradora, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE AcumuloFidelidadeAdministradoraCupomFiscal (
+    Cd_AcumuloFidelidadeAdministradora int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Emissao datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_BDFezAtualizacao int NULL,
+    No_CupomFiscal int NOT NULL,
+    No_Impressora int NOT NULL,
+    PRIMARY KEY (Cd_AcumuloFidelidadeAdministradora, Cd_PessoaUsuaria, Dt_Emissao, No_CupomFiscal, No_Impressora)
+);
+
+CREATE TABLE AcumuloFidelidadeAdministradoraNotaSaida (
+    Cd_PessoaUsuaria int NOT NULL,
+    No_Nota int NOT NULL,
+    Cd_TipoNF tinyint NOT NULL,
+    Cd_AcumuloFidelidadeAdministradora int NOT NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Nota, Cd_TipoNF, Cd_AcumuloFidelidadeAdministradora)
+);
+
+CREATE TABLE AdiantamentoCliente (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_AdiantamentoCliente int NOT NULL,
+    Dt_AdiantamentoCliente date NULL,
+    Cd_Cliente int NULL,
+    Vl_Adiantamento decimal(18,4) NULL,
+    No_DestinoRecurso int NULL,
+    Cd_Banco int NULL,
+    Cd_Agencia int NULL,
+    Cd_Conta int NULL,
+    Cd_Haver int NULL,
+    No_LanCcBancaria int NULL,
+    No_LancamentoCaixaGeral int NULL,
+    Ic_Sincronizado bit NULL,
+    No_Recebimento int NULL,
+    PRIMARY KEY (Cd_AdiantamentoCliente, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE AdministradoraCartao (
+    Cd_AdministradoraCartao int NOT NULL,
+    Cd_Agencia int NULL,
+    Cd_Banco int NULL,
+    Cd_Conta int NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Observacao varchar(30) NULL,
+    Cd_AdministradoraCartaoEDI int NULL,
+    No_AdquirenteNaConciliadoraCartao int NULL,
+    PRIMARY KEY (Cd_AdministradoraCartao)
+);
+
+CREATE TABLE AdministradoraCartaoEDI (
+    DsRaizCaminhoArquivosEDI varchar(50) NULL,
+    IdAdministradoraCartao int NULL,
+    NmAdministradoraCartao varchar(50) NULL,
+    NoLeiauteImportacao int NULL,
+    Cd_AdministradoraCartaoEDI int NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_AdministradoraCartaoEDI varchar(50) NULL,
+    DsDominioEmail varchar(255) NULL,
+    DsRaizCaminhoHistoricoArquivosEDI varchar(max) NULL
+);
+
+CREATE TABLE AdministradoraFidelidade (
+    Cd_AdministradoraFidelidade int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_AdministradoraFidelidade)
+);
+
+CREATE TABLE AdministradoraTerminal (
+    Cd_AdministradoraTerminal int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_AdministradoraTerminal varchar(50) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_AdministradoraTerminal, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE adquirente (
+    ds_dominio_email varchar(255) NULL,
+    ds_raiz_caminho_arquivo_ee varchar(max) NULL,
+    ds_raiz_caminho_historico_arquivo_ee varchar(max) NULL,
+    id_adquirente int NULL,
+    nm_adquirente varchar(25) NULL
+);
+
+CREATE TABLE ajuste_ee (
+    ds_comprovante_ee_original varchar(255) NULL,
+    ds_numero_cartao varchar(20) NULL,
+    ds_numero_documento varchar(20) NULL,
+    ds_terminal varchar(8) NULL,
+    dt_pagamento_original datetime NULL,
+    dt_solicitacao_cancelamento datetime NULL,
+    dt_transacao_original datetime NULL,
+    id_ajuste_ee int NULL,
+    id_resumo_ee int NULL,
+    id_tipo_ajuste_ee int NULL,
+    no_resumo_ee_original int NULL,
+    no_tipo_ajuste_ee int NULL,
+    vl_ajuste_ee decimal(18,4) NULL
+);
+
+CREATE TABLE AjusteEDI (
+    Cd_PessoaUsuaria int NULL,
+    Id_ResumoEletronicoCartaoEDI int NULL,
+    Id_AjusteEDI int NULL,
+    Ds_NumeroDocumento varchar(20) NULL,
+    Vl_AjusteEDI decimal(18,4) NULL,
+    No_TipoAjusteEDI int NULL,
+    Ds_TipoAjusteEDI varchar(100) NULL,
+    Dt_SolicitacaoCancelamento datetime NULL,
+    Ds_NumeroCartao varchar(20) NULL,
+    No_ResumoDeVendaOriginal int NULL,
+    Ds_ComprovanteVendaOriginal varchar(20) NULL,
+    Dt_TransacaoOriginal datetime NULL,
+    Ds_Terminal varchar(8) NULL,
+    Dt_PagamentoOriginal datetime NULL,
+    No_LanCcBancaria int NULL,
+    Ic_Sincronizado bit NULL,
+    DsComprovanteVendaOriginal varchar(20) NULL,
+    DsNumeroCartao varchar(20) NULL,
+    DsNumeroDocumento varchar(20) NULL,
+    DsTerminal varchar(8) NULL,
+    DtPagamentoOriginal datetime NULL,
+    DtSolicitacaoCancelamento datetime NULL,
+    DtTransacaoOriginal datetime NULL,
+    IdAdministradoraCartao int NULL,
+    IdAjusteEDI int NULL,
+    IdArquivoEDI int NULL,
+    IdResumoDeVenda bigint NULL,
+    IdTipoAjusteEDI int NULL,
+    NoEstabelecimento int NULL,
+    NoResumoDeVendaOriginal int NULL,
+    NoTipoAjusteEDI int NULL,
+    VlAjusteEDI decimal(18,4) NULL
+);
+
+CREATE TABLE Almoxarifado (
+    Cd_Almoxarifado int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Almoxarifado varchar(40) NULL,
+    PRIMARY KEY (Cd_Almoxarifado, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE AndamentoFechamentoDiario (
+    Cd_PessoaUsuaria int NOT NULL,
+    No_Sequencia int NOT NULL,
+    Ds_Evento varchar(200) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Sequencia)
+);
+
+CREATE TABLE AnexoTarefa (
+    IdAnexoTarefa int NOT NULL,
+    ByArquivo varchar(1) NULL,
+    HrAnexoTarefa datetime NULL,
+    IdTarefa int NULL,
+    NmArquivo varchar(200) NULL,
+    PRIMARY KEY (IdAnexoTarefa)
+);
+
+CREATE TABLE ApuracaoCofins (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Ano int NOT NULL,
+    No_Mes int NOT NULL,
+    Vl_ARecolher decimal(18,4) NULL,
+    Vl_BCCreditoOperacoesPropriasComercializacao decimal(18,4) NULL,
+    Vl_BCCreditoOperacoesPropriasDespesa decimal(18,4) NULL,
+    Vl_BcDebitoOperacoesProprias decimal(18,4) NULL,
+    Vl_CreditoOperacoesPropriasComercializacao decimal(18,4) NULL,
+    Vl_CreditoOperacoesPropriasDespesa decimal(18,4) NULL,
+    Vl_CreditoPeriodoAnterior decimal(18,4) NULL,
+    Vl_CreditoPeriodoFuturo decimal(18,4) NULL,
+    Vl_CreditoUtilizadoDePeriodoAnterior decimal(18,4) NULL,
+    Vl_CreditoUtilizadoDessePeriodo decimal(18,4) NULL,
+    Vl_DebitoOperacoesProprias decimal(18,4) NULL,
+    Vl_OperacoesMonofasicas decimal(18,4) NULL,
+    Vl_OperacoesSemIncidencia decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Ano, No_Mes)
+);
+
+CREATE TABLE ApuracaoICMS (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Ano int NOT NULL,
+    No_FolhaInicialRegistroEntrada int NULL,
+    No_FolhaInicialRegistroSaida int NULL,
+    No_Mes int NOT NULL,
+    Vl_AjusteCredito2ICMS decimal(18,4) NULL,
+    Vl_AjusteCreditoICMS decimal(18,4) NULL,
+    Vl_AjusteDebito2ICMS decimal(18,4) NULL,
+    Vl_AjusteDebitoICMS decimal(18,4) NULL,
+    Vl_ARecolherICMS decimal(18,4) NULL,
+    Vl_DebitoEspecialICMS decimal(18,4) NULL,
+    Vl_DebitoICMS decimal(18,4) NULL,
+    Vl_DeducoesICMS decimal(18,4) NULL,
+    Vl_EstornoCreditoICMS decimal(18,4) NULL,
+    Vl_EstornoDebitoICMS decimal(18,4) NULL,
+    Vl_SaldoICMS decimal(18,4) NULL,
+    Vl_SaldoICMSATransportar decimal(18,4) NULL,
+    Vl_SaldoICMSMesAnterior decimal(18,4) NULL,
+    Vl_TotalCreditoICMS decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Ano, No_Mes)
+);
+
+CREATE TABLE ApuracaoICMSST (
+    Cd_PessoaUsuaria int NOT NULL,
+    No_Ano int NOT NULL,
+    No_Mes int NOT NULL,
+    Vl_SaldoCredorSTMesAnterior money NULL,
+    Vl_DevolucaoST money NULL,
+    Vl_RessarcimentoST money NULL,
+    Vl_OutrosCreditosST money NULL,
+    Vl_AjusteCreditoST money NULL,
+    Vl_RetidoST money NULL,
+    Vl_OutrosDebitosST money NULL,
+    Vl_AjusteDebitoST money NULL,
+    Vl_SaldoDevedorAnteriorST money NULL,
+    Vl_DeducoesST money NULL,
+    Vl_ARecolherST money NULL,
+    Vl_SaldoCreditoSTTransportar money NULL,
+    Vl_DebitoRecolherST money NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Ano, No_Mes)
+);
+
+CREATE TABLE ApuracaoPIS (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Ano int NOT NULL,
+    No_Mes int NOT NULL,
+    Vl_ARecolher decimal(18,4) NULL,
+    Vl_BCCreditoOperacoesPropriasComercializacao decimal(18,4) NULL,
+    Vl_BCCreditoOperacoesPropriasDespesa decimal(18,4) NULL,
+    Vl_BcDebitoOperacoesProprias decimal(18,4) NULL,
+    Vl_CreditoOperacoesPropriasComercializacao decimal(18,4) NULL,
+    Vl_CreditoOperacoesPropriasDespesa decimal(18,4) NULL,
+    Vl_CreditoPeriodoAnterior decimal(18,4) NULL,
+    Vl_CreditoPeriodoFuturo decimal(18,4) NULL,
+    Vl_CreditoUtilizadoDePeriodoAnterior decimal(18,4) NULL,
+    Vl_CreditoUtilizadoDessePeriodo decimal(18,4) NULL,
+    Vl_DebitoOperacoesProprias decimal(18,4) NULL,
+    Vl_OperacoesMonofasicas decimal(18,4) NULL,
+    Vl_OperacoesSemIncidencia decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Ano, No_Mes)
+);
+
+CREATE TABLE arquivo_ee (
+    dt_emissao datetime NULL,
+    id_adquirente int NULL,
+    id_arquivo_ee bigint NULL,
+    no_sequencia_arquivo int NULL
+);
+
+CREATE TABLE ArquivoCNAB240 (
+    Cd_Agencia int NULL,
+    Cd_ArquivoCNAB240 int NOT NULL,
+    Cd_Banco int NULL,
+    Cd_Conta int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_GeracaoArquivoCNAB240 datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_BDFezAtualizacao int NULL,
+    PRIMARY KEY (Cd_ArquivoCNAB240, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ArquivoEDI (
+    DsCodigoEstabelecimento varchar(20) NULL,
+    DsUsoAdministradoraCartao varchar(255) NULL,
+    DtEmissao datetime NULL,
+    IdAdministradoraCartao int NULL,
+    IdArquivoEDI bigint NULL,
+    NmEmpresa varchar(30) NULL,
+    NoEstabelecimento int NULL,
+    NoSequenciaArquivo int NULL,
+    NoTipoArquivoEDI int NULL,
+    NoTipoMovimento int NULL,
+    QtComprovanteVendaAcatado int NULL,
+    QtComprovanteVendaRejeitado int NULL,
+    QtRegistros int NULL,
+    VlTotalBruto decimal(18,4) NULL,
+    VlTotalDesconto int NULL,
+    VlTotalGorjeta decimal(18,4) NULL,
+    VlTotalLiquido decimal(18,4) NULL,
+    VlTotalParceladoSemJuros decimal(18,4) NULL,
+    VlTotalRejeitado decimal(18,4) NULL,
+    VlTotalRotativo decimal(18,4) NULL,
+    HrInicioImportacao datetime NULL,
+    NmArquivo varchar(100) NULL,
+    HrFinalImportacao datetime NULL
+);
+
+CREATE TABLE AtividadeEconomica (
+    Cd_AtividadeEconomica varchar(15) NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Ic_VendeCombustiveis bit NULL,
+    Nm_AtividadeEconomica varchar(35) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_AtividadeEconomica)
+);
+
+CREATE TABLE AutomacaoBomba (
+    Cd_AutomacaoBomba int NOT NULL,
+    Cd_ModeloAutomacaoBombas int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_UltimoVerificacaoSemAbastecimento datetime NULL,
+    Ic_BloquearBicoQuandoFecharCaixa bit NULL,
+    Ic_ConfirmarPrecoNaAlteracao bit NULL,
+    Ic_GerarAbastecimentoDasDiferencasDeEncerrante bit NULL,
+    Ic_GerarErroNasDiferencasNegativasDeEncerrante bit NULL,
+    Ic_Sincronizado bit NULL,
+    Ic_VerificarGabAntesFecharCaixa bit NULL,
+    Nm_ComputadorAutomacao varchar(30) NULL,
+    No_CompativelPreset int NULL,
+    No_ContadorAutomacaoBombas int NULL,
+    No_IP varchar(100) NULL,
+    No_ModoEncontrarQuantidade int NULL,
+    No_PortaAutomacao int NULL,
+    Qt_AbastecimentosPerdidos int NULL,
+    Qt_TempoVerificarAbastecimentosPerdidos int NULL,
+    Ic_ExcluirCartaoFechamentoCaixa bit NULL,
+    No_Porta int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_AutomacaoBomba, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE Backups (
+    IdBackup int NOT NULL,
+    DsCaminhoBackupEspelho1 varchar(250) NULL,
+    DsCaminhoBackupEspelho2 varchar(250) NULL,
+    DsCaminhoBackupLocal varchar(250) NULL,
+    DsCaminhoBackupNuvem varchar(250) NULL,
+    IdCliente int NULL,
+    IdDispositivo int NULL,
+    NmBD varchar(50) NULL,
+    NmEstanciaBD varchar(50) NULL,
+    NoPlanoDeBackup int NULL,
+    PRIMARY KEY (IdBackup)
+);
+
+CREATE TABLE Bairro (
+    Cd_Bairro int NOT NULL,
+    Cd_Cidade int NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Bairro varchar(25) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Bairro)
+);
+
+CREATE TABLE BaixaRecebivelCartao (
+    Cd_BaixaRecebivelCartao int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_RecebivelCartao int NULL,
+    Dt_Recebimento datetime NULL,
+    Ic_Atualizar bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_TipoBaixaRecebivelCartao int NULL,
+    Vl_Ajuste decimal(18,4) NULL,
+    Vl_Desconto decimal(18,4) NULL,
+    Vl_JurosAntecipacao decimal(18,4) NULL,
+    Vl_Recebido decimal(18,4) NULL,
+    Id_ResumoEletronicoCartaoEDI bigint NULL,
+    PRIMARY KEY (Cd_BaixaRecebivelCartao, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE Banco (
+    Cd_Banco int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Banco varchar(60) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Banco)
+);
+
+CREATE TABLE bandeira (
+    id_bandeira int NULL,
+    nm_bandeira varchar(25) NULL
+);
+
+CREATE TABLE BandeiraCartao (
+    Cd_AdministradoraCartao int NULL,
+    Cd_BandeiraCartao int NOT NULL,
+    Cd_ConPag int NULL,
+    Cd_ContaGerencialAFaturar int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_BandeiraCartao varchar(40) NULL,
+    No_TipoBandeiraCartao int NULL,
+    Qt_Parcelas int NULL,
+    Qt_PrazoRecebimento int NULL,
+    Tx_Administracao decimal(18,4) NULL,
+    No_TipoBandeiraNfe int NULL,
+    No_BandeiraNaConciliadoraCartao int NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_BandeiraCartao)
+);
+
+CREATE TABLE BandeiraCartaoContratoEDI (
+    Cd_AdministradoraCartaoEDI int NOT NULL,
+    Cd_BandeiraCartao int NOT NULL,
+    Cd_BandeiraCartaoEDI int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    PRIMARY KEY (Cd_AdministradoraCartaoEDI, Cd_BandeiraCartao, Cd_BandeiraCartaoEDI, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE BandeiraCartaoEDI (
+    Cd_BandeiraCartaoEDI int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_BandeiraCartaoEDI varchar(20) NULL,
+    PRIMARY KEY (Cd_BandeiraCartaoEDI)
+);
+
+CREATE TABLE BandeiraEDI (
+    IdBandeira int NULL,
+    NmBandeira varchar(20) NULL
+);
+
+CREATE TABLE BD (
+    IdBD int NOT NULL,
+    DsConexao varchar(300) NULL,
+    DsFormatoData varchar(20) NULL,
+    IdCliente int NULL,
+    NmBD varchar(50) NULL,
+    NmEstanciaBD varchar(50) NULL,
+    NmFantasiaCliente varchar(100) NULL,
+    NoTipoBD int NULL,
+    NoPorta int NULL,
+    NoLocalidadeBD int NULL,
+    PRIMARY KEY (IdBD)
+);
+
+CREATE TABLE Bico (
+    Cd_Agencia int NULL,
+    Cd_AltPreco int NULL,
+    Cd_AutomacaoBomba int NULL,
+    Cd_Banco int NULL,
+    Cd_Bico int NOT NULL,
+    Cd_Bomba int NULL,
+    Cd_Caixa int NULL,
+    Cd_Conta varchar(20) NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_SisTubulacao int NULL,
+    Cd_Veiculo varchar(8) NULL,
+    De_EnderecoLogicoBico varchar(2) NULL,
+    De_Status varchar(10) NULL,
+    Ds_Bico varchar(2) NULL,
+    Ds_SequenciaLeituraEncerrante varchar(5) NULL,
+    Fl_AlterarPrecoAutomacao bit NULL,
+    Fl_AutorizarAbastecimento bit NULL,
+    Fl_BloquearBico bit NULL,
+    Hr_UltimaConferenciaEncerrante datetime NULL,
+    Ic_BaixaAutomatica bit NULL,
+    Ic_BloqueadoPorFaltaDeCaixa bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_ComputadorBaixaAutomatica varchar(30) NULL,
+    Nm_IdDocumento varchar(20) NULL,
+    No_Bomba int NULL,
+    No_ChecksumPAF int NULL,
+    No_EncerranteInicial float NULL,
+    No_Hodometro int NULL,
+    No_Mangueira int NULL,
+    No_SequenciaDeEncerrante int NULL,
+    No_TipoControleResponsabilidade int NULL,
+    No_TipoPagamento int NULL,
+    No_TipoVencimento int NULL,
+    No_UltEncerrante float NULL,
+    No_UltEncerranteAutomacao float NULL,
+    No_UltimoSequencialAutomacaoConferido int NULL,
+    Qt_AbaMed float NULL,
+    Qt_Diferenca float NULL,
+    Qt_DiferencaEncerranteMecanico float NULL,
+    Qt_Emitir float NULL,
+    Qt_LitrosReinicioAutomacao int NULL,
+    Qt_ReinicioAutomacao int NULL,
+    Tx_Acrescimo decimal(18,4) NULL,
+    Tx_Desconto decimal(18,4) NULL,
+    Tx_DescontoAbastecimento decimal(18,4) NULL,
+    Vl_Abastecimento decimal(18,4) NULL,
+    Vl_Acrescimo decimal(18,4) NULL,
+    Vl_Desconto decimal(18,4) NULL,
+    Ic_Ativo bit NULL,
+    PRIMARY KEY (Cd_Bico, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE BicosComQuebraContinuidadeEncerrantes (
+    Cd_PessoaUsuaria int NULL,
+    Cd_Bico int NULL,
+    No_SequenciaDeEncerrante int NULL,
+    No_EncerranteInicial decimal(18,4) NULL,
+    No_EncerranteFinal decimal(18,4) NULL,
+    Qt_Venda decimal(18,4) NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL
+);
+
+CREATE TABLE Boleto (
+    Cd_Agencia int NULL,
+    Cd_Banco int NULL,
+    Cd_CarteiraBoleto int NULL,
+    Cd_Conta int NULL,
+    Cd_ContaAReceber int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Documento varchar(20) NULL,
+    Ds_NossoNumero varchar(20) NULL,
+    Dt_GeracaoBoleto date NULL,
+    Dt_Vencimento date NULL,
+    Dt_GeracaoRemessa datetime NULL,
+    Ic_Aceite bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_BDFezAtualizacao int NULL,
+    No_Situacao int NULL,
+    Vl_MoraDia decimal(18,4) NULL,
+    Vl_Multa decimal(18,4) NULL,
+    No_AndamentoBoleto int NULL,
+    NmCarteiraBoleto varchar(150) NULL,
+    PRIMARY KEY (Cd_ContaAReceber, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE Bomba (
+    Cd_Bomba int NOT NULL,
+    Cd_ModeloBomba int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_SerieBomba varchar(50) NULL,
+    Ic_Sincronizado bit NULL,
+    No_ChecksumPAF int NULL,
+    PRIMARY KEY (Cd_Bomba, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE Brinde (
+    Cd_Brinde int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_DisponivelParaResgateDePontosFidelidade bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Brinde varchar(50) NULL,
+    Qt_Ponto decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Brinde, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE BrindeConcedido (
+    Cd_Brinde int NULL,
+    Cd_BrindeConcedido int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_Promocao int NULL,
+    Dt_Emissao datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_CupomFiscal int NULL,
+    No_Impressora int NULL,
+    Qt_Brinde decimal(18,4) NULL,
+    Qt_Produto decimal(18,4) NULL,
+    Cd_TipoNF int NULL,
+    No_Nota int NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    Ic_ImprimirUmaUnidadePorRelatorio bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_BrindeConcedido, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE BrindeFidelidade (
+    Cd_BrindeFidelidade int NOT NULL,
+    Ic_DisponivelParaResgate int NULL,
+    Ic_Sincronizado bit NULL,
+    Im_Brinde varbinary(max) NULL,
+    Nm_Brinde varchar(50) NULL,
+    No_TipoBrindeFidelidade int NULL,
+    Qt_Ponto decimal(18,4) NULL,
+    Vl_Desconto decimal(18,4) NULL,
+    PRIMARY KEY (Cd_BrindeFidelidade)
+);
+
+CREATE TABLE CacheLanContaGerencial (
+    Id_SerieHD varchar(255) NULL,
+    Ds_Titulo varchar(255) NULL,
+    Ds_ContaGerencial varchar(255) NULL,
+    Cd_ContaGerencial int NULL,
+    Dt_Lancamento datetime NULL,
+    Nm_Historico varchar(80) NULL,
+    Vl_Lancamento decimal(18,4) NULL
+);
+
+CREATE TABLE CacheMargemContribuicao (
+    Id_SerieHD varchar(255) NULL,
+    Cd_Produto int NULL,
+    Nm_Produto varchar(120) NULL,
+    Nm_GrupoProduto varchar(30) NULL,
+    Qt_Unidade float NULL,
+    Vl_VendaMedio decimal(18,4) NULL,
+    Vl_CustoMedio decimal(18,4) NULL,
+    Vl_TotalCusto decimal(18,4) NULL,
+    Vl_TotalVenda decimal(18,4) NULL,
+    Tx_MargemCompra decimal(18,4) NULL,
+    Tx_MargemVenda decimal(18,4) NULL,
+    Vl_MargemContribuicaoUnitaria decimal(18,4) NULL,
+    Vl_TotalMargemContribuicao decimal(18,4) NULL
+);
+
+CREATE TABLE CacheResumoFinanceiro (
+    Id_SerieHD varchar(255) NULL,
+    No_Grupo int NULL,
+    Ds_Grupo varchar(150) NULL,
+    No_Item int NULL,
+    Ds_Item varchar(150) NULL,
+    Cd_Pessoa int NULL,
+    Nm_Pessoa varchar(100) NULL,
+    Dt_Vencimento datetime NULL,
+    Vl_Total decimal(18,4) NULL
+);
+
+CREATE TABLE Caixa (
+    Cd_Caixa int NULL,
+    Cd_Funcionario int NOT NULL,
+    Cd_FuncionarioControladorEstoquePv int NULL,
+    Cd_FuncionarioEstoquePvAnterior int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Situacao int NULL,
+    Cd_TipoCaixa int NULL,
+    Dt_Abertura datetime NOT NULL,
+    Dt_AberturaControladorEstoquePv datetime NULL,
+    Dt_AberturaEstoquePvAnterior datetime NULL,
+    Dt_Fechamento date NULL,
+    Dt_LancamentoCaixaGeral date NULL,
+    Fl_Conferido int NULL,
+    Fl_Recebimentos int NULL,
+    Fl_TotCombustiveisVendidos int NULL,
+    Fl_TotContasRec int NULL,
+    Fl_TotProdutosVend int NULL,
+    Fl_TotServicos int NULL,
+    Fl_VendaCredito int NULL,
+    Hr_Abertura varchar(8) NULL,
+    Hr_Fechamento varchar(8) NULL,
+    Ic_Sincronizado bit NULL,
+    No_ModoCalculoDinheiroNoCaixaVendasRecebimentos int NULL,
+    No_ModoControleEstoqueProdutos int NULL,
+    No_Sequencial int NOT NULL,
+    No_SequencialControladorEstoquePv int NULL,
+    No_SequencialEstoquePvAnterior int NULL,
+    Vl_AbastecimentosPendentes decimal(18,4) NULL,
+    Vl_Comissao decimal(18,4) NULL,
+    Vl_CredOutroCaixa decimal(18,4) NULL,
+    Vl_DebOutroCaixa decimal(18,4) NULL,
+    Vl_DescontoCF decimal(18,4) NULL,
+    Vl_Diferenca decimal(18,4) NULL,
+    Vl_FaltaSangria decimal(18,4) NULL,
+    Vl_OutrosCreditos decimal(18,4) NULL,
+    Vl_OutrosDebitos decimal(18,4) NULL,
+    Vl_Recebimentos decimal(18,4) NULL,
+    Vl_Resultado decimal(18,4) NULL,
+    Vl_SobraSangria decimal(18,4) NULL,
+    Vl_Suprimento decimal(18,4) NULL,
+    Vl_TotCombustiveisVend decimal(18,4) NULL,
+    Vl_TotContasRec decimal(18,4) NULL,
+    Vl_TotCreditos decimal(18,4) NULL,
+    Vl_TotDebitos decimal(18,4) NULL,
+    Vl_TotProdutosVend decimal(18,4) NULL,
+    Vl_TotServicos decimal(18,4) NULL,
+    Vl_Vales decimal(18,4) NULL,
+    Vl_VendaCredito decimal(18,4) NULL,
+    Ic_UniaoDeCaixa bigint NULL,
+    Vl_TotalEntrega decimal(18,4) NULL,
+    Cd_FolhaDePagamento int NULL,
+    PRIMARY KEY (Cd_Funcionario, Cd_PessoaUsuaria, Dt_Abertura, No_Sequencial)
+);
+
+CREATE TABLE CarCob (
+    Cd_CarCob int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_CarCob varchar(30) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_CarCob, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE CargaFila (
+    Cd_Caixa int NULL,
+    Cd_CargaFila int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_SequencialCartaFrete int NULL,
+    Cd_TerminalDescarga int NULL,
+    Cd_Transportadora int NULL,
+    Cd_Veiculo varchar(8) NULL,
+    Ds_Obervacao varchar(300) NULL,
+    Dt_ChamadaDescarga datetime NULL,
+    Dt_Chegada datetime NULL,
+    Dt_Retorno datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_ChamadaFila int NULL,
+    No_Ctrc int NULL,
+    No_NotaFiscal int NULL,
+    No_Situacao int NULL,
+    Qt_PesoDestino decimal(18,4) NULL,
+    Qt_PesoOrigem decimal(18,4) NULL,
+    Vl_Mercadoria decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_CargaFila, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE CartaFrete (
+    Cd_Caixa int NULL,
+    Cd_Cliente int NULL,
+    Cd_ContaAReceber int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_SequencialCartaFrete int NOT NULL,
+    Cd_TipoCartaFrete int NULL,
+    Ds_CartaFrete varchar(20) NULL,
+    Ds_Observacao varchar(300) NULL,
+    Dt_Faturamento datetime NULL,
+    Dt_Inclusao datetime NULL,
+    Dt_Vencimento datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_FormaDescontoQuebra int NULL,
+    No_SituacaoCartaFrete int NULL,
+    No_TipoPesoParaCalculo int NULL,
+    Qt_PesoChegada decimal(18,4) NULL,
+    Qt_PesoParaCalculo decimal(18,4) NULL,
+    Qt_PesoQuebra decimal(18,4) NULL,
+    Qt_PesoSaida decimal(18,4) NULL,
+    Qt_PesoToleranciaQuebra decimal(18,4) NULL,
+    Tx_ToleranciaQuebra decimal(18,4) NULL,
+    Vl_Adiantamento decimal(18,4) NULL,
+    Vl_CartaFrete decimal(18,4) NULL,
+    Vl_Classificacao decimal(18,4) NULL,
+    Vl_CustoMercadoria decimal(18,4) NULL,
+    Vl_DescontoQuebra decimal(18,4) NULL,
+    Vl_Estadia decimal(18,4) NULL,
+    Vl_FaltaMercadoria decimal(18,4) NULL,
+    Vl_FretePeso decimal(18,4) NULL,
+    Vl_ICMS decimal(18,4) NULL,
+    Vl_IRRF decimal(18,4) NULL,
+    Vl_Mercadoria decimal(18,4) NULL,
+    Vl_Outros decimal(18,4) NULL,
+    Vl_RetencaoINSS decimal(18,4) NULL,
+    Vl_Seguro decimal(18,4) NULL,
+    Vl_SestSenat decimal(18,4) NULL,
+    Vl_ValePedagio decimal(18,4) NULL,
+    Cd_CaixaOrigem int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_SequencialCartaFrete)
+);
+
+CREATE TABLE Cartao (
+    Cd_Cartao int NOT NULL,
+    Cd_Cliente int NULL,
+    Cd_CnpjCpf varchar(18) NULL,
+    Cd_IEstRg varchar(25) NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoCartao int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Pessoa varchar(40) NULL,
+    No_TipoPessoa int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Cartao, Cd_PessoaUsuaria, Cd_TipoCartao)
+);
+
+CREATE TABLE CartaoFidelidade (
+    Cd_CartaoFidelidade int NOT NULL,
+    Cd_ClienteFidelidade int NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Portador varchar(50) NULL,
+    PRIMARY KEY (Cd_CartaoFidelidade)
+);
+
+CREATE TABLE CartaoRfId (
+    Cd_Pessoa int NULL,
+    Cd_Veiculo varchar(8) NULL,
+    Cd_Funcionario int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Etiqueta varchar(16) NULL,
+    Ds_IdentificadorCartao varchar(16) NOT NULL,
+    Ds_TipoAtualizacaoAutomacao varchar(1) NULL,
+    Ic_Sincronizado bit NULL,
+    No_PosicaoRegistro int NULL,
+    Im_Etiqueta image NULL,
+    Im_Veiculo image NULL,
+    No_TipoIdentificacao int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Ds_IdentificadorCartao)
+);
+
+CREATE TABLE CarteiraBoleto (
+    Cd_Agencia int NOT NULL,
+    Cd_Banco int NOT NULL,
+    Cd_CarteiraBoleto int NOT NULL,
+    Cd_Conta int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_NumeroConvenio varchar(30) NULL,
+    Ds_PrimeiraInstrucaoBoleto varchar(100) NULL,
+    Ds_SegundaInstrucaoBoleto varchar(100) NULL,
+    Ic_Ativa bit NULL,
+    Ic_Sincronizado bit NULL,
+    Ic_UtilizarNoBdEmNossoNumero bit NULL,
+    Nm_CarteiraBoleto varchar(50) NULL,
+    No_BDFezAtualizacao int NULL,
+    No_MaximoNossoNumero int NULL,
+    No_ProximoNossoNumero int NULL,
+    No_TipoArquivoRemessaERetorno int NULL,
+    Ds_LocalPagamento varchar(100) NULL,
+    Ic_GerarMensagemVariavelRemessa bit NULL,
+    Tx_DeJurosAposVencimento decimal(18,4) NULL,
+    Tx_DeMultaAposVencimento decimal(18,4) NULL,
+    PRIMARY KEY (Cd_Agencia, Cd_Banco, Cd_CarteiraBoleto, Cd_Conta, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE CentroDeCustoCliente (
+    Cd_CentroDeCustoCliente int NOT NULL,
+    Cd_Cliente int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_CentroDeCustoCliente varchar(50) NULL,
+    No_ModoControleFornecimento int NULL,
+    PRIMARY KEY (Cd_CentroDeCustoCliente, Cd_Cliente, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE CentroDeResultado (
+    Cd_CentroDeResultado int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_CentroDeResultado varchar(30) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_CentroDeResultado, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE CEP (
+    Cd_Bairro int NULL,
+    Cd_Cidade int NULL,
+    Cd_Ep varchar(9) NOT NULL,
+    Cd_TipoLogradouro int NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Logradouro varchar(100) NULL,
+    No_BDFezAtualizacao int NULL,
+    PRIMARY KEY (Cd_Ep)
+);
+
+CREATE TABLE Certificado (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Certificado varchar(100) NOT NULL,
+    Ds_Token1 varchar(6) NULL,
+    Ds_Token2 varchar(100) NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Ds_Certificado)
+);
+
+CREATE TABLE CEST (
+    Cd_CEST varchar(7) NOT NULL,
+    Ds_CEST varchar(300) NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_CEST)
+);
+
+CREATE TABLE CFOP (
+    Cd_Cfop int NOT NULL,
+    Ds_Cfop varchar(160) NULL,
+    Ic_GeraCreditoIcms bit NULL,
+    Ic_GeraCreditoPisCofins bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_NaturezaPisCofins int NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Cfop)
+);
+
+CREATE TABLE ChaveLiberacao (
+    Ds_ChaveLiberacao varchar(10) NULL,
+    Dt_Liberacao datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_Serie varchar(32) NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (No_Serie)
+);
+
+CREATE TABLE CheckSumTabela (
+    Nm_Tabela varchar(100) NOT NULL,
+    No_CheckSum int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Nm_Tabela)
+);
+
+CREATE TABLE ChequeEmDepositoCCBancaria (
+    Cd_DepositoCCBancaria int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Recebimento int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_DepositoCCBancaria, Cd_PessoaUsuaria, No_Recebimento)
+);
+
+CREATE TABLE ChequeReapresentado (
+    Cd_Agencia int NULL,
+    Cd_Banco int NULL,
+    Cd_Conta int NULL,
+    Cd_Devolucao int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Historico varchar(50) NULL,
+    Dt_Debito datetime NULL,
+    Dt_Deposito datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_LanCcBancariaDebito int NULL,
+    No_LanCcBancariaDeposito int NULL,
+    Vl_Cheque decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Devolucao, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ChequeTroco (
+    Cd_Funcionario int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Inclusao datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_Estado int NULL,
+    No_LanCcBancaria int NOT NULL,
+    No_LoteChequeTroco int NULL,
+    No_RecebimentoSuprimento int NULL,
+    No_RecebimentoTroco int NULL,
+    Ds_Extenso1 varchar(80) NULL,
+    Ds_Extenso2 varchar(80) NULL,
+    Cd_Produto int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_LanCcBancaria)
+);
+
+CREATE TABLE Cidade (
+    Cd_Cidade int NOT NULL,
+    Cd_CidadeIBGE int NULL,
+    Cd_EpFinal varchar(9) NULL,
+    Cd_EpInicial varchar(9) NULL,
+    Cd_UF int NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Cidade varchar(40) NULL,
+    IdCidade int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Cidade)
+);
+
+CREATE TABLE ClassificacaoFiscalProduto (
+    Cd_PessoaUsuaria int NOT NULL,
+    No_Mes int NOT NULL,
+    No_Ano int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Tx_IcmsStAnterior decimal(5,2) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Mes, No_Ano, Cd_Produto)
+);
+
+CREATE TABLE Cliente (
+    Cd_CarCob int NULL,
+    Cd_Cliente int NULL,
+    Cd_CondPagCartaFrete int NULL,
+    Cd_GrupoCliente int NULL,
+    Cd_Pag int NULL,
+    Cd_PessoaUsuaria int NULL,
+    Ds_EMail varchar(200) NULL,
+    Ds_ObservacaoNfFatura varchar(250) NULL,
+    Fl_BloqAutCredito int NULL,
+    Fl_CanCredito int NULL,
+    Fl_CarCob1 int NULL,
+    Fl_CarCob2 int NULL,
+    Fl_CarCob3 int NULL,
+    Fl_ChequeEmissao int NULL,
+    Fl_ChequeEmissaoPreDatado int NULL,
+    Fl_ChequeTerceiro int NULL,
+    Fl_CupomAssinado int NULL,
+    Fl_DigCampoExtraCF int NULL,
+    Fl_ProAdmCobranca int NULL,
+    Fl_SempreConsultarCheque int NULL,
+    Ic_DestacarIcmsST bit NULL,
+    Ic_ExigirHodometroNaVenda bit NULL,
+    Ic_ExigirRequisicaoNaVenda bit NULL,
+    Ic_MascaraCampoExtraCF varchar(50) NULL,
+    Ic_PermitidoCartaFrete int NULL,
+    Ic_PermitidoNegociarPrecoCartaFrete bit NULL,
+    Ic_PermitidoNegociarPrecoVendaAcertada bit NULL,
+    Ic_PermitidoVale bit NULL,
+    Ic_RestringirVeiculo bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_EMailAtualizacao varchar(200) NULL,
+    Nm_EMailContasPagar varchar(200) NULL,
+    Nm_InfFreAba varchar(150) NULL,
+    Nm_Observacao varchar(30) NULL,
+    Nm_RefBan1 varchar(45) NULL,
+    Nm_RefBan2 varchar(45) NULL,
+    Nm_RefBan3 varchar(45) NULL,
+    Nm_RefCom1 varchar(45) NULL,
+    Nm_RefCom2 varchar(45) NULL,
+    Nm_RefCom3 varchar(45) NULL,
+    Nm_RefPes1 varchar(45) NULL,
+    Nm_RefPes2 varchar(45) NULL,
+    Nm_RefPes3 varchar(45) NULL,
+    No_ConcederBrinde int NULL,
+    No_LayOutArqImpCartoes int NULL,
+    No_ModoRelacionarCupomNfe int NULL,
+    No_QuandoConsiderarCondEspecialPreco int NULL,
+    No_RestricaoDeVenda int NULL,
+    No_SituacaoCredito int NULL,
+    No_TipoEnvioNF int NULL,
+    No_TipoPagamento int NULL,
+    No_TipoPesoCalculoFrete int NULL,
+    Te_LblCampoExtraCF varchar(20) NULL,
+    TL_RefBan1 varchar(13) NULL,
+    Tl_RefBan2 varchar(13) NULL,
+    Tl_RefBan3 varchar(13) NULL,
+    Tl_RefCom1 varchar(13) NULL,
+    Tl_RefCom2 varchar(13) NULL,
+    Tl_RefCom3 varchar(13) NULL,
+    Tl_RefPes1 varchar(13) NULL,
+    Tl_RefPes2 varchar(13) NULL,
+    Tl_RefPes3 varchar(13) NULL,
+    Tx_AcrPag decimal(18,4) NULL,
+    Tx_DesPag decimal(18,4) NULL,
+    Vl_Limite decimal(18,4) NULL,
+    Vl_Salario decimal(18,4) NULL,
+    Ds_Observacao varchar(8000) NULL,
+    Nm_ApelidoPortalCliente varchar(10) NULL,
+    Ic_MostrarLimiteDisponivelNaNfce bit NULL,
+    Ic_GerarBoletoNoFaturamento bit NULL,
+    IdCliente int NULL,
+    CdCnpjOucCpf varchar(18) NULL,
+    DsEmailBackupNuvem varchar(50) NULL,
+    DsIPServidorHospedado varchar(15) NULL,
+    DsTelefone varchar(59) NULL,
+    NmApelido varchar(30) NULL,
+    NmCliente varchar(50) NULL,
+    NoPortaHospedado int NULL,
+    NoSituacao int NULL,
+    NoInterface int NULL
+);
+
+CREATE TABLE ClienteFidelidade (
+    Cd_ClienteFidelidade int NOT NULL,
+    Cd_GrupoCliente int NULL,
+    Ds_CriptoSenha varchar(32) NULL,
+    Ds_Email varchar(50) NULL,
+    Ic_Sincronizado bit NULL,
+    Im_ClienteFidelidade image NULL,
+    PRIMARY KEY (Cd_ClienteFidelidade)
+);
+
+CREATE TABLE CodRegSaida (
+    Cd_Cfop varchar(4) NOT NULL,
+    Cd_CodIntegrado int NULL,
+    Cd_Contabil varchar(10) NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_DescProduto varchar(20) NULL,
+    Nm_DescRecebimento varchar(20) NULL,
+    Tp_Produto int NOT NULL,
+    Tp_Recebimento int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Cfop, Cd_PessoaUsuaria, Tp_Produto, Tp_Recebimento)
+);
+
+CREATE TABLE ColetaDeSangria (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Observacao varchar(100) NULL,
+    Dt_ColetaSangria datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_LanCcBancaria int NULL,
+    No_ColetaDeSangria int NOT NULL,
+    Cd_TipoSangria int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_ColetaDeSangria)
+);
+
+CREATE TABLE ComandaEletronica (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_ComandaEletronica int NOT NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_ComandaEletronica)
+);
+
+CREATE TABLE ComboProduto (
+    Cd_ComboProduto int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_ComboProduto varchar(40) NULL,
+    Vl_Preco decimal(18,4) NULL,
+    Im_ComboProduto image NULL,
+    Ic_Ativo bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ComboProduto, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE comprovante_ee (
+    ds_autorizacao varchar(20) NULL,
+    ds_comprovante varchar(255) NULL,
+    ds_numero_cartao varchar(20) NULL,
+    ds_terminal varchar(8) NULL,
+    dt_comprovante_ee datetime NULL,
+    id_comprovante_ee int NULL,
+    id_motivo_rejeicao int NULL,
+    id_resumo_ee int NULL,
+    id_tipo_captura_ee int NULL,
+    vl_comissao decimal(18,4) NULL
+);
+
+CREATE TABLE ComprovanteDeVendaEDI (
+    DsAutorizacao varchar(10) NULL,
+    DsComprovanteVenda varchar(20) NULL,
+    DsNumeroCartao varchar(20) NULL,
+    DsTerminal varchar(8) NULL,
+    DtComprovanteVenda datetime NULL,
+    IdAdministradoraCartao int NULL,
+    IdArquivoEDI int NULL,
+    IdComprovanteVenda bigint NULL,
+    IdMotivoRejeicao int NULL,
+    IdResumoDeVenda bigint NULL,
+    IdTipoCaptura int NULL,
+    NoEstabelecimento int NULL,
+    VlComprovanteVenda decimal(18,4) NULL,
+    VlDesconto decimal(18,4) NULL,
+    VlGorjeta decimal(18,4) NULL,
+    VlLiquido decimal(18,4) NULL,
+    VlComissao decimal(18,4) NULL,
+    IcGeradoDaVenda bit NULL,
+    DtCredito datetime NULL
+);
+
+CREATE TABLE Computador (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Certificado varchar(100) NULL,
+    Nm_Computador varchar(100) NOT NULL,
+    Ds_Serie varchar(100) NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Dt_MaximaEnvioNfeOffLine datetime NULL,
+    No_VersaoTLS int NULL,
+    Qt_MinutoNfeOffLine int NULL,
+    Ds_PortaSerial varchar(8) NULL,
+    Ds_CaminhoBaseGunnebo varchar(100) NULL,
+    Ds_IPServidorGunnebo varchar(15) NULL,
+    No_PDVGunnebo int NULL,
+    Qt_SegundosEntrarOffLine int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Nm_Computador, Ds_Serie)
+);
+
+CREATE TABLE ConBan (
+    Cd_Agencia int NOT NULL,
+    Cd_Banco int NOT NULL,
+    Cd_ClienteBanco int NULL,
+    Cd_ConBan int NULL,
+    Cd_Conta int NOT NULL,
+    Cd_ContaCMC7 varchar(10) NULL,
+    Cd_ContaGerencialAtivo int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Telefone varchar(59) NULL,
+    Dv_Agencia varchar(1) NULL,
+    Dv_Conta varchar(2) NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Correntista varchar(40) NULL,
+    Nm_Gerente varchar(20) NULL,
+    Vl_LimiteChequeEsp decimal(18,4) NULL,
+    Ic_UtilizaChequeTroco bit NULL,
+    Ds_ConvenioNoBanco varchar(20) NULL,
+    Ic_UtilizaExtratoArquivoOFX bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Agencia, Cd_Banco, Cd_Conta, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ConciliacaoEstoqueSisTubulacao (
+    Cd_FuncionarioFez int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_SisTubulacao int NOT NULL,
+    Dt_Conciliacao datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Qt_Diferenca float NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_SisTubulacao, Dt_Conciliacao)
+);
+
+CREATE TABLE ConciliacaoEstoqueTanques (
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Conciliacao datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Tanque int NOT NULL,
+    Qt_Estoque float NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Dt_Conciliacao, No_Tanque)
+);
+
+CREATE TABLE ConciliacaoOFX (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ConciliacaoOFX bigint NOT NULL,
+    Cd_Usuario int NULL,
+    Dt_Atualizacao datetime NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_ConciliacaoOFX)
+);
+
+CREATE TABLE ConciliadoraCartao (
+    Cd_ConciliadoraCartao int NOT NULL,
+    Nm_ConciliadoraCartao varchar(40) NULL,
+    PRIMARY KEY (Cd_ConciliadoraCartao)
+);
+
+CREATE TABLE CondicaoDeUsoCorrecaoCte (
+    Cd_CondecaoDeUsoCorrecaoCte int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_CondicaoDeUsoCorrecaoCte varchar(2000) NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_CondecaoDeUsoCorrecaoCte, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE Conexao (
+    IdConexao int NOT NULL,
+    CdAutomacaoBomba int NULL,
+    CdMedidorDeTanque int NULL,
+    CdFazenda int NULL,
+    CdPessoaUsuaria int NULL,
+    DsFormatoData varchar(10) NULL,
+    HrUltimoAcesso varchar(255) NULL,
+    IdBD int NULL,
+    IdDispositivo int NULL,
+    IdModuloSistema int NULL,
+    IdPosto int NULL,
+    IdUsuarioExterno int NULL,
+    NoTipoConexao int NULL,
+    IdServicoWeb int NULL,
+    DsSerieHD varchar(255) NULL,
+    NmDispositivo varchar(150) NULL,
+    PRIMARY KEY (IdConexao)
+);
+
+CREATE TABLE ConferenciaDeColetaDeSangria (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Observacao varchar(100) NULL,
+    Dt_ConferenciaDeColetaDeSangria datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_ColetaDeSangria int NOT NULL,
+    No_LanCcBancaria int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_ColetaDeSangria)
+);
+
+CREATE TABLE ConPag (
+    Cd_ConPag int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_TipoFaturamento int NULL,
+    Qt_A1 int NULL,
+    Qt_A2 int NULL,
+    Qt_A3 int NULL,
+    Qt_A4 int NULL,
+    Qt_A5 int NULL,
+    Qt_De1 int NULL,
+    Qt_De2 int NULL,
+    Qt_De3 int NULL,
+    Qt_De4 int NULL,
+    Qt_De5 int NULL,
+    Qt_DiasPrazo int NULL,
+    Qt_Fechamento1 int NULL,
+    Qt_Fechamento2 int NULL,
+    Qt_Fechamento3 int NULL,
+    Qt_Fechamento4 int NULL,
+    Qt_Fechamento5 int NULL,
+    Qt_Pagamento1 int NULL,
+    Qt_Pagamento2 int NULL,
+    Qt_Pagamento3 int NULL,
+    Qt_Pagamento4 int NULL,
+    Qt_Pagamento5 int NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ConPag, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ConsultaCheque (
+    Cd_Agencia int NOT NULL,
+    Cd_Banco int NOT NULL,
+    Cd_CgcCpf0 varchar(18) NULL,
+    Cd_CgcCpf1 varchar(18) NULL,
+    Cd_Cmc7 varchar(30) NULL,
+    Cd_Conta varchar(20) NOT NULL,
+    Cd_Tipo0 int NULL,
+    Cd_Tipo1 int NULL,
+    Dt_Consulta datetime NULL,
+    Dt_Vencimento datetime NULL,
+    Fl_Consultado bit NULL,
+    Fl_ReceberCheque bit NULL,
+    Hr_Consulta varchar(8) NULL,
+    Ic_LiberadoComRestricoes bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_IdDocumento varchar(20) NOT NULL,
+    Nm_ResConsulta0 varchar(255) NULL,
+    Nm_ResConsulta1 varchar(255) NULL,
+    No_DDD0 int NULL,
+    No_DDD1 int NULL,
+    No_DigitoDocumento varchar(1) NULL,
+    No_Maquina int NULL,
+    No_Telefone0 int NULL,
+    No_Telefone1 int NULL,
+    No_TipoConsulta0 int NULL,
+    No_TipoConsulta1 int NULL,
+    Tp_Consulta0 varchar(1) NULL,
+    Tp_Consulta1 varchar(1) NULL,
+    Tp_Operacao int NULL,
+    Vl_Cheque decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Agencia, Cd_Banco, Cd_Conta, Nm_IdDocumento)
+);
+
+CREATE TABLE ConsumoComandaEletronica (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Dt_Emissao datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_Andamento int NULL,
+    No_ComandaEletronica int NOT NULL,
+    No_ConsumoComandaEletronica int NOT NULL,
+    No_CupomFiscal int NULL,
+    No_Impressora int NULL,
+    No_Item int NULL,
+    Qt_Unidade decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_ComandaEletronica, No_ConsumoComandaEletronica)
+);
+
+CREATE TABLE ContaAPagar (
+    Cd_BancoContaAPagar int NULL,
+    Cd_FPag int NULL,
+    Cd_Pessoa int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoContaAPagar int NULL,
+    Dt_Lancamento date NULL,
+    Dt_Vencimento datetime NULL,
+    Ic_LancamentoFeitoPeloSistema bit NULL,
+    Ic_Sincronizado bit NULL,
+    Id_DocumentoFornecedor varchar(25) NULL,
+    No_CodigoBarras varchar(47) NULL,
+    No_ContasAPagar int NOT NULL,
+    No_SeqDespesa int NULL,
+    No_Situacao int NULL,
+    Qt_DiasProtesto int NULL,
+    Vl_Acrescimo decimal(18,4) NULL,
+    Vl_Debito decimal(18,4) NULL,
+    Vl_Descontos decimal(18,4) NULL,
+    Vl_MoraDiaria decimal(18,4) NULL,
+    Vl_MoraMulta decimal(18,4) NULL,
+    Vl_Pagamentos decimal(18,4) NULL,
+    Vl_SaldoDebito decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_ContasAPagar)
+);
+
+CREATE TABLE ContaAPagarDeDespesa (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_ContasAPagar int NOT NULL,
+    No_Despesa int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_ContasAPagar, No_Despesa)
+);
+
+CREATE TABLE ContaAPagarDeNotaEntrada (
+    Cd_Fornecedor int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoNF int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_ContasAPagar int NOT NULL,
+    No_Nota int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Fornecedor, Cd_PessoaUsuaria, Cd_TipoNF, No_ContasAPagar, No_Nota)
+);
+
+CREATE TABLE ContaAReceber (
+    Cd_Agencia int NULL,
+    Cd_AgenciaContrapartida int NULL,
+    Cd_Banco int NULL,
+    Cd_BancoContrapartida int NULL,
+    Cd_CarCob int NULL,
+    Cd_Cmc7 varchar(30) NULL,
+    Cd_Conta varchar(20) NULL,
+    Cd_ContaAReceber int NOT NULL,
+    Cd_ContaContrapartida int NULL,
+    Cd_Funcionario int NULL,
+    Cd_Origem int NULL,
+    Cd_Pessoa int NULL,
+    Cd_PessoaAvalista int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_RecebimentoOrigem int NULL,
+    Cd_TipoContaAReceber int NULL,
+    Ds_Observacao varchar(100) NULL,
+    Dt_BloqueioCredito datetime NULL,
+    Dt_Emissao datetime NULL,
+    Dt_ExcNegativo datetime NULL,
+    Dt_IncInsoluvel datetime NULL,
+    Dt_IncNegativo datetime NULL,
+    Dt_Lanc datetime NULL,
+    Dt_ProCarCob datetime NULL,
+    Dt_Vencimento datetime NULL,
+    Dt_VencPro datetime NULL,
+    Fl_LiberarXdiasJuros int NULL,
+    Ic_Avalista bit NULL,
+    Ic_EFechamento bit NULL,
+    Ic_LancamentoFeitoPeloSistema bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_IdDocumento varchar(20) NULL,
+    No_LanCcBancaria int NULL,
+    No_SituacaoPagamento int NULL,
+    No_TipoFaturamento int NULL,
+    Qt_DiasAtraso int NULL,
+    Qt_DiasPro int NULL,
+    Tp_ProCarCob varchar(1) NULL,
+    Tx_Mora decimal(18,4) NULL,
+    Vl_AcrPag decimal(18,4) NULL,
+    Vl_ComJuros decimal(18,4) NULL,
+    Vl_Debito decimal(18,4) NULL,
+    Vl_DesPag decimal(18,4) NULL,
+    Vl_Pagamentos decimal(18,4) NULL,
+    Vl_Saldo decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ContaAReceber, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ContaAReceberDeReceita (
+    Cd_ContaAReceber int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Receita int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ContaAReceber, Cd_PessoaUsuaria, No_Receita)
+);
+
+CREATE TABLE ContaContabil (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_ContaReferenciadoRFB varchar(60) NULL,
+    Ds_IdentificacaoContaContabil varchar(30) NOT NULL,
+    Ds_IdentificacaoContaContabil2 varchar(30) NULL,
+    Ds_IndicadorConta varchar(1) NULL,
+    Dt_InclusaoOuAlteracao datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_ContaContabil varchar(60) NULL,
+    No_Natureza int NULL,
+    No_NivelConta int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Ds_IdentificacaoContaContabil)
+);
+
+CREATE TABLE ContaDRE (
+    Cd_ContaDRE int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_SubGrupoContaDRE int NULL,
+    Ds_ContaDRE varchar(200) NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ContaDRE, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ContaFidelidade (
+    Cd_ClienteFidelidade int NULL,
+    Cd_ContaFidelidade int NOT NULL,
+    Cd_Veiculo varchar(8) NULL,
+    No_TipoContaFidelidade int NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_ContaFidelidade)
+);
+
+CREATE TABLE ContaGerencial (
+    Cd_ContaDRE int NULL,
+    Cd_ContaGerencial int NOT NULL,
+    Cd_ContaPosicaoLiquidez int NULL,
+    Cd_Despesa int NULL,
+    Cd_LancDespesa int NULL,
+    Cd_Nivel1 int NULL,
+    Cd_Nivel2 int NULL,
+    Cd_Nivel3 int NULL,
+    Cd_Nivel4 int NULL,
+    Cd_Nivel5 int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Folha bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_ContaGerencial varchar(150) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ContaGerencial, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ContaPortalCliente (
+    IdContaPortalCliente int NOT NULL,
+    CdClienteNoPosto int NULL,
+    DsContaPortalCliente varchar(21) NULL,
+    IdConexao int NULL,
+    CdPessoaUsuaria int NULL,
+    PRIMARY KEY (IdContaPortalCliente)
+);
+
+CREATE TABLE ContaPosicaoLiquidez (
+    Cd_ContaPosicaoLiquidez int NOT NULL,
+    Cd_Nivel1 int NULL,
+    Cd_Nivel2 int NULL,
+    Cd_Nivel3 int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_ContaPosicaoLiquidez varchar(50) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ContaPosicaoLiquidez, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ContratoAdministradoraCartao (
+    Cd_AdministradoraCartao int NOT NULL,
+    Cd_Agencia int NULL,
+    Cd_Banco int NULL,
+    Cd_Conta int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_AdministradoraCartao, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ContratoEDI (
+    Cd_AdministradoraCartaoEDI int NOT NULL,
+    Cd_BandeiraCartaoEDI int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_InicioUtilizacaoEDI datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Tx_Administracao decimal(18,4) NULL,
+    PRIMARY KEY (Cd_AdministradoraCartaoEDI, Cd_BandeiraCartaoEDI, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ControleDeSincronizacao (
+    Nm_Tabela varchar(200) NOT NULL,
+    No_UltimaAtualizacao bigint NULL,
+    No_UltimaAtualizacaoEnviada bigint NULL,
+    No_UltimaAtualizacaoRecebida bigint NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Nm_Tabela)
+);
+
+CREATE TABLE CorrecaoCte (
+    Cd_CondecaoDeUsoCorrecaoCte int NULL,
+    Cd_CorrecaoCte int NOT NULL,
+    Cd_PessoaEmitente int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoCTe int NULL,
+    Ds_Alteracao varchar(500) NULL,
+    Ds_Correcao varchar(1000) NULL,
+    Ds_Evento varchar(60) NULL,
+    Ds_GrupoAlterado varchar(20) NULL,
+    Ds_MotivoRejeicao varchar(500) NULL,
+    Ds_Protocolo varchar(40) NULL,
+    Ds_ProtocoloCancelamento varchar(40) NULL,
+    Dt_Envio datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_CampoAlterado varchar(20) NULL,
+    No_CTe int NULL,
+    No_SequencialCorrecao int NULL,
+    PRIMARY KEY (Cd_CorrecaoCte, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE CorrecaoNotaFiscal (
+    Cd_CorrecaoNotaFiscal int NOT NULL,
+    Cd_Fornecedor int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoNFEntrada int NULL,
+    Cd_TipoNFSaida int NULL,
+    Ds_Correcao varchar(1000) NULL,
+    Ds_MotivoRejeicao varchar(500) NULL,
+    Ds_Protocolo varchar(40) NULL,
+    Ds_ProtocoloCancelamento varchar(40) NULL,
+    Dt_Envio date NULL,
+    Ic_Sincronizado bit NULL,
+    No_NotaEntrada int NULL,
+    No_NotaSaida int NULL,
+    No_SequencialNotaSaida int NULL,
+    No_SequencialNotaEntrada int NULL,
+    No_TipoNotaFiscal int NULL,
+    PRIMARY KEY (Cd_CorrecaoNotaFiscal, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE CreditoCofins (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_AnoApuracao int NOT NULL,
+    No_AnoCredito int NOT NULL,
+    No_MesApuracao int NOT NULL,
+    No_MesCredito int NOT NULL,
+    Vl_Credito decimal(18,4) NULL,
+    Vl_CreditoDisponivelParaUtilizacao decimal(18,4) NULL,
+    Vl_CreditoExtemporaneo decimal(18,4) NULL,
+    Vl_CreditoPeriodoFuturo decimal(18,4) NULL,
+    Vl_CreditoUtilizadoEmPeriodosAnteriores decimal(18,4) NULL,
+    Vl_CreditoUtilizadoNessePeriodo decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_AnoApuracao, No_AnoCredito, No_MesApuracao, No_MesCredito)
+);
+
+CREATE TABLE CreditoPIS (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_AnoApuracao int NOT NULL,
+    No_AnoCredito int NOT NULL,
+    No_MesApuracao int NOT NULL,
+    No_MesCredito int NOT NULL,
+    Vl_Credito decimal(18,4) NULL,
+    Vl_CreditoDisponivelParaUtilizacao decimal(18,4) NULL,
+    Vl_CreditoExtemporaneo decimal(18,4) NULL,
+    Vl_CreditoPeriodoFuturo decimal(18,4) NULL,
+    Vl_CreditoUtilizadoEmPeriodosAnteriores decimal(18,4) NULL,
+    Vl_CreditoUtilizadoNessePeriodo decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_AnoApuracao, No_AnoCredito, No_MesApuracao, No_MesCredito)
+);
+
+CREATE TABLE CTe (
+    Cd_Cfop int NULL,
+    Cd_CidadeFim int NULL,
+    Cd_CidadeInicio int NULL,
+    Cd_PessoaDestinatario int NULL,
+    Cd_PessoaEmitente int NOT NULL,
+    Cd_PessoaExpedidor int NULL,
+    Cd_PessoaRecebedor int NULL,
+    Cd_PessoaRemetente int NULL,
+    Cd_PessoaSeguradora int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoCTe int NOT NULL,
+    Ds_ChaveCTe varchar(44) NULL,
+    Ds_ClienteRetira varchar(160) NULL,
+    Ds_Cst varchar(4) NULL,
+    Ds_InformacoesComplmentares varchar(255) NULL,
+    Ds_MotivoRejeicao varchar(500) NULL,
+    Ds_OutrasCaracteristicasDaCarga varchar(30) NULL,
+    Ds_ProdutoPredominante varchar(60) NULL,
+    Dt_PrevistaEntrega datetime NULL,
+    Hr_Emissao datetime NULL,
+    Ic_ClienteRetira bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_CTe int NOT NULL,
+    No_Modal int NULL,
+    No_Modelo int NULL,
+    No_Serie int NULL,
+    No_StatusCTe int NULL,
+    No_TipoCTe int NULL,
+    No_TipoEmissao int NULL,
+    No_TipoMedida int NULL,
+    No_TipoMedida1 int NULL,
+    No_Tomador int NULL,
+    No_UnidadeMedida int NULL,
+    Qt_Carga decimal(18,4) NULL,
+    Qt_PesoCarga decimal(18,4) NULL,
+    Qt_Volume int NULL,
+    Tx_Icms decimal(18,4) NULL,
+    Tx_ReducaoBaseCalculo decimal(18,4) NULL,
+    Vl_BaseCalculoICMS decimal(18,4) NULL,
+    Vl_Credito decimal(18,4) NULL,
+    Vl_Frete decimal(18,4) NULL,
+    Vl_Icms decimal(18,4) NULL,
+    Vl_Receber decimal(18,4) NULL,
+    Vl_TotalCarga decimal(18,4) NULL,
+    Ds_XML varbinary(max) NULL,
+    No_cCT int NULL,
+    Cd_ContaAReceber int NULL,
+    Cd_PessoaTomador int NULL,
+    Cd_Cliente int NULL,
+    Cd_ClienteNF int NULL,
+    Cd_TipoCtrc int NULL,
+    Cd_TipoNF int NULL,
+    Ds_ProtocoloCTe varchar(255) NULL,
+    Dt_EmissaoCTRCEmitido datetime NULL,
+    PRIMARY KEY (Cd_PessoaEmitente, Cd_PessoaUsuaria, Cd_TipoCTe, No_CTe)
+);
+
+CREATE TABLE CteMDFe (
+    Cd_PessoaUsuaria int NOT NULL,
+    No_MDFe int NOT NULL,
+    Cd_TipoCTe int NOT NULL,
+    Cd_PessoaEmitente int NOT NULL,
+    No_CTe int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_MDFe, Cd_TipoCTe, Cd_PessoaEmitente, No_CTe)
+);
+
+CREATE TABLE CTRC (
+    Cd_Cfop int NULL,
+    Cd_Fornecedor int NOT NULL,
+    Cd_FornecedorNF int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoCtrc int NOT NULL,
+    Cd_TipoNF int NULL,
+    Ds_ChaveCte varchar(44) NULL,
+    Dt_EmissaoCtrc datetime NULL,
+    Dt_EmissaoNF datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_Ctrc int NOT NULL,
+    No_ModalidadeFrete int NULL,
+    No_Nf int NULL,
+    Vl_BaseCalculoIcms decimal(18,4) NULL,
+    Vl_Frete decimal(18,4) NULL,
+    Vl_Icms decimal(18,4) NULL,
+    Vl_Isenta decimal(18,4) NULL,
+    Vl_Nf decimal(18,4) NULL,
+    Vl_Outras decimal(18,4) NULL,
+    Ds_ChaveNfe varchar(44) NULL,
+    No_Despesa int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Fornecedor, Cd_PessoaUsuaria, Cd_TipoCtrc, No_Ctrc)
+);
+
+CREATE TABLE CTRCEmitido (
+    Cd_Cfop int NULL,
+    Cd_Cliente int NULL,
+    Cd_ClienteNF int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoCtrc int NOT NULL,
+    Cd_TipoNF int NULL,
+    Ds_ChaveCte varchar(44) NULL,
+    Dt_EmissaoCTRCEmitido datetime NULL,
+    Dt_EmissaoNF datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_CTRCEmitido int NOT NULL,
+    No_ModalidadeFrete int NULL,
+    No_Nf int NULL,
+    Vl_BaseCalculoIcms decimal(18,4) NULL,
+    Vl_Frete decimal(18,4) NULL,
+    Vl_Icms decimal(18,4) NULL,
+    Vl_Isenta decimal(18,4) NULL,
+    Vl_Nf decimal(18,4) NULL,
+    Vl_Outras decimal(18,4) NULL,
+    Cd_Fornecedor int NULL,
+    Cd_FornecedorNF int NULL,
+    Dt_EmissaoCtrc datetime NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TipoCtrc, No_CTRCEmitido)
+);
+
+CREATE TABLE CupomFiscal (
+    Cd_Caixa int NULL,
+    Cd_CartaoFidelidade int NULL,
+    Cd_Cfop varchar(7) NULL,
+    Cd_Cliente int NULL,
+    Cd_ContaAReceber int NULL,
+    Cd_FuncionarioEfeFechamento int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_SequenciaNotaCupom int NULL,
+    Cd_SequenciaNotaServico int NULL,
+    Cd_TipoNF int NULL,
+    Cd_TipoVenda int NULL,
+    Cd_Veiculo varchar(8) NULL,
+    Cd_Vendedor int NULL,
+    Ds_Frota varchar(20) NULL,
+    Dt_Conclusao datetime NULL,
+    Dt_EfeFechamento datetime NULL,
+    Dt_Emissao datetime NOT NULL,
+    Dt_Fechamento datetime NULL,
+    Dt_Movimento datetime NULL,
+    Dt_Vencimento datetime NULL,
+    FL_Fechada varchar(1) NULL,
+    Fl_IssRetido bit NULL,
+    Hr_Emissao varchar(8) NULL,
+    Ic_BaixaAutomatica bit NULL,
+    Ic_CancelamentoAntesConcluir bit NULL,
+    Ic_CupomConcluido bit NULL,
+    Ic_Excluido bit NULL,
+    Ic_RemanescentePAF bit NULL,
+    Ic_Sincronizado bit NULL,
+    Id_CampoExtraCF varchar(50) NULL,
+    Id_Empenho varchar(18) NULL,
+    Nm_IdCliente varchar(30) NULL,
+    No_ChecksumPAF int NULL,
+    No_ContadorCupomFiscal int NULL,
+    No_CupomFiscal bigint NOT NULL,
+    No_Impressora bigint NOT NULL,
+    No_Km int NULL,
+    No_NF int NULL,
+    No_Requisicao int NULL,
+    Qt_ContReducoes int NULL,
+    Tp_ImpNf int NULL,
+    Tx_Iss decimal(18,4) NULL,
+    Vl_BasCalIcms decimal(18,4) NULL,
+    Vl_BasCalIss decimal(18,4) NULL,
+    Vl_Cancelamentos decimal(18,4) NULL,
+    Vl_DesAcr decimal(18,4) NULL,
+    Vl_DescontoCF decimal(18,4) NULL,
+    Vl_GTotal decimal(18,4) NULL,
+    Vl_Icms decimal(18,4) NULL,
+    Vl_Isentas decimal(18,4) NULL,
+    Vl_Iss decimal(18,4) NULL,
+    Vl_IssRetido decimal(18,4) NULL,
+    Vl_NaoTributadoICMS decimal(18,4) NULL,
+    Vl_SubTrib decimal(18,4) NULL,
+    Vl_Total decimal(18,4) NULL,
+    Vl_TotalLiquido decimal(18,4) NULL,
+    Vl_TotProd decimal(18,4) NULL,
+    Vl_TotSer decimal(18,4) NULL,
+    No_KmAnterior int NULL,
+    Qt_MediaKmPorLitro decimal(18,4) NULL,
+    Cd_CaixaOrigem int NULL,
+    Ds_ProtocoloCancelamento varchar(40) NULL,
+    Dt_Entrega datetime NULL,
+    No_Entrada int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Dt_Emissao, No_CupomFiscal, No_Impressora)
+);
+
+CREATE TABLE DepositoCCBancaria (
+    Cd_Agencia int NULL,
+    Cd_Banco int NULL,
+    Cd_Conta int NULL,
+    Cd_DepositoCCBancaria int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_LanPrevisto date NULL,
+    Ic_Sincronizado bit NULL,
+    No_LancamentoCaixaGeral int NULL,
+    No_LanCcBancaria int NULL,
+    Vl_DepositoEmCheque decimal(18,4) NULL,
+    Vl_DepositoEmDinheiro decimal(18,4) NULL,
+    Id_Lancamento varchar(10) NULL,
+    Dt_Movimento date NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_DepositoCCBancaria, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE DesbloqueioBico (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_DesbloqueioBico bigint NOT NULL,
+    Ds_IdentificacaoCartaoFrentista varchar(16) NULL,
+    Ds_IdentificacaoCartaoCliente varchar(16) NULL,
+    Cd_Bico tinyint NULL,
+    Qt_Litros decimal(6,3) NULL,
+    Vl_Total decimal(6,2) NULL,
+    No_SituacaoDesbloqueioDoBico int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_DesbloqueioBico)
+);
+
+CREATE TABLE Descarga (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ProdutoDescarga int NULL,
+    Cd_SisTubulacao int NULL,
+    Ic_Sincronizado bit NULL,
+    No_Entrada int NOT NULL,
+    No_Tanque int NOT NULL,
+    Qt_UnidadeDescarga real NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Entrada, No_Tanque)
+);
+
+CREATE TABLE DescontinuidadeEncerranteBico (
+    Cd_Bico int NULL,
+    Cd_CnpjEmpresaFezManutencaoBomba varchar(18) NULL,
+    Cd_CpfTecnicoFezManutencaoBomba varchar(14) NULL,
+    Cd_DescontinuidadeEncerranteBico int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Justificativa varchar(50) NULL,
+    Ds_LacreBombaAplicado varchar(50) NULL,
+    Ds_LacreBombaRemovido varchar(50) NULL,
+    Ds_MedidaAdotadaParaCorrecao varchar(50) NULL,
+    Ds_Motivo varchar(50) NULL,
+    Dt_DescontinuidadeEncerranteBico datetime NULL,
+    Ic_HouveSubstituicaoDaCPU bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_EmpresaFezManutencaoBomba varchar(30) NULL,
+    No_ChecksumPAF int NULL,
+    No_EncerranteAntesDescontinuidade decimal(18,4) NULL,
+    No_EncerranteAposDescontinuidade decimal(18,4) NULL,
+    No_SequenciaDeEncerranteAnterior int NULL,
+    No_SequenciaDeEncerrantePosterior int NULL,
+    Qt_VariacaoEncerrante float NULL,
+    PRIMARY KEY (Cd_DescontinuidadeEncerranteBico, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE DescontoFidelidadeAdministradora (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_DescontoFidelidadeAdministradora int NOT NULL,
+    Cd_ProgramaFidelidadeAdministradora int NULL,
+    Dt_DescontoFidelidadeAdministradora datetime NULL,
+    No_Status int NULL,
+    Ds_IdentificacaoVenda varchar(200) NULL,
+    Ds_CPFCliente varchar(11) NULL,
+    Vl_Compra money NULL,
+    Vl_Desconto money NULL,
+    Ic_Sincronizado bit NULL,
+    No_BDFezAtualizacao int NULL,
+    Ds_JSon varchar(max) NULL,
+    Ds_JSonConfirmacao varchar(max) NULL,
+    Ds_IdentificacaoVendaConfirmacao varchar(200) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_DescontoFidelidadeAdministradora)
+);
+
+CREATE TABLE DescontoFidelidadeAdministradoraAbastecimento (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Abastecimento int NOT NULL,
+    Cd_DescontoFidelidadeAdministradora int NULL,
+    Vl_DescontoPorUnidade money NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Abastecimento)
+);
+
+CREATE TABLE DescontoFidelidadeAdministradoraNotaSaida (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoNF tinyint NOT NULL,
+    No_Nota int NOT NULL,
+    Cd_DescontoFidelidadeAdministradora int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota)
+);
+
+CREATE TABLE Despesa (
+    Cd_Despesa int NULL,
+    Cd_Fornecedor int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_SeqDespesa int NULL,
+    Ds_Despesa varchar(60) NULL,
+    Dt_Inclusao datetime NULL,
+    Dt_Lancamento datetime NULL,
+    Ic_LancamentoFeitoPeloSistema bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_Despesa int NOT NULL,
+    No_Nota int NULL,
+    No_TipoDespesa int NULL,
+    Vl_Total decimal(18,4) NULL,
+    Cd_TipoDocumentoDespesa int NULL,
+    Dt_Pagamento datetime NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Despesa)
+);
+
+CREATE TABLE Dispositivo (
+    IdDispositivo int NOT NULL,
+    DsSenha varchar(50) NULL,
+    DsSerie varchar(50) NULL,
+    IcEServidorBD bit NULL,
+    NmDispositivo varchar(50) NULL,
+    NmUsuario varchar(50) NULL,
+    IdCliente int NULL,
+    PRIMARY KEY (IdDispositivo)
+);
+
+CREATE TABLE DivergenciaCaixa (
+    Cd_Caixa int NOT NULL,
+    Cd_TipoDivergenciaCaixa int NOT NULL,
+    Ds_Divergencia varchar(200) NULL,
+    Ic_Sincronizado bit NULL,
+    Vl_Divergencia decimal(18,4) NULL,
+    Cd_CaixaOrigem int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Caixa, Cd_TipoDivergenciaCaixa)
+);
+
+CREATE TABLE EAN13 (
+    Cd_CodBarras varchar(14) NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_CodBarras, Cd_PessoaUsuaria, Cd_Produto)
+);
+
+CREATE TABLE ECF (
+    Al_T01 decimal(18,4) NULL,
+    Al_T02 decimal(18,4) NULL,
+    Al_T03 decimal(18,4) NULL,
+    Al_T04 decimal(18,4) NULL,
+    Al_T05 decimal(18,4) NULL,
+    Al_T06 decimal(18,4) NULL,
+    Al_T07 decimal(18,4) NULL,
+    Al_T08 decimal(18,4) NULL,
+    Al_T09 decimal(18,4) NULL,
+    Al_T10 decimal(18,4) NULL,
+    Al_T11 decimal(18,4) NULL,
+    Al_T12 decimal(18,4) NULL,
+    Al_T13 decimal(18,4) NULL,
+    Al_T14 decimal(18,4) NULL,
+    Al_T15 decimal(18,4) NULL,
+    Al_T16 decimal(18,4) NULL,
+    Al_T17 decimal(18,4) NULL,
+    Al_T18 decimal(18,4) NULL,
+    Al_T19 decimal(18,4) NULL,
+    Al_T20 decimal(18,4) NULL,
+    Cd_ModeloECF int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_DataSWBasicoCriptografado varchar(50) NULL,
+    Ds_DataUsuarioCriptografado varchar(50) NULL,
+    Ds_FormaRecebimentoNotaCooperado varchar(30) NULL,
+    Ds_FormaRecebimentoVendaACredito varchar(30) NULL,
+    Ds_GTotalCriptografado varchar(50) NULL,
+    Ds_MarcaECF varchar(15) NULL,
+    Ds_MFAdicionalCriptografado varchar(50) NULL,
+    Ds_ModeloECF varchar(20) NULL,
+    Ds_TipoECF varchar(7) NULL,
+    Ds_VersaoSoftwareBasicoCriptografado varchar(50) NULL,
+    Dt_UltimoDiaAberto date NULL,
+    Ic_EmitirComprovanteVinculadoVendasACredito bit NULL,
+    Ic_EmitirTerceiraViaComprovanteVinculadoVendasACredito bit NULL,
+    Ic_ImprimirNomeClienteFinalCFACredito bit NULL,
+    Ic_ImprimirNomeCnpjEnderecoFinalCupom bit NULL,
+    Ic_MonitorarReducaoZPendente bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_ChecksumPAF int NULL,
+    No_Impressora bigint NOT NULL,
+    No_Serie varchar(100) NULL,
+    No_TipoCalculoTotalItem int NULL,
+    No_TipoMonitoramentoPoucoPapel int NULL,
+    Tp_T01 int NULL,
+    Tp_T02 int NULL,
+    Tp_T03 int NULL,
+    Tp_T04 int NULL,
+    Tp_T05 int NULL,
+    Tp_T06 int NULL,
+    Tp_T07 int NULL,
+    Tp_T08 int NULL,
+    Tp_T09 int NULL,
+    Tp_T10 int NULL,
+    Tp_T11 int NULL,
+    Tp_T12 int NULL,
+    Tp_T13 int NULL,
+    Tp_T14 int NULL,
+    Tp_T15 int NULL,
+    Tp_T16 int NULL,
+    Tp_T17 int NULL,
+    Tp_T18 int NULL,
+    Tp_T19 int NULL,
+    Tp_T20 int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Impressora)
+);
+
+CREATE TABLE ECFRegistro60Analitico (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_TipoRegistro varchar(4) NOT NULL,
+    Ds_Transferiu varchar(1) NULL,
+    Dt_Movimento datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Impressora int NOT NULL,
+    Vl_Cancelamentos decimal(18,4) NULL,
+    Vl_Descontos decimal(18,4) NULL,
+    Vl_PorAliquota decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Ds_TipoRegistro, Dt_Movimento, No_Impressora)
+);
+
+CREATE TABLE ECFRegistro60Mestre (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_ModeloECF varchar(5) NULL,
+    Ds_Transferiu varchar(1) NULL,
+    Dt_Movimento datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CupomFiscalFinal int NULL,
+    No_CupomFiscalInicial int NULL,
+    No_Impressora int NOT NULL,
+    No_ReinicioDaOperacao int NULL,
+    Qt_ContReducoes int NULL,
+    Vl_GTotalFinal decimal(18,4) NULL,
+    Vl_GTotalInicial decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Dt_Movimento, No_Impressora)
+);
+
+CREATE TABLE Empenho (
+    Cd_Cliente int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_IdentificadorEmpenhoNaVenda varchar(20) NULL,
+    Ds_Observacao varchar(250) NULL,
+    Dt_Emissao datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Id_Empenho varchar(18) NOT NULL,
+    No_Situacao int NULL,
+    Vl_Total decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Cliente, Cd_PessoaUsuaria, Id_Empenho)
+);
+
+CREATE TABLE EmpresaUsuaria (
+    Cd_AtividadeEconomica varchar(15) NULL,
+    Cd_BancoEmissaoBoleta int NULL,
+    Cd_ContaContAcreFatura int NULL,
+    Cd_ContaContDesFatura int NULL,
+    Cd_ContaContJurosRecebidos int NULL,
+    Cd_ContaGerencialEstoque varchar(20) NULL,
+    Cd_ContaGerencialInadiplencia int NULL,
+    Cd_ContaGerencialTaxaVendaComCartao int NULL,
+    Cd_ContaPerdaEvaporacao int NULL,
+    Cd_Crc varchar(15) NULL,
+    Cd_FornecedorContador int NULL,
+    Cd_FornecedorEscritorioContabilidade int NULL,
+    Cd_GrupoClientePadrao int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    No_OpcaoTributacaoReceitaFederal int NULL,
+    Cd_TipoContaAReceberFaturamentoCartaFrete int NULL,
+    Cd_TipoContaAReceberFaturamentoVale int NULL,
+    Cd_TipoContaAReceberFaturamentoVendaCartao int NULL,
+    Cd_TipoLanCCBancariaDeposito int NULL,
+    Cd_TipoNfFaturamento int NULL,
+    Cd_TipoRecebimentoChequeTroco int NULL,
+    Ds_MensagemFatura varchar(200) NULL,
+    Ds_MensagemPDV varchar(200) NULL,
+    Ds_ObservacaoChequeEmitido varchar(50) NULL,
+    Ds_PerfilSped varchar(1) NULL,
+    Ds_ReceitaPadraoCofinsM605 varchar(6) NULL,
+    Ds_ReceitaPadraoPisM205 varchar(6) NULL,
+    Ds_TextoFinalCF varchar(200) NULL,
+    Ds_TituloColunaResumoRecebimentosCaixa varchar(100) NULL,
+    Dt_InicialContEstoque datetime NULL,
+    Dt_InicioControleAtivoPassivoEmContaGerencial date NULL,
+    Dt_UltimaRotinaDiaria datetime NULL,
+    Dt_UltimoFechamento datetime NULL,
+    Dt_UltimoFechamentoFiscal datetime NULL,
+    Dt_UltimoVerificacaoAbastecimentoRemanescente date NULL,
+    Fl_BloqAutCredito int NULL,
+    Fl_CanCredito int NULL,
+    Fl_CarCob1 int NULL,
+    Fl_CarCob2 int NULL,
+    Fl_CarCob3 int NULL,
+    Fl_EmitirNfServicosDeCupom bit NULL,
+    Fl_ImpNfFechamento bit NULL,
+    Fl_ProAdmCobranca tinyint NULL,
+    Fl_SempreConsultarCheque int NULL,
+    Ic_AceitarChClienteCreditoADefinir bit NULL,
+    Ic_AceitarChClienteNaoAutorizado bit NULL,
+    Ic_AceitarChPreClienteNaoCadastrado bit NULL,
+    Ic_AceitarClienteSemCpfOuCnpj bit NULL,
+    Ic_AceitarEstoqueNegativoNoFechamentoFiscal bit NULL,
+    Ic_AutoConciliarLancamentoCaixaGeralNaInclusao bit NULL,
+    Ic_AvisarQuandoBaixarAbastAntesAberCaixa bit NULL,
+    No_ModoSangriaEmAcertoAbastecimento int NULL,
+    No_ModoEmissaoAutomaticaAbastecimentoPendente int NULL,
+    Ic_BaixarAbastecimentosPafEcf bit NULL,
+    Ic_BloquearVendaQuandoEstoqueForNegativo bit NULL,
+    Ic_BucarClienteQuandoInformarPlaca bit NULL,
+    Ic_ConcederBrindeSomente1VezParaVeiculoNoDia int NULL,
+    Ic_ConfirmarAntesEmitirSegundaViaCupom bit NULL,
+    Ic_ConfirmarDiferencaGtEcfEmCupons bit NULL,
+    Ic_ControlarAtivoPassivoEmContaGerencial bit NULL,
+    Ic_DetalharRecebimentosFechamentoCaixa bit NULL,
+    Ic_EmitirNotaFiscalComValorLiquido bit NULL,
+    Ic_EmpresaPagaComissao bit NULL,
+    Ic_ExigidoPAFECF bit NULL,
+    No_RegraEmissaoVendaCaixa int NULL,
+    Ic_ExigirDigitacaoContasAPagarNotaEntrada bit NULL,
+    Ic_ExigirDigitacaoContrapartidaDespesa bit NULL,
+    Ic_ExigirHodometroNaVenda bit NULL,
+    Ic_ExigirInclusaoDeDespesaCompraConsumo bit NULL,
+    Ic_ExportaNotaConsumoPisCofins bit NULL,
+    Ic_ExportarItemNfeModelo55DeFaturamentoParaSped bit NULL,
+    Ic_FazerSangriaDeDinheiroPorLancamento bit NULL,
+    Ic_FecharCaixaAposReducaoZ bit NULL,
+    Ic_ForcarEanProdutoQuandoCadastrado bit NULL,
+    Ic_ImprimirCFComPrecoLiquido bit NULL,
+    Ic_IncluirSTNoRegistro54DoSintegra bit NULL,
+    Ic_LancarInadiplenciaPerdidaNoFechamentoDiario bit NULL,
+    Ic_MostrarAbastecimentoPendenteMaisRecentePrimeiro bit NULL,
+    Ic_MostrarOpcaoLiberacaoBicoNoPDV bit NULL,
+    Ic_MostrarVencimentoImpressaoCF bit NULL,
+    Ic_ObrigatorioAssumirTodosBicosNaTrocaDeTurno bit NULL,
+    Ic_PermitidoAjustarRecebimentoPorValor bit NULL,
+    Ic_PermitirAjusteEstoquePorInventario bit NULL,
+    Ic_PermitirDataFuturaCaixaGeral bit NULL,
+    Ic_PermitirDescontoCF bit NULL,
+    Ic_PermitirDescontoItemCF bit NULL,
+    Ic_PermitirGerarSintegraSemFechamentoDiario bit NULL,
+    Ic_PermitirLancamentoContaAPagarSemContrapartida bit NULL,
+    Ic_PermitirLancamentoManualCaixaGeral bit NULL,
+    Ic_PermitirLancamentoManualContaBanco bit NULL,
+    Ic_PermitirSelecionarMuitosAbastecimentoNaBaixa bit NULL,
+    Ic_PermitirTransferenciaAbastecimento bit NULL,
+    Ic_PorPadraoSelecionarEmissaoAutomaticaDeCupom bit NULL,
+    Ic_Sincronizado bit NULL,
+    Ic_UtilizaCartaoIdentificarCliente bit NULL,
+    Ic_UtilizaColetaDeSangria bit NULL,
+    Ic_UtilizaTransferenciaEmbalagem bit NULL,
+    Ic_VerificarCheckSumNoFechamento bit NULL,
+    Ic_PermitirConciliacaoSeDiaFechado bit NULL,
+    Ic_PerguntarEmitirReducaoZNoFechamentoCaixa bit NULL,
+    Nm_MensagemBoleta varchar(50) NULL,
+    No_ChecksumPAF int NULL,
+    No_MetodoApropriacaoCreditoPisCofins int NULL,
+    No_ModoControleVendaCartao int NULL,
+    No_OpcaoGeracaoMFeMFDNaAberturaDoMes int NULL,
+    No_RegimeEscrituracao int NULL,
+    No_TipoDescontoPadraoCF int NULL,
+    No_TipoImpressaoBoleta int NULL,
+    No_TipoRegistroICMS int NULL,
+    No_TipoRelatorioAnaliticoDoCaixa int NULL,
+    No_TipoSpedPisCofins int NULL,
+    No_TipoTelaInicialDeVendas int NULL,
+    No_TipoTributacaoFederal int NULL,
+    No_UltimoNsuDeNfe bigint NULL,
+    Qt_BloqAutCredito int NULL,
+    Qt_CanCredito int NULL,
+    Qt_CaracterPesoBalanca int NULL,
+    Qt_CaractersCodigoProdutoBalanca int NULL,
+    Qt_CaracterValorTotalBalanca int NULL,
+    Qt_CarCob1 int NULL,
+    Qt_CarCob2 int NULL,
+    Qt_CarCob3 int NULL,
+    Qt_DiasAtrasoPermitirLibCredito int NULL,
+    Qt_DiasCompensacaoChequeLimiteCredito int NULL,
+    Qt_DiasConCobIns int NULL,
+    Qt_DiasPermitidoAbrirCaixaAntigo int NULL,
+    Qt_DiasPermitirMovimentoAposUltimoFechamento int NULL,
+    Qt_DiasSemCobrarJuros int NULL,
+    Qt_MaximaMostrarAbastecimentosPendentes int NULL,
+    Qt_MaximaTransfEmbalagem int NULL,
+    Qt_MaximoAbastecimentoPorCupom int NULL,
+    Qt_ProAdmCobranca int NULL,
+    Qt_SegundosBaixarAbastecimentoSemBaixaAutomatica int NULL,
+    Tx_Cofins decimal(18,4) NULL,
+    Tx_ComissaoPadrao decimal(18,4) NULL,
+    Tx_Iss decimal(18,4) NULL,
+    Tx_MargemTransferenciaEmbalagemMaxima decimal(18,4) NULL,
+    Tx_MargemTransferenciaEmbalagemMinima decimal(18,4) NULL,
+    Tx_MaxPerdaSobra decimal(18,4) NULL,
+    Tx_Mora decimal(18,4) NULL,
+    Tx_Pis decimal(18,4) NULL,
+    Vl_ChequeMaior decimal(18,4) NULL,
+    Vl_ContaAReceberAbaixoDesteDeveraCobrarDespesaBoleta decimal(18,4) NULL,
+    Vl_DespesaBoleta decimal(18,4) NULL,
+    Vl_PadraoLimiteCreditoCliente decimal(18,4) NULL,
+    No_ModoMostrarPendenciaNoAcertoAbastecimento int NULL,
+    Ic_UtilizaFluxoDeCaixa bit NULL,
+    Ic_ValidarFechamentoCartaoComCaixasNoFechamento bit NULL,
+    Ds_RNTRC varchar(8) NULL,
+    Ic_PermitirAlterarNotaFaturamento bit NULL,
+    Ic_PermitirSomenteCaixaSequencial1 bit NULL,
+    Ic_ExportarNotaDeEntradaSemCredito bit NULL,
+    Ic_PermitirCupomAcertadoParaClienteBloqueado bit NULL,
+    Cd_TipoApuracaoPisCofins int NULL,
+    Ds_SerieCertificadoNfe varchar(100) NULL,
+    Fl_ControlarLimiteCreditoVendaCheque bit NULL,
+    No_ModoAjusteKardexComLmc int NULL,
+    Ic_PermitirIncluirChequeTrocoNoTroco bit NULL,
+    Ic_ExigirDataAbastecimentoIgualDataDoCaixa bit NULL,
+    Ic_UsarDataAberturaCaixaNoLancamentoCaixaGeral bit NULL,
+    Qt_AbastecimentoPorCupomEmEmissaoAutomatica int NULL,
+    No_ModoCalcularAcumuloVeiculo int NULL,
+    Cd_Produto int NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao int NULL,
+    [Fl_ProAdmCobrança] tinyint NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria)
+);
+
+CREATE TABLE Emprestimo (
+    Cd_Agencia int NULL,
+    Cd_Banco int NULL,
+    Cd_Conta int NULL,
+    Cd_ContaAReceber int NULL,
+    Cd_Emprestimo int NOT NULL,
+    Cd_Pessoa int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Emprestimo datetime NULL,
+    Dt_Vencimento datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_ContasAPagar int NULL,
+    No_DestinoRecurso int NULL,
+    No_LancamentoCaixaGeral int NULL,
+    No_LanCcBancaria int NULL,
+    No_Operacao int NULL,
+    No_OrigemRecurso int NULL,
+    Vl_Emprestimo decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Emprestimo, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE Entregador (
+    Cd_Entregador int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_Entregador, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ErroAndamentoFechamentoDiario (
+    Cd_PessoaUsuaria int NOT NULL,
+    No_Sequencia int NOT NULL,
+    No_Erro int NOT NULL,
+    Ds_Erro varchar(1024) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Sequencia, No_Erro)
+);
+
+CREATE TABLE estabelecimento (
+    id_estabelecimento int NULL,
+    nm_estabelecimento varchar(150) NULL,
+    no_cnpj_estabelecimento varchar(255) NULL
+);
+
+CREATE TABLE EstadoCivil (
+    Cd_EstadoCivil int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_EstadoCivil varchar(30) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_EstadoCivil)
+);
+
+CREATE TABLE Estoque (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Cd_TipoKardex int NOT NULL,
+    Dt_Movimento datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Qt_Entradas decimal(18,4) NULL,
+    Qt_EstoqueFinal decimal(18,4) NULL,
+    Qt_EstoqueInicial decimal(18,4) NULL,
+    Qt_Saidas decimal(18,4) NULL,
+    Vl_CustoMedioEntrada decimal(18,4) NULL,
+    Vl_CustoMedioFinal decimal(18,4) NULL,
+    Vl_CustoMedioInicial decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto, Cd_TipoKardex, Dt_Movimento)
+);
+
+CREATE TABLE EstoqueAlmoxarifado (
+    Cd_Almoxarifado int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Dt_Movimento datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Qt_Entradas decimal(18,4) NULL,
+    Qt_EstoqueFinal decimal(18,4) NULL,
+    Qt_EstoqueInicial decimal(18,4) NULL,
+    Qt_Saidas decimal(18,4) NULL,
+    PRIMARY KEY (Cd_Almoxarifado, Cd_PessoaUsuaria, Cd_Produto, Dt_Movimento)
+);
+
+CREATE TABLE EstoqueConsolidado (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Dt_Referencia datetime NOT NULL,
+    No_ChecksumPAF int NULL,
+    Qt_Estoque decimal(18,4) NULL,
+    Vl_CustoMedio decimal(18,4) NULL,
+    Vl_IcmsRecuperar decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto, Dt_Referencia)
+);
+
+CREATE TABLE EstoqueFisicoCombustivelPAF (
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Referencia datetime NOT NULL,
+    Ic_ImpressaoConcluida bit NULL,
+    No_Tanque int NOT NULL,
+    Qt_Estoque decimal(18,4) NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Dt_Referencia, No_Tanque)
+);
+
+CREATE TABLE EstoqueLMC (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Cd_SisTubulacao int NULL,
+    Ds_Tanque varchar(10) NULL,
+    Dt_Lmc datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Tanque int NOT NULL,
+    Qt_Estoque float NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto, Dt_Lmc, No_Tanque)
+);
+
+CREATE TABLE EstoquePV (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Funcionario int NOT NULL,
+    No_Sequencial int NOT NULL,
+    Dt_Abertura datetime NOT NULL,
+    Cd_Produto int NOT NULL,
+    Qt_Abertura decimal(18,4) NULL,
+    Qt_Devolucao decimal(18,4) NULL,
+    Qt_Entrada decimal(18,4) NULL,
+    Qt_Fechamento decimal(18,4) NULL,
+    Qt_TotalVenda decimal(18,4) NULL,
+    Qt_VendaCF decimal(18,4) NULL,
+    Qt_VendaCFCaixaControlado decimal(18,4) NULL,
+    Qt_VendaNF decimal(18,4) NULL,
+    Vl_Preco decimal(18,4) NULL,
+    Ic_Sincronizado bit NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    PRIMARY KEY (Cd_Funcionario, Cd_PessoaUsuaria, Cd_Produto, Dt_Abertura, No_Sequencial)
+);
+
+CREATE TABLE EstoqueSisTubulacao (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_SisTubulacao int NOT NULL,
+    Dt_Estoque datetime NOT NULL,
+    Fl_CalcFecDiario int NULL,
+    Ic_Sincronizado bit NULL,
+    Qt_Entradas float NULL,
+    Qt_Estoque float NULL,
+    Qt_EstoqueAnt float NULL,
+    Qt_Perdas float NULL,
+    Qt_Saidas float NULL,
+    Qt_Sobras float NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_SisTubulacao, Dt_Estoque)
+);
+
+CREATE TABLE EventoFolhaDePagamento (
+    Cd_ContaGerencial int NULL,
+    Cd_EventoFolhaDePagamento int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_EventoFolhaDePagamento varchar(50) NULL,
+    No_TipoEventoFolhaDePagamento int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_EventoFolhaDePagamento, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE EventoFolhaDePagamentoFuncionario (
+    Cd_ContaAReceber int NULL,
+    Cd_ContaGerencial int NULL,
+    Cd_EventoFolhaDePagamento int NOT NULL,
+    Cd_FolhaDePagamento int NOT NULL,
+    Cd_Funcionario int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Recebimento int NULL,
+    Vl_Evento decimal(18,4) NULL,
+    No_ItemDespesa int NULL,
+    Cd_SeqDespesa int NULL,
+    Vl_Sistema money NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_EventoFolhaDePagamento, Cd_FolhaDePagamento, Cd_Funcionario, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE EventoNFe (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_ChaveNfe varchar(44) NULL,
+    Ds_CnpjOuCpf varchar(18) NULL,
+    Ds_Evento varchar(60) NULL,
+    Ds_Protocolo varchar(15) NULL,
+    Hr_Autorizacao datetime NULL,
+    Hr_Evento datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_Nsu bigint NOT NULL,
+    No_SequenciaEvento int NULL,
+    No_TipoEvento int NULL,
+    No_VersaoLeiaute decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    No_Nota int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Nsu)
+);
+
+CREATE TABLE ExtratoEletronicoCartaoEDI (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Autorizacao varchar(10) NULL,
+    No_Transacao bigint NULL,
+    Ds_MotivoRejeicao varchar(100) NULL,
+    Ds_NumeroCartao varchar(20) NULL,
+    Ds_Terminal varchar(8) NULL,
+    Ds_TipoCaptura varchar(20) NULL,
+    Dt_CapturaTransacao datetime NULL,
+    Dt_ComprovanteVenda datetime NULL,
+    Dt_EmissaoArquivo datetime NULL,
+    Dt_ResumoVenda datetime NULL,
+    Id_LancamentoEDI int NOT NULL,
+    Id_ResumoEletronicoCartaoEDI int NOT NULL,
+    Vl_ComprovanteVenda decimal(18,4) NULL,
+    Vl_Desconto decimal(18,4) NULL,
+    Vl_Liquido decimal(18,4) NULL,
+    Ic_Duplicado bit NULL,
+    Ic_Sincronizado bit NULL,
+    Ds_TipoResumoVenda varchar(50) NULL,
+    Dt_Credito datetime NULL,
+    Dt_CreditoParcela date NULL,
+    Hr_FinalImportacao datetime NULL,
+    Hr_InicioImportacao datetime NULL,
+    Id_AdministradoraCartao int NULL,
+    Id_Bandeira int NULL,
+    Id_ComprovanteVenda bigint NULL,
+    Nm_AdministradoraCartao varchar(50) NULL,
+    Nm_Bandeira varchar(25) NULL,
+    No_Agencia bigint NULL,
+    No_Banco bigint NULL,
+    No_Conta bigint NULL,
+    No_Estabelecimento bigint NULL,
+    No_LanCcBancaria int NULL,
+    No_Parcela int NULL,
+    No_ResumoDeVenda bigint NULL,
+    No_SequenciaArquivo int NULL,
+    No_TipoResumoVenda bigint NULL,
+    Tx_Comissao decimal(18,4) NULL,
+    Tx_Garantia decimal(18,4) NULL,
+    Vl_DescontoParcela decimal(18,4) NULL,
+    Vl_LiquidoParcela decimal(18,4) NULL,
+    Vl_Parcela decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Id_LancamentoEDI, Id_ResumoEletronicoCartaoEDI)
+);
+
+CREATE TABLE ExtratoOFX (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ExtratoOFX bigint NOT NULL,
+    Cd_Banco smallint NULL,
+    Cd_Agencia smallint NULL,
+    Cd_Conta int NULL,
+    Ds_TipoTransacao varchar(15) NULL,
+    Dt_Transacao datetime NULL,
+    Vl_Transacao decimal(10,2) NULL,
+    Ds_IdentificacaoTransacao varchar(150) NULL,
+    No_Documento bigint NULL,
+    Ds_Historico varchar(200) NULL,
+    Cd_ConciliacaoOFX bigint NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_ExtratoOFX)
+);
+
+CREATE TABLE ExtratoTEF (
+    Cd_ExtratoTef bigint NULL,
+    Cd_PessoaUsuaria int NULL,
+    Cd_TefHouse int NULL,
+    Ds_Autorizacao varchar(20) NULL,
+    Ds_EstadoTransacao varchar(50) NULL,
+    Ds_Loja varchar(20) NULL,
+    Ds_ModoEntrada varchar(20) NULL,
+    Ds_NumeroCartao varchar(20) NULL,
+    Ds_PDV varchar(20) NULL,
+    Ds_TipoCartao varchar(20) NULL,
+    Ds_TipoProduto varchar(20) NULL,
+    Dt_DocumentoFiscal datetime NULL,
+    Dt_Transacao datetime NULL,
+    Ic_Duplicado bit NULL,
+    Nm_Bandeira varchar(25) NULL,
+    Nm_Rede varchar(30) NULL,
+    No_DocumentoFiscal bigint NULL,
+    No_Estabelecimento bigint NULL,
+    No_Parcela int NULL,
+    No_TransacaoAdquirente bigint NULL,
+    No_TransacaoTefHouse bigint NULL,
+    Vl_Saque decimal(18,4) NULL,
+    Vl_Transacao decimal(18,4) NULL,
+    DsAutorizacao varchar(20) NULL,
+    DsEstadoTransacao varchar(50) NULL,
+    DsLoja varchar(20) NULL,
+    DsModoEntrada varchar(20) NULL,
+    DsNumeroCartao varchar(20) NULL,
+    DsPDV varchar(20) NULL,
+    DsTipoCartao varchar(20) NULL,
+    DsTipoProduto varchar(20) NULL,
+    DtDocumentoFiscal datetime NULL,
+    DtTransacao datetime NULL,
+    IcDuplicado bit NULL,
+    IdExtratoTef bigint NULL,
+    IdTefHouse int NULL,
+    NmBandeira varchar(25) NULL,
+    NmRede varchar(30) NULL,
+    NoDocumentoFiscal bigint NULL,
+    NoEstabelecimento bigint NULL,
+    NoParcela int NULL,
+    NoTransacaoAdquirente bigint NULL,
+    NoTransacaoTefHouse bigint NULL,
+    VlSaque decimal(18,4) NULL,
+    VlTransacao decimal(18,4) NULL
+);
+
+CREATE TABLE FabricanteBomba (
+    Cd_FabricanteBomba int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_FabricanteBomba varchar(60) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_FabricanteBomba)
+);
+
+CREATE TABLE FaturamentoCartoes (
+    Cd_ContaAReceber int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Despesa int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ContaAReceber, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE FecDiario (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Resultado varchar(max) NULL,
+    Dt_FecDiario datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Vl_AcrFat decimal(18,4) NULL,
+    Vl_CobDig decimal(18,4) NULL,
+    Vl_CobFat decimal(18,4) NULL,
+    Vl_CupomDig decimal(18,4) NULL,
+    Vl_CupomFat decimal(18,4) NULL,
+    Vl_DesFat decimal(18,4) NULL,
+    Vl_InsRecDia decimal(18,4) NULL,
+    Vl_JurosRec decimal(18,4) NULL,
+    Vl_NovInsDia decimal(18,4) NULL,
+    Vl_PagCob decimal(18,4) NULL,
+    Vl_ProvInsDia decimal(18,4) NULL,
+    Vl_SalAntCob decimal(18,4) NULL,
+    Vl_SalAntCupom decimal(18,4) NULL,
+    Vl_SalAntProIns decimal(18,4) NULL,
+    Vl_SalAtuProIns decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Dt_FecDiario)
+);
+
+CREATE TABLE FechamentoCartao (
+    Cd_AdministradoraCartao int NULL,
+    Cd_FechamentoCartao int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_FechamentoCartao date NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_FechamentoCartao, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE FechamentoCartaoBandeira (
+    Cd_BandeiraCartao int NOT NULL,
+    Cd_FechamentoCartao int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Vl_Venda decimal(18,4) NULL,
+    PRIMARY KEY (Cd_BandeiraCartao, Cd_FechamentoCartao, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE FechamentoDiario (
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_FechamentoFiscal datetime NULL,
+    Dt_FechamentoGerencial datetime NULL,
+    Dt_FechamentoCaixa datetime NULL,
+    Dt_UltimaEdicao datetime NULL,
+    Cd_UsuarioUltimaEdicao int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria)
+);
+
+CREATE TABLE Feriado (
+    Ds_Feriado varchar(30) NULL,
+    Dt_Feriado datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Dt_Feriado)
+);
+
+CREATE TABLE FiltroRelatorio (
+    Cd_FiltroRelatorio int NOT NULL,
+    Ds_FiltroRelatorio varchar(200) NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_FiltroRelatorio varchar(50) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_FiltroRelatorio)
+);
+
+CREATE TABLE FolhaDePagamento (
+    Cd_FolhaDePagamento int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_FolhaDePagamento varchar(60) NULL,
+    Ic_Concluido bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_AnoReferencia int NULL,
+    No_Despesa int NULL,
+    No_MesReferencia int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_FolhaDePagamento, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE FolhaDePagamentoFuncionario (
+    Cd_FolhaDePagamento int NOT NULL,
+    Cd_Funcionario int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Vale int NULL,
+    Ic_Sincronizado bit NULL,
+    No_ContasAPagar int NULL,
+    Vl_ContaRecebida decimal(18,4) NULL,
+    Vl_Descontos decimal(18,4) NULL,
+    Vl_Salario decimal(18,4) NULL,
+    Vl_Saldo decimal(18,4) NULL,
+    Cd_TipoDocumentoDespesa int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_FolhaDePagamento, Cd_Funcionario, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE FonteIncidenciaImposto (
+    Cd_FonteIncidenciaImposto int NOT NULL,
+    Nm_FonteIncidenciaImposto varchar(40) NULL,
+    Ds_Referencia varchar(20) NULL,
+    No_Prioridade int NULL,
+    PRIMARY KEY (Cd_FonteIncidenciaImposto)
+);
+
+CREATE TABLE Fornecedor (
+    Cd_Agencia int NULL,
+    Cd_Banco int NULL,
+    Cd_Conta int NULL,
+    Cd_Fornecedor int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_EMail varchar(200) NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Observacao varchar(30) NULL,
+    PRIMARY KEY (Cd_Fornecedor, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE Funcao (
+    Cd_Funcao int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Funcao varchar(40) NULL,
+    Tx_AdicionalPericulosidade decimal(18,4) NULL,
+    Vl_Salario decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Funcao)
+);
+
+CREATE TABLE Funcionario (
+    Cd_Banco int NULL,
+    Cd_Agencia varchar(10) NULL,
+    Dv_Agencia int NULL,
+    Cd_Conta varchar(20) NULL,
+    Dv_Conta int NULL,
+    Cd_CidadeNaturalidade int NULL,
+    Cd_Funcao int NULL,
+    Cd_Funcionario int NOT NULL,
+    Cd_HorarioTrabalho int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoEstadoCivil int NULL,
+    Cd_UFNaturalidade varchar(2) NULL,
+    Dt_Admissao datetime NULL,
+    Dt_Demissao datetime NULL,
+    Fl_PermitirDigNumCracha int NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_CatCNH varchar(5) NULL,
+    Nm_CategoriaCertAlistamento varchar(8) NULL,
+    Nm_CertAlistamento varchar(25) NULL,
+    Nm_CNH varchar(25) NULL,
+    Nm_Conjuge varchar(45) NULL,
+    Nm_CTPS varchar(10) NULL,
+    Nm_SerieCertAlistamento varchar(8) NULL,
+    Nm_SerieCTPS varchar(10) NULL,
+    No_PisPasep varchar(11) NULL,
+    No_SecaoEleitoral varchar(4) NULL,
+    No_TituloEleitor varchar(13) NULL,
+    No_ZonaEleitoral varchar(3) NULL,
+    Qt_DepMenor14Anos int NULL,
+    Qt_HorasBancoHoras int NULL,
+    Tp_GrauInstrucao int NULL,
+    Tp_Nacionalidade int NULL,
+    Tp_OptanteValeTransporte int NULL,
+    Tp_Sexo int NULL,
+    No_Cor int NULL,
+    PRIMARY KEY (Cd_Funcionario, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE GradeComissao (
+    Cd_Funcao int NOT NULL,
+    Cd_GrupoCliente int NOT NULL,
+    Cd_GrupoProduto int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Tx_Comissao decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Funcao, Cd_GrupoCliente, Cd_GrupoProduto, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE GrauInstrucao (
+    Cd_GrauInstrucao int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_GrauInstrucao varchar(30) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_GrauInstrucao)
+);
+
+CREATE TABLE GrupoCliente (
+    Cd_GrupoCliente int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_GrupoCliente varchar(30) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_GrupoCliente)
+);
+
+CREATE TABLE GrupoContaAReceber (
+    Cd_GrupoContaAReceber int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_GrupoContaAReceber varchar(30) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_GrupoContaAReceber)
+);
+
+CREATE TABLE GrupoContaDRE (
+    Cd_GrupoContaDRE int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_GrupoContaDRE varchar(100) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_GrupoContaDRE, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE GrupoNBM (
+    Cd_GrupoNBM int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_GrupoNBM varchar(30) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_GrupoNBM)
+);
+
+CREATE TABLE GrupoProduto (
+    Cd_GrupoProduto int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_GrupoProduto varchar(30) NULL,
+    Tx_Despesa decimal(18,4) NULL,
+    Tx_Margem decimal(18,4) NULL,
+    Vl_Despesa decimal(18,4) NULL,
+    Im_GrupoProduto varbinary(max) NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_GrupoProduto)
+);
+
+CREATE TABLE GrupoProdutoTef (
+    Cd_GrupoProdutoTef int NOT NULL,
+    Nm_GrupoProdutoTef varchar(50) NULL,
+    PRIMARY KEY (Cd_GrupoProdutoTef)
+);
+
+CREATE TABLE GrupoTipoRecebimento (
+    Cd_GrupoTipoRecebimento int NOT NULL,
+    Ds_GrupoTipoRecebimento varchar(30) NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_GrupoTipoRecebimento)
+);
+
+CREATE TABLE GrupoTributacaoPIS (
+    Cd_GrupoTributacaoPIS int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_GrupoTributacaoPIS varchar(100) NULL,
+    No_CstEntrada int NULL,
+    No_CstSaida int NULL,
+    No_NaturezaReceita int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_GrupoTributacaoPIS)
+);
+
+CREATE TABLE GrupoUsuario (
+    IdGrupoUsuario int NOT NULL,
+    ClienteAlterar bit NULL,
+    ClienteConsultar bit NULL,
+    ClienteExcluir bit NULL,
+    ClienteIncluir bit NULL,
+    ComputadorAlterar bit NULL,
+    ComputadorConsultar bit NULL,
+    ComputadorExcluir bit NULL,
+    ComputadorIncluir bit NULL,
+    ConexaoAlterar bit NULL,
+    ConexaoConsultar bit NULL,
+    ConexaoExcluir bit NULL,
+    ConexaoIncluir bit NULL,
+    IcUsuarioAlterar bit NULL,
+    IcUsuarioConsultar bit NULL,
+    IcUsuarioExcluir bit NULL,
+    IcUsuarioIncluir bit NULL,
+    ModuloSistemaAlterar bit NULL,
+    ModuloSistemaConsultar bit NULL,
+    ModuloSistemaExcluir bit NULL,
+    ModuloSistemaIncluir bit NULL,
+    MonitoramentoAlterar bit NULL,
+    MonitoramentoConsultar bit NULL,
+    MonitoramentoExcluir bit NULL,
+    MonitoramentoIncluir bit NULL,
+    NmGrupoUsuario varchar(50) NULL,
+    UsuarioClienteAlterar bit NULL,
+    UsuarioClienteConsultar bit NULL,
+    UsuarioClienteExcluir bit NULL,
+    UsuarioClienteIncluir bit NULL,
+    PRIMARY KEY (IdGrupoUsuario)
+);
+
+CREATE TABLE Haver (
+    Cd_Haver int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Haver varchar(200) NULL,
+    Dt_Haver datetime NULL,
+    Ic_HaverLiquidado int NULL,
+    Ic_Sincronizado bit NULL,
+    No_RecebimentoEmitido int NULL,
+    No_RecebimentoRecebido int NULL,
+    Vl_Haver decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Haver, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE HistoricoChequeTroco (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_HistoricoChequeTroco varchar(200) NULL,
+    Dt_HistoricoChequeTroco datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_HistoricoChequeTroco int NULL,
+    No_LanCcBancaria int NOT NULL,
+    No_SequenciaHistoricoChequeTroco int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_LanCcBancaria, No_SequenciaHistoricoChequeTroco)
+);
+
+CREATE TABLE HistoricoPessoa (
+    Cd_Bairro int NULL,
+    Cd_BairroCob int NULL,
+    Cd_CgcCpf varchar(18) NULL,
+    Cd_Cidade int NULL,
+    Cd_CidadeCob int NULL,
+    Cd_Ep varchar(9) NULL,
+    Cd_EpCob varchar(9) NULL,
+    Cd_IEstRg varchar(25) NULL,
+    Cd_IMunicipal varchar(14) NULL,
+    Cd_Pessoa int NULL,
+    Cd_Telefone varchar(59) NULL,
+    Cd_TipoLogradouro int NULL,
+    Cd_UF int NULL,
+    Cd_UfCob int NULL,
+    Ds_Complemento varchar(60) NULL,
+    Ds_ComplementoCob varchar(60) NULL,
+    Dt_Alteracao datetime NULL,
+    Dt_FundNasc datetime NULL,
+    Dt_Inclusao datetime NULL,
+    Fl_IssRetido bit NULL,
+    Nm_Fantasia varchar(45) NULL,
+    Nm_Filiacao varchar(60) NULL,
+    Nm_Logradouro varchar(100) NULL,
+    Nm_Pessoa varchar(100) NULL,
+    No_Imovel int NULL,
+    No_ImovelCob int NULL,
+    No_TipoPessoa int NULL,
+    Cd_Logradouro int NULL,
+    Cd_TipoLogradouroCob int NULL,
+    No_CheckSumPAF int NULL
+);
+
+CREATE TABLE HistoricoProduto (
+    Cd_PessoaUsuaria int NULL,
+    Cd_Produto int NULL,
+    Dt_FimAlteracao datetime NULL,
+    Dt_InicioAlteracao datetime NULL,
+    Nm_Produto varchar(40) NULL,
+    No_CheckSumPAF int NULL
+);
+
+CREATE TABLE HorarioTrabalho (
+    Cd_HorarioTrabalho int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Hr_Final_AI datetime NULL,
+    Hr_Final_DI datetime NULL,
+    Hr_Inicial_AI datetime NULL,
+    Hr_Inicial_DI datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Qt_DivisaoDaJornadaDiaria int NULL,
+    Qt_MinutosIntervaloDiluido int NULL,
+    Qt_MinutosPermanenciaEmpresa int NULL,
+    Qt_MinutosTrabalhado int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_HorarioTrabalho, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE IcmsStDoEstoque (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Dt_Movimento datetime NOT NULL,
+    Cd_TipoKardex int NOT NULL,
+    Vl_IcmsStInicialPorUnidade decimal(15,6) NULL,
+    Vl_IcmsStEntradaPorUnidade decimal(15,6) NULL,
+    Vl_IcmsStFinalPorUnidade decimal(15,6) NULL,
+    Qt_UnidadeVendida decimal(12,3) NULL,
+    Vl_TotalVendido money NULL,
+    Qt_Compras decimal(15,3) NULL,
+    Vl_UnitarioInicialSemIcmsSt decimal(15,6) NULL,
+    Vl_UnitarioEntradaSemIcmsSt decimal(15,6) NULL,
+    Vl_UnitarioFinalSemIcmsSt decimal(15,6) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto, Dt_Movimento, Cd_TipoKardex)
+);
+
+CREATE TABLE IcmsStDoKardex (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Kardex int NOT NULL,
+    Vl_BaseCalculoIcmsST decimal(15,6) NULL,
+    Tx_AliquotaIcmsST decimal(5,2) NULL,
+    Vl_IcmsST decimal(15,6) NULL,
+    Vl_IcmsSTPorUnidade decimal(15,6) NULL,
+    Vl_UnitarioSemIcmsSt decimal(15,6) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Kardex)
+);
+
+CREATE TABLE identificacao_estabelecimento (
+    id_adquirente int NULL,
+    id_estabelecimento int NULL,
+    no_codigo_estabelecimento int NULL
+);
+
+CREATE TABLE IdentificacaoDoCliente (
+    Cd_Cliente int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Id_CampoExtraCF varchar(50) NOT NULL,
+    Nm_IdentificacaoDoCliente varchar(60) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Cliente, Cd_PessoaUsuaria, Id_CampoExtraCF)
+);
+
+CREATE TABLE IdentificacaoECF (
+    Cd_MarcaECF int NOT NULL,
+    Cd_Modelo int NOT NULL,
+    Cd_Versao int NOT NULL,
+    Ds_MarcaECF varchar(20) NULL,
+    Ds_ModeloECF varchar(20) NULL,
+    Ds_TipoECF varchar(7) NULL,
+    Ds_VersaoSoftwareBasicoECF varchar(20) NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_MarcaECF, Cd_Modelo, Cd_Versao)
+);
+
+CREATE TABLE ImportacaoXML (
+    Cd_PessoaRemetente int NULL,
+    Cd_PessoaTransportador int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_ChaveNfe varchar(44) NOT NULL,
+    Dt_Emissao datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_Nota int NULL,
+    Vl_Total decimal(18,4) NULL,
+    Ic_CorrigirBairroRemetente bit NULL,
+    Ic_CorrigirBairroTransportador bit NULL,
+    Ic_CorrigirCepRemetente bit NULL,
+    Ic_CorrigirCepTransportador bit NULL,
+    Ic_CorrigirCidadeRemetente bit NULL,
+    Ic_CorrigirCidadeTransportador bit NULL,
+    Ic_CorrigirEnderecoRemetente bit NULL,
+    Ic_CorrigirEnderecoTransportador bit NULL,
+    Ic_CorrigirIERemetente bit NULL,
+    Ic_CorrigirIETransportador bit NULL,
+    Ic_CorrigirRazaoSocialRemetente bit NULL,
+    Ic_CorrigirRazaoSocialTransportador bit NULL,
+    Ic_CorrigirTelefoneRemetente bit NULL,
+    Ic_CorrigirTelefoneTransportador bit NULL,
+    Ic_CorrigirUFRemetente bit NULL,
+    Ic_CorrigirUFTransportador bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Ds_ChaveNfe)
+);
+
+CREATE TABLE Imposto (
+    Cd_PessoaUsuaria int NULL,
+    Cd_ReceitaParaFisco varchar(50) NULL,
+    Cd_TipoImposto int NULL,
+    No_DiaVencimento int NULL
+);
+
+CREATE TABLE ImpostoFecombustiveis (
+    Cd_UF int NOT NULL,
+    Cd_ProdutoANP int NOT NULL,
+    Vl_FederalSeProdutoNacional money NULL,
+    Vl_EstadualSeProdutoNacional money NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_UF, Cd_ProdutoANP)
+);
+
+CREATE TABLE ImpostoIBPT (
+    Cd_NCM int NOT NULL,
+    Cd_UF int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Ex int NOT NULL,
+    No_Tipo int NOT NULL,
+    Tx_AliquotaEstadual decimal(18,4) NULL,
+    Tx_AliquotaFederalSeProdutoImportado decimal(18,4) NULL,
+    Tx_AliquotaFederalSeProdutoNacional decimal(18,4) NULL,
+    Tx_AliquotaMunicipal decimal(18,4) NULL,
+    Cd_ImpostoIBPT int NULL,
+    codigo varchar(50) NULL,
+    estadual decimal(18,4) NULL,
+    ex int NULL,
+    importadosfederal decimal(18,4) NULL,
+    municipal decimal(18,4) NULL,
+    nacionalfederal decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    No_Tabela int NULL,
+    tipo int NULL,
+    Tx_AliquotaImportacao decimal(18,4) NULL,
+    Tx_AliquotaNacional decimal(18,4) NULL,
+    vigenciafim datetime NULL,
+    vigenciainicio datetime NULL,
+    PRIMARY KEY (Cd_NCM, Cd_UF, No_Ex, No_Tipo)
+);
+
+CREATE TABLE InsumoProducao (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Cd_ProdutoInsumo int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Qt_Unidade decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto, Cd_ProdutoInsumo)
+);
+
+CREATE TABLE Integracao (
+    Ds_Chave varchar(50) NULL,
+    Ds_Evento varchar(2) NULL,
+    Hr_Sincronizacao datetime NULL,
+    Id_Integracao int NOT NULL,
+    Nm_Tabela varchar(100) NULL,
+    PRIMARY KEY (Id_Integracao)
+);
+
+CREATE TABLE InventarioDeEstoque (
+    Cd_InventarioDeEstoque int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Hr_Geracao datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_Andamento int NULL,
+    Ds_InventarioDeEstoque varchar(100) NULL,
+    Cd_FuncionarioContagem int NULL,
+    Cd_FuncionarioAjuste int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_InventarioDeEstoque, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ItemComboProduto (
+    Cd_ComboProduto int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Qt_Unidade decimal(18,4) NULL,
+    Vl_Desconto decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ComboProduto, Cd_PessoaUsuaria, Cd_Produto)
+);
+
+CREATE TABLE ItemCupomFiscal (
+    Cd_Abastecimento int NULL,
+    Cd_Bico int NULL,
+    Cd_CFOP varchar(4) NULL,
+    Cd_CompCFOP varchar(2) NULL,
+    Cd_Kardex int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_PonVen int NULL,
+    Cd_Produto int NULL,
+    Cd_SisTubulacao int NULL,
+    Cd_Unidade varchar(2) NULL,
+    Dt_Emissao datetime NOT NULL,
+    Ic_Excluido bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_ChecksumPAF int NULL,
+    No_CstPisCofins int NULL,
+    No_CupomFiscal bigint NOT NULL,
+    No_Impressora bigint NOT NULL,
+    No_Item bigint NOT NULL,
+    No_NaturezaReceita int NULL,
+    No_SitTributaria varchar(3) NULL,
+    No_TribIcms varchar(1) NULL,
+    Qt_KmPorLitro decimal(18,4) NULL,
+    Qt_Unidade float NULL,
+    Qt_UnidadeECF decimal(18,4) NULL,
+    Tx_AliquotaEstadual decimal(18,4) NULL,
+    Tx_AliquotaFederal decimal(18,4) NULL,
+    Tx_AliquotaMunicipal decimal(18,4) NULL,
+    Tx_BaseCalculo real NULL,
+    Tx_Icms real NULL,
+    Tx_Iss decimal(18,4) NULL,
+    Vl_AltAut decimal(18,4) NULL,
+    Vl_AltDig decimal(18,4) NULL,
+    Vl_AltFinalCupom decimal(18,4) NULL,
+    Vl_BCCofins decimal(18,4) NULL,
+    Vl_BCPis decimal(18,4) NULL,
+    Vl_ComissaoVendedor decimal(18,4) NULL,
+    Vl_UnitTabela decimal(18,4) NULL,
+    Vl_UnitVenda decimal(18,4) NULL,
+    Cd_ProdutoItem int NULL,
+    No_Entrada int NULL,
+    Vl_TotalAltFinalCupom decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Dt_Emissao, No_CupomFiscal, No_Impressora, No_Item)
+);
+
+CREATE TABLE ItemDespesa (
+    Cd_CentroDeResultado int NULL,
+    Cd_ContaGerencial int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_SeqDespesa int NOT NULL,
+    Nm_HistoricoComplementar varchar(200) NULL,
+    No_ItemDespesa int NOT NULL,
+    Vl_Lancamento decimal(18,4) NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_SeqDespesa, No_ItemDespesa)
+);
+
+CREATE TABLE ItemEmpenho (
+    Cd_Cliente int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Ic_Sincronizado bit NULL,
+    Id_Empenho varchar(18) NOT NULL,
+    No_Item int NOT NULL,
+    Qt_Unidade float NULL,
+    Vl_Unitario decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Cliente, Cd_PessoaUsuaria, Id_Empenho, No_Item)
+);
+
+CREATE TABLE ItemInsumoProducao (
+    Cd_Kardex int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ProducaoProduto int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Cd_ProdutoProduzido int NULL,
+    Ic_Sincronizado bit NULL,
+    Qt_Unidade decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_ProducaoProduto, Cd_Produto)
+);
+
+CREATE TABLE ItemNotaEntrada (
+    Cd_Cfop int NULL,
+    Cd_CfopItem varchar(4) NULL,
+    Cd_Kardex int NULL,
+    Cd_Operacao int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ProdutoItem int NULL,
+    Ic_Sincronizado bit NULL,
+    No_CstPisCofins int NULL,
+    No_Entrada int NOT NULL,
+    No_Item int NOT NULL,
+    No_NaturezaReceita int NULL,
+    No_SitTributaria varchar(4) NULL,
+    Qt_UnidadeItem float NULL,
+    Tx_DescontoItem decimal(18,4) NULL,
+    Tx_Icms decimal(18,4) NULL,
+    Tx_IcmsRegistroEntrada decimal(18,4) NULL,
+    Tx_IPI decimal(18,4) NULL,
+    Vl_BaseCalculoIcms decimal(18,4) NULL,
+    Vl_BaseCalculoICMSRegistroEntrada decimal(18,4) NULL,
+    Vl_BaseCalculoIcmsSt decimal(18,4) NULL,
+    Vl_BaseCalculoIcmsStAnterior decimal(18,4) NULL,
+    Vl_BCCofins decimal(18,4) NULL,
+    Vl_BCPis decimal(18,4) NULL,
+    Vl_CredIcms float NULL,
+    Vl_DescontoItem decimal(18,4) NULL,
+    Vl_Despesas float NULL,
+    Vl_DespesaTotal decimal(18,4) NULL,
+    Vl_Frete float NULL,
+    Vl_IcmsStAnterior decimal(18,4) NULL,
+    Vl_IcmsSTItem float NULL,
+    Vl_IpiItem float NULL,
+    Vl_IsentasOuNaoTributadaRegistroEntrada decimal(18,4) NULL,
+    Vl_OutrasRegistroEntrada decimal(18,4) NULL,
+    Vl_RateioAcrescimoGeral float NULL,
+    Vl_RateioDescontoGeral float NULL,
+    Vl_TotalItem decimal(18,4) NULL,
+    Vl_UnitFinal float NULL,
+    Vl_UnitNota float NULL,
+    Vl_BCFCPSTItem decimal(18,4) NULL,
+    Tx_FCPSTItem decimal(18,4) NULL,
+    Vl_FCPSTItem decimal(18,4) NULL,
+    Tx_DiferencaAliquotaIcms decimal(18,4) NULL,
+    Vl_OutrasDiferencaAliquota decimal(18,4) NULL,
+    Vl_BaseCalculoDiferencaAliquotaICMS decimal(18,4) NULL,
+    Cd_TipoNF int NULL,
+    No_CheckSumPAF int NULL,
+    No_Nota bigint NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Entrada, No_Item)
+);
+
+CREATE TABLE ItemNotaSaida (
+    Cd_Abastecimento int NULL,
+    Cd_CfopItem varchar(4) NULL,
+    Cd_CompCFOP varchar(2) NULL,
+    Cd_Kardex int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_TipoNF int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_ChecksumPAF int NULL,
+    No_CstPisCofins int NULL,
+    No_Item bigint NOT NULL,
+    No_NaturezaReceita int NULL,
+    No_Nota bigint NOT NULL,
+    No_SitTributaria varchar(4) NULL,
+    No_TribIcms varchar(1) NULL,
+    Qt_Unidade decimal(18,4) NULL,
+    Tx_AliquotaEstadual decimal(18,4) NULL,
+    Tx_AliquotaFederal decimal(18,4) NULL,
+    Tx_AliquotaMunicipal decimal(18,4) NULL,
+    Tx_BaseCalculo real NULL,
+    Tx_Icms real NULL,
+    Tx_IPIItem decimal(18,4) NULL,
+    Vl_AcrescimoItem decimal(18,4) NULL,
+    Vl_BaseCalculoIcmsStAnterior decimal(18,4) NULL,
+    Vl_BCCofins decimal(18,4) NULL,
+    Vl_BCIcmsItem decimal(18,4) NULL,
+    Vl_BCIcmsSTItem decimal(18,4) NULL,
+    Vl_BCPis decimal(18,4) NULL,
+    Vl_DescontoItem decimal(18,4) NULL,
+    Vl_IcmsItem decimal(18,4) NULL,
+    Vl_IcmsStAnterior decimal(18,4) NULL,
+    Vl_IcmsSTItem decimal(18,4) NULL,
+    Vl_IPIItem decimal(18,4) NULL,
+    Vl_OutrasDespesasItem decimal(18,4) NULL,
+    Vl_UnitTabela decimal(18,4) NULL,
+    Vl_UnitVenda decimal(18,4) NULL,
+    Ds_Observacao varchar(500) NULL,
+    Vl_Comissao money NULL,
+    Cd_TipoNFFaturamento tinyint NULL,
+    No_NotaFaturamento int NULL,
+    Vl_FederalSeProdutoNacional money NULL,
+    Vl_EstadualSeProdutoNacional money NULL,
+    Cd_FonteIncidenciaImposto int NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    Dt_Emissao datetime NULL,
+    Ic_Excluido bit NULL,
+    No_CupomFiscal bigint NULL,
+    No_Impressora bigint NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TipoNF, No_Item, No_Nota)
+);
+
+CREATE TABLE ItemProduzido (
+    Cd_Kardex int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ProducaoProduto int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Qt_Unidade decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_ProducaoProduto, Cd_Produto)
+);
+
+CREATE TABLE ItemReceita (
+    Cd_CentroDeResultado int NULL,
+    Cd_ContaGerencial int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_SeqReceita int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_HistoricoComplementar varchar(200) NULL,
+    No_ItemReceita int NOT NULL,
+    Vl_Lancamento decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_SeqReceita, No_ItemReceita)
+);
+
+CREATE TABLE ItemTransfEmbalagem (
+    Cd_KardexBaixa int NULL,
+    Cd_KardexEntrada int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ProdutoBaixa int NULL,
+    Cd_ProdutoEntrada int NULL,
+    Ic_Sincronizado bit NULL,
+    No_Transferencia int NOT NULL,
+    Qt_UnidadeBaixa float NULL,
+    Qt_UnidadeEntrada float NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Transferencia)
+);
+
+CREATE TABLE ItemTransferenciaAlmoxarifado (
+    Cd_KardexEntrada int NULL,
+    Cd_KardexSaida int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_TransferenciaAlmoxarifado int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_ItemTransferenciaAlmoxarifado int NOT NULL,
+    Qt_Unidade decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TransferenciaAlmoxarifado, No_ItemTransferenciaAlmoxarifado)
+);
+
+CREATE TABLE Kardex (
+    Cd_Almoxarifado int NULL,
+    Cd_Kardex int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_SisTubulacao int NULL,
+    Cd_TipoKardex int NULL,
+    Cd_TipoMovimentoKardex int NULL,
+    Dt_Movimento date NULL,
+    Ic_Sincronizado bit NULL,
+    Qt_Unidade decimal(18,4) NULL,
+    Vl_Unitario decimal(18,4) NULL,
+    Dt_Emissao date NULL,
+    No_ChecksumPAF int NULL,
+    No_Tipo int NULL,
+    Qt_Estoque float NULL,
+    Vl_CustoMedio decimal(18,4) NULL,
+    PRIMARY KEY (Cd_Kardex, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE LacreBomba (
+    Cd_Bomba int NOT NULL,
+    Cd_LacreBomba int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_LacreBomba varchar(20) NULL,
+    Dt_AplicacaoLacreBomba datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Bomba, Cd_LacreBomba, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE LacresMDFe (
+    Cd_PessoaUsuaria int NOT NULL,
+    No_MDFe int NOT NULL,
+    Ds_LacreMDFe varchar(20) NOT NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_MDFe, Ds_LacreMDFe)
+);
+
+CREATE TABLE LanBancoHoras (
+    Cd_Funcionario int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Lancamento datetime NOT NULL,
+    Fl_Digitado bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Historico varchar(50) NULL,
+    No_LancamentoBancoHoras int NOT NULL,
+    Qt_Minutos int NULL,
+    Qt_Saldo int NULL,
+    Tp_Lancamento int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Funcionario, Cd_PessoaUsuaria, Dt_Lancamento, No_LancamentoBancoHoras)
+);
+
+CREATE TABLE LanCaixaGeral (
+    Cd_Caixa int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Historico varchar(200) NULL,
+    Dt_Conciliacao date NULL,
+    Dt_Lancamento date NULL,
+    Ic_Conciliado bit NULL,
+    Ic_LancamentoFeitoPeloSistema bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_LancamentoCaixaGeral int NOT NULL,
+    No_SequenciaLancamentoCaixa int NULL,
+    Vl_Lancamento decimal(18,4) NULL,
+    Vl_Saldo decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_LancamentoCaixaGeral)
+);
+
+CREATE TABLE LancamentoFluxoCaixa (
+    Cd_ContaGerencial int NULL,
+    Cd_LancamentoFluxoCaixa int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoLancamentoFluxoCaixa int NULL,
+    Dt_LancamentoFluxoCaixa datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_LancamentoCaixaGeral int NULL,
+    No_LanCcBancaria int NULL,
+    No_OrigemLancamentoFluxoCaixa int NULL,
+    Vl_LancamentoFluxoCaixa decimal(18,4) NULL,
+    PRIMARY KEY (Cd_LancamentoFluxoCaixa, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE LancamentoPontoProgramaFidelidade (
+    Cd_Abastecimento int NULL,
+    Cd_Funcionario int NULL,
+    Cd_PessoaUsuaria int NULL,
+    Cd_TipoNF int NULL,
+    Cd_ContaFidelidade int NULL,
+    Ds_LancamentoPontoProgramaFidelidade varchar(100) NULL,
+    Dt_Emissao datetime NULL,
+    Hr_Lancamento datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_CupomFiscal int NULL,
+    No_Impressora int NULL,
+    No_LancamentoPontoProgramaFidelidade int NOT NULL,
+    No_ModoIdentificacao int NULL,
+    No_Nota int NULL,
+    No_Operacao int NULL,
+    No_ResgateProgramaFidelidade int NULL,
+    Qt_Ponto decimal(18,4) NULL,
+    Qt_Saldo decimal(18,4) NULL,
+    Vl_Compra decimal(18,4) NULL,
+    PRIMARY KEY (No_LancamentoPontoProgramaFidelidade)
+);
+
+CREATE TABLE LanCcBancaria (
+    Cd_Agencia int NULL,
+    Cd_Banco int NULL,
+    Cd_Conta int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoLanCCBancaria int NULL,
+    Ds_Historico varchar(200) NULL,
+    Dt_LanPrevisto date NULL,
+    Dt_LanRealizado datetime NULL,
+    Ic_Conciliado bit NULL,
+    Ic_LancamentoFeitoPeloSistema bit NULL,
+    Ic_Sincronizado bit NULL,
+    Id_Lancamento varchar(10) NULL,
+    Nm_Favorecido varchar(50) NULL,
+    No_LanCcBancaria int NOT NULL,
+    Vl_Lancamento decimal(18,4) NULL,
+    Vl_Saldo decimal(18,4) NULL,
+    Cd_ConciliacaoOFX bigint NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_LanCcBancaria)
+);
+
+CREATE TABLE LanCCPessoa (
+    Cd_Pessoa int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Historico varchar(60) NULL,
+    Dt_Lancamento datetime NULL,
+    Fl_Digitado bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_LancamentoCcPessoa int NOT NULL,
+    Tp_Lancamento int NULL,
+    Vl_Lancamento decimal(18,4) NULL,
+    Vl_Saldo decimal(18,4) NULL,
+    Cd_SeqDespesa int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_LancamentoCcPessoa)
+);
+
+CREATE TABLE LanContaGerencial (
+    Cd_Caixa int NULL,
+    Cd_CentroDeResultado int NULL,
+    Cd_ConBan int NULL,
+    Cd_ContaAReceber int NULL,
+    Cd_ContaDRE int NULL,
+    Cd_ContaGerencial int NOT NULL,
+    Cd_DepositoCCBancaria int NULL,
+    Cd_Devolucao int NULL,
+    Cd_Emprestimo int NULL,
+    Cd_Pagamento int NULL,
+    Cd_Pessoa int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ProcessoContaGerencial int NULL,
+    Cd_Produto int NULL,
+    Cd_ResgateDeCheque int NULL,
+    Cd_SequencialNota int NULL,
+    Cd_TransferenciaBanco int NULL,
+    Dt_Lancamento datetime NULL,
+    Fl_IncluidoPorFecDiario bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Historico varchar(80) NULL,
+    No_ContasAPagar int NULL,
+    No_Despesa int NULL,
+    No_Entrada int NULL,
+    No_LaCcBancariaChequeTroco int NULL,
+    No_Lancamento int NOT NULL,
+    No_LoteChequeTroco int NULL,
+    No_LoteLanContaGerencial int NULL,
+    No_OrdemLancFecDiario int NULL,
+    No_Recebimento int NULL,
+    No_Receita int NULL,
+    No_SaqueConBan int NULL,
+    Vl_Lancamento decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ContaGerencial, Cd_PessoaUsuaria, No_Lancamento)
+);
+
+CREATE TABLE LanContaGerencialConsolidado (
+    Cd_CentroDeResultado int NOT NULL,
+    Cd_ContaGerencial int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Ano int NOT NULL,
+    No_Mes int NOT NULL,
+    Vl_Resultado decimal(18,4) NULL,
+    Vl_Resultado01 decimal(18,4) NULL,
+    Vl_Resultado02 decimal(18,4) NULL,
+    Vl_Resultado03 decimal(18,4) NULL,
+    Vl_Resultado04 decimal(18,4) NULL,
+    Vl_Resultado05 decimal(18,4) NULL,
+    Vl_Resultado06 decimal(18,4) NULL,
+    Vl_Resultado07 decimal(18,4) NULL,
+    Vl_Resultado08 decimal(18,4) NULL,
+    Vl_Resultado09 decimal(18,4) NULL,
+    Vl_Resultado10 decimal(18,4) NULL,
+    Vl_Resultado11 decimal(18,4) NULL,
+    Vl_Resultado12 decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_CentroDeResultado, Cd_ContaGerencial, Cd_PessoaUsuaria, No_Ano, No_Mes)
+);
+
+CREATE TABLE LayOutCamposNotaFiscalSaida (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Campo varchar(30) NOT NULL,
+    Qt_Caracter int NULL,
+    Qt_DistanciaEsquerdaEmMilimetro int NULL,
+    Qt_DistanciaTopoEmMilimetro int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Nm_Campo)
+);
+
+CREATE TABLE LayoutCheque (
+    Cd_Banco int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Qt_CaracteresExtenso1 int NULL,
+    Qt_CaracteresExtenso2 int NULL,
+    Qt_CaracteresFavorecido int NULL,
+    Qt_CaracteresValor int NULL,
+    Qt_DistanciaEsquerdaAno int NULL,
+    Qt_DistanciaEsquerdaDiaMes int NULL,
+    Qt_DistanciaEsquerdaExtenso1 int NULL,
+    Qt_DistanciaEsquerdaExtenso2 int NULL,
+    Qt_DistanciaEsquerdaExtensoMes int NULL,
+    Qt_DistanciaEsquerdaFavorecido int NULL,
+    Qt_DistanciaEsquerdaIdentificacaoChequeEmitido int NULL,
+    Qt_DistanciaEsquerdaLocalidade int NULL,
+    Qt_DistanciaEsquerdaObservacao int NULL,
+    Qt_DistanciaEsquerdaValor int NULL,
+    Qt_DistanciaTopoData int NULL,
+    Qt_DistanciaTopoExtenso1 int NULL,
+    Qt_DistanciaTopoExtenso2 int NULL,
+    Qt_DistanciaTopoFavorecido int NULL,
+    Qt_DistanciaTopoIdentificacaoChequeEmitido int NULL,
+    Qt_DistanciaTopoObservacao int NULL,
+    Qt_DistanciaTopoValor int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Banco)
+);
+
+CREATE TABLE LayOutNotaFiscalSaida (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_LocalNFCanhoto int NULL,
+    Qt_ComprimentoPapel int NULL,
+    Qt_DistanciaDoTopoLinhaObservacao int NULL,
+    Qt_DistanciaDoTopoPrimeiroItem int NULL,
+    Qt_DistanciaDoTopoUltimoItem int NULL,
+    Qt_LarguraPapel int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria)
+);
+
+CREATE TABLE LeiauteImportacaoEDI (
+    IdAdministradoraCartao int NOT NULL,
+    NoLeiauteImportacaoEDI int NOT NULL,
+    DsLeiauteImportacaoEDI varchar(20) NULL,
+    DtInicioUtilizacao datetime NULL,
+    PRIMARY KEY (IdAdministradoraCartao, NoLeiauteImportacaoEDI)
+);
+
+CREATE TABLE Lembrete (
+    Cd_Lembrete int NOT NULL,
+    Cd_Pessoa int NOT NULL,
+    Cd_PessoaUsuaria int NULL,
+    Cd_Usuario int NULL,
+    Dt_Lembrete datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Assunto varchar(30) NULL,
+    No_Documento int NULL,
+    No_TipoDocumento int NULL,
+    Te_Lembrete varchar(255) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Lembrete, Cd_Pessoa)
+);
+
+CREATE TABLE LiberacaoBico (
+    Cd_Abastecimento int NULL,
+    Cd_Bico int NOT NULL,
+    Cd_Cliente int NULL,
+    Cd_Funcionario int NULL,
+    Cd_LiberacaoBico int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Veiculo varchar(8) NULL,
+    Ds_IdentificadorRFIDCliente varchar(16) NULL,
+    Ds_IdentificadorRFIDFrentista varchar(16) NULL,
+    No_Km int NULL,
+    No_Situacao int NULL,
+    Qt_Litros decimal(18,4) NULL,
+    Vl_Limite decimal(18,4) NULL,
+    Vl_Saldo decimal(18,4) NULL,
+    Vl_Total decimal(18,4) NULL,
+    PRIMARY KEY (Cd_Bico, Cd_LiberacaoBico, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE Lmc (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Ds_Observacao1 varchar(50) NULL,
+    Ds_Observacao2 varchar(50) NULL,
+    Ds_Observacao3 varchar(50) NULL,
+    Ds_Observacao4 varchar(50) NULL,
+    Ds_Observacao5 varchar(50) NULL,
+    Ds_Precos varchar(40) NULL,
+    Dt_Lmc datetime NOT NULL,
+    Dt_NF1 datetime NULL,
+    Dt_NF2 datetime NULL,
+    Dt_NF3 datetime NULL,
+    Dt_NF4 datetime NULL,
+    Dt_NF5 datetime NULL,
+    Dt_NF6 datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_EstAbeTanq1 varchar(10) NULL,
+    Nm_EstAbeTanq2 varchar(10) NULL,
+    Nm_EstAbeTanq3 varchar(10) NULL,
+    Nm_EstAbeTanq4 varchar(10) NULL,
+    Nm_EstAbeTanq5 varchar(10) NULL,
+    Nm_EstAbeTanq6 varchar(10) NULL,
+    Nm_EstFecTanq1 varchar(10) NULL,
+    Nm_EstFecTanq2 varchar(10) NULL,
+    Nm_EstFecTanq3 varchar(10) NULL,
+    Nm_EstFecTanq4 varchar(10) NULL,
+    Nm_EstFecTanq5 varchar(10) NULL,
+    Nm_EstFecTanq6 varchar(10) NULL,
+    No_Bico1 int NULL,
+    No_Bico10 int NULL,
+    No_Bico11 int NULL,
+    No_Bico12 int NULL,
+    No_Bico13 int NULL,
+    No_Bico14 int NULL,
+    No_Bico15 int NULL,
+    No_Bico16 int NULL,
+    No_Bico17 int NULL,
+    No_Bico18 int NULL,
+    No_Bico19 int NULL,
+    No_Bico2 int NULL,
+    No_Bico20 int NULL,
+    No_Bico3 int NULL,
+    No_Bico4 int NULL,
+    No_Bico5 int NULL,
+    No_Bico6 int NULL,
+    No_Bico7 int NULL,
+    No_Bico8 int NULL,
+    No_Bico9 int NULL,
+    No_EncAbe1 float NULL,
+    No_EncAbe10 float NULL,
+    No_EncAbe11 float NULL,
+    No_EncAbe12 float NULL,
+    No_EncAbe13 float NULL,
+    No_EncAbe14 float NULL,
+    No_EncAbe15 float NULL,
+    No_EncAbe16 float NULL,
+    No_EncAbe17 float NULL,
+    No_EncAbe18 float NULL,
+    No_EncAbe19 float NULL,
+    No_EncAbe2 float NULL,
+    No_EncAbe20 float NULL,
+    No_EncAbe3 float NULL,
+    No_EncAbe4 float NULL,
+    No_EncAbe5 float NULL,
+    No_EncAbe6 float NULL,
+    No_EncAbe7 float NULL,
+    No_EncAbe8 float NULL,
+    No_EncAbe9 float NULL,
+    No_EncFec1 float NULL,
+    No_EncFec10 float NULL,
+    No_EncFec11 float NULL,
+    No_EncFec12 float NULL,
+    No_EncFec13 float NULL,
+    No_EncFec14 float NULL,
+    No_EncFec15 float NULL,
+    No_EncFec16 float NULL,
+    No_EncFec17 float NULL,
+    No_EncFec18 float NULL,
+    No_EncFec19 float NULL,
+    No_EncFec2 float NULL,
+    No_EncFec20 float NULL,
+    No_EncFec3 float NULL,
+    No_EncFec4 float NULL,
+    No_EncFec5 float NULL,
+    No_EncFec6 float NULL,
+    No_EncFec7 float NULL,
+    No_EncFec8 float NULL,
+    No_EncFec9 float NULL,
+    No_NF1 int NULL,
+    No_NF2 int NULL,
+    No_NF3 int NULL,
+    No_NF4 int NULL,
+    No_NF5 int NULL,
+    No_NF6 int NULL,
+    No_Pagina int NULL,
+    No_TanqDes1 int NULL,
+    No_TanqDes2 int NULL,
+    No_TanqDes3 int NULL,
+    No_TanqDes4 int NULL,
+    No_TanqDes5 int NULL,
+    No_TanqDes6 int NULL,
+    No_Tanque1 varchar(10) NULL,
+    No_Tanque10 varchar(10) NULL,
+    No_Tanque11 varchar(11) NULL,
+    No_Tanque12 varchar(12) NULL,
+    No_Tanque13 varchar(13) NULL,
+    No_Tanque14 varchar(14) NULL,
+    No_Tanque15 varchar(15) NULL,
+    No_Tanque16 varchar(16) NULL,
+    No_Tanque17 varchar(17) NULL,
+    No_Tanque18 varchar(18) NULL,
+    No_Tanque19 varchar(19) NULL,
+    No_Tanque2 varchar(10) NULL,
+    No_Tanque20 varchar(20) NULL,
+    No_Tanque3 varchar(10) NULL,
+    No_Tanque4 varchar(10) NULL,
+    No_Tanque5 varchar(10) NULL,
+    No_Tanque6 varchar(10) NULL,
+    No_Tanque7 varchar(10) NULL,
+    No_Tanque8 varchar(10) NULL,
+    No_Tanque9 varchar(10) NULL,
+    Qt_Afericoes1 float NULL,
+    Qt_Afericoes10 float NULL,
+    Qt_Afericoes11 float NULL,
+    Qt_Afericoes12 float NULL,
+    Qt_Afericoes13 float NULL,
+    Qt_Afericoes14 float NULL,
+    Qt_Afericoes15 float NULL,
+    Qt_Afericoes16 float NULL,
+    Qt_Afericoes17 float NULL,
+    Qt_Afericoes18 float NULL,
+    Qt_Afericoes19 float NULL,
+    Qt_Afericoes2 float NULL,
+    Qt_Afericoes20 float NULL,
+    Qt_Afericoes3 float NULL,
+    Qt_Afericoes4 float NULL,
+    Qt_Afericoes5 float NULL,
+    Qt_Afericoes6 float NULL,
+    Qt_Afericoes7 float NULL,
+    Qt_Afericoes8 float NULL,
+    Qt_Afericoes9 float NULL,
+    Qt_EstAbeTanq1 float NULL,
+    Qt_EstAbeTanq2 float NULL,
+    Qt_EstAbeTanq3 float NULL,
+    Qt_EstAbeTanq4 float NULL,
+    Qt_EstAbeTanq5 float NULL,
+    Qt_EstAbeTanq6 float NULL,
+    Qt_EstFecTanq1 float NULL,
+    Qt_EstFecTanq2 float NULL,
+    Qt_EstFecTanq3 float NULL,
+    Qt_EstFecTanq4 float NULL,
+    Qt_EstFecTanq5 float NULL,
+    Qt_EstFecTanq6 float NULL,
+    Qt_EstoqueEscritural float NULL,
+    Qt_EstoqueFechamento float NULL,
+    Qt_PerdasSobras float NULL,
+    Qt_TotEstAbertura float NULL,
+    Qt_TotEstFechamento float NULL,
+    Qt_TotVolumeRec float NULL,
+    Qt_Venda1 float NULL,
+    Qt_Venda10 float NULL,
+    Qt_Venda11 float NULL,
+    Qt_Venda12 float NULL,
+    Qt_Venda13 float NULL,
+    Qt_Venda14 float NULL,
+    Qt_Venda15 float NULL,
+    Qt_Venda16 float NULL,
+    Qt_Venda17 float NULL,
+    Qt_Venda18 float NULL,
+    Qt_Venda19 float NULL,
+    Qt_Venda2 float NULL,
+    Qt_Venda20 float NULL,
+    Qt_Venda3 float NULL,
+    Qt_Venda4 float NULL,
+    Qt_Venda5 float NULL,
+    Qt_Venda6 float NULL,
+    Qt_Venda7 float NULL,
+    Qt_Venda8 float NULL,
+    Qt_Venda9 float NULL,
+    Qt_VendaDia float NULL,
+    Qt_VolumeDisp float NULL,
+    Qt_VolumeRec1 float NULL,
+    Qt_VolumeRec2 float NULL,
+    Qt_VolumeRec3 float NULL,
+    Qt_VolumeRec4 float NULL,
+    Qt_VolumeRec5 float NULL,
+    Qt_VolumeRec6 float NULL,
+    Vl_VendasAcuMes decimal(18,4) NULL,
+    Vl_VendasDia decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto, Dt_Lmc)
+);
+
+CREATE TABLE LmcEmAndamento (
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Lmc datetime NOT NULL,
+    Cd_Produto int NOT NULL,
+    No_Pagina smallint NULL,
+    Nm_EstAbeTanq1 varchar(10) NULL,
+    Nm_EstAbeTanq2 varchar(10) NULL,
+    Nm_EstAbeTanq3 varchar(10) NULL,
+    Nm_EstAbeTanq4 varchar(10) NULL,
+    Nm_EstAbeTanq5 varchar(10) NULL,
+    Nm_EstAbeTanq6 varchar(10) NULL,
+    Qt_EstAbeTanq1 float NULL,
+    Qt_EstAbeTanq2 float NULL,
+    Qt_EstAbeTanq3 float NULL,
+    Qt_EstAbeTanq4 float NULL,
+    Qt_EstAbeTanq5 float NULL,
+    Qt_EstAbeTanq6 float NULL,
+    Qt_TotEstAbertura float NULL,
+    No_NF1 int NULL,
+    No_NF2 int NULL,
+    No_NF3 int NULL,
+    No_NF4 int NULL,
+    No_NF5 int NULL,
+    No_NF6 int NULL,
+    Dt_NF1 datetime NULL,
+    Dt_NF2 datetime NULL,
+    Dt_NF3 datetime NULL,
+    Dt_NF4 datetime NULL,
+    Dt_NF5 datetime NULL,
+    Dt_NF6 datetime NULL,
+    No_TanqDes1 tinyint NULL,
+    No_TanqDes2 tinyint NULL,
+    No_TanqDes3 tinyint NULL,
+    No_TanqDes4 tinyint NULL,
+    No_TanqDes5 tinyint NULL,
+    No_TanqDes6 tinyint NULL,
+    Qt_VolumeRec1 float NULL,
+    Qt_VolumeRec2 float NULL,
+    Qt_VolumeRec3 float NULL,
+    Qt_VolumeRec4 float NULL,
+    Qt_VolumeRec5 float NULL,
+    Qt_VolumeRec6 float NULL,
+    Qt_TotVolumeRec float NULL,
+    Qt_VolumeDisp float NULL,
+    No_Tanque1 varchar(10) NULL,
+    No_Tanque2 varchar(10) NULL,
+    No_Tanque3 varchar(10) NULL,
+    No_Tanque4 varchar(10) NULL,
+    No_Tanque5 varchar(10) NULL,
+    No_Tanque6 varchar(10) NULL,
+    No_Tanque7 varchar(10) NULL,
+    No_Tanque8 varchar(10) NULL,
+    No_Tanque9 varchar(10) NULL,
+    No_Tanque10 varchar(10) NULL,
+    No_Tanque11 varchar(11) NULL,
+    No_Tanque12 varchar(12) NULL,
+    No_Tanque13 varchar(13) NULL,
+    No_Tanque14 varchar(14) NULL,
+    No_Tanque15 varchar(15) NULL,
+    No_Tanque16 varchar(16) NULL,
+    No_Tanque17 varchar(17) NULL,
+    No_Tanque18 varchar(18) NULL,
+    No_Tanque19 varchar(19) NULL,
+    No_Tanque20 varchar(20) NULL,
+    No_Bico1 tinyint NULL,
+    No_Bico2 tinyint NULL,
+    No_Bico3 tinyint NULL,
+    No_Bico4 tinyint NULL,
+    No_Bico5 tinyint NULL,
+    No_Bico6 tinyint NULL,
+    No_Bico7 tinyint NULL,
+    No_Bico8 tinyint NULL,
+    No_Bico9 tinyint NULL,
+    No_Bico10 tinyint NULL,
+    No_Bico11 tinyint NULL,
+    No_Bico12 tinyint NULL,
+    No_Bico13 tinyint NULL,
+    No_Bico14 tinyint NULL,
+    No_Bico15 tinyint NULL,
+    No_Bico16 tinyint NULL,
+    No_Bico17 tinyint NULL,
+    No_Bico18 tinyint NULL,
+    No_Bico19 tinyint NULL,
+    No_Bico20 tinyint NULL,
+    No_EncFec1 float NULL,
+    No_EncFec2 float NULL,
+    No_EncFec3 float NULL,
+    No_EncFec4 float NULL,
+    No_EncFec5 float NULL,
+    No_EncFec6 float NULL,
+    No_EncFec7 float NULL,
+    No_EncFec8 float NULL,
+    No_EncFec9 float NULL,
+    No_EncFec10 float NULL,
+    No_EncFec11 float NULL,
+    No_EncFec12 float NULL,
+    No_EncFec13 float NULL,
+    No_EncFec14 float NULL,
+    No_EncFec15 float NULL,
+    No_EncFec16 float NULL,
+    No_EncFec17 float NULL,
+    No_EncFec18 float NULL,
+    No_EncFec19 float NULL,
+    No_EncFec20 float NULL,
+    No_EncAbe1 float NULL,
+    No_EncAbe2 float NULL,
+    No_EncAbe3 float NULL,
+    No_EncAbe4 float NULL,
+    No_EncAbe5 float NULL,
+    No_EncAbe6 float NULL,
+    No_EncAbe7 float NULL,
+    No_EncAbe8 float NULL,
+    No_EncAbe9 float NULL,
+    No_EncAbe10 float NULL,
+    No_EncAbe11 float NULL,
+    No_EncAbe12 float NULL,
+    No_EncAbe13 float NULL,
+    No_EncAbe14 float NULL,
+    No_EncAbe15 float NULL,
+    No_EncAbe16 float NULL,
+    No_EncAbe17 float NULL,
+    No_EncAbe18 float NULL,
+    No_EncAbe19 float NULL,
+    No_EncAbe20 float NULL,
+    Qt_Afericoes1 float NULL,
+    Qt_Afericoes2 float NULL,
+    Qt_Afericoes3 float NULL,
+    Qt_Afericoes4 float NULL,
+    Qt_Afericoes5 float NULL,
+    Qt_Afericoes6 float NULL,
+    Qt_Afericoes7 float NULL,
+    Qt_Afericoes8 float NULL,
+    Qt_Afericoes9 float NULL,
+    Qt_Afericoes10 float NULL,
+    Qt_Afericoes11 float NULL,
+    Qt_Afericoes12 float NULL,
+    Qt_Afericoes13 float NULL,
+    Qt_Afericoes14 float NULL,
+    Qt_Afericoes15 float NULL,
+    Qt_Afericoes16 float NULL,
+    Qt_Afericoes17 float NULL,
+    Qt_Afericoes18 float NULL,
+    Qt_Afericoes19 float NULL,
+    Qt_Afericoes20 float NULL,
+    Qt_Venda1 float NULL,
+    Qt_Venda2 float NULL,
+    Qt_Venda3 float NULL,
+    Qt_Venda4 float NULL,
+    Qt_Venda5 float NULL,
+    Qt_Venda6 float NULL,
+    Qt_Venda7 float NULL,
+    Qt_Venda8 float NULL,
+    Qt_Venda9 float NULL,
+    Qt_Venda10 float NULL,
+    Qt_Venda11 float NULL,
+    Qt_Venda12 float NULL,
+    Qt_Venda13 float NULL,
+    Qt_Venda14 float NULL,
+    Qt_Venda15 float NULL,
+    Qt_Venda16 float NULL,
+    Qt_Venda17 float NULL,
+    Qt_Venda18 float NULL,
+    Qt_Venda19 float NULL,
+    Qt_Venda20 float NULL,
+    Qt_VendaDia float NULL,
+    Qt_EstoqueEscritural float NULL,
+    Qt_EstoqueFechamento float NULL,
+    Qt_PerdasSobras float NULL,
+    Vl_VendasDia money NULL,
+    Vl_VendasAcuMes money NULL,
+    Nm_EstFecTanq1 varchar(10) NULL,
+    Nm_EstFecTanq2 varchar(10) NULL,
+    Nm_EstFecTanq3 varchar(10) NULL,
+    Nm_EstFecTanq4 varchar(10) NULL,
+    Nm_EstFecTanq5 varchar(10) NULL,
+    Nm_EstFecTanq6 varchar(10) NULL,
+    Qt_EstFecTanq1 float NULL,
+    Qt_EstFecTanq2 float NULL,
+    Qt_EstFecTanq3 float NULL,
+    Qt_EstFecTanq4 float NULL,
+    Qt_EstFecTanq5 float NULL,
+    Qt_EstFecTanq6 float NULL,
+    Qt_TotEstFechamento float NULL,
+    Ds_Observacao1 varchar(50) NULL,
+    Ds_Observacao2 varchar(50) NULL,
+    Ds_Observacao3 varchar(50) NULL,
+    Ds_Observacao4 varchar(50) NULL,
+    Ds_Observacao5 varchar(50) NULL,
+    Ds_Precos varchar(40) NULL,
+    Ic_AjustarDiferencaLMC bit NULL,
+    Ic_NaoConcluir bit NULL,
+    Nm_Produto varchar(120) NULL,
+    Cd_SisTubulacao int NULL,
+    Ds_Tanques varchar(120) NULL,
+    Qt_Diferenca float NULL,
+    Qt_Estoque float NULL,
+    Qt_DiferencaConstatada float NULL,
+    Qt_DifrencaPermitida float NULL,
+    Qt_DiferencaAConsiderar float NULL,
+    Qt_EstoqueSisTubulacaoAntesAlteracao float NULL,
+    Ic_DiferencaMenorQuePermitido bit NULL,
+    Ic_IgnorarEstoqueAcimaCapacidadeTanque bit NULL,
+    Ic_PerguntarDiferencaAcimaPermitido bit NULL,
+    Ds_JustifivativaQueJaExistia varchar(500) NULL,
+    Ds_Justificativa varchar(500) NULL,
+    Cd_Kardex int NULL,
+    Ic_Sincronizado bit NULL,
+    No_Atualizacao bigint NULL,
+    No_BDFezAtualizacao int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto, Dt_Lmc)
+);
+
+CREATE TABLE LocalRelatorioMostrado (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Relatorio int NOT NULL,
+    Ds_LocalRelatorio varchar(200) NOT NULL,
+    Ds_Relatorio varchar(200) NULL,
+    Ic_UtilizadoSistema01 bit NULL,
+    Ic_UtilizadoSistema05 bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Relatorio, Ds_LocalRelatorio)
+);
+
+CREATE TABLE LogBackup (
+    IdLogBackup int NOT NULL,
+    IdBackup int NULL,
+    NoSequenciaBackup int NULL,
+    HrBackupNuvem datetime NULL,
+    HrBackupCliente datetime NULL,
+    DsHashMD5 varchar(32) NULL,
+    IcFoiConferidoBackupNuvem bit NULL,
+    PRIMARY KEY (IdLogBackup)
+);
+
+CREATE TABLE LogDocumentoEmitidoECF (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_TipoDocumento varchar(3) NULL,
+    Dt_Emissao datetime NOT NULL,
+    Dt_Fim datetime NULL,
+    Dt_Inicio datetime NULL,
+    Ic_Sangria bit NULL,
+    Ic_Sincronizado bit NULL,
+    Ic_Suprimento bit NULL,
+    No_ChecksumPAF int NULL,
+    No_ContadorCDC int NULL,
+    No_ContadorGNF int NULL,
+    No_ContadorGRG int NULL,
+    No_COO int NOT NULL,
+    No_Impressora int NOT NULL,
+    Vl_Documento decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Dt_Emissao, No_COO, No_Impressora)
+);
+
+CREATE TABLE LogErros (
+    IdLogErros int NOT NULL,
+    DsErro varchar(8000) NULL,
+    HrLogErro datetime NULL,
+    IdCliente int NULL,
+    IdModuloSistema int NULL,
+    DtLogErros datetime NULL,
+    PRIMARY KEY (IdLogErros)
+);
+
+CREATE TABLE LogFechamentoDiario (
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Edicao datetime NOT NULL,
+    Cd_UsuarioEdicao int NULL,
+    Dt_FechamentoFiscal datetime NULL,
+    Dt_FechamentoGerencial datetime NULL,
+    Dt_FechamentoCaixa datetime NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Dt_Edicao)
+);
+
+CREATE TABLE LogIntegracao (
+    Ds_Chave varchar(50) NULL,
+    Ds_Evento varchar(2) NULL,
+    Hr_Sincronizacao datetime NULL,
+    Id_Integracao int NOT NULL,
+    Nm_Tabela varchar(100) NULL,
+    PRIMARY KEY (Id_Integracao)
+);
+
+CREATE TABLE LogLiberacaoBico (
+    Cd_Bico int NULL,
+    Cd_Caixa int NULL,
+    Cd_Funcionario int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Veiculo varchar(8) NULL,
+    Dt_Liberacao datetime NULL,
+    Ic_BaixaAutomatica bit NULL,
+    No_Liberacao int NOT NULL,
+    No_TipoHardware int NULL,
+    No_TipoPagamento int NULL,
+    No_TipoVencimento int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Liberacao)
+);
+
+CREATE TABLE LogNtkConvencional (
+    C000_Comando varchar(3) NULL,
+    C001_Identificacao int NULL,
+    C002_DocumentoFiscal int NULL,
+    C003_ValorTotal int NULL,
+    C004_TipoMoeda int NULL,
+    C007_IdentificacaoCliente varchar(16) NULL,
+    C009_StatusTransacao varchar(3) NULL,
+    C010_RedeAdquirente varchar(8) NULL,
+    C011_TipoTransacao int NULL,
+    C012_NSURedeAdquirente varchar(40) NULL,
+    C013_CodigoAutorizacao varchar(6) NULL,
+    C017_TipoParcelamento int NULL,
+    C018_NoParcelas int NULL,
+    C022_DataComprovante varchar(8) NULL,
+    C023_HoraComprovante varchar(6) NULL,
+    C025_NSUOriginal varchar(40) NULL,
+    C026_DataTransacaoOriginal varchar(10) NULL,
+    C027_CodControlePayGo varchar(30) NULL,
+    C030_MensagemOperador varchar(40) NULL,
+    C040_NomeCartaoAdm varchar(12) NULL,
+    C706_CapacidadeAutomacao int NULL,
+    C707_ValorOriginal int NULL,
+    C708_ValorTroco int NULL,
+    C709_ValorDesconto int NULL,
+    C716_NomeEmpresaAutomacao varchar(40) NULL,
+    C717_DataHoraCupomFiscal varchar(12) NULL,
+    C718_NoTerminal varchar(50) NULL,
+    C719_CodEstabelecimento varchar(50) NULL,
+    C729_StatusConfirmacaoTransacao int NULL,
+    C730_Operacao int NULL,
+    C731_TipoCartao int NULL,
+    C732_TipoFinanciamento int NULL,
+    C733_VersaoInterface int NULL,
+    C735_NomeAplicacaoAutomacao varchar(40) NULL,
+    C736_VersaoAplicacaoAutomacao varchar(20) NULL,
+    C737_TipoImpressaoViasComprovante int NULL,
+    C738_RegistroCertificacao varchar(20) NULL,
+    C739_CodRedeAdquirente int NULL,
+    C740_NumCartao varchar(19) NULL,
+    C741_NomeCliente varchar(40) NULL,
+    C742_NomeCartao varchar(40) NULL,
+    C743_ValorDevido int NULL,
+    C744_ValorReajustado int NULL,
+    C999_RegistroFinalizador int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_BDFezAtualizacao int NULL,
+    No_LogNtkConvencional int NOT NULL,
+    No_TransacaoTEF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_LogNtkConvencional)
+);
+
+CREATE TABLE LogNtkPosWeb (
+    AUTEXTREF_IdentificadorTransacaoExclusivoAdquirente varchar(50) NULL,
+    AUTHCODE_CodigoDeAutorizacao varchar(6) NULL,
+    AUTHSYST_NomeAdquirente varchar(20) NULL,
+    AUTLOCREF_IdentificadorTransacaoExclusivoSistema varchar(50) NULL,
+    AUTMERCHID_IdentificadorComercianteAdquirente varchar(50) NULL,
+    AUTRESPCODE_CasoTransacaoChegueSistemaAutorizador varchar(3) NULL,
+    BOARDINGTAX_ValorDaTaxaEmbarque varchar(12) NULL,
+    CARDENTMODE_UmaTransacaoAtualRetornoDeUmFallback varchar(4) NULL,
+    CARDNAME_NomeDoCartaoOuEmissor varchar(12) NULL,
+    CARDPARCPAN_NumeroCartaoMascarado varchar(19) NULL,
+    CARDTYPE_ModalidadeTransacaoCartao int NULL,
+    CASHBACKAMT_ValorDoSaqueTroco varchar(12) NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    [CHOLDVERIF_verificaçãoOfflineDaSenha] varchar(1) NULL,
+    CURRENCY_CodigoDeMoeda int NULL,
+    DATETIME_DataHoraTransacao bigint NULL,
+    DISCOUNTAMT_ValorDescontoConcedidoPeloProvedor varchar(3) NULL,
+    DUEAMNT_ValorPeloUsuario varchar(12) NULL,
+    FINTYPE_ModalidadeFinanciamentoDaTransacao int NULL,
+    FISCALREF_NumeroDaFatura varchar(12) NULL,
+    Ic_Sincronizado bit NULL,
+    INSTALLMDATE_DadosVencimentoPrimeiraParcela varchar(6) NULL,
+    INSTALLMENTS_QuantidadeDeParcelas int NULL,
+    LANGUAGE_IdiomaUsadoParaInterfaceComCliente varchar(1) NULL,
+    [MERCHADDDATA1_NumeroReferenciaTransacaoAutomaçãoComercial] varchar(127) NULL,
+    MERCHADDDATA2_NiveisAdicionaisNegocio varchar(127) NULL,
+    MERCHADDDATA3_DadosAdicionaisNegocio varchar(127) NULL,
+    MERCHADDDATA4_DadosAdicionaisNegocio varchar(127) NULL,
+    MERCHANTCNPJCPF_CnpjOuCPF varchar(14) NULL,
+    No_BDFezAtualizacao int NULL,
+    No_LogNtkPosWeb int NOT NULL,
+    No_TransacaoTEF int NULL,
+    OPERATION_TransacaoRealizada varchar(2) NULL,
+    [PNDAUTEXTREF_ReferenciaParaProvedorTransaçãoEstaPendente] varchar(50) NULL,
+    PNDAUTHSYST_NomeProvedorParaQualExisteUmatransacaoPendente varchar(20) NULL,
+    PNDAUTLOCREF_ReferenciaParaOrganizacaoErro varchar(50) NULL,
+    PNDVIRTMERCH_IdentificadorEstabelecimentoExisteCorrentePendente varchar(9) NULL,
+    PRODUCTNAME_NomeTipoProdutoUtilizado varchar(20) NULL,
+    RCPTCHOLDER_ComprovanteViaPortador varchar(3200) NULL,
+    RCPTCHSHORT_ComprovanteViaReduzida varchar(3200) NULL,
+    RCPTFULL_ComprovanteViaCompleta varchar(3200) NULL,
+    RCPTMERCH_ComprovanteViaEstabelecimento varchar(3200) NULL,
+    READJUSTEDAMNT_ValorTotalDaTransacaoReajustado varchar(12) NULL,
+    REQNUM_IdentificadorExclusivoTransacao int NULL,
+    RESULT_CasoSejaExecutadoFuncaoRetornada varchar(80) NULL,
+    RESULTMSG_CodigoDeErro varchar(80) NULL,
+    TIPAMOUNT_ValorDaTaxaDeServico varchar(12) NULL,
+    TOTAMNT_ValorFinalTransacao bigint NULL,
+    TRNORIGAUTH_CodigoAutorizacaoTransacaoOriginal varchar(6) NULL,
+    TRNORIGDATE_DataTransacaoOriginal int NULL,
+    TRNORIGNSU_NumeroReferenciaDaTransacaoOriginal varchar(50) NULL,
+    TRNORIGTIME_HorarioTransacaoOriginal int NULL,
+    VIRTMERCH_IdentificadorComercianteSistema int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_LogNtkPosWeb)
+);
+
+CREATE TABLE LogPrecoProduto (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Dt_Edicao datetime NOT NULL,
+    Vl_Preco decimal(13,3) NULL,
+    Cd_UsuarioEdicao int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto, Dt_Edicao)
+);
+
+CREATE TABLE Logradouro (
+    Cd_Logradouro int NULL
+);
+
+CREATE TABLE LogSincronizacao (
+    Ds_Chave varchar(200) NULL,
+    Ds_Evento varchar(1) NULL,
+    Hr_Sincronizacao datetime NULL,
+    Id_Sincronizacao bigint NOT NULL,
+    Nm_Tabela varchar(100) NULL,
+    Nm_UsuarioDB varchar(50) NULL,
+    No_BinaryChecksum int NULL,
+    Hr_Sincronizou datetime NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Id_Sincronizacao)
+);
+
+CREATE TABLE LogSincronizacaoAdministradoraFidelidade (
+    Id_SincronizacaoAdministradoraFidelidade bigint NOT NULL,
+    Nm_Tabela varchar(100) NULL,
+    Hr_Sincronizacao datetime NULL,
+    Ds_Chave varchar(50) NULL,
+    PRIMARY KEY (Id_SincronizacaoAdministradoraFidelidade)
+);
+
+CREATE TABLE LogSiTefConvencional (
+    C000_Header varchar(8) NULL,
+    C001_Identificacao int NULL,
+    C002_RegistroFiscalVinculado int NULL,
+    C003_Valor decimal(18,4) NULL,
+    C004_Moeda int NULL,
+    C005_Cmc7 varchar(30) NULL,
+    C006_TipoPessoa varchar(1) NULL,
+    C007_DocumentoPessoa varchar(16) NULL,
+    C008_DataDoCheque varchar(8) NULL,
+    C009_StatusTransacao varchar(30) NULL,
+    C010_BinCartao int NULL,
+    C010_CodBandeira varchar(5) NULL,
+    C010_CodRedeAutorizadora varchar(3) NULL,
+    C010_Rede varchar(16) NULL,
+    C011_TipoTransacao int NULL,
+    C012_NumeroTransacao int NULL,
+    C013_CodigoAutorizacao varchar(6) NULL,
+    C015_DataTransacaoHost varchar(10) NULL,
+    C017_TipoParcelamento int NULL,
+    C018_QuantidadeParcelas int NULL,
+    C019_DataParcelaTransacao varchar(8) NULL,
+    C020_ValorParcela varchar(12) NULL,
+    C022_DataTransacao varchar(8) NULL,
+    C023_HoraTransacao varchar(6) NULL,
+    C025_NumeroTransacaoCancelada varchar(12) NULL,
+    C026_DataHoraTransacaoCancelada varchar(10) NULL,
+    C027_Finalizacao varchar(30) NULL,
+    C030_TextoEspecialOperador varchar(40) NULL,
+    C032_Autenticacao varchar(39) NULL,
+    C033_Banco varchar(4) NULL,
+    C034_Agencia varchar(1) NULL,
+    C035_AgenciaDC varchar(1) NULL,
+    C036_ContaCorrente varchar(1) NULL,
+    C037_ContaCorrenteDC varchar(1) NULL,
+    C038_NumeroDoCheque varchar(1) NULL,
+    C039_NumeroDoChequeDC varchar(1) NULL,
+    C040_DataExpiraPreAutorizacao varchar(8) NULL,
+    C042_CodCompensacao varchar(3) NULL,
+    C043_NumeroTransacaoSitef int NULL,
+    C047_CodResposta varchar(2) NULL,
+    C051_CodRespostaExtendido varchar(11) NULL,
+    C150_CodEstabelecimento varchar(1) NULL,
+    C170_NumeroTransacaoHost int NULL,
+    C171_NumeroTransacaoSitef int NULL,
+    C172_CodAutorizacaoHost varchar(6) NULL,
+    C173_NomeProdutoRede varchar(16) NULL,
+    C174_CodRedeAutorizadora varchar(2) NULL,
+    C204_DataEmissaoCupom varchar(8) NULL,
+    C204_NumeroCupom int NULL,
+    C210_HoraCupomFiscal varchar(6) NULL,
+    C250_CodProduto int NULL,
+    C250_LitrosCombustivel varchar(1) NULL,
+    C250_MatriculaMotorista int NULL,
+    C250_Placa varchar(8) NULL,
+    C250_Quilometragem int NULL,
+    C400_ChaveDeAcesso varchar(20) NULL,
+    C806_IcPermiteParcelamento varchar(1) NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_BDFezAtualizacao int NULL,
+    No_LogSitefConvencional int NOT NULL,
+    No_TransacaoTEF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_LogSitefConvencional)
+);
+
+CREATE TABLE LogSitefPos (
+    BANDEIRA varchar(5) NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    COD_AUTORIZACAO varchar(15) NULL,
+    COD_CLIENTE varchar(20) NULL,
+    CODRESP varchar(2) NULL,
+    CODTRANS varchar(2) NULL,
+    COMP_CUPOM_FISCAL varchar(20) NULL,
+    COMP_DATA_FISCAL varchar(8) NULL,
+    COMP_HORA_FISCAL varchar(6) NULL,
+    DATAHORA_SITEF varchar(14) NULL,
+    EMPRESA varchar(8) NULL,
+    Ic_Sincronizado bit NULL,
+    MOD_TRN int NULL,
+    No_BDFezAtualizacao int NULL,
+    No_LogSitefPos int NOT NULL,
+    No_TransacaoTEF int NULL,
+    NOME_PORTADOR varchar(60) NULL,
+    NSU_HOST varchar(15) NULL,
+    NSU_HOST_DIGITADO varchar(15) NULL,
+    NSU_HOST_RECARGA varchar(15) NULL,
+    NSU_SITEF varchar(6) NULL,
+    NSU_SITEF_RECARGA varchar(6) NULL,
+    NUM_PARC int NULL,
+    PAN_CARTAO_MASCARADO varchar(25) NULL,
+    REDE_AUT varchar(5) NULL,
+    REENVIO int NULL,
+    SUB_NOME_FANTASIA varchar(22) NULL,
+    TERMINAL varchar(8) NULL,
+    TIPO_PARC varchar(2) NULL,
+    TIPO_TRN int NULL,
+    VALOR decimal(18,4) NULL,
+    VENCIMENTO_CARTAO varchar(4) NULL,
+    VLTROCO decimal(18,4) NULL,
+    Ds_Identificacao varchar(20) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_LogSitefPos)
+);
+
+CREATE TABLE LogSmartTEF (
+    Cd_PessoaUsuaria int NOT NULL,
+    No_TransacaoTEF int NOT NULL,
+    Ds_Retorno varchar(max) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_TransacaoTEF)
+);
+
+CREATE TABLE LoteArquivoCNAB240 (
+    Cd_ArquivoCNAB240 int NOT NULL,
+    Cd_LoteArquivoCNAB240 int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_BDFezAtualizacao int NULL,
+    No_FormaLancamento int NULL,
+    No_IndicativoFormaDebito int NULL,
+    No_TipoServico int NULL,
+    PRIMARY KEY (Cd_ArquivoCNAB240, Cd_LoteArquivoCNAB240, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ManifestacaoNFe (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_ChaveNfe varchar(44) NULL,
+    Ds_CnpjOuCpf varchar(18) NULL,
+    Ds_DigestValue varchar(28) NULL,
+    Ds_InscricaoEstadual varchar(14) NULL,
+    Ds_Justificativa varchar(1000) NULL,
+    Ds_MotivoRejeicao varchar(500) NULL,
+    Ds_Protocolo varchar(15) NULL,
+    Hr_Autorizacao datetime NULL,
+    Hr_Emissao datetime NULL,
+    Ic_FoiBaixadoXml bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_PessoaEmitente varchar(60) NULL,
+    No_Nota int NULL,
+    No_Nsu bigint NOT NULL,
+    No_SituacaoNfe int NULL,
+    No_TipoEvento int NULL,
+    No_TipoOperacao int NULL,
+    No_VersaoLeiaute decimal(18,4) NULL,
+    Vl_Total decimal(18,4) NULL,
+    Ds_CNPJEmitente varchar(255) NULL,
+    Dt_Emissao datetime NULL,
+    Ic_LancadoEmNotaEntrada bit NULL,
+    Nm_EmitenteNfe varchar(150) NULL,
+    No_CheckSumPAF int NULL,
+    No_SituacaoManifestacao int NULL,
+    Vl_Nfe decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Nsu)
+);
+
+CREATE TABLE MapaResumoECF (
+    Al_T01 decimal(18,4) NULL,
+    Al_T02 decimal(18,4) NULL,
+    Al_T03 decimal(18,4) NULL,
+    Al_T04 decimal(18,4) NULL,
+    Al_T05 decimal(18,4) NULL,
+    Al_T06 decimal(18,4) NULL,
+    Al_T07 decimal(18,4) NULL,
+    Al_T08 decimal(18,4) NULL,
+    Al_T09 decimal(18,4) NULL,
+    Al_T10 decimal(18,4) NULL,
+    Al_T11 decimal(18,4) NULL,
+    Al_T12 decimal(18,4) NULL,
+    Al_T13 decimal(18,4) NULL,
+    Al_T14 decimal(18,4) NULL,
+    Al_T15 decimal(18,4) NULL,
+    Al_T16 decimal(18,4) NULL,
+    Al_T17 decimal(18,4) NULL,
+    Al_T18 decimal(18,4) NULL,
+    Al_T19 decimal(18,4) NULL,
+    Al_T20 decimal(18,4) NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_EmissaoReducaoZ datetime NULL,
+    Dt_Movimento datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Checksum int NULL,
+    No_ContadorReinicioDeOperacao int NULL,
+    No_CupomFiscalFinal int NULL,
+    No_CupomFiscalInicial int NULL,
+    No_Impressora bigint NOT NULL,
+    No_OrdemUsuario int NULL,
+    Qt_ContOperacoes int NULL,
+    Qt_ContReducoes bigint NOT NULL,
+    Tp_T01 int NULL,
+    Tp_T02 int NULL,
+    Tp_T03 int NULL,
+    Tp_T04 int NULL,
+    Tp_T05 int NULL,
+    Tp_T06 int NULL,
+    Tp_T07 int NULL,
+    Tp_T08 int NULL,
+    Tp_T09 int NULL,
+    Tp_T10 int NULL,
+    Tp_T11 int NULL,
+    Tp_T12 int NULL,
+    Tp_T13 int NULL,
+    Tp_T14 int NULL,
+    Tp_T15 int NULL,
+    Tp_T16 int NULL,
+    Tp_T17 int NULL,
+    Tp_T18 int NULL,
+    Tp_T19 int NULL,
+    Tp_T20 int NULL,
+    Vl_Acrescimos decimal(18,4) NULL,
+    Vl_Cancelamentos decimal(18,4) NULL,
+    Vl_Descontos decimal(18,4) NULL,
+    Vl_GTotalFinal decimal(18,4) NULL,
+    Vl_GTotalInicial decimal(18,4) NULL,
+    Vl_Isentas decimal(18,4) NULL,
+    Vl_NaoIncidencia decimal(18,4) NULL,
+    Vl_Servicos decimal(18,4) NULL,
+    Vl_SubTrib decimal(18,4) NULL,
+    Vl_T01 decimal(18,4) NULL,
+    Vl_T02 decimal(18,4) NULL,
+    Vl_T03 decimal(18,4) NULL,
+    Vl_T04 decimal(18,4) NULL,
+    Vl_T05 decimal(18,4) NULL,
+    Vl_T06 decimal(18,4) NULL,
+    Vl_T07 decimal(18,4) NULL,
+    Vl_T08 decimal(18,4) NULL,
+    Vl_T09 decimal(18,4) NULL,
+    Vl_T10 decimal(18,4) NULL,
+    Vl_T11 decimal(18,4) NULL,
+    Vl_T12 decimal(18,4) NULL,
+    Vl_T13 decimal(18,4) NULL,
+    Vl_T14 decimal(18,4) NULL,
+    Vl_T15 decimal(18,4) NULL,
+    Vl_T16 decimal(18,4) NULL,
+    Vl_T17 decimal(18,4) NULL,
+    Vl_T18 decimal(18,4) NULL,
+    Vl_T19 decimal(18,4) NULL,
+    Vl_T20 decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Dt_Movimento, No_Impressora, Qt_ContReducoes)
+);
+
+CREATE TABLE MapeamentoIdentificacaoRFIDAutomacao (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_AutomacaoBomba int NOT NULL,
+    Ds_IdentificadorCartao varchar(16) NOT NULL,
+    No_PosicaoRegistro int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_AutomacaoBomba, Ds_IdentificadorCartao)
+);
+
+CREATE TABLE MDFe (
+    Cd_PessoaUsuaria int NOT NULL,
+    No_MDFe int NOT NULL,
+    No_TipoEmitente int NULL,
+    No_TipoTransportador int NULL,
+    Dt_Saida datetime NULL,
+    Qt_Documento int NULL,
+    Qt_PesoCarga decimal(10,2) NULL,
+    Vl_TotalCarga money NULL,
+    Ds_Observacao varchar(500) NULL,
+    Ds_Chave varchar(44) NULL,
+    Ds_LoteAbertura varchar(30) NULL,
+    Ds_LoteFechamento varchar(30) NULL,
+    Ds_ProtocoloAbertura varchar(30) NULL,
+    Ds_ProtocoloFechamento varchar(30) NULL,
+    Ds_ProtocoloCancelamento varchar(30) NULL,
+    Cd_VeiculoTracao int NULL,
+    Cd_Motorista int NULL,
+    Cd_Transportador int NULL,
+    Cd_VeiculoReboque1 int NULL,
+    Cd_VeiculoReboque2 int NULL,
+    Cd_VeiculoReboque3 int NULL,
+    No_Modal int NULL,
+    No_TipoEmissao int NULL,
+    No_StatusMDFe int NULL,
+    Cd_CidadeOrigem int NULL,
+    Cd_UfFim int NULL,
+    Ic_Sincronizado bit NULL,
+    Ds_XML varbinary(max) NULL,
+    Ds_MotivoRejeicao varchar(500) NULL,
+    Cd_PessoaContratante int NULL,
+    Cd_PessoaSeguradora int NULL,
+    No_ResponsavelSeguro int NULL,
+    Ds_Apolice varchar(20) NULL,
+    Ds_Averbacao varchar(40) NULL,
+    Cd_ProdutoTransportador int NULL,
+    No_UnidadeDeMedidaDoPeso int NULL,
+    Ds_ProtocoloEncerramento varchar(30) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_MDFe)
+);
+
+CREATE TABLE MedicaoDeTanque (
+    Cd_MedicaoDeTanque int NOT NULL,
+    Cd_MedidorDeTanque int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_MedicaoDoTanque datetime NULL,
+    Ic_RecebendoProduto bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_Tanque int NULL,
+    Qt_Litros decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_MedicaoDeTanque, Cd_MedidorDeTanque, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE MedidaTanque (
+    Ic_Sincronizado bit NULL,
+    Qt_Centimetros decimal(18,4) NOT NULL,
+    Qt_Litros decimal(18,4) NULL,
+    Tp_MedidaTanque int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Qt_Centimetros, Tp_MedidaTanque)
+);
+
+CREATE TABLE MedidorDeTanque (
+    Cd_MedidorDeTanque int NOT NULL,
+    Cd_ModeloMedidorDeTanque int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Computador varchar(30) NULL,
+    No_IP varchar(100) NULL,
+    No_PortaAutomacao int NULL,
+    No_PortaMedidor int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_MedidorDeTanque, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE MensagemModuloSistema (
+    Ds_Mensagem varchar(100) NULL,
+    Ds_RespostaMensagem varchar(400) NULL,
+    Ic_Concluido int NULL,
+    Nm_Computador varchar(30) NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_ModuloSistema varchar(30) NULL
+);
+
+CREATE TABLE MenuTWC (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_MenuTWC int NOT NULL,
+    Ds_CamposMenuTWC varchar(200) NULL,
+    Ic_Sincronizado bit NULL,
+    Ic_Ativo bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_MenuTWC)
+);
+
+CREATE TABLE MFDAliquotas (
+    Aliquota varchar(6) NULL,
+    IDCodAliquota int NOT NULL,
+    Indice int NULL,
+    Ic_Sincronizado bit NULL,
+    Tipo int NULL,
+    PRIMARY KEY (IDCodAliquota)
+);
+
+CREATE TABLE MFDContribuintesPorLeitMF (
+    CNPJ varchar(30) NOT NULL,
+    CodificacaoGT varchar(20) NULL,
+    contCOOLeitMF int NULL,
+    contCRO int NULL,
+    DataHoraProg datetime NULL,
+    HoraInicioLeitMF datetime NULL,
+    HorarioVerao int NULL,
+    Ic_Sincronizado bit NULL,
+    InscEstadual varchar(30) NULL,
+    InscMunicipal varchar(30) NULL,
+    Ordem int NULL,
+    TipoImpressora varchar(5) NULL,
+    UF varchar(2) NULL,
+    ValorGT decimal(18,4) NULL,
+    PRIMARY KEY (CNPJ)
+);
+
+CREATE TABLE MFDCuponsFiscais (
+    Cancelado bit NULL,
+    CNPJ_CPFConsumidor varchar(30) NULL,
+    contCCF int NULL,
+    contCOO int NOT NULL,
+    contCRZ int NULL,
+    CupomAdicional bit NULL,
+    DescontoISSDesabilitado bit NULL,
+    Endereco varchar(80) NULL,
+    HoraInicio datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Nome varchar(30) NULL,
+    SomaPgto decimal(18,4) NULL,
+    SubTotal decimal(18,4) NULL,
+    TextoSuplementar varchar(max) NULL,
+    Total decimal(18,4) NULL,
+    Troco decimal(18,4) NULL,
+    ValorAcrescimo decimal(18,4) NULL,
+    ValorDesconto decimal(18,4) NULL,
+    PRIMARY KEY (contCOO)
+);
+
+CREATE TABLE MFDIdentidadeECF (
+    Ic_Sincronizado bit NULL,
+    IDNumSerie varchar(30) NOT NULL,
+    Marca varchar(30) NULL,
+    Modelo varchar(30) NULL,
+    Tipo varchar(7) NULL,
+    PRIMARY KEY (IDNumSerie)
+);
+
+CREATE TABLE MFDItensCadastrados (
+    Codigo varchar(50) NOT NULL,
+    Descricao varchar(255) NULL,
+    Ic_Sincronizado bit NULL,
+    IDCodigoItem int NULL,
+    UnidMedida varchar(3) NULL,
+    PRIMARY KEY (Codigo)
+);
+
+CREATE TABLE MFDItensPorCupom (
+    AcresDescPosterior int NULL,
+    Cancelado bit NULL,
+    CodigoItem int NULL,
+    contCOOCupom int NOT NULL,
+    HoraInicioCupom datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Ordem int NOT NULL,
+    Quantidade real NULL,
+    SituacaoTributaria int NULL,
+    ValorAcrescimo decimal(18,4) NULL,
+    ValorDesconto decimal(18,4) NULL,
+    ValorPosterior decimal(18,4) NULL,
+    ValorTotal decimal(18,4) NULL,
+    ValorUnitario decimal(18,4) NULL,
+    PRIMARY KEY (Ordem, contCOOCupom)
+);
+
+CREATE TABLE MFDLeiturasX_ReducoesZ (
+    contCCF_CBP int NULL,
+    contCDC int NULL,
+    contCFC_BPC int NULL,
+    contCFD int NULL,
+    contCOO int NOT NULL,
+    contCRO int NULL,
+    contCRZ int NULL,
+    contGNF int NULL,
+    contGRG int NULL,
+    contNFC int NULL,
+    DataReferencia datetime NULL,
+    HoraInicio datetime NULL,
+    Ic_Sincronizado bit NULL,
+    indNCN int NULL,
+    mfdNumSerie varchar(255) NULL,
+    mfdRestante int NULL,
+    tempoEmitindoFiscal datetime NULL,
+    tempoOperacional datetime NULL,
+    TipoImpressora varchar(5) NULL,
+    totalAcresICMS decimal(18,4) NULL,
+    totalAcresISSQN decimal(18,4) NULL,
+    totalAcresNF decimal(18,4) NULL,
+    totalCancICMS decimal(18,4) NULL,
+    totalCancISSQN decimal(18,4) NULL,
+    totalCancNF decimal(18,4) NULL,
+    totalDescICMS decimal(18,4) NULL,
+    totalDescISSQN decimal(18,4) NULL,
+    totalDescNF decimal(18,4) NULL,
+    totalGT decimal(18,4) NULL,
+    totalImpostoICMS decimal(18,4) NULL,
+    totalImpostoISSQN decimal(18,4) NULL,
+    totalIsencaoICMS decimal(18,4) NULL,
+    totalIsencaoISSQN decimal(18,4) NULL,
+    totalISSQN decimal(18,4) NULL,
+    totalNaoIncidenciaICMS decimal(18,4) NULL,
+    totalNaoIncidenciaISSQN decimal(18,4) NULL,
+    totalParciaisICMS decimal(18,4) NULL,
+    totalParciaisISSQN decimal(18,4) NULL,
+    totalSubstTributariaICMS decimal(18,4) NULL,
+    totalSubstTributariaISSQN decimal(18,4) NULL,
+    totalTroco decimal(18,4) NULL,
+    totalVB decimal(18,4) NULL,
+    totalVendaLiquida decimal(18,4) NULL,
+    PRIMARY KEY (contCOO)
+);
+
+CREATE TABLE ModeloBomba (
+    Cd_FabricanteBomba int NULL,
+    Cd_ModeloBomba int NOT NULL,
+    Ds_ModeloBomba varchar(30) NULL,
+    Ic_Sincronizado bit NULL,
+    No_TipoBomba int NULL,
+    Nm_ModeloBomba varchar(150) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ModeloBomba)
+);
+
+CREATE TABLE ModeloECF (
+    Cd_ModeloECF int NOT NULL,
+    Ds_ModeloECF varchar(20) NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ModeloECF)
+);
+
+CREATE TABLE ModeloMedidorDeTanque (
+    Cd_ModeloMedidorDeTanque int NOT NULL,
+    Ds_ModeloMedidorDeTanque varchar(50) NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ModeloMedidorDeTanque)
+);
+
+CREATE TABLE ModoAutorizacaoRecebimento (
+    Cd_ModoAutorizacaoRecebimento int NOT NULL,
+    Ds_CaminhoRequisicao varchar(50) NULL,
+    Ds_CaminhoResposta varchar(50) NULL,
+    Ds_ModoAutorizacaoRecebimento varchar(50) NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_ModoAutorizacaoRecebimento)
+);
+
+CREATE TABLE ModuloSistema (
+    IdModuloSistema int NOT NULL,
+    NmModuloSistema varchar(40) NULL,
+    PRIMARY KEY (IdModuloSistema)
+);
+
+CREATE TABLE Monitoramento (
+    DtUltimaExecucaoGAB datetime NULL,
+    DtUltimaSincronizacao datetime NULL,
+    DtUltimBackupLocal datetime NULL,
+    DtUltimoBackupEspelho1 datetime NULL,
+    DtUltimoBackupEspelho2 datetime NULL,
+    DtUltimoBackupNuvemNaoConfirmado datetime NULL,
+    DtUltimoExecucaoAgente datetime NULL,
+    IdCliente int NOT NULL,
+    DtUltimaSincronizacaoSemErro datetime NULL,
+    IcResultadoUltimaSincronizacao bit NULL,
+    PRIMARY KEY (IdCliente)
+);
+
+CREATE TABLE motivo_rejeicao (
+    ds_motivo_rejeicao varchar(500) NULL,
+    id_motivo_rejeicao int NULL
+);
+
+CREATE TABLE MotivoRejeicaoEDI (
+    DsMotivoRejeicao varchar(30) NULL,
+    IdMotivoRejeicao int NULL
+);
+
+CREATE TABLE Motorista (
+    Cd_Pessoa int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_Pessoa)
+);
+
+CREATE TABLE MovimentoDiarioRecebivelCartao (
+    Cd_AdministradoraCartao int NOT NULL,
+    Cd_BandeiraCartao int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Movimento datetime NOT NULL,
+    Ic_Atualizar bit NULL,
+    Ic_Sincronizado bit NULL,
+    Vl_AjusteRecebimento decimal(18,4) NULL,
+    Vl_AjusteVenda decimal(18,4) NULL,
+    Vl_DescontoRecebimento decimal(18,4) NULL,
+    Vl_DescontoVenda decimal(18,4) NULL,
+    Vl_JurosAntecipacaoRecebimento decimal(18,4) NULL,
+    Vl_JurosAntecipacaoVenda decimal(18,4) NULL,
+    Vl_RecebidoSemVenda decimal(18,4) NULL,
+    Vl_SaldoFinal decimal(18,4) NULL,
+    Vl_SaldoInicial decimal(18,4) NULL,
+    Vl_TotalRecebidoAntecipado decimal(18,4) NULL,
+    Vl_TotalRecebidoNaData decimal(18,4) NULL,
+    Vl_Venda decimal(18,4) NULL,
+    PRIMARY KEY (Cd_AdministradoraCartao, Cd_BandeiraCartao, Cd_PessoaUsuaria, Dt_Movimento)
+);
+
+CREATE TABLE NaturezaProduto (
+    Cd_CFOPBaixaEstoqueDecorrenteDePerdaRouboOuDeterioracao int NULL,
+    Cd_CFOPCompraConsumoEstadual varchar(4) NULL,
+    Cd_CFOPCompraConsumoInterestadual varchar(4) NULL,
+    Cd_CFOPCompraDeBemParaAtivoImobilizadoEstadual int NULL,
+    Cd_CFOPCompraDeBemParaAtivoImobilizadoInterestadual int NULL,
+    Cd_CFOPCompraEstadual varchar(4) NULL,
+    Cd_CFOPCompraInterestadual varchar(4) NULL,
+    Cd_CFOPCompRemessaConsertoInterestadual varchar(4) NULL,
+    Cd_CFOPDevolucaoConsignacaoEstadual int NULL,
+    Cd_CFOPDevolucaoConsignacaoIntestadual int NULL,
+    Cd_CFOPDevolucaoEstadual varchar(4) NULL,
+    Cd_CFOPDevolucaoInterestadual varchar(4) NULL,
+    Cd_CFOPDevolucaoRemessaGarantiaEstadual varchar(4) NULL,
+    Cd_CFOPDevolucaoRemessaGarantiaInterestadual varchar(4) NULL,
+    Cd_CFOPEntradaBonificacaoDoacaoBrindeEstadual varchar(4) NULL,
+    Cd_CFOPEntradaBonificacaoDoacaoBrindeInterestadual varchar(4) NULL,
+    Cd_CFOPNotaCupomEstadual varchar(4) NULL,
+    Cd_CFOPNotaCupomInterestadual varchar(4) NULL,
+    Cd_CFOPRemessaBonificacaoDoacaoOuBrindeEstadual int NULL,
+    Cd_CFOPRemessaBonificacaoDoacaoOuBrindeInterestadual int NULL,
+    Cd_CFOPRemessaConsertoEstadual varchar(4) NULL,
+    Cd_CFOPRemessaConsertoInterestadual varchar(4) NULL,
+    Cd_CFOPRemessaConsignacaoEstadual int NULL,
+    Cd_CFOPRemessaConsignacaoIntestadual int NULL,
+    Cd_CFOPRemessaDeBemPorComodatoEstadual int NULL,
+    Cd_CFOPRemessaDeBemPorComodatoInterestadual int NULL,
+    Cd_CFOPSimplesRemessaEstadual varchar(4) NULL,
+    Cd_CFOPSimplesRemessaInterestadual varchar(4) NULL,
+    Cd_CFOPTransferenciaEntreFiliaisEstadual varchar(4) NULL,
+    Cd_CFOPTransferenciaEntreFiliaisInterestadual varchar(4) NULL,
+    Cd_CFOPTrocaProdutoEstadual varchar(4) NULL,
+    Cd_CFOPTrocaProdutoInterestadual varchar(4) NULL,
+    Cd_CFOPVendaAntecipadaEstadual int NULL,
+    Cd_CFOPVendaAntecipadaInterestadual int NULL,
+    Cd_CFOPVendaEstadual varchar(4) NULL,
+    Cd_CFOPVendaInterestadual varchar(4) NULL,
+    Cd_CompCFOPCompraEstadual varchar(4) NULL,
+    Cd_CompCFOPCompraInterestadual varchar(4) NULL,
+    Cd_CompCFOPDevolucaoEstadual varchar(4) NULL,
+    Cd_CompCFOPDevolucaoInterestadual varchar(4) NULL,
+    Cd_CompCFOPNotaCupomEstadual varchar(4) NULL,
+    Cd_CompCFOPNotaCupomInterestadual varchar(4) NULL,
+    Cd_CompCFOPRemessaConsertoEstadual varchar(4) NULL,
+    Cd_CompCFOPSimplesRemessaEstadual varchar(4) NULL,
+    Cd_CompCFOPSimplesRemessaInterestadual varchar(4) NULL,
+    Cd_CompCFOPVendaEstadual varchar(4) NULL,
+    Cd_CompCFOPVendaInterestadual varchar(4) NULL,
+    Cd_Natureza int NOT NULL,
+    Ic_DestacarIcmsST bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Natureza varchar(30) NULL,
+    No_SitTributaria varchar(4) NULL,
+    Cd_CFOPComodatoEstadual varchar(4) NULL,
+    Cd_CFOPComodatoInterestadual varchar(4) NULL,
+    Cd_CFOPOutrasSaidasNaoEspecificadasEstadual varchar(4) NULL,
+    Cd_CFOPOutrasSaidasNaoEspecificadasInterestadual varchar(4) NULL,
+    Cd_CFOPRestituicaoDeIcmsStAspectoQuantitativoEstadual varchar(4) NULL,
+    Cd_CFOPRestituicaoDeIcmsStAspectoQuantitativoInterestadual varchar(4) NULL,
+    Cd_CFOPComplementoDeIcmsStAspectoQuantitativoEstadual varchar(4) NULL,
+    Cd_CFOPComplementoDeIcmsStAspectoQuantitativoInterestadual varchar(4) NULL,
+    Cd_CFOPRetornoDeMercadoriaEstadual varchar(4) NULL,
+    Cd_CFOPRetornoDeMercadoriaInterestadual varchar(4) NULL,
+    Cd_CFOPSubstituicaoEmGarantiaEstadual varchar(4) NULL,
+    Cd_CFOPSubstituicaoEmGarantiaInterestadual varchar(4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Natureza)
+);
+
+CREATE TABLE NCMCapitulo (
+    Cd_NCMCapitulo int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_NCMCapitulo)
+);
+
+CREATE TABLE NCMCapituloCEST (
+    Cd_CEST varchar(7) NOT NULL,
+    Cd_NCMCapitulo int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_CEST, Cd_NCMCapitulo)
+);
+
+CREATE TABLE NCMItem (
+    Cd_NCMCapitulo int NOT NULL,
+    Cd_NCMItem int NOT NULL,
+    Cd_NCMPosicao int NOT NULL,
+    Cd_NCMSubPosicao int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_NCMCapitulo, Cd_NCMItem, Cd_NCMPosicao, Cd_NCMSubPosicao)
+);
+
+CREATE TABLE NCMItemCEST (
+    Cd_CEST varchar(7) NOT NULL,
+    Cd_NCMCapitulo int NOT NULL,
+    Cd_NCMItem int NOT NULL,
+    Cd_NCMPosicao int NOT NULL,
+    Cd_NCMSubPosicao int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_CEST, Cd_NCMCapitulo, Cd_NCMItem, Cd_NCMPosicao, Cd_NCMSubPosicao)
+);
+
+CREATE TABLE NCMPosicao (
+    Cd_NCMCapitulo int NOT NULL,
+    Cd_NCMPosicao int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_NCMCapitulo, Cd_NCMPosicao)
+);
+
+CREATE TABLE NCMPosicaoCEST (
+    Cd_CEST varchar(7) NOT NULL,
+    Cd_NCMCapitulo int NOT NULL,
+    Cd_NCMPosicao int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_CEST, Cd_NCMCapitulo, Cd_NCMPosicao)
+);
+
+CREATE TABLE NCMSubItem (
+    Cd_NCMCapitulo int NOT NULL,
+    Cd_NCMItem int NOT NULL,
+    Cd_NCMPosicao int NOT NULL,
+    Cd_NCMSubItem int NOT NULL,
+    Cd_NCMSubPosicao int NOT NULL,
+    Ds_NCM varchar(8) NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_NCMSubItem varchar(600) NULL,
+    Dt_Inicio date NULL,
+    Dt_Fim date NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_NCMCapitulo, Cd_NCMItem, Cd_NCMPosicao, Cd_NCMSubItem, Cd_NCMSubPosicao)
+);
+
+CREATE TABLE NCMSubItemCEST (
+    Cd_CEST varchar(7) NOT NULL,
+    Cd_NCMCapitulo int NOT NULL,
+    Cd_NCMItem int NOT NULL,
+    Cd_NCMPosicao int NOT NULL,
+    Cd_NCMSubItem int NOT NULL,
+    Cd_NCMSubPosicao int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_CEST, Cd_NCMCapitulo, Cd_NCMItem, Cd_NCMPosicao, Cd_NCMSubItem, Cd_NCMSubPosicao)
+);
+
+CREATE TABLE NCMSubPosicao (
+    Cd_NCMCapitulo int NOT NULL,
+    Cd_NCMPosicao int NOT NULL,
+    Cd_NCMSubPosicao int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_NCMCapitulo, Cd_NCMPosicao, Cd_NCMSubPosicao)
+);
+
+CREATE TABLE NCMSubPosicaoCEST (
+    Cd_CEST varchar(7) NOT NULL,
+    Cd_NCMCapitulo int NOT NULL,
+    Cd_NCMPosicao int NOT NULL,
+    Cd_NCMSubPosicao int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_CEST, Cd_NCMCapitulo, Cd_NCMPosicao, Cd_NCMSubPosicao)
+);
+
+CREATE TABLE NegociacaoDePreco (
+    Cd_Cliente int NULL,
+    Cd_GrupoCliente int NULL,
+    Cd_NegociacaoDePreco int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoVenda int NULL,
+    Ic_Ativo bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_PublicoAlvo int NULL,
+    Ic_ExigirIdentificacaoDoClienteNoAbastecimento bit NULL,
+    Ic_AceitarProgramaFidelidadeAdministradora bit NULL,
+    PRIMARY KEY (Cd_NegociacaoDePreco, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE NegociacaoDePrecoProduto (
+    Cd_NegociacaoDePreco int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_TipoNegociacao int NULL,
+    Vl_Negociacao decimal(18,4) NULL,
+    Vl_Preco decimal(18,4) NULL,
+    PRIMARY KEY (Cd_NegociacaoDePreco, Cd_PessoaUsuaria, Cd_Produto)
+);
+
+CREATE TABLE NFeCTe (
+    Cd_PessoaEmitente int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoCTe int NOT NULL,
+    Ds_ChaveNFe varchar(44) NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CTe int NOT NULL,
+    Vl_NFe decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaEmitente, Cd_PessoaUsuaria, Cd_TipoCTe, Ds_ChaveNFe, No_CTe)
+);
+
+CREATE TABLE NfeMDFe (
+    Cd_PessoaUsuaria int NOT NULL,
+    No_MDFe int NOT NULL,
+    Ds_ChaveNFe varchar(44) NOT NULL,
+    Vl_NFe money NULL,
+    Cd_CidadeDescarga int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_MDFe, Ds_ChaveNFe)
+);
+
+CREATE TABLE NotaEntrada (
+    Cd_Cfop varchar(4) NULL,
+    Cd_ForFrete int NULL,
+    Cd_Fornecedor int NOT NULL,
+    Cd_Operacao int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoNF int NOT NULL,
+    Cd_Veiculo1 varchar(8) NULL,
+    Cd_Veiculo2 varchar(8) NULL,
+    Ds_ChaveNfe varchar(44) NULL,
+    Ds_Serie varchar(3) NULL,
+    Dt_Emissao datetime NULL,
+    Dt_Entrega datetime NULL,
+    Dt_Saida datetime NULL,
+    Ic_Concluido bit NULL,
+    Ic_NotaAvulsa bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_ConhFrete varchar(11) NULL,
+    No_Despesa int NULL,
+    No_Entrada int NULL,
+    No_Nota int NOT NULL,
+    No_TipoEntrada int NULL,
+    No_TipoFrete int NULL,
+    Vl_AcrescimoGeral decimal(18,4) NULL,
+    Vl_BasCalIcms decimal(18,4) NULL,
+    Vl_BasCalIcmsST decimal(18,4) NULL,
+    Vl_BCCofins decimal(18,4) NULL,
+    Vl_BCPis decimal(18,4) NULL,
+    Vl_DescontoGeral decimal(18,4) NULL,
+    Vl_Frete decimal(18,4) NULL,
+    Vl_FreteCTRC decimal(18,4) NULL,
+    Vl_Icms decimal(18,4) NULL,
+    Vl_IcmsST decimal(18,4) NULL,
+    Vl_IPI decimal(18,4) NULL,
+    Vl_OutrasDespesas decimal(18,4) NULL,
+    Vl_Seguro decimal(18,4) NULL,
+    Vl_Total decimal(18,4) NULL,
+    Vl_TotProd decimal(18,4) NULL,
+    Ds_ChaveNfeOrigem varchar(44) NULL,
+    Ds_MotivoRejeicao varchar(500) NULL,
+    Ds_ProtocoloCancelamento varchar(30) NULL,
+    Ds_ProtocoloNfe varchar(30) NULL,
+    Ic_Cancelada bit NULL,
+    Nm_Observacao varchar(5000) NULL,
+    No_StatusNFe int NULL,
+    Vl_FCP decimal(18,4) NULL,
+    Vl_FCPST decimal(18,4) NULL,
+    Vl_FCPSTRet decimal(18,4) NULL,
+    Ds_MesAnoReferencia varchar(7) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Fornecedor, Cd_PessoaUsuaria, Cd_TipoNF, No_Nota)
+);
+
+CREATE TABLE NotaSaida (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoNF int NOT NULL,
+    No_Nota bigint NOT NULL,
+    Cd_Caixa int NULL,
+    Cd_Cfop varchar(7) NULL,
+    Cd_ContaAReceber int NULL,
+    Cd_Operacao int NULL,
+    Cd_Pessoa int NULL,
+    Cd_SequencialNota int NULL,
+    Cd_Transportador int NULL,
+    Cd_Veiculo varchar(8) NULL,
+    Ds_ChaveNfe varchar(50) NULL,
+    Ds_ChaveNfeOrigem varchar(44) NULL,
+    Ds_ImpostoIBPT varchar(250) NULL,
+    Ds_LoteSefaz varchar(30) NULL,
+    Ds_MotivoRejeicao varchar(500) NULL,
+    Ds_ProtocoloCancelamento varchar(30) NULL,
+    Ds_ProtocoloNfe varchar(30) NULL,
+    Dt_Emissao datetime NULL,
+    Dt_Saida datetime NULL,
+    Dt_Vencimento datetime NULL,
+    Fl_FatUnicoCupom bit NULL,
+    Fl_FatVariosCupons bit NULL,
+    Fl_NfServicosDeCupom bit NULL,
+    Hr_Emissao varchar(8) NULL,
+    Ic_Cancelada bit NULL,
+    Ic_Concluido bit NULL,
+    Ic_DestacadoIcmsST int NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_IdCliente varchar(60) NULL,
+    Nm_Observacao varchar(5000) NULL,
+    No_ChecksumPAF int NULL,
+    No_CupomFinal int NULL,
+    No_Km int NULL,
+    No_StatusNFe int NULL,
+    Tx_Iss decimal(18,4) NULL,
+    Vl_Acrescimo decimal(18,4) NULL,
+    Vl_BasCalIcms decimal(18,4) NULL,
+    Vl_BasCalIcmsST decimal(18,4) NULL,
+    Vl_BasCalIss decimal(18,4) NULL,
+    Vl_BaseCalculoIcmsStAnterior decimal(18,4) NULL,
+    Vl_Desconto decimal(18,4) NULL,
+    Vl_Frete decimal(18,4) NULL,
+    Vl_Icms decimal(18,4) NULL,
+    Vl_IcmsST decimal(18,4) NULL,
+    Vl_IcmsStAnterior decimal(18,4) NULL,
+    Vl_IPI decimal(18,4) NULL,
+    Vl_Isentas decimal(18,4) NULL,
+    Vl_Iss decimal(18,4) NULL,
+    Vl_IssRetido decimal(18,4) NULL,
+    Vl_OutrasDespesas decimal(18,4) NULL,
+    Vl_Seguro decimal(18,4) NULL,
+    Vl_SubTrib decimal(18,4) NULL,
+    Vl_Total decimal(18,4) NULL,
+    Vl_TotalLiquido decimal(18,4) NULL,
+    Vl_TotProd decimal(18,4) NULL,
+    Vl_TotSer decimal(18,4) NULL,
+    Cd_CartaoFidelidade int NULL,
+    Cd_TipoVenda int NULL,
+    Cd_Vendedor int NULL,
+    Id_Empenho varchar(18) NULL,
+    Dt_LimiteTransmissaoNf datetime NULL,
+    Dt_Faturamento date NULL,
+    Ds_SerieComputador varchar(50) NULL,
+    No_AndamentoVenda int NULL,
+    Cd_CaixaOrigem int NULL,
+    Ic_FazerEntrega bit NULL,
+    No_AndamentoEntrega int NULL,
+    No_SenhaChamadaCliente int NULL,
+    Vl_Entrega decimal(18,4) NULL,
+    Tx_Desconto decimal(18,4) NULL,
+    Ic_ParaViagem bit NULL,
+    No_TipoPessoa int NULL,
+    Ds_XML varbinary(max) NULL,
+    Ic_Faturado bit NULL,
+    Ds_MesAnoReferencia varchar(7) NULL,
+    Dt_EfetuadoFaturamento date NULL,
+    No_KmAnterior int NULL,
+    Qt_MediaKmPorLitro money NULL,
+    Qt_KmRodado money NULL,
+    No_Requisicao int NULL,
+    Nm_Motorista varchar(100) NULL,
+    Ds_Pedido varchar(30) NULL,
+    Nm_Computador varchar(100) NULL,
+    No_ModalidadeDoFrete int NULL,
+    Ds_EspecieDoVolumeTransportado varchar(60) NULL,
+    Qt_VolumeTransportado bigint NULL,
+    Qt_PesoLiquido float NULL,
+    Qt_PesoBruto float NULL,
+    Ds_ChaveDaNotaSubstituta varchar(44) NULL,
+    Cd_Destinatario int NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    Ic_ConcluidoVenda bit NULL,
+    Cd_Cliente int NULL,
+    Cd_Fornecedor int NULL,
+    Dt_Entrega datetime NULL,
+    Dt_Movimento datetime NULL,
+    Ic_Excluido bit NULL,
+    NmIdCliente varchar(60) NULL,
+    NmObservacao varchar(5000) NULL,
+    No_CupomFiscal bigint NULL,
+    No_Impressora bigint NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota)
+);
+
+CREATE TABLE ObservacaoInventarioEstoque (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Ds_Observacao varchar(100) NULL,
+    Dt_Referencia date NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Vl_IcmsARecuperar decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto, Dt_Referencia)
+);
+
+CREATE TABLE OperacaoTEF (
+    Cd_TipoRecebimento int NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Rede varchar(30) NOT NULL,
+    No_TipoTransacao int NOT NULL,
+    PRIMARY KEY (Nm_Rede, No_TipoTransacao)
+);
+
+CREATE TABLE PAF_Bomba (
+    Cd_Bomba int NULL,
+    Cd_Identificador int NULL
+);
+
+CREATE TABLE PAF_Identificador (
+    Cd_Identificador int NULL,
+    Ds_Identificador varchar(255) NULL
+);
+
+CREATE TABLE PAF_LacreBomba (
+    Cd_Bomba int NOT NULL,
+    Cd_LacreBomba int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_LacreBomba varchar(20) NULL,
+    Dt_AplicacaoLacreBomba datetime NULL,
+    Dt_CadastroLacreBomba datetime NULL,
+    Ic_Sincronizado bit NULL,
+    CheckSum int NULL,
+    PRIMARY KEY (Cd_Bomba, Cd_LacreBomba, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE PAFECF (
+    Dt_Instalacao datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_Release int NOT NULL,
+    No_Versao int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (No_Release, No_Versao)
+);
+
+CREATE TABLE Pagamento (
+    Cd_Pagamento int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Pagamento datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_PagamentoDe int NULL,
+    No_PagamentoPor int NULL,
+    Vl_MoraOuMulta decimal(18,4) NULL,
+    Vl_Pagamento decimal(18,4) NULL,
+    Vl_Principal decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Pagamento, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE PagamentoDeConta (
+    Cd_Funcionario int NULL,
+    Cd_Pagamento int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_ContasAPagar int NOT NULL,
+    Cd_Pessoa int NULL,
+    Dt_Lancamento datetime NULL,
+    No_CheckSumPAF int NULL,
+    No_LancamentoCcPessoa int NULL,
+    PRIMARY KEY (Cd_Pagamento, Cd_PessoaUsuaria, No_ContasAPagar)
+);
+
+CREATE TABLE PagamentoDeDespesa (
+    Cd_Pagamento int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Despesa int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Pagamento, Cd_PessoaUsuaria, No_Despesa)
+);
+
+CREATE TABLE PagamentoPorCaixa (
+    Cd_Pagamento int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Lancamento datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_LancamentoCaixaGeral int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Pagamento, Cd_PessoaUsuaria, Dt_Lancamento, No_LancamentoCaixaGeral)
+);
+
+CREATE TABLE PagamentoPorCNAB240 (
+    Cd_ArquivoCNAB240 int NOT NULL,
+    Cd_LoteArquivoCNAB240 int NOT NULL,
+    Cd_Pagamento int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    No_RegistroLoteArquivoCNAB240 int NOT NULL,
+    PRIMARY KEY (Cd_ArquivoCNAB240, Cd_LoteArquivoCNAB240, Cd_Pagamento, Cd_PessoaUsuaria, No_RegistroLoteArquivoCNAB240)
+);
+
+CREATE TABLE PagamentoPorLanCcBancaria (
+    Cd_Pagamento int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_LanCcBancaria int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Pagamento, Cd_PessoaUsuaria, No_LanCcBancaria)
+);
+
+CREATE TABLE PagamentoPorLanCcPessoa (
+    Cd_Pagamento int NOT NULL,
+    Cd_Pessoa int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Lancamento datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_LancamentoCcPessoa int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Pagamento, Cd_Pessoa, Cd_PessoaUsuaria, Dt_Lancamento, No_LancamentoCcPessoa)
+);
+
+CREATE TABLE Parametro (
+    Ic_UtilizaSinconizacaoDoBancoDeDados bit NULL,
+    No_BD int NULL,
+    No_UltimaAtualizacao int NULL,
+    No_UltimaAtualizacaoEnviada bigint NULL,
+    No_UltimaAtualizacaoRecebida bigint NULL,
+    No_UltimaCorrecaoAplicada int NULL,
+    No_UltimaExclusaoLidaLocalProcessadaServidor bigint NULL,
+    No_UltimaExclusaoLidaServidorProcessadaLocal bigint NULL,
+    No_VersaoBD int NULL,
+    No_VersaoMinimaNfe int NULL,
+    No_VersaoMinimaPermitidaPDV int NULL,
+    No_VersaoMinimaPermitidaRetFiscal int NULL,
+    No_VersaoMinimaPermitidaRetGerencial int NULL,
+    No_VersaoMinimaPermitidaSincronizador int NULL,
+    No_VersaoMinimaPermitidaPDV5 int NULL,
+    No_VersaoMinimaPermitidaRetGerencial5 int NULL,
+    Ic_PermitirSomenteCaixaSequencial1 bit NULL,
+    Ic_UtilizaGatecash bit NULL,
+    No_VersaoMinimaPermitidaGAB int NULL,
+    Ic_UtilizaSincronizacaoAdministradoraFidelidade bit NULL
+);
+
+CREATE TABLE ParametroAlmoxarifado (
+    Cd_AlmoxarifadoCompraInsumo int NULL,
+    Cd_AlmoxarifadoCompraRevenda int NULL,
+    Cd_AlmoxarifadoEntradaProducao int NULL,
+    Cd_AlmoxarifadoSaidaInsumoProducao int NULL,
+    Cd_AlmoxarifadoVendaCfOuNfce int NULL,
+    Cd_AlmoxarifadoVendaNfe int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ParametroBoleto (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoRecebimentoBaixaBoleto int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ParametroColetaDeSangria (
+    Cd_Agencia int NULL,
+    Cd_Banco int NULL,
+    Cd_Conta int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ParametroConciliadoraCartao (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ConciliadoraCartao int NULL,
+    Ds_EmpresaNaConciliadora varchar(10) NULL,
+    Ds_SenhaNaConciliadora varchar(10) NULL,
+    Ds_ChaveAPI varchar(40) NULL,
+    Ds_Estabelecimento varchar(10) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ParametroContaGerencial (
+    Cd_ContaAPagar int NULL,
+    Cd_ContaAReceber int NULL,
+    Cd_ContaAReceberAFaturar int NULL,
+    Cd_ContaAtivoImobilizado int NULL,
+    Cd_ContaCaixa int NULL,
+    Cd_ContaCartaFreteAFaturar int NULL,
+    Cd_ContaChequeEmCarteira int NULL,
+    Cd_ContaChequeTrocoEmitido int NULL,
+    Cd_ContaDespesaPerdaEstoque int NULL,
+    Cd_ContaDiferencaCaixa int NULL,
+    Cd_ContaEstoque int NULL,
+    Cd_ContaHaverCliente int NULL,
+    Cd_ContaLucroAcumulado int NULL,
+    Cd_ContaPrejuizoAcumulado int NULL,
+    Cd_ContaReceitaSobraEstoque int NULL,
+    Cd_ContaValeAFaturar int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ParametroCurvaABC (
+    Cd_ParametroCurvaABC int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_ParametroCurvaABC varchar(30) NULL,
+    Ic_Sincronizado bit NULL,
+    Tx_AcumuladoA int NULL,
+    Tx_AcumuladoB int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ParametroCurvaABC, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ParametroEDI (
+    DsComplementoCaminhoArquivosEDI varchar(50) NULL,
+    IdAdministradoraCartao int NOT NULL,
+    IdCliente int NULL,
+    NoEstabelecimento int NOT NULL,
+    NoLeiauteImportacaoEDI int NULL,
+    PRIMARY KEY (IdAdministradoraCartao, NoEstabelecimento)
+);
+
+CREATE TABLE ParametroEMail (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_EmailEnvioNfe varchar(50) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ParametroEmpresaUsuaria (
+    Cd_ParametroEmpresaUsuaria int NOT NULL,
+    Cd_PessoaUsuaria int NULL,
+    Cd_TipoParametroEmpresaUsuaria int NULL,
+    Ds_ValorParametroEmpresaUsuaria varchar(50) NULL,
+    Dt_InicioVigencia datetime NULL,
+    Dt_FinalVigencia datetime NULL,
+    PRIMARY KEY (Cd_ParametroEmpresaUsuaria)
+);
+
+CREATE TABLE ParametroExtratoEletronicoVendaCartaoEDI (
+    Cd_BandeiraCartao int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_InicioUtilizacao datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_AdministradoraCartao varchar(150) NOT NULL,
+    Nm_Bandeira varchar(25) NOT NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Nm_AdministradoraCartao, Nm_Bandeira)
+);
+
+CREATE TABLE ParametroImpressora (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_PortaOuIP varchar(15) NULL,
+    Ds_Serie varchar(50) NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Computador varchar(100) NOT NULL,
+    No_BDFezAtualizacao int NULL,
+    No_ModeloImpressora int NULL,
+    No_TipoImpresso varchar(18) NOT NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Ds_Serie, Nm_Computador, No_TipoImpresso)
+);
+
+CREATE TABLE ParametroIntegracao (
+    Cd_CondPagVendaACredito int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoIntegracao int NULL,
+    Ds_Conexao varchar(400) NULL,
+    Ds_DB varchar(100) NULL,
+    Ds_Login varchar(30) NULL,
+    Ds_Senha varchar(30) NULL,
+    Ds_Servidor varchar(50) NULL,
+    Ic_Sincronizado bit NULL,
+    Id_Empresa int NULL,
+    No_Porta int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ParametroLmc (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Ds_Observacao varchar(250) NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto)
+);
+
+CREATE TABLE ParametroModoControleVendaCartao (
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Final datetime NULL,
+    Dt_Inicial datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_BDFezAtualizacao int NULL,
+    No_ModoControleVendaCartao int NOT NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_ModoControleVendaCartao)
+);
+
+CREATE TABLE ParametroPortalCliente (
+    Cd_PessoaUsuaria int NOT NULL,
+    Id_ConexaoControlador int NULL,
+    Nm_ApelidoPortalCliente varchar(10) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ParametroProgramaFidelidade (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_EmailContatoSite varchar(200) NULL,
+    Ds_TextoSobreDoSite varchar(8000) NULL,
+    Ic_IdentificarClienteBiometriaDigital bit NULL,
+    Ic_IdentificarClientePorCartaoCodBarras bit NULL,
+    Ic_IdentificarClientePorCartaoTarjaMagnetica bit NULL,
+    Ic_IdentificarClientePorCpfESenha bit NULL,
+    Ic_IdentificarClientePorEtiquetaRFID bit NULL,
+    No_TipoContaFidelidade int NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ParametroProgramaFidelidadeAdministradora (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ProgramaFidelidadeAdministradora int NOT NULL,
+    Ic_AceitoEmRecebimentoCartaoPOS bit NULL,
+    Ic_AceitoEmRecebimentoCartaoTEF bit NULL,
+    Ic_AceitoEmRecebimentoCheque bit NULL,
+    Ic_AceitoEmRecebimentoDinheiro bit NULL,
+    No_RegraAcumulo int NULL,
+    Ic_Sincronizado bit NULL,
+    No_BDFezAtualizacao bigint NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_ProgramaFidelidadeAdministradora)
+);
+
+CREATE TABLE ParametroRecebimentoTEF (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoRecebimento int NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Adquirente varchar(25) NOT NULL,
+    Nm_Bandeira varchar(25) NOT NULL,
+    No_BDFezAtualizacao int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Nm_Adquirente, Nm_Bandeira)
+);
+
+CREATE TABLE ParametroSpedPisCofins (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_IdentificacaoContaContabilA170 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilC381 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilC385 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilC481 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilC485 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilC501 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilC505 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilD501 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilD505 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilF550 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilM400 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilM410 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilM800 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilM810 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilD101 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilD105 varchar(30) NULL,
+    Ds_IdentificacaoContaContabilD100 varchar(30) NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ParametroSpedPisCofinsCfop (
+    Cd_Cfop int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_IdentificacaoContaContabil varchar(30) NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_Cfop, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE ParametroTEF (
+    DsLoja varchar(20) NULL,
+    IdCliente int NOT NULL,
+    IdTefHouse int NOT NULL,
+    PRIMARY KEY (IdCliente, IdTefHouse)
+);
+
+CREATE TABLE ParametroTerminalTEF (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_CaminhoArquivosTerminalTEF varchar(200) NULL,
+    Ds_MensgaemInicialTerminalTEF varchar(20) NULL,
+    No_PortaServidorDeTerminalTEF int NULL,
+    No_TimeOutTerminalTEF int NULL,
+    Qt_MaximoConexoesSimultaneas int NULL,
+    Ic_PermitidoPreAbastecimento bit NULL,
+    No_ModoIdentificarFrentista int NULL,
+    No_ModoIdentificarCaixa int NULL,
+    Ds_ServidorSitef varchar(100) NULL,
+    Qt_TempoMaximoMinutosMostrarAbastecimento int NULL,
+    Qt_MaximaDeParcelas int NULL,
+    No_TipoParcelamento int NULL,
+    No_TipoRecebimentoAceito int NULL,
+    Ds_Loja varchar(20) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria)
+);
+
+CREATE TABLE parcela_comprovante_ee (
+    id_comprovante_ee int NULL,
+    id_parcela_comprovante_ee int NULL,
+    no_parcela int NULL,
+    vl_desconto decimal(18,4) NULL,
+    vl_liquido decimal(18,4) NULL,
+    vl_parcela decimal(18,4) NULL
+);
+
+CREATE TABLE parcela_resumo_ee (
+    dt_credito_parcela date NULL,
+    id_parcela_resumo_ee int NULL,
+    id_resumo_ee int NULL,
+    no_parcela int NULL,
+    vl_desconto decimal(18,4) NULL,
+    vl_liquido decimal(18,4) NULL,
+    vl_parcela decimal(18,4) NULL
+);
+
+CREATE TABLE ParcelaComprovanteDeVendaEDI (
+    DtCreditoParcela date NULL,
+    IdAdministradoraCartao int NULL,
+    IdArquivoEDI int NULL,
+    IdComprovanteVenda bigint NULL,
+    IdResumoDeVenda bigint NULL,
+    NoEstabelecimento int NULL,
+    NoParcela int NULL,
+    VlDesconto decimal(18,4) NULL,
+    VlLiquido decimal(18,4) NULL,
+    VlParcela decimal(18,4) NULL
+);
+
+CREATE TABLE ParcelaFechamentoCartaoBandeira (
+    Cd_BandeiraCartao int NOT NULL,
+    Cd_FechamentoCartao int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_SeqDespesa int NULL,
+    Dt_CreditoBanco date NULL,
+    Ic_Sincronizado bit NULL,
+    No_ItemDespesa int NULL,
+    No_LanCcBancaria int NULL,
+    No_Parcela int NOT NULL,
+    Vl_Venda decimal(18,4) NULL,
+    Cd_RecebivelCartao int NULL,
+    Cd_BaixaRecebivelCartao int NULL,
+    PRIMARY KEY (Cd_BandeiraCartao, Cd_FechamentoCartao, Cd_PessoaUsuaria, No_Parcela)
+);
+
+CREATE TABLE PercursoMDFe (
+    Cd_PessoaUsuaria int NOT NULL,
+    No_MDFe int NOT NULL,
+    Cd_Cidade int NOT NULL,
+    No_SequenciaPercursoEntrega int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_MDFe, Cd_Cidade)
+);
+
+CREATE TABLE PerdaComunicacaoBico (
+    Cd_Bico int NOT NULL,
+    Cd_PerdaComunicacaoBico int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_InicioPerda datetime NULL,
+    Dt_RetornoComunicacao datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_AndamentoImpressao int NULL,
+    No_AndamentoRegistro int NULL,
+    No_CooRelAlertaComunicacao int NULL,
+    No_CooRelPerdaComunicacao int NULL,
+    No_CooRelRetornoComunicacao int NULL,
+    No_EncerrantePerda float NULL,
+    No_EncerranteRetono float NULL,
+    No_ImpressoraRelAlertaComunicacao int NULL,
+    No_ImpressoraRelPerdaComunicacao int NULL,
+    No_ImpressoraRelRetornoComunicacao int NULL,
+    PRIMARY KEY (Cd_Bico, Cd_PerdaComunicacaoBico, Cd_PessoaUsuaria)
+);
+
+CREATE TABLE Pessoa (
+    Cd_Bairro int NULL,
+    Cd_BairroCob int NULL,
+    Cd_CgcCpf varchar(18) NULL,
+    Cd_Cidade int NULL,
+    Cd_CidadeCob int NULL,
+    Cd_Ep varchar(9) NULL,
+    Cd_EpCob varchar(9) NULL,
+    Cd_IEstRg varchar(25) NULL,
+    Cd_IMunicipal varchar(14) NULL,
+    Cd_Pessoa int NOT NULL,
+    Cd_Telefone varchar(59) NULL,
+    Cd_TipoLogradouro int NULL,
+    Cd_TipoLogradouroCob int NULL,
+    Cd_UF int NULL,
+    Cd_UfCob int NULL,
+    Ds_Complemento varchar(60) NULL,
+    Ds_ComplementoCob varchar(60) NULL,
+    Dt_FundNasc datetime NULL,
+    Dt_Inclusao datetime NULL,
+    Fl_IssRetido bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Fantasia varchar(45) NULL,
+    Nm_Filiacao varchar(60) NULL,
+    Nm_Logradouro varchar(100) NULL,
+    Nm_LogradouroCob varchar(100) NULL,
+    Nm_Pessoa varchar(100) NULL,
+    No_ChecksumPAF int NULL,
+    No_Imovel int NULL,
+    No_ImovelCob int NULL,
+    No_TipoPessoa int NULL,
+    Ds_PontoDeReferencia varchar(300) NULL,
+    Nm_EMail varchar(200) NULL,
+    Im_Pessoa image NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    PRIMARY KEY (Cd_Pessoa)
+);
+
+CREATE TABLE PessoaIntegracao (
+    Cd_Operador int NULL,
+    Cd_Pessoa int NOT NULL,
+    Cd_PessoaIntegracao int NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_Pessoa)
+);
+
+CREATE TABLE PontoFuncionario (
+    Cd_Funcionario int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Entrada1 datetime NULL,
+    Dt_Entrada2 datetime NULL,
+    Dt_Ponto datetime NOT NULL,
+    Dt_Saida1 datetime NULL,
+    Dt_Saida2 datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_ProximoAndamento int NULL,
+    Qt_MinutosDevidosNaEscala int NULL,
+    Qt_MinutosIntervaloDiluido int NULL,
+    Qt_MinutosPermanenciaEmpresa int NULL,
+    Qt_MinutosTrabalhado int NULL,
+    Qt_SaldoParaBancoHoras int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Funcionario, Cd_PessoaUsuaria, Dt_Ponto)
+);
+
+CREATE TABLE PonVen (
+    Cd_Caixa int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_PonVen int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_PonVen varchar(30) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_PonVen)
+);
+
+CREATE TABLE PrecoProduto (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Vl_Preco decimal(13,3) NULL,
+    Dt_UltimaEdicao datetime NULL,
+    Cd_UsuarioUltimaEdicao int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto)
+);
+
+CREATE TABLE ProcessoContaGerencial (
+    Cd_ProcessoContaGerencial int NOT NULL,
+    Ds_ProcessoContaGerencial varchar(100) NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_ProcessoContaGerencial)
+);
+
+CREATE TABLE ProducaoProduto (
+    Cd_Caixa int NULL,
+    Cd_Funcionario int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ProducaoProduto int NOT NULL,
+    Dt_ProducaoProduto datetime NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_ProducaoProduto)
+);
+
+CREATE TABLE Produto (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Cd_CEST varchar(7) NULL,
+    Cd_ContaMargemContribuicao int NULL,
+    Cd_GrupoNBM int NULL,
+    Cd_GrupoProduto int NULL,
+    Cd_GrupoTributacaoPIS int NULL,
+    Cd_Natureza int NULL,
+    Cd_Origem varchar(1) NULL,
+    Cd_ProdutoANP int NULL,
+    Cd_ProdutoSEF int NULL,
+    Cd_Unidade varchar(2) NULL,
+    Ds_CalculoValorTotal varchar(1) NULL,
+    Ds_ClassificacaoFiscal varchar(15) NULL,
+    Ds_SiglaProduto varchar(2) NULL,
+    Fl_Complemento int NULL,
+    Fl_VendBomba int NULL,
+    Ic_Ativo int NULL,
+    Ic_PermitidoVenderFracaoDeUnidade bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Produto varchar(120) NULL,
+    No_CalculoValorTotal int NULL,
+    No_ChecksumPAF int NULL,
+    No_PresIcms varchar(1) NULL,
+    No_SitTributaria varchar(3) NULL,
+    No_Tipo int NULL,
+    No_TipoProducao int NULL,
+    No_TribIcms varchar(1) NULL,
+    Qt_DiferencaInventarioEstoque float NULL,
+    Qt_Emitir float NULL,
+    Qt_Estoque float NULL,
+    Qt_EstoqueMinimo decimal(18,4) NULL,
+    Qt_SugestaoDeCompra float NULL,
+    Qt_Venda decimal(18,4) NULL,
+    Tx_BaseCalculo float NULL,
+    Tx_Icms real NULL,
+    Tx_IcmsStAnterior decimal(18,4) NULL,
+    Tx_IcmsSub real NULL,
+    Vl_BaseCalculoIcmsStAnterior decimal(18,4) NULL,
+    Vl_CredIcmsMedio decimal(18,4) NULL,
+    Vl_CredIcmsMedioInicial float NULL,
+    Vl_CustoMedio decimal(18,4) NULL,
+    Vl_PresIcms decimal(18,4) NULL,
+    Ic_SemGTIN bit NULL,
+    Im_Produto varbinary(max) NULL,
+    Vl_UltimoCusto decimal(18,4) NULL,
+    Qt_EstoqueInicial decimal(18,4) NULL,
+    Vl_CustoMedioInicial decimal(18,4) NULL,
+    Cd_GrupoProdutoTef int NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    Cd_CodBarras varchar(255) NULL,
+    Cd_Operacao int NULL,
+    Cd_TipoNF int NULL,
+    Dt_Emissao datetime NULL,
+    Ic_Excluido bit NULL,
+    No_CupomFiscal bigint NULL,
+    No_Impressora bigint NULL,
+    No_Nota bigint NULL,
+    No_StatusNFe int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto)
+);
+
+CREATE TABLE ProdutoANP (
+    Cd_ProdutoANP int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_ProdutoANP varchar(60) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ProdutoANP)
+);
+
+CREATE TABLE ProdutoEmInventarioDeEstoque (
+    Cd_InventarioDeEstoque int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Qt_Diferenca decimal(18,4) NULL,
+    Qt_EstoqueFisico decimal(18,4) NULL,
+    Qt_EstoqueSistema decimal(18,4) NULL,
+    Cd_Kardex int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_InventarioDeEstoque, Cd_PessoaUsuaria, Cd_Produto)
+);
+
+CREATE TABLE ProdutoFornecedor (
+    Cd_Fornecedor int NOT NULL,
+    Cd_Operacao int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_ProdutoFornecedor varchar(50) NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Tx_Conversao decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Fornecedor, Cd_PessoaUsuaria, Cd_ProdutoFornecedor)
+);
+
+CREATE TABLE ProdutoImportacaoVendaECF (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_ProdutoVendaECF varchar(50) NOT NULL,
+    Cd_TipoImportacaoVendaECF int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Tx_Conversao decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_ProdutoVendaECF, Cd_TipoImportacaoVendaECF)
+);
+
+CREATE TABLE ProdutoIntegracao (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Cd_ProdutoIntegracao int NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto)
+);
+
+CREATE TABLE ProdutoPermitidoCentroDeCustoCliente (
+    Cd_CentroDeCustoCliente int NOT NULL,
+    Cd_Cliente int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Qt_Unidade decimal(18,4) NULL,
+    PRIMARY KEY (Cd_CentroDeCustoCliente, Cd_Cliente, Cd_PessoaUsuaria, Cd_Produto)
+);
+
+CREATE TABLE ProdutoProgramaFidelidadeAdministradora (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Cd_ProgramaFidelidadeAdministradora int NOT NULL,
+    Ds_ModalidadeProduto varchar(50) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto, Cd_ProgramaFidelidadeAdministradora)
+);
+
+CREATE TABLE ProdutoTerminal (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ProdutoTerminal int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_ProdutoTerminal varchar(50) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_ProdutoTerminal)
+);
+
+CREATE TABLE ProdutoTransferencia (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ProdutoBaixa int NOT NULL,
+    Cd_ProdutoEntrada int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Ic_TransferenciaAutomatica bit NULL,
+    Qt_FatorMultiplicacao decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_ProdutoBaixa, Cd_ProdutoEntrada)
+);
+
+CREATE TABLE ProdutoTransportador (
+    Cd_ProdutoTransportador int NOT NULL,
+    Nm_ProdutoTransportador varchar(50) NULL,
+    Ds_Ean13 varchar(13) NULL,
+    Ds_NCM varchar(8) NULL,
+    No_Tipo int NULL,
+    PRIMARY KEY (Cd_ProdutoTransportador)
+);
+
+CREATE TABLE ProgramaFidelidadeAdministradora (
+    Cd_AdministradoraFidelidade int NULL,
+    Cd_ConPag int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ProgramaFidelidadeAdministradora int NOT NULL,
+    Cd_TipoRecebimento int NULL,
+    Ds_ChaveLoja varchar(36) NULL,
+    Ds_IP varchar(20) NULL,
+    Ds_SenhaEmpresaUsuariaCripto varchar(50) NULL,
+    Ds_Url varchar(300) NULL,
+    Ic_Sincronizado bit NULL,
+    Ic_UtilizaAcumulo bit NULL,
+    Ic_UtilizaResgateComoRecebimento bit NULL,
+    Nm_ProgramaFidelidadeAdministradora varchar(30) NULL,
+    No_BDFezAtualizacao bigint NULL,
+    No_Porta int NULL,
+    No_ProtocoloAutorizacao int NULL,
+    Tx_CustoAcumuloFidelidadeAdministradora decimal(18,4) NULL,
+    Tx_CustoResgateFidelidadeAdministradora decimal(18,4) NULL,
+    Qt_AcumuloPermitidoPorDia int NULL,
+    Qt_AcumuloPermitidoPorMes int NULL,
+    Qt_MaximaDeItemPermitido int NULL,
+    No_Atualizacao int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_ProgramaFidelidadeAdministradora)
+);
+
+CREATE TABLE Promocao (
+    Cd_Brinde int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_Promocao int NOT NULL,
+    Ds_TextoCupomPromocao varchar(240) NULL,
+    Ic_ImprimirUmaUnidadePorRelatorio bit NULL,
+    Ic_PagarMultiplosBrindes bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_TipoPromocao int NULL,
+    Qt_Brinde decimal(18,4) NULL,
+    Qt_DiasLimiteResgate decimal(18,4) NULL,
+    Qt_Minima decimal(18,4) NULL,
+    Qt_Produto decimal(18,4) NULL,
+    Vl_ConversaoEmReais decimal(18,4) NULL,
+    Vl_Total decimal(18,4) NULL,
+    Tx_CashBack decimal(5,2) NULL,
+    No_CheckSumPAF int NULL,
+    Qt_Maxima decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Promocao)
+);
+
+CREATE TABLE Recebimento (
+    Cd_AgenciaRec int NULL,
+    Cd_BancoRec int NULL,
+    Cd_Caixa int NULL,
+    Cd_CgcCpf0 varchar(18) NULL,
+    Cd_CgcCpf1 varchar(18) NULL,
+    Cd_Cmc7Rec varchar(30) NULL,
+    Cd_ContaAReceber int NULL,
+    Cd_ContaRec varchar(20) NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_SequencialCartaFrete int NULL,
+    Cd_Tipo0 int NULL,
+    Cd_Tipo1 int NULL,
+    Cd_TipoRecebimento int NULL,
+    Dt_Lancamento datetime NULL,
+    Dt_Recebimento datetime NULL,
+    Ic_AjusteTipoRecebimento bit NULL,
+    Ic_Depositado int NULL,
+    Ic_Recebido bit NULL,
+    Ic_Sincronizado bit NULL,
+    Ic_Suprimento int NULL,
+    Nm_IdDocumentoRec varchar(20) NULL,
+    No_LancamentoCaixaGeral int NULL,
+    No_LanCcBancaria int NULL,
+    No_Recebimento int NOT NULL,
+    No_Sangria int NULL,
+    Qt_DiasAtraso int NULL,
+    Tp_DocDebito int NULL,
+    Tp_Operacao int NULL,
+    Tx_MoraRec decimal(18,4) NULL,
+    Vl_Amortizacao decimal(18,4) NULL,
+    Vl_JurosRec decimal(18,4) NULL,
+    Vl_Recebimento decimal(18,4) NULL,
+    Ds_Autorizacao varchar(20) NULL,
+    Cd_CaixaOrigem int NULL,
+    Vl_Tarifa decimal(18,4) NULL,
+    No_Transacao bigint NULL,
+    Ic_TransacaoTEF bit NULL,
+    Cd_Abastecimento int NULL,
+    Cd_Bico int NULL,
+    Ic_Afericao bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Recebimento)
+);
+
+CREATE TABLE RecebimentoCupom (
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Emissao datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CupomFiscal int NOT NULL,
+    No_Impressora int NOT NULL,
+    No_Recebimento int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Dt_Emissao, No_CupomFiscal, No_Impressora, No_Recebimento)
+);
+
+CREATE TABLE RecebimentoDeReceita (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Recebimento int NOT NULL,
+    No_Receita int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Recebimento, No_Receita)
+);
+
+CREATE TABLE RecebimentoFiscal (
+    Cd_AgenciaRec int NULL,
+    Cd_BancoRec int NULL,
+    Cd_CgcCpf0 varchar(18) NULL,
+    Cd_CgcCpf1 varchar(18) NULL,
+    Cd_Cmc7Rec varchar(30) NULL,
+    Cd_ContaRec varchar(20) NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Tipo0 int NULL,
+    Cd_Tipo1 int NULL,
+    Cd_TipoRecebimento int NULL,
+    Dt_Lancamento datetime NULL,
+    Dt_Recebimento datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_IdDocumentoRec varchar(20) NULL,
+    No_BDFezAtualizacao int NULL,
+    No_RecebimentoFiscal int NOT NULL,
+    Tp_Operacao int NULL,
+    Tx_MoraRec decimal(18,4) NULL,
+    Vl_Amortizacao decimal(18,4) NULL,
+    Vl_JurosRec decimal(18,4) NULL,
+    Vl_Recebimento decimal(18,4) NULL,
+    No_Atualizacao int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_RecebimentoFiscal)
+);
+
+CREATE TABLE RecebimentoFiscalNotaSaida (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoNF int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_BDFezAtualizacao int NULL,
+    No_Nota int NOT NULL,
+    No_RecebimentoFiscal int NOT NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, No_RecebimentoFiscal)
+);
+
+CREATE TABLE RecebimentoNotaSaida (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoNF int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Nota int NOT NULL,
+    No_Recebimento int NOT NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, No_Recebimento)
+);
+
+CREATE TABLE RecebimentoPeloECF (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoDocumentoECF int NULL,
+    Cd_TipoRecebimentoECF int NULL,
+    Dt_Emissao datetime NOT NULL,
+    Dt_Movimento datetime NULL,
+    No_ChecksumPAF int NULL,
+    No_COO bigint NOT NULL,
+    No_Impressora bigint NOT NULL,
+    No_Recebimento int NULL,
+    No_RecebimentoPeloECF bigint NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Vl_Recebimento decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Dt_Emissao, No_COO, No_Impressora, No_RecebimentoPeloECF)
+);
+
+CREATE TABLE RecebimentoPorCaixa (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_LancamentoCaixaGeral int NOT NULL,
+    No_Recebimento int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_LancamentoCaixaGeral, No_Recebimento)
+);
+
+CREATE TABLE RecebimentoPorLanCcBancaria (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_LanCcBancaria int NOT NULL,
+    No_Recebimento int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_LanCcBancaria, No_Recebimento)
+);
+
+CREATE TABLE RecebimentoPorLanCcPessoa (
+    Cd_Pessoa int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Lancamento datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_LancamentoCcPessoa int NOT NULL,
+    No_Recebimento int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Pessoa, Cd_PessoaUsuaria, Dt_Lancamento, No_LancamentoCcPessoa, No_Recebimento)
+);
+
+CREATE TABLE RecebivelCartao (
+    Cd_AdministradoraCartao int NULL,
+    Cd_BandeiraCartao int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_RecebivelCartao int NOT NULL,
+    Dt_Vencimento date NULL,
+    Dt_Venda date NULL,
+    Ic_Atualizar bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_TipoRecebivelCartao int NULL,
+    Vl_Ajuste decimal(18,4) NULL,
+    Vl_AReceber decimal(18,4) NULL,
+    Vl_Desconto decimal(18,4) NULL,
+    Vl_JurosAntecipacao decimal(18,4) NULL,
+    Vl_Recebido decimal(18,4) NULL,
+    Vl_Saldo decimal(18,4) NULL,
+    Id_ResumoEletronicoCartaoEDI bigint NULL,
+    Cd_VendaCartao int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_RecebivelCartao)
+);
+
+CREATE TABLE Receita (
+    Cd_Cliente int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Receita int NULL,
+    Cd_SeqReceita int NULL,
+    Ds_Receita varchar(60) NULL,
+    Dt_Inclusao datetime NULL,
+    Dt_Lancamento datetime NULL,
+    Ic_LancamentoFeitoPeloSistema bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_Nota int NULL,
+    No_Receita int NOT NULL,
+    No_TipoLiquidacao int NULL,
+    Vl_Total decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Receita)
+);
+
+CREATE TABLE ReducaoZ (
+    Al_T01 decimal(18,4) NULL,
+    Al_T02 decimal(18,4) NULL,
+    Al_T03 decimal(18,4) NULL,
+    Al_T04 decimal(18,4) NULL,
+    Al_T05 decimal(18,4) NULL,
+    Al_T06 decimal(18,4) NULL,
+    Al_T07 decimal(18,4) NULL,
+    Al_T08 decimal(18,4) NULL,
+    Al_T09 decimal(18,4) NULL,
+    Al_T10 decimal(18,4) NULL,
+    Al_T11 decimal(18,4) NULL,
+    Al_T12 decimal(18,4) NULL,
+    Al_T13 decimal(18,4) NULL,
+    Al_T14 decimal(18,4) NULL,
+    Al_T15 decimal(18,4) NULL,
+    Al_T16 decimal(18,4) NULL,
+    Al_T17 decimal(18,4) NULL,
+    Al_T18 decimal(18,4) NULL,
+    Al_T19 decimal(18,4) NULL,
+    Al_T20 decimal(18,4) NULL,
+    Cd_IEstadualEmpresaUsuariaECF varchar(20) NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_ContadorEspecificoOperacoesNaoFiscais varchar(120) NULL,
+    Ds_ContadorEspecificoRelatoriosGerenciais varchar(120) NULL,
+    Ds_LetraIndicativaMemoriaAdicional varchar(5) NULL,
+    Ds_MarcaECF varchar(15) NULL,
+    Ds_ModeloECF varchar(20) NULL,
+    Ds_TipoECF varchar(7) NULL,
+    Ds_TotalizadoresParciaisNaoSujeitosAoICMS varchar(392) NULL,
+    Ds_VersaoSoftwareBasicoECF varchar(20) NULL,
+    Dt_EmissaoReducaoZ datetime NULL,
+    Dt_InstalacaoSoftwareECF datetime NULL,
+    Dt_Movimento datetime NOT NULL,
+    Ic_PermiteDescontoISS bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_Checksum int NULL,
+    No_CnpjEmpresaUsuariaECF varchar(20) NULL,
+    No_ContadorComprovantesDebitoOuCredito int NULL,
+    No_ContadorComprovantesDebitoOuCreditoCancelados int NULL,
+    No_ContadorComprovantesDeDebitoOuCreditoNaoEmitidos int NULL,
+    No_ContadorCupomFiscal int NULL,
+    No_ContadorCupomFiscalCancelado int NULL,
+    No_ContadorFitaDetalheEmitida int NULL,
+    No_ContadorGeralOperacoesNaoFiscais int NULL,
+    No_ContadorGeralRelatorioGerencial int NULL,
+    No_ContadorOperacaoNaoFiscalCancelada int NULL,
+    No_ContadorReducaoZ int NULL,
+    No_ContadorReinicioDeOperacao int NULL,
+    No_Impressora bigint NOT NULL,
+    No_ModoEmissaoReducaoZ int NULL,
+    No_OrdemUsuario int NULL,
+    No_Serie varchar(100) NULL,
+    Qt_ContOperacoes int NULL,
+    Qt_ContReducoes int NULL,
+    Tp_T01 int NULL,
+    Tp_T02 int NULL,
+    Tp_T03 int NULL,
+    Tp_T04 int NULL,
+    Tp_T05 int NULL,
+    Tp_T06 int NULL,
+    Tp_T07 int NULL,
+    Tp_T08 int NULL,
+    Tp_T09 int NULL,
+    Tp_T10 int NULL,
+    Tp_T11 int NULL,
+    Tp_T12 int NULL,
+    Tp_T13 int NULL,
+    Tp_T14 int NULL,
+    Tp_T15 int NULL,
+    Tp_T16 int NULL,
+    Tp_T17 int NULL,
+    Tp_T18 int NULL,
+    Tp_T19 int NULL,
+    Tp_T20 int NULL,
+    Vl_AcrescimosICMS decimal(18,4) NULL,
+    Vl_AcrescimosISS decimal(18,4) NULL,
+    Vl_CancelamentosICMS decimal(18,4) NULL,
+    Vl_CancelamentosISS decimal(18,4) NULL,
+    Vl_DescontosICMS decimal(18,4) NULL,
+    Vl_DescontosISS decimal(18,4) NULL,
+    Vl_GTotalFinal decimal(18,4) NULL,
+    Vl_IsentasICMS decimal(18,4) NULL,
+    Vl_IsentasISS decimal(18,4) NULL,
+    Vl_NaoIncidenciaICMS decimal(18,4) NULL,
+    Vl_NaoIncidenciaISS decimal(18,4) NULL,
+    Vl_SubTribICMS decimal(18,4) NULL,
+    Vl_SubTribISS decimal(18,4) NULL,
+    Vl_T01 decimal(18,4) NULL,
+    Vl_T02 decimal(18,4) NULL,
+    Vl_T03 decimal(18,4) NULL,
+    Vl_T04 decimal(18,4) NULL,
+    Vl_T05 decimal(18,4) NULL,
+    Vl_T06 decimal(18,4) NULL,
+    Vl_T07 decimal(18,4) NULL,
+    Vl_T08 decimal(18,4) NULL,
+    Vl_T09 decimal(18,4) NULL,
+    Vl_T10 decimal(18,4) NULL,
+    Vl_T11 decimal(18,4) NULL,
+    Vl_T12 decimal(18,4) NULL,
+    Vl_T13 decimal(18,4) NULL,
+    Vl_T14 decimal(18,4) NULL,
+    Vl_T15 decimal(18,4) NULL,
+    Vl_T16 decimal(18,4) NULL,
+    Vl_T17 decimal(18,4) NULL,
+    Vl_T18 decimal(18,4) NULL,
+    Vl_T19 decimal(18,4) NULL,
+    Vl_T20 decimal(18,4) NULL,
+    Vl_TotalizadorAcrescimosNaoFiscais decimal(18,4) NULL,
+    Vl_TotalizadorCancelamentosNaoFiscais decimal(18,4) NULL,
+    Vl_TotalizadorDescontosNaoFiscais decimal(18,4) NULL,
+    Vl_TotalizadorSangria decimal(18,4) NULL,
+    Vl_TotalizadorSuprimento decimal(18,4) NULL,
+    No_ChecksumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Dt_Movimento, No_Impressora)
+);
+
+CREATE TABLE RegistroDeEntradaICMS (
+    Cd_PessoaUsuaria int NOT NULL,
+    No_Ano int NOT NULL,
+    No_Mes int NOT NULL,
+    Cd_TipoNF int NOT NULL,
+    No_DocumentoFiscal int NOT NULL,
+    Cd_Pessoa int NOT NULL,
+    Cd_Cfop int NOT NULL,
+    Tx_Icms decimal(18,4) NOT NULL,
+    Dt_Escrituracao datetime NULL,
+    Vl_Contabil decimal(18,4) NULL,
+    Vl_BaseCalculoICMS decimal(18,4) NULL,
+    Vl_Icms decimal(18,4) NULL,
+    Vl_IsentasOuNaoTributada decimal(18,4) NULL,
+    Vl_Outras decimal(18,4) NULL,
+    Vl_BasCalIcmsNF decimal(18,4) NULL,
+    Vl_IcmsNF decimal(18,4) NULL,
+    Vl_BasCalIcmsSTNF decimal(18,4) NULL,
+    Vl_IcmsSTNF decimal(18,4) NULL,
+    Ds_ObservacaoUsuario varchar(200) NULL,
+    No_Entrada int NULL,
+    No_Atualizacao int NULL,
+    Ic_Sincronizado bit NULL,
+    No_BDFezAtualizacao bigint NULL,
+    PRIMARY KEY (Cd_Cfop, Cd_Pessoa, Cd_PessoaUsuaria, Cd_TipoNF, No_Ano, No_DocumentoFiscal, No_Mes, Tx_Icms)
+);
+
+CREATE TABLE RegistroDeSaidaICMS (
+    Cd_PessoaUsuaria int NOT NULL,
+    No_Ano int NOT NULL,
+    No_Mes int NOT NULL,
+    Cd_TipoNF int NOT NULL,
+    No_DocumentoFiscalInicial int NOT NULL,
+    Cd_Cfop int NOT NULL,
+    Tx_Icms decimal(18,4) NOT NULL,
+    Dt_Escrituracao datetime NOT NULL,
+    No_DocumentoFiscalFinal int NULL,
+    Cd_UFDestino int NULL,
+    Vl_Contabil decimal(18,4) NULL,
+    Vl_BaseCalculoICMS decimal(18,4) NULL,
+    Vl_Icms decimal(18,4) NULL,
+    Vl_IsentasOuNaoTributada decimal(18,4) NULL,
+    Vl_Outras decimal(18,4) NULL,
+    Ds_ObservacaoUsuario varchar(200) NULL,
+    Ds_ObservacaoSistema varchar(max) NULL,
+    Ic_Cancelada bit NULL,
+    No_Impressora bigint NULL,
+    Dt_Movimento datetime NULL,
+    Qt_ContReducoes bigint NULL,
+    Ic_Sincronizado bit NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    PRIMARY KEY (Cd_Cfop, Cd_PessoaUsuaria, Cd_TipoNF, Dt_Escrituracao, No_Ano, No_DocumentoFiscalInicial, No_Mes, Tx_Icms)
+);
+
+CREATE TABLE RegistroE2 (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Ds_Unidade varchar(6) NULL,
+    Nm_Produto varchar(40) NULL,
+    No_ChecksumPAF int NULL,
+    Qt_Estoque decimal(18,4) NULL,
+    Ic_Sincronizado bit NULL,
+    Vl_CustoMedio decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto)
+);
+
+CREATE TABLE RegistroE3 (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_MarcaECF varchar(20) NULL,
+    Ds_MFAdicional varchar(1) NULL,
+    Ds_ModeloECF varchar(20) NULL,
+    Ds_TipoECF varchar(7) NULL,
+    Dt_AtualizacaoEstoque datetime NULL,
+    No_ChecksumPAF int NULL,
+    Ic_Sincronizado bit NULL,
+    No_Serie varchar(20) NOT NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Serie)
+);
+
+CREATE TABLE RegistroExcluido (
+    Ds_Cd varchar(50) NULL,
+    Dt_ExclusaoRegistro datetime NULL,
+    Nm_Tabela varchar(100) NULL,
+    No_CheckSumPAF int NULL
+);
+
+CREATE TABLE RegistroLoteArquivoCNAB240 (
+    Cd_Agencia int NULL,
+    Cd_ArquivoCNAB240 int NOT NULL,
+    Cd_Banco int NULL,
+    Cd_Conta int NULL,
+    Cd_LoteArquivoCNAB240 int NOT NULL,
+    Cd_Pessoa int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Pagamento datetime NULL,
+    Dv_Agencia varchar(1) NULL,
+    Dv_AgenciaConta varchar(1) NULL,
+    Dv_Conta varchar(1) NULL,
+    Ic_Sincronizado bit NULL,
+    No_BDFezAtualizacao int NULL,
+    No_CamaraCentralizadora int NULL,
+    No_Finalidade int NULL,
+    No_ModoAviso int NULL,
+    No_RegistroLoteArquivoCNAB240 int NOT NULL,
+    Vl_Pagamento decimal(18,4) NULL,
+    PRIMARY KEY (Cd_ArquivoCNAB240, Cd_LoteArquivoCNAB240, Cd_PessoaUsuaria, No_RegistroLoteArquivoCNAB240)
+);
+
+CREATE TABLE RegraProgramaFidelidade (
+    Cd_Cliente int NULL,
+    Cd_ClienteFidelidade int NULL,
+    Cd_GrupoCliente int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_RegraProgramaFidelidade int NOT NULL,
+    Cd_TipoVenda int NULL,
+    Ic_Ativo int NULL,
+    Ic_Sincronizado bit NULL,
+    No_PublicoAlvo int NULL,
+    Qt_CasaDecimaisParaPontosFidelidade int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_RegraProgramaFidelidade)
+);
+
+CREATE TABLE RegraProgramaFidelidadeProduto (
+    Cd_GrupoProduto int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_RegraProgramaFidelidade int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Escopo int NULL,
+    No_Regra int NOT NULL,
+    No_TipoReferenciaPontuacao int NULL,
+    Qt_Pontos decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_RegraProgramaFidelidade, No_Regra)
+);
+
+CREATE TABLE Relatorio (
+    Cd_FiltroRelatorio int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Relatorio int NOT NULL,
+    Ds_Agrupamento varchar(200) NULL,
+    Ds_Aplicacao varchar(200) NULL,
+    Ic_Ativo bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_ArquivoRelatorio varchar(200) NULL,
+    No_ExecutarAntesChamadaRelatorio int NULL,
+    Ic_AlertarSobreFechamentoDiarioAtrasado bit NULL,
+    Ds_CamposFiltrosDesabilitar varchar(200) NULL,
+    Ic_ExigirSincronizacao bit NULL,
+    Ds_CamposFiltrosObrigatorio varchar(200) NULL,
+    Ds_CampoFiltroNaoAtribuirParametro varchar(200) NULL,
+    Ds_LocalRelatorio varchar(200) NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Relatorio)
+);
+
+CREATE TABLE RelatorioFavorito (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Relatorio int NOT NULL,
+    Cd_Usuario int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Relatorio, Cd_Usuario)
+);
+
+CREATE TABLE RelFinanceiro1 (
+    Ds_Observacao varchar(200) NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Descricao varchar(200) NULL,
+    Nm_Grupo varchar(200) NULL,
+    Vl_Soma1 decimal(18,4) NULL,
+    No_CheckSumPAF int NULL
+);
+
+CREATE TABLE ResgateDeCheque (
+    Cd_Cliente int NULL,
+    Cd_ContaAReceber int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ResgateDeCheque int NOT NULL,
+    Dt_ResgateCheque datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_Recebimento int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_ResgateDeCheque)
+);
+
+CREATE TABLE ResgateFidelidadeAdministradora (
+    Cd_ContaAReceber int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ProgramaFidelidadeAdministradora int NULL,
+    Cd_ResgateFidelidadeAdministradora int NOT NULL,
+    Ds_CPFCliente varchar(11) NULL,
+    Ds_IdentificacaoRecebimento varchar(200) NULL,
+    Ds_IdentificacaoVenda varchar(200) NULL,
+    Ds_MensagemRetorno varchar(100) NULL,
+    Ds_NSU varchar(40) NULL,
+    Ds_StringEnviada varchar(200) NULL,
+    Ds_StringRecebida varchar(200) NULL,
+    Dt_Fechamento datetime NULL,
+    Dt_ResgateFidelidadeAdministradora datetime NULL,
+    Dt_Vencimento datetime NULL,
+    Ic_Fechada bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_Andamento int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    No_Recebimento int NULL,
+    Vl_Compra decimal(18,4) NULL,
+    Vl_Custo decimal(18,4) NULL,
+    Vl_PagoPeloCliente decimal(18,4) NULL,
+    Vl_ResgateFidelidadeAdministradora decimal(18,4) NULL,
+    Cd_TipoNF tinyint NULL,
+    No_Nota int NULL,
+    Nm_Usuario varchar(20) NULL,
+    No_Atualizacao int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_ResgateFidelidadeAdministradora)
+);
+
+CREATE TABLE ResgateProgramaFidelidade (
+    Cd_BrindeFidelidade int NULL,
+    Hr_ResgateProgramaFidelidade datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_ResgateProgramaFidelidade int NOT NULL,
+    Qt_BrindeFidelidade decimal(18,4) NULL,
+    PRIMARY KEY (No_ResgateProgramaFidelidade)
+);
+
+CREATE TABLE RespBico (
+    Cd_Bico int NOT NULL,
+    Cd_Caixa int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_RespBico datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_EncerranteEletronicoAbertura float NULL,
+    No_EncerranteEletronicoFechamento float NULL,
+    No_EncerranteMecanicoAbertura float NULL,
+    No_EncerranteMecanicoFechamento float NULL,
+    Qt_Venda float NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Bico, Cd_Caixa, Cd_PessoaUsuaria, Dt_RespBico)
+);
+
+CREATE TABLE RestricaoDeVenda (
+    Cd_Cliente int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_PermitirVenda int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Cliente, Cd_PessoaUsuaria, Cd_Produto)
+);
+
+CREATE TABLE resumo_ee (
+    dt_captura datetime NULL,
+    dt_credito datetime NULL,
+    dt_resumo_ee datetime NULL,
+    ic_duplicado bit NULL,
+    id_arquivo_ee int NULL,
+    id_bandeira int NULL,
+    id_resumo_ee int NULL,
+    no_agencia bigint NULL,
+    no_banco bigint NULL,
+    no_codigo_estabelecimento int NULL,
+    no_conta bigint NULL,
+    no_resumo_venda int NULL,
+    no_tipo_resumo_venda bigint NULL,
+    qt_comprovante_aceito decimal(18,4) NULL,
+    qt_comprovante_rejeitado decimal(18,4) NULL,
+    vl_bruto decimal(18,4) NULL,
+    vl_desconto decimal(18,4) NULL,
+    vl_gorjeta decimal(18,4) NULL,
+    vl_liquido decimal(18,4) NULL,
+    vl_rejeitado decimal(18,4) NULL,
+    vl_taxa_servico decimal(18,4) NULL
+);
+
+CREATE TABLE ResumoDeVendaEDI (
+    DtCredito varchar(18) NULL,
+    DtResumoVenda datetime NULL,
+    IdAdministradoraCartao int NULL,
+    IdArquivoEDI int NULL,
+    IdBandeira int NULL,
+    IdResumoDeVenda bigint NULL,
+    NoAgencia int NULL,
+    NoBanco int NULL,
+    NoConta bigint NULL,
+    NoEstabelecimento int NULL,
+    NoResumoDeVenda int NULL,
+    NoTipoResumoVenda int NULL,
+    QtComprovanteVendaAceito int NULL,
+    QtComprovanteVendaRejeitado int NULL,
+    VlBruto decimal(18,4) NULL,
+    VlDesconto decimal(18,4) NULL,
+    VlGorjeta decimal(18,4) NULL,
+    VlLiquido decimal(18,4) NULL,
+    VlRejeitado decimal(18,4) NULL,
+    VlTaxaServico decimal(18,4) NULL,
+    DsTipoNaAdministradoraEDI varchar(40) NULL,
+    DtCapturaTransacao datetime NULL,
+    TxComissao decimal(18,4) NULL,
+    TxGarantia decimal(18,4) NULL,
+    IcDuplicado bit NULL,
+    NoParcela int NULL,
+    QtParcela int NULL,
+    DsIdentificadorUnico varchar(50) NULL,
+    IcVendaGeradaPeloRecebimento bit NULL,
+    VlTarifa decimal(18,4) NULL
+);
+
+CREATE TABLE ResumoEletronicoCartaoEDI (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_TipoResumoVenda varchar(50) NULL,
+    Dt_CapturaTransacao date NULL,
+    Dt_Credito date NULL,
+    Dt_EmissaoArquivo date NULL,
+    Dt_ResumoVenda date NULL,
+    Id_ArquivoEDI int NULL,
+    Id_ResumoEletronicoCartaoEDI bigint NOT NULL,
+    Cd_AdministradoraCartaoEDI int NULL,
+    Cd_BandeiraCartaoEDI int NULL,
+    No_Agencia int NULL,
+    No_Banco int NULL,
+    No_Conta bigint NULL,
+    No_Estabelecimento int NULL,
+    No_LanCcBancaria int NULL,
+    No_ResumoDeVenda bigint NULL,
+    No_SequenciaArquivo int NULL,
+    No_TipoResumoVenda int NULL,
+    Qt_ComprovanteVendaAceito int NULL,
+    Qt_ComprovanteVendaRejeitado int NULL,
+    Tx_Comissao decimal(18,4) NULL,
+    Tx_Garantia decimal(18,4) NULL,
+    Vl_Bruto decimal(18,4) NULL,
+    Vl_Desconto decimal(18,4) NULL,
+    Vl_Liquido decimal(18,4) NULL,
+    Vl_Rejeitado decimal(18,4) NULL,
+    Ic_Sincronizado bit NULL,
+    Ic_Duplicado bit NULL,
+    Cd_BaixaRecebivelCartao int NULL,
+    Cd_RecebivelCartao int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Id_ResumoEletronicoCartaoEDI)
+);
+
+CREATE TABLE SaldoDiarioContaGerencial (
+    Cd_ContaGerencial int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Lancamento datetime NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Vl_Credito decimal(18,4) NULL,
+    Vl_Debito decimal(18,4) NULL,
+    Vl_SaldoFinal decimal(18,4) NULL,
+    Vl_SaldoInicial decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_ContaGerencial, Cd_PessoaUsuaria, Dt_Lancamento)
+);
+
+CREATE TABLE Sangria (
+    Cd_Caixa int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Sangria int NOT NULL,
+    Cd_TipoRecebimento int NULL,
+    Cd_TipoSangria int NULL,
+    Dt_Emissao datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_AcertoAbastecimento int NULL,
+    No_BDFezAtualizacao int NULL,
+    No_ColetaDeSangria int NULL,
+    No_Coo int NULL,
+    No_Identificacao int NULL,
+    No_Impressora int NULL,
+    No_LancamentoCaixaGeral int NULL,
+    Vl_ConferenciaDeSangria decimal(18,4) NULL,
+    Vl_Sangria decimal(18,4) NULL,
+    Cd_CaixaOrigem int NULL,
+    No_Atualizacao int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Sangria)
+);
+
+CREATE TABLE SangriaNaoRegistrada (
+    Cd_Caixa int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoRecebimento int NULL,
+    Cd_TipoSangria int NULL,
+    Dt_Emissao datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_ColetaDeSangria int NULL,
+    No_Identificacao int NULL,
+    No_LancamentoCaixaGeral int NULL,
+    No_SangriaNaoRegistrada int NOT NULL,
+    Vl_Sangria decimal(18,4) NULL,
+    Cd_CaixaOrigem int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_SangriaNaoRegistrada)
+);
+
+CREATE TABLE SaqueConBan (
+    Cd_Agencia int NULL,
+    Cd_Banco int NULL,
+    Cd_Conta int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoLanCCBancaria int NULL,
+    Ds_Historico varchar(50) NULL,
+    Dt_Saque datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Id_Lancamento varchar(10) NULL,
+    No_LancamentoCaixaGeral int NULL,
+    No_LanCcBancaria int NULL,
+    No_SaqueConBan int NOT NULL,
+    Vl_Saque decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_SaqueConBan)
+);
+
+CREATE TABLE SequenciadorGeral (
+    Nm_Atributo varchar(50) NOT NULL,
+    No_Sequencial int NULL,
+    Ic_Sincronizado bit NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    PRIMARY KEY (Nm_Atributo)
+);
+
+CREATE TABLE SerieNF (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Serie int NOT NULL,
+    Ic_ObrigatorioDigPessoa bit NULL,
+    Ic_PermitirCompra bit NULL,
+    Ic_PermitirDevolucoes bit NULL,
+    Ic_PermitirOutrasSaidas bit NULL,
+    Ic_PermitirVenda bit NULL,
+    Ic_Sincronizado bit NULL,
+    Ic_Utilizado bit NULL,
+    Nm_Serie varchar(2) NULL,
+    Tp_Emissao int NULL,
+    Tp_Numeracao int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Serie)
+);
+
+CREATE TABLE ServicoCTe (
+    Cd_PessoaEmitente int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ServicoTransporte int NOT NULL,
+    Cd_TipoCTe int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CTe int NOT NULL,
+    Vl_Servico decimal(18,4) NULL,
+    PRIMARY KEY (Cd_PessoaEmitente, Cd_PessoaUsuaria, Cd_ServicoTransporte, Cd_TipoCTe, No_CTe)
+);
+
+CREATE TABLE ServicoTransporte (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ServicoTransporte int NOT NULL,
+    Ds_ServicoTransporte varchar(100) NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_ServicoTransporte)
+);
+
+CREATE TABLE ServicoWeb (
+    IdServicoWeb int NOT NULL,
+    DsUrlServicoWeb varchar(300) NULL,
+    IdCliente int NULL,
+    NmServicoWeb varchar(100) NULL,
+    PRIMARY KEY (IdServicoWeb)
+);
+
+CREATE TABLE Sincronizacao (
+    Ds_Chave varchar(200) NULL,
+    Ds_Evento varchar(1) NULL,
+    Hr_Sincronizacao datetime NULL,
+    Id_Sincronizacao int NOT NULL,
+    Nm_Tabela varchar(100) NULL,
+    Nm_UsuarioDB varchar(50) NULL,
+    No_BinaryChecksum int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Id_Sincronizacao)
+);
+
+CREATE TABLE SincronizacaoAdministradoraFidelidade (
+    Id_SincronizacaoAdministradoraFidelidade int NOT NULL,
+    Nm_Tabela varchar(100) NULL,
+    Hr_Sincronizacao datetime NULL,
+    Ds_Chave varchar(50) NULL,
+    PRIMARY KEY (Id_SincronizacaoAdministradoraFidelidade)
+);
+
+CREATE TABLE SistemaTerceiro (
+    DsChaveSistemaTerceiro varchar(32) NULL,
+    DsSenhaCripto varchar(100) NULL,
+    IdSistemaTerceiro int NOT NULL,
+    NmSistemaTerceiro varchar(30) NULL,
+    PRIMARY KEY (IdSistemaTerceiro)
+);
+
+CREATE TABLE SisTubulacao (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_SisTubulacao int NOT NULL,
+    Ic_Ativo bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_SisTubulacao varchar(10) NULL,
+    Qt_Diferenca float NULL,
+    Qt_Estoque decimal(18,4) NULL,
+    Qt_EstoqueInicial float NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_SisTubulacao)
+);
+
+CREATE TABLE SiTef (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Status varchar(3) NULL,
+    Ds_TipoOperacao varchar(3) NOT NULL,
+    Dt_PreDatado datetime NULL,
+    Dt_Transacao datetime NULL,
+    Hr_TransacaoHost datetime NULL,
+    Hr_TransacaoLocal datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Rede varchar(8) NULL,
+    No_Autorizacao int NULL,
+    No_BDFezAtualizacao int NULL,
+    No_Identificacao int NOT NULL,
+    No_Lote int NULL,
+    No_Recebimento int NULL,
+    No_TipoParcelamento int NULL,
+    No_TipoTransacao int NULL,
+    No_Transacao varchar(12) NULL,
+    Qt_Parcelas int NULL,
+    No_Atualizacao int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Ds_TipoOperacao, No_Identificacao)
+);
+
+CREATE TABLE SubGrupoContaDRE (
+    Cd_GrupoContaDRE int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_SubGrupoContaDRE int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_SubGrupoContaDRE varchar(40) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_SubGrupoContaDRE)
+);
+
+CREATE TABLE Tanque (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_SisTubulacao int NULL,
+    Ic_Ativo int NULL,
+    Ic_Sincronizado bit NULL,
+    No_ChecksumPAF int NULL,
+    No_Tanque int NOT NULL,
+    Qt_Capacidade decimal(18,4) NULL,
+    Qt_Estoque float NULL,
+    Tp_MedidaTanque int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_Tanque)
+);
+
+CREATE TABLE TanqueDesativado (
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Desativacao datetime NOT NULL,
+    No_Tanque int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_SisTubulacao int NULL,
+    Ic_Sincronizado bit NULL,
+    Qt_Capacidade decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Dt_Desativacao, No_Tanque)
+);
+
+CREATE TABLE Tarefa (
+    IdTarefa int NOT NULL,
+    DsTarefa varchar(8000) NULL,
+    DsTituloTarefa varchar(150) NULL,
+    PRIMARY KEY (IdTarefa)
+);
+
+CREATE TABLE TarefaBD (
+    IdTarefaBD int NOT NULL,
+    DsTarefaBD varchar(255) NULL,
+    DsTituloTarefaBD varchar(255) NULL,
+    DtConclusao datetime NULL,
+    IcConcluido bit NULL,
+    IdBD int NULL,
+    NoTipoTarefa int NULL,
+    PRIMARY KEY (IdTarefaBD)
+);
+
+CREATE TABLE TarefaIdentificacaoRFIDAutomacao (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_AutomacaoBomba int NOT NULL,
+    No_TarefaIdentificacaoRFIDAutomacao bigint NOT NULL,
+    Ds_IdentificadorCartao varchar(16) NULL,
+    No_Tarefa int NULL,
+    Ic_Concluido bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_AutomacaoBomba, No_TarefaIdentificacaoRFIDAutomacao)
+);
+
+CREATE TABLE TecBan (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Status varchar(3) NULL,
+    Ds_TipoOperacao varchar(3) NOT NULL,
+    Dt_PreDatado datetime NULL,
+    Dt_Transacao datetime NULL,
+    Hr_TransacaoHost datetime NULL,
+    Hr_TransacaoLocal datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Rede varchar(8) NULL,
+    No_Autorizacao int NULL,
+    No_Identificacao int NOT NULL,
+    No_Lote int NULL,
+    No_Recebimento int NULL,
+    No_TipoParcelamento int NULL,
+    No_TipoTransacao int NULL,
+    No_Transacao varchar(12) NULL,
+    Qt_Parcelas int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Ds_TipoOperacao, No_Identificacao)
+);
+
+CREATE TABLE TEF (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_Status varchar(3) NULL,
+    Ds_TipoOperacao varchar(3) NOT NULL,
+    Dt_PreDatado datetime NULL,
+    Dt_Transacao datetime NULL,
+    Hr_TransacaoHost datetime NULL,
+    Hr_TransacaoLocal datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Rede varchar(8) NULL,
+    No_Autorizacao int NULL,
+    No_Identificacao int NOT NULL,
+    No_Lote int NULL,
+    No_Recebimento int NULL,
+    No_TipoParcelamento int NULL,
+    No_TipoTransacao int NULL,
+    No_Transacao varchar(12) NULL,
+    Qt_Parcelas int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Ds_TipoOperacao, No_Identificacao)
+);
+
+CREATE TABLE TEFHouse (
+    Nm_TefHouse varchar(30) NULL,
+    Cd_TefHouse int NULL,
+    DsTefHouse varchar(30) NULL,
+    IdTefHouse int NULL
+);
+
+CREATE TABLE TempRelCaixa14 (
+    Label1 varchar(100) NULL,
+    Label2 varchar(100) NULL,
+    Label3 varchar(100) NULL,
+    Label4 varchar(100) NULL,
+    Cd_Grupo varchar(20) NULL,
+    Nm_Grupo varchar(150) NULL,
+    Cd_Item int NULL,
+    Nm_Item varchar(150) NULL,
+    Valor1 decimal(18,4) NULL,
+    Valor2 decimal(18,4) NULL,
+    Valor3 decimal(18,4) NULL
+);
+
+CREATE TABLE TerminalDescarga (
+    Cd_AdministradoraTerminal int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_ProdutoTerminal int NULL,
+    Cd_TerminalDescarga int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Terminal varchar(50) NULL,
+    No_ProximaChamadaFila int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TerminalDescarga)
+);
+
+CREATE TABLE TerminalTEF (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TerminalTEF int NOT NULL,
+    Ds_IdentificadorTerminalTEF varchar(20) NULL,
+    Ds_MACTerminalTEF varchar(20) NULL,
+    Ds_ModeloTerminal varchar(20) NULL,
+    Ds_SerialTerminalTEF varchar(40) NULL,
+    Ds_OTP varchar(50) NULL,
+    No_TipoApiTEF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TerminalTEF)
+);
+
+CREATE TABLE TermoLMC (
+    Cd_CgcCpf varchar(18) NULL,
+    Cd_IEstRg varchar(25) NULL,
+    Ds_DataExtenso varchar(60) NULL,
+    Ds_Endereco varchar(100) NULL,
+    Ds_Termo varchar(40) NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Cidade varchar(50) NULL,
+    Nm_Combustivel varchar(60) NULL,
+    Nm_Distribuidora varchar(60) NULL,
+    Nm_Pessoa varchar(60) NULL,
+    Nm_UF varchar(25) NULL,
+    No_Livro int NULL,
+    No_PaginaFinal int NULL,
+    No_PaginaInicial int NULL,
+    Qt_CapacidadeTanque decimal(18,4) NULL,
+    Qt_Paginas int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Ds_Termo)
+);
+
+CREATE TABLE tipo_ajuste_ee (
+    ds_tipo_ajuste_ee varchar(255) NULL,
+    id_tipo_ajuste_ee int NULL
+);
+
+CREATE TABLE tipo_captura_ee (
+    DsTipoCaptura varchar(20) NULL,
+    id_tipo_captura_ee int NULL
+);
+
+CREATE TABLE TipoAjusteEDI (
+    DsTipoAjusteEDI varchar(100) NULL,
+    IdAdministradoraCartao int NOT NULL,
+    IdTipoAjusteEDI int NOT NULL,
+    PRIMARY KEY (IdAdministradoraCartao, IdTipoAjusteEDI)
+);
+
+CREATE TABLE TipoApuracaoPisCofins (
+    No_OpcaoTributacaoReceitaFederal int NOT NULL,
+    Ds_TipoApuracaoPisCofins varchar(50) NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (No_OpcaoTributacaoReceitaFederal)
+);
+
+CREATE TABLE TipoCaixa (
+    Cd_TipoCaixa int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_TipoCaixa varchar(21) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_TipoCaixa)
+);
+
+CREATE TABLE TipoCapturaEDI (
+    DsTipoCaptura varchar(20) NULL,
+    IdTipoCaptura int NULL
+);
+
+CREATE TABLE TipoCartaFrete (
+    Cd_TipoCartaFrete int NOT NULL,
+    Ic_DigitarAdiantamento bit NULL,
+    Ic_DigitarCustoMercadoria bit NULL,
+    Ic_DigitarDescontoQuebra bit NULL,
+    Ic_DigitarDescontos bit NULL,
+    Ic_DigitarPeso bit NULL,
+    Ic_DigitarValorMercadoria bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_TipoCartaFrete varchar(40) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_TipoCartaFrete)
+);
+
+CREATE TABLE TipoCartao (
+    Cd_TipoCartao int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_TipoCartao varchar(20) NULL,
+    No_PessoaImpressaNoCupom int NULL,
+    Qt_PendenciasPermitidas int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_TipoCartao)
+);
+
+CREATE TABLE TipoCartaoCliente (
+    Cd_Cliente int NULL,
+    Cd_PessoaUsuaria int NULL,
+    Cd_TipoCartao int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Estabelecimento int NULL,
+    No_ProcedimentoAutorizacao int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_TipoCartao)
+);
+
+CREATE TABLE TipoContaAPagar (
+    Cd_TipoContaAPagar int NOT NULL,
+    Ds_ContaAPagar varchar(30) NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_TipoContaAPagar)
+);
+
+CREATE TABLE TipoContaAReceber (
+    Cd_TipoContaAReceber int NOT NULL,
+    Cd_GrupoContaAReceber int NULL,
+    Fl_Bloquear bit NULL,
+    Fl_Cobrar bit NULL,
+    Fl_DigAgencia bit NULL,
+    Fl_DigBanco bit NULL,
+    Fl_DigCmc7 bit NULL,
+    Fl_DigConta bit NULL,
+    Fl_DigNumero bit NULL,
+    Fl_Negativar bit NULL,
+    Fl_Reapresentar bit NULL,
+    Ic_GeraDebitoContaBanco bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_ContaReceber varchar(20) NULL,
+    Nm_Descricao varchar(100) NULL,
+    Nm_Mensagem varchar(255) NULL,
+    Nm_MotivoReapresentar varchar(100) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_TipoContaAReceber)
+);
+
+CREATE TABLE TipoCorrecaoNotaSaida (
+    Cd_TipoCorrecaoNotaSaida int NOT NULL,
+    Ds_TipoCorrecaoNotaSaida varchar(60) NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_TipoCorrecaoNotaSaida)
+);
+
+CREATE TABLE TipoCTe (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoCTe int NOT NULL,
+    Ds_TipoCte varchar(30) NULL,
+    Ic_Sincronizado bit NULL,
+    No_Modelo int NULL,
+    No_Serie int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TipoCTe)
+);
+
+CREATE TABLE TipoCtrc (
+    Cd_Modelo int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_SubSerie int NULL,
+    Cd_TipoCtrc int NOT NULL,
+    Ds_Serie varchar(1) NULL,
+    Ds_TipoCtrc varchar(30) NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TipoCtrc)
+);
+
+CREATE TABLE TipoDespesa (
+    Cd_Despesa int NOT NULL,
+    Fl_DigFornecedor bit NULL,
+    Fl_DigNotaFiscal bit NULL,
+    Fl_HabContaPagar bit NULL,
+    Fl_HabLanBan bit NULL,
+    Fl_HabLanCCFuncionario bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Despesa varchar(35) NULL,
+    Te_HistoricoComplementar varchar(30) NULL,
+    Tx_Provisao13 decimal(18,4) NULL,
+    Tx_ProvisaoFerias decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Despesa)
+);
+
+CREATE TABLE TipoDivergenciaCaixa (
+    Cd_TipoDivergenciaCaixa int NOT NULL,
+    Ds_DivergenciaCaixa varchar(40) NULL,
+    Ic_Sincronizado bit NULL,
+    No_NaturezaDivergencia int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_TipoDivergenciaCaixa)
+);
+
+CREATE TABLE TipoDocumentoDespesa (
+    Cd_TipoDocumentoDespesa int NOT NULL,
+    Nm_TipoDocumentoDespesa varchar(30) NULL,
+    Ic_UtilizadoEmFolha bit NULL,
+    PRIMARY KEY (Cd_TipoDocumentoDespesa)
+);
+
+CREATE TABLE TipoDocumentoECF (
+    Cd_TipoDocumentoECF int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_TipoDocumentoECF varchar(25) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_TipoDocumentoECF)
+);
+
+CREATE TABLE TipoImportacaoVendaECF (
+    Cd_TipoImportacaoVendaECF int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_ImportacaoVendaECF varchar(40) NULL,
+    PRIMARY KEY (Cd_TipoImportacaoVendaECF)
+);
+
+CREATE TABLE TipoImposto (
+    Cd_TipoImposto int NOT NULL,
+    Ds_TipoImposto varchar(20) NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_TipoImposto)
+);
+
+CREATE TABLE TipoIntegracao (
+    Cd_TipoIntegracao int NOT NULL,
+    Ds_TipoIntegracao varchar(30) NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_TipoIntegracao)
+);
+
+CREATE TABLE TipoKardex (
+    Cd_TipoKardex int NOT NULL,
+    Ds_TipoKardex varchar(30) NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_TipoKardex)
+);
+
+CREATE TABLE TipoLancamentoFluxoCaixa (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoLancamentoFluxoCaixa int NOT NULL,
+    Ds_TipoLancamentoFluxoCaixa varchar(50) NULL,
+    Ic_Sincronizado bit NULL,
+    Cd_ContaGerencial int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TipoLancamentoFluxoCaixa)
+);
+
+CREATE TABLE TipoLanCCBancaria (
+    Cd_ContaDespesa int NULL,
+    Cd_TipoLanCCBancaria int NOT NULL,
+    Fl_DigitarNumero bit NULL,
+    Fl_PermitirDuplicidadeNumero bit NULL,
+    Fl_PermitirFavorecido bit NULL,
+    Fl_PermitirNaoDigDt_LanConta bit NULL,
+    Fl_PermitirValorNegativo bit NULL,
+    Fl_PermitirValorPositivo bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_TipoLanCCBancaria varchar(15) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_TipoLanCCBancaria)
+);
+
+CREATE TABLE TipoLogradouro (
+    Cd_TipoLogradouro int NOT NULL,
+    Ds_AbreviadoTipoLogradouro varchar(5) NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_TipoLogradouro varchar(20) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_TipoLogradouro)
+);
+
+CREATE TABLE TipoMovimentoKardex (
+    Cd_TipoMovimentoKardex int NOT NULL,
+    Ds_TipoMovimentoKardex varchar(40) NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_TipoMovimentoKardex)
+);
+
+CREATE TABLE TipoNF (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_SubSerie int NULL,
+    Cd_TipoNF int NOT NULL,
+    Ds_ModeloNF varchar(2) NULL,
+    Ds_Serie varchar(3) NULL,
+    Ds_TipoNF varchar(30) NULL,
+    Ic_DisponivelNaEntrada int NULL,
+    Ic_DisponivelNaSaida int NULL,
+    Ic_ObrigatorioDigPessoa bit NULL,
+    Ic_PermitirBonificacaoDoacaoBrinde bit NULL,
+    Ic_PermitirCompra bit NULL,
+    Ic_PermitirDevolucaoComodato bit NULL,
+    Ic_PermitirDevolucaoCompra bit NULL,
+    Ic_PermitirDevolucaoDemonstracao bit NULL,
+    Ic_PermitirDevolucaoGarantia bit NULL,
+    Ic_PermitirNotaDeCupom bit NULL,
+    Ic_PermitirOutrasSaida bit NULL,
+    Ic_PermitirPerdaRouboOuDeterioracao bit NULL,
+    Ic_PermitirReclamacaoGarantia bit NULL,
+    Ic_PermitirRemessaConserto bit NULL,
+    Ic_PermitirTransferenciaEntreFiliais bit NULL,
+    Ic_PermitirVendaAntecipada bit NULL,
+    Ic_PermitirVendaComercializacao bit NULL,
+    Ic_PermitirVendaImobilizado bit NULL,
+    Ic_Sincronizado bit NULL,
+    Ic_Utilizado bit NULL,
+    No_LayOutNF int NULL,
+    No_Sequencial int NULL,
+    Tp_Emissao int NULL,
+    Tp_Numeracao int NULL,
+    Cd_Produto int NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    No_CheckSumPAF int NULL,
+    No_Tipo int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TipoNF)
+);
+
+CREATE TABLE TipoParametroEmpresaUsuaria (
+    Cd_TipoParametroEmpresaUsuaria int NOT NULL,
+    Nm_TipoParametroEmpresaUsuaria varchar(50) NULL,
+    PRIMARY KEY (Cd_TipoParametroEmpresaUsuaria)
+);
+
+CREATE TABLE TipoRecebimento (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_AdministradoraFidelidade int NULL,
+    Cd_BandeiraCartao int NULL,
+    Cd_GrupoTipoRecebimento int NULL,
+    Cd_TipoRecebimento int NOT NULL,
+    Ds_CadastroECF varchar(20) NULL,
+    Fl_AceitarDataAtual bit NULL,
+    Fl_AceitarDataFutura bit NULL,
+    Fl_AceitarDataPassada bit NULL,
+    Fl_AceitarDuplicidade bit NULL,
+    Fl_AceitarValorNegativo bit NULL,
+    Fl_AceitarValorPositivo bit NULL,
+    Fl_AvisarParaAnotaNumero bit NULL,
+    Fl_DigAgencia bit NULL,
+    Fl_DigBanco bit NULL,
+    Fl_DigCmc7 bit NULL,
+    Fl_DigConta bit NULL,
+    Fl_DigNumero bit NULL,
+    Fl_DigOperacao bit NULL,
+    Fl_DisCobranca bit NULL,
+    Fl_DisParaSuprimento bit NULL,
+    Fl_eCartaFrete bit NULL,
+    Fl_eCheque bit NULL,
+    Fl_eChequeTroco bit NULL,
+    Fl_eChequeTrocoRetornado bit NULL,
+    Cd_ModoAutorizacaoRecebimento int NULL,
+    Fl_eTransferenciaBanco bit NULL,
+    Fl_eValeTrocoCartaFrete bit NULL,
+    Fl_PermitidoTroco bit NULL,
+    Fl_PermitirTrocoNaVenda bit NULL,
+    Fl_SomarNoFaturamento bit NULL,
+    Ic_eGeradoDeTefOuTecban bit NULL,
+    Ic_EHaverEmitido bit NULL,
+    Ic_EHaverRecebido bit NULL,
+    Ic_EResgateFidelidade bit NULL,
+    Ic_ExigirRecebimentoMesmoValorCompra bit NULL,
+    Ic_PermitirSomenteUmCombustivelPorCupom bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Mensagem varchar(255) NULL,
+    Nm_TipoRecebimento varchar(40) NULL,
+    No_ChecksumPAF int NULL,
+    No_SequenciaColunaRelatorioRecebimentos int NULL,
+    No_TipoPagamento int NULL,
+    No_TipoVencimento int NULL,
+    Vl_AdmitidoDiferencaValorCompraERecebimento decimal(18,4) NULL,
+    No_FormaPagamentoNfe int NULL,
+    No_TipoIntegracaoRecebimento int NULL,
+    Ic_AceitoPOS bit NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
+    Cd_Bico int NULL,
+    Cd_ConPag int NULL,
+    Cd_Produto int NULL,
+    Cd_TipoVenda int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TipoRecebimento)
+);
+
+CREATE TABLE TipoRecebimentoAceitoEmTipoVenda (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoRecebimento int NOT NULL,
+    Cd_TipoVenda int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TipoRecebimento, Cd_TipoVenda)
+);
+
+CREATE TABLE TipoRecebimentoECF (
+    Cd_TipoRecebimentoECF int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_TipoRecebimentoECF varchar(25) NULL,
+    No_ChecksumPAF int NULL,
+    PRIMARY KEY (Cd_TipoRecebimentoECF)
+);
+
+CREATE TABLE TipoRecebimentoIntegracao (
+    Cd_Operadora int NULL,
+    Cd_TipoRecebimento int NULL,
+    Cd_TipoRecebimentoIntegracao int NULL,
+    Ic_Sincronizado bit NULL,
+    Cd_PessoaUsuaria int NULL
+);
+
+CREATE TABLE TipoResumoVendaEDI (
+    DsTipoNaAdministradoraEDI varchar(4) NOT NULL,
+    DsTipoResumoVendaEDI varchar(50) NULL,
+    IdAdministradoraCartao int NOT NULL,
+    PRIMARY KEY (DsTipoNaAdministradoraEDI, IdAdministradoraCartao)
+);
+
+CREATE TABLE TipoSaidaCheque (
+    Cd_Banco int NULL,
+    Cd_SaidaCheque int NOT NULL,
+    Fl_AceitarChDataFutura bit NULL,
+    Fl_DigAgencia bit NULL,
+    Fl_DigConta bit NULL,
+    Fl_DigFornecedor bit NULL,
+    Fl_PedirConfirmacaoChDataFutura bit NULL,
+    Fl_SaidaParaBanco bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_SaidaCheque varchar(35) NULL,
+    No_LayOutExportacao int NULL,
+    No_Relatorio int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_SaidaCheque)
+);
+
+CREATE TABLE TipoSangria (
+    Cd_Agencia int NULL,
+    Cd_Banco int NULL,
+    Cd_Conta int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoSangria int NOT NULL,
+    Ds_Identificacao varchar(30) NULL,
+    Ic_Ativo bit NULL,
+    Ic_ExigirIdentificacao bit NULL,
+    Ic_PermitidoCheque bit NULL,
+    Ic_PermitidoEspecie bit NULL,
+    Ic_PermitidoRecebiveis bit NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_TipoSangria varchar(30) NULL,
+    No_DestinoValoresEmEspecie int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TipoSangria)
+);
+
+CREATE TABLE TipoVenda (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoVenda int NOT NULL,
+    Ds_TipoVenda varchar(60) NULL,
+    Ic_Ativo bit NULL,
+    Ic_ExigirCliente bit NULL,
+    Ic_GerarNfNaVenda bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_FormaRecebimento int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TipoVenda)
+);
+
+CREATE TABLE TituloEPatente (
+    Cd_TituloEPatente int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_AbreviacaoTituloEPatente varchar(15) NULL,
+    Nm_TituloEPatente varchar(50) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_TituloEPatente)
+);
+
+CREATE TABLE TransacaoPosSitef (
+    Cd_PessoaUsuaria int NULL,
+    Cd_Abastecimento int NULL,
+    Cd_Caixa int NULL,
+    Cd_Funcionario int NULL,
+    Cd_TipoRecebimento int NULL,
+    Nm_TipoRecebimento varchar(150) NULL,
+    TERMINAL varchar(8) NULL,
+    NUMERO_SERIE varchar(255) NULL,
+    VERSAO_APL varchar(255) NULL,
+    MODALIDADE_APL varchar(255) NULL,
+    No_TransacaoTEF int NULL,
+    Cd_ResgateFidelidadeAdministradora int NULL,
+    Ds_Identificacao varchar(20) NULL,
+    No_Andamento int NULL,
+    Ic_Sincronizado bit NULL
+);
+
+CREATE TABLE TransacaoTEF (
+    Cd_PessoaUsuaria int NOT NULL,
+    Dt_Transacao datetime NULL,
+    Hr_TransacaoHost datetime NULL,
+    Hr_TransacaoLocal datetime NULL,
+    Ic_ConciliadoComExtratoEletronicoCartao char(1) NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Bandeira varchar(25) NULL,
+    Nm_Rede varchar(30) NULL,
+    No_BDFezAtualizacao bigint NULL,
+    No_BinCartao int NULL,
+    No_OrigemTransacao int NULL,
+    No_Recebimento int NULL,
+    No_TipoParcelamento int NULL,
+    No_TipoTransacao int NULL,
+    No_Transacao varchar(12) NULL,
+    No_TransacaoCancelada varchar(255) NULL,
+    No_TransacaoTEF int NOT NULL,
+    No_TransacaoTEFDeCancelamento int NULL,
+    Qt_Parcelas int NULL,
+    Vl_Desconto decimal(18,4) NULL,
+    Vl_Transacao decimal(18,4) NULL,
+    Vl_Troco decimal(18,4) NULL,
+    No_BinCartao2 int NULL,
+    No_Identificacao int NULL,
+    No_AndamentoTransacaoTEF int NULL,
+    Nm_Portador varchar(50) NULL,
+    Ds_Autorizacao varchar(20) NULL,
+    Cd_Abastecimento int NULL,
+    Ds_MensagemOperador varchar(max) NULL,
+    Ds_ImpressaoVia1 varchar(255) NULL,
+    Ds_ImpressaoVia2 varchar(255) NULL,
+    Cd_TipoNF int NULL,
+    No_Nota bigint NULL,
+    Cd_ContaAReceber int NULL,
+    Cd_Caixa int NULL,
+    Ic_PreRecebimento bit NULL,
+    Cd_BandeiraSitef int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, No_TransacaoTEF)
+);
+
+CREATE TABLE TransferenciaAlmoxarifado (
+    Cd_AlmoxarifadoEntrada int NULL,
+    Cd_AlmoxarifadoSaida int NULL,
+    Cd_Funcionario int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TransferenciaAlmoxarifado int NOT NULL,
+    Dt_TransferenciaAlmoxarifado datetime NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TransferenciaAlmoxarifado)
+);
+
+CREATE TABLE TransferenciaBanco (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TransferenciaBanco int NOT NULL,
+    Dt_TransferenciaBanco datetime NULL,
+    Ic_Sincronizado bit NULL,
+    No_LanCcBancariaDestino int NULL,
+    No_LanCcBancariaOrigem int NULL,
+    Cd_PessoaUsuariaDestino int NULL,
+    Cd_PessoaUsuariaOrigem int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TransferenciaBanco)
+);
+
+CREATE TABLE Transportador (
+    Cd_Pessoa int NOT NULL,
+    No_TipoProprietario int NULL,
+    No_RNTRC int NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_Pessoa)
+);
+
+CREATE TABLE TributosDespesa (
+    Cd_Cfop int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Ic_Sincronizado bit NULL,
+    No_Despesa int NOT NULL,
+    No_SitTributaria varchar(3) NOT NULL,
+    Tx_Icms decimal(18,4) NOT NULL,
+    Vl_Icms decimal(18,4) NULL,
+    Vl_TotalItem decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Cfop, Cd_PessoaUsuaria, No_Despesa, No_SitTributaria, Tx_Icms)
+);
+
+CREATE TABLE TrocaDeCheque (
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TrocaDeCheque int NOT NULL,
+    Dt_TrocaDeCheque datetime NULL,
+    No_RecebimentoCheque int NULL,
+    No_LancamentoCaixaGeral int NULL,
+    Ic_Sincronizado char(18) NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_TrocaDeCheque)
+);
+
+CREATE TABLE UF (
+    Cd_UF int NOT NULL,
+    Cd_UfIBGE int NULL,
+    Ds_PerfilPAF varchar(2) NULL,
+    Ds_SiglaUF varchar(2) NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_UF varchar(25) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_UF)
+);
+
+CREATE TABLE Unidade (
+    Cd_Unidade varchar(2) NOT NULL,
+    Ds_UnidadeMedida varchar(20) NULL,
+    Ic_Sincronizado bit NULL,
+    Cd_PessoaUsuaria int NULL,
+    Cd_TipoNF int NULL,
+    No_CheckSumPAF int NULL,
+    No_Nota bigint NULL,
+    PRIMARY KEY (Cd_Unidade)
+);
+
+CREATE TABLE Usuario (
+    Cd_Funcionario int NULL,
+    Cd_PessoaUsuaria int NULL,
+    Cd_Usuario int NULL,
+    Ds_CriptoSenha varchar(32) NULL,
+    Fl_DescontoAbastecimento varchar(1) NULL,
+    FlCBancos_A varchar(1) NULL,
+    FlcBancos_C varchar(1) NULL,
+    FlcBancos_E varchar(1) NULL,
+    FlCBancos_I varchar(1) NULL,
+    FlCBicos_A varchar(1) NULL,
+    FlCBicos_C varchar(1) NULL,
+    FlCBicos_E varchar(1) NULL,
+    FlCBicos_I varchar(1) NULL,
+    FlcCarCob_A varchar(1) NULL,
+    FlcCarCob_C varchar(1) NULL,
+    FlcCarCob_E varchar(1) NULL,
+    FlcCarCob_I varchar(1) NULL,
+    FlCCartao_A varchar(1) NULL,
+    FlCCartao_C varchar(1) NULL,
+    FlCCartao_E varchar(1) NULL,
+    FlCCartao_I varchar(1) NULL,
+    FlCCliente_A varchar(1) NULL,
+    FlCCliente_C varchar(1) NULL,
+    FlCCliente_E varchar(1) NULL,
+    FlCCliente_I varchar(1) NULL,
+    FlcClienteCobBloq_I varchar(1) NULL,
+    FlcClienteCom_I varchar(1) NULL,
+    FlCClienteCred_I varchar(1) NULL,
+    FlCClienteLibCredito_I varchar(1) NULL,
+    FlCClienteLibVendaCupomAssinado_I varchar(1) NULL,
+    FlCConBan_A varchar(1) NULL,
+    FlCConBan_C varchar(1) NULL,
+    FlCConBan_E varchar(1) NULL,
+    FlCConBan_I varchar(1) NULL,
+    FlcCondEspecialPreco_U varchar(1) NULL,
+    FlCFornecedor_A varchar(1) NULL,
+    FlCFornecedor_C varchar(1) NULL,
+    FlCFornecedor_E varchar(1) NULL,
+    FlCFornecedor_I varchar(1) NULL,
+    FlCFuncionario_A varchar(1) NULL,
+    FlCFuncionario_C varchar(1) NULL,
+    FlCFuncionario_E varchar(1) NULL,
+    FlCFuncionario_I varchar(1) NULL,
+    FlCLiberarLimiteCreditoAcimaValorPadrao_I varchar(1) NULL,
+    FlCPonVen_A varchar(1) NULL,
+    FlCPonVen_C varchar(1) NULL,
+    FlCPonVen_E varchar(1) NULL,
+    FlCPonVen_I varchar(1) NULL,
+    FlCProdutos_A varchar(1) NULL,
+    FlCProdutos_C varchar(1) NULL,
+    FlCProdutos_E varchar(1) NULL,
+    FlCProdutos_I varchar(1) NULL,
+    FlCSecoes_A varchar(1) NULL,
+    FlCSecoes_C varchar(1) NULL,
+    FlCSecoes_E varchar(1) NULL,
+    FlCSecoes_I varchar(1) NULL,
+    FlCUsuarios_A varchar(1) NULL,
+    FlCUsuarios_C varchar(1) NULL,
+    FlCUsuarios_E varchar(1) NULL,
+    FlCUsuarios_I varchar(1) NULL,
+    FlCVeiculos_A varchar(1) NULL,
+    FlCVeiculos_C varchar(1) NULL,
+    FlCVeiculos_E varchar(1) NULL,
+    FlCVeiculos_I varchar(1) NULL,
+    FlEFaturamento_U varchar(1) NULL,
+    FlEFecDiario_A varchar(1) NULL,
+    FlEFecDiario_C varchar(1) NULL,
+    FlEFecDiario_E varchar(1) NULL,
+    FlEFecDiario_I varchar(1) NULL,
+    FlmCaixaConferencia_U varchar(1) NULL,
+    FlMCobrancas_A varchar(1) NULL,
+    FlMCobrancas_C varchar(1) NULL,
+    FlMCobrancas_E varchar(1) NULL,
+    FlMCobrancas_I varchar(1) NULL,
+    FlMColetaDeSangria_A varchar(1) NULL,
+    FlMColetaDeSangria_C varchar(1) NULL,
+    FlMColetaDeSangria_E varchar(1) NULL,
+    FlMColetaDeSangria_I varchar(1) NULL,
+    FlMConCor_A varchar(1) NULL,
+    FlMConCor_C varchar(1) NULL,
+    FlMConCor_E varchar(1) NULL,
+    FlMConCor_I varchar(1) NULL,
+    FlMConferenciaDeColetaDeSangria_A varchar(1) NULL,
+    FlMConferenciaDeColetaDeSangria_C varchar(1) NULL,
+    FlMConferenciaDeColetaDeSangria_E varchar(1) NULL,
+    FlMConferenciaDeColetaDeSangria_I varchar(1) NULL,
+    FlMConPag_A varchar(1) NULL,
+    FlMConPag_C varchar(1) NULL,
+    FlMConPag_E varchar(1) NULL,
+    FlMConPag_I varchar(1) NULL,
+    FlMContasAPagar_A varchar(1) NULL,
+    FlMContasAPagar_C varchar(1) NULL,
+    FlMContasAPagar_E varchar(1) NULL,
+    FlMContasAPagar_I varchar(1) NULL,
+    FlMContasReceberLibJuros_I varchar(1) NULL,
+    FlMCupomFiscal_A varchar(1) NULL,
+    FlMCupomFiscal_C varchar(1) NULL,
+    FlMCupomFiscal_E varchar(1) NULL,
+    FlMCupomFiscal_I varchar(1) NULL,
+    FlMDespesas_A varchar(1) NULL,
+    FlMDespesas_C varchar(1) NULL,
+    FlMDespesas_E varchar(1) NULL,
+    FlMDespesas_I varchar(1) NULL,
+    FlMEmprestimo_A varchar(1) NULL,
+    FlMEmprestimo_C varchar(1) NULL,
+    FlMEmprestimo_E varchar(1) NULL,
+    FlMEmprestimo_I varchar(1) NULL,
+    FlMFecCai_A varchar(1) NULL,
+    FlMFecCai_C varchar(1) NULL,
+    FlMFecCai_E varchar(1) NULL,
+    FlMFecCai_I varchar(1) NULL,
+    FlMInventarioDeEstoque_A varchar(1) NULL,
+    FlMInventarioDeEstoque_C varchar(1) NULL,
+    FlMInventarioDeEstoque_E varchar(1) NULL,
+    FlMInventarioDeEstoque_I varchar(1) NULL,
+    FlMLanBan_A varchar(1) NULL,
+    FlMLanBan_C varchar(1) NULL,
+    FlMLanBan_E varchar(1) NULL,
+    FlMLanBan_I varchar(1) NULL,
+    FlMLiberarChequeRestricao varchar(1) NULL,
+    FlMNotaEntrada_A varchar(1) NULL,
+    FlMNotaEntrada_C varchar(1) NULL,
+    FlMNotaEntrada_E varchar(1) NULL,
+    FlMNotaEntrada_I varchar(1) NULL,
+    FlMNotaSaida_A varchar(1) NULL,
+    FlMNotaSaida_C varchar(1) NULL,
+    FlMNotaSaida_E varchar(1) NULL,
+    FlMNotaSaida_I varchar(1) NULL,
+    FlMOS_A varchar(1) NULL,
+    FlMOS_C varchar(1) NULL,
+    FlMOS_E varchar(1) NULL,
+    FlMOS_I varchar(1) NULL,
+    FlMPagamentos_I varchar(1) NULL,
+    FlMPermitidoAfericoes varchar(1) NULL,
+    FlMPosFin_I varchar(1) NULL,
+    FlMTraEst_A varchar(1) NULL,
+    FlMTraEst_C varchar(1) NULL,
+    FlMTraEst_E varchar(1) NULL,
+    FlMTraEst_I varchar(1) NULL,
+    FlPermitidoRelAbastecimentos varchar(1) NULL,
+    FlPermitidoRelAfericoes varchar(1) NULL,
+    FlPermitidoRelCaixaGeral varchar(1) NULL,
+    FlPermitidoRelCaixasVendasRecebimentos varchar(1) NULL,
+    FlPermitidoRelCapitalDeGiro varchar(1) NULL,
+    FlPermitidoRelCheques varchar(1) NULL,
+    FlPermitidoRelClientes varchar(1) NULL,
+    FlPermitidoRelCompras varchar(1) NULL,
+    FlPermitidoRelConciliacaoDosTanques varchar(1) NULL,
+    FlPermitidoRelContasAPagar varchar(1) NULL,
+    FlPermitidoRelContasAReceber varchar(1) NULL,
+    FlPermitidoRelControleDeentradas varchar(1) NULL,
+    FlPermitidoRelCuponsFiscais varchar(1) NULL,
+    FlPermitidoRelDespesas varchar(1) NULL,
+    FlPermitidoRelEstoque varchar(1) NULL,
+    FlPermitidoRelEstoqueDeCombustiveis varchar(1) NULL,
+    FlPermitidoRelFaturamento varchar(1) NULL,
+    FlPermitidoRelHistoricoPrecosCombustiveis varchar(1) NULL,
+    FlPermitidoRelInadimplencia varchar(1) NULL,
+    FlPermitidoRelLMC varchar(1) NULL,
+    FlPermitidoRelMovimentoDeCombustiveis varchar(1) NULL,
+    FlPermitidoRelNotasDeEntrada varchar(1) NULL,
+    FlPermitidoRelNotasDeSaida varchar(1) NULL,
+    FlPermitidoRelPagamentos varchar(1) NULL,
+    FlPermitidoRelPrecoNegociado varchar(1) NULL,
+    FlPermitidoRelPrecos varchar(1) NULL,
+    FlPermitidoRelPrecoVendaMargem varchar(1) NULL,
+    FlPermitidoRelRecebimentoVendas varchar(1) NULL,
+    FlPermitidoRelSugestaoDeCompra varchar(1) NULL,
+    FlPermitidoRelVeiculos varchar(1) NULL,
+    FlPermitidoRelVendas varchar(1) NULL,
+    FlRBalancete_I varchar(1) NULL,
+    Ic_AlterarCaixaGeral varchar(1) NULL,
+    Ic_AlterarCartaFrete varchar(1) NULL,
+    Ic_ConsultarCaixaGeral varchar(1) NULL,
+    Ic_ConsultarCartaFrete varchar(1) NULL,
+    Ic_DefinirLimiteCredito varchar(1) NULL,
+    Ic_ExcluirCaixaGeral varchar(1) NULL,
+    Ic_ExcluirCartaFrete varchar(1) NULL,
+    Ic_IncluirCaixaGeral varchar(1) NULL,
+    Ic_IncluirCartaFrete varchar(1) NULL,
+    Ic_PermitidoAlterarOpcaoDeEmissaoAutomaticaDeCupom bit NULL,
+    Ic_PermitidoConciliarBanco varchar(1) NULL,
+    Ic_PermitidoConciliarCaixaGeral varchar(1) NULL,
+    Ic_PermitidoCorrigirValorDasSangrias varchar(1) NULL,
+    Ic_PermitidoDesconciliarBanco varchar(1) NULL,
+    Ic_PermitidoDesconciliarCaixaGeral varchar(1) NULL,
+    Ic_PermitidoVisualizarEstoqueNoInventario varchar(1) NULL,
+    Ic_PermitirConciliarTanques varchar(1) NULL,
+    Ic_PermitirLancarOutrosDebitosEOutrosCreditos varchar(1) NULL,
+    Ic_PermitirTransferirEmbalagem varchar(1) NULL,
+    Ic_PermitirVerAbastecimentoOutrosNoPDV varchar(1) NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Usuario varchar(20) NULL,
+    No_NivelAcessoUsuario int NULL,
+    Tx_MaximoDescontoCF decimal(18,4) NULL,
+    Tx_MaximoDescontoItemCF decimal(18,4) NULL,
+    Ic_PermitidoConsultaPrecoPorCodigoBarrasNoPdv varchar(1) NULL,
+    FlMEntregador_C varchar(1) NULL,
+    FlMEntregador_E varchar(1) NULL,
+    FlMEntregador_I varchar(1) NULL,
+    FlMEntregador_A varchar(1) NULL,
+    Ic_AndamentoPedido varchar(1) NULL,
+    Ic_ParametroFidelidade varchar(1) NULL,
+    Ic_RegraPontuacao_I varchar(1) NULL,
+    Ic_RegraPontuacao_A varchar(1) NULL,
+    Ic_RegraPontuacao_C varchar(1) NULL,
+    Ic_RegraPontuacao_E varchar(1) NULL,
+    Ic_ClienteFidelidade_I varchar(1) NULL,
+    Ic_ClienteFidelidade_A varchar(1) NULL,
+    Ic_ClienteFidelidade_C varchar(1) NULL,
+    Ic_ClienteFidelidade_E varchar(1) NULL,
+    Ic_EtiquetaRFID_I varchar(1) NULL,
+    Ic_EtiquetaRFID_A varchar(1) NULL,
+    Ic_EtiquetaRFID_C varchar(1) NULL,
+    Ic_EtiquetaRFID_E varchar(1) NULL,
+    Ic_PontosFidelidade_I varchar(1) NULL,
+    Ic_PontosFidelidade_A varchar(1) NULL,
+    Ic_PontosFidelidade_C varchar(1) NULL,
+    Ic_PontosFidelidade_E varchar(1) NULL,
+    Ic_ResgateFidelidade_I varchar(1) NULL,
+    Ic_ResgateFidelidade_A varchar(1) NULL,
+    Ic_ResgateFidelidade_C varchar(1) NULL,
+    Ic_ResgateFidelidade_E varchar(1) NULL,
+    Ic_Brinde_I varchar(1) NULL,
+    Ic_Brinde_A varchar(1) NULL,
+    Ic_Brinde_C varchar(1) NULL,
+    Ic_Brinde_E varchar(1) NULL,
+    Ds_VariavelDeAmbiente varchar(5000) NULL,
+    Ic_Abastecimento_C varchar(1) NULL,
+    Ic_Adquirente_A varchar(1) NULL,
+    Ic_Adquirente_C varchar(1) NULL,
+    Ic_Adquirente_E varchar(1) NULL,
+    Ic_Adquirente_I varchar(1) NULL,
+    Ic_ChequeTroco_A varchar(1) NULL,
+    Ic_ChequeTroco_C varchar(1) NULL,
+    Ic_ChequeTroco_E varchar(1) NULL,
+    Ic_ChequeTroco_I varchar(1) NULL,
+    Ic_ConciliacaoCartao_A varchar(1) NULL,
+    Ic_ConciliacaoCartao_C varchar(1) NULL,
+    Ic_Ctrc_A varchar(1) NULL,
+    Ic_Ctrc_C varchar(1) NULL,
+    Ic_Ctrc_E varchar(1) NULL,
+    Ic_Ctrc_I varchar(1) NULL,
+    Ic_Deposito_A varchar(1) NULL,
+    Ic_Deposito_C varchar(1) NULL,
+    Ic_Deposito_E varchar(1) NULL,
+    Ic_Deposito_I varchar(1) NULL,
+    Ic_Estoque_C varchar(1) NULL,
+    Ic_EventoFolhaPagamento_A varchar(1) NULL,
+    Ic_EventoFolhaPagamento_C varchar(1) NULL,
+    Ic_EventoFolhaPagamento_E varchar(1) NULL,
+    Ic_EventoFolhaPagamento_I varchar(1) NULL,
+    Ic_ExportacaoArquivoFiscal varchar(1) NULL,
+    Ic_FolhaPagamento_A varchar(1) NULL,
+    Ic_FolhaPagamento_C varchar(1) NULL,
+    Ic_FolhaPagamento_E varchar(1) NULL,
+    Ic_FolhaPagamento_I varchar(1) NULL,
+    Ic_GradeComissao_A varchar(1) NULL,
+    Ic_GradeComissao_C varchar(1) NULL,
+    Ic_Haver_C varchar(1) NULL,
+    Ic_Inadimplencia_C varchar(1) NULL,
+    Ic_InformacoesGerenciaisEResultado varchar(1) NULL,
+    Ic_LancamentoPontoProgramaFidelidade_A varchar(1) NULL,
+    Ic_LancamentoPontoProgramaFidelidade_C varchar(1) NULL,
+    Ic_LancamentoPontoProgramaFidelidade_E varchar(1) NULL,
+    Ic_LancamentoPontoProgramaFidelidade_I varchar(1) NULL,
+    Ic_MovimentoCombustivel_C varchar(1) NULL,
+    Ic_NegociacaoPreco_A varchar(1) NULL,
+    Ic_NegociacaoPreco_C varchar(1) NULL,
+    Ic_NegociacaoPreco_E varchar(1) NULL,
+    Ic_NegociacaoPreco_I varchar(1) NULL,
+    Ic_Pagamento_C varchar(1) NULL,
+    Ic_Preco_C varchar(1) NULL,
+    Ic_Recebimento_C varchar(1) NULL,
+    Ic_Receita_A varchar(1) NULL,
+    Ic_Receita_C varchar(1) NULL,
+    Ic_Receita_E varchar(1) NULL,
+    Ic_Receita_I varchar(1) NULL,
+    Ic_ResgateCheque_A varchar(1) NULL,
+    Ic_ResgateCheque_C varchar(1) NULL,
+    Ic_ResgateCheque_E varchar(1) NULL,
+    Ic_ResgateCheque_I varchar(1) NULL,
+    Ic_Resultado_C varchar(1) NULL,
+    Ic_Saque_A varchar(1) NULL,
+    Ic_Saque_C varchar(1) NULL,
+    Ic_Saque_E varchar(1) NULL,
+    Ic_Saque_I varchar(1) NULL,
+    Qt_MaximoDiasPermitidoGerarNfeDeNfce int NULL,
+    Ic_IncluirFechamentoCartao varchar(1) NULL,
+    Ic_AlterarFechamentoCartao varchar(1) NULL,
+    Ic_ConsultarFechamentoCartao varchar(1) NULL,
+    Ic_ExcluirFechamentoCartao varchar(1) NULL,
+    Ic_ExcluirItemDeNfce varchar(1) NULL,
+    Ic_CancelarNfce char(1) NULL,
+    Ic_InutilizarNfce char(1) NULL,
+    Ic_PermitidoInformarDataAberturaCaixaNoGerencial varchar(1) NULL,
+    IdUsuario int NULL,
+    DsHashSenha varchar(32) NULL,
+    IdGrupoUsuario int NULL,
+    NmUsuario varchar(20) NULL,
+    No_CheckSumPAF int NULL
+);
+
+CREATE TABLE UsuarioCliente (
+    Cd_PessoaUsuaria int NULL,
+    Cd_Cliente int NULL,
+    Ds_Email varchar(60) NULL,
+    No_NivelAcesso int NULL,
+    Ds_CriptoSenha varchar(32) NULL,
+    Ic_AlterarSenhaProximoAcesso bit NULL,
+    DsEmail varchar(200) NULL,
+    DsTelefone varchar(59) NULL,
+    IdCliente int NULL,
+    IdUsuarioCliente int NULL,
+    NmUsuarioCliente varchar(20) NULL
+);
+
+CREATE TABLE UsuarioExterno (
+    DsCPF varchar(11) NULL,
+    IdUsuarioExterno int NOT NULL,
+    DsTelefone varchar(11) NULL,
+    PRIMARY KEY (IdUsuarioExterno)
+);
+
+CREATE TABLE Vale (
+    Cd_Caixa int NULL,
+    Cd_Cliente int NULL,
+    Cd_ContaAReceber int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Vale int NOT NULL,
+    Cd_Veiculo varchar(8) NULL,
+    Ds_Cargo varchar(40) NULL,
+    Ds_Vale varchar(300) NULL,
+    Dt_Vale datetime NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Motorista varchar(40) NULL,
+    Nm_PessoaAutorizou varchar(50) NULL,
+    No_RecebimentoContrapartida int NULL,
+    Vl_Vale decimal(18,4) NULL,
+    Cd_CaixaOrigem int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Vale)
+);
+
+CREATE TABLE Veiculo (
+    Cd_Cliente int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_Veiculo varchar(8) NOT NULL,
+    Ds_SituacaoCredito varchar(50) NULL,
+    Fl_AbastecerSomento1VezDia int NULL,
+    Ic_Sincronizado bit NULL,
+    Nm_Cor varchar(30) NULL,
+    Nm_IdCliente varchar(30) NULL,
+    Nm_InfFreAba varchar(64) NULL,
+    Nm_Marca varchar(30) NULL,
+    No_SituacaoCredito int NULL,
+    Tx_DesPag decimal(18,4) NULL,
+    Vl_Limite decimal(18,4) NULL,
+    Cd_CentroDeCustoCliente int NULL,
+    Id int NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_Veiculo)
+);
+
+CREATE TABLE VeiculoTransportador (
+    Cd_VeiculoTransportador int NOT NULL,
+    No_Propriedade int NULL,
+    Ds_Placa varchar(7) NULL,
+    No_TipoVeiculo int NULL,
+    No_TipoRodado int NULL,
+    No_TipoCarroceria int NULL,
+    Qt_TaraKg int NULL,
+    Qt_CapacidadeKg int NULL,
+    Qt_CapacidadeM3 int NULL,
+    Ds_Renavam varchar(11) NULL,
+    Cd_UF int NULL,
+    Ic_Sincronizado bit NULL,
+    PRIMARY KEY (Cd_VeiculoTransportador)
+);
+
+CREATE TABLE VendaCartao (
+    Cd_BandeiraCartao int NULL,
+    Cd_ContaAReceber int NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_VendaCartao int NOT NULL,
+    Dt_Fechamento datetime NULL,
+    Dt_Vencimento datetime NULL,
+    Ic_Fechada bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_Parcela int NULL,
+    No_Recebimento int NULL,
+    Vl_VendaCartao decimal(18,4) NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Cd_VendaCartao)
+);
+
+CREATE TABLE VendaCartaoPorCupomFiscal (
+    Cd_Cartao int NOT NULL,
+    Cd_PessoaUsuaria int NOT NULL,
+    Cd_TipoCartao int NOT NULL,
+    Dt_Aprovacao datetime NULL,
+    Dt_Emissao datetime NOT NULL,
+    Ic_Aprovado bit NULL,
+    Ic_Sincronizado bit NULL,
+    No_CupomFiscal int NOT NULL,
+    No_Impressora int NOT NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_Cartao, Cd_PessoaUsuaria, Cd_TipoCartao, Dt_Emissao, No_CupomFiscal, No_Impressora)
+);

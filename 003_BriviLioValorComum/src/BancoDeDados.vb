@@ -56,7 +56,19 @@ Public Class BancoDeDados
                 _aberturas(Conexao) = QtAberturas - 1
             Else
                 _aberturas.Remove(Conexao)
-                If Conexao.State <> ConnectionState.Closed Then Conexao.Close()
+                If Transactions.Transaction.Current IsNot Nothing Then
+                    ' Under Mono, closing an enlisted connection before its TransactionScope ends
+                    ' makes the commit fail, so it is closed once the transaction has completed.
+                    Dim ConexaoAlistada As DbConnection = Conexao
+                    AddHandler Transactions.Transaction.Current.TransactionCompleted,
+                        Sub()
+                            SyncLock _aberturas
+                                If Not _aberturas.ContainsKey(ConexaoAlistada) Then ConexaoAlistada.Close()
+                            End SyncLock
+                        End Sub
+                ElseIf Conexao.State <> ConnectionState.Closed Then
+                    Conexao.Close()
+                End If
             End If
         End SyncLock
     End Sub

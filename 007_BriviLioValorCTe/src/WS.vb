@@ -27,7 +27,8 @@ Public Class WS
     ''' <returns></returns>
     Public Shared Function Consulta(UF As TipoUF, ByRef Cabecalho As wsCteConsulta.cteCabecMsg, Ambiente As TipoAmbiente, CertificadoSerialNumber As String, CertificadoFileNme As String, CertificadoPassword As String, Contingencia As Boolean) As wsCteConsulta.CteConsultaSoap12Client
 
-        Dim _Client As New wsCteConsulta.CteConsultaSoap12Client(BindingPadrao(), New EndpointAddress(GetURL(UF, TipoServico.Consulta, Ambiente, Contingencia)))
+        Dim Url As String = GetURL(UF, TipoServico.Consulta, Ambiente, Contingencia)
+        Dim _Client As New wsCteConsulta.CteConsultaSoap12Client(BindingPadrao(Url), New EndpointAddress(Url))
 
         _Client.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, CertificadoFileNme, CertificadoPassword)
         Cabecalho.cUF = CInt(UF).ToString
@@ -50,7 +51,8 @@ Public Class WS
     ''' <returns></returns>
     Public Shared Function Inutiliza(UF As TipoUF, ByRef Cabecalho As wsCteInutilizacao.cteCabecMsg, Ambiente As TipoAmbiente, CertificadoSerialNumber As String, CertificadoFileNme As String, CertificadoPassword As String, Contingencia As Boolean) As wsCteInutilizacao.CteInutilizacaoSoap12Client
 
-        Dim _Client As New wsCteInutilizacao.CteInutilizacaoSoap12Client(BindingPadrao(), New EndpointAddress(GetURL(UF, TipoServico.Inutilizacao, Ambiente, Contingencia)))
+        Dim Url As String = GetURL(UF, TipoServico.Inutilizacao, Ambiente, Contingencia)
+        Dim _Client As New wsCteInutilizacao.CteInutilizacaoSoap12Client(BindingPadrao(Url), New EndpointAddress(Url))
 
         _Client.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, CertificadoFileNme, CertificadoPassword)
         Cabecalho.cUF = CInt(UF).ToString
@@ -73,7 +75,8 @@ Public Class WS
     ''' <returns></returns>
     Public Shared Function Recepcao(UF As TipoUF, ByRef Cabecalho As wsCteRecepcao.cteCabecMsg, Ambiente As TipoAmbiente, CertificadoSerialNumber As String, CertificadoFileNme As String, CertificadoPassword As String, Contingencia As Boolean) As wsCteRecepcao.CteRecepcaoSoap12Client
 
-        Dim _Client As New wsCteRecepcao.CteRecepcaoSoap12Client(BindingPadrao(), New EndpointAddress(GetURL(UF, TipoServico.Recepcao, Ambiente, Contingencia)))
+        Dim Url As String = GetURL(UF, TipoServico.Recepcao, Ambiente, Contingencia)
+        Dim _Client As New wsCteRecepcao.CteRecepcaoSoap12Client(BindingPadrao(Url), New EndpointAddress(Url))
 
         _Client.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, CertificadoFileNme, CertificadoPassword)
         Cabecalho.cUF = CInt(UF).ToString
@@ -96,7 +99,8 @@ Public Class WS
     ''' <returns></returns>
     Public Shared Function RecepcaoEvento(UF As TipoUF, ByRef Cabecalho As wsCteRecepcaoEvento.cteCabecMsg, Ambiente As TipoAmbiente, CertificadoSerialNumber As String, CertificadoFileNme As String, CertificadoPassword As String, Contingencia As Boolean) As wsCteRecepcaoEvento.CteRecepcaoEventoSoap12Client
 
-        Dim _Client As New wsCteRecepcaoEvento.CteRecepcaoEventoSoap12Client(BindingPadrao(), New EndpointAddress(GetURL(UF, TipoServico.RecepcaoEvento, Ambiente, Contingencia)))
+        Dim Url As String = GetURL(UF, TipoServico.RecepcaoEvento, Ambiente, Contingencia)
+        Dim _Client As New wsCteRecepcaoEvento.CteRecepcaoEventoSoap12Client(BindingPadrao(Url), New EndpointAddress(Url))
 
         _Client.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, CertificadoFileNme, CertificadoPassword)
         Cabecalho.cUF = CInt(UF).ToString
@@ -119,7 +123,8 @@ Public Class WS
     ''' <returns></returns>
     Public Shared Function RetRecepcao(UF As TipoUF, ByRef Cabecalho As wsCteRetRecepcao.cteCabecMsg, Ambiente As TipoAmbiente, CertificadoSerialNumber As String, CertificadoFileNme As String, CertificadoPassword As String, Contingencia As Boolean) As wsCteRetRecepcao.CteRetRecepcaoSoap12Client
 
-        Dim _Client As New wsCteRetRecepcao.CteRetRecepcaoSoap12Client(BindingPadrao(), New EndpointAddress(GetURL(UF, TipoServico.RetRecepcao, Ambiente, Contingencia)))
+        Dim Url As String = GetURL(UF, TipoServico.RetRecepcao, Ambiente, Contingencia)
+        Dim _Client As New wsCteRetRecepcao.CteRetRecepcaoSoap12Client(BindingPadrao(Url), New EndpointAddress(Url))
 
         _Client.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, CertificadoFileNme, CertificadoPassword)
         Cabecalho.cUF = CInt(UF).ToString
@@ -142,7 +147,8 @@ Public Class WS
     ''' <returns></returns>
     Public Shared Function StatusServico(UF As TipoUF, ByRef Cabecalho As wsCteStatusServico.cteCabecMsg, Ambiente As TipoAmbiente, CertificadoSerialNumber As String, CertificadoFileNme As String, CertificadoPassword As String, Contingencia As Boolean) As wsCteStatusServico.CteStatusServicoSoap12Client
 
-        Dim _Client As New wsCteStatusServico.CteStatusServicoSoap12Client(BindingPadrao(), New EndpointAddress(GetURL(UF, TipoServico.Status, Ambiente, Contingencia)))
+        Dim Url As String = GetURL(UF, TipoServico.Status, Ambiente, Contingencia)
+        Dim _Client As New wsCteStatusServico.CteStatusServicoSoap12Client(BindingPadrao(Url), New EndpointAddress(Url))
 
         _Client.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, CertificadoFileNme, CertificadoPassword)
         Cabecalho.cUF = CInt(UF).ToString
@@ -152,11 +158,15 @@ Public Class WS
 
     End Function
 
-    Private Shared Function BindingPadrao() As Channels.Binding
+    ''' <summary>
+    ''' SOAP 1.2 over https with the client certificate; over plain http when the address (from a
+    ''' setting) is the stand-in on this machine.
+    ''' </summary>
+    Private Shared Function BindingPadrao(Url As String) As Channels.Binding
 
         Dim bindgCustom As New CustomBinding
         bindgCustom.Elements.Add(TextMessageEncodingElement)
-        bindgCustom.Elements.Add(HttpsTransportElement)
+        bindgCustom.Elements.Add(If(Url.StartsWith("https:", StringComparison.OrdinalIgnoreCase), HttpsTransportElement(), New HttpTransportBindingElement()))
         Dim tempoConexao As New TimeSpan(0, 3, 0)
         bindgCustom.CloseTimeout = tempoConexao
         bindgCustom.OpenTimeout = tempoConexao
@@ -207,6 +217,10 @@ Public Class WS
     End Function
 
     Private Shared Function GetURL(UF As TipoUF, Servico As TipoServico, Ambiente As TipoAmbiente, Contingencia As Boolean) As String
+        ' An address in the settings, keyed as the client's folder (wsCteRecepcao, wsCteConsulta...),
+        ' takes the place of SEFAZ's: the stand-in on this machine.
+        Dim Configurado As String = System.Configuration.ConfigurationManager.AppSettings("wsCte" & If(Servico = TipoServico.Status, "StatusServico", Servico.ToString()))
+        If Not String.IsNullOrEmpty(Configurado) Then Return Configurado
         Select Case UF
             Case TipoUF.MG
                 Select Case Ambiente

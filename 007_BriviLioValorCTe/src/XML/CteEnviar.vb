@@ -450,7 +450,7 @@ Namespace XML
                 Dim ValidaXmlInut As New BriviLio.ValorCTe.ValidaXML
                 ValidaXmlInut.Validar(doc.OuterXml(), "inutCTe_v3.00.xsd")
                 Dim retornoXmlCTe As XmlNode = soapRetorno.cteInutilizacaoCT(cabec, doc)
-                Dim Retorno = New retInutCTe()
+                Dim Retorno = New TRetInutCTe()
                 Retorno = Util.Deserializar(Retorno, retornoXmlCTe.OuterXml)
 
                 Return Retorno

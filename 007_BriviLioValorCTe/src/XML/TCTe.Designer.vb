@@ -85,7 +85,7 @@ Namespace XML
             Me.infCte.emit = New TCTeInfCteEmit()
             Me.infCte.emit.CNPJ = Dados.CNPJEmitente.Trim.Replace(".", "").Replace("/", "").Replace("-", "")
             Me.infCte.emit.IE = Dados.IEEmitente.Trim
-            If (Me.infCte.ide.tpAmb = "2") Then
+            If (Me.infCte.ide.tpAmb = TAmb.Item2) Then
                 Me.infCte.emit.xNome = "CT-E EMITIDO EM AMBIENTE DE HOMOLOGACAO - SEM VALOR FISCAL"
             Else
                 Me.infCte.emit.xNome = Util.TrataCaracters(Dados.RazaoSocialEmitente)
@@ -124,7 +124,7 @@ Namespace XML
             Else
                 Me.infCte.[rem].IE = ""
             End If
-            If (Me.infCte.ide.tpAmb = "2") Then
+            If (Me.infCte.ide.tpAmb = TAmb.Item2) Then
                 Me.infCte.[rem].xNome = "CT-E EMITIDO EM AMBIENTE DE HOMOLOGACAO - SEM VALOR FISCAL"
             Else
                 Me.infCte.[rem].xNome = Util.TrataCaracters(Dados.RazaoSocialRemetente)
@@ -161,7 +161,7 @@ Namespace XML
                 Else
                     Me.infCte.exped.IE = ""
                 End If
-                If (Me.infCte.ide.tpAmb = "2") Then
+                If (Me.infCte.ide.tpAmb = TAmb.Item2) Then
                     Me.infCte.exped.xNome = "CT-E EMITIDO EM AMBIENTE DE HOMOLOGACAO - SEM VALOR FISCAL"
                 Else
                     Me.infCte.exped.xNome = Util.TrataCaracters(Dados.RazaoSocialExpedidor)
@@ -203,7 +203,7 @@ Namespace XML
                     Me.infCte.receb.IE = ""
                 End If
 
-                If (Me.infCte.ide.tpAmb = "2") Then
+                If (Me.infCte.ide.tpAmb = TAmb.Item2) Then
                     Me.infCte.receb.xNome = "CT-E EMITIDO EM AMBIENTE DE HOMOLOGACAO - SEM VALOR FISCAL"
                 Else
                     Me.infCte.receb.xNome = Util.TrataCaracters(Dados.RazaoSocialRecebedor)
@@ -242,7 +242,7 @@ Namespace XML
             Else
                 Me.infCte.dest.IE = ""
             End If
-            If (Me.infCte.ide.tpAmb = "2") Then
+            If (Me.infCte.ide.tpAmb = TAmb.Item2) Then
                 Me.infCte.dest.xNome = "CT-E EMITIDO EM AMBIENTE DE HOMOLOGACAO - SEM VALOR FISCAL"
             Else
                 Me.infCte.dest.xNome = Util.TrataCaracters(Dados.RazaoSocialDestinatario)

@@ -1,0 +1,178 @@
+Imports System.IO
+Imports System.Net
+Imports System.Security.Cryptography.X509Certificates
+Imports System.Security.Cryptography.Xml
+Imports System.Xml
+Imports BriviLio.ValorCTe
+Imports BriviLio.ValorCTe.Model
+Imports BriviLio.ValorCTe.XML
+Imports Xunit
+
+Public Class CTeTestes
+    Implements IDisposable
+
+    Private Const NS As String = "http://www.portalfiscal.inf.br/cte"
+    Private ReadOnly Pasta As String = Path.Combine(Path.GetTempPath(), "cte-testes-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly ArquivoPfx As String = Path.Combine(Pasta, "certificado.pfx")
+
+    ''' <summary>
+    ''' A throwaway self-signed certificate (openssl), in a PFX that Mono reads (SHA1/3DES).
+    ''' </summary>
+    Public Sub New()
+        Directory.CreateDirectory(Pasta)
+        Executar("req -x509 -newkey rsa:2048 -nodes -keyout chave.pem -out cert.pem -days 2 -subj /CN=Transportadora")
+        Executar("pkcs12 -export -in cert.pem -inkey chave.pem -out certificado.pfx -passout pass:senha -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1")
+    End Sub
+
+    Private Sub Executar(ByVal Argumentos As String)
+        Dim info As New ProcessStartInfo("openssl", Argumentos) With {.WorkingDirectory = Pasta, .UseShellExecute = False, .RedirectStandardError = True}
+        Using p As Process = Process.Start(info)
+            p.StandardError.ReadToEnd()
+            p.WaitForExit()
+        End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Pasta, True)
+    End Sub
+
+    Private Shared Function Conhecimento(ByVal Ambiente As TipoAmbiente) As DadosConhecimento
+        Dim d As New DadosConhecimento With {
+            .TAmb = Ambiente, .CFOP = 5353, .NaturezaOperacao = "Prestação de serviço de transporte", .Serie = "1", .NumeroCTe = 123, .cCT = 12345678,
+            .DataHoraEmissao = New Date(2024, 5, 10, 14, 30, 0), .TipoEmissao = TCTeInfCteIdeTpEmis.Normal,
+            .CodigoMunicipioEmissao = "3106200", .DescricaoMunicipioEmissao = "Belo Horizonte",
+            .CodigoMunicipioInicio = "3106200", .DescricaoMunicioInicio = "Belo Horizonte", .UFInicio = "MG",
+            .CodigoMunicipioFim = "3550308", .DescricaoMunicioFim = "São Paulo", .UFFim = "SP",
+            .Tomador = TCTeInfCteIdeToma3Toma.Destinatario, .Situacao_Tributaria = "00",
+            .CNPJEmitente = "11.222.333/0001-81", .IEEmitente = "0012345670011", .RazaoSocialEmitente = "Transportes Teste Ltda",
+            .LogradouroEmitente = "Rua A", .LogradouroNumeroEmitente = "10", .BairroEmitente = "Centro", .CodigoMunicipioEmitente = "3106200",
+            .DescricaoMunicioEmitente = "Belo Horizonte", .CEPEmitente = "30110000", .UFEmitente = "MG",
+            .CNPJCPFRemetente = "12345678909", .RazaoSocialRemetente = "Fulano de Tal", .LogradouroRemetente = "Rua B", .LogradouroNumeroRemetente = "20",
+            .BairroRemetente = "Savassi", .CodigoMunicipioRemetente = "3106200", .DescricaoMunicioRemetente = "Belo Horizonte", .UFRemetente = "MG",
+            .CNPJCPFDestinatario = "44.555.666/0001-72", .IEDestinatario = "123456789", .RazaoSocialDestinatario = "Distribuidora Destino SA",
+            .LogradouroDestinatario = "Av. C", .LogradouroNumeroDestinatario = "30", .BairroDestinatario = "Lapa", .CodigoMunicipioDestinatario = "3550308",
+            .DescricaoMunicioDestinatario = "São Paulo", .UFDestinatario = "SP",
+            .ValorTotal = 1500D, .ValorRecebido = 1500D, .DescricaoServicos = "Frete peso", .ValorServico = 1500D,
+            .PercentualDaAliquota = 12D, .BaseCalcIcms = 1500D, .ValorICMS = 180D,
+            .ValorCarga = 25000.5D, .ProdutoPredominante = "Oleo diesel", .TipoMedida = "PESO BRUTO", .PesoCarga = 1200.5D,
+            .UnidadeMedida = TCTeInfCteInfCTeNormInfCargaInfQCUnid.LITROS, .TipoMedida2 = "VOLUME", .QuantidadeCarga = 1500,
+            .ChavesAcessoNFe = New List(Of String) From {"31240511222333000181550010000004561123456780"},
+            .RNTC = "12345678", .DataPrevisaoEntrega = "15/05/2024"}
+        Return d
+    End Function
+
+    Private Shared Function Texto(ByVal Documento As XmlDocument, ByVal Caminho As String) As String
+        Dim prefixos As New XmlNamespaceManager(Documento.NameTable)
+        prefixos.AddNamespace("c", NS)
+        Return Documento.SelectSingleNode(Caminho, prefixos).InnerText
+    End Function
+
+    ''' <summary>
+    ''' The job as CTeBO._enviarParaSefaz does it: a signed CT-e from DadosConhecimento in an enviCTe
+    ''' batch, sent to SEFAZ (here a stand-in on this machine, see App.config) and its answer read.
+    ''' The document SEFAZ received is read back: fields and a signature that checks.
+    ''' </summary>
+    <Fact>
+    Public Sub CTeAssinadoEnviadoNoLote()
+        Dim xmlCT As New TCTe(TipoUF.MG, Conhecimento(TipoAmbiente.Homologacao), "", ArquivoPfx, "senha")
+        Dim enviCT As New TEnviCTe("123", TipoUF.MG, TipoAmbiente.Homologacao, "", ArquivoPfx, "senha")
+        Assert.True(enviCT.AddCTE(xmlCT))
+
+        Dim ouvinte As New HttpListener()
+        ouvinte.Prefixes.Add("http://127.0.0.1:18457/cte/services/")
+        ouvinte.Start()
+        Dim recebido As Task(Of String) = Task.Run(Function() Responder(ouvinte))
+        Dim retorno As TRetEnviCTe
+        Try
+            retorno = enviCT.Enviar(False)
+        Finally
+            ouvinte.Stop()
+        End Try
+
+        Assert.Equal("103", retorno.cStat)
+        Assert.Equal("311000000012345", retorno.infRec.nRec)
+
+        Dim soap As New XmlDocument()
+        soap.LoadXml(recebido.Result)
+        Dim lote As XmlNode = soap.GetElementsByTagName("enviCTe", NS)(0)
+        Assert.Equal("cteDadosMsg", lote.ParentNode.LocalName)
+        Dim doc As New XmlDocument()
+        doc.LoadXml(lote.OuterXml)
+
+        Assert.Equal("123", Texto(doc, "/c:enviCTe/c:idLote"))
+        Assert.Equal("CTe31240511222333000181570010000001231123456783", doc.SelectSingleNode("//*[local-name()='infCte']/@Id").Value)
+        Assert.Equal("2", Texto(doc, "//c:ide/c:tpAmb"))
+        Assert.Equal("CT-E EMITIDO EM AMBIENTE DE HOMOLOGACAO - SEM VALOR FISCAL", Texto(doc, "//c:dest/c:xNome"))
+        Assert.Equal("44555666000172", Texto(doc, "//c:dest/c:CNPJ"))
+        Assert.Equal("12345678909", Texto(doc, "//c:rem/c:CPF"))
+        Assert.Equal("1500.00", Texto(doc, "//c:vPrest/c:vTPrest"))
+        Assert.Equal("180.00", Texto(doc, "//c:ICMS00/c:vICMS"))
+        Assert.Equal("04", Texto(doc, "//c:infQ[2]/c:cUnid"))
+        Assert.Equal("12345678", Texto(doc, "//c:infModal/c:rodo/c:RNTRC"))
+
+        Dim assinatura As XmlElement = CType(doc.GetElementsByTagName("Signature", SignedXml.XmlDsigNamespaceUrl)(0), XmlElement)
+        Assert.Equal("CTe", assinatura.ParentNode.LocalName)
+        Dim conferencia As New SignedXml(doc)
+        conferencia.LoadXml(assinatura)
+        Assert.True(conferencia.CheckSignature(New X509Certificate2(ArquivoPfx, "senha"), True))
+    End Sub
+
+    ''' <summary>
+    ''' SEFAZ's side of one exchange: keeps the SOAP request and answers "lote recebido".
+    ''' </summary>
+    Private Shared Function Responder(ByVal Ouvinte As HttpListener) As String
+        Dim contexto As HttpListenerContext = Ouvinte.GetContext()
+        Dim pedido As String = New StreamReader(contexto.Request.InputStream).ReadToEnd()
+        Dim resposta As Byte() = Text.Encoding.UTF8.GetBytes(
+            "<soap12:Envelope xmlns:soap12=""http://www.w3.org/2003/05/soap-envelope""><soap12:Header>" &
+            "<cteCabecMsg xmlns=""http://www.portalfiscal.inf.br/cte/wsdl/CteRecepcao""><cUF>31</cUF><versaoDados>3.00</versaoDados></cteCabecMsg>" &
+            "</soap12:Header><soap12:Body><cteRecepcaoLoteResult xmlns=""http://www.portalfiscal.inf.br/cte/wsdl/CteRecepcao"">" &
+            "<retEnviCte versao=""3.00"" xmlns=""http://www.portalfiscal.inf.br/cte""><tpAmb>2</tpAmb><cUF>31</cUF><verAplic>MG-3.00</verAplic>" &
+            "<cStat>103</cStat><xMotivo>Lote recebido com sucesso</xMotivo><infRec><nRec>311000000012345</nRec>" &
+            "<dhRecbto>2024-05-10T14:30:05-03:00</dhRecbto><tMed>1</tMed></infRec></retEnviCte></cteRecepcaoLoteResult></soap12:Body></soap12:Envelope>")
+        contexto.Response.ContentType = "application/soap+xml; charset=utf-8"
+        contexto.Response.OutputStream.Write(resposta, 0, resposta.Length)
+        contexto.Response.Close()
+        Return pedido
+    End Function
+
+    ''' <summary>
+    ''' In production the real names go out and the QR code says tpAmb=1.
+    ''' </summary>
+    <Fact>
+    Public Sub EmProducaoLevaOsNomesReais()
+        Dim doc As XmlDocument = New TCTe(TipoUF.MG, Conhecimento(TipoAmbiente.Producao), "", ArquivoPfx, "senha").GetXML()
+
+        Assert.Equal("1", Texto(doc, "//c:ide/c:tpAmb"))
+        Assert.Equal("Distribuidora Destino SA", Texto(doc, "//c:dest/c:xNome"))
+        Assert.EndsWith("&tpAmb=1", Texto(doc, "//c:infCTeSupl/c:qrCodCTe"))
+    End Sub
+
+    ''' <summary>
+    ''' Access key: cUF, AAMM, CNPJ, model 57, series, number, emission type, cCT and the module-11
+    ''' digit (worked out by hand for these values).
+    ''' </summary>
+    <Fact>
+    Public Sub ChaveDeAcessoComDigitoEContingencia()
+        Dim emissao As New Date(2024, 5, 10)
+        Assert.Equal("31240511222333000181570010000001231123456783", Util.GetChaveAcesso(31, emissao, "11222333000181", "1", "123", TCTeInfCteIdeTpEmis.Normal, 12345678))
+        Assert.Equal("31240511222333000181570010000001238123456780", Util.GetChaveAcesso(31, emissao, "11222333000181", "1", "123", TCTeInfCteIdeTpEmis.SVCSP, 12345678))
+    End Sub
+
+    ''' <summary>
+    ''' The correction letter (DaCCe) is printed from the sent event and SEFAZ's answer.
+    ''' </summary>
+    <Fact>
+    Public Sub CartaDeCorrecaoEmPdf()
+        Dim correcoes As New List(Of evCCeCTeInfCorrecao) From {New evCCeCTeInfCorrecao With {.grupoAlterado = "rem", .campoAlterado = "nro", .valorAlterado = "170", .nroItemAlterado = "1"}}
+        Dim envio As New TEvento With {.infEvento = New TEventoInfEvento With {.CNPJ = "11222333000181",
+            .detEvento = New TEventoInfEventoDetEvento With {.Any = New evCCeCTe(correcoes).GetXML().DocumentElement}}}
+        Dim retorno As New TRetEvento With {.infEvento = New TRetEventoInfEvento With {.cStat = "135", .nProt = "131240000000001",
+            .dhRegEvento = "2024-05-11T10:00:00-03:00", .chCTe = "31240511222333000181570010000001231123456783"}}
+
+        Dim pdf As Byte() = New PDF.CartaDeCorrecao().GetCCe(envio, retorno, "Distribuidora Destino SA", 123, 1, New Date(2024, 5, 10))
+
+        Assert.Equal(1, New iTextSharp.text.pdf.PdfReader(pdf).NumberOfPages)
+    End Sub
+
+End Class

@@ -6493,6 +6493,14 @@ Public Class Enumerador
         Exclusao = 4
         Cancelamento = 5
         IncluindoItem = 6
+        ' Outros nomes com que as partes chamam a inclusão e a alteração.
+        Incluir = Inclusao
+        Incluindo = Inclusao
+        edInsert = Inclusao
+        Alterar = Alteracao
+        Alterando = Alteracao
+        Editando = Alteracao
+        edUpdate = Alteracao
     End Enum
 
     Enum TipoKardex

@@ -122,8 +122,8 @@ Public Class AdministradoraCartaoEDIDALSqlServer
         cmdSQL.Parameters("@NmAdministradoraCartao").Value = String.Empty
       End If
       'NoLeiauteImportacao - int(10)
-      If Not IsDBNull(.NoLeiauteImportacao) Then
-        cmdSQL.Parameters("@NoLeiauteImportacao").Value = .NoLeiauteImportacao
+      If Not IsDBNull(.NoLeiauteImportacaoEDI) Then
+        cmdSQL.Parameters("@NoLeiauteImportacao").Value = .NoLeiauteImportacaoEDI
       Else
         cmdSQL.Parameters("@NoLeiauteImportacao").Value = Convert.DBNull
       End If
@@ -167,8 +167,8 @@ Public Class AdministradoraCartaoEDIDALSqlServer
         cmdSQL.Parameters("@NmAdministradoraCartao").Value = String.Empty
       End If
       'NoLeiauteImportacao - int(10)
-      If Not IsDBNull(.NoLeiauteImportacao) Then
-        cmdSQL.Parameters("@NoLeiauteImportacao").Value = .NoLeiauteImportacao
+      If Not IsDBNull(.NoLeiauteImportacaoEDI) Then
+        cmdSQL.Parameters("@NoLeiauteImportacao").Value = .NoLeiauteImportacaoEDI
       Else
         cmdSQL.Parameters("@NoLeiauteImportacao").Value = Convert.DBNull
       End If

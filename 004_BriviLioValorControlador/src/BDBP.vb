@@ -34,7 +34,7 @@ Public Class BDBP
             Me.BDados.AbrirConexao()
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Exception.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             leitor = BDAL._consultar(Me.BDados, IdBD, IdCliente, NmFantasiaCliente)
@@ -86,7 +86,7 @@ Public Class BDBP
             Me.BDados.AbrirConexao()
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Exception.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             leitor = BDAL._obter(Me.BDados, IdBD)
@@ -134,7 +134,7 @@ Public Class BDBP
             Me.BDados.AbrirConexao()
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Exception.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             leitor = BDAL._consultar(Me.BDados, IdBD, IdCliente, NmFantasiaCliente)
@@ -186,7 +186,7 @@ Public Class BDBP
             Me.BDados.AbrirConexao()
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Exception.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             leitor = BDAL._obter(Me.BDados, IdBD)
@@ -231,7 +231,7 @@ Public Class BDBP
             Me.BDados.AbrirConexao()
 
             If Not _acessoPermitido("Alterar") Then
-                Throw New Exception.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
 
             Me.BDados.FecharConexao()
@@ -260,7 +260,7 @@ Public Class BDBP
             Me.BDados.AbrirConexao()
 
             If Not _acessoPermitido("Alterar") Then
-                Throw New Exception.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
 
             Me.BDados.FecharConexao()
@@ -282,7 +282,7 @@ Public Class BDBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Exception.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             Return New BDBO(Me.BDados)
         Catch ex As Exception
@@ -296,7 +296,7 @@ Public Class BDBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Incluir") Then
-                Throw New Exception.ErroGenericoException("Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
             BD.DefinirBDados(Me.BDados)
             Return BD._incluir()
@@ -311,7 +311,7 @@ Public Class BDBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Exception.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             BD.DefinirBDados(Me.BDados)
             BD._alterar()
@@ -326,7 +326,7 @@ Public Class BDBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Excluir") Then
-                Throw New Exception.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
 
             Me.BDados.FecharConexao()
@@ -351,7 +351,7 @@ Public Class BDBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Excluir") Then
-                Throw New Exception.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
 
             Me.BDados.FecharConexao()
@@ -384,7 +384,7 @@ Public Class BDBP
             Case "Alterar" : Permitido = True
             Case "Excluir" : Permitido = True
             Case "Imprimir" : Permitido = True
-            Case Else : Throw New Exception.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+            Case Else : Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
         End Select
         Return Permitido
     End Function

@@ -863,7 +863,7 @@ Public Class ConexaoBO
   ''' </summary>
   Private Sub _validar()
     Dim daConexao As IConexaoDAL = FabricaDeDados.FabricarConexaoDAL()
-    Dim lista As New List(Of Comum.ExceptionValidacaoVO)
+    Dim lista As New List(Of ExceptionValidacaoVO)
     Dim erroEncontrado As Boolean = False
     Dim noCheckSumBanco As Integer
 
@@ -873,38 +873,38 @@ Public Class ConexaoBO
     If Me.NoEdicaoObjeto = Enumerador.TipoEdicao.Alterando Then
       noCheckSumBanco = daConexao._obterNoCheckSum(BDados, Me.IdConexao)
       If noCheckSumBanco <> Me.NoCheckSum Then
-        lista.Add(New Comum.ExceptionValidacaoVO("IdConexao", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
+        lista.Add(New ExceptionValidacaoVO("IdConexao", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
         erroEncontrado = True
       End If
     End If
 
     ' IdConexao is required even for inserts. _incluir fills it from the DAL first when it is 0.
-    If IdConexao = 0 Then lista.Add(New Comum.ExceptionValidacaoVO("IdConexao", "Obrigatório")) : erroEncontrado = True
-    If IdModuloSistema = 0 Then lista.Add(New Comum.ExceptionValidacaoVO("IdModuloSistema", "Obrigatório")) : erroEncontrado = True
+    If IdConexao = 0 Then lista.Add(New ExceptionValidacaoVO("IdConexao", "Obrigatório")) : erroEncontrado = True
+    If IdModuloSistema = 0 Then lista.Add(New ExceptionValidacaoVO("IdModuloSistema", "Obrigatório")) : erroEncontrado = True
     ' When IdModuloSistema is 14, a web-service URL is required instead of IdBD. For every other
     ' module, IdBD is required and the URL is not checked.
     If IdModuloSistema = 14 Then
-      If DsUrlServicoWeb = String.Empty Then lista.Add(New Comum.ExceptionValidacaoVO("DsUrlServicoWeb", "Obrigatório")) : erroEncontrado = True
+      If DsUrlServicoWeb = String.Empty Then lista.Add(New ExceptionValidacaoVO("DsUrlServicoWeb", "Obrigatório")) : erroEncontrado = True
     Else
-      If IdBD = 0 Then lista.Add(New Comum.ExceptionValidacaoVO("IdBD", "Obrigatório")) : erroEncontrado = True
+      If IdBD = 0 Then lista.Add(New ExceptionValidacaoVO("IdBD", "Obrigatório")) : erroEncontrado = True
     End If
 
-    If CdPessoaUsuaria = 0 Then lista.Add(New Comum.ExceptionValidacaoVO("CdPessoaUsuaria", "Obrigatório")) : erroEncontrado = True
+    If CdPessoaUsuaria = 0 Then lista.Add(New ExceptionValidacaoVO("CdPessoaUsuaria", "Obrigatório")) : erroEncontrado = True
     ' A NoTipoConexao of 1 requires IdDispositivo, and 2 requires IdUsuarioExterno. Any other
     ' nonzero type requires neither.
     If NoTipoConexao = 0 Then
-      lista.Add(New Comum.ExceptionValidacaoVO("NoTipoConexao", "Obrigatório"))
+      lista.Add(New ExceptionValidacaoVO("NoTipoConexao", "Obrigatório"))
       erroEncontrado = True
     Else
       If NoTipoConexao = 1 Then ' Dispositivo
-        If IdDispositivo = 0 Then lista.Add(New Comum.ExceptionValidacaoVO("IdDispositivo", "Obrigatório")) : erroEncontrado = True
+        If IdDispositivo = 0 Then lista.Add(New ExceptionValidacaoVO("IdDispositivo", "Obrigatório")) : erroEncontrado = True
       ElseIf NoTipoConexao = 2 Then 'Usuário externo
-        If IdUsuarioExterno = 0 Then lista.Add(New Comum.ExceptionValidacaoVO("NmEstanciaBD", "Obrigatório")) : erroEncontrado = True
+        If IdUsuarioExterno = 0 Then lista.Add(New ExceptionValidacaoVO("NmEstanciaBD", "Obrigatório")) : erroEncontrado = True
       End If
     End If
     ' All failures are collected first, so a single ErroValidacaoException reports every missing
     ' field at once rather than only the first.
-    If erroEncontrado = True Then Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da {0}", IdConexao.ToString), Nothing, lista)
+    If erroEncontrado = True Then Throw New ErroValidacaoException(String.Format("Erro na validação da {0}", IdConexao.ToString), Nothing, lista)
   End Sub
 
 #End Region

@@ -2,6 +2,7 @@ Imports System.Data
 Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports BriviLio.Valor.Comum.Conversor
+Imports BriviLio.Valor.Controlador.ConexaoDALSQL
 
 ''' <summary>
 ''' SQL Server implementation of IConexaoDAL. Every method runs on the connection held by BDados

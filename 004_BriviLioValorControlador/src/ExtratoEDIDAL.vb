@@ -25,7 +25,7 @@ Public Class ExtratoEDIDAL
     ''' numbers and 1/1/0001 for dates. A field tested with IsDBNull is sent as it is unless it is
     ''' DBNull.Value, so a zero there goes through as zero.
     ''' </summary>
-    Public Sub _incluirArquivoEDI(ByRef BDados As BancoDeDados, ByRef ArquivoEDIBO As ExtratoEDIBOArquivoEDIBO)
+    Public Sub _incluirArquivoEDI(ByRef BDados As BancoDeDados, ByRef ArquivoEDIBO As ExtratoEDIBOArquivoEDIBO) Implements IExtratoEDIDAL._incluirArquivoEDI
 
         '// Obtém o comando de inserção
         Dim _comando As Common.DbCommand = Me._consultarComandoIncluirArquivoEDI(BDados.Conexao)
@@ -81,7 +81,7 @@ Public Class ExtratoEDIDAL
 
     End Sub
 
-    Public Sub _alterarArquivoEDI(ByRef BDados As BancoDeDados, ByRef ArquivoEDIBO As ExtratoEDIBOArquivoEDIBO)
+    Public Sub _alterarArquivoEDI(ByRef BDados As BancoDeDados, ByRef ArquivoEDIBO As ExtratoEDIBOArquivoEDIBO) Implements IExtratoEDIDAL._alterarArquivoEDI
 
         '// Obtém o comando de atualização
         Dim _comando As Common.DbCommand = Me._consultarComandoAtualizarArquivoEDI(BDados.Conexao)
@@ -128,7 +128,7 @@ Public Class ExtratoEDIDAL
     ''' parameter here; a placeholder without one makes SQL Server reject the statement. A field at
     ''' its default (0, an unset date, or an empty name) adds no parameter.
     ''' </summary>
-    Public Sub _atualizarArquivoEDI(ByRef BDados As BancoDeDados, ByVal ArquivoEDIBO As ExtratoEDIBOArquivoEDIBO)
+    Public Sub _atualizarArquivoEDI(ByRef BDados As BancoDeDados, ByVal ArquivoEDIBO As ExtratoEDIBOArquivoEDIBO) Implements IExtratoEDIDAL._atualizarArquivoEDI
 
         Dim sSQL As String = ExtratoEDIDALSqlServer._atualizarArquivoEDISQL(ArquivoEDIBO.IdAdministradoraCartao, _
                                             ArquivoEDIBO.NoEstabelecimento, _
@@ -362,7 +362,7 @@ Public Class ExtratoEDIDAL
     ''' ExecuteNonQuery's result. That result is the number of affected rows, or -1 when the
     ''' statement reports no count. No CommandTimeout is set, so the 30-second default applies.
     ''' </summary>
-    Public Function _GerarComprovantesGeradosDeVendas(ByRef BDados As BancoDeDados, ArquivoEDIBO As ExtratoEDIBOArquivoEDIBO) As Integer
+    Public Function _GerarComprovantesGeradosDeVendas(ByRef BDados As BancoDeDados, ArquivoEDIBO As ExtratoEDIBOArquivoEDIBO) As Integer Implements IExtratoEDIDAL._GerarComprovantesGeradosDeVendas
 
         Dim _comando As Common.DbCommand = _obterSQLInsertComprovantesGeradosDeVendas(BDados.Conexao)
 
@@ -1118,7 +1118,7 @@ Public Class ExtratoEDIDAL
     ''' parameter here, or the statement is rejected.
     ''' </summary>
     Public Function _obterNoCheckSum(ByRef BDados As BancoDeDados, ByRef IdAdministradoraCartao As Integer, ByRef IdAjusteEDI As Integer, ByRef IdArquivoEDI As Integer,
-                                     ByRef IdResumoDeVenda As Integer, ByRef IdTipoAjusteEDI As Integer, ByRef NoEstabelecimento As Integer) As Integer
+                                     ByRef IdResumoDeVenda As Integer, ByRef IdTipoAjusteEDI As Integer, ByRef NoEstabelecimento As Integer) As Integer Implements IExtratoEDIDAL._obterNoCheckSum
 
         Dim sSQL As String = AjusteEDIDALSQL._obterNoCheckSumSQLSelect(IdAdministradoraCartao, IdAjusteEDI, IdArquivoEDI, IdResumoDeVenda, IdTipoAjusteEDI, NoEstabelecimento)
         Dim _comando As New SqlCommand(sSQL, BDados.Conexao)
@@ -1419,7 +1419,7 @@ Public Class ExtratoEDIDAL
     ''' stored. Any positive scalar means true. An empty result converts to 0 and gives false, while
     ''' a DBNull scalar throws on the conversion to Long.
     ''' </summary>
-    Public Function _verificaSeRegistroExiste(ByRef BDados As BancoDeDados, ByVal DtTransacao As Date, ByVal DsLoja As String, ByVal NoTransacaoTefHouse As Long) As Boolean
+    Public Function _verificaSeRegistroExiste(ByRef BDados As BancoDeDados, ByVal DtTransacao As Date, ByVal DsLoja As String, ByVal NoTransacaoTefHouse As Long) As Boolean Implements IExtratoEDIDAL._verificaSeRegistroExiste
         Dim sSQL As String = ExtratoEDIDALSqlServer._verificaSeRegistroExisteSQL()
         Dim _comando As New SqlCommand(sSQL, BDados.Conexao)
 

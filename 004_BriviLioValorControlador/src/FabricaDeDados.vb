@@ -1,6 +1,6 @@
 Imports BriviLio.Valor.Comum
 Imports BriviLio.Valor.Comum.Enumerador
-Imports BriviLio.Valor.Comum.Cripto
+Imports BriviLio.Valor.Comum.Seguranca
 Imports System.Transactions
 Imports System.Data.Common
 Imports System.Data.SqlClient

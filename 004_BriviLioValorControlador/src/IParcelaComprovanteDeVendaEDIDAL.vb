@@ -7,12 +7,11 @@ Imports System.Runtime.InteropServices
 Public Interface IParcelaComprovanteDeVendaEDIDAL
     Function _consultarIdentificador(ByRef BDados As BancoDeDados) As Integer
     ''' <summary>
-    ''' DtCreditoParcela is made optional through attributes; when omitted it arrives as a DateTime
-    ''' of zero ticks (DateTime.MinValue). Omitted integer filters arrive as 0.
+    ''' When omitted, DtCreditoParcela arrives as a DateTime of zero ticks (DateTime.MinValue).
+    ''' Omitted integer filters arrive as 0.
     ''' </summary>
     Function _consultar(ByRef BDados As BancoDeDados,
-                        <[Optional](), DateTimeConstant(0)>
-                        ByVal DtCreditoParcela As DateTime,
+                        Optional ByVal DtCreditoParcela As DateTime = Nothing,
                         Optional ByVal IdAdministradoraCartao As Integer = 0,
                         Optional ByVal IdArquivoEDI As Integer = 0,
                         Optional ByVal IdComprovanteVenda As Integer = 0,

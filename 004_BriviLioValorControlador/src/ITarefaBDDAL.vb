@@ -7,15 +7,12 @@ Imports System.Runtime.InteropServices
 Public Interface ITarefaBDDAL
     Function _consultarIdentificador(ByRef BDados As BancoDeDados) As Integer
     ''' <summary>
-    ''' IdTarefaBD and DtConclusao are made optional through attributes. When omitted they arrive as
-    ''' 0 and as a DateTime of zero ticks (DateTime.MinValue). IcConcluido defaults to -1, so
-    ''' omission differs from 0.
+    ''' When omitted, IdTarefaBD and DtConclusao arrive as 0 and as a DateTime of zero ticks
+    ''' (DateTime.MinValue). IcConcluido defaults to -1, so omission differs from 0.
     ''' </summary>
     Function _consultar(ByRef BDados As BancoDeDados,
-                        <[Optional](), DefaultParameterValue(0)>
-                        ByVal IdTarefaBD As Integer,
-                        <[Optional](), DateTimeConstant(0)>
-                        ByVal DtConclusao As DateTime,
+                        Optional ByVal IdTarefaBD As Integer = 0,
+                        Optional ByVal DtConclusao As DateTime = Nothing,
                         Optional ByVal IcConcluido As Integer = -1,
                         Optional ByVal IdBD As Integer = 0,
                         Optional ByVal IdCliente As Integer = 0) As System.Data.Common.DbDataReader

@@ -60,7 +60,7 @@ Public Class LogBackupBP
 			BDados.AbrirConexao()
 
 			If Not _acessoPermitido("Consultar") Then
-				Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+				Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 			End If
 
 
@@ -119,7 +119,7 @@ Public Class LogBackupBP
 			BDados.AbrirConexao()
 
 			If Not _acessoPermitido("Consultar") Then
-				Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+				Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 			End If
 
 
@@ -167,7 +167,7 @@ Public Class LogBackupBP
 		Try
 
 			If Not _acessoPermitido("Consultar") Then
-				Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+				Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 			End If
 
 
@@ -216,7 +216,7 @@ Public Class LogBackupBP
 		Try
 
 			If Not _acessoPermitido("Consultar") Then
-				Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+				Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 			End If
 
 
@@ -257,7 +257,7 @@ Public Class LogBackupBP
 			BDados.AbrirConexao()
 
 			If Not _acessoPermitido("Alterar") Then
-				Throw New Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+				Throw New ErroGenericoException("Usuário não tem permissão para salvar")
 			End If
 
 			' The connection is closed after the permission check and reopened inside the scope so
@@ -304,7 +304,7 @@ Public Class LogBackupBP
 			BDados.AbrirConexao()
 
 			If Not _acessoPermitido("Alterar") Then
-				Throw New Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+				Throw New ErroGenericoException("Usuário não tem permissão para salvar")
 			End If
 
 			Me.BDados.FecharConexao()
@@ -339,7 +339,7 @@ Public Class LogBackupBP
 			' closes the connection after the object is built, so the returned object holds BDados
 			' while it is closed.
 			If Not _acessoPermitido("Alterar") Then
-				Throw New Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+				Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
 			End If
 			Return New LogBackupBO(BDados)
 
@@ -361,7 +361,7 @@ Public Class LogBackupBP
 			BDados.AbrirConexao()
 
 			If Not _acessoPermitido("Incluir") Then
-				Throw New Comum.ErroGenericoException("Usuário não tem permissão para Incluir")
+				Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
 			End If
 			LogBackup.DefinirBDados(BDados)
 			' Returns whatever _incluir returns. This runs on the plain connection without a
@@ -386,7 +386,7 @@ Public Class LogBackupBP
 			BDados.AbrirConexao()
 
 			If Not _acessoPermitido("Alterar") Then
-				Throw New Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+				Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
 			End If
 			LogBackup.DefinirBDados(BDados)
 			' Runs without a TransactionScope, unlike Salvar.
@@ -408,7 +408,7 @@ Public Class LogBackupBP
 			BDados.AbrirConexao()
 
 			If Not _acessoPermitido("Excluir") Then
-				Throw New Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+				Throw New ErroGenericoException("Usuário não tem permissão para excluir")
 			End If
 			Me.BDados.FecharConexao()
 			Dim oTransacao As TransactionScope
@@ -442,7 +442,7 @@ Public Class LogBackupBP
 			BDados.AbrirConexao()
 
 			If Not _acessoPermitido("Excluir") Then
-				Throw New Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+				Throw New ErroGenericoException("Usuário não tem permissão para excluir")
 			End If
 
 			Me.BDados.FecharConexao()
@@ -491,7 +491,7 @@ Public Class LogBackupBP
 			Case "Imprimir"
 				acessoPermitido = True
 			Case Else
-				Throw New Comum.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+				Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
 		End Select
 
 		Return acessoPermitido

@@ -32,7 +32,7 @@ Public Class TipoCapturaEDIBP
         Try
             BDados.AbrirConexao()
             If _acessoPermitido("Consultar") = False Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             _DR = _TipoCapturaEDIDAL._consultar(BDados, DsTipoCaptura, IdTipoCaptura)
             Do While _DR.Read
@@ -61,7 +61,7 @@ Public Class TipoCapturaEDIBP
         Try
             BDados.AbrirConexao()
             If _acessoPermitido("Consultar") = False Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             _DR = _TipoCapturaEDIDAL._obter(BDados)
             If _DR.Read Then
@@ -89,7 +89,7 @@ Public Class TipoCapturaEDIBP
         Dim _ListaTipoCapturaEDIBO As New List(Of TipoCapturaEDIBO)
         Try
             If _acessoPermitido("Consultar") = False Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             _DR = _TipoCapturaEDIDAL._consultar(BDados, DsTipoCaptura, IdTipoCaptura)
             Do While _DR.Read
@@ -116,7 +116,7 @@ Public Class TipoCapturaEDIBP
         Dim _TipoCapturaEDIBO As TipoCapturaEDIBO = Nothing
         Try
             If _acessoPermitido("Consultar") = False Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             _DR = _TipoCapturaEDIDAL._obter(BDados)
             If _DR.Read Then
@@ -139,7 +139,7 @@ Public Class TipoCapturaEDIBP
     Public Sub Salvar(ByRef TipoCapturaEDIBO As List(Of TipoCapturaEDIBO))
         Try
             BDados.AbrirConexao()
-            If _acessoPermitido("Alterar") = False Then Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para salvar")
+            If _acessoPermitido("Alterar") = False Then Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             BDados.FecharConexao()
             Using _Tr As New TransactionScope(TransactionScopeOption.RequiresNew)
                 BDados.AbrirConexao()
@@ -160,7 +160,7 @@ Public Class TipoCapturaEDIBP
     Public Sub Salvar(ByRef TipoCapturaEDIBO As TipoCapturaEDIBO)
         Try
             BDados.AbrirConexao()
-            If _acessoPermitido("Alterar") = False Then Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para salvar")
+            If _acessoPermitido("Alterar") = False Then Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             BDados.FecharConexao()
 
             Using _Tr As New TransactionScope(TransactionScopeOption.RequiresNew)
@@ -178,7 +178,7 @@ Public Class TipoCapturaEDIBP
     Public Function Novo() As TipoCapturaEDIBO
         Try
             BDados.AbrirConexao()
-            If _acessoPermitido("Alterar") = False Then Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para Alterar")
+            If _acessoPermitido("Alterar") = False Then Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             Return New TipoCapturaEDIBO(BDados)
         Catch ex As Exception
             Throw ex
@@ -190,7 +190,7 @@ Public Class TipoCapturaEDIBP
     Public Function Incluir(ByRef TipoCapturaEDI As TipoCapturaEDIBO) As Int32
         Try
             BDados.AbrirConexao()
-            If _acessoPermitido("Incluir") = False Then Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para Incluir")
+            If _acessoPermitido("Incluir") = False Then Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             TipoCapturaEDI.DefinirBDados(BDados)
             Return TipoCapturaEDI._incluir
         Catch ex As Exception
@@ -202,7 +202,7 @@ Public Class TipoCapturaEDIBP
     Public Sub Alterar(ByRef TipoCapturaEDI As TipoCapturaEDIBO)
         Try
             BDados.AbrirConexao()
-            If _acessoPermitido("Alterar") = False Then Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para Alterar")
+            If _acessoPermitido("Alterar") = False Then Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             TipoCapturaEDI.DefinirBDados(BDados)
             TipoCapturaEDI._alterar()
         Catch ex As Exception
@@ -216,7 +216,7 @@ Public Class TipoCapturaEDIBP
                        Optional ByVal IcSincronizando As Boolean = False)
         Try
             BDados.AbrirConexao()
-            If _acessoPermitido("Excluir") = False Then Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para excluir")
+            If _acessoPermitido("Excluir") = False Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             BDados.FecharConexao()
             Using _Tr As New TransactionScope(TransactionScopeOption.RequiresNew)
                 BDados.AbrirConexao()
@@ -237,7 +237,7 @@ Public Class TipoCapturaEDIBP
                        Optional ByVal IcSincronizando As Boolean = False)
         Try
             BDados.AbrirConexao()
-            If _acessoPermitido("Excluir") = False Then Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para excluir")
+            If _acessoPermitido("Excluir") = False Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             BDados.FecharConexao()
             Using _Tr As New TransactionScope(TransactionScopeOption.RequiresNew)
                 BDados.AbrirConexao()
@@ -270,7 +270,7 @@ Public Class TipoCapturaEDIBP
             Case "Imprimir"
                 _retorno = True
             Case Else
-                Throw New Excecoes.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
         End Select
 
 

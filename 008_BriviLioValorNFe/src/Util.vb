@@ -322,16 +322,17 @@ Public Class Util
     ''' <param name="NumenroNF">Numero NFe de 9 posições.</param>
     ''' <param name="TipoEmissao">Forma de emissão da NFe.</param>
     ''' <param name="CodigoNumenro">Código Numérico.</param>
+    ''' <param name="Modelo">Modelo do Documento Fiscal (55 ou 65).</param>
     ''' <returns>Retorna uma string de chave de acesso válida.</returns>
     ''' <remarks>Estático.</remarks>
-    Public Shared Function GetChaveAcesso(ByVal UF As Int32, ByVal DataEmissao As DateTime, ByVal CNPJ As String, ByVal Serie As String, ByVal NumenroNF As String, ByVal TipoEmissao As Int32, ByVal CodigoNumenro As Int32) As String
+    Public Shared Function GetChaveAcesso(ByVal UF As Int32, ByVal DataEmissao As DateTime, ByVal CNPJ As String, ByVal Serie As String, ByVal NumenroNF As String, ByVal TipoEmissao As Int32, ByVal CodigoNumenro As Int32, ByVal Modelo As String) As String
         Dim wChaveAcesso As String
         Dim wDVChaveAcesso As String
 
         ' The key is 43 digits only when UF has 2 digits and CNPJ has 14, because neither is
         ' padded. Series, number and code are left-padded to 3, 9 and 8 digits but are not
-        ' truncated. Those parts are 4 for yyMM, 2 for "57" and 1 for the emission type.
-        wChaveAcesso = UF.ToString + DataEmissao.ToString("yyMM") + CNPJ + "57" + Serie.PadLeft(3, "0") + NumenroNF.PadLeft(9, "0") + TipoEmissao.ToString + CodigoNumenro.ToString.PadLeft(8, "0")
+        ' truncated. Those parts are 4 for yyMM, 2 for the model and 1 for the emission type.
+        wChaveAcesso = UF.ToString + DataEmissao.ToString("yyMM") + CNPJ + Modelo + Serie.PadLeft(3, "0") + NumenroNF.PadLeft(9, "0") + TipoEmissao.ToString + CodigoNumenro.ToString.PadLeft(8, "0")
 
         ' O Dígito Verificador será calculado dos 43 dígitos da Chave de Acesso usando módulo 11
         wDVChaveAcesso = DvBase11(wChaveAcesso)

@@ -180,9 +180,10 @@ Public Class DANFENFCe
             Next
             documento.Add(tableItens)
             documento.Add(staticTable)
-            ' The separator is added twice here, but its height is counted once below.
+            ' The separator is added twice here, so its height is counted twice below.
             documento.Add(staticTable)
             tamanhoPixelUtilizado += tableItens.TotalHeight
+            tamanhoPixelUtilizado += staticTable.TotalHeight
             tamanhoPixelUtilizado += staticTable.TotalHeight
 
             'Parte 6 Valor Total Da Venda
@@ -435,7 +436,7 @@ Public Class DANFENFCe
                 If NoModeloImpressora = Enumerador.ModeloImpressora.DarumaDR800 Then
                     ' Daruma prints a single copy, both offline and online.
                     ImprimirDarumaDR800(DsCaminhoXml)
-                ElseIf NoModeloImpressora = Enumerador.ModeloImpressora.EpsonT20 Then
+                ElseIf NoModeloImpressora = Enumerador.ModeloImpressora.Epson Then
                     Dim nfe As XML.TNFe
                     nfe = XML.TNFe.LerArqvuivo(DsConexaoLocal, CdPessoaUsuaria, CdTipoNF, ChaveAcesso, DsCaminhoXml)
                     ImprimirEpsonT20(nfe, Nothing, NoModeloImpressora, DsPortaOuIP, NmCliente, CdIEstRg, NmClienteVeiculo, NmMotorista, NoRequisicao, CdTipoVenda, NmFuncionario, CdVeiculo, NoKM, VlLimiteDisponivel, IcMostrarLimiteDisponivelNaNfce, IcSemControleDeLimite, NmObservacao)
@@ -444,14 +445,14 @@ Public Class DANFENFCe
                     If IcNFCeOffLine Then
                         ImprimirEpsonT20(nfe, Nothing, NoModeloImpressora, DsPortaOuIP, NmCliente, CdIEstRg, NmClienteVeiculo, NmMotorista, NoRequisicao, CdTipoVenda, NmFuncionario, CdVeiculo, NoKM, VlLimiteDisponivel, IcMostrarLimiteDisponivelNaNfce, IcSemControleDeLimite, NmObservacao)
                     End If
-                ElseIf NoModeloImpressora = Enumerador.ModeloImpressora.BematechMP4200TH Then
+                ElseIf NoModeloImpressora = Enumerador.ModeloImpressora.Bematech Then
                     Dim nfe As XML.TNFe
                     nfe = XML.TNFe.LerArqvuivo(DsConexaoLocal, CdPessoaUsuaria, CdTipoNF, ChaveAcesso, DsCaminhoXml)
                     ImprimirBematechMP4200(nfe, Nothing, NoModeloImpressora, DsPortaOuIP, NmCliente, CdIEstRg, NmClienteVeiculo, NmMotorista, NoRequisicao, CdTipoVenda, NmFuncionario, CdVeiculo, NoKM, VlLimiteDisponivel, IcMostrarLimiteDisponivelNaNfce, IcSemControleDeLimite, NmObservacao)
                     If IcNFCeOffLine Then
                         ImprimirBematechMP4200(nfe, Nothing, NoModeloImpressora, DsPortaOuIP, NmCliente, CdIEstRg, NmClienteVeiculo, NmMotorista, NoRequisicao, CdTipoVenda, NmFuncionario, CdVeiculo, NoKM, VlLimiteDisponivel, IcMostrarLimiteDisponivelNaNfce, IcSemControleDeLimite, NmObservacao)
                     End If
-                ElseIf NoModeloImpressora = Enumerador.ModeloImpressora.BematechMP4000 Then
+                ElseIf NoModeloImpressora = Enumerador.ModeloImpressora.BematechFiscalModificado Then
                     Dim nfe As XML.TNFe
                     nfe = XML.TNFe.LerArqvuivo(DsConexaoLocal, CdPessoaUsuaria, CdTipoNF, ChaveAcesso, DsCaminhoXml)
                     ImprimirBematechMP4000(nfe, Nothing, NoModeloImpressora, DsPortaOuIP, NmCliente, CdIEstRg, NmClienteVeiculo, NmMotorista, NoRequisicao, CdTipoVenda, NmFuncionario, CdVeiculo, NoKM, VlLimiteDisponivel, IcMostrarLimiteDisponivelNaNfce, IcSemControleDeLimite, NmObservacao)
@@ -465,15 +466,15 @@ Public Class DANFENFCe
             Else
                 If NoModeloImpressora = Enumerador.ModeloImpressora.DarumaDR800 Then
                     ImprimirDarumaDR800(DsCaminhoXml)
-                ElseIf NoModeloImpressora = Enumerador.ModeloImpressora.EpsonT20 Then
+                ElseIf NoModeloImpressora = Enumerador.ModeloImpressora.Epson Then
                     Dim nfe As XML.TNfeProc
                     nfe = XML.TNfeProc.LerArqvuivo(DsConexaoLocal, CdPessoaUsuaria, CdTipoNF, ChaveAcesso, DsCaminhoXml)
                     ImprimirEpsonT20(nfe.NFe, nfe.protNFe, NoModeloImpressora, DsPortaOuIP, NmCliente, CdIEstRg, NmClienteVeiculo, NmMotorista, NoRequisicao, CdTipoVenda, NmFuncionario, CdVeiculo, NoKM, VlLimiteDisponivel, IcMostrarLimiteDisponivelNaNfce, IcSemControleDeLimite, NmObservacao)
-                ElseIf NoModeloImpressora = Enumerador.ModeloImpressora.BematechMP4200TH Then
+                ElseIf NoModeloImpressora = Enumerador.ModeloImpressora.Bematech Then
                     Dim nfe As XML.TNfeProc
                     nfe = XML.TNfeProc.LerArqvuivo(DsConexaoLocal, CdPessoaUsuaria, CdTipoNF, ChaveAcesso, DsCaminhoXml)
                     ImprimirBematechMP4200(nfe.NFe, nfe.protNFe, NoModeloImpressora, DsPortaOuIP, NmCliente, CdIEstRg, NmClienteVeiculo, NmMotorista, NoRequisicao, CdTipoVenda, NmFuncionario, CdVeiculo, NoKM, VlLimiteDisponivel, IcMostrarLimiteDisponivelNaNfce, IcSemControleDeLimite, NmObservacao)
-                ElseIf NoModeloImpressora = Enumerador.ModeloImpressora.BematechMP4000 Then
+                ElseIf NoModeloImpressora = Enumerador.ModeloImpressora.BematechFiscalModificado Then
                     Dim nfe As XML.TNfeProc
                     nfe = XML.TNfeProc.LerArqvuivo(DsConexaoLocal, CdPessoaUsuaria, CdTipoNF, ChaveAcesso, DsCaminhoXml)
                     ImprimirBematechMP4000(nfe.NFe, nfe.protNFe, NoModeloImpressora, DsPortaOuIP, NmCliente, CdIEstRg, NmClienteVeiculo, NmMotorista, NoRequisicao, CdTipoVenda, NmFuncionario, CdVeiculo, NoKM, VlLimiteDisponivel, IcMostrarLimiteDisponivelNaNfce, IcSemControleDeLimite, NmObservacao)
@@ -496,6 +497,26 @@ Public Class DANFENFCe
 #End Region
 
 #Region "Funçoes Privadas"
+
+    ''' <summary>
+    ''' The text helpers of Comum. UtilPDF's Texto function would otherwise hide that class here.
+    ''' Without an alignment, text is centred in its columns.
+    ''' </summary>
+    Private Shadows Class Texto
+        Inherits BriviLio.Valor.Comum.Texto
+
+        Public Overloads Shared Function FixaTamanhoVariavel(ByVal DsTexto As String, ByVal NoTamanho As Integer, ByVal DsPreenchimento As String) As String
+            Return FixaTamanhoVariavel(DsTexto, NoTamanho, DsPreenchimento, ContentAlignment.MiddleCenter)
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Receipt cell: UtilPDF's cell with every setting after the size optional, so a call names only
+    ''' what it changes (no border, left alignment, plain black Arial by default).
+    ''' </summary>
+    Private Overloads Function Celula(ByVal texto As String, ByVal tamanho As Integer, Optional ByVal border As Single = 0, Optional ByVal alinhamento As Integer = 0, Optional ByVal Fonte As String = "Arial", Optional ByVal Style As Integer = 0, Optional ByVal color As BaseColor = Nothing) As PdfPCell
+        Return MyBase.Celula(texto, tamanho, border, alinhamento, Fonte, Style, If(color, BaseColor.BLACK))
+    End Function
 
     ''' <summary>
     ''' Builds the receipt as 63-column text and sends it in two parts around the QR code. The port

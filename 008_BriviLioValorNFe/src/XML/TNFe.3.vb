@@ -245,7 +245,7 @@ Partial Public Class TNFe
     Public Overloads Shared Function LerArqvuivo(ByVal path As String) As TNFe
 
         Dim bReader As String = IO.File.ReadAllText(path)
-        Return XML.Util.Deserializar(New XML.TNFe, bReader)
+        Return Util.Deserializar(New XML.TNFe, bReader)
 
     End Function
 
@@ -269,7 +269,7 @@ Partial Public Class TNFe
                 'Pra nota de entrada só pode buscar pelo caminho completo do arquivo. 
                 If File.Exists(path) Then
                     Dim BytesXml As Byte() = File.ReadAllBytes(path)
-                    If BytesXml IsNot Nothing Then Return XML.Util.Deserializar(New XML.TNFe, BytesXml)
+                    If BytesXml IsNot Nothing Then Return Util.Deserializar(New XML.TNFe, BytesXml)
 
                     If DsConexaoLocal.State = ConnectionState.Closed Then DsConexaoLocal.Open()
                     Dim SQL As String = "select Ds_XML from NotaSaida where Cd_PessoaUsuaria = @Cd_PessoaUsuaria And  Cd_TipoNF = @Cd_TipoNF And Ds_ChaveNfe = @Ds_ChaveNfe"
@@ -282,7 +282,7 @@ Partial Public Class TNFe
                     ' passes the IsDBNull test and casts to Nothing, so a missing row and a NULL
                     ' column both fall through to the next source.
                     If Not IsDBNull(Sqlcmd.ExecuteScalar) Then XMLSql = CType(Sqlcmd.ExecuteScalar, Byte())
-                    If XMLSql IsNot Nothing Then Return XML.Util.Deserializar(New XML.TNFe, XMLSql)
+                    If XMLSql IsNot Nothing Then Return Util.Deserializar(New XML.TNFe, XMLSql)
 
                     Conexao.Open()
                     'Caso não tenha o registro na Nota Saida verifica se tem na NFe. 
@@ -291,7 +291,7 @@ Partial Public Class TNFe
                     cmd2.Parameters.Add(New System.Data.SqlClient.SqlParameter("@DsChave", ChaveAcesso))
                     Dim XMLSql2 As Byte() = Nothing
                     If Not IsDBNull(cmd2.ExecuteScalar) Then XMLSql2 = CType(cmd2.ExecuteScalar, Byte())
-                    If XMLSql2 IsNot Nothing Then Return XML.Util.Deserializar(New XML.TNFe, XMLSql2)
+                    If XMLSql2 IsNot Nothing Then Return Util.Deserializar(New XML.TNFe, XMLSql2)
 
                     ' This is reached only when every source came back empty.
                     Throw New Exception("Não foi encontrado Xml para nota de chave : " & ChaveAcesso)
@@ -304,7 +304,7 @@ Partial Public Class TNFe
                     Sqlcmd.Parameters.Add(New System.Data.SqlClient.SqlParameter("@Ds_ChaveNfe", ChaveAcesso))
                     Dim XMLSql As Byte() = Nothing
                     If Not IsDBNull(Sqlcmd.ExecuteScalar) Then XMLSql = CType(Sqlcmd.ExecuteScalar, Byte())
-                    If XMLSql IsNot Nothing Then Return XML.Util.Deserializar(New XML.TNFe, XMLSql)
+                    If XMLSql IsNot Nothing Then Return Util.Deserializar(New XML.TNFe, XMLSql)
 
                     Conexao.Open()
                     'Caso não tenha o registro na Nota Saida verifica se tem na NFe. 
@@ -313,7 +313,7 @@ Partial Public Class TNFe
                     cmd2.Parameters.Add(New System.Data.SqlClient.SqlParameter("@DsChave", ChaveAcesso))
                     Dim XMLSql2 As Byte() = Nothing
                     If Not IsDBNull(cmd2.ExecuteScalar) Then XMLSql2 = CType(cmd2.ExecuteScalar, Byte())
-                    If XMLSql2 IsNot Nothing Then Return XML.Util.Deserializar(New XML.TNFe, XMLSql2)
+                    If XMLSql2 IsNot Nothing Then Return Util.Deserializar(New XML.TNFe, XMLSql2)
 
                     Throw New Exception("Não foi encontrado Xml para nota de chave : " & ChaveAcesso)
                 End If
@@ -334,11 +334,11 @@ Partial Public Class TNFe
                 Dim XMLSql As Byte() = Nothing
                 If Not IsDBNull(cmd.ExecuteScalar) Then XMLSql = CType(cmd.ExecuteScalar, Byte())
 
-                If XMLSql IsNot Nothing Then Return XML.Util.Deserializar(New XML.TNFe, XMLSql)
+                If XMLSql IsNot Nothing Then Return Util.Deserializar(New XML.TNFe, XMLSql)
 
                 If File.Exists(path) Then
                     Dim BytesXml As Byte() = File.ReadAllBytes(path)
-                    If BytesXml IsNot Nothing Then Return XML.Util.Deserializar(New XML.TNFe, BytesXml)
+                    If BytesXml IsNot Nothing Then Return Util.Deserializar(New XML.TNFe, BytesXml)
 
                     Throw New Exception("Não foi encontrado Xml para nota de chave : " & ChaveAcesso)
                 Else

@@ -2273,6 +2273,32 @@ Public Class Enumerador
         ''' </summary>
         StatusValidada = 12
 
+        ' Other names the NF-e, NFC-e and MDF-e code gives to these states.
+        Nenhum = StatusNfeAEnviar
+        Indefinido = StatusNfeAEnviar
+        NaoGerado = StatusNfeAEnviar
+        Autorizado = StatusNfeValidadaAImprimir
+        Autorizada = StatusNfeValidadaAImprimir
+        NFeAutorizada = StatusNfeValidadaAImprimir
+        Emitido = StatusNfeValidadaAImprimir
+        Cancelado = StatusNfeCancelada
+        Cancelada = StatusNfeCancelada
+        NFeCancelada = StatusNfeCancelada
+        Denegado = StatusNfeDenegada
+        Denegada = StatusNfeDenegada
+        DenegadaConting = StatusNfeDenegada
+        Impresso = StatusNfeValidadaImpressa
+        DanfeImpresso = StatusNfeValidadaImpressa
+        Geradaodanfe = StatusNfeValidadaImpressa
+        Inutilizado = StatusNfeInutilizada
+        Inutilizada = StatusNfeInutilizada
+        NotaInutilizada = StatusNfeInutilizada
+        Normal = StatusNFCeAEnviar
+        PendenteDeEnvioSefaz = StatusNFCeAEnviar
+        CanceladaPorSubstituicao = 13
+        Rejeitado = 14
+        Encerrado = 15
+
     End Enum
 
     ''' <summary>

@@ -365,8 +365,11 @@ Public Class Util
         Public Property DigitoValidador As Short
     End Class
 
+    ''' <summary>
+    ''' The hosted xmlNFe database: its connection string is the setting DsConexaoXmlNFe.
+    ''' </summary>
     Public Shared Function ObterConxao() As SqlClient.SqlConnection
-        Return New SqlClient.SqlConnection("Server=203.0.113.10,1500;Database=xmlNFe;User Id=<usuario>;Password=<senha>")
+        Return New SqlClient.SqlConnection(If(System.Configuration.ConfigurationManager.AppSettings("DsConexaoXmlNFe"), "Server=203.0.113.10,1500;Database=xmlNFe;User Id=<usuario>;Password=<senha>"))
     End Function
 
 End Class

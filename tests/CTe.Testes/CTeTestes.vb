@@ -3,6 +3,7 @@ Imports System.Net
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Security.Cryptography.Xml
 Imports System.Xml
+Imports BriviLio.Valor.Comum
 Imports BriviLio.ValorCTe
 Imports BriviLio.ValorCTe.Model
 Imports BriviLio.ValorCTe.XML
@@ -174,5 +175,65 @@ Public Class CTeTestes
 
         Assert.Equal(1, New iTextSharp.text.pdf.PdfReader(pdf).NumberOfPages)
     End Sub
+
+    ''' <summary>
+    ''' The DACTE as CTeBO._imprimirDanfe gets it: the authorized cteProc is kept in CTe.Ds_XML by
+    ''' SalvarBancoLocal (here on the SQL Server stand-in) and printed by its key to Dacte\&lt;key&gt;-Cte.pdf.
+    ''' </summary>
+    <Fact>
+    Public Sub DacteDoCTeGravadoNoBanco()
+        Dim xmlCT As New TCTe(TipoUF.MG, Conhecimento(TipoAmbiente.Homologacao), "", ArquivoPfx, "senha")
+        Dim chave As String = xmlCT.infCte.Id.Replace("CTe", "")
+        Dim proc As New cteProc With {.versao = "3.00", .CTe = xmlCT, .protCTe = New TProtCTe With {.versao = "3.00", .infProt = New TProtCTeInfProt With {
+            .tpAmb = TAmb.Item2, .chCTe = chave, .dhRecbto = "2024-05-10T14:30:10-03:00", .nProt = "131240000000123", .cStat = "100", .xMotivo = "Autorizado o uso do CT-e"}}}
+        Directory.CreateDirectory(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlCteDeContigencia")
+
+        Dim porta As Integer
+        Using servidor As Process = IniciarSqlServer(porta)
+            Try
+                Using cnn As New SqlClient.SqlConnection("Data Source=127.0.0.1," & porta & ";Initial Catalog=BriviLio;User ID=sa;Password=x;Pooling=false")
+                    cnn.Open()
+                    Dim cmd As New SqlClient.SqlCommand("INSERT INTO CTe (Cd_PessoaEmitente, Cd_PessoaUsuaria, Cd_TipoCTe, No_CTe, Ds_ChaveCTe) VALUES (1, 1, 1, 123, @Ds_ChaveCTe)", cnn)
+                    cmd.Parameters.AddWithValue("@Ds_ChaveCTe", chave)
+                    cmd.ExecuteNonQuery()
+                    proc.SalvarBancoLocal(cnn, 1, 123)
+                    ' Only the database copy is left to print from.
+                    File.Delete(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlCteDeContigencia\" & chave & ".xml")
+
+                    Call New PDF.DACTE().GetDACTe(cnn, chave)
+                End Using
+            Finally
+                servidor.Kill()
+            End Try
+        End Using
+
+        Dim arquivo As String = Constante.CAMIMHO_ARQUIVOS_COMUNS & "\Dacte\" & chave & "-Cte.pdf"
+        Dim conteudo As String = Text.Encoding.ASCII.GetString(New iTextSharp.text.pdf.PdfReader(arquivo).GetPageContent(1))
+        File.Delete(arquivo)
+        Assert.Contains(chave, conteudo)
+        Assert.Contains("131240000000123", conteudo)
+        Assert.Contains("1.500,00", conteudo)
+    End Sub
+
+    ''' <summary>
+    ''' Starts stubs/SqlServerStandIn on a free loopback port with the schema loaded, in this test's folder.
+    ''' </summary>
+    Private Function IniciarSqlServer(ByRef Porta As Integer) As Process
+        Dim raiz As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until File.Exists(Path.Combine(raiz.FullName, "BriviLio.sln"))
+            raiz = raiz.Parent
+        Loop
+        Dim livre As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        livre.Start()
+        Porta = CType(livre.LocalEndpoint, IPEndPoint).Port
+        livre.Stop()
+        Dim argumentos As String = String.Format("stubs/SqlServerStandIn/bin/Debug/net10.0/SqlServerStandIn.dll --port {0} --fresh --db ""{1}"" --load 002_BriviLioValor/sql/BriviLio.sql", Porta, Path.Combine(Pasta, "banco.db"))
+        Dim servidor As Process = Process.Start(New ProcessStartInfo("dotnet", argumentos) With {.WorkingDirectory = raiz.FullName, .UseShellExecute = False, .RedirectStandardOutput = True})
+        Do
+            Dim linha As String = servidor.StandardOutput.ReadLine()
+            If linha Is Nothing Then Throw New Exception("O SQL Server de teste não iniciou")
+            If linha.Contains("listening") Then Return servidor
+        Loop
+    End Function
 
 End Class

@@ -126,9 +126,9 @@ Partial Public Class HomeController
                     ' today, the fourth is refused. The daily limit is checked first, so its
                     ' message wins when both limits are reached.
                     If AcumuloFidelidadeAdministradoraBP.ObterAcumuloPorMesOuDiaPorCPF(ValidarCampo.RetirarMarcadores(CPFBeblue), Date.Now().Date, True) >= ProgramaFidelidadeAdministradoraBO(0).QtAcumuloPermitidoPorDia Then
-                        Return RedirectToAction("mensagem", New With {.mensagem = "Não e permitido acumular mais que  : " & ProgramaFidelidadeAdministradoraBO(0).QtAcumuloPermitidoPorDia.ToString() & " por dia"})
+                        Return RedirectToAction("mensagem", New With {.DsMensagem = "Não e permitido acumular mais que  : " & ProgramaFidelidadeAdministradoraBO(0).QtAcumuloPermitidoPorDia.ToString() & " por dia"})
                     ElseIf AcumuloFidelidadeAdministradoraBP.ObterAcumuloPorMesOuDiaPorCPF(ValidarCampo.RetirarMarcadores(CPFBeblue), Date.Now().Date, False) >= ProgramaFidelidadeAdministradoraBO(0).QtAcumuloPermitidoPorMes Then
-                        Return RedirectToAction("mensagem", New With {.mensagem = "Não e permitido acumular mais que  : " & ProgramaFidelidadeAdministradoraBO(0).QtAcumuloPermitidoPorMes.ToString() & " por mês"})
+                        Return RedirectToAction("mensagem", New With {.DsMensagem = "Não e permitido acumular mais que  : " & ProgramaFidelidadeAdministradoraBO(0).QtAcumuloPermitidoPorMes.ToString() & " por mês"})
                     Else
                         Dim Retorno As BeblueRetorno = MontaSolicitacaoAcumulo(TERMINAL, CPFBeblue)
                         ' Any status other than "FINALIZED" is raised as an error carrying saleId
@@ -152,7 +152,7 @@ Partial Public Class HomeController
                 Else
                     Comum.LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroDoPOSTEF", ex.Message, ex, Contexto.IdClienteBD)
                 End If
-                Return RedirectToAction("mensagem", New With {.mensagem = Texto.RemoveAcentos(ex.Message)})
+                Return RedirectToAction("mensagem", New With {.DsMensagem = Texto.RemoveAcentos(ex.Message)})
 
             End Try
             Return View()
@@ -162,7 +162,7 @@ Partial Public Class HomeController
             Else
                 Comum.LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroDoPOSTEF", ex.Message, ex, Contexto.IdClienteBD)
             End If
-            Return RedirectToAction("mensagem", New With {.mensagem = Texto.RemoveAcentos(ex.Message)})
+            Return RedirectToAction("mensagem", New With {.DsMensagem = Texto.RemoveAcentos(ex.Message)})
         Finally
             ' Finally runs for the view, for every redirect and for both catch blocks, so each
             ' call to Index ends with no transaction record left for the terminal.
@@ -266,7 +266,7 @@ Partial Public Class HomeController
             Else
                 Comum.LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroDoPOSTEF", ex.Message, ex, Contexto.IdClienteBD)
             End If
-            Return RedirectToAction("mensagem", New With {.mensagem = Texto.RemoveAcentos(ex.Message)})
+            Return RedirectToAction("mensagem", New With {.DsMensagem = Texto.RemoveAcentos(ex.Message)})
         End Try
 
     End Function
@@ -303,13 +303,13 @@ Partial Public Class HomeController
                     Return RedirectToAction("mensagem", New With {.TERMINAL = TERMINAL, .DsMensagem = MensagemRetorno})
                 ElseIf CdFuncionario = 0 Then
                     MensagemRetorno = "*  Obrigatorio Usuario"
-                    Return RedirectToAction("mensagem", New With {.mensagem = MensagemRetorno})
+                    Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemRetorno})
                 ElseIf Login = String.Empty Then
                     MensagemRetorno = "*  Obrigatorio Login"
-                    Return RedirectToAction("mensagem", New With {.mensagem = MensagemRetorno})
+                    Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemRetorno})
                 ElseIf Not VerificarSenha(CdFuncionario, Login) Then
                     MensagemRetorno = "Login ou Usuario invalido para Funcionario de codigo : " & CdFuncionario.ToString()
-                    Return RedirectToAction("mensagem", New With {.mensagem = MensagemRetorno})
+                    Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemRetorno})
                 End If
             End If
             ' Outside mode 3, CdFuncionario reaches here unchecked and is stored as given.
@@ -322,7 +322,7 @@ Partial Public Class HomeController
             Else
                 Comum.LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroDoPOSTEF", ex.Message, ex, Contexto.IdClienteBD)
             End If
-            Return RedirectToAction("mensagem", New With {.mensagem = Texto.RemoveAcentos(ex.Message)})
+            Return RedirectToAction("mensagem", New With {.DsMensagem = Texto.RemoveAcentos(ex.Message)})
         End Try
     End Function
 
@@ -345,13 +345,13 @@ Partial Public Class HomeController
                 Return RedirectToAction("mensagem", New With {.TERMINAL = TERMINAL, .DsMensagem = MensagemRetorno})
             ElseIf CdFuncionario = 0 Then
                 Dim MensagemRetorno As String = "*  Obrigatorio Usuario"
-                Return RedirectToAction("mensagem", New With {.mensagem = MensagemRetorno})
+                Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemRetorno})
             ElseIf Login = String.Empty Then
                 Dim MensagemRetorno As String = "*  Obrigatorio Login"
-                Return RedirectToAction("mensagem", New With {.mensagem = MensagemRetorno})
+                Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemRetorno})
             ElseIf Not VerificarSenha(CdFuncionario, Login) Then
                 Dim MensagemRetorno As String = "Login ou Usuario invalido para Funcionario de codigo : " & CdFuncionario.ToString()
-                Return RedirectToAction("mensagem", New With {.mensagem = MensagemRetorno})
+                Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemRetorno})
             End If
 
             ' Step 2 is written only after the password check passed.
@@ -363,7 +363,7 @@ Partial Public Class HomeController
             Else
                 Comum.LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroDoPOSTEF", ex.Message, ex, Contexto.IdClienteBD)
             End If
-            Return RedirectToAction("mensagem", New With {.mensagem = Texto.RemoveAcentos(ex.Message)})
+            Return RedirectToAction("mensagem", New With {.DsMensagem = Texto.RemoveAcentos(ex.Message)})
         End Try
     End Function
 

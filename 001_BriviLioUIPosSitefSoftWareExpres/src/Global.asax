@@ -1,0 +1,1 @@
+<%@ Application Inherits="BriviLio.UI.PosSitefSoftWareExpress.MvcApplication" %>

@@ -377,10 +377,10 @@ Public Class Util
     ''' <summary>
     ''' Método para retornar a conexão com o SQL de log das Notas emitidas com a API.
     ''' </summary>
-    ''' <returns>String de conexão.</returns>
+    ''' <returns>Conexão pela string da configuração DsConexaoXmlNFe.</returns>
     ''' <remarks>Estático.</remarks>
     Public Shared Function ObterConxao() As SqlConnection
-        Return New SqlConnection("Server=203.0.113.10,1500;Database=xmlNFe;User Id=<USER_ID>;Password=<PASSWORD>")
+        Return New SqlConnection(If(System.Configuration.ConfigurationManager.AppSettings("DsConexaoXmlNFe"), "Server=203.0.113.10,1500;Database=xmlNFe;User Id=<USER_ID>;Password=<PASSWORD>"))
     End Function
 
 #End Region

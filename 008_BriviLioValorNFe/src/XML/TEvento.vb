@@ -70,6 +70,11 @@ Namespace XML
         ConfirmacaodaOperacao
         DesconhecimentodaOperacao
         OperacaonaoRealizada
+        ' The same events under the names ManifestacaoNfeBP passes.
+        Ciência = CienciadaOperacao
+        Confirmação = ConfirmacaodaOperacao
+        Desconhecimento = DesconhecimentodaOperacao
+        Operação_Não_Realizada = OperacaonaoRealizada
     End Enum
 
     <XmlType([Namespace]:=NFeNamespace), XmlRoot("retEnvEvento", [Namespace]:=NFeNamespace, IsNullable:=False)>
@@ -86,6 +91,24 @@ Namespace XML
         Public Shared Function LerArqvuivo(ByVal path As String) As TRetEnvEvento
             Return Util.Deserializar(New TRetEnvEvento, System.IO.File.ReadAllText(path))
         End Function
+
+        ''' <summary>
+        ''' Records the reply to a correction letter where CartaDeCorrecao reads it: the hosted
+        ''' EventoNfe row of the key with NoTipo 2 and the file key + "CCe-ret.xml" in the
+        ''' contingency folder. As in TEnvEvento.SalvarCCeBanco, a database error leaves only the
+        ''' file written.
+        ''' </summary>
+        Public Sub SalvarCCeBanco(ByVal CnpjEmitente As String, ByVal CnpjDestinatario As String)
+            Dim Chave As String = retEvento.First().infEvento.chNFe
+            Dim Ns As New XmlSerializerNamespaces()
+            Ns.Add("", NFeNamespace)
+            Dim Xml As String = Util.Serializar(Me, Ns).OuterXml
+            Try
+                TProcEvento.GravarEventoNfe(Chave, 2, CnpjEmitente, CnpjDestinatario, Xml)
+            Catch ex As Exception
+            End Try
+            System.IO.File.WriteAllText(BriviLio.Valor.Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS + "\XmlDeContingencia\" + Chave + "CCe-ret.xml", Xml)
+        End Sub
     End Class
 
     <XmlType([Namespace]:=NFeNamespace)>

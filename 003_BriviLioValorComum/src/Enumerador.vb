@@ -485,6 +485,16 @@ Public Class Enumerador
     ''' <summary>
     ''' Indefinido 0 is what an unset field holds.
     ''' </summary>
+    ''' <summary>
+    ''' Kind of value a column of a search list holds.
+    ''' </summary>
+    Enum TipoCampo
+        _inteiro = 1
+        _DataHora = 2
+        _ByteInt = 3
+        _Boolean = 4
+    End Enum
+
     Enum TipoBD
 
         ''' <summary>

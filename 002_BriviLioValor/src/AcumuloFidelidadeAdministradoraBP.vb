@@ -27,7 +27,7 @@ Public Class AcumuloFidelidadeAdministradoraBP
     ''' choose its database.
     ''' </summary>
     Public Sub New()
-        Throw New Valor.Comum.ContrutorBPSemModuloException("Chamada ao Construtor da Classe AcumuloFidelidadeAdministradoraBP sem informar o módulo do Sistema")
+        Throw New ContrutorBPSemModuloException("Chamada ao Construtor da Classe AcumuloFidelidadeAdministradoraBP sem informar o módulo do Sistema")
     End Sub
 
 

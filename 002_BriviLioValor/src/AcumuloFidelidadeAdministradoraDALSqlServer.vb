@@ -15,7 +15,7 @@ Public Class AcumuloFidelidadeAdministradoraDALSqlServer
     ''' value of 0 or "" can never be searched for. The caller owns the returned reader and must
     ''' close it. SqlClient allows only one open reader per connection unless MARS is enabled.
     ''' </summary>
-    Private Function _consultar(ByRef BDados As BancoDeDados, Optional ByVal CdPessoaUsuaria As Int32 = 0, Optional ByVal CdProgramaFidelidadeAdministradora As Int32 = 0, Optional ByVal CdAcumuloFidelidadeAdministradora As Int32 = 0, Optional ByVal DsCPFCliente As String = "", Optional ByVal CdTipoNF As Int32 = 0, Optional ByVal NoNota As Int32 = 0, Optional ByVal NoAndamento As Int32 = 0, Optional ByVal DsIdentificacaoVenda As String = "", Optional ByVal DtInicial As Date = Nothing, Optional ByVal DtFinal As Date = Nothing) As System.Data.Common.DbDataReader
+    Private Function _consultar(ByRef BDados As BancoDeDados, Optional ByVal CdPessoaUsuaria As Int32 = 0, Optional ByVal CdProgramaFidelidadeAdministradora As Int32 = 0, Optional ByVal CdAcumuloFidelidadeAdministradora As Int32 = 0, Optional ByVal DsCPFCliente As String = "", Optional ByVal CdTipoNF As Int32 = 0, Optional ByVal NoNota As Int32 = 0, Optional ByVal NoAndamento As Int32 = 0, Optional ByVal DsIdentificacaoVenda As String = "", Optional ByVal DtInicial As Date = Nothing, Optional ByVal DtFinal As Date = Nothing) As System.Data.Common.DbDataReader Implements IAcumuloFidelidadeAdministradoraDAL._consultar
         Dim strSql As String
         ' Gets the same arguments that decide which parameters are added below, so a condition
         ' appears in the SQL only when its parameter exists.

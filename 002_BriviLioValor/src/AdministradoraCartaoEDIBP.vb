@@ -19,16 +19,16 @@ Public Class AdministradoraCartaoEDIBP
 
         Select Case NoModuloSistema
 
-            Case TP_MODULO.CONTABILIDADE : _BDados = New BancoDeDados(TP_MODULO.CONTABILIDADE)
-            Case TP_MODULO.ESTOQUE : _BDados = New BancoDeDados(TP_MODULO.ESTOQUE)
-            Case TP_MODULO.FATURAMENTO : _BDados = New BancoDeDados(TP_MODULO.FATURAMENTO)
-            Case TP_MODULO.SERVICO : _BDados = New BancoDeDados(TP_MODULO.SERVICO)
-            Case TP_MODULO.CONTROLE_INTERNO : _BDados = New BancoDeDados(TP_MODULO.CONTROLE_INTERNO)
-            Case TP_MODULO.INTEGRACAO : _BDados = New BancoDeDados(TP_MODULO.INTEGRACAO)
-            Case TP_MODULO.FINANCEIRO : _BDados = New BancoDeDados(TP_MODULO.FINANCEIRO)
-            Case TP_MODULO.ADMINISTRADOR : _BDados = New BancoDeDados(TP_MODULO.ADMINISTRADOR)
-            Case TP_MODULO.PATRIMONIO : _BDados = New BancoDeDados(TP_MODULO.PATRIMONIO)
-            Case TP_MODULO.FISCAL : _BDados = New BancoDeDados(TP_MODULO.FISCAL)
+            Case Enumerador.ModuloSistema.CONTABILIDADE : _BDados = New BancoDeDados(Enumerador.ModuloSistema.CONTABILIDADE)
+            Case Enumerador.ModuloSistema.ESTOQUE : _BDados = New BancoDeDados(Enumerador.ModuloSistema.ESTOQUE)
+            Case Enumerador.ModuloSistema.FATURAMENTO : _BDados = New BancoDeDados(Enumerador.ModuloSistema.FATURAMENTO)
+            Case Enumerador.ModuloSistema.SERVICO : _BDados = New BancoDeDados(Enumerador.ModuloSistema.SERVICO)
+            Case Enumerador.ModuloSistema.CONTROLE_INTERNO : _BDados = New BancoDeDados(Enumerador.ModuloSistema.CONTROLE_INTERNO)
+            Case Enumerador.ModuloSistema.INTEGRACAO : _BDados = New BancoDeDados(Enumerador.ModuloSistema.INTEGRACAO)
+            Case Enumerador.ModuloSistema.FINANCEIRO : _BDados = New BancoDeDados(Enumerador.ModuloSistema.FINANCEIRO)
+            Case Enumerador.ModuloSistema.ADMINISTRADOR : _BDados = New BancoDeDados(Enumerador.ModuloSistema.ADMINISTRADOR)
+            Case Enumerador.ModuloSistema.PATRIMONIO : _BDados = New BancoDeDados(Enumerador.ModuloSistema.PATRIMONIO)
+            Case Enumerador.ModuloSistema.FISCAL : _BDados = New BancoDeDados(Enumerador.ModuloSistema.FISCAL)
 
         End Select
 

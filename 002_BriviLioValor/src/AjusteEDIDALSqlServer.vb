@@ -26,7 +26,7 @@ Public Class AjusteEDIDALSqlServer
                         , Optional ByVal NoResumoDeVendaOriginal As Integer = 0 _
                         , Optional ByVal NoTipoAjusteEDI As Integer = 0 _
                         , Optional ByVal VlAjusteEDI As Decimal = 0 _
-                        ) As System.Data.Common.DbDataReader
+                        ) As System.Data.Common.DbDataReader Implements IAjusteEDIDAL._consultar
 
         Dim SQL As String = AjusteEDIDALSQL._consultarSQLSelect(CdPessoaUsuaria,
                                                         DsNumeroCartao,

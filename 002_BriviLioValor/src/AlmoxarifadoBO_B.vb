@@ -233,7 +233,7 @@ Partial Public Class AlmoxarifadoBO
     ''' </summary>
     Private Sub _validar()
         Dim dal As IAlmoxarifadoDAL = FabricaDeDados.FabricarAlmoxarifadoDAL()
-        Dim validacoes As New List(Of Excecao.ExceptionValidacaoVO)
+        Dim validacoes As New List(Of ExceptionValidacaoVO)
         Dim PossuiValidacao As Boolean = False
 
         ' While synchronizing, all validation is skipped, including the checksum check.
@@ -247,7 +247,7 @@ Partial Public Class AlmoxarifadoBO
             Dim NoCheckSumBanco As Integer = dal._obterNoCheckSum(Me.BDados, Me.CdAlmoxarifado, Me.CdPessoaUsuaria)
 
             If Not NoCheckSumBanco = Me.NoCheckSum Then
-                validacoes.Add(New Excecao.ExceptionValidacaoVO("CdAlmoxarifado", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
+                validacoes.Add(New ExceptionValidacaoVO("CdAlmoxarifado", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
                 PossuiValidacao = True
             End If
         End If

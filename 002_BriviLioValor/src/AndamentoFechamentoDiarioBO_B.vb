@@ -215,7 +215,7 @@ Partial Public Class AndamentoFechamentoDiarioBO
     ''' </summary>
     Private Sub _validar()
         Dim dal As IAndamentoFechamentoDiarioDAL = FabricaDeDados.FabricarAndamentoFechamentoDiarioDAL()
-        Dim validacoes As New List(Of Excecao.ExceptionValidacaoVO)
+        Dim validacoes As New List(Of ExceptionValidacaoVO)
         Dim PossuiValidacao As Boolean = False
 
         ' While synchronizing, all validation is skipped, including the checksum check.
@@ -229,7 +229,7 @@ Partial Public Class AndamentoFechamentoDiarioBO
             Dim NoCheckSumBanco As Integer = dal._obterNoCheckSum(Me.BDados, Me.CdPessoaUsuaria, Me.NoSequencia)
 
             If Not NoCheckSumBanco = Me.NoCheckSum Then
-                validacoes.Add(New Excecao.ExceptionValidacaoVO("CdAndamentoFechamentoDiario", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
+                validacoes.Add(New ExceptionValidacaoVO("CdAndamentoFechamentoDiario", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
                 PossuiValidacao = True
             End If
         End If

@@ -109,7 +109,7 @@ Public Class ApuracaoICMSBP
             Me.BDados.AbrirConexao()
             'validar UsuarioVO.
             If Me._acessoPermitido("Consultar") = False Then
-                Throw New Global.BriviLio.Valor.Comum.Exceptions.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             With _ApuracaoICMSDAL
                 dr = .[_consultar](Me.BDados, CdPessoaUsuaria, NoAno, NoMes)
@@ -288,7 +288,7 @@ Public Class ApuracaoICMSBP
             Me.BDados.AbrirConexao()
             'validar UsuarioVO.
             If Me._acessoPermitido("Consultar") = False Then
-                Throw New Global.BriviLio.Valor.Comum.Exceptions.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             With _ApuracaoICMSDAL
                 dr = .[_obter](Me.BDados, CdPessoaUsuaria, NoAno, NoMes)
@@ -455,7 +455,7 @@ Public Class ApuracaoICMSBP
         Try
             'validar UsuarioVO.
             If Me._acessoPermitido("Consultar") = False Then
-                Throw New Global.BriviLio.Valor.Comum.Exceptions.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             With _ApuracaoICMSDAL
                 dr = .[_consultar](Me.BDados, CdPessoaUsuaria, NoAno, NoMes)
@@ -628,7 +628,7 @@ Public Class ApuracaoICMSBP
         Try
             'validar UsuarioVO.
             If Me._acessoPermitido("Consultar") = False Then
-                Throw New Global.BriviLio.Valor.Comum.Exceptions.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             With _ApuracaoICMSDAL
                 dr = .[_obter](Me.BDados, CdPessoaUsuaria, NoAno, NoMes)
@@ -784,7 +784,7 @@ Public Class ApuracaoICMSBP
             ' The permission check needs an open connection to load the user.
             Me.BDados.AbrirConexao()
             If Me._acessoPermitido("Alterar") = False Then
-                Throw New Global.BriviLio.Valor.Comum.Exceptions.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             Me.BDados.FecharConexao()
             ' The connection used for the permission check is closed before the scope is
@@ -827,7 +827,7 @@ Public Class ApuracaoICMSBP
             ' The permission check needs an open connection to load the user.
             Me.BDados.AbrirConexao()
             If Me._acessoPermitido("Alterar") = False Then
-                Throw New Global.BriviLio.Valor.Comum.Exceptions.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             Me.BDados.FecharConexao()
             ' Same sequence as the list overload: the check connection is closed first so the
@@ -858,7 +858,7 @@ Public Class ApuracaoICMSBP
             ' closed again in Finally before the caller uses the new object.
             Me.BDados.AbrirConexao()
             If Me._acessoPermitido("Incluir") = False Then
-                Throw New Global.BriviLio.Valor.Comum.Exceptions.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             ' The new object is bound to this BDados but not saved. It is persisted later
             ' through Salvar or Incluir.
@@ -880,7 +880,7 @@ Public Class ApuracaoICMSBP
         Try
             Me.BDados.AbrirConexao()
             If Me._acessoPermitido("Incluir") = False Then
-                Throw New Global.BriviLio.Valor.Comum.Exceptions.ErroGenericoException("Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
             ' The object is rebound to this BDados so the insert goes through the connection
             ' opened above.
@@ -902,7 +902,7 @@ Public Class ApuracaoICMSBP
         Try
             Me.BDados.AbrirConexao()
             If Me._acessoPermitido("Alterar") = False Then
-                Throw New Global.BriviLio.Valor.Comum.Exceptions.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             ' The object is rebound to this BDados before the update so it uses the connection
             ' opened above.
@@ -925,7 +925,7 @@ Public Class ApuracaoICMSBP
             ' The permission check needs an open connection to load the user.
             Me.BDados.AbrirConexao()
             If Me._acessoPermitido("Excluir") = False Then
-                Throw New Global.BriviLio.Valor.Comum.Exceptions.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             Me.BDados.FecharConexao()
             ' The permission connection is closed before the scope so the deleting connection
@@ -958,7 +958,7 @@ Public Class ApuracaoICMSBP
             ' The permission check needs an open connection to load the user.
             Me.BDados.AbrirConexao()
             If Me._acessoPermitido("Excluir") = False Then
-                Throw New Global.BriviLio.Valor.Comum.Exceptions.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             Me.BDados.FecharConexao()
             ' Closing and reopening around the scope follows the same rule as the batch
@@ -1008,7 +1008,7 @@ Public Class ApuracaoICMSBP
             Case Else
                 ' The action name is included in the message so an unknown name can be
                 ' identified from the error text.
-                Throw New Global.BriviLio.Valor.Comum.Exceptions.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo + " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo + " procure o suporte técnico"))
         End Select
 
         Return retorno

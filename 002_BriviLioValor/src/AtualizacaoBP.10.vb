@@ -11,7 +11,7 @@ Partial Public Class AtualizacaoBP
     ''' semicolons. Returns True once the queue entry is removed and False on an ordinary error.
     ''' A lost connection is rethrown.
     ''' </summary>
-    Private Function _receberDescontoFidelidadeAdministradoraNotaSaida(ByVal SincronizacaoBO As BriviLio.Valor.Comum.InfraServico.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberDescontoFidelidadeAdministradoraNotaSaida(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim Keys As String()
 
         Dim CdFilial As String
@@ -72,7 +72,7 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as the loyalty discount receiver, for Despesa. DsChave holds branch, then
     ''' expense number.
     ''' </summary>
-    Private Function _receberDespesa(ByVal SincronizacaoBO As BriviLio.Valor.Comum.InfraServico.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberDespesa(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim Keys As String()
 
         Dim CdFilial As String
@@ -113,7 +113,7 @@ Partial Public Class AtualizacaoBP
     ''' Same flow, for DivergenciaCaixa. The key is the daily closing id, then the divergence
     ''' id, with no branch in it.
     ''' </summary>
-    Private Function _receberDivergenciaCaixa(ByVal SincronizacaoBO As BriviLio.Valor.Comum.InfraServico.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberDivergenciaCaixa(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim Keys As String()
 
         Dim IdFechamentoDiario As String
@@ -152,7 +152,7 @@ Partial Public Class AtualizacaoBP
     ''' Same flow, for EAN13. The key order is item, branch, barcode, unlike most receivers
     ''' here, which start with the branch.
     ''' </summary>
-    Private Function _receberEAN13(ByVal SincronizacaoBO As BriviLio.Valor.Comum.InfraServico.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberEAN13(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim Keys As String()
 
         Dim CdItem As String
@@ -195,7 +195,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Same flow, for ECF. DsChave holds branch, then till.
     ''' </summary>
-    Private Function _receberECF(ByVal SincronizacaoBO As BriviLio.Valor.Comum.InfraServico.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberECF(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim Keys As String()
 
         Dim CdFilial As String
@@ -234,7 +234,7 @@ Partial Public Class AtualizacaoBP
     ''' Same flow, for ECFRegistro60Analitico, with a four-part key: master id, model code,
     ''' usage date, base code. All four parts are required.
     ''' </summary>
-    Private Function _receberECFRegistro60Analitico(ByVal SincronizacaoBO As BriviLio.Valor.Comum.InfraServico.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberECFRegistro60Analitico(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim Keys As String()
 
         Dim IdECFRegistro60Mestre As String
@@ -279,7 +279,7 @@ Partial Public Class AtualizacaoBP
     ''' Same flow, for ECFRegistro60Mestre. DsChave holds branch, movement date and till; the
     ''' date sits in the middle, not last.
     ''' </summary>
-    Private Function _receberECFRegistro60Mestre(ByVal SincronizacaoBO As BriviLio.Valor.Comum.InfraServico.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberECFRegistro60Mestre(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim Keys As String()
 
         Dim CdFilial As String
@@ -319,7 +319,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Same flow, for Empenho. The key order is item, number, branch, so the branch comes last.
     ''' </summary>
-    Private Function _receberEmpenho(ByVal SincronizacaoBO As BriviLio.Valor.Comum.InfraServico.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberEmpenho(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim Keys As String()
 
         Dim CdItem As String
@@ -360,7 +360,7 @@ Partial Public Class AtualizacaoBP
     ''' Same flow, for EmpresaUsuaria, keyed by a single id. An empty DsChave still splits into
     ''' one empty part, so no index error is raised and the empty text reaches _obter.
     ''' </summary>
-    Private Function _receberEmpresaUsuaria(ByVal SincronizacaoBO As BriviLio.Valor.Comum.InfraServico.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberEmpresaUsuaria(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim Keys As String()
 
         Dim idEmpresaUsuaria As String
@@ -396,7 +396,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Same flow, for Emprestimo. DsChave holds branch, then loan number.
     ''' </summary>
-    Private Function _receberEmprestimo(ByVal SincronizacaoBO As BriviLio.Valor.Comum.InfraServico.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberEmprestimo(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim Keys As String()
 
         Dim CdFilial As String
@@ -434,7 +434,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Same flow, for Entregador. DsChave holds branch, then courier code.
     ''' </summary>
-    Private Function _receberEntregador(ByVal SincronizacaoBO As BriviLio.Valor.Comum.InfraServico.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberEntregador(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim Keys As String()
 
         Dim CdFilial As String
@@ -473,7 +473,7 @@ Partial Public Class AtualizacaoBP
     ''' Same flow, for ErroAndamentoFechamentoDiario. The closing date comes first, then branch
     ''' and till, and all three parts are required.
     ''' </summary>
-    Private Function _receberErroAndamentoFechamentoDiario(ByVal SincronizacaoBO As BriviLio.Valor.Comum.InfraServico.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberErroAndamentoFechamentoDiario(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim Keys As String()
 
         Dim DtFechamento As String

@@ -17,7 +17,7 @@ Partial Public Class AtualizacaoBP
     ''' Deletes on the server the ParametroPortalCliente record named by the sync entry. Returns
     ''' True when the record was deleted or was already missing, and False when any step threw.
     ''' </summary>
-    Private Function _excluirParametroPortalClienteServidor(SincronizacaoBO As BriviLio.Valor.Comum.SincronizacaoBO,
+    Private Function _excluirParametroPortalClienteServidor(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO,
                                         QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
         Try
             ' The object is built on ServidorBDados, so the lookup and the delete go to the server
@@ -67,7 +67,7 @@ Partial Public Class AtualizacaoBP
     ''' follows the same rules as _excluirParametroPortalClienteServidor, but the key has two
     ''' fields.
     ''' </summary>
-    Private Function _excluirParametroModoControleVendaCartaoServidor(SincronizacaoBO As BriviLio.Valor.Comum.SincronizacaoBO,
+    Private Function _excluirParametroModoControleVendaCartaoServidor(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO,
                                         QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
         Try
             Dim ParametroModoControleVendaCartaoBP As BriviLio.Valor.ParametroModoControleVendaCartaoBP = New BriviLio.Valor.ParametroModoControleVendaCartaoBP(ServidorBDados, usuarioVO)
@@ -98,7 +98,7 @@ Partial Public Class AtualizacaoBP
     ''' Deletes on the server the ParametroLmc record for one company. The key is read as
     ''' id;company, like the card sale mode parameter.
     ''' </summary>
-    Private Function _excluirParametroLmcServidor(SincronizacaoBO As BriviLio.Valor.Comum.SincronizacaoBO,
+    Private Function _excluirParametroLmcServidor(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO,
                                         QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
         Try
             Dim ParametroLmcBP As BriviLio.Valor.ParametroLmcBP = New BriviLio.Valor.ParametroLmcBP(ServidorBDados, usuarioVO)
@@ -130,7 +130,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Deletes on the server the ParametroIntegracao record. Only the first key field is used.
     ''' </summary>
-    Private Function _excluirParametroIntegracaoServidor(SincronizacaoBO As BriviLio.Valor.Comum.SincronizacaoBO,
+    Private Function _excluirParametroIntegracaoServidor(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO,
                                         QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
         Try
             Dim ParametroIntegracaoBP As BriviLio.Valor.ParametroIntegracaoBP = New BriviLio.Valor.ParametroIntegracaoBP(ServidorBDados, usuarioVO)
@@ -158,7 +158,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Deletes on the server the ParametroImpressora record. _obter takes four key fields.
     ''' </summary>
-    Private Function _excluirParametroImpressoraServidor(SincronizacaoBO As BriviLio.Valor.Comum.SincronizacaoBO,
+    Private Function _excluirParametroImpressoraServidor(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO,
                                         QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
         Try
             Dim ParametroImpressoraBP As BriviLio.Valor.ParametroImpressoraBP = New BriviLio.Valor.ParametroImpressoraBP(ServidorBDados, usuarioVO)
@@ -192,7 +192,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Deletes on the server the ParametroEmpresaUsuaria record. Only the first key field is used.
     ''' </summary>
-    Private Function _excluirParametroEmpresaUsuariaServidor(SincronizacaoBO As BriviLio.Valor.Comum.SincronizacaoBO,
+    Private Function _excluirParametroEmpresaUsuariaServidor(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO,
                                         QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
         Try
             Dim ParametroEmpresaUsuariaBP As BriviLio.Valor.ParametroEmpresaUsuariaBP = New BriviLio.Valor.ParametroEmpresaUsuariaBP(ServidorBDados, usuarioVO)
@@ -220,7 +220,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Deletes on the server the ParametroEMail record. Only the first key field is used.
     ''' </summary>
-    Private Function _excluirParametroEMailServidor(SincronizacaoBO As BriviLio.Valor.Comum.SincronizacaoBO,
+    Private Function _excluirParametroEMailServidor(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO,
                                         QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
         Try
             Dim ParametroEMailBP As BriviLio.Valor.ParametroEMailBP = New BriviLio.Valor.ParametroEMailBP(ServidorBDados, usuarioVO)
@@ -246,7 +246,7 @@ Partial Public Class AtualizacaoBP
     ''' Deletes on the server the ParametroCurvaABC record for one company. The key must be
     ''' id;company.
     ''' </summary>
-    Private Function _excluirParametroCurvaABCServidor(SincronizacaoBO As BriviLio.Valor.Comum.SincronizacaoBO,
+    Private Function _excluirParametroCurvaABCServidor(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO,
                                         QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
         Try
             Dim ParametroCurvaABCBP As BriviLio.Valor.ParametroCurvaABCBP = New BriviLio.Valor.ParametroCurvaABCBP(ServidorBDados, usuarioVO)
@@ -274,7 +274,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Deletes on the server the ParametroContaGerencial record. Only the first key field is used.
     ''' </summary>
-    Private Function _excluirParametroContaGerencialServidor(SincronizacaoBO As BriviLio.Valor.Comum.SincronizacaoBO,
+    Private Function _excluirParametroContaGerencialServidor(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO,
                                         QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
         Try
             Dim ParametroContaGerencialBP As BriviLio.Valor.ParametroContaGerencialBP = New BriviLio.Valor.ParametroContaGerencialBP(ServidorBDados, usuarioVO)
@@ -300,7 +300,7 @@ Partial Public Class AtualizacaoBP
     ''' Deletes on the server the ParametroConciliadoraCartao record. Only the first key field is
     ''' used.
     ''' </summary>
-    Private Function _excluirParametroConciliadoraCartaoServidor(SincronizacaoBO As BriviLio.Valor.Comum.SincronizacaoBO,
+    Private Function _excluirParametroConciliadoraCartaoServidor(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO,
                                         QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
         Try
             Dim ParametroConciliadoraCartaoBP As BriviLio.Valor.ParametroConciliadoraCartaoBP = New BriviLio.Valor.ParametroConciliadoraCartaoBP(ServidorBDados, usuarioVO)
@@ -325,7 +325,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Deletes on the server the ParametroColetaDeSangria record. Only the first key field is used.
     ''' </summary>
-    Private Function _excluirParametroColetaDeSangriaServidor(SincronizacaoBO As BriviLio.Valor.Comum.SincronizacaoBO,
+    Private Function _excluirParametroColetaDeSangriaServidor(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO,
                                         QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
         Try
             Dim ParametroColetaDeSangriaBP As BriviLio.Valor.ParametroColetaDeSangriaBP = New BriviLio.Valor.ParametroColetaDeSangriaBP(ServidorBDados, usuarioVO)
@@ -350,7 +350,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Deletes on the server the ParametroBoleto record. Only the first key field is used.
     ''' </summary>
-    Private Function _excluirParametroBoletoServidor(SincronizacaoBO As BriviLio.Valor.Comum.SincronizacaoBO,
+    Private Function _excluirParametroBoletoServidor(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO,
                                         QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
         Try
             Dim ParametroBoletoBP As BriviLio.Valor.ParametroBoletoBP = New BriviLio.Valor.ParametroBoletoBP(ServidorBDados, usuarioVO)
@@ -378,7 +378,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Deletes on the server the ParametroAlmoxarifado record. Only the first key field is used.
     ''' </summary>
-    Private Function _excluirParametroAlmoxarifadoServidor(SincronizacaoBO As BriviLio.Valor.Comum.SincronizacaoBO,
+    Private Function _excluirParametroAlmoxarifadoServidor(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO,
                                         QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
         Try
             Dim ParametroAlmoxarifadoBP As BriviLio.Valor.ParametroAlmoxarifadoBP = New BriviLio.Valor.ParametroAlmoxarifadoBP(ServidorBDados, usuarioVO)
@@ -408,7 +408,7 @@ Partial Public Class AtualizacaoBP
     ''' file, five fields, and the same rules for a missing record, errors and clearing the sync
     ''' entry.
     ''' </summary>
-    Private Function _excluirPagamentoPorLanCcPessoaServidor(SincronizacaoBO As BriviLio.Valor.Comum.SincronizacaoBO,
+    Private Function _excluirPagamentoPorLanCcPessoaServidor(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO,
                                         QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
         Try
             Dim PagamentoPorLanCcPessoaBP As BriviLio.Valor.PagamentoPorLanCcPessoaBP = New BriviLio.Valor.PagamentoPorLanCcPessoaBP(ServidorBDados, usuarioVO)

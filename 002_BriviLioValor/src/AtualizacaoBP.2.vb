@@ -17,7 +17,7 @@ Partial Public Class AtualizacaoBP
     ''' Connection-loss errors are rethrown instead. QtTotalDeRegistro and QtRegistroProcessado are
     ''' used only for the progress event.
     ''' </summary>
-    Private Function _receberAbastecimento(ByVal SincronizacaoBO As Comum.BO.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberAbastecimento(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim AbastecimentoBO As Comum.BO.AbastecimentoBO = Nothing
         Try
             Dim AbastecimentoBPServidor As New BriviLio.Valor.Comum.BP.AbastecimentoBP(Me.ServidorBDados, Me.usuarioVO)
@@ -72,7 +72,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Same flow as _receberAbastecimento, applied to AcertoAbastecimento.
     ''' </summary>
-    Private Function _receberAcertoAbastecimento(ByVal SincronizacaoBO As Comum.BO.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberAcertoAbastecimento(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim AcertoAbastecimentoBO As Comum.BO.AcertoAbastecimentoBO = Nothing
         Try
             Dim AcertoAbastecimentoBPServidor As New BriviLio.Valor.Comum.BP.AcertoAbastecimentoBP(Me.ServidorBDados, Me.usuarioVO)
@@ -104,7 +104,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Same flow as _receberAbastecimento, applied to AcumuloFidelidadeAdministradora.
     ''' </summary>
-    Private Function _receberAcumuloFidelidadeAdministradora(ByVal SincronizacaoBO As Comum.BO.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberAcumuloFidelidadeAdministradora(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim AcumuloFidelidadeAdministradoraBO As Comum.BO.AcumuloFidelidadeAdministradoraBO = Nothing
         Try
             Dim AcumuloFidelidadeAdministradoraBPServidor As New BriviLio.Valor.Comum.BP.AcumuloFidelidadeAdministradoraBP(Me.ServidorBDados, Me.usuarioVO)
@@ -136,7 +136,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Same flow as _receberAbastecimento, applied to AcumuloFidelidadeAdministradoraAbastecimento.
     ''' </summary>
-    Private Function _receberAcumuloFidelidadeAdministradoraAbastecimento(ByVal SincronizacaoBO As Comum.BO.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberAcumuloFidelidadeAdministradoraAbastecimento(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim AcumuloFidelidadeAdministradoraAbastecimentoBO As Comum.BO.AcumuloFidelidadeAdministradoraAbastecimentoBO = Nothing
         Try
             Dim AcumuloFidelidadeAdministradoraAbastecimentoBPServidor As New BriviLio.Valor.Comum.BP.AcumuloFidelidadeAdministradoraAbastecimentoBP(Me.ServidorBDados, Me.usuarioVO)
@@ -169,7 +169,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Same flow as _receberAbastecimento, applied to AcumuloFidelidadeAdministradoraCupomFiscal.
     ''' </summary>
-    Private Function _receberAcumuloFidelidadeAdministradoraCupomFiscal(ByVal SincronizacaoBO As Comum.BO.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberAcumuloFidelidadeAdministradoraCupomFiscal(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim AcumuloFidelidadeAdministradoraCupomFiscalBO As Comum.BO.AcumuloFidelidadeAdministradoraCupomFiscalBO = Nothing
         Try
             Dim AcumuloFidelidadeAdministradoraCupomFiscalBPServidor As New BriviLio.Valor.Comum.BP.AcumuloFidelidadeAdministradoraCupomFiscalBP(Me.ServidorBDados, Me.usuarioVO)
@@ -206,7 +206,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Same flow as _receberAbastecimento, applied to AcumuloFidelidadeAdministradoraNotaSaida.
     ''' </summary>
-    Private Function _receberAcumuloFidelidadeAdministradoraNotaSaida(ByVal SincronizacaoBO As Comum.BO.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberAcumuloFidelidadeAdministradoraNotaSaida(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim AcumuloFidelidadeAdministradoraNotaSaidaBO As Comum.BO.AcumuloFidelidadeAdministradoraNotaSaidaBO = Nothing
         Try
             Dim AcumuloFidelidadeAdministradoraNotaSaidaBPServidor As New BriviLio.Valor.Comum.BP.AcumuloFidelidadeAdministradoraNotaSaidaBP(Me.ServidorBDados, Me.usuarioVO)
@@ -240,7 +240,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Same flow as _receberAbastecimento, applied to AdiantamentoCliente.
     ''' </summary>
-    Private Function _receberAdiantamentoCliente(ByVal SincronizacaoBO As Comum.BO.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberAdiantamentoCliente(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim AdiantamentoClienteBO As Comum.BO.AdiantamentoClienteBO = Nothing
         Try
             Dim AdiantamentoClienteBPServidor As New BriviLio.Valor.Comum.BP.AdiantamentoClienteBP(Me.ServidorBDados, Me.usuarioVO)
@@ -272,7 +272,7 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberAbastecimento, applied to AdministradoraCartao, which is keyed by its
     ''' own code alone.
     ''' </summary>
-    Private Function _receberAdministradoraCartao(ByVal SincronizacaoBO As Comum.BO.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberAdministradoraCartao(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim AdministradoraCartaoBO As Comum.BO.AdministradoraCartaoBO = Nothing
         Try
             Dim AdministradoraCartaoBPServidor As New BriviLio.Valor.Comum.BP.AdministradoraCartaoBP(Me.ServidorBDados, Me.usuarioVO)
@@ -304,7 +304,7 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberAbastecimento, applied to AdministradoraCartaoEDI, with a single-field
     ''' key.
     ''' </summary>
-    Private Function _receberAdministradoraCartaoEDI(ByVal SincronizacaoBO As Comum.BO.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberAdministradoraCartaoEDI(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim AdministradoraCartaoEDIBO As Comum.BO.AdministradoraCartaoEDIBO = Nothing
         Try
             Dim AdministradoraCartaoEDIBPServidor As New BriviLio.Valor.Comum.BP.AdministradoraCartaoEDIBP(Me.ServidorBDados, Me.usuarioVO)
@@ -335,7 +335,7 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberAbastecimento, applied to AdministradoraFidelidade, with a single-field
     ''' key.
     ''' </summary>
-    Private Function _receberAdministradoraFidelidade(ByVal SincronizacaoBO As Comum.BO.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberAdministradoraFidelidade(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim AdministradoraFidelidadeBO As Comum.BO.AdministradoraFidelidadeBO = Nothing
         Try
             Dim AdministradoraFidelidadeBPServidor As New BriviLio.Valor.Comum.BP.AdministradoraFidelidadeBP(Me.ServidorBDados, Me.usuarioVO)
@@ -365,7 +365,7 @@ Partial Public Class AtualizacaoBP
     ''' <summary>
     ''' Same flow as _receberAbastecimento, applied to AdministradoraTerminal.
     ''' </summary>
-    Private Function _receberAdministradoraTerminal(ByVal SincronizacaoBO As Comum.BO.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
+    Private Function _receberAdministradoraTerminal(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
         Dim AdministradoraTerminalBO As Comum.BO.AdministradoraTerminalBO = Nothing
         Try
             Dim AdministradoraTerminalBPServidor As New BriviLio.Valor.Comum.BP.AdministradoraTerminalBP(Me.ServidorBDados, Me.usuarioVO)

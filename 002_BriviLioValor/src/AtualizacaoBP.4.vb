@@ -14,14 +14,14 @@ Partial Public Class AtualizacaoBP
     ''' to the local one. Returns True when the entry was consumed and False when it failed and
     ''' stays pending. A lost connection is rethrown instead of returning.
     ''' </summary>
-    Private Function _receberBandeiraCartaoEDI(SincronizacaoBO As Controlador.ObjetosBO.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
-        Dim _BandeiraCartaoEDIBP As Controlador.ObjetosBP.BandeiraCartaoEDIBP
-        Dim _BandeiraCartaoEDIBPLocal As Controlador.ObjetosBP.BandeiraCartaoEDIBP
-        Dim _BandeiraCartaoEDIBO As Controlador.ObjetosBO.BandeiraCartaoEDIBO = Nothing
+    Private Function _receberBandeiraCartaoEDI(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
+        Dim _BandeiraCartaoEDIBP As BandeiraCartaoEDIBP
+        Dim _BandeiraCartaoEDIBPLocal As BandeiraCartaoEDIBP
+        Dim _BandeiraCartaoEDIBO As BandeiraCartaoEDIBO = Nothing
         Try
-            _BandeiraCartaoEDIBP = New Controlador.ObjetosBP.BandeiraCartaoEDIBP(ServidorBDados, usuarioVO)
-            _BandeiraCartaoEDIBPLocal = New Controlador.ObjetosBP.BandeiraCartaoEDIBP(LocalBDados, usuarioVO)
-            _BandeiraCartaoEDIBO = New Controlador.ObjetosBO.BandeiraCartaoEDIBO(LocalBDados)
+            _BandeiraCartaoEDIBP = New BandeiraCartaoEDIBP(ServidorBDados, usuarioVO)
+            _BandeiraCartaoEDIBPLocal = New BandeiraCartaoEDIBP(LocalBDados, usuarioVO)
+            _BandeiraCartaoEDIBO = New BandeiraCartaoEDIBO(LocalBDados)
 
             ' DsChave holds the record's key fields in a fixed order, separated by semicolons.
             ' This table reads only field 0, so "12" gives IdBandeiraCartaoEDI 12, and any further
@@ -77,14 +77,14 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberBandeiraCartaoEDI for the Bico table. The key is "IdTanque;IdBico", so
     ''' "3;7" reads tank 3, nozzle 7.
     ''' </summary>
-    Private Function _receberBico(SincronizacaoBO As Controlador.ObjetosBO.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
-        Dim _BicoBP As Controlador.ObjetosBP.BicoBP
-        Dim _BicoBPLocal As Controlador.ObjetosBP.BicoBP
-        Dim _BicoBO As Controlador.ObjetosBO.BicoBO = Nothing
+    Private Function _receberBico(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
+        Dim _BicoBP As BicoBP
+        Dim _BicoBPLocal As BicoBP
+        Dim _BicoBO As BicoBO = Nothing
         Try
-            _BicoBP = New Controlador.ObjetosBP.BicoBP(ServidorBDados, usuarioVO)
-            _BicoBPLocal = New Controlador.ObjetosBP.BicoBP(LocalBDados, usuarioVO)
-            _BicoBO = New Controlador.ObjetosBO.BicoBO(LocalBDados)
+            _BicoBP = New BicoBP(ServidorBDados, usuarioVO)
+            _BicoBPLocal = New BicoBP(LocalBDados, usuarioVO)
+            _BicoBO = New BicoBO(LocalBDados)
 
             Dim DsChaveSeparadaPorPontoevirgula As String() = SincronizacaoBO.DsChave.Split(CChar(";"))
 
@@ -121,14 +121,14 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberBandeiraCartaoEDI for the Boleto table. The key is
     ''' "IdBoleto;IdMovimento", so "40;5" reads slip 40 in movement 5.
     ''' </summary>
-    Private Function _receberBoleto(SincronizacaoBO As Controlador.ObjetosBO.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
-        Dim _BoletoBP As Controlador.ObjetosBP.BoletoBP
-        Dim _BoletoBPLocal As Controlador.ObjetosBP.BoletoBP
-        Dim _BoletoBO As Controlador.ObjetosBO.BoletoBO = Nothing
+    Private Function _receberBoleto(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
+        Dim _BoletoBP As BoletoBP
+        Dim _BoletoBPLocal As BoletoBP
+        Dim _BoletoBO As BoletoBO = Nothing
         Try
-            _BoletoBP = New Controlador.ObjetosBP.BoletoBP(ServidorBDados, usuarioVO)
-            _BoletoBPLocal = New Controlador.ObjetosBP.BoletoBP(LocalBDados, usuarioVO)
-            _BoletoBO = New Controlador.ObjetosBO.BoletoBO(LocalBDados)
+            _BoletoBP = New BoletoBP(ServidorBDados, usuarioVO)
+            _BoletoBPLocal = New BoletoBP(LocalBDados, usuarioVO)
+            _BoletoBO = New BoletoBO(LocalBDados)
 
             Dim DsChaveSeparadaPorPontoevirgula As String() = SincronizacaoBO.DsChave.Split(CChar(";"))
 
@@ -163,14 +163,14 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberBandeiraCartaoEDI for the Bomba table. The key is "IdTanque;IdBomba",
     ''' in the same order as for Bico: tank first.
     ''' </summary>
-    Private Function _receberBomba(SincronizacaoBO As Controlador.ObjetosBO.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
-        Dim _BombaBP As Controlador.ObjetosBP.BombaBP
-        Dim _BombaBPLocal As Controlador.ObjetosBP.BombaBP
-        Dim _BombaBO As Controlador.ObjetosBO.BombaBO = Nothing
+    Private Function _receberBomba(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
+        Dim _BombaBP As BombaBP
+        Dim _BombaBPLocal As BombaBP
+        Dim _BombaBO As BombaBO = Nothing
         Try
-            _BombaBP = New Controlador.ObjetosBP.BombaBP(ServidorBDados, usuarioVO)
-            _BombaBPLocal = New Controlador.ObjetosBP.BombaBP(LocalBDados, usuarioVO)
-            _BombaBO = New Controlador.ObjetosBO.BombaBO(LocalBDados)
+            _BombaBP = New BombaBP(ServidorBDados, usuarioVO)
+            _BombaBPLocal = New BombaBP(LocalBDados, usuarioVO)
+            _BombaBO = New BombaBO(LocalBDados)
 
             Dim DsChaveSeparadaPorPontoevirgula As String() = SincronizacaoBO.DsChave.Split(CChar(";"))
 
@@ -205,14 +205,14 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberBandeiraCartaoEDI for the Brinde table. The key is
     ''' "IdBrinde;IdMovimento".
     ''' </summary>
-    Private Function _receberBrinde(SincronizacaoBO As Controlador.ObjetosBO.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
-        Dim _BrindeBP As Controlador.ObjetosBP.BrindeBP
-        Dim _BrindeBPLocal As Controlador.ObjetosBP.BrindeBP
-        Dim _BrindeBO As Controlador.ObjetosBO.BrindeBO = Nothing
+    Private Function _receberBrinde(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
+        Dim _BrindeBP As BrindeBP
+        Dim _BrindeBPLocal As BrindeBP
+        Dim _BrindeBO As BrindeBO = Nothing
         Try
-            _BrindeBP = New Controlador.ObjetosBP.BrindeBP(ServidorBDados, usuarioVO)
-            _BrindeBPLocal = New Controlador.ObjetosBP.BrindeBP(LocalBDados, usuarioVO)
-            _BrindeBO = New Controlador.ObjetosBO.BrindeBO(LocalBDados)
+            _BrindeBP = New BrindeBP(ServidorBDados, usuarioVO)
+            _BrindeBPLocal = New BrindeBP(LocalBDados, usuarioVO)
+            _BrindeBO = New BrindeBO(LocalBDados)
 
             Dim DsChaveSeparadaPorPontoevirgula As String() = SincronizacaoBO.DsChave.Split(CChar(";"))
 
@@ -247,14 +247,14 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberBandeiraCartaoEDI for the BrindeConcedido table. The key is
     ''' "IdBrinde;IdTabela", and both fields are required.
     ''' </summary>
-    Private Function _receberBrindeConcedido(SincronizacaoBO As Controlador.ObjetosBO.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
-        Dim _BrindeConcedidoBP As Controlador.ObjetosBP.BrindeConcedidoBP
-        Dim _BrindeConcedidoBPLocal As Controlador.ObjetosBP.BrindeConcedidoBP
-        Dim _BrindeConcedidoBO As Controlador.ObjetosBO.BrindeConcedidoBO = Nothing
+    Private Function _receberBrindeConcedido(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
+        Dim _BrindeConcedidoBP As BrindeConcedidoBP
+        Dim _BrindeConcedidoBPLocal As BrindeConcedidoBP
+        Dim _BrindeConcedidoBO As BrindeConcedidoBO = Nothing
         Try
-            _BrindeConcedidoBP = New Controlador.ObjetosBP.BrindeConcedidoBP(ServidorBDados, usuarioVO)
-            _BrindeConcedidoBPLocal = New Controlador.ObjetosBP.BrindeConcedidoBP(LocalBDados, usuarioVO)
-            _BrindeConcedidoBO = New Controlador.ObjetosBO.BrindeConcedidoBO(LocalBDados)
+            _BrindeConcedidoBP = New BrindeConcedidoBP(ServidorBDados, usuarioVO)
+            _BrindeConcedidoBPLocal = New BrindeConcedidoBP(LocalBDados, usuarioVO)
+            _BrindeConcedidoBO = New BrindeConcedidoBO(LocalBDados)
 
             Dim DsChaveSeparadaPorPontoevirgula As String() = SincronizacaoBO.DsChave.Split(CChar(";"))
 
@@ -289,14 +289,14 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberBandeiraCartaoEDI for the BrindeFidelidade table. The key is the single
     ''' field IdBrindeFidelidade.
     ''' </summary>
-    Private Function _receberBrindeFidelidade(SincronizacaoBO As Controlador.ObjetosBO.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
-        Dim _BrindeFidelidadeBP As Controlador.ObjetosBP.BrindeFidelidadeBP
-        Dim _BrindeFidelidadeBPLocal As Controlador.ObjetosBP.BrindeFidelidadeBP
-        Dim _BrindeFidelidadeBO As Controlador.ObjetosBO.BrindeFidelidadeBO = Nothing
+    Private Function _receberBrindeFidelidade(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
+        Dim _BrindeFidelidadeBP As BrindeFidelidadeBP
+        Dim _BrindeFidelidadeBPLocal As BrindeFidelidadeBP
+        Dim _BrindeFidelidadeBO As BrindeFidelidadeBO = Nothing
         Try
-            _BrindeFidelidadeBP = New Controlador.ObjetosBP.BrindeFidelidadeBP(ServidorBDados, usuarioVO)
-            _BrindeFidelidadeBPLocal = New Controlador.ObjetosBP.BrindeFidelidadeBP(LocalBDados, usuarioVO)
-            _BrindeFidelidadeBO = New Controlador.ObjetosBO.BrindeFidelidadeBO(LocalBDados)
+            _BrindeFidelidadeBP = New BrindeFidelidadeBP(ServidorBDados, usuarioVO)
+            _BrindeFidelidadeBPLocal = New BrindeFidelidadeBP(LocalBDados, usuarioVO)
+            _BrindeFidelidadeBO = New BrindeFidelidadeBO(LocalBDados)
 
             Dim DsChaveSeparadaPorPontoevirgula As String() = SincronizacaoBO.DsChave.Split(CChar(";"))
 
@@ -330,14 +330,14 @@ Partial Public Class AtualizacaoBP
     ''' "IdEmpresa;IdMovimento;DtMovimento;IdCodigo". All four must be present and convertible, or
     ''' the entry stays pending.
     ''' </summary>
-    Private Function _receberCaixa(SincronizacaoBO As Controlador.ObjetosBO.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
-        Dim _CaixaBP As Controlador.ObjetosBP.CaixaBP
-        Dim _CaixaBPLocal As Controlador.ObjetosBP.CaixaBP
-        Dim _CaixaBO As Controlador.ObjetosBO.CaixaBO = Nothing
+    Private Function _receberCaixa(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
+        Dim _CaixaBP As CaixaBP
+        Dim _CaixaBPLocal As CaixaBP
+        Dim _CaixaBO As CaixaBO = Nothing
         Try
-            _CaixaBP = New Controlador.ObjetosBP.CaixaBP(ServidorBDados, usuarioVO)
-            _CaixaBPLocal = New Controlador.ObjetosBP.CaixaBP(LocalBDados, usuarioVO)
-            _CaixaBO = New Controlador.ObjetosBO.CaixaBO(LocalBDados)
+            _CaixaBP = New CaixaBP(ServidorBDados, usuarioVO)
+            _CaixaBPLocal = New CaixaBP(LocalBDados, usuarioVO)
+            _CaixaBO = New CaixaBO(LocalBDados)
 
             Dim DsChaveSeparadaPorPontoevirgula As String() = SincronizacaoBO.DsChave.Split(CChar(";"))
 
@@ -381,14 +381,14 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberBandeiraCartaoEDI for the CarCob table. The key is
     ''' "IdMotorista;IdCarro", driver first.
     ''' </summary>
-    Private Function _receberCarCob(SincronizacaoBO As Controlador.ObjetosBO.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
-        Dim _CarCobBP As Controlador.ObjetosBP.CarCobBP
-        Dim _CarCobBPLocal As Controlador.ObjetosBP.CarCobBP
-        Dim _CarCobBO As Controlador.ObjetosBO.CarCobBO = Nothing
+    Private Function _receberCarCob(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
+        Dim _CarCobBP As CarCobBP
+        Dim _CarCobBPLocal As CarCobBP
+        Dim _CarCobBO As CarCobBO = Nothing
         Try
-            _CarCobBP = New Controlador.ObjetosBP.CarCobBP(ServidorBDados, usuarioVO)
-            _CarCobBPLocal = New Controlador.ObjetosBP.CarCobBP(LocalBDados, usuarioVO)
-            _CarCobBO = New Controlador.ObjetosBO.CarCobBO(LocalBDados)
+            _CarCobBP = New CarCobBP(ServidorBDados, usuarioVO)
+            _CarCobBPLocal = New CarCobBP(LocalBDados, usuarioVO)
+            _CarCobBO = New CarCobBO(LocalBDados)
 
             Dim DsChaveSeparadaPorPontoevirgula As String() = SincronizacaoBO.DsChave.Split(CChar(";"))
 
@@ -424,14 +424,14 @@ Partial Public Class AtualizacaoBP
     ''' "IdFilaCarga;IdEmpresa". The queue id comes first here, unlike CartaFrete and Cartao, which
     ''' start with IdEmpresa.
     ''' </summary>
-    Private Function _receberCargaFila(SincronizacaoBO As Controlador.ObjetosBO.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
-        Dim _CargaFilaBP As Controlador.ObjetosBP.CargaFilaBP
-        Dim _CargaFilaBPLocal As Controlador.ObjetosBP.CargaFilaBP
-        Dim _CargaFilaBO As Controlador.ObjetosBO.CargaFilaBO = Nothing
+    Private Function _receberCargaFila(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
+        Dim _CargaFilaBP As CargaFilaBP
+        Dim _CargaFilaBPLocal As CargaFilaBP
+        Dim _CargaFilaBO As CargaFilaBO = Nothing
         Try
-            _CargaFilaBP = New Controlador.ObjetosBP.CargaFilaBP(ServidorBDados, usuarioVO)
-            _CargaFilaBPLocal = New Controlador.ObjetosBP.CargaFilaBP(LocalBDados, usuarioVO)
-            _CargaFilaBO = New Controlador.ObjetosBO.CargaFilaBO(LocalBDados)
+            _CargaFilaBP = New CargaFilaBP(ServidorBDados, usuarioVO)
+            _CargaFilaBPLocal = New CargaFilaBP(LocalBDados, usuarioVO)
+            _CargaFilaBO = New CargaFilaBO(LocalBDados)
 
             Dim DsChaveSeparadaPorPontoevirgula As String() = SincronizacaoBO.DsChave.Split(CChar(";"))
 
@@ -466,14 +466,14 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberBandeiraCartaoEDI for the CartaFrete table. The key is
     ''' "IdEmpresa;IdOrigem".
     ''' </summary>
-    Private Function _receberCartaFrete(SincronizacaoBO As Controlador.ObjetosBO.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
-        Dim _CartaFreteBP As Controlador.ObjetosBP.CartaFreteBP
-        Dim _CartaFreteBPLocal As Controlador.ObjetosBP.CartaFreteBP
-        Dim _CartaFreteBO As Controlador.ObjetosBO.CartaFreteBO = Nothing
+    Private Function _receberCartaFrete(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
+        Dim _CartaFreteBP As CartaFreteBP
+        Dim _CartaFreteBPLocal As CartaFreteBP
+        Dim _CartaFreteBO As CartaFreteBO = Nothing
         Try
-            _CartaFreteBP = New Controlador.ObjetosBP.CartaFreteBP(ServidorBDados, usuarioVO)
-            _CartaFreteBPLocal = New Controlador.ObjetosBP.CartaFreteBP(LocalBDados, usuarioVO)
-            _CartaFreteBO = New Controlador.ObjetosBO.CartaFreteBO(LocalBDados)
+            _CartaFreteBP = New CartaFreteBP(ServidorBDados, usuarioVO)
+            _CartaFreteBPLocal = New CartaFreteBP(LocalBDados, usuarioVO)
+            _CartaFreteBO = New CartaFreteBO(LocalBDados)
 
             Dim DsChaveSeparadaPorPontoevirgula As String() = SincronizacaoBO.DsChave.Split(CChar(";"))
 
@@ -508,14 +508,14 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberBandeiraCartaoEDI for the Cartao table. The key is
     ''' "IdEmpresa;IdMovimento;IdCartao", so "1;20;305" reads card 305 of movement 20 in company 1.
     ''' </summary>
-    Private Function _receberCartao(SincronizacaoBO As Controlador.ObjetosBO.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
-        Dim _CartaoBP As Controlador.ObjetosBP.CartaoBP
-        Dim _CartaoBPLocal As Controlador.ObjetosBP.CartaoBP
-        Dim _CartaoBO As Controlador.ObjetosBO.CartaoBO = Nothing
+    Private Function _receberCartao(SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, QtTotalDeRegistro As Integer, QtRegistroProcessado As Integer) As Boolean
+        Dim _CartaoBP As CartaoBP
+        Dim _CartaoBPLocal As CartaoBP
+        Dim _CartaoBO As CartaoBO = Nothing
         Try
-            _CartaoBP = New Controlador.ObjetosBP.CartaoBP(ServidorBDados, usuarioVO)
-            _CartaoBPLocal = New Controlador.ObjetosBP.CartaoBP(LocalBDados, usuarioVO)
-            _CartaoBO = New Controlador.ObjetosBO.CartaoBO(LocalBDados)
+            _CartaoBP = New CartaoBP(ServidorBDados, usuarioVO)
+            _CartaoBPLocal = New CartaoBP(LocalBDados, usuarioVO)
+            _CartaoBO = New CartaoBO(LocalBDados)
 
             Dim DsChaveSeparadaPorPontoevirgula As String() = SincronizacaoBO.DsChave.Split(CChar(";"))
 

@@ -55,7 +55,7 @@ Partial Public Class AtualizacaoBP
             Return True
 
         Catch ex As Exception
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Enviando para Servidor da Tabela Usuario", ex.Message, Enumerador.AndamentoProcessamento.Conexao, QtTotalDeRegistro)
+            RaiseEvent Andamento(QtRegistroProcessado, "Enviando para Servidor da Tabela Usuario", ex.Message, Enumerador.AndamentoProcessamento.Conexao, QtTotalDeRegistro)
             LogErrosEmTxt.Escrever("Sincronizacao", ex.Message, ex)
 
             ' Only these two connection-loss messages are rethrown, so the caller can stop the
@@ -105,7 +105,7 @@ Partial Public Class AtualizacaoBP
             Return True
 
         Catch ex As Exception
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Enviando para Servidor da Tabela UsuarioCliente", ex.Message, Enumerador.AndamentoProcessamento.Conexao, QtTotalDeRegistro)
+            RaiseEvent Andamento(QtRegistroProcessado, "Enviando para Servidor da Tabela UsuarioCliente", ex.Message, Enumerador.AndamentoProcessamento.Conexao, QtTotalDeRegistro)
             LogErrosEmTxt.Escrever("Sincronizacao", ex.Message, ex)
 
             If ex.Message.IndexOf("O estado atual da conexão é fechada.") <> -1 OrElse ex.Message.IndexOf("(provider: TCP Provider, error: 0 - Foi forçado o cancelamento de uma conexão existente pelo host remoto.)") <> -1 Then
@@ -149,7 +149,7 @@ Partial Public Class AtualizacaoBP
             Return True
 
         Catch ex As Exception
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Enviando para Servidor da Tabela Vale", ex.Message, Enumerador.AndamentoProcessamento.Conexao, QtTotalDeRegistro)
+            RaiseEvent Andamento(QtRegistroProcessado, "Enviando para Servidor da Tabela Vale", ex.Message, Enumerador.AndamentoProcessamento.Conexao, QtTotalDeRegistro)
             LogErrosEmTxt.Escrever("Sincronizacao", ex.Message, ex)
 
             If ex.Message.IndexOf("O estado atual da conexão é fechada.") <> -1 OrElse ex.Message.IndexOf("(provider: TCP Provider, error: 0 - Foi forçado o cancelamento de uma conexão existente pelo host remoto.)") <> -1 Then
@@ -193,7 +193,7 @@ Partial Public Class AtualizacaoBP
             Return True
 
         Catch ex As Exception
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Enviando para Servidor da Tabela Veiculo", ex.Message, Enumerador.AndamentoProcessamento.Conexao, QtTotalDeRegistro)
+            RaiseEvent Andamento(QtRegistroProcessado, "Enviando para Servidor da Tabela Veiculo", ex.Message, Enumerador.AndamentoProcessamento.Conexao, QtTotalDeRegistro)
             LogErrosEmTxt.Escrever("Sincronizacao", ex.Message, ex)
 
             If ex.Message.IndexOf("O estado atual da conexão é fechada.") <> -1 OrElse ex.Message.IndexOf("(provider: TCP Provider, error: 0 - Foi forçado o cancelamento de uma conexão existente pelo host remoto.)") <> -1 Then
@@ -235,7 +235,7 @@ Partial Public Class AtualizacaoBP
             Return True
 
         Catch ex As Exception
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Enviando para Servidor da Tabela VeiculoTransportador", ex.Message, Enumerador.AndamentoProcessamento.Conexao, QtTotalDeRegistro)
+            RaiseEvent Andamento(QtRegistroProcessado, "Enviando para Servidor da Tabela VeiculoTransportador", ex.Message, Enumerador.AndamentoProcessamento.Conexao, QtTotalDeRegistro)
             LogErrosEmTxt.Escrever("Sincronizacao", ex.Message, ex)
 
             If ex.Message.IndexOf("O estado atual da conexão é fechada.") <> -1 OrElse ex.Message.IndexOf("(provider: TCP Provider, error: 0 - Foi forçado o cancelamento de uma conexão existente pelo host remoto.)") <> -1 Then
@@ -278,7 +278,7 @@ Partial Public Class AtualizacaoBP
             Return True
 
         Catch ex As Exception
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Enviando para Servidor da Tabela VendaCartao", ex.Message, Enumerador.AndamentoProcessamento.Conexao, QtTotalDeRegistro)
+            RaiseEvent Andamento(QtRegistroProcessado, "Enviando para Servidor da Tabela VendaCartao", ex.Message, Enumerador.AndamentoProcessamento.Conexao, QtTotalDeRegistro)
             LogErrosEmTxt.Escrever("Sincronizacao", ex.Message, ex)
 
             If ex.Message.IndexOf("O estado atual da conexão é fechada.") <> -1 OrElse ex.Message.IndexOf("(provider: TCP Provider, error: 0 - Foi forçado o cancelamento de uma conexão existente pelo host remoto.)") <> -1 Then
@@ -327,7 +327,7 @@ Partial Public Class AtualizacaoBP
             Return True
 
         Catch ex As Exception
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Enviando para Servidor da Tabela VendaCartaoPorCupomFiscal", ex.Message, Enumerador.AndamentoProcessamento.Conexao, QtTotalDeRegistro)
+            RaiseEvent Andamento(QtRegistroProcessado, "Enviando para Servidor da Tabela VendaCartaoPorCupomFiscal", ex.Message, Enumerador.AndamentoProcessamento.Conexao, QtTotalDeRegistro)
             LogErrosEmTxt.Escrever("Sincronizacao", ex.Message, ex)
 
             If ex.Message.IndexOf("O estado atual da conexão é fechada.") <> -1 OrElse ex.Message.IndexOf("(provider: TCP Provider, error: 0 - Foi forçado o cancelamento de uma conexão existente pelo host remoto.)") <> -1 Then
@@ -361,8 +361,8 @@ Partial Public Class AtualizacaoBP
 
         ' An empty queue counts as success and still raises both progress events.
         If lstIntegracao.Count = 0 Then
-            RaiseEvent AndamentoRegistroExcluirLocalEvent(Now.ToString)
-            RaiseEvent AndamentoRegistroEvent("Nao Existe Registro Para Sincronizar " & Now)
+            RaiseEvent AndamentoRegistroExcluirLocal(Now.ToString)
+            RaiseEvent AndamentoRegistro("Nao Existe Registro Para Sincronizar " & Now)
             blEnvioServidor = True
             Return blEnvioServidor
         End If
@@ -424,8 +424,8 @@ Partial Public Class AtualizacaoBP
                     End Select
                     ' Raised whether or not the send succeeded, and always with the ConexaoSucesso
                     ' status.
-                    RaiseEvent AndamentoRegistroEvent("Enviando registro do servidor " & QtRegistroEnviados.ToString)
-                    RaiseEvent AndamentoEvent(QtRegistroEnviados, "Enviando registro servidor da Tabela " & Integracao.NmTabela, "", Enumerador.AndamentoProcessamento.ConexaoSucesso, QtTotalRegistro)
+                    RaiseEvent AndamentoRegistro("Enviando registro do servidor " & QtRegistroEnviados.ToString)
+                    RaiseEvent Andamento(QtRegistroEnviados, "Enviando registro servidor da Tabela " & Integracao.NmTabela, "", Enumerador.AndamentoProcessamento.ConexaoSucesso, QtTotalRegistro)
                 Case "C" 'Tratamento para cancelamento
 
                     QtRegistroEnviados += 1
@@ -445,8 +445,8 @@ Partial Public Class AtualizacaoBP
                         Case Else
                             _excluirIntegracaoLocal(Integracao.IdIntegracao)
                     End Select
-                    RaiseEvent AndamentoRegistroEvent("Enviando registro do servidor " & QtRegistroEnviados.ToString)
-                    RaiseEvent AndamentoEvent(QtRegistroEnviados, "Enviando registro servidor da Tabela " & Integracao.NmTabela, "", Enumerador.AndamentoProcessamento.ConexaoSucesso, QtTotalRegistro)
+                    RaiseEvent AndamentoRegistro("Enviando registro do servidor " & QtRegistroEnviados.ToString)
+                    RaiseEvent Andamento(QtRegistroEnviados, "Enviando registro servidor da Tabela " & Integracao.NmTabela, "", Enumerador.AndamentoProcessamento.ConexaoSucesso, QtTotalRegistro)
 
                 Case "I" 'Tratamento para inutilização da NFC-e
                     QtRegistroEnviados += 1
@@ -462,8 +462,8 @@ Partial Public Class AtualizacaoBP
                             _excluirIntegracaoLocal(Integracao.IdIntegracao)
                     End Select
 
-                    RaiseEvent AndamentoRegistroEvent("Enviando registro do servidor " & QtRegistroEnviados.ToString)
-                    RaiseEvent AndamentoEvent(QtRegistroEnviados, "Enviando registro servidor da Tabela " & Integracao.NmTabela, "", Enumerador.AndamentoProcessamento.ConexaoSucesso, QtTotalRegistro)
+                    RaiseEvent AndamentoRegistro("Enviando registro do servidor " & QtRegistroEnviados.ToString)
+                    RaiseEvent Andamento(QtRegistroEnviados, "Enviando registro servidor da Tabela " & Integracao.NmTabela, "", Enumerador.AndamentoProcessamento.ConexaoSucesso, QtTotalRegistro)
 
             End Select
         Next

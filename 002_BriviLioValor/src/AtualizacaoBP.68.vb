@@ -7,9 +7,6 @@ Imports System.ServiceModel
 Partial Public Class AtualizacaoBP
 
 
-    Public Event AndamentoEvent As AndamentoEventHandler
-    Public Event AndamentoRegistroEvent As AndamentoRegistroEventHandler
-    Public Event AndamentoRegistroExcluirLocalEvent As AndamentoRegistroExcluirLocalEventHandler
 
 #Region "Integracao"
 
@@ -85,7 +82,7 @@ Partial Public Class AtualizacaoBP
                 transaction.Rollback()
             End If
 
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Enviando para Servidor da Tabela NotaSaida", ex.Message, Enumerador.AndamentoProcessamento.ERRO_AO_RECEBER_DADOS, QtTotalDeRegistro)
+            RaiseEvent Andamento(QtRegistroProcessado, "Enviando para Servidor da Tabela NotaSaida", ex.Message, Enumerador.AndamentoProcessamento.ERRO_AO_RECEBER_DADOS, QtTotalDeRegistro)
             LogErrosEmTxt.Escrever("Integracao", ex.Message, ex)
 
             Return False
@@ -154,7 +151,7 @@ Partial Public Class AtualizacaoBP
                 transaction.Rollback()
             End If
 
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Enviando para Servidor da Tabela NotaSaida", ex.Message, Enumerador.AndamentoProcessamento.ERRO_AO_RECEBER_DADOS, QtTotalDeRegistro)
+            RaiseEvent Andamento(QtRegistroProcessado, "Enviando para Servidor da Tabela NotaSaida", ex.Message, Enumerador.AndamentoProcessamento.ERRO_AO_RECEBER_DADOS, QtTotalDeRegistro)
             LogErrosEmTxt.Escrever("Integracao", ex.Message, ex)
 
             Return False
@@ -229,7 +226,7 @@ Partial Public Class AtualizacaoBP
                 transaction.Rollback()
             End If
 
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Enviando para Servidor da Tabela NotaSaida", ex.Message, Enumerador.AndamentoProcessamento.ERRO_AO_RECEBER_DADOS, QtTotalDeRegistro)
+            RaiseEvent Andamento(QtRegistroProcessado, "Enviando para Servidor da Tabela NotaSaida", ex.Message, Enumerador.AndamentoProcessamento.ERRO_AO_RECEBER_DADOS, QtTotalDeRegistro)
             LogErrosEmTxt.Escrever("Integracao", ex.Message, ex)
 
             Return False
@@ -304,7 +301,7 @@ Partial Public Class AtualizacaoBP
                 transaction.Rollback()
             End If
 
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Enviando para Servidor da Tabela NotaSaida", ex.Message, Enumerador.AndamentoProcessamento.ERRO_AO_RECEBER_DADOS, QtTotalDeRegistro)
+            RaiseEvent Andamento(QtRegistroProcessado, "Enviando para Servidor da Tabela NotaSaida", ex.Message, Enumerador.AndamentoProcessamento.ERRO_AO_RECEBER_DADOS, QtTotalDeRegistro)
             LogErrosEmTxt.Escrever("Integracao", ex.Message, ex)
 
             Return False
@@ -333,8 +330,8 @@ Partial Public Class AtualizacaoBP
         ' An empty queue still raises both progress events, so listeners see that this run took
         ' place.
         If SincronizacaoAdministradoraFidelidadeBOLista.Count = 0 Then
-            RaiseEvent AndamentoRegistroExcluirLocalEvent(Now.ToString())
-            RaiseEvent AndamentoRegistroEvent("Nao Existe Registro Para Sincronizar " & Now)
+            RaiseEvent AndamentoRegistroExcluirLocal(Now.ToString())
+            RaiseEvent AndamentoRegistro("Nao Existe Registro Para Sincronizar " & Now)
             Return True
         End If
 
@@ -358,8 +355,8 @@ Partial Public Class AtualizacaoBP
 
             End Select
 
-            RaiseEvent AndamentoRegistroEvent("Enviando para Posto Aki o produto alterado no banco Servidor " & QtRegistroProcessado.ToString())
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Enviando para Posto Aki o produto alterado no banco Servidor " + SincronizacaoAdministradoraFidelidadeBO.NmTabela, "", Enumerador.AndamentoProcessamento.COMPLETO, QtTotalDeRegistro)
+            RaiseEvent AndamentoRegistro("Enviando para Posto Aki o produto alterado no banco Servidor " & QtRegistroProcessado.ToString())
+            RaiseEvent Andamento(QtRegistroProcessado, "Enviando para Posto Aki o produto alterado no banco Servidor " + SincronizacaoAdministradoraFidelidadeBO.NmTabela, "", Enumerador.AndamentoProcessamento.COMPLETO, QtTotalDeRegistro)
 
         Next
         Return Retorno
@@ -390,7 +387,7 @@ Partial Public Class AtualizacaoBP
 
             Return True
         Catch ex As System.Exception
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Recebendo Local da Tabela Produto", ex.Message, Enumerador.AndamentoProcessamento.ERRO_AO_RECEBER_DADOS, QtTotalDeRegistro)
+            RaiseEvent Andamento(QtRegistroProcessado, "Recebendo Local da Tabela Produto", ex.Message, Enumerador.AndamentoProcessamento.ERRO_AO_RECEBER_DADOS, QtTotalDeRegistro)
             LogErrosEmTxt.Escrever("SincronizacaoAdministradoraFidelidade", ex.Message, ex)
             ' Only these two exact message texts are rethrown, which ends the caller's loop. Any
             ' other error returns False and keeps the queue row, so that row is tried again on a
@@ -419,8 +416,8 @@ Partial Public Class AtualizacaoBP
         Dim QtTotalDeRegistro As Integer = SincronizacaoAdministradoraFidelidadeBOLista.Count
 
         If SincronizacaoAdministradoraFidelidadeBOLista.Count = 0 Then
-            RaiseEvent AndamentoRegistroExcluirLocalEvent(Now.ToString())
-            RaiseEvent AndamentoRegistroEvent("Nao Existe Registro Para Sincronizar " & Now)
+            RaiseEvent AndamentoRegistroExcluirLocal(Now.ToString())
+            RaiseEvent AndamentoRegistro("Nao Existe Registro Para Sincronizar " & Now)
             Return True
         End If
 
@@ -444,8 +441,8 @@ Partial Public Class AtualizacaoBP
 
             End Select
 
-            RaiseEvent AndamentoRegistroEvent("Enviando para Posto Aki o produto alterado no banco local " & QtRegistroProcessado.ToString())
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Enviando para Posto Aki o produto alterado no banco local " + SincronizacaoAdministradoraFidelidadeBO.NmTabela, "", Enumerador.AndamentoProcessamento.COMPLETO, QtTotalDeRegistro)
+            RaiseEvent AndamentoRegistro("Enviando para Posto Aki o produto alterado no banco local " & QtRegistroProcessado.ToString())
+            RaiseEvent Andamento(QtRegistroProcessado, "Enviando para Posto Aki o produto alterado no banco local " + SincronizacaoAdministradoraFidelidadeBO.NmTabela, "", Enumerador.AndamentoProcessamento.COMPLETO, QtTotalDeRegistro)
 
         Next
         Return Retorno
@@ -474,7 +471,7 @@ Partial Public Class AtualizacaoBP
 
             Return True
         Catch ex As System.Exception
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Enviando para Posto Aki o produto alterado no banco local ", ex.Message, Enumerador.AndamentoProcessamento.ERRO_AO_RECEBER_DADOS, QtTotalDeRegistro)
+            RaiseEvent Andamento(QtRegistroProcessado, "Enviando para Posto Aki o produto alterado no banco local ", ex.Message, Enumerador.AndamentoProcessamento.ERRO_AO_RECEBER_DADOS, QtTotalDeRegistro)
             LogErrosEmTxt.Escrever("SincronizacaoAdministradoraFidelidade", ex.Message, ex)
             ' Only these two exact message texts are rethrown, which ends the caller's loop. Any
             ' other error returns False and keeps the queue row for a later run.
@@ -524,7 +521,7 @@ Partial Public Class AtualizacaoBP
             ' sees False.
             Return True
         Catch ex As System.Exception
-            RaiseEvent AndamentoEvent(QtRegistroProcessado, "Exclusão Local da Tabela VendaCartaoPorCupomFiscal", ex.Message, Enumerador.AndamentoProcessamento.ERRO_AO_RECEBER_DADOS, QtTotalDeRegistro)
+            RaiseEvent Andamento(QtRegistroProcessado, "Exclusão Local da Tabela VendaCartaoPorCupomFiscal", ex.Message, Enumerador.AndamentoProcessamento.ERRO_AO_RECEBER_DADOS, QtTotalDeRegistro)
             LogErrosEmTxt.Escrever("Sincronizacao", ex.Message, ex)
             Return False
         End Try

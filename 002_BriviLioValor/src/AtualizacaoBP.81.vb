@@ -12,8 +12,8 @@ Partial Public Class AtualizacaoBP
                                        ByVal QtTotalDeRegistro As Integer, _
                                        ByVal QtRegistroProcessado As Integer) As Boolean
         Try
-            Dim _manifestacaoNFeBP = New Controlador.ManifestacaoNFeBP(Me.LocalBDados, Me.usuarioVO)
-            Dim _manifestacaoNFeBO As New Controlador.ManifestacaoNFeBO(Me.LocalBDados)
+            Dim _manifestacaoNFeBP = New ManifestacaoNFeBP(Me.LocalBDados, Me.usuarioVO)
+            Dim _manifestacaoNFeBO As New ManifestacaoNFeBO(Me.LocalBDados)
 
             ' DsChave holds the key fields joined by ';', in the order the server wrote them, for
             ' example "10;3" gives IdMovimento "10" and NumeroItem "3". A key with fewer parts
@@ -59,8 +59,8 @@ Partial Public Class AtualizacaoBP
                                        ByVal QtTotalDeRegistro As Integer, _
                                        ByVal QtRegistroProcessado As Integer) As Boolean
         Try
-            Dim _loteArquivoCNAB240BP = New Controlador.LoteArquivoCNAB240BP(Me.LocalBDados, Me.usuarioVO)
-            Dim _loteArquivoCNAB240BO As New Controlador.LoteArquivoCNAB240BO(Me.LocalBDados)
+            Dim _loteArquivoCNAB240BP = New LoteArquivoCNAB240BP(Me.LocalBDados, Me.usuarioVO)
+            Dim _loteArquivoCNAB240BO As New LoteArquivoCNAB240BO(Me.LocalBDados)
 
             ' Expected key layout: IdLoteArquivoCNAB;IdArquivoCNAB;NumeroLote.
             Dim DsChave = SincronizacaoBO.DsChave.Split(";")
@@ -92,8 +92,8 @@ Partial Public Class AtualizacaoBP
                                        ByVal QtTotalDeRegistro As Integer, _
                                        ByVal QtRegistroProcessado As Integer) As Boolean
         Try
-            Dim _logSitefPosBP = New Controlador.LogSitefPosBP(Me.LocalBDados, Me.usuarioVO)
-            Dim _logSitefPosBO As New Controlador.LogSitefPosBO(Me.LocalBDados)
+            Dim _logSitefPosBP = New LogSitefPosBP(Me.LocalBDados, Me.usuarioVO)
+            Dim _logSitefPosBO As New LogSitefPosBO(Me.LocalBDados)
 
             ' Expected key layout: IdLogSitefPos;IdRelogio.
             Dim DsChave = SincronizacaoBO.DsChave.Split(";")
@@ -124,8 +124,8 @@ Partial Public Class AtualizacaoBP
                                        ByVal QtTotalDeRegistro As Integer, _
                                        ByVal QtRegistroProcessado As Integer) As Boolean
         Try
-            Dim _logSiTefConvencionalBP = New Controlador.LogSiTefConvencionalBP(Me.LocalBDados, Me.usuarioVO)
-            Dim _logSiTefConvencionalBO As New Controlador.LogSiTefConvencionalBO(Me.LocalBDados)
+            Dim _logSiTefConvencionalBP = New LogSiTefConvencionalBP(Me.LocalBDados, Me.usuarioVO)
+            Dim _logSiTefConvencionalBO As New LogSiTefConvencionalBO(Me.LocalBDados)
 
             ' The date comes first here: Data;IdRelogio. LogFechamentoDiario uses the reverse
             ' order, so the two layouts must not be swapped.
@@ -157,8 +157,8 @@ Partial Public Class AtualizacaoBP
                                        ByVal QtTotalDeRegistro As Integer, _
                                        ByVal QtRegistroProcessado As Integer) As Boolean
         Try
-            Dim _logPrecoProdutoBP = New Controlador.LogPrecoProdutoBP(Me.LocalBDados, Me.usuarioVO)
-            Dim _logPrecoProdutoBO As New Controlador.LogPrecoProdutoBO(Me.LocalBDados)
+            Dim _logPrecoProdutoBP = New LogPrecoProdutoBP(Me.LocalBDados, Me.usuarioVO)
+            Dim _logPrecoProdutoBO As New LogPrecoProdutoBO(Me.LocalBDados)
 
             ' Expected key layout: IdRelogio;IdProduto;Data.
             Dim DsChave = SincronizacaoBO.DsChave.Split(";")
@@ -190,8 +190,8 @@ Partial Public Class AtualizacaoBP
                                        ByVal QtTotalDeRegistro As Integer, _
                                        ByVal QtRegistroProcessado As Integer) As Boolean
         Try
-            Dim _logNtkPosWebBP = New Controlador.LogNtkPosWebBP(Me.LocalBDados, Me.usuarioVO)
-            Dim _logNtkPosWebBO As New Controlador.LogNtkPosWebBO(Me.LocalBDados)
+            Dim _logNtkPosWebBP = New LogNtkPosWebBP(Me.LocalBDados, Me.usuarioVO)
+            Dim _logNtkPosWebBO As New LogNtkPosWebBO(Me.LocalBDados)
 
             ' Expected key layout: IdLogNtkPosWeb;IdRelogio.
             Dim DsChave = SincronizacaoBO.DsChave.Split(";")
@@ -222,8 +222,8 @@ Partial Public Class AtualizacaoBP
                                        ByVal QtTotalDeRegistro As Integer, _
                                        ByVal QtRegistroProcessado As Integer) As Boolean
         Try
-            Dim _logNtkConvencionalBP = New Controlador.LogNtkConvencionalBP(Me.LocalBDados, Me.usuarioVO)
-            Dim _logNtkConvencionalBO As New Controlador.LogNtkConvencionalBO(Me.LocalBDados)
+            Dim _logNtkConvencionalBP = New LogNtkConvencionalBP(Me.LocalBDados, Me.usuarioVO)
+            Dim _logNtkConvencionalBO As New LogNtkConvencionalBO(Me.LocalBDados)
 
             ' Expected key layout: IdLogNtkConvencional;IdRelogio.
             Dim DsChave = SincronizacaoBO.DsChave.Split(";")
@@ -254,8 +254,8 @@ Partial Public Class AtualizacaoBP
                                        ByVal QtTotalDeRegistro As Integer, _
                                        ByVal QtRegistroProcessado As Integer) As Boolean
         Try
-            Dim _logLiberacaoBicoBP = New Controlador.LogLiberacaoBicoBP(Me.LocalBDados, Me.usuarioVO)
-            Dim _logLiberacaoBicoBO As New Controlador.LogLiberacaoBicoBO(Me.LocalBDados)
+            Dim _logLiberacaoBicoBP = New LogLiberacaoBicoBP(Me.LocalBDados, Me.usuarioVO)
+            Dim _logLiberacaoBicoBO As New LogLiberacaoBicoBO(Me.LocalBDados)
 
             ' Expected key layout: IdLogLiberacaoBico;IdRelogio.
             Dim DsChave = SincronizacaoBO.DsChave.Split(";")
@@ -286,8 +286,8 @@ Partial Public Class AtualizacaoBP
                                        ByVal QtTotalDeRegistro As Integer, _
                                        ByVal QtRegistroProcessado As Integer) As Boolean
         Try
-            Dim _logFechamentoDiarioBP = New Controlador.LogFechamentoDiarioBP(Me.LocalBDados, Me.usuarioVO)
-            Dim _logFechamentoDiarioBO As New Controlador.LogFechamentoDiarioBO(Me.LocalBDados)
+            Dim _logFechamentoDiarioBP = New LogFechamentoDiarioBP(Me.LocalBDados, Me.usuarioVO)
+            Dim _logFechamentoDiarioBO As New LogFechamentoDiarioBO(Me.LocalBDados)
 
             ' IdRelogio comes first here: IdRelogio;Data. This is the reverse of the
             ' LogSiTefConvencional key.
@@ -319,8 +319,8 @@ Partial Public Class AtualizacaoBP
                                        ByVal QtTotalDeRegistro As Integer, _
                                        ByVal QtRegistroProcessado As Integer) As Boolean
         Try
-            Dim _logDocumentoEmitidoECFBP = New Controlador.LogDocumentoEmitidoECFBP(Me.LocalBDados, Me.usuarioVO)
-            Dim _logDocumentoEmitidoECFBO As New Controlador.LogDocumentoEmitidoECFBO(Me.LocalBDados)
+            Dim _logDocumentoEmitidoECFBP = New LogDocumentoEmitidoECFBP(Me.LocalBDados, Me.usuarioVO)
+            Dim _logDocumentoEmitidoECFBO As New LogDocumentoEmitidoECFBO(Me.LocalBDados)
 
             ' Expected key layout: IdRelogio;Data;NumeroDoCupom;TpDocumento. A three-part key
             ' fails at DsChave(3).
@@ -354,8 +354,8 @@ Partial Public Class AtualizacaoBP
                                        ByVal QtTotalDeRegistro As Integer, _
                                        ByVal QtRegistroProcessado As Integer) As Boolean
         Try
-            Dim _lmcEmAndamentoBP = New Controlador.LmcEmAndamentoBP(Me.LocalBDados, Me.usuarioVO)
-            Dim _lmcEmAndamentoBO As New Controlador.LmcEmAndamentoBO(Me.LocalBDados)
+            Dim _lmcEmAndamentoBP = New LmcEmAndamentoBP(Me.LocalBDados, Me.usuarioVO)
+            Dim _lmcEmAndamentoBO As New LmcEmAndamentoBO(Me.LocalBDados)
 
             ' Same key layout as the Lmc step: IdRelogio;IdMovimento;DtMovimento.
             Dim DsChave = SincronizacaoBO.DsChave.Split(";")
@@ -387,8 +387,8 @@ Partial Public Class AtualizacaoBP
                                        ByVal QtTotalDeRegistro As Integer, _
                                        ByVal QtRegistroProcessado As Integer) As Boolean
         Try
-            Dim _lmcBP = New Controlador.LmcBP(Me.LocalBDados, Me.usuarioVO)
-            Dim _lmcBO As New Controlador.LmcBO(Me.LocalBDados)
+            Dim _lmcBP = New LmcBP(Me.LocalBDados, Me.usuarioVO)
+            Dim _lmcBO As New LmcBO(Me.LocalBDados)
 
             ' Expected key layout: IdRelogio;IdMovimento;DtMovimento. DtMovimento is passed on as
             ' the raw text from the key.
@@ -421,8 +421,8 @@ Partial Public Class AtualizacaoBP
                                        ByVal QtTotalDeRegistro As Integer, _
                                        ByVal QtRegistroProcessado As Integer) As Boolean
         Try
-            Dim _lembreteBP = New Controlador.LembreteBP(Me.LocalBDados, Me.usuarioVO)
-            Dim _lembreteBO As New Controlador.LembreteBO(Me.LocalBDados)
+            Dim _lembreteBP = New LembreteBP(Me.LocalBDados, Me.usuarioVO)
+            Dim _lembreteBO As New LembreteBO(Me.LocalBDados)
 
             ' Expected key layout: IdLembrete;IdRelogio.
             Dim DsChave = SincronizacaoBO.DsChave.Split(";")

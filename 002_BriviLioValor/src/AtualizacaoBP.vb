@@ -71,7 +71,7 @@ Partial Public Class AtualizacaoBP
     ''' Always throws, so callers must pass a ModuloSistema.
     ''' </summary>
     Public Sub New()
-        Throw New BriviLio.Valor.Comum.ContrutorBPSemModuloException("Chamada ao Construtor da Classe AtualizacaoBP sem informar o módulo do Sistema")
+        Throw New ContrutorBPSemModuloException("Chamada ao Construtor da Classe AtualizacaoBP sem informar o módulo do Sistema")
     End Sub
     Public Sub New(ByRef NoModuloSistema As ModuloSistema, ByRef UsuarioVO As UsuarioVO)
 

@@ -28,7 +28,7 @@ Public Class BoletoDALSqlServer
                                        Optional ByVal CdCarteiraBoleto As Integer = Nothing, _
                                        Optional ByVal NoSituacao As Integer = -1, _
                                        Optional ByVal NoAndamentoBoleto As Integer = -1, _
-                                       Optional ByVal NmPessoa As String = "") As System.Data.Common.DbDataReader
+                                       Optional ByVal NmPessoa As String = "") As System.Data.Common.DbDataReader Implements IBoletoDAL._consultar
   Dim strSQL As String = BoletoDALSQL._consultarSQLSelect(CdAgencia, CdBanco, CdConta, CdContaAReceber, CdPessoaUsuaria, _
                                                           IcAceite, NmCarteiraBoleto, DsDocumento, _
                                                           DsNossoNumero, _

@@ -15,7 +15,7 @@ Partial Public Class CaixaBP
     Public Function GerarRelatorioDoCaixa(ByVal NoModeloImpressora As Integer, ByVal CaixaBO As CaixaBO, ByVal IcFechamentoDeCaixa As Boolean) As [String]
         ' Every query below receives BDados, so all of them share the single connection opened
         ' inside the Try.
-        Dim CaixaDAL As BriviLio.Valor.Controlador.ICaixaDAL = FabricaDeDados.FabricarCaixaDAL()
+        Dim CaixaDAL As ICaixaDAL = FabricaDeDados.FabricarCaixaDAL()
 
         ' dr is declared outside the Try so the Finally block can close whichever reader is still
         ' assigned when an error occurs.

@@ -356,7 +356,7 @@ Partial Public Class CaixaBP
                 ' Zero means no receipt exists yet, so a new one is inserted. Otherwise the given
                 ' receipt is updated. The resulting number is used for the later links and is the
                 ' return value.
-                If NoRecebimento = vazio_Zero Then
+                If NoRecebimento = Constantes.vazio_Zero Then
                     NoRecebimento = ._incluir()
                 Else
 
@@ -451,8 +451,8 @@ Partial Public Class CaixaBP
 
             ' The cashback redemption is tied to the receipt number just inserted or updated.
             If NmTipoRecebimento = "CASHBACK BEBLUE" Then
-                Me._ResgateFidelidadeAdministradoraBP().SalvarResgateBeBlue(CdPessoaUsuaria, vazio_Zero, vazio_Zero, String.Empty, vazio_Zero_Decimal, vazio_Zero_Decimal, String.Empty, _
-                                                            String.Empty, String.Empty, vazio_Zero, CdResgateFidelidadeAdministradora, NoRecebimento, 3, False)
+                Me._ResgateFidelidadeAdministradoraBP().SalvarResgateBeBlue(CdPessoaUsuaria, Constantes.vazio_Zero, Constantes.vazio_Zero, String.Empty, Constantes.vazio_Zero_Decimal, Constantes.vazio_Zero_Decimal, String.Empty, _
+                                                            String.Empty, String.Empty, Constantes.vazio_Zero, CdResgateFidelidadeAdministradora, NoRecebimento, 3, False)
             End If
 
             ' The fuelling record is updated only for a positive CdAbastecimento.

@@ -5,7 +5,7 @@ Partial Public Class CaixaBP
     Private _BDados As BancoDeDados
     Private _usuarioVO As BriviLio.Valor.Comum.UsuarioVO
 
-    Public Event AndamentoCaixa(ByVal eventArgs As AndamentoCaixaEventArgs)
+    Public Event AndamentoCaixa As AndamentoCaixaEventHandler
 
 #End Region
 

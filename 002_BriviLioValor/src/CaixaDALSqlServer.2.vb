@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports System.Exception
-Imports System.Data.IDbCommand
+Imports System.Data
 Imports BriviLio.Valor.Comum.Conversor
 
 Partial Public Class CaixaDALSqlServer

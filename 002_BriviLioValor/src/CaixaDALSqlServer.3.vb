@@ -149,7 +149,7 @@ Partial Public Class CaixaDALSqlServer
     ''' Both parameters are always bound, even when zero. A zero here becomes a literal filter value
     ''' instead of "no filter".
     ''' </summary>
-    Public Function _VerificarSangriaCaixa(ByRef BDados As BancoDeDados, CdPessoaUsuaria As Int32, CdCaixa As Integer) As System.Data.Common.DbDataReader
+    Public Function _VerificarSangriaCaixa(ByRef BDados As BancoDeDados, CdPessoaUsuaria As Int32, CdCaixa As Integer) As System.Data.Common.DbDataReader Implements ICaixaDAL._VerificarSangriaCaixa
         Dim ComandoSQL As String = CaixaDALSQL._VerificarSangriaCaixaSQL
 
         Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(ComandoSQL, BDados.Conexao)

@@ -54,7 +54,7 @@ Public Class CertificadoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             CertificadoDR = CertificadoDAL._consultar(BDados, CdPessoaUsuaria, DsCertificado)
             While CertificadoDR.Read
@@ -111,7 +111,7 @@ Public Class CertificadoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             CertificadoDR = CertificadoDAL._obter(BDados, CdPessoaUsuaria, DsCertificado)
             If CertificadoDR.Read Then
@@ -167,7 +167,7 @@ Public Class CertificadoBP
         Try
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             CertificadoDR = CertificadoDAL._consultar(BDados, CdPessoaUsuaria, DsCertificado)
             While CertificadoDR.Read
@@ -223,7 +223,7 @@ Public Class CertificadoBP
         Try
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             CertificadoDR = CertificadoDAL._obter(BDados, CdPessoaUsuaria, DsCertificado)
             If CertificadoDR.Read Then
@@ -274,7 +274,7 @@ Public Class CertificadoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             BDados.FecharConexao()
             Using ts As TransactionScope = New TransactionScope(TransactionScopeOption.RequiresNew)
@@ -298,7 +298,7 @@ Public Class CertificadoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             BDados.FecharConexao()
             Using ts As TransactionScope = New TransactionScope(TransactionScopeOption.RequiresNew)
@@ -318,7 +318,7 @@ Public Class CertificadoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Incluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             Novo = New CertificadoBO(BDados)
         Catch ex As Exception
@@ -332,7 +332,7 @@ Public Class CertificadoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Incluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
             Certificado.DefinirBDados(BDados)
             Incluir = Certificado._incluir()
@@ -347,7 +347,7 @@ Public Class CertificadoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             Certificado.DefinirBDados(BDados)
             Certificado._alterar()
@@ -362,7 +362,7 @@ Public Class CertificadoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Excluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             BDados.FecharConexao()
             Using ts As TransactionScope = New TransactionScope(TransactionScopeOption.RequiresNew)
@@ -383,7 +383,7 @@ Public Class CertificadoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Excluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             BDados.FecharConexao()
             Using ts As TransactionScope = New TransactionScope(TransactionScopeOption.RequiresNew)
@@ -414,7 +414,7 @@ Public Class CertificadoBP
             Case "Imprimir"
                 lnAcessoPermitido = True
             Case Else
-                Throw New Comum.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo + " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo + " procure o suporte técnico"))
         End Select
         Return lnAcessoPermitido
     End Function

@@ -27,7 +27,7 @@ Public Class ConsultaChequeDALSqlServer
                                 Optional ByVal DtVencimentoInicial As Date = Nothing, _
                                 Optional ByVal DtVencimentoFinal As Date = Nothing, _
                                 Optional ByVal NmIdDocumento As String = "") _
-                                As System.Data.Common.DbDataReader
+                                As System.Data.Common.DbDataReader Implements IConsultaChequeDAL._consultar
         Dim strSQLSelect As String = ConsultaChequeDALSQL._consultarSQLSelect(CdAgencia, CdBanco, CdCgcCpf0, CdCgcCpf1, CdCmc7, CdConta, DtConsulta, DtVencimentoInicial, DtVencimentoFinal, NmIdDocumento)
         Dim objSqlCommand As New SqlClient.SqlCommand(strSQLSelect, BDados.Conexao)
 

@@ -86,7 +86,7 @@ Public Class ContaAPagarDeNotaEntradaBP
 
          BDados.AbrirConexao()
          If Not _acessoPermitido("Consultar") Then
-            Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+            Throw New ErroGenericoException("Usuário não tem permissão para consultar")
          End If
 
          dataReaderContaAPagarDeNotaEntradaDALI = _ContaAPagarDeNotaEntradaDAL._consultar(BDados, CdFornecedor, CdPessoaUsuaria, CdTipoNF, NoContasAPagar, NoNota, "")
@@ -302,7 +302,7 @@ Public Class ContaAPagarDeNotaEntradaBP
 
          BDados.AbrirConexao()
          If Not _acessoPermitido("Consultar") Then
-            Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+            Throw New ErroGenericoException("Usuário não tem permissão para consultar")
          End If
 
          dataReaderContaAPagarDeNotaEntradaDALI = _ContaAPagarDeNotaEntradaDAL._obter(BDados, CdFornecedor, CdPessoaUsuaria, CdTipoNF, NoContasAPagar, NoNota)
@@ -513,7 +513,7 @@ Public Class ContaAPagarDeNotaEntradaBP
       Try
 
          If Not _acessoPermitido("Consultar") Then
-            Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+            Throw New ErroGenericoException("Usuário não tem permissão para consultar")
          End If
 
          dataReaderContaAPagarDeNotaEntradaDALI = _ContaAPagarDeNotaEntradaDAL._consultar(BDados, CdFornecedor, CdPessoaUsuaria, CdTipoNF, NoContasAPagar, NoNota, "")
@@ -727,7 +727,7 @@ Public Class ContaAPagarDeNotaEntradaBP
       Try
 
          If Not _acessoPermitido("Consultar") Then
-            Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+            Throw New ErroGenericoException("Usuário não tem permissão para consultar")
          End If
 
          dataReaderContaAPagarDeNotaEntradaDALI = _ContaAPagarDeNotaEntradaDAL._obter(BDados, CdFornecedor, CdPessoaUsuaria, CdTipoNF, NoContasAPagar, NoNota)
@@ -932,7 +932,7 @@ Public Class ContaAPagarDeNotaEntradaBP
       Try
          BDados.AbrirConexao()
          If Not _acessoPermitido("Alterar") Then
-            Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+            Throw New ErroGenericoException("Usuário não tem permissão para salvar")
          End If
          BDados.FecharConexao()
          Using transacao As New TransactionScope(TransactionScopeOption.RequiresNew)
@@ -957,7 +957,7 @@ Public Class ContaAPagarDeNotaEntradaBP
       Try
          BDados.AbrirConexao()
          If Not _acessoPermitido("Alterar") Then
-            Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+            Throw New ErroGenericoException("Usuário não tem permissão para salvar")
          End If
          BDados.FecharConexao()
 
@@ -981,7 +981,7 @@ Public Class ContaAPagarDeNotaEntradaBP
       Try
          BDados.AbrirConexao()
          If Not _acessoPermitido("Incluir") Then
-            Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+            Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
          End If
          Return New ContaAPagarDeNotaEntradaBO(BDados)
       Catch ex As Exception
@@ -995,7 +995,7 @@ Public Class ContaAPagarDeNotaEntradaBP
       Try
          BDados.AbrirConexao()
          If Not _acessoPermitido("Incluir") Then
-            Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para Incluir")
+            Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
          End If
          ContaAPagarDeNotaEntrada.DefinirBDados(BDados)
          Return ContaAPagarDeNotaEntrada._incluir()
@@ -1010,7 +1010,7 @@ Public Class ContaAPagarDeNotaEntradaBP
       Try
          BDados.AbrirConexao()
          If Not _acessoPermitido("Alterar") Then
-            Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+            Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
          End If
          ContaAPagarDeNotaEntrada.DefinirBDados(BDados)
          ContaAPagarDeNotaEntrada._alterar()
@@ -1025,7 +1025,7 @@ Public Class ContaAPagarDeNotaEntradaBP
       Try
          BDados.AbrirConexao()
          If Not _acessoPermitido("Excluir") Then
-            Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+            Throw New ErroGenericoException("Usuário não tem permissão para excluir")
          End If
          BDados.FecharConexao()
          Using transacao As New TransactionScope(TransactionScopeOption.RequiresNew)
@@ -1049,7 +1049,7 @@ Public Class ContaAPagarDeNotaEntradaBP
       Try
          BDados.AbrirConexao()
          If Not _acessoPermitido("Excluir") Then
-            Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+            Throw New ErroGenericoException("Usuário não tem permissão para excluir")
          End If
          BDados.FecharConexao()
          Using transacao As New TransactionScope(TransactionScopeOption.RequiresNew)
@@ -1099,7 +1099,7 @@ Public Class ContaAPagarDeNotaEntradaBP
 
          BDados.AbrirConexao()
          If Not _acessoPermitido("Consultar") Then
-            Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+            Throw New ErroGenericoException("Usuário não tem permissão para consultar")
          End If
 
          dataReaderContaAPagarDeNotaEntradaDALI = _ContaAPagarDeNotaEntradaDAL._consultar(BDados, CdFornecedor, CdPessoaUsuaria, CdTipoNF, NoContasAPagar, NoNota, "")

@@ -176,7 +176,7 @@ Public Class ContaAReceberDALSqlServer
     ''' Lists receivables filtered by any mix of the optional arguments. Each filter is bound only
     ''' when set, following the rules below; a filter left at its default adds no parameter.
     ''' </summary>
-    Function _consultar(ByRef BDados As BancoDeDados, Optional ByVal CdContaAReceber As Integer = Nothing, Optional ByVal CdOrigem As Byte = Nothing, Optional ByVal CdPessoaUsuaria As Integer = Nothing, Optional ByVal DtEmissaoInicial As Date = Nothing, Optional ByVal DtEmissaoFinal As Date = Nothing, Optional ByVal DtVencimentoInicial As Date = Nothing, Optional ByVal DtVencimentoFinal As Date = Nothing, Optional ByVal NoSituacaoPagamento As Byte = Nothing, Optional NmPessoaSacado As String = "", Optional NmFuncionario As String = "") As Common.DbDataReader
+    Function _consultar(ByRef BDados As BancoDeDados, Optional ByVal CdContaAReceber As Integer = Nothing, Optional ByVal CdOrigem As Byte = Nothing, Optional ByVal CdPessoaUsuaria As Integer = Nothing, Optional ByVal DtEmissaoInicial As Date = Nothing, Optional ByVal DtEmissaoFinal As Date = Nothing, Optional ByVal DtVencimentoInicial As Date = Nothing, Optional ByVal DtVencimentoFinal As Date = Nothing, Optional ByVal NoSituacaoPagamento As Byte = Nothing, Optional NmPessoaSacado As String = "", Optional NmFuncionario As String = "") As Common.DbDataReader Implements IContaAReceberDAL._consultar
         Dim sql As String = ContaAReceberDALSQL._consultarSQLSelect(CdContaAReceber, CdOrigem, CdPessoaUsuaria, DtEmissaoInicial, DtEmissaoFinal, DtVencimentoInicial, DtVencimentoFinal, NoSituacaoPagamento, NmPessoaSacado, NmFuncionario)
         Dim cmd As New SqlCommand(sql, BDados.Conexao)
 

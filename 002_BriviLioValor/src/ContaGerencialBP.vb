@@ -63,7 +63,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             Registro = contaGerencialDAL._consultar(Me.BDados, CdContaGerencial, CdPessoaUsuaria, NmContaGerencial, NoNivel, IcFolha)
@@ -113,7 +113,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             Registro = contaGerencialDAL._obter(Me.BDados, CdContaGerencial, CdPessoaUsuaria)
@@ -156,7 +156,7 @@ Public Class ContaGerencialBP
         Dim lstContaGerencialBO As New List(Of ContaGerencialBO)
         Try
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             Registro = contaGerencialDAL._consultar(Me.BDados, CdContaGerencial, CdPessoaUsuaria, NmContaGerencial, 0, IcFolha)
@@ -203,7 +203,7 @@ Public Class ContaGerencialBP
         Dim contaGerencialBO As ContaGerencialBO = Nothing
         Try
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             Registro = contaGerencialDAL._obter(Me.BDados, CdContaGerencial, CdPessoaUsuaria)
@@ -243,7 +243,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             Me.BDados.FecharConexao()
 
@@ -268,7 +268,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             Me.BDados.FecharConexao()
 
@@ -289,7 +289,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Incluir") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
 
             Return New ContaGerencialBO(Me.BDados)
@@ -304,7 +304,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Incluir") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
             ContaGerencial.DefinirBDados(Me.BDados)
             Return ContaGerencial._incluir()
@@ -320,7 +320,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
 
             ContaGerencial.DefinirBDados(Me.BDados)
@@ -336,7 +336,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Excluir") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             Me.BDados.FecharConexao()
             Using scope As New TransactionScope(TransactionScopeOption.RequiresNew)
@@ -358,7 +358,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Excluir") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             Me.BDados.FecharConexao()
 
@@ -394,7 +394,7 @@ Public Class ContaGerencialBP
             Case "Impremir"
                 acessoPermitido = True
             Case Else
-                Throw New Excecoes.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo + " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo + " procure o suporte técnico"))
         End Select
         Return acessoPermitido
 
@@ -423,7 +423,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             Registro = contaGerencialDAL._consultarContasTreeView(Me.BDados, CdPessoaUsuaria, DtInIcial, DtInFinal)
@@ -459,7 +459,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             Registro = contaGerencialDAL._consultarContas(Me.BDados, CdPessoaUsuaria, DtInIcial, DtInFinal, DsNivel, CdNivel1, CdNivel2, CdNivel3)
@@ -496,7 +496,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             Registro = contaGerencialDAL._consultarContasTotalizadas(Me.BDados, CdPessoaUsuaria, DtInIcial, DtInFinal, VlValor, DsDescricao)
@@ -531,7 +531,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             Registro = contaGerencialDAL._consultarReceitaDespesaTreeView(Me.BDados, CdPessoaUsuaria, DtInIcial, DtInFinal)
@@ -567,7 +567,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             Registro = contaGerencialDAL._consultarReceitaDespesa(Me.BDados, CdPessoaUsuaria, DtInIcial, DtInFinal, DsNivel, CdNivel1, CdNivel2, CdNivel3)
@@ -603,7 +603,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             Registro = contaGerencialDAL._consultarReceitaDespesaTotalizadas(Me.BDados, CdPessoaUsuaria, DtInIcial, DtInFinal, VlValor, DsDescricao)
@@ -636,7 +636,7 @@ Public Class ContaGerencialBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             Registro = contaGerencialDAL._consultarContaGerencialDespesas(Me.BDados, CdPessoaUsuaria)

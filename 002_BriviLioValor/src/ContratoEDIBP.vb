@@ -23,7 +23,7 @@ Public Class ContratoEDIBP
 #Region "Construtores da Classe"
 
     Public Sub New()
-        Throw New Comum.Exception.ContrutorBPSemModuloException("Chamada ao Construtor da Classe ContratoEDIBP sem informar o módulo do Sistema")
+        Throw New ContrutorBPSemModuloException("Chamada ao Construtor da Classe ContratoEDIBP sem informar o módulo do Sistema")
     End Sub
 
     Public Sub New(ByRef NoModuloSistema As Comum.Enumerador.ModuloSistema, ByRef UsuarioVO As BriviLio.Valor.Comum.UsuarioVO)
@@ -99,7 +99,7 @@ Public Class ContratoEDIBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.Exception.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             _dr = IContratoEDIDAL._consultar(Me.BDados, CdAdministradoraCartaoEDI _
@@ -158,7 +158,7 @@ Public Class ContratoEDIBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.Exception.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             _dr = IContratoEDIDAL._obter(Me.BDados,
@@ -209,7 +209,7 @@ Public Class ContratoEDIBP
         Try
 
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.Exception.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             _dr = IContratoEDIDAL._consultar(Me.BDados, CdAdministradoraCartaoEDI _
@@ -262,7 +262,7 @@ Public Class ContratoEDIBP
         Try
 
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.Exception.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             _dr = IContratoEDIDAL._obter(Me.BDados,
@@ -303,7 +303,7 @@ Public Class ContratoEDIBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Comum.Exception.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             Me.BDados.FecharConexao()
             Using transacao As TransactionScope = New TransactionScope(TransactionScopeOption.RequiresNew)
@@ -330,7 +330,7 @@ Public Class ContratoEDIBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Comum.Exception.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             Me.BDados.FecharConexao()
             Using transacao As TransactionScope = New TransactionScope(TransactionScopeOption.RequiresNew)
@@ -353,7 +353,7 @@ Public Class ContratoEDIBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Incluir") Then
-                Throw New Comum.Exception.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             Return New ContratoEDIBO(Me.BDados)
         Catch ex As Exception
@@ -370,7 +370,7 @@ Public Class ContratoEDIBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Incluir") Then
-                Throw New Comum.Exception.ErroGenericoException("Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
             ContratoEDI.DefinirBDados(Me.BDados)
             Return ContratoEDI._incluir
@@ -388,7 +388,7 @@ Public Class ContratoEDIBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Comum.Exception.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             ContratoEDI.DefinirBDados(Me.BDados)
             ContratoEDI._alterar()
@@ -406,7 +406,7 @@ Public Class ContratoEDIBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Excluir") Then
-                Throw New Comum.Exception.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             Me.BDados.FecharConexao()
             Using transacao As TransactionScope = New TransactionScope(TransactionScopeOption.RequiresNew)
@@ -431,7 +431,7 @@ Public Class ContratoEDIBP
         Try
             Me.BDados.AbrirConexao()
             If Not Me._acessoPermitido("Excluir") Then
-                Throw New Comum.Exception.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             Me.BDados.FecharConexao()
             Using transacao As TransactionScope = New TransactionScope(TransactionScopeOption.RequiresNew)
@@ -469,7 +469,7 @@ Public Class ContratoEDIBP
                 acessoPermitido = True
                 Exit Select
             Case Else
-                Throw New Comum.Exception.ErroGenericoException($"O usuário não tem permissão para modulo  : {dsMetodo + " procure o suporte técnico"}")
+                Throw New ErroGenericoException($"O usuário não tem permissão para modulo  : {dsMetodo + " procure o suporte técnico"}")
         End Select
 
         Return acessoPermitido

@@ -854,7 +854,7 @@ Public Class CorrecaoCteBO
 
           Dim dal As ICorrecaoCteDAL = FabricaDeDados.FabricarCorrecaoCteDAL()
 
-          Dim erros As New List(Of Comum.ExceptionValidacaoVO)
+          Dim erros As New List(Of ExceptionValidacaoVO)
           Dim existeErro As Boolean = False
 
 		 ' Se TRUE , durante o _adicionar não precisa validar pois já foi validada

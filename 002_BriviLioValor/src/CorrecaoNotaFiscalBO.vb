@@ -693,7 +693,7 @@ Public Class CorrecaoNotaFiscalBO
 
 
 		Dim dal As ICorrecaoNotaFiscalDAL = FabricaDeDados.FabricarCorrecaoNotaFiscalDAL
-		Dim msgExceptions As New List(Of Comum.ExceptionValidacaoVO)
+		Dim msgExceptions As New List(Of ExceptionValidacaoVO)
 		Dim temErro As Boolean = False
 		Dim _noCheckSum As Integer
 		If Me.IcSincronizando Then
@@ -709,54 +709,54 @@ Public Class CorrecaoNotaFiscalBO
 
 			_noCheckSum = dal._obterNoCheckSum(BDados, CdCorrecaoNotaFiscal, CdPessoaUsuaria)
 			If _noCheckSum <> NoCheckSum Then
-				msgExceptions.Add(New Comum.ExceptionValidacaoVO("CdCorrecaoNotaFiscal", "Esta alteração não é permitido pois o registro esta desatualizado " & "'Obtenha uma nova pesquisa antes de alteralo'"))
+				msgExceptions.Add(New ExceptionValidacaoVO("CdCorrecaoNotaFiscal", "Esta alteração não é permitido pois o registro esta desatualizado " & "'Obtenha uma nova pesquisa antes de alteralo'"))
 				temErro = True
 			End If
 		End If
 		If CdPessoaUsuaria = 0 Then
-			msgExceptions.Add(New Comum.ExceptionValidacaoVO("CdCorrecaoNotaSaida", "Obrigatório"))
+			msgExceptions.Add(New ExceptionValidacaoVO("CdCorrecaoNotaSaida", "Obrigatório"))
 			temErro = True
 		End If
 
 		If CdCorrecaoNotaFiscal = 0 Then
-			msgExceptions.Add(New Comum.ExceptionValidacaoVO("CdCorrecaoNotaFiscal", "Obrigatório"))
+			msgExceptions.Add(New ExceptionValidacaoVO("CdCorrecaoNotaFiscal", "Obrigatório"))
 			temErro = True
 		End If
 
 		If DsCorrecao = String.Empty Then
-			msgExceptions.Add(New Comum.ExceptionValidacaoVO("DsCorrecao", "Obrigatório"))
+			msgExceptions.Add(New ExceptionValidacaoVO("DsCorrecao", "Obrigatório"))
 			temErro = True
 		End If
 		' NoTipoNotaFiscal 1 requires the issued-note fields. 2 requires the received-note fields
 		' plus CdFornecedor. Any other value checks only the common fields.
 		If NoTipoNotaFiscal = 1 Then
 			If CdTipoNFSaida = 0 Then
-				msgExceptions.Add(New Comum.ExceptionValidacaoVO("CdTipoNFSaida", "Obrigatório"))
+				msgExceptions.Add(New ExceptionValidacaoVO("CdTipoNFSaida", "Obrigatório"))
 				temErro = True
 			End If
 			If NoNotaSaida = 0 Then
-				msgExceptions.Add(New Comum.ExceptionValidacaoVO("NoNotaSaida", "Obrigatório"))
+				msgExceptions.Add(New ExceptionValidacaoVO("NoNotaSaida", "Obrigatório"))
 				temErro = True
 			End If
 			If NoSequencialNotaSaida = 0 Then
-				msgExceptions.Add(New Comum.ExceptionValidacaoVO("NoSequencialNotaSaida", "Obrigatório"))
+				msgExceptions.Add(New ExceptionValidacaoVO("NoSequencialNotaSaida", "Obrigatório"))
 				temErro = True
 			End If
 		ElseIf NoTipoNotaFiscal = 2 Then
 			If CdTipoNFEntrada = 0 Then
-				msgExceptions.Add(New Comum.ExceptionValidacaoVO("CdTipoNFEntrada", "Obrigatório"))
+				msgExceptions.Add(New ExceptionValidacaoVO("CdTipoNFEntrada", "Obrigatório"))
 				temErro = True
 			End If
 			If NoNotaEntrada = 0 Then
-				msgExceptions.Add(New Comum.ExceptionValidacaoVO("NoNotaEntrada", "Obrigatório"))
+				msgExceptions.Add(New ExceptionValidacaoVO("NoNotaEntrada", "Obrigatório"))
 				temErro = True
 			End If
 			If CdFornecedor = 0 Then
-				msgExceptions.Add(New Comum.ExceptionValidacaoVO("CdFornecedor", "Obrigatório"))
+				msgExceptions.Add(New ExceptionValidacaoVO("CdFornecedor", "Obrigatório"))
 				temErro = True
 			End If
 			If NoSequencialNotaEntrada = 0 Then
-				msgExceptions.Add(New Comum.ExceptionValidacaoVO("NoSequencialNotaEntrada", "Obrigatório"))
+				msgExceptions.Add(New ExceptionValidacaoVO("NoSequencialNotaEntrada", "Obrigatório"))
 				temErro = True
 			End If
 		End If
@@ -765,36 +765,36 @@ Public Class CorrecaoNotaFiscalBO
 		' carries the whole list.
 		If temErro Then
 			If CdPessoaUsuaria = 0 Then
-				Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da CorrecaoNotaSaida CdPessoaUsuaria {0}", CdPessoaUsuaria.ToString), Nothing, msgExceptions)
+				Throw New ErroValidacaoException(String.Format("Erro na validação da CorrecaoNotaSaida CdPessoaUsuaria {0}", CdPessoaUsuaria.ToString), Nothing, msgExceptions)
 			End If
 			If CdCorrecaoNotaFiscal = 0 Then
-				Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da CorrecaoNotaSaida CdCorrecaoNotaSaida {0}", CdCorrecaoNotaFiscal.ToString), Nothing, msgExceptions)
+				Throw New ErroValidacaoException(String.Format("Erro na validação da CorrecaoNotaSaida CdCorrecaoNotaSaida {0}", CdCorrecaoNotaFiscal.ToString), Nothing, msgExceptions)
 			End If
 			If DsCorrecao = String.Empty Then
-				Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da DsCorrecao {0}", DsCorrecao), Nothing, msgExceptions)
+				Throw New ErroValidacaoException(String.Format("Erro na validação da DsCorrecao {0}", DsCorrecao), Nothing, msgExceptions)
 			End If
 			If NoTipoNotaFiscal = 1 Then
 				If (CdTipoNFSaida = 0) Then
-					Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da CdTipoNF {0}", CdTipoNFSaida.ToString), Nothing, msgExceptions)
+					Throw New ErroValidacaoException(String.Format("Erro na validação da CdTipoNF {0}", CdTipoNFSaida.ToString), Nothing, msgExceptions)
 				End If
 				If NoNotaSaida = 0 Then
-					Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da NoNota {0}", NoNotaSaida.ToString), Nothing, msgExceptions)
+					Throw New ErroValidacaoException(String.Format("Erro na validação da NoNota {0}", NoNotaSaida.ToString), Nothing, msgExceptions)
 				End If
 				If NoSequencialNotaSaida = 0 Then
-					Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da NoSequencial {0}", NoSequencialNotaSaida.ToString), Nothing, msgExceptions)
+					Throw New ErroValidacaoException(String.Format("Erro na validação da NoSequencial {0}", NoSequencialNotaSaida.ToString), Nothing, msgExceptions)
 				End If
 			ElseIf NoTipoNotaFiscal = 2 Then
 				If (CdTipoNFEntrada = 0) Then
-					Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da CorrecaoNotaSaida CdCorrecaoNotaSaida {0}", CdTipoNFEntrada.ToString), Nothing, msgExceptions)
+					Throw New ErroValidacaoException(String.Format("Erro na validação da CorrecaoNotaSaida CdCorrecaoNotaSaida {0}", CdTipoNFEntrada.ToString), Nothing, msgExceptions)
 				End If
 				If CdFornecedor = 0 Then
-					Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da DsCorrecao {0}", CdFornecedor.ToString), Nothing, msgExceptions)
+					Throw New ErroValidacaoException(String.Format("Erro na validação da DsCorrecao {0}", CdFornecedor.ToString), Nothing, msgExceptions)
 				End If
 				If NoNotaEntrada = 0 Then
-					Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da CdTipoNF {0}", NoNotaEntrada.ToString), Nothing, msgExceptions)
+					Throw New ErroValidacaoException(String.Format("Erro na validação da CdTipoNF {0}", NoNotaEntrada.ToString), Nothing, msgExceptions)
 				End If
 				If NoSequencialNotaEntrada = 0 Then
-					Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da NoSequencial {0}", NoSequencialNotaEntrada.ToString), Nothing, msgExceptions)
+					Throw New ErroValidacaoException(String.Format("Erro na validação da NoSequencial {0}", NoSequencialNotaEntrada.ToString), Nothing, msgExceptions)
 				End If
 			End If
 

@@ -15,27 +15,27 @@ Public Class EmpenhoBP
 
         Select Case NoModuloSistema
             Case Comum.Enumerador.ModuloSistema.Caixa
-                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Caixa, Conexao._Identificador)
+                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Caixa, "")
             Case Comum.Enumerador.ModuloSistema.Contas_A_Pagar
-                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Contas_A_Pagar, Conexao._Identificador)
+                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Contas_A_Pagar, "")
             Case Comum.Enumerador.ModuloSistema.Contas_A_Receber
-                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Contas_A_Receber, Conexao._Identificador)
+                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Contas_A_Receber, "")
             Case Comum.Enumerador.ModuloSistema.Fiscal
-                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Fiscal, Conexao._Identificador)
+                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Fiscal, "")
             Case Comum.Enumerador.ModuloSistema.NFe
-                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.NFe, Conexao._Identificador)
+                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.NFe, "")
             Case Comum.Enumerador.ModuloSistema.Bancos
-                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Bancos, Conexao._Identificador)
+                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Bancos, "")
             Case Comum.Enumerador.ModuloSistema.Pessoa
-                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Pessoa, Conexao._Identificador)
+                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Pessoa, "")
             Case Comum.Enumerador.ModuloSistema.Venda
-                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Venda, Conexao._Identificador)
+                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Venda, "")
             Case Comum.Enumerador.ModuloSistema.Compra
-                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Compra, Conexao._Identificador)
+                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Compra, "")
             Case Comum.Enumerador.ModuloSistema.Estoque
-                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Estoque, Conexao._Identificador)
+                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Estoque, "")
             Case Comum.Enumerador.ModuloSistema.Manutencao
-                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Manutencao, Conexao._Identificador)
+                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Manutencao, "")
         End Select
 
         Me._usuarioVO = UsuarioVO
@@ -78,7 +78,7 @@ Public Class EmpenhoBP
 
             BDados.AbrirConexao()
 
-            If Not Me._acessoPermitido("Consultar") Then Throw New Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not Me._acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 
             DRDados = IEmpenho._consultar(Me.BDados, CdCliente, CdPessoaUsuaria, DtEmissaoInicial, DtEmissaoFinal, IdEmpenho, NoSituacao)
 
@@ -126,7 +126,7 @@ Public Class EmpenhoBP
 
             BDados.AbrirConexao()
 
-            If Not Me._acessoPermitido("Consultar") Then Throw New Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not Me._acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             DRDados = IEmpenho._obter(Me.BDados, CdCliente, CdPessoaUsuaria, IdEmpenho)
 
             If DRDados.Read() Then
@@ -170,7 +170,7 @@ Public Class EmpenhoBP
         Dim ListaVO As New List(Of EmpenhoBO)
         Try
 
-            If Not Me._acessoPermitido("Consultar") Then Throw New Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not Me._acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             DRDados = IEmpenho._consultar(Me.BDados, CdCliente, CdPessoaUsuaria, DtEmissaoInicial, DtEmissaoFinal, IdEmpenho)
 
             While DRDados.Read()
@@ -214,7 +214,7 @@ Public Class EmpenhoBP
         Dim ValorVO As EmpenhoBO = Nothing
         Try
 
-            If Not Me._acessoPermitido("Consultar") Then Throw New Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not Me._acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             DRDados = IEmpenho._obter(Me.BDados, CdCliente, CdPessoaUsuaria, IdEmpenho)
 
             If DRDados.Read() Then
@@ -252,7 +252,7 @@ Public Class EmpenhoBP
 
             Me.BDados.AbrirConexao()
 
-            If Not Me._acessoPermitido("Alterar") Then Throw New Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para salvar")
+            If Not Me._acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para salvar")
 
             Me.BDados.FecharConexao()
 
@@ -284,7 +284,7 @@ Public Class EmpenhoBP
 
             Me.BDados.AbrirConexao()
 
-            If Not Me._acessoPermitido("Alterar") Then Throw New Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para salvar")
+            If Not Me._acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para salvar")
 
             Me.BDados.FecharConexao()
 
@@ -310,7 +310,7 @@ Public Class EmpenhoBP
     Public Function Novo() As EmpenhoBO
         Try
             Me.BDados.AbrirConexao()
-            If Not Me._acessoPermitido("Incluir") Then Throw New Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para Incluir")
+            If Not Me._acessoPermitido("Incluir") Then Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             Return New EmpenhoBO(Me.BDados)
         Catch ex As Exception
             Throw ex
@@ -322,7 +322,7 @@ Public Class EmpenhoBP
     Public Function Incluir(ByRef Empenho As EmpenhoBO) As Integer
         Try
             Me.BDados.AbrirConexao()
-            If Not Me._acessoPermitido("Incluir") Then Throw New Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para Incluir")
+            If Not Me._acessoPermitido("Incluir") Then Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             Empenho.DefinirBDados(Me.BDados)
             Return Empenho._incluir()
 
@@ -336,7 +336,7 @@ Public Class EmpenhoBP
     Public Sub Alterar(ByRef Empenho As EmpenhoBO)
         Try
             Me.BDados.AbrirConexao()
-            If Not Me._acessoPermitido("Alterar") Then Throw New Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para Alterar")
+            If Not Me._acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
 
             Empenho.DefinirBDados(Me.BDados)
             Empenho._alterar()
@@ -352,7 +352,7 @@ Public Class EmpenhoBP
 
         Try
             Me.BDados.AbrirConexao()
-            If Not Me._acessoPermitido("Excluir") Then Throw New Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para excluir")
+            If Not Me._acessoPermitido("Excluir") Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
 
             Me.BDados.FecharConexao()
 
@@ -383,7 +383,7 @@ Public Class EmpenhoBP
         Try
             Me.BDados.AbrirConexao()
 
-            If Not Me._acessoPermitido("Excluir") Then Throw New Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para excluir")
+            If Not Me._acessoPermitido("Excluir") Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
 
             Me.BDados.FecharConexao()
 
@@ -429,7 +429,7 @@ Public Class EmpenhoBP
                 RetorneTrue = True
 
             Case Else
-                Throw New Comum.Excecoes.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
 
         End Select
 

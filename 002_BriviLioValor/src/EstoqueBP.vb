@@ -95,7 +95,7 @@ Public Class EstoqueBP
             Me.BDados.AbrirConexao()
             'Verifica Permissão de Acesso
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             'Cria datareader com resultado da consulta
@@ -167,7 +167,7 @@ Public Class EstoqueBP
 
             'Verifica Permissão de Acesso
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             'Cria data reader com o resultado da pesquisa
@@ -229,7 +229,7 @@ Public Class EstoqueBP
         Try
             'Verifica Permissão de Acesso
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             'Cria datareader com resultado da consulta
@@ -292,7 +292,7 @@ Public Class EstoqueBP
         Try
             'Verifica Permissão de Acesso
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             'Cria data reader com o resultado da pesquisa
@@ -351,7 +351,7 @@ Public Class EstoqueBP
 
             'Verifica Permissão de Acesso
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
 
             'Fecha Conexao
@@ -403,7 +403,7 @@ Public Class EstoqueBP
 
             'Verifica Permissão de Acesso
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
 
             'Fecha Conexao
@@ -447,7 +447,7 @@ Public Class EstoqueBP
 
             'Verifica Permissão de Acesso
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
 
             'Cria um novo objeto Estoque
@@ -475,7 +475,7 @@ Public Class EstoqueBP
 
             'Verifica Permissão de Acesso
             If Not Me._acessoPermitido("Incluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
 
             'Identifica banco de dados para o objeto Estoque
@@ -505,7 +505,7 @@ Public Class EstoqueBP
 
             'Verifica Permissão de Acesso
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
 
             'Identifica banco de dados para o objeto Estoque
@@ -536,7 +536,7 @@ Public Class EstoqueBP
 
             'Verifica Permissão de Acesso
             If Not Me._acessoPermitido("Excluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
 
             'Fecha Conexao
@@ -578,7 +578,7 @@ Public Class EstoqueBP
 
             'Verifica Permissão de Acesso
             If Not Me._acessoPermitido("Excluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
 
             'Fecha Conexao
@@ -632,7 +632,7 @@ Public Class EstoqueBP
             ' string fails loudly at the call.
             Case Else
                 'Caso o método não seja encontrado na lista laça a exceção abaixo
-                Throw New Comum.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
         End Select
 
 
@@ -661,7 +661,7 @@ Public Class EstoqueBP
             Me.BDados.AbrirConexao()
             'Verifica Permissão de Acesso
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             'Cria datareader com resultado da consulta
@@ -712,7 +712,7 @@ Public Class EstoqueBP
             Me.BDados.AbrirConexao()
             'Verifica Permissão de Acesso
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             'Cria datareader com resultado da consulta
@@ -766,7 +766,7 @@ Public Class EstoqueBP
             Me.BDados.AbrirConexao()
             'Verifica Permissão de Acesso
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             'Cria datareader com resultado da consulta

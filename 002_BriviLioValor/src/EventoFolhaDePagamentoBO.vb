@@ -15,6 +15,12 @@ Public Class EventoFolhaDePagamentoBO
 
 #Region "[Atributos]"
 
+   ' Valores padrão com que os campos são limpos e comparados.
+   Private Const ValGetFalse As Boolean = False
+   Private Const ValGetTrue As Boolean = True
+   Private Const ValGetNumeroZero As Integer = 0
+   Private Const ValGetStringVazio As String = ""
+
    Private _cdContaGerencial As Integer
    Private _cdEventoFolhaDePagamento As Integer
    Private _cdPessoaUsuaria As Integer

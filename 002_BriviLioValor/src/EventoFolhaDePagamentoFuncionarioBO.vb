@@ -478,7 +478,7 @@ Public Class EventoFolhaDePagamentoFuncionarioBO
 		Return True
 	End Function
 
-	Private Function _consultarIdentificadorEventoFolhaDePagamentoFuncionario(ByRef dal As Fabricas.IEventoFolhaDePagamentoFuncionarioDAL) As Integer
+	Private Function _consultarIdentificadorEventoFolhaDePagamentoFuncionario(ByRef dal As IEventoFolhaDePagamentoFuncionarioDAL) As Integer
 		Return dal._consultarIdentificador(BDados)
 	End Function
 
@@ -576,7 +576,7 @@ Public Class EventoFolhaDePagamentoFuncionarioBO
 
 	Private Sub _validar()
 		Dim dal = FabricaDeDados.FabricarEventoFolhaDePagamentoFuncionarioDAL
-		Dim ListaDeExcecoesValidacao = New List(Of Comum.ExceptionValidacaoVO)
+		Dim ListaDeExcecoesValidacao = New List(Of ExceptionValidacaoVO)
 		Dim TeveErros As Boolean = False
 
 		' During synchronisation every check is skipped, including the stale-edit check and the
@@ -589,19 +589,19 @@ Public Class EventoFolhaDePagamentoFuncionarioBO
 		If NoEdicaoObjeto = Comum.Enumerador.TipoEdicao.alterando Then
 			noCheckSumAtual = dal._obterNoCheckSum(BDados, CdEventoFolhaDePagamento, CdFolhaDePagamento, CdFuncionario, CdPessoaUsuaria)
 			If noCheckSumAtual <> NoCheckSum Then
-				ListaDeExcecoesValidacao.Add(New Comum.ExceptionValidacaoVO("CdEventoFolhaDePagamento", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
+				ListaDeExcecoesValidacao.Add(New ExceptionValidacaoVO("CdEventoFolhaDePagamento", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
 				TeveErros = True
 			End If
 		End If
 
 		' For Integer, Nothing is 0, so these checks reject a zero code.
 		If CdPessoaUsuaria = Nothing Then
-			ListaDeExcecoesValidacao.Add(New Comum.ExceptionValidacaoVO("CdPessoaUsuaria", "Obrigatório"))
+			ListaDeExcecoesValidacao.Add(New ExceptionValidacaoVO("CdPessoaUsuaria", "Obrigatório"))
 			TeveErros = True
 		End If
 
 		If CdEventoFolhaDePagamento = Nothing Then
-			ListaDeExcecoesValidacao.Add(New Comum.ExceptionValidacaoVO("CdEventoFolhaDePagamento", "Obrigatório"))
+			ListaDeExcecoesValidacao.Add(New ExceptionValidacaoVO("CdEventoFolhaDePagamento", "Obrigatório"))
 			TeveErros = True
 		Else
 			' The type code is held as text on the loaded event and converted to Integer here; a
@@ -611,13 +611,13 @@ Public Class EventoFolhaDePagamentoFuncionarioBO
 				' A discount must be strictly negative; zero is rejected as well as positive
 				' values, e.g. -150.00 passes and 0.00 fails.
 				If VlEvento >= 0.00 Then
-					ListaDeExcecoesValidacao.Add(New Comum.ExceptionValidacaoVO("VlEvento", "Não é permitido lançar valores positivo para esse tipo Evento Folha de Pagamento Funcionario "))
+					ListaDeExcecoesValidacao.Add(New ExceptionValidacaoVO("VlEvento", "Não é permitido lançar valores positivo para esse tipo Evento Folha de Pagamento Funcionario "))
 					TeveErros = True
 				End If
 			Else
 				' Any other type only rejects zero, so negative values are accepted here.
 				If VlEvento = Nothing Then
-					ListaDeExcecoesValidacao.Add(New Comum.ExceptionValidacaoVO("VlEvento", "Obrigatório VlEvento"))
+					ListaDeExcecoesValidacao.Add(New ExceptionValidacaoVO("VlEvento", "Obrigatório VlEvento"))
 					TeveErros = True
 				End If
 			End If
@@ -626,13 +626,13 @@ Public Class EventoFolhaDePagamentoFuncionarioBO
 			' account instead.
 			If NoTipoEventoFolhaDePagamento = Comum.Enumerador.TipoEventoFolhaDePagamento.credito Then
 				If CdContaAReceber = Nothing Then
-					ListaDeExcecoesValidacao.Add(New Comum.ExceptionValidacaoVO("CdContaAReceber", "Obrigatório CdContaAReceber"))
+					ListaDeExcecoesValidacao.Add(New ExceptionValidacaoVO("CdContaAReceber", "Obrigatório CdContaAReceber"))
 					TeveErros = True
 				End If
 			Else
 				If CdContaGerencial = Nothing Then
 					If CdContaGerencial = Nothing Then
-						ListaDeExcecoesValidacao.Add(New Comum.ExceptionValidacaoVO("CdContaGerencial", "Obrigatório CdContaGerencial"))
+						ListaDeExcecoesValidacao.Add(New ExceptionValidacaoVO("CdContaGerencial", "Obrigatório CdContaGerencial"))
 						TeveErros = True
 					End If
 				End If
@@ -642,25 +642,25 @@ Public Class EventoFolhaDePagamentoFuncionarioBO
 			' be changed.
 			Dim ErroValidacao As String = dal._validarAlteracaoExclusaoDaDespesa(BDados, CdPessoaUsuaria, CdFolhaDePagamento, CdFuncionario)
 			If ErroValidacao <> String.Empty Then
-				ListaDeExcecoesValidacao.Add(New Comum.ExceptionValidacaoVO("CdFolhaDePagamento", ErroValidacao.ToString))
+				ListaDeExcecoesValidacao.Add(New ExceptionValidacaoVO("CdFolhaDePagamento", ErroValidacao.ToString))
 				TeveErros = True
 			End If
 		End If
 
 		If CdFolhaDePagamento = Nothing Then
-			ListaDeExcecoesValidacao.Add(New Comum.ExceptionValidacaoVO("CdFolhaDePagamento", "Obrigatório CdFolhaDePagamento"))
+			ListaDeExcecoesValidacao.Add(New ExceptionValidacaoVO("CdFolhaDePagamento", "Obrigatório CdFolhaDePagamento"))
 			TeveErros = True
 		End If
 
 		If CdFuncionario = Nothing Then
-			ListaDeExcecoesValidacao.Add(New Comum.ExceptionValidacaoVO("CdFuncionario", "Obrigatório CdFuncionario"))
+			ListaDeExcecoesValidacao.Add(New ExceptionValidacaoVO("CdFuncionario", "Obrigatório CdFuncionario"))
 			TeveErros = True
 		End If
 
 		' All failures are gathered first and raised together in one exception carrying the full
 		' list.
 		If TeveErros Then
-			Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da {0}", CdEventoFolhaDePagamento.ToString), Nothing, ListaDeExcecoesValidacao)
+			Throw New ErroValidacaoException(String.Format("Erro na validação da {0}", CdEventoFolhaDePagamento.ToString), Nothing, ListaDeExcecoesValidacao)
 		End If
 	End Sub
 
@@ -674,7 +674,7 @@ Public Class EventoFolhaDePagamentoFuncionarioBO
 	End Sub
 
 	Private Sub _alterarContaAReceber(CdPessoaUsuaria As Integer, CdContaAReceber As Integer)
-		Dim dal = Fabricas.FabricaDeDados.FabricarEventoFolhaDePagamentoFuncionarioDAL
+		Dim dal = FabricaDeDados.FabricarEventoFolhaDePagamentoFuncionarioDAL
 		Dim oContaAReceber As New ContaAReceberBO(BDados)
 		Dim qtPagamentos As Integer = dal._obterQtRecebimento(BDados, CdPessoaUsuaria, CdContaAReceber)
 		With oContaAReceber

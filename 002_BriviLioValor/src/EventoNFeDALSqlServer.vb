@@ -14,7 +14,7 @@ Public Class EventoNFeDALSqlServer
     ''' real key of 0 therefore cannot be searched for. The string arguments must not be
     ''' Nothing, because .Trim is called on them.
     ''' </summary>
-    Private Function _consultar(ByRef BDados As BancoDeDados, Optional ByVal CdPessoaUsuaria As Integer = Nothing, Optional ByVal NoNsu As Integer = Nothing, Optional ByVal DsChaveNfe As String = "", Optional ByVal DsCnpjOuCpf As String = "", Optional ByVal DsProtocolo As String = "", Optional ByVal HrAutorizacaoInicial As Date = Nothing, Optional ByVal HrAutorizacaoFinal As Date = Nothing, Optional ByVal HrEventoInicial As Date = Nothing, Optional ByVal HrEventoFinal As Date = Nothing, Optional ByVal NoNota As Integer = Nothing, Optional ByVal NoTipoEvento As Integer = Nothing) As Common.DbDataReader
+    Private Function _consultar(ByRef BDados As BancoDeDados, Optional ByVal CdPessoaUsuaria As Integer = Nothing, Optional ByVal NoNsu As Integer = Nothing, Optional ByVal DsChaveNfe As String = "", Optional ByVal DsCnpjOuCpf As String = "", Optional ByVal DsProtocolo As String = "", Optional ByVal HrAutorizacaoInicial As Date = Nothing, Optional ByVal HrAutorizacaoFinal As Date = Nothing, Optional ByVal HrEventoInicial As Date = Nothing, Optional ByVal HrEventoFinal As Date = Nothing, Optional ByVal NoNota As Integer = Nothing, Optional ByVal NoTipoEvento As Integer = Nothing) As Common.DbDataReader Implements IEventoNFeDAL._consultar
 
         ' The SQL text is built from the same arguments, so the placeholders it emits must
         ' match the parameters added below under the same conditions. A name present in one

@@ -89,7 +89,7 @@ Public Class ErroValidacaoException
 	''' <summary>
 	''' Only overload that fills ListaExceptionVO.
 	''' </summary>
-	Public Sub New(ByVal mensagem As String, ByVal innerException As Exception, ByVal listExceptionVO As List(Of ExceptionValidacaoVO))
+	Public Sub New(ByVal mensagem As String, Optional ByVal innerException As Exception = Nothing, Optional ByVal listExceptionVO As List(Of ExceptionValidacaoVO) = Nothing)
 		MyBase.New(mensagem, innerException)
 		' The caller's list object itself is stored, not a copy, so entries added to it later
 		' also show up here. Passing Nothing leaves the field Nothing.

@@ -4,7 +4,7 @@ Public Class GrauInstrucaoBP
     Private _BDados As BancoDeDados
     Private _usuarioVO As UsuarioVO
     Public Sub New()
-        Throw New Exceptions.ContrutorBPSemModuloException("Chamada ao Construtor da Classe GrauInstrucaoBP sem informar o módulo do Sistema")
+        Throw New ContrutorBPSemModuloException("Chamada ao Construtor da Classe GrauInstrucaoBP sem informar o módulo do Sistema")
     End Sub
 
 
@@ -62,7 +62,7 @@ Public Class GrauInstrucaoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Consultar") Then
-                Throw New Exceptions.ErroGenericoException($"Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException($"Usuário não tem permissão para consultar")
             End If
             drGrauInstrucao = GrauInstrucaoDAL._consultar(BDados, CdGrauInstrucao)
             Dim GrauInstrucao As GrauInstrucaoBO
@@ -94,7 +94,7 @@ Public Class GrauInstrucaoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Consultar") Then
-                Throw New Exceptions.ErroGenericoException($"Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException($"Usuário não tem permissão para consultar")
             End If
             drGrauInstrucao = GrauInstrucaoDAL._obter(BDados, CdGrauInstrucao)
             If drGrauInstrucao.Read Then
@@ -122,7 +122,7 @@ Public Class GrauInstrucaoBP
         Dim GrauInstrucaos As New List(Of GrauInstrucaoBO)
         Try
             If Not _acessoPermitido("Consultar") Then
-                Throw New Exceptions.ErroGenericoException($"Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException($"Usuário não tem permissão para consultar")
             End If
             drGrauInstrucao = GrauInstrucaoDAL._consultar(BDados, CdGrauInstrucao)
             Dim GrauInstrucao As GrauInstrucaoBO
@@ -152,7 +152,7 @@ Public Class GrauInstrucaoBP
         Dim GrauInstrucao As GrauInstrucaoBO = Nothing
         Try
             If Not _acessoPermitido("Consultar") Then
-                Throw New Exceptions.ErroGenericoException($"Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException($"Usuário não tem permissão para consultar")
             End If
             drGrauInstrucao = GrauInstrucaoDAL._obter(BDados, CdGrauInstrucao)
             If drGrauInstrucao.Read Then
@@ -176,7 +176,7 @@ Public Class GrauInstrucaoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Exceptions.ErroGenericoException($"Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException($"Usuário não tem permissão para salvar")
             End If
             BDados.FecharConexao()
             Using ts As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
@@ -201,7 +201,7 @@ Public Class GrauInstrucaoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Exceptions.ErroGenericoException($"Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException($"Usuário não tem permissão para salvar")
             End If
             BDados.FecharConexao()
             Using ts As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
@@ -221,7 +221,7 @@ Public Class GrauInstrucaoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Exceptions.ErroGenericoException($"Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException($"Usuário não tem permissão para Alterar")
             End If
             Dim GrauInstrucaoBO As New GrauInstrucaoBO(BDados)
             Return GrauInstrucaoBO
@@ -236,7 +236,7 @@ Public Class GrauInstrucaoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Incluir") Then
-                Throw New Exceptions.ErroGenericoException($"Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException($"Usuário não tem permissão para Incluir")
             End If
             GrauInstrucao.DefinirBDados(BDados)
             Return GrauInstrucao._incluir
@@ -250,7 +250,7 @@ Public Class GrauInstrucaoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Exceptions.ErroGenericoException($"Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException($"Usuário não tem permissão para Alterar")
             End If
             GrauInstrucao.DefinirBDados(BDados)
             GrauInstrucao._alterar()
@@ -264,7 +264,7 @@ Public Class GrauInstrucaoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Excluir") Then
-                Throw New Exceptions.ErroGenericoException($"Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException($"Usuário não tem permissão para excluir")
             End If
             BDados.FecharConexao()
             Using ts As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
@@ -288,7 +288,7 @@ Public Class GrauInstrucaoBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Excluir") Then
-                Throw New Exceptions.ErroGenericoException($"Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException($"Usuário não tem permissão para excluir")
             End If
             BDados.FecharConexao()
             Using ts As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
@@ -325,7 +325,7 @@ Public Class GrauInstrucaoBP
                 'permissão Impremir
                 Permitido = True
             Case Else
-                Throw New Exceptions.ErroGenericoException($"O usuário não tem permissão para modulo  : {dsMetodo + " procure o suporte técnico"}")
+                Throw New ErroGenericoException($"O usuário não tem permissão para modulo  : {dsMetodo + " procure o suporte técnico"}")
         End Select
         Return Permitido
 

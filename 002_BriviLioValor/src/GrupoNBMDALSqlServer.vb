@@ -32,7 +32,7 @@ Public Class GrupoNBMDALSqlServer
             Dim dtrGrupoNBM As SqlDataReader = cmdGrupoNBM.ExecuteReader()
             Return dtrGrupoNBM
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(cmdGrupoNBM, Data.IDbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(CType(cmdGrupoNBM, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -56,7 +56,7 @@ Public Class GrupoNBMDALSqlServer
             Dim dtrGrupoNBM As SqlDataReader = cmdGrupoNBM.ExecuteReader()
             Return dtrGrupoNBM
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(cmdGrupoNBM, Data.IDbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(CType(cmdGrupoNBM, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -95,7 +95,7 @@ Public Class GrupoNBMDALSqlServer
             GrupoNBMCommand.ExecuteNonQuery()
 
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(GrupoNBMCommand, Data.IDbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(CType(GrupoNBMCommand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -128,7 +128,7 @@ Public Class GrupoNBMDALSqlServer
             GrupoNBMCommand.ExecuteNonQuery()
 
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(GrupoNBMCommand, Data.IDbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(CType(GrupoNBMCommand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -144,7 +144,7 @@ Public Class GrupoNBMDALSqlServer
         Try
             GrupoNBMMCommand.ExecuteNonQuery()
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(GrupoNBMMCommand, Data.IDbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(CType(GrupoNBMMCommand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -180,7 +180,7 @@ Public Class GrupoNBMDALSqlServer
                 Return (False)
             End If
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(GrupoNBMCmd, Data.IDbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(CType(GrupoNBMCmd, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -201,7 +201,7 @@ Public Class GrupoNBMDALSqlServer
         Try
             Return (CInt(GrupoNBMCmd.ExecuteScalar()))
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(GrupoNBMCmd, Data.IDbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(CType(GrupoNBMCmd, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -231,7 +231,7 @@ Public Class GrupoNBMDALSqlServer
                 Return (CInt(cmdGrupoNBM.ExecuteScalar()))
             End If
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(cmdGrupoNBM, Data.IDbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(CType(cmdGrupoNBM, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -257,7 +257,7 @@ Public Class GrupoNBMDALSqlServer
         Try
             SqlCmmand.ExecuteNonQuery()
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(SqlCmmand, Data.IDbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(CType(SqlCmmand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -273,7 +273,7 @@ Public Class GrupoNBMDALSqlServer
         Try
             SqlCmmand.ExecuteNonQuery()
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(SqlCmmand, Data.IDbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(CType(SqlCmmand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -301,7 +301,7 @@ Public Class GrupoNBMDALSqlServer
             End If
             Return icValido
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(SqlCmmand, Data.IDbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(CType(SqlCmmand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -336,7 +336,7 @@ Public Class GrupoNBMDALSqlServer
             End If
             Return icValido
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(SqlCmmand, Data.IDbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(CType(SqlCmmand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try

@@ -5,7 +5,7 @@ Public Class GrupoProdutoTefBP
 
 #Region "Construtores"
     Public Sub New()
-        Throw New BriviLio.Valor.Comum.ContrutorBPSemModuloException("Chamada ao Construtor da Classe GrupoProdutoTefBP sem informar o módulo do Sistema")
+        Throw New ContrutorBPSemModuloException("Chamada ao Construtor da Classe GrupoProdutoTefBP sem informar o módulo do Sistema")
     End Sub
 
     Public Sub New(ByRef NoModuloSistema As Comum.Enumerador.ModuloSistema, ByRef UsuarioVO As Comum.UsuarioVO)

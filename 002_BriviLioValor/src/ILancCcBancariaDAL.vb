@@ -78,10 +78,10 @@ Public Interface ILancCcBancariaDAL
                     ByRef NoLanCcBancaria As Integer) As FbDataReader
 
     Sub _incluir(ByRef BDados As BancoDeDados,
-                 ByRef LancCcBancariaBO As LancCcBancariaBO)
+                 ByRef LancCcBancariaBO As LanCcBancariaBO)
 
     Sub _alterar(ByRef BDados As BancoDeDados,
-                 ByRef LancCcBancariaBO As LancCcBancariaBO)
+                 ByRef LancCcBancariaBO As LanCcBancariaBO)
 
     Sub _excluir(ByRef BDados As BancoDeDados,
                  ByRef CdPessoaUsuaria As Integer, _

@@ -11,7 +11,7 @@ Friend Class ItemComboProdutoDALSQL
     ''' Builds the list query for bundle items, with product name, unit price and computed line
     ''' total. Zero arguments drop their filter.
     ''' </summary>
-    Friend Shared Function _consultarSQLSelect(Optional ByVal CdComboProduto As [Integer] = 0, Optional ByVal CdPessoaUsuaria As [Integer] = 0, Optional ByVal CdProduto As [Integer] = 0) As String
+    Friend Shared Function _consultarSQLSelect(Optional ByVal CdComboProduto As Integer = 0, Optional ByVal CdPessoaUsuaria As Integer = 0, Optional ByVal CdProduto As Integer = 0) As String
         Dim objSQL As New Text.StringBuilder()
 
         objSQL.AppendLine("SELECT ")
@@ -85,7 +85,7 @@ Friend Class ItemComboProdutoDALSQL
     ''' Same statement as _consultarSQLSelect. The arguments are only read, so passing them
     ''' ByRef leaves the caller's values unchanged.
     ''' </summary>
-    Friend Shared Function _obterSQLSelect(ByRef CdComboProduto As [Integer], ByRef CdPessoaUsuaria As [Integer], ByRef CdProduto As [Integer]) As String
+    Friend Shared Function _obterSQLSelect(ByRef CdComboProduto As Integer, ByRef CdPessoaUsuaria As Integer, ByRef CdProduto As Integer) As String
         Dim objSQL As New Text.StringBuilder()
 
         objSQL.AppendLine("SELECT ")
@@ -145,7 +145,7 @@ Friend Class ItemComboProdutoDALSQL
     ''' Reads ItemComboProduto alone with no join to Produto. An item row is found here even
     ''' when the list queries, which use an INNER JOIN, would drop it.
     ''' </summary>
-    Friend Shared Function _existeSQLSelect(ByRef CdComboProduto As [Integer], ByRef CdPessoaUsuaria As [Integer], ByRef CdProduto As [Integer]) As String
+    Friend Shared Function _existeSQLSelect(ByRef CdComboProduto As Integer, ByRef CdPessoaUsuaria As Integer, ByRef CdProduto As Integer) As String
         Dim objSQL As New Text.StringBuilder()
 
         objSQL.AppendLine("Select ")
@@ -196,7 +196,7 @@ Friend Class ItemComboProdutoDALSQL
     ''' Joins Produto but not PrecoProduto. Zero arguments drop their filter as in the other
     ''' selects.
     ''' </summary>
-    Friend Shared Function _obterNoCheckSumSQLSelect(ByRef CdComboProduto As [Integer], ByRef CdPessoaUsuaria As [Integer], ByRef CdProduto As [Integer]) As String
+    Friend Shared Function _obterNoCheckSumSQLSelect(ByRef CdComboProduto As Integer, ByRef CdPessoaUsuaria As Integer, ByRef CdProduto As Integer) As String
         Dim objSQL As New Text.StringBuilder()
 
         objSQL.AppendLine("Select ")

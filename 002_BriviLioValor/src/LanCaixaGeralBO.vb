@@ -683,7 +683,7 @@ Public Class LanCaixaGeralBO
 
 
         Dim LanCaixaGeralDAL As ILanCaixaGeralDAL = FabricaDeDados.FabricarLanCaixaGeralDAL
-        Dim ListaExceptionValidacaoVO As New List(Of BriviLio.Valor.Comum.ExceptionValidacaoVO)
+        Dim ListaExceptionValidacaoVO As New List(Of ExceptionValidacaoVO)
         Dim existeErro As Boolean = False
 
         ' Synchronisation bypasses every check below, including the checksum test.

@@ -129,7 +129,7 @@ BDados.AbrirConexao()
 
 ' _acessoPermitido loads the user through BDados, which is why the connection is
 ' opened before this check.
-If Not _acessoPermitido("Consultar") Then Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 
 _drLanCaixaGeral = _LanCaixaGeralDAL._consultar(BDados, CdCaixa,CdPessoaUsuaria,DtConciliacaoInicial,DtConciliacaoFinal,DtLancamentoInicial,DtLancamentoFinal,IcConciliado,NoLancamentoCaixaGeral)
 
@@ -254,7 +254,7 @@ Dim _drLanCaixaGeral As DbDataReader
 Dim _LanCaixaGeralBO As LanCaixaGeralBO = Nothing
 Try
 BDados.AbrirConexao()
-If Not _acessoPermitido("Consultar") Then Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 _drLanCaixaGeral = _LanCaixaGeralDAL._obter(BDados,CdPessoaUsuaria,NoLancamentoCaixaGeral)
 
 ' Only the first row is read. When nothing matches, Nothing is returned rather than an
@@ -370,7 +370,7 @@ Dim _drLanCaixaGeral As DbDataReader = Nothing
 Dim _pLanCaixaGeral As New List(Of LanCaixaGeralBO)
 Try
 
-If Not _acessoPermitido("Consultar") Then Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 
 _drLanCaixaGeral = _LanCaixaGeralDAL._consultar(BDados, CdCaixa,CdPessoaUsuaria,DtConciliacaoInicial,DtConciliacaoFinal,DtLancamentoInicial,DtLancamentoFinal,IcConciliado,NoLancamentoCaixaGeral)
 
@@ -491,7 +491,7 @@ Dim _LanCaixaGeralDAL As ILanCaixaGeralDAL = FabricaDeDados.FabricarLanCaixaGera
 Dim _drLanCaixaGeral As DbDataReader
 Dim _LanCaixaGeralBO As LanCaixaGeralBO = Nothing
 Try
-If Not _acessoPermitido("Consultar") Then Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 _drLanCaixaGeral = _LanCaixaGeralDAL._obter(BDados,CdPessoaUsuaria,NoLancamentoCaixaGeral)
 
 If _drLanCaixaGeral.Read() Then
@@ -599,7 +599,7 @@ End Function
 Public Sub Salvar(ByRef LanCaixaGeralBO As List(Of LanCaixaGeralBO))
 Try
 BDados.AbrirConexao()
-If Not _acessoPermitido("Alterar") Then Throw New Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para salvar")
 
 ' The connection used for the permission check is closed here so that it is reopened
 ' inside the scope below. An ADO.NET provider that enlists at open time then joins the
@@ -641,7 +641,7 @@ End Sub
 Public Sub Salvar(ByRef LanCaixaGeralBO As LanCaixaGeralBO)
 Try
 BDados.AbrirConexao()
-If Not _acessoPermitido("Alterar") Then Throw New Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para salvar")
 
 BDados.FecharConexao()
 ' A single save also runs in its own RequiresNew transaction, with the connection
@@ -667,7 +667,7 @@ Public Function Novo() As LanCaixaGeralBO
 ' holds this BDados, whose connection is closed again before the caller gets it.
 Try
 BDados.AbrirConexao()
-If Not _acessoPermitido("Alterar") Then Throw New Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
 
 
 Dim _LanCaixaGeralBO As New LanCaixaGeralBO(BDados)
@@ -686,7 +686,7 @@ End Function
 Public Function Incluir(ByRef LanCaixaGeral As LanCaixaGeralBO) As Integer
 Try
 BDados.AbrirConexao()
-If Not _acessoPermitido("Incluir") Then Throw New Comum.ErroGenericoException("Usuário não tem permissão para Incluir")
+If Not _acessoPermitido("Incluir") Then Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
 
 LanCaixaGeral.DefinirBDados(BDados)
 ' The Finally block still runs after this Return, so the connection is closed only
@@ -706,7 +706,7 @@ End Function
 Public Sub Alterar(ByRef LanCaixaGeral As LanCaixaGeralBO)
 Try
 BDados.AbrirConexao()
-If Not _acessoPermitido("Alterar") Then Throw New Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
 
 LanCaixaGeral.DefinirBDados(BDados)
 ' Unlike Salvar and Excluir, this runs without a TransactionScope of its own. It joins
@@ -727,7 +727,7 @@ End Sub
 Public Sub Excluir(ByRef LanCaixaGeralBO As List(Of LanCaixaGeralBO), Optional ByVal IcSincronizando As Boolean = False)
 Try
 BDados.AbrirConexao()
-If Not _acessoPermitido("Excluir") Then Throw New Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+If Not _acessoPermitido("Excluir") Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
 
 BDados.FecharConexao()
 Using TrxScope As New TransactionScope(TransactionScopeOption.RequiresNew)
@@ -754,7 +754,7 @@ End Sub
 Public Sub Excluir(ByRef LanCaixaGeralBO As LanCaixaGeralBO, Optional ByVal IcSincronizando As Boolean = False)
 Try
 BDados.AbrirConexao()
-If Not _acessoPermitido("Excluir") Then Throw New Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+If Not _acessoPermitido("Excluir") Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
 
 BDados.FecharConexao()
 ' A single delete follows the same close-then-reopen pattern, so the delete runs
@@ -797,7 +797,7 @@ _permitido = True
 Case "Impremir"
 _permitido = True
 Case Else
-Throw New Comum.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
 End Select
 
 Return _permitido
@@ -1042,7 +1042,7 @@ Dim _pLanCaixaGeral As New List(Of LanCaixaGeralBO)
 Try
 BDados.AbrirConexao()
 
-If Not _acessoPermitido("Consultar") Then Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 
 _drLanCaixaGeral = _LanCaixaGeralDAL._consultarCaixaGeralPorReceita(BDados, CdPessoaUsuaria, NoReceita)
 
@@ -1180,7 +1180,7 @@ Public Function CosultarLancamentoCaixaGeralPorContaAPagar(ByVal CdPessoaUsuaria
     Try
         BDados.AbrirConexao()
 
-        If Not _acessoPermitido("Consultar") Then Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+        If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 
         _drLanCaixaGeral = _LanCaixaGeralDAL._cosultarLancamentoCaixaGeralPorContaAPagar(BDados, CdPessoaUsuaria, NoContasAPagar)
 

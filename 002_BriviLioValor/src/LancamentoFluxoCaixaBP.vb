@@ -84,7 +84,7 @@ Public Class LancamentoFluxoCaixaBP
             ' The connection is opened before the permission check because _acessoPermitido loads
             ' the user through BDados.
             BDados.AbrirConexao()
-            If Not _acessoPermitido("Consultar") Then Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             myDataReader = DAL._consultar(BDados, CdContaGerencial, CdLancamentoFluxoCaixa, CdPessoaUsuaria, CdTipoLancamentoFluxoCaixa, DtLancamentoFluxoCaixaInicial, DtLancamentoFluxoCaixaFinal, NoLancamentoCaixaGeral, NoLanCcBancaria, NoOrigemLancamentoFluxoCaixa)
             While myDataReader.Read
                 Dim d As New LancamentoFluxoCaixaBO(BDados)
@@ -175,7 +175,7 @@ Public Class LancamentoFluxoCaixaBP
         Dim d As LancamentoFluxoCaixaBO = Nothing
         Try
             BDados.AbrirConexao()
-            If Not _acessoPermitido("Consultar") Then Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             myDataReader = DAL._obter(BDados, CdLancamentoFluxoCaixa, CdPessoaUsuaria)
             ' Only the first row is read. Any further rows the DAL returns are ignored, and the
             ' result stays Nothing when there are none.
@@ -258,7 +258,7 @@ Public Class LancamentoFluxoCaixaBP
         Dim myDataReader As DbDataReader = Nothing
         Dim lst As New List(Of LancamentoFluxoCaixaBO)
         Try
-            If Not _acessoPermitido("Consultar") Then Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             myDataReader = DAL._consultar(BDados, CdContaGerencial, CdLancamentoFluxoCaixa, CdPessoaUsuaria, CdTipoLancamentoFluxoCaixa, DtLancamentoFluxoCaixaInicial, DtLancamentoFluxoCaixaFinal, NoLancamentoCaixaGeral, NoLanCcBancaria, NoOrigemLancamentoFluxoCaixa)
             While myDataReader.Read
                 Dim d As New LancamentoFluxoCaixaBO(BDados)
@@ -341,7 +341,7 @@ Public Class LancamentoFluxoCaixaBP
         Dim myDataReader As DbDataReader
         Dim d As LancamentoFluxoCaixaBO = Nothing
         Try
-            If Not _acessoPermitido("Consultar") Then Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             myDataReader = DAL._obter(BDados, CdLancamentoFluxoCaixa, CdPessoaUsuaria)
             If myDataReader.Read Then
                 d = New LancamentoFluxoCaixaBO(BDados)
@@ -420,7 +420,7 @@ Public Class LancamentoFluxoCaixaBP
     Public Sub Salvar(ByRef LancamentoFluxoCaixaBO As List(Of LancamentoFluxoCaixaBO))
         Try
             BDados.AbrirConexao()
-            If Not _acessoPermitido("Alterar") Then Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para salvar")
+            If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             BDados.FecharConexao()
             ' The scope is opened only after the permission check's connection is closed, so the
             ' connection reopened on the next line is opened inside the scope and can enlist in
@@ -452,7 +452,7 @@ Public Class LancamentoFluxoCaixaBP
     Public Sub Salvar(ByRef LancamentoFluxoCaixaBO As LancamentoFluxoCaixaBO)
         Try
             BDados.AbrirConexao()
-            If Not _acessoPermitido("Alterar") Then Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para salvar")
+            If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             BDados.FecharConexao()
             Using t As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
                 BDados.AbrirConexao()
@@ -476,7 +476,7 @@ Public Class LancamentoFluxoCaixaBP
     Public Function Novo() As LancamentoFluxoCaixaBO
         Try
             BDados.AbrirConexao()
-            If Not _acessoPermitido("Alterar") Then Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para Alterar")
+            If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             Return New LancamentoFluxoCaixaBO(BDados)
         Catch ex As Exception
             Throw ex
@@ -493,7 +493,7 @@ Public Class LancamentoFluxoCaixaBP
 
         Try
             BDados.AbrirConexao()
-            If Not _acessoPermitido("Incluir") Then Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para Incluir")
+            If Not _acessoPermitido("Incluir") Then Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             LancamentoFluxoCaixa.DefinirBDados(BDados)
             Return LancamentoFluxoCaixa._incluir
         Catch ex As Exception
@@ -510,7 +510,7 @@ Public Class LancamentoFluxoCaixaBP
     Public Sub Alterar(ByRef LancamentoFluxoCaixa As LancamentoFluxoCaixaBO)
         Try
             BDados.AbrirConexao()
-            If Not _acessoPermitido("Alterar") Then Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para Alterar")
+            If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             LancamentoFluxoCaixa.DefinirBDados(BDados)
             LancamentoFluxoCaixa._alterar()
         Catch ex As Exception
@@ -527,7 +527,7 @@ Public Class LancamentoFluxoCaixaBP
     Public Sub Excluir(ByRef LancamentoFluxoCaixaBO As List(Of LancamentoFluxoCaixaBO), Optional ByVal IcSincronizando As Boolean = False)
         Try
             BDados.AbrirConexao()
-            If Not _acessoPermitido("Excluir") Then Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para excluir")
+            If Not _acessoPermitido("Excluir") Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             BDados.FecharConexao()
             Using t As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
                 BDados.AbrirConexao()
@@ -549,7 +549,7 @@ Public Class LancamentoFluxoCaixaBP
     Public Sub Excluir(ByRef LancamentoFluxoCaixaBO As LancamentoFluxoCaixaBO, Optional ByVal IcSincronizando As Boolean = False)
         Try
             BDados.AbrirConexao()
-            If Not _acessoPermitido("Excluir") Then Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para excluir")
+            If Not _acessoPermitido("Excluir") Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             BDados.FecharConexao()
             ' Same pattern as the list overload: the permission check runs outside the scope, and
             ' the delete runs on a connection reopened inside it.
@@ -590,7 +590,7 @@ Public Class LancamentoFluxoCaixaBP
             Case "Imprimir"
                 ret = True
             Case Else
-                Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
         End Select
 
         Return ret
@@ -609,7 +609,7 @@ Public Class LancamentoFluxoCaixaBP
         Dim lst As New List(Of PosicaoFinanceiraVO)
         Try
             BDados.AbrirConexao()
-            If Not _acessoPermitido("Consultar") Then Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             myDataReader = DAL._consultarPosicaoFinanceiraSintetica(BDados, CdPessoaUsuaria, DsSerieHD, DtInicial, DtFinal)
             While myDataReader.Read
                 Dim d As New PosicaoFinanceiraVO
@@ -672,7 +672,7 @@ Public Class LancamentoFluxoCaixaBP
         Dim lst As New List(Of PosicaoFinanceiraVO)
         Try
             BDados.AbrirConexao()
-            If Not _acessoPermitido("Consultar") Then Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             myDataReader = DAL._consultarPosicaoFinanceiraAnalitica(BDados, DsSerieHD, NoGrupo, NoItem)
             While myDataReader.Read
                 Dim d As New PosicaoFinanceiraVO
@@ -744,7 +744,7 @@ Public Class LancamentoFluxoCaixaBP
     Friend Sub _gerarLancamentoFluxoCaixa(ByVal CdPessoaUsuaria As Integer, ByVal DsLanCcBancaria As String)
         Dim DAL As ILancamentoFluxoCaixaDAL
         DAL = FabricaDeDados.FabricarLancamentoFluxoCaixaDAL
-        If Not _acessoPermitido("Incluir") Then Throw New BriviLio.Valor.Comum.Excecoes.ErroGenericoException("Usuário não tem permissão para incluir")
+        If Not _acessoPermitido("Incluir") Then Throw New ErroGenericoException("Usuário não tem permissão para incluir")
         DAL._gerarLancamentoFluxoDeCaixa(BDados, CdPessoaUsuaria, DsLanCcBancaria)
     End Sub
 #End Region

@@ -20,9 +20,9 @@ Imports BriviLio.ValorCTe.BP
 Partial Public Class LmcBP
 
     ''' <summary>
-    ''' The handler receives the progress description as text.
+    ''' The handler receives the percentage done (ByRef) and the progress description as text.
     ''' </summary>
-    Public Delegate Sub AndamentoLmcEventHandler(ByVal DsAndamento As String)
+    Public Delegate Sub AndamentoLmcEventHandler(ByRef Percentual As Integer, ByVal Mensagem As String)
 
     ''' <summary>
     ''' Builds a new LmcBO on the BDados connection of this class and copies the in-progress entry

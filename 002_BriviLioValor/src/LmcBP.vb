@@ -27,7 +27,7 @@ Partial Public Class LmcBP
 	''' Percentual is ByRef, so a handler that assigns it changes the value the raising code
 	''' sees after RaiseEvent.
 	''' </summary>
-	Public Event AndamentoLmc(ByRef Percentual As Integer, ByVal Mensagem As String)
+	Public Event AndamentoLmc As AndamentoLmcEventHandler
 	Private LmcBO As LmcBO
 
 	''' <summary>

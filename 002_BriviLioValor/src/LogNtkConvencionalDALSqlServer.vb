@@ -59,7 +59,7 @@ Public Class LogNtkConvencionalDALSqlServer : Implements ILogNtkConvencionalDAL
             ' inner exception, and the message is built from the command and the error.
             ' Callers that catch ExecuteSqlException therefore see database failures from
             ' every method in this class. Any other exception is thrown on.
-            Throw New ExecuteSqlException(message:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
+            Throw New ExecuteSqlException(mensagem:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
         Catch ex As Exception
             Throw ex
         End Try
@@ -101,7 +101,7 @@ Public Class LogNtkConvencionalDALSqlServer : Implements ILogNtkConvencionalDAL
             Dim reader As SqlDataReader = cmm.ExecuteReader
             Return reader
         Catch ex As SqlException
-            Throw New ExecuteSqlException(message:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
+            Throw New ExecuteSqlException(mensagem:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
         Catch ex As Exception
             Throw ex
         End Try
@@ -438,7 +438,7 @@ Public Class LogNtkConvencionalDALSqlServer : Implements ILogNtkConvencionalDAL
 
             cmm.ExecuteNonQuery()
         Catch ex As SqlException
-            Throw New ExecuteSqlException(message:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
+            Throw New ExecuteSqlException(mensagem:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
         Catch ex As Exception
             Throw ex
         End Try
@@ -839,7 +839,7 @@ Public Class LogNtkConvencionalDALSqlServer : Implements ILogNtkConvencionalDAL
             ' without error.
             cmm.ExecuteNonQuery()
         Catch ex As SqlException
-            Throw New ExecuteSqlException(message:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
+            Throw New ExecuteSqlException(mensagem:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
         Catch ex As Exception
             Throw ex
         End Try
@@ -947,7 +947,7 @@ Public Class LogNtkConvencionalDALSqlServer : Implements ILogNtkConvencionalDAL
             ' not exist completes without error.
             cmm.ExecuteNonQuery()
         Catch ex As SqlException
-            Throw New ExecuteSqlException(message:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
+            Throw New ExecuteSqlException(mensagem:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
         Catch ex As Exception
             Throw ex
         End Try
@@ -1031,7 +1031,7 @@ Public Class LogNtkConvencionalDALSqlServer : Implements ILogNtkConvencionalDAL
             End If
 
         Catch ex As SqlException
-            Throw New ExecuteSqlException(message:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
+            Throw New ExecuteSqlException(mensagem:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
         Catch ex As Exception
             Throw ex
         End Try
@@ -1062,7 +1062,7 @@ Public Class LogNtkConvencionalDALSqlServer : Implements ILogNtkConvencionalDAL
             identificador = cmm.ExecuteScalar
             Return identificador
         Catch ex As SqlException
-            Throw New ExecuteSqlException(message:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
+            Throw New ExecuteSqlException(mensagem:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
         Catch ex As Exception
             Throw ex
         End Try
@@ -1114,7 +1114,7 @@ Public Class LogNtkConvencionalDALSqlServer : Implements ILogNtkConvencionalDAL
             End If
 
         Catch ex As SqlException
-            Throw New ExecuteSqlException(message:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
+            Throw New ExecuteSqlException(mensagem:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
         Catch ex As Exception
             Throw ex
         End Try

@@ -429,7 +429,7 @@ Public Class LoteArquivoCNAB240BO
 
         If oExisteErro Then
             ' All collected errors are raised together, and the message carries the lot code.
-            Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da {0}", Me.CdLoteArquivoCNAB240.ToString), Nothing, oErros)
+            Throw New ErroValidacaoException(String.Format("Erro na validação da {0}", Me.CdLoteArquivoCNAB240.ToString), Nothing, oErros)
         End If
 
     End Sub

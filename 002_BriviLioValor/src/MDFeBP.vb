@@ -1727,7 +1727,7 @@ Public Class MDFeBP
             ' An unknown name throws instead of returning False. Any new operation name a caller
             ' passes must be added here as a Case, or that caller fails with this message.
             Case Else
-                Throw New Comum.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
 
         End Select
 

@@ -11,6 +11,9 @@ Imports BriviLio.Valor.Comum.Conversor
 Public Class MDFeDALSqlServer
     Implements IMDFeDAL
 
+    ' Valor padrão dos filtros numéricos não informados.
+    Private Const ZERO As Integer = 0
+
     ''' <summary>
     ''' Consultar MDFe na base de dados.
     ''' </summary>

@@ -606,7 +606,7 @@ Public Class ManifestacaoNFeBO
 #End Region
 
 #Region "Declarando variaveis"
-        Dim ListaExceptionValidacaoVO As New List(Of Comum.ExceptionValidacaoVO)
+        Dim ListaExceptionValidacaoVO As New List(Of ExceptionValidacaoVO)
         Dim ExisteErro As Boolean = False
 #End Region
 

@@ -33,7 +33,7 @@ Public Class MedicaoDeTanqueBP
     ''' Always throws. An instance must be built with a module and a user.
     ''' </summary>
     Public Sub New()
-        Throw New Excecao.ContrutorBPSemModuloException("Chamada ao Construtor da Classe MedicaoDeTanqueBP sem informar o módulo do Sistema")
+        Throw New ContrutorBPSemModuloException("Chamada ao Construtor da Classe MedicaoDeTanqueBP sem informar o módulo do Sistema")
     End Sub
 
     ''' <summary>
@@ -89,7 +89,7 @@ Public Class MedicaoDeTanqueBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Consultar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             dr = iDAL._consultar(BDados, CdMedicaoDeTanque, CdMedidorDeTanque, CdPessoaUsuaria)
             ' Each row becomes a new BO bound to BDados. FecharConexao runs in Finally before the
@@ -173,7 +173,7 @@ Public Class MedicaoDeTanqueBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Consultar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             dr = iDAL._obter(BDados, CdMedicaoDeTanque, CdMedidorDeTanque, CdPessoaUsuaria)
             ' Only the first row is read. With no row the method returns Nothing rather than
@@ -244,7 +244,7 @@ Public Class MedicaoDeTanqueBP
             ' The check runs before the scope is opened, so a refusal throws before any
             ' transaction starts.
             If Not _acessoPermitido("Alterar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             BDados.FecharConexao()
             ' RequiresNew always starts a transaction of its own, so a caller's ambient
@@ -280,7 +280,7 @@ Public Class MedicaoDeTanqueBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             BDados.FecharConexao()
             ' Same close-then-reopen around a RequiresNew scope as the batch overload, so this
@@ -302,7 +302,7 @@ Public Class MedicaoDeTanqueBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             ' The returned object is built before Finally closes the connection, so it starts with
             ' a closed BDados. Nothing is written until it is passed to Incluir or Salvar.
@@ -318,7 +318,7 @@ Public Class MedicaoDeTanqueBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Incluir") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
             ' Unlike Salvar and Excluir, no TransactionScope is opened here. The insert runs
             ' directly on the connection opened above.
@@ -338,7 +338,7 @@ Public Class MedicaoDeTanqueBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             ' No TransactionScope of its own, as in Incluir.
             MedicaoDeTanque.DefinirBDados(BDados)
@@ -357,7 +357,7 @@ Public Class MedicaoDeTanqueBP
             ' As in Salvar, the permission check happens before the scope, so a refused delete
             ' touches nothing.
             If Not _acessoPermitido("Excluir") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             BDados.FecharConexao()
             ' Same pattern as the batch Salvar: an independent transaction and a connection
@@ -382,7 +382,7 @@ Public Class MedicaoDeTanqueBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Excluir") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             BDados.FecharConexao()
             ' A single delete in its own RequiresNew transaction, committed only when _excluir
@@ -421,7 +421,7 @@ Public Class MedicaoDeTanqueBP
             Case "Impremir"
                 AcessoPermitido = True
             Case Else
-                Throw New Excecao.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo + " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo + " procure o suporte técnico"))
         End Select
         Return AcessoPermitido
     End Function
@@ -441,7 +441,7 @@ Public Class MedicaoDeTanqueBP
         Dim lista As New System.Collections.Generic.List(Of MedicaoDeTanqueBO)
         Try
             If Not _acessoPermitido("Consultar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             dr = iDAL._consultar(BDados, CdMedicaoDeTanque, CdMedidorDeTanque, CdPessoaUsuaria)
             While dr.Read
@@ -516,7 +516,7 @@ Public Class MedicaoDeTanqueBP
         Dim oMedicaoDeTanqueBO As MedicaoDeTanqueBO = Nothing
         Try
             If Not _acessoPermitido("Consultar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             dr = iDAL._obter(BDados, CdMedicaoDeTanque, CdMedidorDeTanque, CdPessoaUsuaria)
             If dr.Read Then

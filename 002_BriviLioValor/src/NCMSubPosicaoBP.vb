@@ -85,7 +85,7 @@ Public Class NCMSubPosicaoBP
             ' The connection is opened before the permission check because _acessoPermitido loads
             ' the user through BDados.
             If Not _acessoPermitido("Consultar") Then
-                Throw New ValorException.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             NCMSubPosicaoDR = NCMSubPosicaoDAL._consultar(BDados, CdNCMCapitulo, CdNCMPosicao, CdNCMSubPosicao)
@@ -160,7 +160,7 @@ Public Class NCMSubPosicaoBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New ValorException.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             NCMSubPosicaoDR = NCMSubPosicaoDAL._obter(BDados, CdNCMCapitulo, CdNCMPosicao, CdNCMSubPosicao)
@@ -225,7 +225,7 @@ Public Class NCMSubPosicaoBP
         Try
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New ValorException.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             NCMSubPosicaoDR = NCMSubPosicaoDAL._consultar(BDados, CdNCMCapitulo, CdNCMPosicao, CdNCMSubPosicao)
@@ -292,7 +292,7 @@ Public Class NCMSubPosicaoBP
         Try
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New ValorException.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             NCMSubPosicaoDR = NCMSubPosicaoDAL._obter(BDados, CdNCMCapitulo, CdNCMPosicao, CdNCMSubPosicao)
@@ -349,7 +349,7 @@ Public Class NCMSubPosicaoBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Alterar") Then
-                Throw New ValorException.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
 
             ' The permission check runs on a connection opened outside any transaction scope, so
@@ -397,7 +397,7 @@ Public Class NCMSubPosicaoBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Alterar") Then
-                Throw New ValorException.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
 
             BDados.FecharConexao()
@@ -431,7 +431,7 @@ Public Class NCMSubPosicaoBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Alterar") Then
-                Throw New ValorException.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
 
             Return New NCMSubPosicaoBO(BDados)
@@ -455,7 +455,7 @@ Public Class NCMSubPosicaoBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Incluir") Then
-                Throw New ValorException.ErroGenericoException("Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
 
 
@@ -480,7 +480,7 @@ Public Class NCMSubPosicaoBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Alterar") Then
-                Throw New ValorException.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
 
 
@@ -506,7 +506,7 @@ Public Class NCMSubPosicaoBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Excluir") Then
-                Throw New ValorException.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
 
             BDados.FecharConexao()
@@ -545,7 +545,7 @@ Public Class NCMSubPosicaoBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Excluir") Then
-                Throw New ValorException.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
 
             BDados.FecharConexao()
@@ -595,7 +595,7 @@ Public Class NCMSubPosicaoBP
             Case Else
                 ' The operation name goes into the message, so a misspelled name is reported
                 ' rather than silently denied.
-                Throw New ValorException.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
         End Select
 
         Return permitido

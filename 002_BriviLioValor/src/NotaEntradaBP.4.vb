@@ -21,7 +21,7 @@ Partial Public Class NotaEntradaBP
             NoNota = 0 Then
             Throw New System.Exception("Erro na consulta da NotaEntrada, não foi informado o código para pesquisa")
         End If
-        Dim NotaEntradaDAL As IDAL.INotaEntradaDAL = FabricaDeDados.FabricarNotaEntradaDAL()
+        Dim NotaEntradaDAL As INotaEntradaDAL = FabricaDeDados.FabricarNotaEntradaDAL()
         Dim DR As DbDataReader = Nothing
         Dim retorno As NotaEntradaBO = Nothing
         Try

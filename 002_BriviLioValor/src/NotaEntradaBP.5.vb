@@ -375,7 +375,7 @@ Partial Public Class NotaEntradaBP
                 Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
-            odrLeitor = oNotaEntradaDAL.Registro88STITNFS(BDados, CdPessoaUsuaria, DtInicial, DtFinal)
+            odrLeitor = oNotaEntradaDAL._registro88STITNFS(BDados, CdPessoaUsuaria, DtInicial, DtFinal)
             Do While odrLeitor.Read
                 ' Each row gets a new BO sharing BDados, so the entries in the list are
                 ' independent objects.
@@ -513,7 +513,7 @@ Partial Public Class NotaEntradaBP
         Try
             BDados.AbrirConexao()
 
-            odrLeitor = oNotaEntradaDAL.ObterPrecoNota(BDados, CdPessoaUsuaria, NoEntrada)
+            odrLeitor = oNotaEntradaDAL._obterPrecoNota(BDados, CdPessoaUsuaria, NoEntrada)
             Do While odrLeitor.Read
                 Dim oPrecoNotaEntradaVO As New VO.PrecoNotaEntradaVO
                 With oPrecoNotaEntradaVO

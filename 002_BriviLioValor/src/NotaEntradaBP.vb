@@ -81,7 +81,7 @@ Partial Public Class NotaEntradaBP
     ''' </summary>
     Public Function Consultar(Optional ByVal CdFornecedor As Integer = 0,
                           Optional ByVal CdPessoaUsuaria As Integer = 0,
-                          Optional ByVal CdTipoNF As [Integer] = 0,
+                          Optional ByVal CdTipoNF As Integer = 0,
                           Optional ByVal DsChaveNfe As String = "",
                           Optional ByVal DtEmissaoInicial As Date = Nothing,
                           Optional ByVal DtEmissaoFinal As Date = Nothing,

@@ -9,7 +9,6 @@ Partial Public Class NotaSaidaBO
 
 #Region "Propriedades"
 
-    Public Property NoEdicaoObjeto As TipoEdicao
 
 #End Region
 

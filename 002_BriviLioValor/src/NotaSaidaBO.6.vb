@@ -32,7 +32,7 @@ Partial Public Class NotaSaidaBO
     ''' </summary>
     Friend Function _salvarNFCeOffLine() As Boolean
 
-        Dim daoCupomFiscal As BriviLio.Valor.Controlador.ICupomFiscalDAL
+        Dim daoCupomFiscal As ICupomFiscalDAL
         daoCupomFiscal = FabricaDeDados.FabricarCupomFiscalDAL
         Dim _situacao As Boolean
 

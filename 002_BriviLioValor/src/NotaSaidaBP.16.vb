@@ -3,7 +3,6 @@ Imports FirebirdSql.Data.FirebirdClient
 Imports Npgsql
 
 Partial Public Class NotaSaidaBP
-    Inherits ValorBP
 
     ''' <summary>
     ''' Obtém os dados de uma nota de saída

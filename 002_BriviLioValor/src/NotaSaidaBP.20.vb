@@ -23,7 +23,6 @@ Partial Public Class NotaSaidaBP
 
     Public Delegate Sub AndamentoEventHandler(ByVal QtRegistroFeito As Integer, ByVal QtRegistroTotal As Integer)
 
-    Public Delegate Sub AndamentoNotaSaidaEventHandler(ByVal DsAndamento As String)
 
     Public Delegate Sub IcProcessandoEventHandler()
 

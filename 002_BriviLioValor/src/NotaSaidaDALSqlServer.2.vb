@@ -1,4 +1,4 @@
-#If MSSQL = 1 Then
+#If SQLSERVER = 1 Then
 Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports BriviLio.Valor.Comum.Conversor

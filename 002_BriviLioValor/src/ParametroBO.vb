@@ -703,7 +703,7 @@ Public Class ParametroBO
             Return True
         End With
     End Function
-    Private Function _consultarIdentificadorParametro(ByRef dal As BriviLio.Valor.DAL.DAO.IParametroDAL) As Integer
+    Private Function _consultarIdentificadorParametro(ByRef dal As IParametroDAL) As Integer
         Return dal._consultarIdentificador(BDados)
     End Function
     Private Sub _validar()

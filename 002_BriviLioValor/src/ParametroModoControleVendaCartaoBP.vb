@@ -98,7 +98,7 @@ Public Class ParametroModoControleVendaCartaoBP
             Me.BDados.AbrirConexao()
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             ParametroModoControleVendaCartaoDR = ParametroModoControleVendaCartaoDAL._consultar(Me.BDados, CdPessoaUsuaria, NoModoControleVendaCartao)
 
@@ -170,7 +170,7 @@ Public Class ParametroModoControleVendaCartaoBP
             Me.BDados.AbrirConexao()
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             ParametroModoControleVendaCartaoDR = ParametroModoControleVendaCartaoDAL._obter(Me.BDados, CdPessoaUsuaria, NoModoControleVendaCartao)
 
@@ -240,7 +240,7 @@ Public Class ParametroModoControleVendaCartaoBP
         Try
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             ParametroModoControleVendaCartaoDR = ParametroModoControleVendaCartaoDAL._consultar(Me.BDados, CdPessoaUsuaria, NoModoControleVendaCartao)
 
@@ -309,7 +309,7 @@ Public Class ParametroModoControleVendaCartaoBP
         Try
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             ParametroModoControleVendaCartaoDR = ParametroModoControleVendaCartaoDAL._obter(Me.BDados, CdPessoaUsuaria, NoModoControleVendaCartao)
 
@@ -372,7 +372,7 @@ Public Class ParametroModoControleVendaCartaoBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             'fecha a conexão iniciada acima... no escopo descarrega o banco de dados e reabre...
             Me.BDados.FecharConexao()
@@ -400,7 +400,7 @@ Public Class ParametroModoControleVendaCartaoBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             'fecha a conexão iniciada acima... no escopo descarrega o banco de dados e reabre...
             Me.BDados.FecharConexao()
@@ -424,7 +424,7 @@ Public Class ParametroModoControleVendaCartaoBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             Return New ParametroModoControleVendaCartaoBO(Me.BDados)
         Catch ex As Exception
@@ -438,7 +438,7 @@ Public Class ParametroModoControleVendaCartaoBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Incluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
             ParametroModoControleVendaCartao.DefinirBDados(Me.BDados)
             Return ParametroModoControleVendaCartao._incluir()
@@ -453,7 +453,7 @@ Public Class ParametroModoControleVendaCartaoBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             ParametroModoControleVendaCartao.DefinirBDados(Me.BDados)
             ParametroModoControleVendaCartao._alterar()
@@ -470,7 +470,7 @@ Public Class ParametroModoControleVendaCartaoBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Excluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             'fecha a conexão iniciada acima... no escopo descarrega o banco de dados e reabre...
             Me.BDados.FecharConexao()
@@ -500,7 +500,7 @@ Public Class ParametroModoControleVendaCartaoBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Excluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             'fecha a conexão iniciada acima... no escopo descarrega o banco de dados e reabre...
             Me.BDados.FecharConexao()
@@ -540,7 +540,7 @@ Public Class ParametroModoControleVendaCartaoBP
             Case "Imprimir"
                 ir = True
             Case Else
-                Throw New Comum.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
         End Select
 
         Return ir

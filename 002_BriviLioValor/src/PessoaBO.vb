@@ -1030,7 +1030,7 @@ Public Class PessoaBO
         End If
 
         '+ Declaração de variaveis e objetos 
-        Dim DAL As Dados.IPessoaDAL = Dados.FabricaDeDados.FabricarPessoaDAL()
+        Dim DAL As IPessoaDAL = FabricaDeDados.FabricarPessoaDAL()
         Dim dbDataReader As DbDataReader = Nothing
 
         Try
@@ -1309,7 +1309,7 @@ Public Class PessoaBO
             Else
                 ' On this path NoEdicaoObjeto is left unchanged, so _validar skips the checksum
                 ' comparison even when the existing row gets updated.
-                Dim DAL As Dados.IPessoaDAL = Dados.FabricaDeDados.FabricarPessoaDAL()
+                Dim DAL As IPessoaDAL = FabricaDeDados.FabricarPessoaDAL()
                 If DAL._existe(Me.BDados, Me.CdPessoa) Then
                     _alterar()
                 Else
@@ -1323,7 +1323,7 @@ Public Class PessoaBO
 
     Friend Function _incluir() As Integer
         Try
-            Dim DAL As Dados.IPessoaDAL = Dados.FabricaDeDados.FabricarPessoaDAL()
+            Dim DAL As IPessoaDAL = FabricaDeDados.FabricarPessoaDAL()
             _validar()
             ' No change check runs before inserting. The DAL receives the whole object once
             ' _validar passes.
@@ -1336,7 +1336,7 @@ Public Class PessoaBO
     Friend Function _alterar() As Object
         Try
             _validar()
-            Dim DAL As Dados.IPessoaDAL = Dados.FabricaDeDados.FabricarPessoaDAL()
+            Dim DAL As IPessoaDAL = FabricaDeDados.FabricarPessoaDAL()
             ' This runs after _validar, so an outdated checksum is reported even when nothing
             ' changed. Exit Function returns here without calling DAL._alterar.
             If Not _registroFoiAlterado() Then Exit Function
@@ -1348,7 +1348,7 @@ Public Class PessoaBO
 
     Friend Sub _excluir()
         Try
-            Dim DAL As Dados.IPessoaDAL = Dados.FabricaDeDados.FabricarPessoaDAL()
+            Dim DAL As IPessoaDAL = FabricaDeDados.FabricarPessoaDAL()
             ' Deletes by CdPessoa alone, without validation or checksum. The fields held here keep
             ' their values.
             DAL._excluir(Me.BDados, Me.CdPessoa)
@@ -1505,7 +1505,7 @@ Public Class PessoaBO
 
     End Function
 
-    Private Function _consultarIdentificadorPessoa(ByRef dal As Dados.IPessoaDAL) As Integer
+    Private Function _consultarIdentificadorPessoa(ByRef dal As IPessoaDAL) As Integer
         ' The identifier from the DAL is only returned. CdPessoa is left as it is.
         Return dal._consultarIdentificador(Me.BDados)
     End Function
@@ -1596,7 +1596,7 @@ Public Class PessoaBO
         ' While IcSincronizando is True the method returns before any check runs. In that case
         ' neither the checksum nor the required CdPessoa is enforced, for inserts as well as
         ' updates.
-        Dim DAL As Dados.IPessoaDAL = Dados.FabricaDeDados.FabricarPessoaDAL()
+        Dim DAL As IPessoaDAL = FabricaDeDados.FabricarPessoaDAL()
         Dim Lista As New List(Of ExceptionValidacaoVO)
         Dim FlNotificarUsuario As Boolean = False
 
@@ -1631,7 +1631,7 @@ Public Class PessoaBO
         End If
 
         ' The message and Lista travel together, and callers get the per-field entries from Lista.
-        If FlNotificarUsuario Then Throw New Comum.Excecoes.ErroValidacaoException(String.Format("Erro na validação da cidade {0}", Me.CdPessoa.ToString), Nothing, Lista)
+        If FlNotificarUsuario Then Throw New ErroValidacaoException(String.Format("Erro na validação da cidade {0}", Me.CdPessoa.ToString), Nothing, Lista)
 
     End Sub
 
@@ -1646,7 +1646,7 @@ Public Class PessoaBO
         End If
 
         '+ Declaração de variaveis e objetos 
-        Dim DAL As Dados.IPessoaDAL = Dados.FabricaDeDados.FabricarPessoaDAL()
+        Dim DAL As IPessoaDAL = FabricaDeDados.FabricarPessoaDAL()
         Dim dbDataReader As DbDataReader
 
 

@@ -331,7 +331,7 @@ Public Class ProcessoContaGerencialBO
     ''' <remarks></remarks>
     Private Sub _validar()
         Dim DAL_EventoNFe = FabricaDeDados.FabricarEventoNFeDAL
-        Dim ListaErros As New List(Of Comum.ExceptionValidacaoVO)
+        Dim ListaErros As New List(Of ExceptionValidacaoVO)
         Dim registroComErro As Boolean = False
         ' Records being written by synchronization skip all validation.
         If Me.IcSincronizando Then

@@ -438,7 +438,7 @@ Public Class ProducaoProdutoBO
     ''' <remarks></remarks>
     Private Sub _validar()
         Dim DAL = FabricaDeDados.FabricarProducaoProdutoDAL
-        Dim ListaErros As New List(Of Comum.ExceptionValidacaoVO)
+        Dim ListaErros As New List(Of ExceptionValidacaoVO)
 
         Dim registroComErro As Boolean = False
         ' Records being written by synchronization skip all validation, including the stale-edit
@@ -454,7 +454,7 @@ Public Class ProducaoProdutoBO
                 ' Any difference is treated as a stale copy and the edit is refused.
                 Dim NoCheck = ._obterNoCheckSum(BDados, CdPessoaUsuaria, CdProducaoProduto)
                 If Not NoCheck = Me.NoCheckSum Then
-                    ListaErros.Add(New Comum.ExceptionValidacaoVO("CdProducaoProduto", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
+                    ListaErros.Add(New ExceptionValidacaoVO("CdProducaoProduto", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
                     registroComErro = True
                 End If
             End With

@@ -327,7 +327,7 @@ Public Class ProdutoANPBO
     ''' <remarks></remarks>
     Private Sub _validar()
         Dim DAL = FabricaDeDados.FabricarProdutoANPDAL
-        Dim ListaErros As New List(Of Comum.ExceptionValidacaoVO)
+        Dim ListaErros As New List(Of ExceptionValidacaoVO)
 
         Dim registroComErro As Boolean = False
         ' Records being written by synchronization skip all validation, including the required-key
@@ -341,7 +341,7 @@ Public Class ProdutoANPBO
             With DAL
                 Dim NoCheck = ._obterNoCheckSum(BDados, CdProdutoANP)
                 If Not NoCheck = Me.NoCheckSum Then
-                    ListaErros.Add(New Comum.ExceptionValidacaoVO("CdProdutoANP", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
+                    ListaErros.Add(New ExceptionValidacaoVO("CdProdutoANP", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
                     registroComErro = True
                 End If
             End With
@@ -349,7 +349,7 @@ Public Class ProdutoANPBO
         ' The required-key rule applies to insert and update alike. Because it is checked after
         ' the stale check, one exception can carry both errors.
         If Me.CdProdutoANP = 0 Then
-            ListaErros.Add(New Comum.ExceptionValidacaoVO("CdProdutoANP", "Obrigatório"))
+            ListaErros.Add(New ExceptionValidacaoVO("CdProdutoANP", "Obrigatório"))
             registroComErro = True
         End If
         ' Errors are collected first and thrown together as a single ErroValidacaoException.

@@ -8,7 +8,7 @@ Public Class ProdutoEmInventarioDeEstoqueBP
 
     Public Sub New()
 
-        Throw New Exceptions.ContrutorBPSemModuloException("Chamada ao Construtor da Classe ProdutoEmInventarioDeEstoqueBP sem informar o módulo do Sistema")
+        Throw New ContrutorBPSemModuloException("Chamada ao Construtor da Classe ProdutoEmInventarioDeEstoqueBP sem informar o módulo do Sistema")
 
     End Sub
 
@@ -77,7 +77,7 @@ Public Class ProdutoEmInventarioDeEstoqueBP
 
             BDados.AbrirConexao()
 
-            If Not _acessoPermitido("Consultar") Then Throw New Exceptions.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 
             SQLDataReader = ProdutoEmInventarioDeEstoqueDAL._consultar(BDados, CdInventarioDeEstoque, CdPessoaUsuaria, CdProduto)
 
@@ -193,7 +193,7 @@ Public Class ProdutoEmInventarioDeEstoqueBP
 
             BDados.AbrirConexao()
 
-            If Not _acessoPermitido("Consultar") Then Throw New Exceptions.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 
             SQLDataReader = ProdutoEmInventarioDeEstoqueDAL._obter(BDados, CdInventarioDeEstoque, CdPessoaUsuaria, CdProduto)
             If SQLDataReader.Read Then
@@ -293,7 +293,7 @@ Public Class ProdutoEmInventarioDeEstoqueBP
 
         Try
 
-            If Not _acessoPermitido("Consultar") Then Throw New Exceptions.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 
             SQLDataReader = ProdutoEmInventarioDeEstoqueDAL._consultar(BDados, CdInventarioDeEstoque, CdPessoaUsuaria, CdProduto)
 
@@ -383,7 +383,7 @@ Public Class ProdutoEmInventarioDeEstoqueBP
 
         Try
 
-            If Not _acessoPermitido("Consultar") Then Throw New Exceptions.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 
             SQLDataReader = ProdutoEmInventarioDeEstoqueDAL._obter(BDados, CdInventarioDeEstoque, CdPessoaUsuaria, CdProduto)
             If SQLDataReader.Read Then
@@ -468,7 +468,7 @@ Public Class ProdutoEmInventarioDeEstoqueBP
 
             BDados.AbrirConexao()
 
-            If Not _acessoPermitido("Alterar") Then Throw New Exceptions.ErroGenericoException("Usuário não tem permissão para salvar")
+            If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para salvar")
 
             BDados.FecharConexao()
 
@@ -518,7 +518,7 @@ Public Class ProdutoEmInventarioDeEstoqueBP
 
             BDados.AbrirConexao()
 
-            If Not _acessoPermitido("Alterar") Then Throw New Exceptions.ErroGenericoException("Usuário não tem permissão para salvar")
+            If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para salvar")
 
             BDados.FecharConexao()
 
@@ -560,7 +560,7 @@ Public Class ProdutoEmInventarioDeEstoqueBP
 
             BDados.AbrirConexao()
 
-            If Not _acessoPermitido("Alterar") Then Throw New Exceptions.ErroGenericoException("Usuário não tem permissão para Alterar")
+            If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
 
             Return New ProdutoEmInventarioDeEstoqueBO(BDados)
 
@@ -586,7 +586,7 @@ Public Class ProdutoEmInventarioDeEstoqueBP
 
             BDados.AbrirConexao()
 
-            If Not _acessoPermitido("Incluir") Then Throw New Exceptions.ErroGenericoException("Usuário não tem permissão para Incluir")
+            If Not _acessoPermitido("Incluir") Then Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
 
             With ProdutoEmInventarioDeEstoque
 
@@ -614,7 +614,7 @@ Public Class ProdutoEmInventarioDeEstoqueBP
 
             BDados.AbrirConexao()
 
-            If Not _acessoPermitido("Alterar") Then Throw New Exceptions.ErroGenericoException("Usuário não tem permissão para Alterar")
+            If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
 
             With ProdutoEmInventarioDeEstoque
 
@@ -642,7 +642,7 @@ Public Class ProdutoEmInventarioDeEstoqueBP
 
             BDados.AbrirConexao()
 
-            If Not _acessoPermitido("Excluir") Then Throw New Exceptions.ErroGenericoException("Usuário não tem permissão para excluir")
+            If Not _acessoPermitido("Excluir") Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
 
             BDados.FecharConexao()
 
@@ -684,7 +684,7 @@ Public Class ProdutoEmInventarioDeEstoqueBP
 
             BDados.AbrirConexao()
 
-            If Not _acessoPermitido("Excluir") Then Throw New Exceptions.ErroGenericoException("Usuário não tem permissão para excluir")
+            If Not _acessoPermitido("Excluir") Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
 
             BDados.FecharConexao()
 
@@ -757,7 +757,7 @@ Public Class ProdutoEmInventarioDeEstoqueBP
             Case "Imprimir"
                 bAcessoPermitido = True
             Case Else
-                Throw New Exceptions.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
         End Select
 
         _acessoPermitido = bAcessoPermitido

@@ -86,7 +86,7 @@ Public Class ProdutoImportacaoVendaECFBP
             ' Checked after opening the connection because the permission lookup is given BDados.
             ' A denial still reaches Finally, which closes the connection.
             If Not _acessoPermitido("Consultar") Then
-                Throw New Validacao.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             dataReader = produtoimportacaovendaecfDAL._consultar(BDados,
                                                                  CdPessoaUsuaria,
@@ -204,7 +204,7 @@ Public Class ProdutoImportacaoVendaECFBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Validacao.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             dataReader = produtoimportacaovendaecfDAL._obter(BDados,
                                                              CdPessoaUsuaria,
@@ -311,7 +311,7 @@ Public Class ProdutoImportacaoVendaECFBP
 
         Try
             If Not _acessoPermitido("Consultar") Then
-                Throw New Validacao.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             dataReader = produtoimportacaovendaecfDAL._consultar(BDados,
                                                                  CdPessoaUsuaria,
@@ -420,7 +420,7 @@ Public Class ProdutoImportacaoVendaECFBP
 
         Try
             If Not _acessoPermitido("Consultar") Then
-                Throw New Validacao.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             dataReader = produtoimportacaovendaecfDAL._obter(BDados,
                                                              CdPessoaUsuaria,
@@ -518,7 +518,7 @@ Public Class ProdutoImportacaoVendaECFBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Alterar") Then
-                Throw New Validacao.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             ' The connection used for the permission check is closed here and reopened inside the
             ' scope below. That way the connection doing the saves is opened while the new
@@ -564,7 +564,7 @@ Public Class ProdutoImportacaoVendaECFBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Alterar") Then
-                Throw New Validacao.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             BDados.FecharConexao()
 
@@ -590,7 +590,7 @@ Public Class ProdutoImportacaoVendaECFBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Alterar") Then
-                Throw New Validacao.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             ' The BO is created while the connection is open, but Finally closes that connection
             ' before the caller receives the object. Salvar, Incluir and Alterar pass BDados to it
@@ -613,7 +613,7 @@ Public Class ProdutoImportacaoVendaECFBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Incluir") Then
-                Throw New Validacao.ErroGenericoException("Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
             ProdutoImportacaoVendaECF.DefinirBDados(BDados)
             Return (ProdutoImportacaoVendaECF._incluir())
@@ -633,7 +633,7 @@ Public Class ProdutoImportacaoVendaECFBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Validacao.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             ProdutoImportacaoVendaECF.DefinirBDados(BDados)
             ProdutoImportacaoVendaECF._alterar()
@@ -655,7 +655,7 @@ Public Class ProdutoImportacaoVendaECFBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Excluir") Then
-                Throw New Validacao.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             BDados.FecharConexao()
 
@@ -688,7 +688,7 @@ Public Class ProdutoImportacaoVendaECFBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Excluir") Then
-                Throw New Validacao.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             BDados.FecharConexao()
 
@@ -723,7 +723,7 @@ Public Class ProdutoImportacaoVendaECFBP
             Case "Alterar" : IcPermissao = True
             Case "Excluir" : IcPermissao = True
             Case "Imprimir" : IcPermissao = True
-            Case Else : Throw New Validacao.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo + " procure o suporte técnico"))
+            Case Else : Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo + " procure o suporte técnico"))
         End Select
         Return IcPermissao
     End Function
@@ -743,7 +743,7 @@ Public Class ProdutoImportacaoVendaECFBP
             BDados.AbrirConexao()
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Validacao.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             dataReader = produtoimportacaovendaecfDAL._consultarMFDItensCadastradosSemCorrespondenteNoProdutoImportacaoVendaECF(BDados)
             While dataReader.Read

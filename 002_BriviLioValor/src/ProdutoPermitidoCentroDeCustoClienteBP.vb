@@ -432,7 +432,7 @@ Public Class ProdutoPermitidoCentroDeCustoClienteBP
                 Permitido = True
             Case Else
                 'logica para todos os outros metodos
-                Throw New Comum.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
         End Select
 
         Return Permitido

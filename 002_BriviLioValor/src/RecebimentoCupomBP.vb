@@ -20,7 +20,7 @@ Public Class RecebimentoCupomBP
     ''' and a user for the permission checks.
     ''' </summary>
     Public Sub New()
-        Throw New Comum.ContrutorBPSemModuloException("Chamada ao Construtor da Classe RecebimentoCupomBP sem informar o módulo do Sistema")
+        Throw New ContrutorBPSemModuloException("Chamada ao Construtor da Classe RecebimentoCupomBP sem informar o módulo do Sistema")
     End Sub
 
     ''' <summary>
@@ -99,7 +99,7 @@ Public Class RecebimentoCupomBP
             ' user through BDados.
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
 
@@ -186,7 +186,7 @@ Public Class RecebimentoCupomBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             
             _drdRecebimentoCupom = _DAL._obter(Me.BDados, CdPessoaUsuaria, DtEmissao, NoCupomFiscal, NoImpressora, NoRecebimento)
@@ -262,7 +262,7 @@ Public Class RecebimentoCupomBP
         Dim RecebimentoCupomBO As RecebimentoCupomBO
         Try
             If Not _acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             _drdRecebimentoCupom = _DAL._consultar(Me.BDados, CdPessoaUsuaria, DtEmissao, NoCupomFiscal, NoImpressora, NoRecebimento)
@@ -341,7 +341,7 @@ Public Class RecebimentoCupomBP
 
         Try
             If Not _acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             _drdRecebimentoCupom = _DAL._obter(Me.BDados, CdPessoaUsuaria, DtEmissao, NoCupomFiscal, NoImpressora, NoRecebimento)
@@ -411,7 +411,7 @@ Public Class RecebimentoCupomBP
             ' Opened only so the permission check can load the user.
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             ' Closed before the scope is created so the reopen inside it happens under the new
             ' transaction.
@@ -448,7 +448,7 @@ Public Class RecebimentoCupomBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             Me.BDados.FecharConexao()
             ' One item in its own RequiresNew transaction; unlike the list overload, it does not
@@ -479,7 +479,7 @@ Public Class RecebimentoCupomBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
 
             Return New RecebimentoCupomBO(Me.BDados)
@@ -503,7 +503,7 @@ Public Class RecebimentoCupomBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Incluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
 
             RecebimentoCupom.DefinirBDados(Me.BDados)
@@ -528,7 +528,7 @@ Public Class RecebimentoCupomBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             RecebimentoCupom.DefinirBDados(Me.BDados)
             RecebimentoCupom._alterar()
@@ -553,7 +553,7 @@ Public Class RecebimentoCupomBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Excluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             Me.BDados.FecharConexao()
             Using scope As New System.Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
@@ -585,7 +585,7 @@ Public Class RecebimentoCupomBP
         Try
             Me.BDados.AbrirConexao()
             If Not _acessoPermitido("Excluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             Me.BDados.FecharConexao()
             Using scope As New System.Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)

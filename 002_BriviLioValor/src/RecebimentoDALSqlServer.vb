@@ -28,7 +28,7 @@ Public Class RecebimentoDALSqlServer
                                 Optional NoRecebimento As Integer = Nothing, Optional NmFuncionario As String = "",
                                 Optional CdBancoRec As Integer = Nothing, Optional NmIdDocumentoRec As String = "",
                                 Optional VlRecebimento As Integer = Nothing, Optional IcResgateCheque As Boolean = False,
-                                Optional IcDepositado As Integer = -1, Optional IcSuprimento As Integer = -1, Optional DsCampoOrderBy As String = "") As Data.Common.DbDataReader
+                                Optional IcDepositado As Integer = -1, Optional IcSuprimento As Integer = -1, Optional DsCampoOrderBy As String = "") As Data.Common.DbDataReader Implements IRecebimentoDAL._consultar
 
         ' The SQL text is built from the same arguments that decide below which parameters are
         ' bound. Each skip test here (0, empty string, -1, unset date pair) must agree with when

@@ -1,5 +1,4 @@
 Imports System.Transactions
-Imports BriviLio.Valor.IRegistroDeEntradaICMSDAL
 Public Class RegistroDeEntradaICMSBP
     Private _BDados As BancoDeDados
     Private _usuarioVO As Comum.UsuarioVO

@@ -8,7 +8,7 @@ Public Class ResgateDeChequeBP
 #Region "Construtores"
     Public Sub New()
 
-        Throw New Excecao.ContrutorBPSemModuloException("Chamada ao Construtor da Classe ResgateDeChequeBP sem informar o módulo do Sistema")
+        Throw New ContrutorBPSemModuloException("Chamada ao Construtor da Classe ResgateDeChequeBP sem informar o módulo do Sistema")
 
     End Sub
     Public Sub New(ByRef NoModuloSistema As Valor.Comum.Enumerador.ModuloSistema, ByRef UsuarioVO As Valor.Comum.UsuarioVO)
@@ -77,7 +77,7 @@ Public Class ResgateDeChequeBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             dr = iResgateDeChequeDAL._consultar(Me.BDados, _
@@ -204,7 +204,7 @@ Public Class ResgateDeChequeBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             dr = iResgateDeChequeDAL._obter(Me.BDados, CdPessoaUsuaria, CdResgateDeCheque)
@@ -322,7 +322,7 @@ Public Class ResgateDeChequeBP
         Dim ResgateDeCheques As New List(Of ResgateDeChequeBO)
         Try
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             dr = iResgateDeChequeDAL._consultar(Me.BDados, _
@@ -444,7 +444,7 @@ Public Class ResgateDeChequeBP
 
         Try
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             dr = iResgateDeChequeDAL._obter(Me.BDados, CdPessoaUsuaria, CdResgateDeCheque)
@@ -559,7 +559,7 @@ Public Class ResgateDeChequeBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
 
             Me.BDados.FecharConexao()
@@ -591,7 +591,7 @@ Public Class ResgateDeChequeBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
 
             Me.BDados.FecharConexao()
@@ -624,7 +624,7 @@ Public Class ResgateDeChequeBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
 
             Return New ResgateDeChequeBO(Me.BDados)
@@ -646,7 +646,7 @@ Public Class ResgateDeChequeBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Incluir") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
 
             ResgateDeCheque.DefinirBDados(Me.BDados)
@@ -669,7 +669,7 @@ Public Class ResgateDeChequeBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
 
             ResgateDeCheque.DefinirBDados(Me.BDados)
@@ -692,7 +692,7 @@ Public Class ResgateDeChequeBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Excluir") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
 
             Me.BDados.FecharConexao()
@@ -721,7 +721,7 @@ Public Class ResgateDeChequeBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Excluir") Then
-                Throw New Excecao.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
 
             Me.BDados.FecharConexao()
@@ -763,7 +763,7 @@ Public Class ResgateDeChequeBP
             Case "Impremir"
                 retorno = True
             Case Else
-                Throw New Excecao.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
         End Select
 
         Return retorno

@@ -33,7 +33,7 @@ Public Class ResgateFidelidadeAdministradoraDALSqlServer
                                 , Optional ByVal DsIdentificacaoVenda As String = "" _
                                 , Optional ByVal DsIdentificacaoRecebimento As String = "" _
                                 , Optional ByVal DtInicial As Date = Nothing _
-                                , Optional ByVal DtFinal As Date = Nothing) As System.Data.Common.DbDataReader
+                                , Optional ByVal DtFinal As Date = Nothing) As System.Data.Common.DbDataReader Implements IResgateFidelidadeAdministradoraDAL._consultar
 
 
         Dim strSQL As String
@@ -178,7 +178,7 @@ Public Class ResgateFidelidadeAdministradoraDALSqlServer
                                 , Optional ByVal NoAndamento As Integer = 0 _
                                 , Optional ByVal DsIdentificacaoVenda As String = "" _
                                 , Optional ByVal DtInicial As Date = Nothing _
-                                , Optional ByVal DtFinal As Date = Nothing) As System.Data.Common.DbDataReader
+                                , Optional ByVal DtFinal As Date = Nothing) As System.Data.Common.DbDataReader Implements IResgateFidelidadeAdministradoraDAL._consultarResgateFidelidadeAdministradoraParaCancelar
 
 
         Dim strSQL As String

@@ -95,7 +95,7 @@ End Property
 
 
           'Criar DAO
-          Dim dao As Dados.IRespBicoDAL = Dados.FabricaDeDados.FabricarRespBicoDAL()
+          Dim dao As IRespBicoDAL = FabricaDeDados.FabricarRespBicoDAL()
           Dim reader As Common.DbDataReader = Nothing
           Dim colecaoRespBicoBO As List(Of RespBicoBO) = New List(Of RespBicoBO)
 
@@ -216,7 +216,7 @@ End Property
           End If
 
           'Criar DAO
-          Dim dao As Dados.IRespBicoDAL = Dados.FabricaDeDados.FabricarRespBicoDAL()
+          Dim dao As IRespBicoDAL = FabricaDeDados.FabricarRespBicoDAL()
           Dim reader As Common.DbDataReader = Nothing
           Dim RespBicoBO As RespBicoBO = Nothing
 
@@ -323,7 +323,7 @@ End Property
 
 
           'Criar DAO
-          Dim dao As Dados.IRespBicoDAL = Dados.FabricaDeDados.FabricarRespBicoDAL()
+          Dim dao As IRespBicoDAL = FabricaDeDados.FabricarRespBicoDAL()
           Dim reader As Common.DbDataReader = Nothing
           Dim colecaoRespBicoBO As List(Of RespBicoBO) = New List(Of RespBicoBO)
 
@@ -437,7 +437,7 @@ End Property
           End If
 
           'Criar DAO
-          Dim dao As Dados.IRespBicoDAL = Dados.FabricaDeDados.FabricarRespBicoDAL()
+          Dim dao As IRespBicoDAL = FabricaDeDados.FabricarRespBicoDAL()
           Dim reader As Common.DbDataReader = Nothing
           Dim RespBicoBO As RespBicoBO = Nothing
 
@@ -818,7 +818,7 @@ End Property
       As ResultadoControleDeResponsabilidade
 
           'Criar DAO
-          Dim dao As Dados.IRespBicoDAL = Dados.FabricaDeDados.FabricarRespBicoDAL()
+          Dim dao As IRespBicoDAL = FabricaDeDados.FabricarRespBicoDAL()
           Dim bicosBP As New BicoBP(NoModuloSistema,
                                     usuarioVO)
           Dim cartaoRFIDBP As New CartaoRfIdBP(NoModuloSistema,

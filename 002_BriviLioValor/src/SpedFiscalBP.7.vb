@@ -362,12 +362,12 @@ Partial Public Class SpedFiscalBP
         Dim cDAL As ISpedFiscalDAL = FabricaDeDados.FabricarSpedFiscalDAL
         Dim dr As System.Data.Common.DbDataReader = Nothing
 
-        Dim oRegistroC190VOList As New List(Of RegistroC190VO)
+        Dim oRegistroC190VOList As New List(Of RegistroC190CofinsVO)
         Dim LinhaDoc As String
         Try
             dr = cDAL._registroSpedC190(Me.BDados, Contexto.CdPessoaUsuaria, CdSequencialNota, NoOperacao)
             Do While dr.Read
-                Dim oRegistroC190VO As New RegistroC190VO
+                Dim oRegistroC190VO As New RegistroC190CofinsVO
                 With oRegistroC190VO
 
                     If dr("NoSitTributaria") IsNot DBNull.Value Then
@@ -415,7 +415,7 @@ Partial Public Class SpedFiscalBP
                 dr.Close()
             End If
 
-            For Each oRegistroC190VO As RegistroC190VO In oRegistroC190VOList
+            For Each oRegistroC190VO As RegistroC190CofinsVO In oRegistroC190VOList
                 LinhaDoc = String.Empty
                 LinhaDoc &= "|"
                 LinhaDoc &= "C190|"

@@ -328,7 +328,7 @@ Partial Public Class SpedFiscalBP
 
         Dim ISpedFiscalDAL = FabricaDeDados.FabricarSpedFiscalDAL
         Dim DrSpedFiscal As Common.DbDataReader = Nothing
-        Dim RegistrosC400 As New List(Of RegistroC400VO)
+        Dim RegistrosC400 As New List(Of RegistroC400CofinsVO)
         Dim linha As String
 
         Try
@@ -338,7 +338,7 @@ Partial Public Class SpedFiscalBP
                 DrSpedFiscal = ._registroSpedC400(BDados, Contexto.CdPessoaUsuaria, DtInicio, DtFinal)
 
                 Do While DrSpedFiscal.Read
-                    Dim novoRegistro As New RegistroC400VO
+                    Dim novoRegistro As New RegistroC400CofinsVO
 
                     With novoRegistro
                         ' A null model, serial or printer number defaults to 0.
@@ -407,7 +407,7 @@ Partial Public Class SpedFiscalBP
 
         Dim ISpedFiscalDAL = FabricaDeDados.FabricarSpedFiscalDAL
         Dim DrSpedFiscal As Common.DbDataReader = Nothing
-        Dim RegistrosC405 As New List(Of RegistroC405VO)
+        Dim RegistrosC405 As New List(Of RegistroC405CofinsVO)
         Dim linha As String
 
         Try
@@ -416,7 +416,7 @@ Partial Public Class SpedFiscalBP
             With ISpedFiscalDAL
                 DrSpedFiscal = ._registroSpedC405(BDados, Contexto.CdPessoaUsuaria, NoImpressora, DtInicio, DtFinal)
                 Do While DrSpedFiscal.Read
-                    Dim novoRegistro As New RegistroC405VO
+                    Dim novoRegistro As New RegistroC405CofinsVO
                     With novoRegistro
                         If DrSpedFiscal("DtMovimento") IsNot DBNull.Value Then
                             .DtMovimento = DrSpedFiscal("DtMovimento")

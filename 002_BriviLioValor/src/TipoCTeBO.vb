@@ -176,8 +176,8 @@ Public Class TipoCTeBO
         ' Both key parts must be non-zero, because Nothing converts to 0 for an Integer.
         If Me.CdPessoaUsuaria = Nothing OrElse Me.CdTipoCTe = Nothing Then Throw New Exception("Erro na consulta da TipoCTe, não foi informado o código para pesquisa")
 
-        Dim dao As INT.ITipoCTeDAL = Nothing
-        dao = DAL.FabricaDeDados.FabricarTipoCTeDAL()
+        Dim dao As ITipoCTeDAL = Nothing
+        dao = FabricaDeDados.FabricarTipoCTeDAL()
 
         Dim reader As Data.Common.DbDataReader = Nothing
         Try
@@ -244,7 +244,7 @@ Public Class TipoCTeBO
                 _alterar()
             Else
                 '######
-                Dim dao As INT.ITipoCTeDAL = DAL.FabricaDeDados.FabricarTipoCTeDAL()
+                Dim dao As ITipoCTeDAL = FabricaDeDados.FabricarTipoCTeDAL()
                 ' Any edit mode other than Incluir or Alterar checks whether the pair of keys
                 ' exists to decide between update and insert.
                 If dao._existe(BDados, Me.CdPessoaUsuaria, Me.CdTipoCTe) Then
@@ -261,7 +261,7 @@ Public Class TipoCTeBO
     Friend Function _incluir() As Integer
         Try
             'Inclui TipoCTe
-            Dim dao As INT.ITipoCTeDAL = DAL.FabricaDeDados.FabricarTipoCTeDAL()
+            Dim dao As ITipoCTeDAL = FabricaDeDados.FabricarTipoCTeDAL()
             ' Validation precedes the insert, so nothing is written when it fails.
             _validar()
 
@@ -276,7 +276,7 @@ Public Class TipoCTeBO
         Try
             _validar()
 
-            Dim dao As INT.ITipoCTeDAL = DAL.FabricaDeDados.FabricarTipoCTeDAL()
+            Dim dao As ITipoCTeDAL = FabricaDeDados.FabricarTipoCTeDAL()
             ' The update is sent only when the stored row differs in one of the six compared
             ' fields. A difference in NoCheckSum alone does not trigger it.
             If _registroFoiAlterado() Then
@@ -290,7 +290,7 @@ Public Class TipoCTeBO
 
     Friend Sub _excluir()
         Try
-            Dim dao As INT.ITipoCTeDAL = DAL.FabricaDeDados.FabricarTipoCTeDAL()
+            Dim dao As ITipoCTeDAL = FabricaDeDados.FabricarTipoCTeDAL()
             ' Deletion is keyed by both parts, so an unset CdPessoaUsuaria (0) is sent as it
             ' stands.
             dao._excluir(BDados, Me.CdPessoaUsuaria, Me.CdTipoCTe)
@@ -356,13 +356,13 @@ Public Class TipoCTeBO
 
     End Function
 
-    Private Function _consultarIdentificadorTipoCTe(ByRef dal As INT.ITipoCTeDAL) As Integer
+    Private Function _consultarIdentificadorTipoCTe(ByRef dal As ITipoCTeDAL) As Integer
         Return dal._consultarIdentificador(BDados)
     End Function
 
     Private Sub _validar()
 
-        Dim dao As INT.ITipoCTeDAL = DAL.FabricaDeDados.FabricarTipoCTeDAL()
+        Dim dao As ITipoCTeDAL = FabricaDeDados.FabricarTipoCTeDAL()
 
         Dim listaException As New List(Of ExceptionValidacaoVO)
         Dim existeErro As Boolean = False

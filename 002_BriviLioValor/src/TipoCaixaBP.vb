@@ -18,7 +18,7 @@ Public Class TipoCaixaBP
 
 
     Public Sub New()
-        Throw New Excecao.ContrutorBPSemModuloException("Chamada ao Construtor da Classe TipoCaixaBP sem informar o módulo do Sistema")
+        Throw New ContrutorBPSemModuloException("Chamada ao Construtor da Classe TipoCaixaBP sem informar o módulo do Sistema")
     End Sub
 
     Public Sub New(ByRef NoModuloSistema As Comum.Enumerador.ModuloSistema, ByRef UsuarioVO As Comum.UsuarioVO)
@@ -58,7 +58,7 @@ Public Class TipoCaixaBP
 #Region " -- Métodos de Acesso A Dados -- "
 
     Public Function Consultar(Optional ByVal CdTipoCaixa As Byte = 0) As List(Of TipoCaixaBO)
-        Dim objDAO As DAL.ITipoCaixaDAL = DAL.FabricaDeDados.FabricarTipoCaixaDAL()
+        Dim objDAO As ITipoCaixaDAL = FabricaDeDados.FabricarTipoCaixaDAL()
         Dim DtResultado As System.Data.Common.DbDataReader = Nothing
 
         Dim ListaDeTipoCaixaBO As New List(Of TipoCaixaBO)
@@ -66,7 +66,7 @@ Public Class TipoCaixaBP
         Try
             Me.BDados.AbrirConexao()
 
-            If Not Me._acessoPermitido("Consultar") Then Throw New Excecao.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not Me._acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 
             DtResultado = objDAO._consultar(Me.BDados, CdTipoCaixa)
 
@@ -102,7 +102,7 @@ Public Class TipoCaixaBP
             Throw New Exception("Erro na consulta da TipoCaixa, não foi informado o código para pesquisa")
         End If
 
-        Dim objDAO As DAL.ITipoCaixaDAL = DAL.FabricaDeDados.FabricarTipoCaixaDAL()
+        Dim objDAO As ITipoCaixaDAL = FabricaDeDados.FabricarTipoCaixaDAL()
         Dim DtResultado As System.Data.Common.DbDataReader
 
         Dim objTipoCaixaBO As TipoCaixaBO = Nothing
@@ -110,7 +110,7 @@ Public Class TipoCaixaBP
         Try
             Me.BDados.AbrirConexao()
 
-            If Not Me._acessoPermitido("Consultar") Then Throw New Excecao.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not Me._acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 
             DtResultado = objDAO._obter(Me.BDados, CdTipoCaixa)
 
@@ -138,13 +138,13 @@ Public Class TipoCaixaBP
     End Function
 
     Friend Function _consultar(Optional ByVal CdTipoCaixa As Byte = 0) As List(Of TipoCaixaBO)
-        Dim objDAO As DAL.ITipoCaixaDAL = DAL.FabricaDeDados.FabricarTipoCaixaDAL()
+        Dim objDAO As ITipoCaixaDAL = FabricaDeDados.FabricarTipoCaixaDAL()
         Dim DtResultado As System.Data.Common.DbDataReader = Nothing
 
         Dim ListaDeTipoCaixaBO As New List(Of TipoCaixaBO)
 
         Try
-            If Not Me._acessoPermitido("Consultar") Then Throw New Excecao.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not Me._acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 
             DtResultado = objDAO._consultar(Me.BDados, CdTipoCaixa)
 
@@ -177,13 +177,13 @@ Public Class TipoCaixaBP
             Throw New Exception("Erro na consulta da TipoCaixa, não foi informado o código para pesquisa")
         End If
 
-        Dim objDAO As DAL.ITipoCaixaDAL = DAL.FabricaDeDados.FabricarTipoCaixaDAL()
+        Dim objDAO As ITipoCaixaDAL = FabricaDeDados.FabricarTipoCaixaDAL()
         Dim DtResultado As System.Data.Common.DbDataReader
 
         Dim objTipoCaixaBO As TipoCaixaBO = Nothing
 
         Try
-            If Not Me._acessoPermitido("Consultar") Then Throw New Excecao.ErroGenericoException("Usuário não tem permissão para consultar")
+            If Not Me._acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 
             DtResultado = objDAO._obter(Me.BDados, CdTipoCaixa)
 
@@ -212,7 +212,7 @@ Public Class TipoCaixaBP
         Try
             Me.BDados.AbrirConexao()
 
-            If Not Me._acessoPermitido("Alterar") Then Throw New Excecao.ErroGenericoException("Usuário não tem permissão para salvar")
+            If Not Me._acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para salvar")
 
             Me.BDados.FecharConexao()
 
@@ -242,7 +242,7 @@ Public Class TipoCaixaBP
         Try
             Me.BDados.AbrirConexao()
 
-            If Not Me._acessoPermitido("Alterar") Then Throw New Excecao.ErroGenericoException("Usuário não tem permissão para salvar")
+            If Not Me._acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para salvar")
 
             Me.BDados.FecharConexao()
 
@@ -265,7 +265,7 @@ Public Class TipoCaixaBP
         Try
             Me.BDados.AbrirConexao()
 
-            If Not Me._acessoPermitido("Alterar") Then Throw New Excecao.ErroGenericoException("Usuário não tem permissão para Alterar")
+            If Not Me._acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
 
             Return New TipoCaixaBO(Me.BDados)
         Catch objEx As Exception
@@ -279,7 +279,7 @@ Public Class TipoCaixaBP
         Try
             Me.BDados.AbrirConexao()
 
-            If Not Me._acessoPermitido("Incluir") Then Throw New Excecao.ErroGenericoException("Usuário não tem permissão para Incluir")
+            If Not Me._acessoPermitido("Incluir") Then Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
 
             TipoCaixa.DefinirBDados(Me.BDados)
 
@@ -295,7 +295,7 @@ Public Class TipoCaixaBP
         Try
             Me.BDados.AbrirConexao()
 
-            If Not Me._acessoPermitido("Alterar") Then Throw New Excecao.ErroGenericoException("Usuário não tem permissão para Alterar")
+            If Not Me._acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
 
             TipoCaixa.DefinirBDados(Me.BDados)
             TipoCaixa._alterar()
@@ -310,7 +310,7 @@ Public Class TipoCaixaBP
         Try
             Me.BDados.AbrirConexao()
 
-            If Not Me._acessoPermitido("Excluir") Then Throw New Excecao.ErroGenericoException("Usuário não tem permissão para excluir")
+            If Not Me._acessoPermitido("Excluir") Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
 
             Me.BDados.FecharConexao()
 
@@ -336,7 +336,7 @@ Public Class TipoCaixaBP
         Try
             Me.BDados.AbrirConexao()
 
-            If Not Me._acessoPermitido("Excluir") Then Throw New Excecao.ErroGenericoException("Usuário não tem permissão para excluir")
+            If Not Me._acessoPermitido("Excluir") Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
 
             Me.BDados.FecharConexao()
 
@@ -378,7 +378,7 @@ Public Class TipoCaixaBP
             Case "Impremir"
                 _acesso = True
             Case Else
-                Throw New Excecao.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
         End Select
 
         Return _acesso

@@ -274,7 +274,7 @@ Public Class TipoContaAPagarBO
     Private Sub _validar()
         Dim dal = FabricaDeDados.FabricarTipoContaAPagarDAL()
 
-        Dim erros As New List(Of Comum.ExceptionValidacaoVO)
+        Dim erros As New List(Of ExceptionValidacaoVO)
         Dim existeErro As Boolean = False
 
         ' During synchronisation every check below is skipped, including the stale-edit check.
@@ -285,18 +285,18 @@ Public Class TipoContaAPagarBO
         ' stored row now holds 18, so the edit is refused.
         If NoEdicaoObjeto = Comum.Enumerador.TipoEdicao.Editando Then
             If dal._obterNoCheckSum(BDados, CdTipoContaAPagar) <> NoCheckSum Then
-                erros.Add(New Comum.ExceptionValidacaoVO("CdTipoContaAPagar", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
+                erros.Add(New ExceptionValidacaoVO("CdTipoContaAPagar", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
                 existeErro = True
             End If
         End If
         If CdTipoContaAPagar = Nothing Then
-            erros.Add(New Comum.ExceptionValidacaoVO("CdTipoContaAPagar", "Obrigatório"))
+            erros.Add(New ExceptionValidacaoVO("CdTipoContaAPagar", "Obrigatório"))
             existeErro = True
         End If
 
         ' Errors are collected first and thrown together in one exception that carries the list.
         If existeErro Then
-            Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da Tipo Conta A Pagar {0}", CdTipoContaAPagar.ToString()), Nothing, erros)
+            Throw New ErroValidacaoException(String.Format("Erro na validação da Tipo Conta A Pagar {0}", CdTipoContaAPagar.ToString()), Nothing, erros)
         End If
     End Sub
 End Class

@@ -643,7 +643,7 @@ Public Class TipoContaAReceberBO
     Private Sub _validar()
         Dim dal = FabricaDeDados.FabricarTipoContaAReceberDAL()
 
-        Dim erros As New List(Of Comum.ExceptionValidacaoVO)
+        Dim erros As New List(Of ExceptionValidacaoVO)
         Dim existeErro As Boolean = False
 
         ' During synchronisation every check below is skipped, including the stale-edit check and
@@ -655,14 +655,14 @@ Public Class TipoContaAReceberBO
         ' stored row now holds 18, so the edit is refused.
         If NoEdicaoObjeto = Comum.Enumerador.TipoEdicao.Editando Then
             If dal._obterNoCheckSum(BDados, CdTipoContaAReceber) <> NoCheckSum Then
-                erros.Add(New Comum.ExceptionValidacaoVO("CdGrupoContaAReceber", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
+                erros.Add(New ExceptionValidacaoVO("CdGrupoContaAReceber", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
                 existeErro = True
             End If
         End If
         ' For Int32, Nothing is 0, so a group code of 0 counts as missing. Both this error and the
         ' checksum error are reported under the CdGrupoContaAReceber key.
         If CdGrupoContaAReceber = Nothing Then
-            erros.Add(New Comum.ExceptionValidacaoVO("CdGrupoContaAReceber", "Obrigatório"))
+            erros.Add(New ExceptionValidacaoVO("CdGrupoContaAReceber", "Obrigatório"))
             existeErro = True
         End If
 
@@ -670,7 +670,7 @@ Public Class TipoContaAReceberBO
         ' The message shows the group code, for example ending in "a Receber 0" when the group is
         ' missing.
         If existeErro Then
-            Throw New Comum.ErroValidacaoException(String.Format("Erro na validação da Tipo Conta a Receber {0}", CdGrupoContaAReceber.ToString()), Nothing, erros)
+            Throw New ErroValidacaoException(String.Format("Erro na validação da Tipo Conta a Receber {0}", CdGrupoContaAReceber.ToString()), Nothing, erros)
         End If
     End Sub
 End Class

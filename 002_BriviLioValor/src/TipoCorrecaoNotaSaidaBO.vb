@@ -136,8 +136,8 @@ Public Class TipoCorrecaoNotaSaidaBO
         ' Code 0 counts as "not informed", because Nothing converts to 0 for an Integer.
         If Me.CdTipoCorrecaoNotaSaida = Nothing Then Throw New Exception("Erro na consulta da TipoCorrecaoNotaSaida, não foi informado o código para pesquisa")
 
-        Dim dao As INT.ITipoCorrecaoNotaSaidaDAL = Nothing
-        dao = DAL.FabricaDeDados.FabricarTipoCorrecaoNotaSaidaDAL()
+        Dim dao As ITipoCorrecaoNotaSaidaDAL = Nothing
+        dao = FabricaDeDados.FabricarTipoCorrecaoNotaSaidaDAL()
 
         Dim reader As Data.Common.DbDataReader = Nothing
         Try
@@ -188,7 +188,7 @@ Public Class TipoCorrecaoNotaSaidaBO
                 _alterar()
             Else
                 '######
-                Dim dao As INT.ITipoCorrecaoNotaSaidaDAL = DAL.FabricaDeDados.FabricarTipoCorrecaoNotaSaidaDAL()
+                Dim dao As ITipoCorrecaoNotaSaidaDAL = FabricaDeDados.FabricarTipoCorrecaoNotaSaidaDAL()
                 If dao._existe(BDados, Me.CdTipoCorrecaoNotaSaida) Then
                     _alterar()
                 Else
@@ -203,7 +203,7 @@ Public Class TipoCorrecaoNotaSaidaBO
     Friend Function _incluir() As Integer
         Try
             'Inclui TipoCorrecaoNotaSaida
-            Dim dao As INT.ITipoCorrecaoNotaSaidaDAL = DAL.FabricaDeDados.FabricarTipoCorrecaoNotaSaidaDAL()
+            Dim dao As ITipoCorrecaoNotaSaidaDAL = FabricaDeDados.FabricarTipoCorrecaoNotaSaidaDAL()
             ' Validation runs before the insert, so a failure leaves the database untouched.
             _validar()
 
@@ -218,7 +218,7 @@ Public Class TipoCorrecaoNotaSaidaBO
         Try
             _validar()
 
-            Dim dao As INT.ITipoCorrecaoNotaSaidaDAL = DAL.FabricaDeDados.FabricarTipoCorrecaoNotaSaidaDAL()
+            Dim dao As ITipoCorrecaoNotaSaidaDAL = FabricaDeDados.FabricarTipoCorrecaoNotaSaidaDAL()
             ' The update runs only when the stored row differs from this object in the fields
             ' _objetoEIgual compares. This costs one extra read per update.
             If _registroFoiAlterado() Then
@@ -232,7 +232,7 @@ Public Class TipoCorrecaoNotaSaidaBO
 
     Friend Sub _excluir()
         Try
-            Dim dao As INT.ITipoCorrecaoNotaSaidaDAL = DAL.FabricaDeDados.FabricarTipoCorrecaoNotaSaidaDAL()
+            Dim dao As ITipoCorrecaoNotaSaidaDAL = FabricaDeDados.FabricarTipoCorrecaoNotaSaidaDAL()
             dao._excluir(BDados, Me.CdTipoCorrecaoNotaSaida)
 
         Catch ex As Exception
@@ -288,13 +288,13 @@ Public Class TipoCorrecaoNotaSaidaBO
     End Function
 
     ''TipoCorrecaoNotaSaida
-    Private Function _consultarIdentificadorTipoCorrecaoNotaSaida(ByRef dal As INT.ITipoCorrecaoNotaSaidaDAL) As Integer
+    Private Function _consultarIdentificadorTipoCorrecaoNotaSaida(ByRef dal As ITipoCorrecaoNotaSaidaDAL) As Integer
         Return dal._consultarIdentificador(BDados)
     End Function
 
     Private Sub _validar()
 
-        Dim dao As INT.ITipoCorrecaoNotaSaidaDAL = DAL.FabricaDeDados.FabricarTipoCorrecaoNotaSaidaDAL()
+        Dim dao As ITipoCorrecaoNotaSaidaDAL = FabricaDeDados.FabricarTipoCorrecaoNotaSaidaDAL()
 
         Dim listaException As New List(Of ExceptionValidacaoVO)
         Dim existeErro As Boolean = False

@@ -4,7 +4,7 @@ Public Class TipoNFBP
     Private _usuarioVO As Comum.UsuarioVO
 
     Public Sub New()
-        Throw New Excecoes.ContrutorBPSemModuloException("Chamada ao Construtor da Classe TipoNFBP sem informar o módulo do Sistema")
+        Throw New ContrutorBPSemModuloException("Chamada ao Construtor da Classe TipoNFBP sem informar o módulo do Sistema")
     End Sub
 
     Public Sub New(ByRef NoModuloSistema As Comum.Enumerador.ModuloSistema, ByRef UsuarioVO As Comum.UsuarioVO)
@@ -70,7 +70,7 @@ Public Class TipoNFBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             _dataReader = _TipoNFDAL._consultar(BDados, CdPessoaUsuaria, CdTipoNF, IcDisponivelNaSaida, IcDisponivelNaEntrada)
@@ -272,7 +272,7 @@ Public Class TipoNFBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             _dataReader = _TipoNFDAL._obter(BDados, CdPessoaUsuaria, CdTipoNF)
             If _dataReader.Read Then
@@ -469,7 +469,7 @@ Public Class TipoNFBP
         Try
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             _dataReader = _TipoNFDAL._consultar(BDados, CdPessoaUsuaria, CdTipoNF, -1, -1)
             While _dataReader.Read
@@ -669,7 +669,7 @@ Public Class TipoNFBP
         Try
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
             _dataReader = _TipoNFDAL._obter(BDados, CdPessoaUsuaria, CdTipoNF)
             If _dataReader.Read Then
@@ -859,7 +859,7 @@ Public Class TipoNFBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             BDados.FecharConexao()
             Using TX As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
@@ -887,7 +887,7 @@ Public Class TipoNFBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
             BDados.FecharConexao()
             Using TX As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
@@ -908,7 +908,7 @@ Public Class TipoNFBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             Return New TipoNFBO(BDados)
         Catch ex As Exception
@@ -923,7 +923,7 @@ Public Class TipoNFBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Incluir") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
             TipoNF.DefinirBDados(BDados)
             Return TipoNF._incluir()
@@ -938,7 +938,7 @@ Public Class TipoNFBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Alterar") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
             TipoNF.DefinirBDados(BDados)
             TipoNF._alterar()
@@ -954,7 +954,7 @@ Public Class TipoNFBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Excluir") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             BDados.FecharConexao()
             Using TX As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
@@ -977,7 +977,7 @@ Public Class TipoNFBP
         Try
             BDados.AbrirConexao()
             If Not _acessoPermitido("Excluir") Then
-                Throw New Excecoes.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
             BDados.FecharConexao()
             Using TX As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
@@ -1013,7 +1013,7 @@ Public Class TipoNFBP
             Case "Impremir"
                 lcRetorno = True
             Case Else
-                Throw New Excecoes.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo + " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo + " procure o suporte técnico"))
         End Select
         Return lcRetorno
     End Function

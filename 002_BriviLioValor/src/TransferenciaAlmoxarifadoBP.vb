@@ -60,7 +60,7 @@ Public Class TransferenciaAlmoxarifadoBP
     Try
       BDados.AbrirConexao()
 
-      If Not _acessoPermitido("Consultar") Then Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+      If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
       Dr = ObjDAL._consultar(BDados, CdAlmoxarifadoEntrada, CdAlmoxarifadoSaida, CdFuncionario, CdPessoaUsuaria, CdTransferenciaAlmoxarifado, DtTransferenciaAlmoxarifadoInicial, DtTransferenciaAlmoxarifadoFinal, NmFuncionario, IcSincronizado)
       While Dr.Read
         Dim ObjBOLista As New TransferenciaAlmoxarifadoBO(BDados)
@@ -97,7 +97,7 @@ Public Class TransferenciaAlmoxarifadoBP
     Try
       BDados.AbrirConexao()
 
-      If Not _acessoPermitido("Consultar") Then Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+      If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
       Dr = ObjDAL._obter(BDados, CdPessoaUsuaria, CdTransferenciaAlmoxarifado)
       If Dr.Read Then
         Dim TransferenciaAlmoxarifadoReg As New TransferenciaAlmoxarifadoBO(BDados)
@@ -132,7 +132,7 @@ Public Class TransferenciaAlmoxarifadoBP
     Dim TransferenciaAlmoxarifadoLista As New List(Of TransferenciaAlmoxarifadoBO)
     Try
 
-      If Not _acessoPermitido("Consultar") Then Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+      If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
       Dr = ObjDAL._consultar(BDados, CdAlmoxarifadoEntrada, CdAlmoxarifadoSaida, CdFuncionario, CdPessoaUsuaria, CdTransferenciaAlmoxarifado, DtTransferenciaAlmoxarifadoInicial, DtTransferenciaAlmoxarifadoFinal, "", IcSincronizado)
       While Dr.Read
         Dim TransferenciaAlmoxarifadoReg As New TransferenciaAlmoxarifadoBO(BDados)
@@ -167,7 +167,7 @@ Public Class TransferenciaAlmoxarifadoBP
     Dim TransferenciaAlmoxarifado As TransferenciaAlmoxarifadoBO = Nothing
     Try
 
-      If Not _acessoPermitido("Consultar") Then Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+      If Not _acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
       Dr = ObjDAL._obter(BDados, CdPessoaUsuaria, CdTransferenciaAlmoxarifado)
       If Dr.Read Then
         Dim TransferenciaAlmoxarifadoReg As New TransferenciaAlmoxarifadoBO(BDados)
@@ -199,7 +199,7 @@ Public Class TransferenciaAlmoxarifadoBP
     Try
       BDados.AbrirConexao()
 
-      If Not _acessoPermitido("Alterar") Then Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+      If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para salvar")
       BDados.FecharConexao()
       Using TS As New TransactionScope(TransactionScopeOption.RequiresNew)
         BDados.AbrirConexao()
@@ -222,7 +222,7 @@ Public Class TransferenciaAlmoxarifadoBP
     Try
       BDados.AbrirConexao()
 
-      If Not _acessoPermitido("Alterar") Then Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+      If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para salvar")
       BDados.FecharConexao()
       Using TS As New TransactionScope(TransactionScopeOption.RequiresNew)
         BDados.AbrirConexao()
@@ -242,7 +242,7 @@ Public Class TransferenciaAlmoxarifadoBP
     Try
       BDados.AbrirConexao()
 
-      If Not _acessoPermitido("Alterar") Then Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+      If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
       TransferenciaAlmoxarifado = New TransferenciaAlmoxarifadoBO(BDados)
     Catch ex As System.Exception
       Throw ex
@@ -257,7 +257,7 @@ Public Class TransferenciaAlmoxarifadoBP
     Try
       BDados.AbrirConexao()
 
-      If Not _acessoPermitido("Incluir") Then Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para Incluir")
+      If Not _acessoPermitido("Incluir") Then Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
       TransferenciaAlmoxarifado.DefinirBDados(BDados)
       Return TransferenciaAlmoxarifado._incluir
     Catch ex As System.Exception
@@ -271,7 +271,7 @@ Public Class TransferenciaAlmoxarifadoBP
     Try
       BDados.AbrirConexao()
 
-      If Not _acessoPermitido("Alterar") Then Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+      If Not _acessoPermitido("Alterar") Then Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
       TransferenciaAlmoxarifado.DefinirBDados(BDados)
       TransferenciaAlmoxarifado._alterar()
     Catch ex As System.Exception
@@ -285,7 +285,7 @@ Public Class TransferenciaAlmoxarifadoBP
     Try
       BDados.AbrirConexao()
 
-      If Not _acessoPermitido("Excluir") Then Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+      If Not _acessoPermitido("Excluir") Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
       BDados.FecharConexao()
       Using TS As New TransactionScope(TransactionScopeOption.RequiresNew)
         BDados.AbrirConexao()
@@ -306,7 +306,7 @@ Public Class TransferenciaAlmoxarifadoBP
     Try
       BDados.AbrirConexao()
 
-      If Not _acessoPermitido("Excluir") Then Throw New BriviLio.Valor.Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+      If Not _acessoPermitido("Excluir") Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
       BDados.FecharConexao()
       Using TS As New TransactionScope(TransactionScopeOption.RequiresNew)
         BDados.AbrirConexao()
@@ -337,7 +337,7 @@ Public Class TransferenciaAlmoxarifadoBP
       Case "Imprimir"
         AcessoPermitido = True
       Case Else
-        Throw New BriviLio.Valor.Comum.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+        Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
     End Select
 
     Return AcessoPermitido

@@ -16,7 +16,7 @@ Partial Public Class UsuarioBP
             Me.BDados.AbrirConexao()
 
             If Not _acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             Leitor = DAO._obterNomeEUsuarioAtravesDoCaixa(Me.BDados, CdPessoaUsuaria, CdCaixa)

@@ -67,7 +67,7 @@ Public Class UsuarioClienteBP
 
             BDados.AbrirConexao()
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             ' Obtém os campos da tabela UsuarioCliente.
@@ -112,7 +112,7 @@ Public Class UsuarioClienteBP
 
             BDados.AbrirConexao()
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             ' Obtém os campos da tabela UsuarioCliente.
@@ -157,7 +157,7 @@ Public Class UsuarioClienteBP
         Try
 
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             ' Obtém os campos da tabela UsuarioCliente.
@@ -203,7 +203,7 @@ Public Class UsuarioClienteBP
         Try
 
             If Not Me._acessoPermitido("Consultar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para consultar")
+                Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
             ' Obtém os campos da tabela UsuarioCliente.
@@ -242,7 +242,7 @@ Public Class UsuarioClienteBP
 
 
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
 
             ' Garante que a conexão está fechada antes de iniciar a transação.
@@ -279,7 +279,7 @@ Public Class UsuarioClienteBP
 
 
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para salvar")
+                Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
 
             ' Garante que a conexão está fechada antes de iniciar a transação.
@@ -309,7 +309,7 @@ Public Class UsuarioClienteBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
 
             Return New UsuarioClienteBO(Me.BDados)
@@ -327,7 +327,7 @@ Public Class UsuarioClienteBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Incluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Incluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
 
             UsuarioCliente.DefinirBDados(Me.BDados)
@@ -347,7 +347,7 @@ Public Class UsuarioClienteBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Alterar") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para Alterar")
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
 
             UsuarioCliente.DefinirBDados(Me.BDados)
@@ -367,7 +367,7 @@ Public Class UsuarioClienteBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Excluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
 
             ' Garante que a conexão está fechada antes de iniciar a transação.
@@ -404,7 +404,7 @@ Public Class UsuarioClienteBP
             Me.BDados.AbrirConexao()
 
             If Not Me._acessoPermitido("Excluir") Then
-                Throw New Comum.ErroGenericoException("Usuário não tem permissão para excluir")
+                Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
 
             ' Garante que a conexão está fechada antes de iniciar a transação.
@@ -444,7 +444,7 @@ Public Class UsuarioClienteBP
             Case "Imprimir"
                 adminAux = True
             Case Else
-                Throw New Comum.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
         End Select
         Return adminAux
     End Function

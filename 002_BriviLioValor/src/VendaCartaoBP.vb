@@ -550,7 +550,7 @@ Public Class VendaCartaoBP
             Case "Impremir"
                 _permitido = True
             Case Else
-                Throw New Comum.Excecoes.ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
+                Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))
         End Select
 
         Return _permitido

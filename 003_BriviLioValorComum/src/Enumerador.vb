@@ -483,9 +483,6 @@ Public Class Enumerador
     End Enum
 
     ''' <summary>
-    ''' Indefinido 0 is what an unset field holds.
-    ''' </summary>
-    ''' <summary>
     ''' Kind of value a column of a search list holds.
     ''' </summary>
     Enum TipoCampo
@@ -495,6 +492,9 @@ Public Class Enumerador
         _Boolean = 4
     End Enum
 
+    ''' <summary>
+    ''' Indefinido 0 is what an unset field holds.
+    ''' </summary>
     Enum TipoBD
 
         ''' <summary>

@@ -1,9 +1,9 @@
 Imports BriviLio.Valor
 Imports System.ComponentModel
-Imports Acme.Valor.Comum
-Imports Acme.Valor.Comum.Enumerador
+Imports BriviLio.Valor.Comum
+Imports BriviLio.Valor.Comum.Enumerador
 
-Namespace Global.Acme.Valor
+Namespace Global.BriviLio.Valor
     ''' <summary>
     ''' Customer record bound to one BancoDeDados, keyed by the pair CdCliente and CdPessoaUsuaria.
     ''' Load it with _consultar, then edit through the properties, whose setters raise FoiAtualizado
@@ -126,7 +126,7 @@ Namespace Global.Acme.Valor
         Private _icGerarBoletoNoFaturamento As Boolean
         Private _imPessoa As Byte()
         Private _noCheckSum As Integer
-        Private _noEdicaoObjeto As Acme.Valor.Comum.Enumerador.TipoEdicao
+        Private _noEdicaoObjeto As BriviLio.Valor.Comum.Enumerador.TipoEdicao
         Private _icSincronizando As Boolean
         Private _BDados As BancoDeDados
         Private _icFoiAtualizado As Boolean = False
@@ -1520,11 +1520,11 @@ Namespace Global.Acme.Valor
         ''' <summary>
         '''Numero indicando o modo de edição do objeto. (Inclusão ou Alteração) 
         ''' </summary>
-        Public Property NoEdicaoObjeto As Acme.Valor.Comum.Enumerador.TipoEdicao
+        Public Property NoEdicaoObjeto As BriviLio.Valor.Comum.Enumerador.TipoEdicao
             Get
                 Return _noEdicaoObjeto
             End Get
-            Set(ByVal value As Acme.Valor.Comum.Enumerador.TipoEdicao)
+            Set(ByVal value As BriviLio.Valor.Comum.Enumerador.TipoEdicao)
                 ' Does not raise the change flag. Inclusao and Alteracao pick the path in _salvar,
                 ' and Alteracao also turns on the checksum test in _validar.
                 _noEdicaoObjeto = value

@@ -279,6 +279,8 @@ Public Class Enumerador
         Servico = 255
 
 #End Region
+        ' Other names the code gives to these models.
+        NFC_e = NFCeEmissaoPropria
 
     End Enum
 
@@ -346,6 +348,7 @@ Public Class Enumerador
         ''' Tipo do SPED usado no registro 0500
         ''' </summary>
         PisCofins = 2
+        ECF_RJ = 3
     End Enum
 
     ''' <summary>
@@ -523,6 +526,7 @@ Public Class Enumerador
         SQL_Server = SqlServer
         BDPOSTGRESQL = PostGreSql
         PostGre = PostGreSql
+        SQLSERVER2008 = SqlServer
 
     End Enum
 
@@ -633,6 +637,7 @@ Public Class Enumerador
         AmericamExpress = 3
         Sorocred = 4
         Outros = 99
+        American_Express = AmericamExpress
     End Enum
 
     Enum NoBandeira
@@ -732,6 +737,52 @@ Public Class Enumerador
         ''' 5-Aguardando Processar.
         ''' </summary>
         AguardandoProcessar = 5
+
+        ''' <summary>
+        ''' 6 to 18: the other kinds of report the synchronisation routines raise (each with the error
+        ''' text of the record it could not send, receive or delete).
+        ''' </summary>
+        Mensagem = 6
+        InformacaoAdicional = 7
+        Exibir = 8
+        Alerta = 9
+        Normal = 10
+        Cancelado = 11
+        Exclusao = 12
+        Conexao = 13
+        EnviadoServidor = 14
+        AcaoServidor = 15
+        Incremento = 16
+        TempoIndeterminado = 17
+        outro = 18
+
+        ' Other names the code gives to these values.
+        Erro = ConcluidoComErro
+        Erros = ConcluidoComErro
+        ErroProcessamento = ConcluidoComErro
+        ProcessandoErro = ConcluidoComErro
+        ProcessamentoComErros = ConcluidoComErro
+        ErrodeSincronizacao = ConcluidoComErro
+        ERRO_AO_RECEBER_DADOS = ConcluidoComErro
+        ComErro = ConcluidoComErro
+        atErro = ConcluidoComErro
+        aperr = ConcluidoComErro
+        Errado = ConcluidoComErro
+        Falha = ConcluidoComErro
+        ComFalha = ConcluidoComErro
+        Excecao = ConcluidoComErro
+        EXC_EXCEPTION = ConcluidoComErro
+        Completado = ConcluidoComSucesso
+        COMPLETO = ConcluidoComSucesso
+        ConexaoSucesso = ConcluidoComSucesso
+        Processando = EmProcessamento
+        Sincronizando = EmProcessamento
+        Atualizando = EmProcessamento
+        AguardandoConcluir = AguardandoProcessar
+        InformacoesAdicionais = InformacaoAdicional
+        ArquivoAviso = Alerta
+        ExclusaoLocal = Exclusao
+        Excluindo = Exclusao
 
     End Enum
 
@@ -915,6 +966,7 @@ Public Class Enumerador
         SiTefPos = 4
         Sage = 5
         SmartTEF = 6
+        Sitef_Direto = SiTefConvencional
     End Enum
 
     Enum TipoTransacaoTEF
@@ -938,6 +990,9 @@ Public Class Enumerador
         ''' 3-Administrativa
         ''' </summary>
         Administrativa = 3
+
+        ' A payment started at the register is a sale.
+        IniciarTransacaoTEF = Venda
 
     End Enum
 
@@ -975,6 +1030,16 @@ Public Class Enumerador
         ''' 31-Troco de Dinheiros por um vale.
         ''' </summary>
         TrocaDinheiroPorVale = 31
+
+        ''' <summary>
+        ''' 32-Emissão de documento fiscal eletrônico (NF-e/NFC-e)
+        ''' </summary>
+        EmissaoDFe = 32
+
+        ''' <summary>
+        ''' 33-Cupom fiscal (ECF)
+        ''' </summary>
+        Ecf = 33
 
     End Enum
 
@@ -1050,6 +1115,13 @@ Public Class Enumerador
         Horustech = 9
         HorustechTWC = 10
         CESNA = 11
+        ECR = 12
+        FournecourOPW = 13
+        DismacBlue = 14
+        OPWV2 = 15
+        OPW = 16
+        Procomp = 17
+        ForUse = 18
     End Enum
 
     ''' <summary>
@@ -1087,6 +1159,18 @@ Public Class Enumerador
         PortaIndefinida = 0
         PortaAutomacaoSerial = 1
         PortaAutomacaoSocket = 2
+
+        ' Other names the code gives to these ports.
+        Serial = PortaAutomacaoSerial
+        PortaSerial = PortaAutomacaoSerial
+        PortaSeria = PortaAutomacaoSerial
+        SerialPort = PortaAutomacaoSerial
+        toSerial = PortaAutomacaoSerial
+        Socket = PortaAutomacaoSocket
+        toSocket = PortaAutomacaoSocket
+        PortaRede = PortaAutomacaoSocket
+        NaoInformado = PortaIndefinida
+        NaoDefinido = PortaIndefinida
     End Enum
 
 
@@ -1095,6 +1179,9 @@ Public Class Enumerador
         TrocaDeOleo = 2
         Lavacao = 3
         Escritorio = 4
+
+        ' The situation of the register (SituacaoCaixa), compared under this enum's name.
+        Aberto = SituacaoCaixa.Aberto
     End Enum
 
     ''' <summary>
@@ -1186,6 +1273,8 @@ Public Class Enumerador
         Gerado = 2
         Digitado = 3
         RemanescentePAF = 4
+        ' Pilot rows stand outside the totalizer sequence, like the remaining ones.
+        Piloto = RemanescentePAF
     End Enum
 
     ''' <summary>
@@ -1304,6 +1393,19 @@ Public Class Enumerador
         ''' 03-Concluída
         ''' </summary>
         Concluida = 3
+        ''' <summary>
+        ''' 04-Cancelando pela nota substituta (emitida em contingência)
+        ''' </summary>
+        CancelandoUsandoNotaSubstituta = 4
+        ''' <summary>
+        ''' 05-Aguardando baixa (venda importada de XML)
+        ''' </summary>
+        AguardandoBaixa = 5
+
+        ' Other names the code gives to these values.
+        AguardandoEmissaoDeNFE = PreparadaPEnvio
+        AguardandoImpressaoDaNFEDoCliente = Concluida
+        Baixado = Concluida
 
 
     End Enum
@@ -1842,6 +1944,10 @@ Public Class Enumerador
         ''' </summary>
         InsumoRevenda = 5
 
+        ' Other names the code gives to these types (the same types 1 and 3 NotaSaidaBP.11 tests).
+        ProdutoMercadoria = ProdutoParaRevenda
+        ProdutoNaoVendavel = ProdutoParaConsumo
+
     End Enum
 
     ''' <summary>
@@ -1862,6 +1968,8 @@ Public Class Enumerador
         ''' 5-Nada Fazer
         ''' </summary>
         Nenhum = 5
+
+        SolicitadoParaInclusaoCartaoListaNegra = IncluirIdentificacaoNaListaNegra
 
     End Enum
 
@@ -2308,6 +2416,7 @@ Public Class Enumerador
         CanceladaPorSubstituicao = 13
         Rejeitado = 14
         Encerrado = 15
+        ErroValidacaoSchema = 16
 
     End Enum
 
@@ -3106,6 +3215,8 @@ Public Class Enumerador
     Enum TipoTotalProdutos
         ValorLiquido = 1
         ValorBruto = 2
+        ComIcms = 3
+        SemIcms = 4
     End Enum
 
 
@@ -3217,6 +3328,11 @@ Public Class Enumerador
         ''' 3-Regime Normal (Lucro Presumido ou Real)
         ''' </summary>
         Normal = 3
+
+        ''' <summary>
+        ''' 4-Lucro Presumido
+        ''' </summary>
+        PRESUMIDO = 4
 
     End Enum
 
@@ -3335,6 +3451,11 @@ Public Class Enumerador
         ''' 3-CBR643
         ''' </summary>
         CBR643 = 3
+
+        ''' <summary>
+        ''' 4-GNRE
+        ''' </summary>
+        GNRE = 4
 
     End Enum
 
@@ -3488,6 +3609,50 @@ Public Class Enumerador
         '''  99-Outros
         ''' </summary>
         Outros = 99
+
+        ''' <summary>
+        '''  6-Ticket (outros)
+        ''' </summary>
+        TicketOutros = 6
+
+        ''' <summary>
+        '''  7-Cartão (outros)
+        ''' </summary>
+        CartãoOutros = 7
+
+        ''' <summary>
+        '''  16-Depósito Bancário
+        ''' </summary>
+        DepósitoBancário = 16
+
+        ''' <summary>
+        '''  17-Pix
+        ''' </summary>
+        Pix = 17
+
+        ' Other names the code gives to these values.
+        v01Dinheiro = Dinheiro
+        v02Cheque = Cheque
+        CartaoDeCredito = CartaoCredito
+        v03CartaoDeCredito = CartaoCredito
+        CartãoCréditioVISA = CartaoCredito
+        CartãoCréditioMASTERCARD = CartaoCredito
+        CartaoDeDebito = CartaoDebito
+        v04CartaoDeDebito = CartaoDebito
+        CartãoDébitoVISA = CartaoDebito
+        CartãoDébitoMASTERCARD = CartaoDebito
+        CréditoLoja = CreditoLoja
+        v05CreditoLoja = CreditoLoja
+        ValeAlimentação = ValeAlimentacao
+        TicketAlimentância = ValeAlimentacao
+        TicketVR = ValeRefeicao
+        Boleto = BoletoBancario
+        v90SemPagamento = SemPagamento
+        v99ApresentandoErro = Outros
+        ' NotaSaidaBO's map to the NF-e tPag gives 05 for JãPago and 15 for ValeCombustivel.
+        JãPago = CreditoLoja
+        v15NaoReconhecido = ValeCombustivel
+        PagamentoInstantâneoBACEN = Pix
 
     End Enum
 
@@ -6381,6 +6546,7 @@ Public Class Enumerador
         Rating = 2437
         AnySell = 2438
         Processos = 2439
+        CONTROLE_INTERNO = 2440
     End Enum
 
     Enum NoAndamentoBoleto
@@ -6529,6 +6695,9 @@ Public Class Enumerador
         Exclusao = 4
         Cancelamento = 5
         IncluindoItem = 6
+        LancamentoAutomatico = 7
+        DeEstoque = 8
+        comDelete = 9
         ' Outros nomes com que as partes chamam a inclusão e a alteração.
         Incluir = Inclusao
         Incluindo = Inclusao
@@ -6537,6 +6706,60 @@ Public Class Enumerador
         Alterando = Alteracao
         Editando = Alteracao
         edUpdate = Alteracao
+        ' Other names the code gives to these values.
+        Novo = Inclusao
+        nova = Inclusao
+        NovoComId = Inclusao
+        NOVO_OBJETO = Inclusao
+        EdicaoNovoObjeto = Inclusao
+        Incluido = Inclusao
+        Inclusão = Inclusao
+        tpInclusão = Inclusao
+        _inclusao = Inclusao
+        INCLUI = Inclusao
+        INCLUCAO = Inclusao
+        Inserir = Inclusao
+        edInserir = Inclusao
+        Insert = Inclusao
+        Insercao = Inclusao
+        InsercaoDeRegistro = Inclusao
+        IncluindoRegistro = Inclusao
+        EmInclusao = Inclusao
+        TeInclusao = Inclusao
+        TE_INCLUSAO = Inclusao
+        tpedIncluir = Inclusao
+        TipoIncluir = Inclusao
+        TipoEdicaoIncluir = Inclusao
+        pstrInclusao = Inclusao
+        ModoInclusao = Inclusao
+        Padrao = Inclusao
+        Editar = Alteracao
+        Edicao = Alteracao
+        EdicaoAlterar = Alteracao
+        Alterado = Alteracao
+        Alteração = Alteracao
+        tpAlteração = Alteracao
+        _alteracao = Alteracao
+        ALTERA = Alteracao
+        tpedAlterar = Alteracao
+        edAlterar = Alteracao
+        Atualizar = Alteracao
+        AtualizacaoDeRegistro = Alteracao
+        AlterarAtualizar = Alteracao
+        AlterandoRegistro = Alteracao
+        EmAlteracao = Alteracao
+        TeAlteracao = Alteracao
+        TE_ALTERACAO = Alteracao
+        TipoAlterar = Alteracao
+        TipoEdicaoAlterar = Alteracao
+        pstrAlteracao = Alteracao
+        ModoAlteracao = Alteracao
+        OBJETO_EXISTENTE = Alteracao
+        Obtendo = Consulta
+        Consultando = Consulta
+        Excluir = Exclusao
+        excluido = Exclusao
+        Excluindo = Exclusao
     End Enum
 
     Enum TipoKardex
@@ -6584,6 +6807,9 @@ Public Class Enumerador
         Acertada = 21
         AcertadaComEmissaoNF = 22
         AcertadaComNFSerieD = 23
+        ImportadoXML = 60
+        ' "Credito com placa", as the NFC-e sale's messages say.
+        Crédito = AcreditoComPlaca
     End Enum
 
     Enum TomadorCTe
@@ -6591,6 +6817,211 @@ Public Class Enumerador
         Expedidor = 1
         Recebedor = 2
         Destinatario = 3
+    End Enum
+
+    ''' <summary>
+    ''' Andamento de um registro (PerdaComunicacaoBico: No_AndamentoRegistro, No_AndamentoImpressao).
+    ''' </summary>
+    Enum Andamento
+        NãoExecutado = 0
+        Executado = 1
+    End Enum
+
+    ''' <summary>
+    ''' Same values as SituacaoPagamento.
+    ''' </summary>
+    Enum TipoSituacaoPagamento
+        PagoParcialmente = 2
+        PagoTotalmente = 3
+    End Enum
+
+    ''' <summary>
+    ''' Same values as SituacaoCartaFrete: a received freight letter is released to be invoiced (2).
+    ''' </summary>
+    Enum TipoSituacaoCartaFrete
+        Liberada = 2
+    End Enum
+
+    ''' <summary>
+    ''' Recebimento.Tp_DocDebito, same values as TipoDocumentoDebito.
+    ''' </summary>
+    Enum TipoDocumento
+        Recebimento = 10
+        NotaFiscal = 20
+    End Enum
+
+    ''' <summary>
+    ''' Same value as EstadoChequeTroco.EntregueComoTrocoAoCliente and NoHistoricoChequeTroco.FeitoTroco.
+    ''' </summary>
+    Enum TipoEstadoChequeTroco
+        Utilizado = 4
+    End Enum
+
+    ''' <summary>
+    ''' Same value as NoModoAutorizacaoRecebimento.Nenhum.
+    ''' </summary>
+    Enum TipoModoAutorizacaoRecebimento
+        Nao = 0
+    End Enum
+
+    ''' <summary>
+    ''' Cd_TipoRecebimento of the system's own payment types (NoTipoRecebimento).
+    ''' </summary>
+    Enum TipoInterno
+        Dinheiro = 5
+    End Enum
+
+    ''' <summary>
+    ''' Same values as TipoLancamento.
+    ''' </summary>
+    Enum TipoDebitoCredito
+        Credito = 1
+        Debito = 2
+    End Enum
+
+    ''' <summary>
+    ''' ContaAReceber.Cd_Origem of a receivable the system creates; same value as TipoContaAReceber.
+    ''' </summary>
+    Enum OrigemInformacao
+        ResgateCheque = 255
+    End Enum
+
+    ''' <summary>
+    ''' Passed where the DAL takes its last filter (0 = no filter), so the query is returned whole.
+    ''' </summary>
+    Enum SelectAux
+        DataReader = 0
+    End Enum
+
+    ''' <summary>
+    ''' Almoxarifado 1, the stock the fuel and LMC code write to.
+    ''' </summary>
+    Enum SisAlmoxarifado
+        Estoque = 1
+    End Enum
+
+    ''' <summary>
+    ''' 0 is no tank line (what a fuelling without one writes).
+    ''' </summary>
+    Enum SisTubulacao
+        DaPropriedade = 0
+    End Enum
+
+    ''' <summary>
+    ''' Recebimento.Tp_DocDebito of a receipt tied to an outgoing note (TipoDocumentoDebito).
+    ''' </summary>
+    Enum TipoDocumentoFinanceiro
+        NotaSaida = TipoDocumentoDebito.RecebimentoDeVenda
+    End Enum
+
+    ''' <summary>
+    ''' Cd_TipoRecebimento of the system's cash receipt type (NoTipoRecebimento.Dinheiro).
+    ''' </summary>
+    Enum TipoRecebimento
+        Caixa = NoTipoRecebimento.Dinheiro
+        Executado = Caixa
+    End Enum
+
+    ''' <summary>
+    ''' CdOperacao of a sale item, the note's own operation (OperacaoNotaSaida).
+    ''' </summary>
+    Enum Operacao
+        Venda = OperacaoNotaSaida.OperacaoVendaComercializacao
+    End Enum
+
+    ''' <summary>
+    ''' EmpresaUsuaria.No_TipoTributacaoFederal.
+    ''' </summary>
+    Enum TipoTributacaoFederal
+        LucroPresumido = 1
+    End Enum
+
+    ''' <summary>
+    ''' Names of StatusNFE values.
+    ''' </summary>
+    Enum EnumStatusNFe
+        NFeEmProcessamento = StatusNFE.StatusNfeAEnviar
+        NFeCanceladaPorSubstituicao = StatusNFE.CanceladaPorSubstituicao
+    End Enum
+
+    ''' <summary>
+    ''' No_AndamentoVenda values (NoAndamentoVenda) of a sale not yet concluded.
+    ''' </summary>
+    Enum EnumAndamentoVenda
+        VendaSalvaNFCe = NoAndamentoVenda.Vendendo
+        VendaEmitidaNFCe = NoAndamentoVenda.PreparadaPEnvio
+        VendaSalvaNFeParaFaturamentoPosterior = 6
+    End Enum
+
+    ''' <summary>
+    ''' ChequeTroco.No_Estado, same values as EstadoChequeTroco.
+    ''' </summary>
+    Enum EnumStatusChequeTroco
+        FeitoSuprimento = EstadoChequeTroco.FeitoSuprimento
+        Saiu = EstadoChequeTroco.EntregueComoTrocoAoCliente
+        Entrou = EstadoChequeTroco.RecebidoDeVoltaDoCliente
+    End Enum
+
+    ''' <summary>
+    ''' CartaFrete.No_SituacaoCartaFrete, same values as SituacaoCartaFrete.
+    ''' </summary>
+    Enum EnumSituacaoCartaFrete
+        Entrada_Ativa = SituacaoCartaFrete.Digitado
+        Entrada_Baixada = SituacaoCartaFrete.Faturado
+    End Enum
+
+    ''' <summary>
+    ''' CartaFrete.No_SituacaoCartaFrete, same values as SituacaoCartaFrete.
+    ''' </summary>
+    Enum enuSituacaoCartaFrete
+        Faturada = SituacaoCartaFrete.Faturado
+    End Enum
+
+    ''' <summary>
+    ''' Caixa.Cd_Situacao, same values as SituacaoCaixa.
+    ''' </summary>
+    Enum enuSituacaoCaixa
+        Recebido = SituacaoCaixa.Conferido
+    End Enum
+
+    ''' <summary>
+    ''' TransacaoTEF.No_TipoTransacao, same values as TipoTransacaoTEF.
+    ''' </summary>
+    Enum enuTipoTransacaoTEF
+        Compra = TipoTransacaoTEF.Venda
+    End Enum
+
+    ''' <summary>
+    ''' Cd_TipoRecebimento of the system's own receipt types (NoTipoRecebimento).
+    ''' </summary>
+    Enum enuModeloDinheiroDefault
+        Dinheiro = NoTipoRecebimento.Dinheiro
+        DescontoFidelidade = NoTipoRecebimento.PostoAki
+    End Enum
+
+    ''' <summary>
+    ''' Code of a table in its PAF-ECF record checksum.
+    ''' </summary>
+    Enum TipoTabelasPafECF
+        RecebimentoDeReceita = 1
+    End Enum
+
+    ''' <summary>
+    ''' LanCCPessoa.Tp_Lancamento (a bill payment is written as 9).
+    ''' </summary>
+    Enum TipoLancamentoCC
+        Recebimento = 10
+    End Enum
+
+    ''' <summary>
+    ''' ResgateFidelidadeAdministradora.No_Andamento, same values as
+    ''' AndamentoResgateFidelidadeAdministadora.
+    ''' </summary>
+    Enum StatusTransacaoResgateCashback
+        Pendente = AndamentoResgateFidelidadeAdministadora.Pendente
+        Autorizado = AndamentoResgateFidelidadeAdministadora.autorizado
+        Cancelado = AndamentoResgateFidelidadeAdministadora.Cancelado
+        Confirmado = AndamentoResgateFidelidadeAdministadora.Confirmado
     End Enum
 
 End Class

@@ -3118,7 +3118,26 @@ CREATE TABLE Imposto (
     Cd_PessoaUsuaria int NULL,
     Cd_ReceitaParaFisco varchar(50) NULL,
     Cd_TipoImposto int NULL,
-    No_DiaVencimento int NULL
+    No_DiaVencimento int NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL
+);
+
+CREATE TABLE ImportacaoXMLItem (
+    Cd_PessoaUsuaria int NOT NULL,
+    Ds_ChaveNfe varchar(44) NOT NULL,
+    No_Item int NOT NULL,
+    Cd_Produto int NULL,
+    Cd_ProdutoFornecedor varchar(50) NULL,
+    Cd_Cfop int NULL,
+    Cd_Operacao int NULL,
+    Tx_Conversao decimal(18,4) NULL,
+    Tx_Icms decimal(18,4) NULL,
+    Vl_BCIcms decimal(18,4) NULL,
+    Vl_PrecoVenda decimal(18,4) NULL,
+    Ic_Sincronizado bit NULL,
+    No_CheckSumPAF int NULL,
+    PRIMARY KEY (Cd_PessoaUsuaria, Ds_ChaveNfe, No_Item)
 );
 
 CREATE TABLE ImpostoFecombustiveis (

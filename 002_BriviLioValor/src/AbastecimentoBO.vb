@@ -1836,7 +1836,7 @@ Public Class AbastecimentoBO
         End If
         ' Records whose origin is Automacao may have no cash register. Every other origin
         ' needs CdCaixa, and both 0 and -1 count as unset.
-        If Me.TpOrigemRegistro <> Enumerador.ValorTpOrigemRegistro.Automacao Then
+        If Me.TpOrigemRegistro <> Enumerador.TpOrigemRegistro.Automacao Then
             If Me.CdCaixa = 0 Or Me.CdCaixa = -1 Then
                 LDadosValidacao.Add(New ExceptionValidacaoVO("CdCaixa", "Obrigatório na tabela Abastecimento"))
                 LFlagEstaInvalido = True
@@ -1848,7 +1848,7 @@ Public Class AbastecimentoBO
             ' the counter and the nozzle instead of the record id. This branch is taken even
             ' if other rules failed as well. The full list of failures still travels in
             ' LDadosValidacao.
-            If (Me.TpOrigemRegistro <> Enumerador.ValorTpOrigemRegistro.Automacao) _
+            If (Me.TpOrigemRegistro <> Enumerador.TpOrigemRegistro.Automacao) _
                 AndAlso (Me.CdCaixa = 0 Or Me.CdCaixa = -1) _
                 AndAlso Me.CdBico > 0 Then
                 Throw New ErroValidacaoException(String.Format("Erro na validação do Abastecimento do contador {0}",

@@ -23,7 +23,7 @@ Partial Public Class AlmoxarifadoBO
             Throw New Exception("Erro na consulta da Almoxarifado, não foi informado o código para pesquisa")
         End If
 
-        Dim dalAlmoxarifado As DAL.Interface.IAlmoxarifadoDAL = FabricaDeDados.FabricarAlmoxarifadoDAL()
+        Dim dalAlmoxarifado As IAlmoxarifadoDAL = FabricaDeDados.FabricarAlmoxarifadoDAL()
         Dim dtrAlmoxarifado As Data.Common.DbDataReader = Nothing
 
         Try
@@ -93,7 +93,7 @@ Partial Public Class AlmoxarifadoBO
             ElseIf Me.NoEdicaoObjeto = TipoEdicao.Alterar Then
                 Me._alterar()
             Else
-                Dim dalAlmoxarifado As DAL.Interface.IAlmoxarifadoDAL = FabricaDeDados.FabricarAlmoxarifadoDAL()
+                Dim dalAlmoxarifado As IAlmoxarifadoDAL = FabricaDeDados.FabricarAlmoxarifadoDAL()
 
                 If dalAlmoxarifado._existe(Me.BDados, Me.CdAlmoxarifado, Me.CdPessoaUsuaria) Then
                     Me._alterar()
@@ -111,7 +111,7 @@ Partial Public Class AlmoxarifadoBO
     ''' </summary>
     Friend Function _incluir() As Int32
         Try
-            Dim dalAlmoxarifado As DAL.Interface.IAlmoxarifadoDAL = FabricaDeDados.FabricarAlmoxarifadoDAL()
+            Dim dalAlmoxarifado As IAlmoxarifadoDAL = FabricaDeDados.FabricarAlmoxarifadoDAL()
 
             ' A zero code means none was given, so a new one is taken from the DAL before
             ' validating and inserting. A non-zero code is inserted as given.
@@ -136,7 +136,7 @@ Partial Public Class AlmoxarifadoBO
             ' The checksum check runs before the comparison query, so a stale object is
             ' rejected even when its values match the stored row.
             Me._validar()
-            Dim dalAlmoxarifado As DAL.Interface.IAlmoxarifadoDAL = FabricaDeDados.FabricarAlmoxarifadoDAL()
+            Dim dalAlmoxarifado As IAlmoxarifadoDAL = FabricaDeDados.FabricarAlmoxarifadoDAL()
 
             If Me._registroFoiAlterado Then
                 dalAlmoxarifado._alterar(Me.BDados, Me)
@@ -157,7 +157,7 @@ Partial Public Class AlmoxarifadoBO
     ''' </summary>
     Friend Sub _excluir()
         Try
-            Dim dalAlmoxarifado As DAL.Interface.IAlmoxarifadoDAL = FabricaDeDados.FabricarAlmoxarifadoDAL()
+            Dim dalAlmoxarifado As IAlmoxarifadoDAL = FabricaDeDados.FabricarAlmoxarifadoDAL()
 
             dalAlmoxarifado._excluir(Me.BDados, Me.CdAlmoxarifado, Me.CdPessoaUsuaria)
         Catch ex As Exception

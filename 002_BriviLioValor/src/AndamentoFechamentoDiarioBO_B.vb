@@ -24,7 +24,7 @@ Partial Public Class AndamentoFechamentoDiarioBO
             Throw New Exception("Erro na consulta da AndamentoFechamentoDiario, não foi informado o código para pesquisa")
         End If
 
-        Dim dalAndamentoFechamentoDiario As DAL.Interface.IAndamentoFechamentoDiarioDAL = FabricaDeDados.FabricarAndamentoFechamentoDiarioDAL()
+        Dim dalAndamentoFechamentoDiario As IAndamentoFechamentoDiarioDAL = FabricaDeDados.FabricarAndamentoFechamentoDiarioDAL()
         Dim dtrAndamentoFechamentoDiario As Data.Common.DbDataReader = Nothing
 
         Try
@@ -88,7 +88,7 @@ Partial Public Class AndamentoFechamentoDiarioBO
             ElseIf Me.NoEdicaoObjeto = TipoEdicao.Alterar Then
                 Me._alterar()
             Else
-                Dim dalAndamentoFechamentoDiario As DAL.Interface.IAndamentoFechamentoDiarioDAL = FabricaDeDados.FabricarAndamentoFechamentoDiarioDAL()
+                Dim dalAndamentoFechamentoDiario As IAndamentoFechamentoDiarioDAL = FabricaDeDados.FabricarAndamentoFechamentoDiarioDAL()
 
                 If dalAndamentoFechamentoDiario._existe(Me.BDados, Me.CdPessoaUsuaria, Me.NoSequencia) Then
                     Me._alterar()
@@ -106,7 +106,7 @@ Partial Public Class AndamentoFechamentoDiarioBO
     ''' </summary>
     Friend Function _incluir() As Int32
         Try
-            Dim dalAndamentoFechamentoDiario As DAL.Interface.IAndamentoFechamentoDiarioDAL = FabricaDeDados.FabricarAndamentoFechamentoDiarioDAL()
+            Dim dalAndamentoFechamentoDiario As IAndamentoFechamentoDiarioDAL = FabricaDeDados.FabricarAndamentoFechamentoDiarioDAL()
 
             ' No identifier is requested before inserting. CdPessoaUsuaria and NoSequencia are
             ' sent exactly as they are set.
@@ -125,7 +125,7 @@ Partial Public Class AndamentoFechamentoDiarioBO
             ' The checksum check runs before the comparison query, so a stale object is
             ' rejected even when its values match the stored row.
             Me._validar()
-            Dim dalAndamentoFechamentoDiario As DAL.Interface.IAndamentoFechamentoDiarioDAL = FabricaDeDados.FabricarAndamentoFechamentoDiarioDAL()
+            Dim dalAndamentoFechamentoDiario As IAndamentoFechamentoDiarioDAL = FabricaDeDados.FabricarAndamentoFechamentoDiarioDAL()
 
             ' When the stored row already holds these values, no write is made.
             If Me._registroFoiAlterado Then
@@ -142,7 +142,7 @@ Partial Public Class AndamentoFechamentoDiarioBO
     ''' </summary>
     Friend Sub _excluir()
         Try
-            Dim dalAndamentoFechamentoDiario As DAL.Interface.IAndamentoFechamentoDiarioDAL = FabricaDeDados.FabricarAndamentoFechamentoDiarioDAL()
+            Dim dalAndamentoFechamentoDiario As IAndamentoFechamentoDiarioDAL = FabricaDeDados.FabricarAndamentoFechamentoDiarioDAL()
 
             dalAndamentoFechamentoDiario._excluir(Me.BDados, Me.CdPessoaUsuaria, Me.NoSequencia)
         Catch ex As Exception

@@ -318,13 +318,13 @@ Public Class ArquivoPostoAKI
             If DsTipoCodigo = "DESCONTO" Then
                 Me._descontoFidelidadeAdministradoraBP().SalvarDescontoNotaSaidaPostoAki(Contexto.CdPessoaUsuaria, ProgramaFidelidadeAdministradora(0).CdProgramaFidelidadeAdministradora, _
                                                                                          DsCPF, 104, NoNota, VlTotal, VlDesconto, RetornoValidarCodigo(0).chaveAutenticacao, String.Empty, JsonConvert.SerializeObject(RetornoValidarCodigo), String.Empty, _
-                                                                                         Comum.Enumerador.Status.Finalizada)
+                                                                                         Comum.Enumerador.AndamentoDescontoFidelidadeAdministadora.Finalizado)
             ElseIf DsTipoCodigo = "PONTUACAO" Then
-                Me._AcumuloFidelidadeAdministradoraBP().SalvarAcumoloPostoAkiNotaSaida(Contexto.CdPessoaUsuaria, DsCPF, 104, NoNota, VlTotal, RetornoValidarCodigo(0).chaveAutenticacao, JsonConvert.SerializeObject(RetornoValidarCodigo), Comum.Enumerador.Status.Finalizada)
+                Me._AcumuloFidelidadeAdministradoraBP().SalvarAcumoloPostoAkiNotaSaida(Contexto.CdPessoaUsuaria, DsCPF, 104, NoNota, VlTotal, RetornoValidarCodigo(0).chaveAutenticacao, JsonConvert.SerializeObject(RetornoValidarCodigo), Comum.Enumerador.AndamentoAcumuloFidelidadeAdministadora.Finalizado)
             ElseIf DsTipoCodigo = "DESCONTO_PONTUACAO" Then
                 Me._descontoFidelidadeAdministradoraBP().SalvarDescontoNotaSaidaPostoAki(Contexto.CdPessoaUsuaria, ProgramaFidelidadeAdministradora(0).CdProgramaFidelidadeAdministradora, DsCPF, 104, NoNota, _
-                                                                                        VlTotal, VlDesconto, RetornoValidarCodigo(0).chaveAutenticacao, String.Empty, JsonConvert.SerializeObject(RetornoValidarCodigo), String.Empty, Comum.Enumerador.Status.Finalizada)
-                Me._AcumuloFidelidadeAdministradoraBP().SalvarAcumoloPostoAkiNotaSaida(Contexto.CdPessoaUsuaria, DsCPF, 104, NoNota, VlTotal, RetornoValidarCodigo(0).chaveAutenticacao, JsonConvert.SerializeObject(RetornoValidarCodigo), Comum.Enumerador.Status.Finalizada)
+                                                                                        VlTotal, VlDesconto, RetornoValidarCodigo(0).chaveAutenticacao, String.Empty, JsonConvert.SerializeObject(RetornoValidarCodigo), String.Empty, Comum.Enumerador.AndamentoDescontoFidelidadeAdministadora.Finalizado)
+                Me._AcumuloFidelidadeAdministradoraBP().SalvarAcumoloPostoAkiNotaSaida(Contexto.CdPessoaUsuaria, DsCPF, 104, NoNota, VlTotal, RetornoValidarCodigo(0).chaveAutenticacao, JsonConvert.SerializeObject(RetornoValidarCodigo), Comum.Enumerador.AndamentoAcumuloFidelidadeAdministadora.Finalizado)
             Else
                 ' This is raised inside the Try, so it reaches the Catch and, not matching the
                 ' price message, is rethrown.
@@ -413,12 +413,12 @@ Public Class ArquivoPostoAKI
         ' the service. An unknown type throws only after the service call has already been made.
         If DsTipoCodigo = "DESCONTO" Then
             Me._descontoFidelidadeAdministradoraBP().SalvarDescontoNotaSaidaPostoAki(Contexto.CdPessoaUsuaria, ProgramaFidelidadeAdministradora(0).CdProgramaFidelidadeAdministradora, _
-                                                                                     String.Empty, 104, NoNota, 0, 0, String.Empty, RetornoPosVenda(0).chaveAutenticacao, String.Empty, JsonConvert.SerializeObject(RetornoPosVenda), Enumerador.Status.CanceladaPosVenda)
+                                                                                     String.Empty, 104, NoNota, 0, 0, String.Empty, RetornoPosVenda(0).chaveAutenticacao, String.Empty, JsonConvert.SerializeObject(RetornoPosVenda), Enumerador.AndamentoDescontoFidelidadeAdministadora.Cancelado)
         ElseIf DsTipoCodigo = "PONTUACAO" Then
-            Me._AcumuloFidelidadeAdministradoraBP().SalvarAcumoloPostoAkiNotaSaida(Contexto.CdPessoaUsuaria, String.Empty, 104, NoNota, 0, RetornoPosVenda(0).chaveAutenticacao, JsonConvert.SerializeObject(RetornoPosVenda), Enumerador.Status.CanceladaPosVenda)
+            Me._AcumuloFidelidadeAdministradoraBP().SalvarAcumoloPostoAkiNotaSaida(Contexto.CdPessoaUsuaria, String.Empty, 104, NoNota, 0, RetornoPosVenda(0).chaveAutenticacao, JsonConvert.SerializeObject(RetornoPosVenda), Enumerador.AndamentoAcumuloFidelidadeAdministadora.Cancelado)
         ElseIf DsTipoCodigo = "DESCONTO_PONTUACAO" Then
-            Me._descontoFidelidadeAdministradoraBP().SalvarDescontoNotaSaidaPostoAki(Contexto.CdPessoaUsuaria, ProgramaFidelidadeAdministradora(0).CdProgramaFidelidadeAdministradora, String.Empty, 104, NoNota, 0, 0, String.Empty, RetornoPosVenda(0).chaveAutenticacao, String.Empty, JsonConvert.SerializeObject(RetornoPosVenda), Enumerador.Status.CanceladaPosVenda)
-            Me._AcumuloFidelidadeAdministradoraBP().SalvarAcumoloPostoAkiNotaSaida(Contexto.CdPessoaUsuaria, String.Empty, 104, NoNota, 0, RetornoPosVenda(0).chaveAutenticacao, JsonConvert.SerializeObject(RetornoPosVenda), Enumerador.Status.CanceladaPosVenda)
+            Me._descontoFidelidadeAdministradoraBP().SalvarDescontoNotaSaidaPostoAki(Contexto.CdPessoaUsuaria, ProgramaFidelidadeAdministradora(0).CdProgramaFidelidadeAdministradora, String.Empty, 104, NoNota, 0, 0, String.Empty, RetornoPosVenda(0).chaveAutenticacao, String.Empty, JsonConvert.SerializeObject(RetornoPosVenda), Enumerador.AndamentoDescontoFidelidadeAdministadora.Cancelado)
+            Me._AcumuloFidelidadeAdministradoraBP().SalvarAcumoloPostoAkiNotaSaida(Contexto.CdPessoaUsuaria, String.Empty, 104, NoNota, 0, RetornoPosVenda(0).chaveAutenticacao, JsonConvert.SerializeObject(RetornoPosVenda), Enumerador.AndamentoAcumuloFidelidadeAdministadora.Cancelado)
         Else
             Throw New Exception("O sistema não foi implementando para ter o tipo : " + DsTipoCodigo)
         End If
@@ -475,9 +475,9 @@ Public Class ArquivoPostoAKI
 
         SalvarArquivo("PDV\PostoAki\RetornoCancelarVenda", DescontoFidelidadeAdministradoraBO.CdDescontoFidelidadeAdministradora.ToString, RetornoValidarCodigo)
 
-        ' The local status becomes CanceladaPreVenda only after Enviar returns. If the call
+        ' The local status becomes Cancelado only after Enviar returns. If the call
         ' throws, the record stays as it was.
-        Me._descontoFidelidadeAdministradoraBP.SalvarCancelamentoPostoAki(Contexto.CdPessoaUsuaria, DescontoFidelidadeAdministradoraBO.CdDescontoFidelidadeAdministradora, Enumerador.Status.CanceladaPreVenda)
+        Me._descontoFidelidadeAdministradoraBP.SalvarCancelamentoPostoAki(Contexto.CdPessoaUsuaria, DescontoFidelidadeAdministradoraBO.CdDescontoFidelidadeAdministradora, Enumerador.AndamentoDescontoFidelidadeAdministadora.Cancelado)
 
         Return True
 

@@ -18,11 +18,11 @@ Partial Public Class AtualizacaoBP
     ''' used only for the progress event.
     ''' </summary>
     Private Function _receberAbastecimento(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
-        Dim AbastecimentoBO As Comum.BO.AbastecimentoBO = Nothing
+        Dim AbastecimentoBO As AbastecimentoBO = Nothing
         Try
-            Dim AbastecimentoBPServidor As New BriviLio.Valor.Comum.BP.AbastecimentoBP(Me.ServidorBDados, Me.usuarioVO)
-            Dim AbastecimentoBPLocal As New BriviLio.Valor.Comum.BP.AbastecimentoBP(Me.LocalBDados, Me.usuarioVO)
-            AbastecimentoBO = New BriviLio.Valor.Comum.BO.AbastecimentoBO(Me.LocalBDados)
+            Dim AbastecimentoBPServidor As New AbastecimentoBP(Me.ServidorBDados, Me.usuarioVO)
+            Dim AbastecimentoBPLocal As New AbastecimentoBP(Me.LocalBDados, Me.usuarioVO)
+            AbastecimentoBO = New AbastecimentoBO(Me.LocalBDados)
             ' DsChave holds the key fields joined by semicolons, in the order
             ' CdEmpresa;NuControleInterno. For example, "1;250" gives CdEmpresa "1" and
             ' NuControleInterno "250". Extra fields are ignored. A key with fewer fields throws
@@ -73,11 +73,11 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberAbastecimento, applied to AcertoAbastecimento.
     ''' </summary>
     Private Function _receberAcertoAbastecimento(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
-        Dim AcertoAbastecimentoBO As Comum.BO.AcertoAbastecimentoBO = Nothing
+        Dim AcertoAbastecimentoBO As AcertoAbastecimentoBO = Nothing
         Try
-            Dim AcertoAbastecimentoBPServidor As New BriviLio.Valor.Comum.BP.AcertoAbastecimentoBP(Me.ServidorBDados, Me.usuarioVO)
-            Dim AcertoAbastecimentoBPLocal As New BriviLio.Valor.Comum.BP.AcertoAbastecimentoBP(Me.LocalBDados, Me.usuarioVO)
-            AcertoAbastecimentoBO = New BriviLio.Valor.Comum.BO.AcertoAbastecimentoBO(Me.LocalBDados)
+            Dim AcertoAbastecimentoBPServidor As New AcertoAbastecimentoBP(Me.ServidorBDados, Me.usuarioVO)
+            Dim AcertoAbastecimentoBPLocal As New AcertoAbastecimentoBP(Me.LocalBDados, Me.usuarioVO)
+            AcertoAbastecimentoBO = New AcertoAbastecimentoBO(Me.LocalBDados)
             ' Key order is CdEmpresa;NuControleInterno. For example, "3;77" fetches company "3",
             ' control number "77".
             Dim strChave() As String = SincronizacaoBO.DsChave.Split(";")
@@ -105,11 +105,11 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberAbastecimento, applied to AcumuloFidelidadeAdministradora.
     ''' </summary>
     Private Function _receberAcumuloFidelidadeAdministradora(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
-        Dim AcumuloFidelidadeAdministradoraBO As Comum.BO.AcumuloFidelidadeAdministradoraBO = Nothing
+        Dim AcumuloFidelidadeAdministradoraBO As AcumuloFidelidadeAdministradoraBO = Nothing
         Try
-            Dim AcumuloFidelidadeAdministradoraBPServidor As New BriviLio.Valor.Comum.BP.AcumuloFidelidadeAdministradoraBP(Me.ServidorBDados, Me.usuarioVO)
-            Dim AcumuloFidelidadeAdministradoraBPLocal As New BriviLio.Valor.Comum.BP.AcumuloFidelidadeAdministradoraBP(Me.LocalBDados, Me.usuarioVO)
-            AcumuloFidelidadeAdministradoraBO = New BriviLio.Valor.Comum.BO.AcumuloFidelidadeAdministradoraBO(Me.LocalBDados)
+            Dim AcumuloFidelidadeAdministradoraBPServidor As New AcumuloFidelidadeAdministradoraBP(Me.ServidorBDados, Me.usuarioVO)
+            Dim AcumuloFidelidadeAdministradoraBPLocal As New AcumuloFidelidadeAdministradoraBP(Me.LocalBDados, Me.usuarioVO)
+            AcumuloFidelidadeAdministradoraBO = New AcumuloFidelidadeAdministradoraBO(Me.LocalBDados)
             ' Key order is CdEmpresa;CdAdministradora. Fewer than two fields makes this method
             ' return False.
             Dim strChave() As String = SincronizacaoBO.DsChave.Split(";")
@@ -137,11 +137,11 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberAbastecimento, applied to AcumuloFidelidadeAdministradoraAbastecimento.
     ''' </summary>
     Private Function _receberAcumuloFidelidadeAdministradoraAbastecimento(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
-        Dim AcumuloFidelidadeAdministradoraAbastecimentoBO As Comum.BO.AcumuloFidelidadeAdministradoraAbastecimentoBO = Nothing
+        Dim AcumuloFidelidadeAdministradoraAbastecimentoBO As AcumuloFidelidadeAdministradoraAbastecimentoBO = Nothing
         Try
-            Dim AcumuloFidelidadeAdministradoraAbastecimentoBPServidor As New BriviLio.Valor.Comum.BP.AcumuloFidelidadeAdministradoraAbastecimentoBP(Me.ServidorBDados, Me.usuarioVO)
-            Dim AcumuloFidelidadeAdministradoraAbastecimentoBPLocal As New BriviLio.Valor.Comum.BP.AcumuloFidelidadeAdministradoraAbastecimentoBP(Me.LocalBDados, Me.usuarioVO)
-            AcumuloFidelidadeAdministradoraAbastecimentoBO = New BriviLio.Valor.Comum.BO.AcumuloFidelidadeAdministradoraAbastecimentoBO(Me.LocalBDados)
+            Dim AcumuloFidelidadeAdministradoraAbastecimentoBPServidor As New AcumuloFidelidadeAdministradoraAbastecimentoBP(Me.ServidorBDados, Me.usuarioVO)
+            Dim AcumuloFidelidadeAdministradoraAbastecimentoBPLocal As New AcumuloFidelidadeAdministradoraAbastecimentoBP(Me.LocalBDados, Me.usuarioVO)
+            AcumuloFidelidadeAdministradoraAbastecimentoBO = New AcumuloFidelidadeAdministradoraAbastecimentoBO(Me.LocalBDados)
             ' Key order is CdEmpresa;CdAdministradora;NuControleInterno. For example, "1;4;250"
             ' gives three fields. A key with only two fields fails on strChave(2).
             Dim strChave() As String = SincronizacaoBO.DsChave.Split(";")
@@ -170,11 +170,11 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberAbastecimento, applied to AcumuloFidelidadeAdministradoraCupomFiscal.
     ''' </summary>
     Private Function _receberAcumuloFidelidadeAdministradoraCupomFiscal(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
-        Dim AcumuloFidelidadeAdministradoraCupomFiscalBO As Comum.BO.AcumuloFidelidadeAdministradoraCupomFiscalBO = Nothing
+        Dim AcumuloFidelidadeAdministradoraCupomFiscalBO As AcumuloFidelidadeAdministradoraCupomFiscalBO = Nothing
         Try
-            Dim AcumuloFidelidadeAdministradoraCupomFiscalBPServidor As New BriviLio.Valor.Comum.BP.AcumuloFidelidadeAdministradoraCupomFiscalBP(Me.ServidorBDados, Me.usuarioVO)
-            Dim AcumuloFidelidadeAdministradoraCupomFiscalBPLocal As New BriviLio.Valor.Comum.BP.AcumuloFidelidadeAdministradoraCupomFiscalBP(Me.LocalBDados, Me.usuarioVO)
-            AcumuloFidelidadeAdministradoraCupomFiscalBO = New BriviLio.Valor.Comum.BO.AcumuloFidelidadeAdministradoraCupomFiscalBO(Me.LocalBDados)
+            Dim AcumuloFidelidadeAdministradoraCupomFiscalBPServidor As New AcumuloFidelidadeAdministradoraCupomFiscalBP(Me.ServidorBDados, Me.usuarioVO)
+            Dim AcumuloFidelidadeAdministradoraCupomFiscalBPLocal As New AcumuloFidelidadeAdministradoraCupomFiscalBP(Me.LocalBDados, Me.usuarioVO)
+            AcumuloFidelidadeAdministradoraCupomFiscalBO = New AcumuloFidelidadeAdministradoraCupomFiscalBO(Me.LocalBDados)
             ' Five fields in the order
             ' CdEmpresa;CdAdministradora;DtCupomFiscal;CdEquipamento;NuCupomFiscal. DtCupomFiscal
             ' is passed on as the text from the key, unparsed, and none of its fields may contain
@@ -207,11 +207,11 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberAbastecimento, applied to AcumuloFidelidadeAdministradoraNotaSaida.
     ''' </summary>
     Private Function _receberAcumuloFidelidadeAdministradoraNotaSaida(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
-        Dim AcumuloFidelidadeAdministradoraNotaSaidaBO As Comum.BO.AcumuloFidelidadeAdministradoraNotaSaidaBO = Nothing
+        Dim AcumuloFidelidadeAdministradoraNotaSaidaBO As AcumuloFidelidadeAdministradoraNotaSaidaBO = Nothing
         Try
-            Dim AcumuloFidelidadeAdministradoraNotaSaidaBPServidor As New BriviLio.Valor.Comum.BP.AcumuloFidelidadeAdministradoraNotaSaidaBP(Me.ServidorBDados, Me.usuarioVO)
-            Dim AcumuloFidelidadeAdministradoraNotaSaidaBPLocal As New BriviLio.Valor.Comum.BP.AcumuloFidelidadeAdministradoraNotaSaidaBP(Me.LocalBDados, Me.usuarioVO)
-            AcumuloFidelidadeAdministradoraNotaSaidaBO = New BriviLio.Valor.Comum.BO.AcumuloFidelidadeAdministradoraNotaSaidaBO(Me.LocalBDados)
+            Dim AcumuloFidelidadeAdministradoraNotaSaidaBPServidor As New AcumuloFidelidadeAdministradoraNotaSaidaBP(Me.ServidorBDados, Me.usuarioVO)
+            Dim AcumuloFidelidadeAdministradoraNotaSaidaBPLocal As New AcumuloFidelidadeAdministradoraNotaSaidaBP(Me.LocalBDados, Me.usuarioVO)
+            AcumuloFidelidadeAdministradoraNotaSaidaBO = New AcumuloFidelidadeAdministradoraNotaSaidaBO(Me.LocalBDados)
             ' Four fields in the order CdEmpresa;CdAdministradora;TpNotaSaida;NuNotaSaida, all
             ' passed to _obter as strings.
             Dim strChave() As String = SincronizacaoBO.DsChave.Split(";")
@@ -241,11 +241,11 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberAbastecimento, applied to AdiantamentoCliente.
     ''' </summary>
     Private Function _receberAdiantamentoCliente(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
-        Dim AdiantamentoClienteBO As Comum.BO.AdiantamentoClienteBO = Nothing
+        Dim AdiantamentoClienteBO As AdiantamentoClienteBO = Nothing
         Try
-            Dim AdiantamentoClienteBPServidor As New BriviLio.Valor.Comum.BP.AdiantamentoClienteBP(Me.ServidorBDados, Me.usuarioVO)
-            Dim AdiantamentoClienteBPLocal As New BriviLio.Valor.Comum.BP.AdiantamentoClienteBP(Me.LocalBDados, Me.usuarioVO)
-            AdiantamentoClienteBO = New BriviLio.Valor.Comum.BO.AdiantamentoClienteBO(Me.LocalBDados)
+            Dim AdiantamentoClienteBPServidor As New AdiantamentoClienteBP(Me.ServidorBDados, Me.usuarioVO)
+            Dim AdiantamentoClienteBPLocal As New AdiantamentoClienteBP(Me.LocalBDados, Me.usuarioVO)
+            AdiantamentoClienteBO = New AdiantamentoClienteBO(Me.LocalBDados)
             ' Key order is CdEmpresa;CdAdiantamentoCliente.
             Dim strChave() As String = SincronizacaoBO.DsChave.Split(";")
             Dim CdEmpresa As String = strChave(0)
@@ -273,11 +273,11 @@ Partial Public Class AtualizacaoBP
     ''' own code alone.
     ''' </summary>
     Private Function _receberAdministradoraCartao(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
-        Dim AdministradoraCartaoBO As Comum.BO.AdministradoraCartaoBO = Nothing
+        Dim AdministradoraCartaoBO As AdministradoraCartaoBO = Nothing
         Try
-            Dim AdministradoraCartaoBPServidor As New BriviLio.Valor.Comum.BP.AdministradoraCartaoBP(Me.ServidorBDados, Me.usuarioVO)
-            Dim AdministradoraCartaoBPLocal As New BriviLio.Valor.Comum.BP.AdministradoraCartaoBP(Me.LocalBDados, Me.usuarioVO)
-            AdministradoraCartaoBO = New BriviLio.Valor.Comum.BO.AdministradoraCartaoBO(Me.LocalBDados)
+            Dim AdministradoraCartaoBPServidor As New AdministradoraCartaoBP(Me.ServidorBDados, Me.usuarioVO)
+            Dim AdministradoraCartaoBPLocal As New AdministradoraCartaoBP(Me.LocalBDados, Me.usuarioVO)
+            AdministradoraCartaoBO = New AdministradoraCartaoBO(Me.LocalBDados)
             ' Single-field key. A DsChave without a semicolon still yields one element, and
             ' anything after a first semicolon is ignored.
             Dim strChave() As String = SincronizacaoBO.DsChave.Split(";")
@@ -305,11 +305,11 @@ Partial Public Class AtualizacaoBP
     ''' key.
     ''' </summary>
     Private Function _receberAdministradoraCartaoEDI(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
-        Dim AdministradoraCartaoEDIBO As Comum.BO.AdministradoraCartaoEDIBO = Nothing
+        Dim AdministradoraCartaoEDIBO As AdministradoraCartaoEDIBO = Nothing
         Try
-            Dim AdministradoraCartaoEDIBPServidor As New BriviLio.Valor.Comum.BP.AdministradoraCartaoEDIBP(Me.ServidorBDados, Me.usuarioVO)
-            Dim AdministradoraCartaoEDIBPLocal As New BriviLio.Valor.Comum.BP.AdministradoraCartaoEDIBP(Me.LocalBDados, Me.usuarioVO)
-            AdministradoraCartaoEDIBO = New BriviLio.Valor.Comum.BO.AdministradoraCartaoEDIBO(Me.LocalBDados)
+            Dim AdministradoraCartaoEDIBPServidor As New AdministradoraCartaoEDIBP(Me.ServidorBDados, Me.usuarioVO)
+            Dim AdministradoraCartaoEDIBPLocal As New AdministradoraCartaoEDIBP(Me.LocalBDados, Me.usuarioVO)
+            AdministradoraCartaoEDIBO = New AdministradoraCartaoEDIBO(Me.LocalBDados)
             ' Only the text before the first semicolon is used as the code.
             Dim strChave() As String = SincronizacaoBO.DsChave.Split(";")
             Dim CdAdministradoraCartaoEDI As String = strChave(0)
@@ -336,11 +336,11 @@ Partial Public Class AtualizacaoBP
     ''' key.
     ''' </summary>
     Private Function _receberAdministradoraFidelidade(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
-        Dim AdministradoraFidelidadeBO As Comum.BO.AdministradoraFidelidadeBO = Nothing
+        Dim AdministradoraFidelidadeBO As AdministradoraFidelidadeBO = Nothing
         Try
-            Dim AdministradoraFidelidadeBPServidor As New BriviLio.Valor.Comum.BP.AdministradoraFidelidadeBP(Me.ServidorBDados, Me.usuarioVO)
-            Dim AdministradoraFidelidadeBPLocal As New BriviLio.Valor.Comum.BP.AdministradoraFidelidadeBP(Me.LocalBDados, Me.usuarioVO)
-            AdministradoraFidelidadeBO = New BriviLio.Valor.Comum.BO.AdministradoraFidelidadeBO(Me.LocalBDados)
+            Dim AdministradoraFidelidadeBPServidor As New AdministradoraFidelidadeBP(Me.ServidorBDados, Me.usuarioVO)
+            Dim AdministradoraFidelidadeBPLocal As New AdministradoraFidelidadeBP(Me.LocalBDados, Me.usuarioVO)
+            AdministradoraFidelidadeBO = New AdministradoraFidelidadeBO(Me.LocalBDados)
             ' Only the text before the first semicolon is used as the code.
             Dim strChave() As String = SincronizacaoBO.DsChave.Split(";")
             Dim CdAdministradoraFidelidade As String = strChave(0)
@@ -366,11 +366,11 @@ Partial Public Class AtualizacaoBP
     ''' Same flow as _receberAbastecimento, applied to AdministradoraTerminal.
     ''' </summary>
     Private Function _receberAdministradoraTerminal(ByVal SincronizacaoBO As BriviLio.Valor.SincronizacaoBO, ByVal QtTotalDeRegistro As Integer, ByVal QtRegistroProcessado As Integer) As Boolean
-        Dim AdministradoraTerminalBO As Comum.BO.AdministradoraTerminalBO = Nothing
+        Dim AdministradoraTerminalBO As AdministradoraTerminalBO = Nothing
         Try
-            Dim AdministradoraTerminalBPServidor As New BriviLio.Valor.Comum.BP.AdministradoraTerminalBP(Me.ServidorBDados, Me.usuarioVO)
-            Dim AdministradoraTerminalBPLocal As New BriviLio.Valor.Comum.BP.AdministradoraTerminalBP(Me.LocalBDados, Me.usuarioVO)
-            AdministradoraTerminalBO = New BriviLio.Valor.Comum.BO.AdministradoraTerminalBO(Me.LocalBDados)
+            Dim AdministradoraTerminalBPServidor As New AdministradoraTerminalBP(Me.ServidorBDados, Me.usuarioVO)
+            Dim AdministradoraTerminalBPLocal As New AdministradoraTerminalBP(Me.LocalBDados, Me.usuarioVO)
+            AdministradoraTerminalBO = New AdministradoraTerminalBO(Me.LocalBDados)
             ' Key order is CdEmpresa;CdAdministradoraTerminal. Fewer than two fields makes this
             ' method return False.
             Dim strChave() As String = SincronizacaoBO.DsChave.Split(";")

@@ -930,7 +930,7 @@ Public Class AutomacaoBombaBP
 
                         AutomacaoBombaBO._alterar()
 
-                        If Abastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.AutomacaoPodeCriarEssePedido Then
+                        If Abastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoOProximo Then
                             'Vou contabilizar apenas abastecimentos que serão incluido
                             AutomacaoBombaBO._incrementarContadorNaAutomacao()
                         End If
@@ -1131,7 +1131,7 @@ Public Class AutomacaoBombaBP
                         _bico()._alterar()
                         AutomacaoBombaBO._alterar()
                         Abastecimento._incluir()
-                        If Abastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.AutomacaoPodeCriarEssePedido Then
+                        If Abastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoOProximo Then
                             AutomacaoBombaBO._incrementarContadorNaAutomacao()
                         End If
                         '28/12/2016 
@@ -1710,7 +1710,7 @@ Public Class AutomacaoBombaBP
                         CartaoRfIdBO.CdPessoaUsuaria = Item.CdPessoaUsuaria
                         CartaoRfIdBO.DsIdentificadorCartao = Item.DsIdentificadorCartao
                         CartaoRfIdBO._consultar()
-                        If .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirNaAutomacao Then
+                        If .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirIdentificacaoNaAutomacao Then
                             RaiseEvent Andamento("Inicio da inclusão na automoção as " & Now & " Identificação RFID " + Item.DsIdentificadorCartao.ToString() + " de Etiqueta : " + CartaoRfIdBO.DsEtiqueta.ToString())
                             ResultadoIntegerVO = AutomacaoBombaBO._incluirIdentificadorDeFrentista(CartaoRfIdBO)
                             If ResultadoIntegerVO.DsResultadoErro <> String.Empty Then
@@ -1728,7 +1728,7 @@ Public Class AutomacaoBombaBP
                                 End With
                                 RaiseEvent Andamento("Inicio da inclusão na automoção as " & Now & " Identificação RFID " + Item.DsIdentificadorCartao.ToString() + " de Etiqueta : " + CartaoRfIdBO.DsEtiqueta.ToString() & " ,posição : " & ResultadoIntegerVO.NoResultado)
                             End If
-                        ElseIf .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirListaNegra Then
+                        ElseIf .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirIdentificacaoNaListaNegra Then
                             If IcReexcluiuTodoListaNegra = False Then
                                 '10/04/2018
                                 RaiseEvent Andamento("Inicio a exclusão de todas as identificações da lista negra na automação às " & Now)
@@ -1747,14 +1747,14 @@ Public Class AutomacaoBombaBP
                                 RaiseEvent Andamento(IcRetorno.DsResultadoErro)
                             End If
                             RaiseEvent Andamento("Conclui inclusão na lista negra as " & Now & " Identificação RFID " + Item.DsIdentificadorCartao.ToString() + " de Etiqueta : " + CartaoRfIdBO.DsEtiqueta.ToString())
-                        ElseIf .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.ExcluirDaListaNegra Then
+                        ElseIf .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.ExcluirIdentificacaoDaListaNegra Then
                             RaiseEvent Andamento("Inicio da exclusão da lista as " & Now & " Identificação RFID " + CartaoRfIdBO.DsIdentificadorCartao.ToString() + " de Etiqueta : " + CartaoRfIdBO.DsEtiqueta.ToString())
                             IcRetorno = AutomacaoBombaBO._excluirIdentificadorDaListaNegra(CartaoRfIdBO)
                             If IcRetorno.DsResultadoErro <> String.Empty Then
                                 RaiseEvent Andamento(IcRetorno.DsResultadoErro)
                             End If
                             RaiseEvent Andamento("Conclui a exclusão da lista negra as " & Now & " Identificação RFID " + Item.DsIdentificadorCartao.ToString() + " de Etiqueta : " + CartaoRfIdBO.DsEtiqueta.ToString())
-                        ElseIf .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.ExcluirDaAutomacao Then
+                        ElseIf .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.ExcluirIdentificacaoNaAutomacao Then
                             '10/04/2018
                             RaiseEvent Andamento("Inicio da exclusão da automoção as " & Now & " Identificação RFID " + Item.DsIdentificadorCartao.ToString() + " de Etiqueta : " + CartaoRfIdBO.DsEtiqueta.ToString() & " ,posição : " & CartaoRfIdBO.NoPosicaoRegistro)
                             MapeamentoIdentificacaoRFIDAutomacaoBO.Limpar()
@@ -1973,24 +1973,24 @@ Public Class AutomacaoBombaBP
         colAutomacaoBomba = _consultar()
         For Each Item As AutomacaoBombaBO In colAutomacaoBomba
             NoPosicaoRegistro = _mapeamentoIdentificacaoRFIDAutomacaoBP()._verificarSeIdentificacaoEstaSalvaNaAutomacao(Item.CdAutomacaoBomba, CdPessoaUsuaria, DsIdentificadorCartao)
-            If NoPosicaoRegistro = 0 AndAlso NoAndamentoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirNaAutomacao Then
+            If NoPosicaoRegistro = 0 AndAlso NoAndamentoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirIdentificacaoNaAutomacao Then
                 'NoPosicaoRegistro não tem nenhuma identificação então terei que adicionar na automação
                 With New TarefaIdentificacaoRFIDAutomacaoBO(BDados)
                     .CdPessoaUsuaria = CdPessoaUsuaria
                     .CdAutomacaoBomba = Item.CdAutomacaoBomba
                     .DsIdentificadorCartao = DsIdentificadorCartao
-                    .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirNaAutomacao
+                    .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirIdentificacaoNaAutomacao
                     .IcConcluido = False
                     ._incluir()
                 End With
-            ElseIf NoPosicaoRegistro = 0 AndAlso NoAndamentoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirListaNegra Then
+            ElseIf NoPosicaoRegistro = 0 AndAlso NoAndamentoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirIdentificacaoNaListaNegra Then
                 'Não tenho nenhuma identificação então terei que adicionar a identificação no leitor e na lista negra
                 'Lista Negra
                 With New TarefaIdentificacaoRFIDAutomacaoBO(BDados)
                     .CdPessoaUsuaria = CdPessoaUsuaria
                     .CdAutomacaoBomba = Item.CdAutomacaoBomba
                     .DsIdentificadorCartao = DsIdentificadorCartao
-                    .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirNaAutomacao
+                    .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirIdentificacaoNaAutomacao
                     .IcConcluido = False
                     ._incluir()
                 End With
@@ -1998,39 +1998,39 @@ Public Class AutomacaoBombaBP
                     .CdPessoaUsuaria = CdPessoaUsuaria
                     .CdAutomacaoBomba = Item.CdAutomacaoBomba
                     .DsIdentificadorCartao = DsIdentificadorCartao
-                    .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirListaNegra
+                    .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirIdentificacaoNaListaNegra
                     .IcConcluido = False
                     ._incluir()
                 End With
-            ElseIf NoPosicaoRegistro > 0 AndAlso NoAndamentoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirListaNegra Then
+            ElseIf NoPosicaoRegistro > 0 AndAlso NoAndamentoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirIdentificacaoNaListaNegra Then
                 'Lista Negra
                 With New TarefaIdentificacaoRFIDAutomacaoBO(BDados)
                     .CdPessoaUsuaria = CdPessoaUsuaria
                     .CdAutomacaoBomba = Item.CdAutomacaoBomba
                     .DsIdentificadorCartao = DsIdentificadorCartao
-                    .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirListaNegra
+                    .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirIdentificacaoNaListaNegra
                     .IcConcluido = False
                     ._incluir()
                 End With
-            ElseIf NoPosicaoRegistro > 0 AndAlso NoAndamentoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.ExcluirDaListaNegra Then
+            ElseIf NoPosicaoRegistro > 0 AndAlso NoAndamentoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.ExcluirIdentificacaoDaListaNegra Then
                 'Excluindo da lista Negra
                 With New TarefaIdentificacaoRFIDAutomacaoBO(BDados)
                     .CdPessoaUsuaria = CdPessoaUsuaria
                     .CdAutomacaoBomba = Item.CdAutomacaoBomba
                     .DsIdentificadorCartao = DsIdentificadorCartao
-                    .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.ExcluirDaListaNegra
+                    .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.ExcluirIdentificacaoDaListaNegra
                     .IcConcluido = False
                     ._incluir()
                 End With
-            ElseIf NoPosicaoRegistro > 0 AndAlso NoAndamentoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirNaAutomacao Then
+            ElseIf NoPosicaoRegistro > 0 AndAlso NoAndamentoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirIdentificacaoNaAutomacao Then
                 'A identificação já esta salva na automação
-            ElseIf NoPosicaoRegistro > 0 AndAlso NoAndamentoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.ExcluirDaAutomacao Then
+            ElseIf NoPosicaoRegistro > 0 AndAlso NoAndamentoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.ExcluirIdentificacaoNaAutomacao Then
                 'Excluindo da Automação
                 With New TarefaIdentificacaoRFIDAutomacaoBO(BDados)
                     .CdPessoaUsuaria = CdPessoaUsuaria
                     .CdAutomacaoBomba = Item.CdAutomacaoBomba
                     .DsIdentificadorCartao = DsIdentificadorCartao
-                    .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.ExcluirDaAutomacao
+                    .NoTarefa = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.ExcluirIdentificacaoNaAutomacao
                     .IcConcluido = False
                     ._incluir()
                 End With
@@ -2043,7 +2043,7 @@ Public Class AutomacaoBombaBP
         colCartoesQueDevemSerAdicionadosNaListaNegra = _cartaoRfIdBP()._consultarCartoesQueSeraoIncluidosNaListaNegra(CdPessoaUsuaria)
         For Each CartaoRfIdBO As CartaoRfIdBO In colCartoesQueDevemSerAdicionadosNaListaNegra
             With CartaoRfIdBO
-                _cartaoRfIdBP()._incluirTarefaIdentificacaoRFIDAutomacao(CartaoRfIdBO, Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirListaNegra)
+                _cartaoRfIdBP()._incluirTarefaIdentificacaoRFIDAutomacao(CartaoRfIdBO, Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirIdentificacaoNaListaNegra)
             End With
         Next
 

@@ -395,7 +395,7 @@ Public Class AutomacaoCBC06
         With boAbastecimento
 
             'O sistema é preparado para receber somente pedidos de abastecimentos mannuais
-            .TpOrigemRegistro = TipoOrigemRegistroAbastecimento.MANUAL
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Digitado
 
 
             ' The character at 18 sets the scale of both the amount (1-6) and the volume (7-12).
@@ -571,7 +571,7 @@ Public Class AutomacaoCBC06
 
         With boAbastecimento
             'O sistema é preparado para receber somente pedidos de abastecimentos mannuais
-            .TpOrigemRegistro = TipoOrigemRegistroAbastecimento.MANUAL
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Digitado
 
 
             If strDaAutomacao.Substring(18, 1) = "A" Then
@@ -717,7 +717,7 @@ Public Class AutomacaoCBC06
 
         With boAbastecimento
             'O sistema é preparado para receber somente pedidos de abastecimentos mannuais
-            .TpOrigemRegistro = TipoOrigemRegistroAbastecimento.MANUAL
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Digitado
 
 
             If strDaAutomacao.Substring(19, 1) = "A" Then
@@ -862,7 +862,7 @@ Public Class AutomacaoCBC06
 
         With boAbastecimento
             'O sistema é preparado para receber somente pedidos de abastecimentos mannuais
-            .TpOrigemRegistro = TipoOrigemRegistroAbastecimento.MANUAL
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Digitado
 
 
             If strDaAutomacao.Substring(18, 1) = "A" Then

@@ -346,7 +346,7 @@ Public Class AutomacaoCBC06Identifid
             ' F and B by 1000, 5 by 10. For the volume: A and B divide by 100, E and F by 1000, 5
             ' by 10. For the price code: 3 divides by 1000, 2 by 100, 1 by 10000. Any other code
             ' character leaves that field unassigned.
-            .TpOrigemRegistro = Enumerador.OrigemDoRegistro.AutomacaoBomba
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao
             'posição total D8,D7,D6,D5,D4,D3, algumas vezes o retorno tem o ponto e outras não
             If strDaAutomacao.Substring(18, 1) = "A" Then
                 .VlTotal = Decimal.Parse(strDaAutomacao.Substring(1, 6)) / 100
@@ -394,7 +394,7 @@ Public Class AutomacaoCBC06Identifid
             ' In FISICO mode the litres are the pump's own volume and the total is recomputed from
             ' it. In any other mode the litres are total / price rounded to five places, and a
             ' zero price gives zero litres.
-            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidadeAbastecida.FISICO Then
+            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = Convert.ToDouble(VlLitrosTemp)
                 .VlTotal = System.Math.Round(VlLitrosTemp * .VlPreco, 2)
             Else
@@ -486,7 +486,7 @@ Public Class AutomacaoCBC06Identifid
 
         Dim VlLitrosTemp As Decimal
         With objAbastecimento
-            .TpOrigemRegistro = Enumerador.OrigemDoRegistro.AutomacaoBomba
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao
             'posição total D8,D7,D6,D5,D4,D3, algumas vezes o retorno tem o ponto e outras não
             If strDaAutomacao.Substring(19, 1) = "A" Then
                 .VlTotal = Decimal.Parse(strDaAutomacao.Substring(2, 6)) / 100
@@ -527,7 +527,7 @@ Public Class AutomacaoCBC06Identifid
                 objAbastecimento.VlTotal = System.Math.Round(VlLitrosTemp * .VlPreco, 2)
             End If
 
-            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidadeAbastecida.FISICO Then
+            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = Convert.ToDouble(VlLitrosTemp)
                 .VlTotal = System.Math.Round(VlLitrosTemp * .VlPreco, 2)
             Else
@@ -599,7 +599,7 @@ Public Class AutomacaoCBC06Identifid
 
         Dim VlLitrosTemp As Decimal
         With objAbastecimento
-            .TpOrigemRegistro = Enumerador.OrigemDoRegistro.AutomacaoBomba
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao
             'posição total D8,D7,D6,D5,D4,D3, algumas vezes o retorno tem o ponto e outras não
             If strDaAutomacao.Substring(18, 1) = "A" Then
                 .VlTotal = Decimal.Parse(strDaAutomacao.Substring(1, 6)) / 100
@@ -639,7 +639,7 @@ Public Class AutomacaoCBC06Identifid
                 objAbastecimento.VlTotal = System.Math.Round(VlLitrosTemp * .VlPreco, 2)
             End If
 
-            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidadeAbastecida.FISICO Then
+            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = Convert.ToDouble(VlLitrosTemp)
                 .VlTotal = System.Math.Round(VlLitrosTemp * .VlPreco, 2)
             Else
@@ -1818,12 +1818,12 @@ Public Class AutomacaoCBC06Identifid
                 Throw New System.Exception("Não foi possivel encontrar o tanque para o bico : " & objAbastecimento.CdBico.ToString & " , Contadodor : " & contadorApi.ToString & " , " & strDaAutomacao.ToString)
             End If
 
-            ' SIM marks a record that was fetched by counter number rather than by the plain
+            ' FoiPedidoPorNumero marks a record that was fetched by counter number rather than by the plain
             ' next-record request.
             If FornecerStringDeComandoParaLerArrecadacao_atualizarContador Then
-                objAbastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.Sim_Nao.SIM
+                objAbastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoPorNumero
             Else
-                objAbastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.Sim_Nao.NAO
+                objAbastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoOProximo
             End If
         End If
 

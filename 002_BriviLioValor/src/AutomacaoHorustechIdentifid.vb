@@ -380,7 +380,7 @@ Public Class AutomacaoHorustechIdentifid
         End If
 
         With abastecimento
-            .TpOrigemRegistro = TipoRegistro.Automacao
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao
 
             'o valor total da transação esta na 2ª posição na string 
             'o primeiro caracter referencia o valor
@@ -426,7 +426,7 @@ Public Class AutomacaoHorustechIdentifid
             'caso seja a quantidade de litros abastecido é a mesmo da automação 
             'agora se for a valor a bomba já grava a quantidade certa de acordo com o valor
 
-            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = ModoEncontrarQuantidade.PorQuantidade Then
+            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = Convert.ToDouble(vlRetorno)
                 .VlTotal = Math.Round((vlRetorno) * .VlPreco, 2)
             Else
@@ -507,7 +507,7 @@ Public Class AutomacaoHorustechIdentifid
         End If
         With abastecimento
 
-            .TpOrigemRegistro = TipoRegistro.Automacao
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao
 
             'o valor total da transação esta na 2ª posição na string 
             'o primeiro caracter referencia o valor
@@ -551,7 +551,7 @@ Public Class AutomacaoHorustechIdentifid
             'verifica se a automação é do tipo venda por quantidade
             'caso seja a quantidade de litros abastecido é a mesmo da automação 
             'agora se for a valor a bomba já grava a quantidade certa de acordo com o valor
-            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = ModoEncontrarQuantidade.PorQuantidade Then
+            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = Convert.ToDouble(vlRetorno)
                 .VlTotal = Math.Round((vlRetorno) * .VlPreco, 2)
             Else
@@ -626,7 +626,7 @@ Public Class AutomacaoHorustechIdentifid
             ' Each scaling digit gives the number of decimal places. For example, total digits
             ' "012345" with "2" at index 36 become 123.45. A digit outside the listed ones leaves
             ' the value at 0.
-            .TpOrigemRegistro = TipoRegistro.Automacao
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao
 
             'o primeiro caracter referencia o valor
             If strDaAutomacao.Substring(36, 1) = "6" Then
@@ -683,7 +683,7 @@ Public Class AutomacaoHorustechIdentifid
             'verifica se a automação é do tipo venda por quantidade
             'caso seja a quantidade de litros abastecido é a mesmo da automação 
             'agora se for a valor a bomba já grava a quantidade certa de acordo com o valor
-            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = ModoEncontrarQuantidade.PorQuantidade Then
+            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = Convert.ToDouble(vlRetorno)
                 .VlTotal = Math.Round((vlRetorno) * .VlPreco, 2)
             Else

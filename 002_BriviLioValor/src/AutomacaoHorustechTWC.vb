@@ -304,7 +304,7 @@ Public Class AutomacaoHorustechTWC
                 Throw New Exception("Verifica se o registro e valido (atraves do check sum) posição (120,2)  o valor calculado é : " & DsCheck & " e o valor esperado é : " & strDaAutomacao.Substring(120, 2) & " ,string de retorno : " & strDaAutomacao)
             Else
                 With AbastecimentoBO
-                    .TpOrigemRegistro = Comum.Enumerador.TipoOrigemRegistro.toAutomacao
+                    .TpOrigemRegistro = Comum.Enumerador.TpOrigemRegistro.Automacao
                     ' Character 29 sets the decimal places of the total. Example "012345" with
                     ' "A" gives 123.45. An unlisted code leaves VlTotal at zero, and the step
                     ' after the volume is parsed then rebuilds it from volume times price.
@@ -1388,9 +1388,9 @@ Public Class AutomacaoHorustechTWC
             ' Records obtained through the "&LC" request are tagged differently from the
             ' normal sequential read.
             If IcMudouContador = True Then
-                AbastecimentoBO.FlTipoPedidoFeitoAutomacao = Enumerador.TipoPedidoFeitoAutomacao.PegarAbastecimentoQueNaoEstaCathead
+                AbastecimentoBO.FlTipoPedidoFeitoAutomacao = Enumerador.TipoPedidoFeitoAutomacao.FoiPedidoPorNumero
             Else
-                AbastecimentoBO.FlTipoPedidoFeitoAutomacao = Enumerador.TipoPedidoFeitoAutomacao.ObterAbastecimentoNormal
+                AbastecimentoBO.FlTipoPedidoFeitoAutomacao = Enumerador.TipoPedidoFeitoAutomacao.FoiPedidoOProximo
             End If
         End If
 

@@ -1253,7 +1253,7 @@ Public Class BicoDALSqlServer
         Dim cmdCommand As SqlCommand
         Dim rdrDataReader As SqlDataReader
 
-        strSQL = _obterBicosQueDeveraoSerBloqueadosSQL()
+        strSQL = BicoDALSQL._obterBicosQueDeveraoSerBloqueadosSQL()
 
         cmdCommand = New SqlCommand(strSQL, BDados.Conexao)
 
@@ -1289,7 +1289,7 @@ Public Class BicoDALSqlServer
         Dim cmdCommand As SqlCommand
         Dim rdrDataReader As SqlDataReader
 
-        strSQL = _obterBicosQueDeveraoSerLiberadosSQL()
+        strSQL = BicoDALSQL._obterBicosQueDeveraoSerLiberadosSQL()
 
         cmdCommand = New SqlCommand(strSQL, BDados.Conexao)
 
@@ -1327,7 +1327,7 @@ Public Class BicoDALSqlServer
                                              ByRef IcBloqueadoPorFaltaDeCaixa As Boolean) Implements IBicoDAL._atualizarIcBloqueadoPorFaltaDeCaixa
         Dim strSQL As String
         Dim cmdCommand As SqlCommand
-        strSQL = _atualizarIcBloqueadoPorFaltaDeCaixaSQL()
+        strSQL = BicoDALSQL._atualizarIcBloqueadoPorFaltaDeCaixaSQL()
 
         cmdCommand = New SqlCommand(strSQL, BDados.Conexao)
 
@@ -1736,7 +1736,7 @@ Public Class BicoDALSqlServer
         Dim strSQL As String
         Dim cmdCommand As SqlCommand
 
-        strSQL = _alterarPrecoBicoSQL()
+        strSQL = BicoDALSQL._alterarPrecoBicoSQL()
 
         cmdCommand = New SqlCommand(strSQL, BDados.Conexao)
         Dim NoSequencia As Integer = 0
@@ -1768,7 +1768,7 @@ Public Class BicoDALSqlServer
         Dim strSQL As String
         Dim cmdCommand As SqlCommand
 
-        strSQL = _atribuirSequenciaDeEncerranteAoBicoSQL()
+        strSQL = BicoDALSQL._atribuirSequenciaDeEncerranteAoBicoSQL()
 
         cmdCommand = New SqlCommand(strSQL, BDados.Conexao)
         Dim NoSequencia As Integer = 0
@@ -1799,7 +1799,7 @@ Public Class BicoDALSqlServer
         Dim strSQL As String
         Dim cmdCommand As SqlCommand
 
-        strSQL = _atualizarBicoComQuebraContinuidadeEncerrantesSQL(CdPessoaUsuaria)
+        strSQL = BicoDALSQL._atualizarBicoComQuebraContinuidadeEncerrantesSQL(CdPessoaUsuaria)
 
         cmdCommand = New SqlCommand(strSQL, BDados.Conexao)
 
@@ -1826,7 +1826,7 @@ Public Class BicoDALSqlServer
         Dim strSQL As String
         Dim cmdCommand As SqlCommand
 
-        strSQL = _reenviarPrecoParaBicosSQL(CdPessoaUsuaria)
+        strSQL = BicoDALSQL._reenviarPrecoParaBicosSQL(CdPessoaUsuaria)
 
         cmdCommand = New SqlCommand(strSQL, BDados.Conexao)
 
@@ -1851,7 +1851,7 @@ Public Class BicoDALSqlServer
         Dim strSQL As String
         Dim cmdCommand As SqlCommand
 
-        strSQL = _enviarPrecoParaBicosSQL()
+        strSQL = BicoDALSQL._enviarPrecoParaBicosSQL()
 
         cmdCommand = New SqlCommand(strSQL, BDados.Conexao)
 
@@ -1882,7 +1882,7 @@ Public Class BicoDALSqlServer
         Dim strSQL As String
         Dim cmdCommand As SqlCommand
 
-        strSQL = _atualizarResponsabilidadesSQL(CdPessoaUsuaria, CdBico, CdCaixa)
+        strSQL = BicoDALSQL._atualizarResponsabilidadesSQL(CdPessoaUsuaria, CdBico, CdCaixa)
 
         cmdCommand = New SqlCommand(strSQL, BDados.Conexao)
 
@@ -1920,7 +1920,7 @@ Public Class BicoDALSqlServer
         Dim strSQL As String
         Dim cmdCommand As SqlCommand
 
-        strSQL = _obterUltimoCaixaQueAssumiuResponsabilidadeSQL(CdPessoaUsuaria, CdBico, CdCaixaAtual)
+        strSQL = BicoDALSQL._obterUltimoCaixaQueAssumiuResponsabilidadeSQL(CdPessoaUsuaria, CdBico, CdCaixaAtual)
 
         cmdCommand = New SqlCommand(strSQL, BDados.Conexao)
 
@@ -1956,7 +1956,7 @@ Public Class BicoDALSqlServer
         Dim strSQL As String
         Dim cmdCommand As SqlCommand
 
-        strSQL = _ObterUltimoEncerranteEletronicoSQL(CdPessoaUsuaria, DeEnderecoLogicoBico)
+        strSQL = BicoDALSQL._ObterUltimoEncerranteEletronicoSQL(CdPessoaUsuaria, DeEnderecoLogicoBico)
         cmdCommand = New SqlCommand(strSQL, BDados.Conexao)
 
         With cmdCommand

@@ -1240,9 +1240,9 @@ Public Class BoletoBP
                     .VlPagamentos = Math.Round((VlPago + VlTarifaCobrada) - (VlJuros + VlMulta), 3)
                     .VlSaldo = Math.Round(.VlDebito - .VlPagamentos, 3)
                     If .VlSaldo = 0 Then
-                        .NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.Pago
+                        .NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.Liquidado
                     ElseIf .VlSaldo < .VlDebito Then
-                        .NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.ParcialReceber
+                        .NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.PagoParcialmente
                     Else
                         .NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.Pendente
                     End If
@@ -1266,7 +1266,7 @@ Public Class BoletoBP
                             .CdBancoRec = CdBanco
                             .CdAgenciaRec = CdAgencia
                             .CdContaRec = CdConta
-                            .TpDocDebito = Comum.Enumerador.TipoDocumento.ContaAReceber
+                            .TpDocDebito = Comum.Enumerador.TipoDocumentoDebito.RecebimentoDeConta
                             .CdFuncionario = Contexto.CdFuncionario
                             .DtRecebimento = Date.Now.Date
                             .DtLancamento = Date.Now.Date

@@ -2160,12 +2160,12 @@ End Sub
       .cCT = Me.NocCT
       .NumeroCTe = Me.NoCTe
       .DataHoraEmissao = Me.HrEmissao
-    ' Contingency selects the SVC-AN emission type. The same IcContingencia flag is passed to
+    ' Contingency selects the SVC-SP emission type, the service ValorCTe.WS sends to. The same IcContingencia flag is passed to
     ' Enviar and to every later query, so they all address the same service.
     If IcContingencia = True Then
-      .TipoEmissao = ValorCTe.XML.TCTeInfCteIdeTpEmis.ContingenciaSVCAN
+      .TipoEmissao = ValorCTe.XML.TCTeInfCteIdeTpEmis.SVCSP
     Else
-      .TipoEmissao = ValorCTe.XML.TCTeInfCteIdeTpEmis.teNormal
+      .TipoEmissao = ValorCTe.XML.TCTeInfCteIdeTpEmis.Normal
     End If
       .CodigoMunicipioEmissao = Pessoa._cidadeBO.CdCidadeIBGE
       .DescricaoMunicipioEmissao = Pessoa._cidadeBO.NmCidade.Trim
@@ -2978,7 +2978,7 @@ End Sub
     If Me._verificaVersaoDoArquvivo(System.AppDomain.CurrentDomain.BaseDirectory + "ArquivosPAF-ECF.txt") Then
       Throw New Exception("A versão do ArquivosPAF-ECF.txt esta diferente do sistema da Nota Fiscal, entre em contato com suporte técnico")
     End If
-    Dim Md5 As String = "MD-5: " & MD5.ObterMD5DeArquivo(System.AppDomain.CurrentDomain.BaseDirectory + "ArquivosPAF-ECF.txt")
+    Dim Md5 As String = "MD-5: " & MD5DeArquivo.GerarMD5DoAquivo(System.AppDomain.CurrentDomain.BaseDirectory + "ArquivosPAF-ECF.txt")
     Return Md5
   End Function
 

@@ -148,7 +148,7 @@ Partial Public Class CaixaBP
                         .CdPessoaUsuaria = CdPessoaUsuaria
                         .NoTransacaoTEF = Constantes.vazio_Zero
                         .NmRede = LogNtkPosWebBO.CARDNAMENomeDoCartaoOuEmissor
-                        .NoOrigemTransacao = OrigemTransacaoTEF.ORIGEM_DESCONHECIDA
+                        .NoOrigemTransacao = OrigemTransacaoTEF.Indefinido
                         .NoTransacao = LogNtkPosWebBO.AUTEXTREFIdentificadorTransacaoExclusivoAdquirente
                         .DsAutorizacao = LogNtkPosWebBO.AUTHCODECodigoDeAutorizacao
                         ' DATETIME is read as a string: four digits of year, then two each of
@@ -185,7 +185,7 @@ Partial Public Class CaixaBP
                         ' TOTAMNT is in cents, for example 1250 becomes 12.50.
                         .VlTransacao = Math.Round(New Decimal(LogNtkPosWebBO.TOTAMNTValorFinalTransacao) / 100, 2)
                         .NoTipoTransacao = LogNtkPosWebBO.OPERATIONTransacaoRealizada
-                        .NoAndamentoTransacaoTEF = AndamentoTransacaoTEF.TRANSACAO_TEF_DECLARADA_EM_PDV
+                        .NoAndamentoTransacaoTEF = AndamentoTransacaoTEF.ConfirmadaPDV
                         .NoRecebimento = NoRecebimento
                         NoTransacaoTEF = ._incluir()
                     End With
@@ -376,7 +376,7 @@ Partial Public Class CaixaBP
                     ._consultar()
                     .NmRede = LogSitefPosBO.REDEAUT
                     .NmBandeira = LogSitefPosBO.BANDEIRA
-                    .NoOrigemTransacao = OrigemTransacaoTEF.ORIGEM_DESCONHECIDA
+                    .NoOrigemTransacao = OrigemTransacaoTEF.Indefinido
                     .NoTransacao = LogSitefPosBO.NSUHOST
                     If LogSitefPosBO.CODAUTORIZACAO IsNot Nothing Then
                         .DsAutorizacao = LogSitefPosBO.CODAUTORIZACAO
@@ -424,7 +424,7 @@ Partial Public Class CaixaBP
                     End If
                     .VlTransacao = Math.Round(LogSitefPosBO.VALOR / 100, 2)
                     .NoTipoTransacao = 1
-                    .NoAndamentoTransacaoTEF = AndamentoTransacaoTEF.TRANSACAO_TEF_DECLARADA_EM_PDV
+                    .NoAndamentoTransacaoTEF = AndamentoTransacaoTEF.ConfirmadaPDV
                     .NoRecebimento = NoRecebimento
                     .CdAbastecimento = CdAbastecimento
                     .CdCaixa = CdCaixa

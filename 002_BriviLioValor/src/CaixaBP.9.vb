@@ -68,7 +68,7 @@ Partial Public Class CaixaBP
 
                 ' Every transaction that passes through here is marked as dedicated TEF
                 ' origin.
-                .NoOrigemTransacao = OrigemTransacaoTEF.TEFDedicado
+                .NoOrigemTransacao = OrigemTransacaoTEF.SiTefPos
                 .NoTransacao = LogSitefPosBO.NSUHOST
 
                 ' When the log has no authorization code, the code already stored on the TEF
@@ -113,7 +113,7 @@ Partial Public Class CaixaBP
                 ' The transaction type is always set to 1, and the transaction is marked as
                 ' completed.
                 .NoTipoTransacao = 1
-                .NoAndamentoTransacaoTEF = AndamentoTransacaoTEF.Efetivado
+                .NoAndamentoTransacaoTEF = AndamentoTransacaoTEF.Concluída
                 ' These lines tie the TEF record to the receipt, fueling and cash session
                 ' taken from TransacaoTEF.
                 .NoRecebimento = TransacaoTEF.NoRecebimento

@@ -139,8 +139,8 @@ Partial Friend Class CaixaDALSQL
         ' The enum values are written into the SQL as integer literals, not parameters. These two
         ' lines use Append, so both conditions end up on one line. The leading spaces keep the
         ' number from running into "Or", and the AppendLine after them closes the line.
-        sql.Append("           And (TransacaoTEF.No_AndamentoTransacaoTEF =").Append(CInt(AndamentoTransacaoTEFENUM._Aprovada))
-        sql.Append("                Or TransacaoTEF.No_AndamentoTransacaoTEF =").Append(CInt(AndamentoTransacaoTEFENUM._Paga_Parcialmente)).Append(")")
+        sql.Append("           And (TransacaoTEF.No_AndamentoTransacaoTEF =").Append(CInt(Enumerador.AndamentoTransacaoTEF.ConfirmadaPDV))
+        sql.Append("                Or TransacaoTEF.No_AndamentoTransacaoTEF =").Append(CInt(Enumerador.AndamentoTransacaoTEF.ConfirmadaADM)).Append(")")
         sql.AppendLine("")
         Return sql.ToString
     End Function

@@ -226,7 +226,7 @@ Partial Friend Class CaixaDALSQL
         _stbComando.AppendLine("         AND Convert(Date,Caixa.Dt_Abertura) <= @DtAbastecimento")
         ' The situation is written into the SQL text rather than passed as a parameter, so
         ' changing the enumerator value changes what this query filters on.
-        _stbComando.Append("         AND Caixa.Cd_Situacao =").Append(Enumeradores.enmCaixaSituacao.Aberto)
+        _stbComando.Append("         AND Caixa.Cd_Situacao =").Append(Enumerador.SituacaoCaixa.Aberto)
         ' Append above leaves the line open, so this empty AppendLine ends it. Without it, ORDER
         ' BY would be glued straight onto the situation value and the statement would not parse.
         _stbComando.AppendLine("")
@@ -252,7 +252,7 @@ Partial Friend Class CaixaDALSQL
         _stbComando.AppendLine("         AND Caixa.Cd_Caixa = @Cd_Caixa")
         ' An empty result means the shift either does not exist for this user or is not in the
         ' Aberto situation. The query does not tell the two apart.
-        _stbComando.Append("         AND Caixa.Cd_Situacao =").Append(Enumeradores.enmCaixaSituacao.Aberto)
+        _stbComando.Append("         AND Caixa.Cd_Situacao =").Append(Enumerador.SituacaoCaixa.Aberto)
 
         Return _stbComando.ToString
     End Function
@@ -314,8 +314,8 @@ Partial Friend Class CaixaDALSQL
         ' The parentheses keep both situations inside the date filter. AND binds tighter than OR,
         ' so without them every Encerrado shift from any date would be returned. The value is
         ' appended after the line break, which SQL reads as ordinary whitespace.
-        _stbComando.AppendLine("       And (Cd_Situacao =").Append(Enumeradores.enmCaixaSituacao.Aberto)
-        _stbComando.AppendLine("       Or Cd_Situacao =").Append(Enumeradores.enmCaixaSituacao.Encerrado).Append(")")
+        _stbComando.AppendLine("       And (Cd_Situacao =").Append(Enumerador.SituacaoCaixa.Aberto)
+        _stbComando.AppendLine("       Or Cd_Situacao =").Append(Enumerador.SituacaoCaixa.Encerrado).Append(")")
 
         Return _stbComando.ToString
     End Function

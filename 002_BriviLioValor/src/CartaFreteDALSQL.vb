@@ -917,7 +917,7 @@ Friend Class CartaFreteDALSQL
         Sql.AppendLine("WHERE    CF.Cd_PessoaUsuaria = " & CdPessoaUsuaria)
         ' Only received letters not yet tied to a receivable are offered for billing.
         ' _alterarCartaFreteParaFaturadoSQL is what moves them out of this set.
-        Sql.AppendLine("         And CF.No_SituacaoCartaFrete = " & CartaFreteStatus.DocumentoRecebido)
+        Sql.AppendLine("         And CF.No_SituacaoCartaFrete = " & Enumerador.SituacaoCartaFrete.DocumentoRecebido)
         Sql.AppendLine("         And CF.Cd_ContaAReceber Is NULL")
         Sql.AppendLine("         And CF.Cd_Cliente = " & CdCliente)
         ' Both dates must be set for the range to apply; with only one set, no date filter is
@@ -944,7 +944,7 @@ Friend Class CartaFreteDALSQL
 
         Sql.AppendLine("")
         Sql.AppendLine("UPDATE CartaFrete")
-        Sql.AppendLine("SET    No_SituacaoCartaFrete = " & CartaFreteStatus.Faturado)
+        Sql.AppendLine("SET    No_SituacaoCartaFrete = " & Enumerador.SituacaoCartaFrete.Faturado)
         Sql.AppendLine("      ,Cd_ContaAReceber = " & CdContaAReceber)
         Sql.AppendLine("WHERE  Cd_PessoaUsuaria = " & CdPessoaUsuaria)
         ' An empty or all-blank DsListCartaFrete yields "IN ()", which SQL Server rejects.
@@ -979,7 +979,7 @@ Friend Class CartaFreteDALSQL
 
         Sql.AppendLine("")
         Sql.AppendLine("UPDATE CartaFrete")
-        Sql.AppendLine("SET    No_SituacaoCartaFrete = " & CartaFreteStatus.DocumentoRecebido)
+        Sql.AppendLine("SET    No_SituacaoCartaFrete = " & Enumerador.SituacaoCartaFrete.DocumentoRecebido)
         Sql.AppendLine("      ,Cd_ContaAReceber = NULL")
         Sql.AppendLine("WHERE  Cd_PessoaUsuaria = " & CdPessoaUsuaria)
         Sql.AppendLine("       And Cd_ContaAReceber = " & CdContaAReceber)

@@ -557,7 +557,7 @@ Public Class CartaoDALSqlServer
     ''' values set. _incluir fills them by these exact names, and a name missing here makes the
     ''' Parameters indexer throw.
     ''' </summary>
-    Private Function _consultarComandoIncluir(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Shared Function _consultarComandoIncluir(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim SQLQuery As String = CartaoDALSQL._consultarSQLInsert()
         Dim Comando As New SqlClient.SqlCommand(SQLQuery, conexao)
 
@@ -586,7 +586,7 @@ Public Class CartaoDALSqlServer
     ''' Same parameter set as the insert. These names and the ones used in _alterar must match the
     ''' placeholders of the update text.
     ''' </summary>
-    Private Function _consultarComandoAtualizar(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Shared Function _consultarComandoAtualizar(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim SQLQuery As String = CartaoDALSQL._consultarSQLUpdate()
         Dim Comando As New SqlClient.SqlCommand(SQLQuery, conexao)
 
@@ -611,7 +611,7 @@ Public Class CartaoDALSqlServer
     ''' <summary>
     ''' Declares the three key parameters of the delete; their values are bound in _excluir.
     ''' </summary>
-    Private Function _consultarComandoExcluir(ByRef conexao As System.Data.Common.DbConnection, ByRef CdCartao As System.Int32, ByRef CdPessoaUsuaria As System.Int32, ByRef CdTipoCartao As System.Int32) As System.Data.Common.DbCommand
+    Private Shared Function _consultarComandoExcluir(ByRef conexao As System.Data.Common.DbConnection, ByRef CdCartao As System.Int32, ByRef CdPessoaUsuaria As System.Int32, ByRef CdTipoCartao As System.Int32) As System.Data.Common.DbCommand
 
         Dim SQLQuery As String = CartaoDALSQL._consultarSQLDelete()
         Dim Comando As New SqlClient.SqlCommand(SQLQuery, conexao)
@@ -633,7 +633,7 @@ Public Class CartaoDALSqlServer
     ''' Declares the key parameters of the per-record checksum command;
     ''' _atualizarCheckSumDeRegistroPAF sets their values by these names.
     ''' </summary>
-    Private Function _obterComandoCheckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Shared Function _obterComandoCheckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim SQLQuery As String = CartaoDALSQL._selectUpDateCheckSumDeRegistroPAFSQL
         Dim Comando As New SqlClient.SqlCommand(SQLQuery, conexao)
 
@@ -648,7 +648,7 @@ Public Class CartaoDALSqlServer
     ''' <summary>
     ''' This command declares no parameters, so its SQL text must not reference any.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Shared Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim SQLQuery As String = CartaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

@@ -967,11 +967,11 @@ Public Class CartaoRfIdBP
         If NoTarefaIdentificacaoRFIDAutomacao > 0 Then
             _automacaoBombaBP._IncluirTarefaIdentificacaoRFIDAutomacao(CartaoRfIdBO.CdPessoaUsuaria, CartaoRfIdBO.DsIdentificadorCartao, NoTarefaIdentificacaoRFIDAutomacao)
         Else
-            If CartaoRfIdBO.NoTipoIdentificacao = Enumerador.TipoIdentificacaoAutomacao.Etiqueta_Veiculo OrElse CartaoRfIdBO.NoTipoIdentificacao = Enumerador.TipoIdentificacaoAutomacao.Etiqueta_Inmetro Then
-                NoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.ExcluirIdentificacaoRFIDAutomacao
+            If CartaoRfIdBO.NoTipoIdentificacao = Enumerador.NoTipoIdentificacaoRfid.ClienteFidelidade OrElse CartaoRfIdBO.NoTipoIdentificacao = Enumerador.NoTipoIdentificacaoRfid.Afericao Then
+                NoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.ExcluirIdentificacaoNaAutomacao
                 _automacaoBombaBP._IncluirTarefaIdentificacaoRFIDAutomacao(CartaoRfIdBO.CdPessoaUsuaria, CartaoRfIdBO.DsIdentificadorCartao, NoTarefaIdentificacaoRFIDAutomacao)
-            ElseIf CartaoRfIdBO.NoTipoIdentificacao = Enumerador.TipoIdentificacaoAutomacao.Identificacao_Frentista_RFID_Uso_Geral_Cartao_MifareUltraLightEv1Internacional OrElse CartaoRfIdBO.NoTipoIdentificacao = Enumerador.TipoIdentificacaoAutomacao.Identificacao_Frentista_RFID_Uso_Geral_Cartao_HID_ProximityCard Then
-                NoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirIdentificacaoRFIDAutomacaoGERAL
+            ElseIf CartaoRfIdBO.NoTipoIdentificacao = Enumerador.NoTipoIdentificacaoRfid.Frentista Then
+                NoTarefaIdentificacaoRFIDAutomacao = Enumerador.NoAndamentoTarefaIdentificacaoRFIDAutomacao.IncluirIdentificacaoNaAutomacao
                 _automacaoBombaBP._IncluirTarefaIdentificacaoRFIDAutomacao(CartaoRfIdBO.CdPessoaUsuaria, CartaoRfIdBO.DsIdentificadorCartao, NoTarefaIdentificacaoRFIDAutomacao)
             End If
 

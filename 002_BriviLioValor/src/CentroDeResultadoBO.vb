@@ -307,7 +307,7 @@ Public Class CentroDeResultadoBO
         ' the edit is rejected as out of date.
         If Me.NoEdicaoObjeto = BriviLio.Valor.Comum.Enumerador.TipoEdicao.Alterar Then
             If dalKardex._obterNoCheckSum(Me.BDados, Me.CdCentroDeResultado, Me.CdPessoaUsuaria) <> Me.NoCheckSum Then
-                erros.Add(New ExceptionValidacaoVO(NameOf(KardexBO.CKardex), "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
+                erros.Add(New ExceptionValidacaoVO(NameOf(KardexBO.CdKardex), "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
                 temErro = True
             End If
         End If

@@ -78,7 +78,7 @@ Public Class CondicaoDeUsoCorrecaoCteBP
     ''' business object bound to this instance's BDados.
     ''' </summary>
     Public Function Consultar(Optional ByVal CdCondecaoDeUsoCorrecaoCte As Integer = 0, Optional ByVal CdPessoaUsuaria As Integer = 0) As List(Of CondicaoDeUsoCorrecaoCteBO)
-        Dim iCondicaoDeUsoCorrecaoCteDAL As ICondicaoDeUsoCorrecaoCteDAL = Comum.FabricaDeDados.FabricarCondicaoDeUsoCorrecaoCteDAL
+        Dim iCondicaoDeUsoCorrecaoCteDAL As ICondicaoDeUsoCorrecaoCteDAL = FabricaDeDados.FabricarCondicaoDeUsoCorrecaoCteDAL
         Dim defaultReader As DbDataReader = Nothing
         Dim listaCondicaoDeUsoCorrecaoCteBO As New List(Of CondicaoDeUsoCorrecaoCteBO)
         Try
@@ -154,7 +154,7 @@ Public Class CondicaoDeUsoCorrecaoCteBP
             Throw New Exception("Erro na consulta da CondicaoDeUsoCorrecaoCte, não foi informado o código para pesquisa")
         End If
 
-        Dim iCondicaoDeUsoCorrecaoCteDAL As ICondicaoDeUsoCorrecaoCteDAL = Comum.FabricaDeDados.FabricarCondicaoDeUsoCorrecaoCteDAL
+        Dim iCondicaoDeUsoCorrecaoCteDAL As ICondicaoDeUsoCorrecaoCteDAL = FabricaDeDados.FabricarCondicaoDeUsoCorrecaoCteDAL
         Dim oCondicaoDeUsoCorrecaoCteBO As CondicaoDeUsoCorrecaoCteBO = Nothing
         Dim defaultReader As DbDataReader
         Try
@@ -218,7 +218,7 @@ Public Class CondicaoDeUsoCorrecaoCteBP
     ''' inside its own transaction. The reader is still closed here.
     ''' </summary>
     Friend Function _consultar(Optional ByVal CdCondecaoDeUsoCorrecaoCte As Integer = 0, Optional ByVal CdPessoaUsuaria As Integer = 0) As List(Of CondicaoDeUsoCorrecaoCteBO)
-        Dim iCondicaoDeUsoCorrecaoCteDAL As ICondicaoDeUsoCorrecaoCteDAL = Comum.FabricaDeDados.FabricarCondicaoDeUsoCorrecaoCteDAL
+        Dim iCondicaoDeUsoCorrecaoCteDAL As ICondicaoDeUsoCorrecaoCteDAL = FabricaDeDados.FabricarCondicaoDeUsoCorrecaoCteDAL
         Dim defaultReader As DbDataReader = Nothing
         Dim listaCondicaoDeUsoCorrecaoCteBO As New List(Of CondicaoDeUsoCorrecaoCteBO)
         Try
@@ -285,7 +285,7 @@ Public Class CondicaoDeUsoCorrecaoCteBP
             Throw New Exception("Erro na consulta da CondicaoDeUsoCorrecaoCte, não foi informado o código para pesquisa")
         End If
 
-        Dim iCondicaoDeUsoCorrecaoCteDAL As ICondicaoDeUsoCorrecaoCteDAL = Comum.FabricaDeDados.FabricarCondicaoDeUsoCorrecaoCteDAL
+        Dim iCondicaoDeUsoCorrecaoCteDAL As ICondicaoDeUsoCorrecaoCteDAL = FabricaDeDados.FabricarCondicaoDeUsoCorrecaoCteDAL
         Dim oCondicaoDeUsoCorrecaoCteBO As CondicaoDeUsoCorrecaoCteBO = Nothing
         Dim defaultReader As DbDataReader
         Try

@@ -20,23 +20,23 @@ Public Class ConsumoComandaEletronicaBP
 
         Select Case NoModuloSistema
             Case Enumerador.ModuloSistema.Auditoria
-                Me._BDados = New BancoDeDados(ModuloSistema:=Enumerador.ModuloSistema.Auditoria, BDadosNome:="")
+                Me._BDados = New BancoDeDados(NoModuloSistema:=Enumerador.ModuloSistema.Auditoria, DsConexao:="")
             Case Enumerador.ModuloSistema.Estoque
-                Me._BDados = New BancoDeDados(ModuloSistema:=Enumerador.ModuloSistema.Estoque, BDadosNome:="")
+                Me._BDados = New BancoDeDados(NoModuloSistema:=Enumerador.ModuloSistema.Estoque, DsConexao:="")
             Case Enumerador.ModuloSistema.Financeiro
-                Me._BDados = New BancoDeDados(ModuloSistema:=Enumerador.ModuloSistema.Financeiro, BDadosNome:="")
+                Me._BDados = New BancoDeDados(NoModuloSistema:=Enumerador.ModuloSistema.Financeiro, DsConexao:="")
             Case Enumerador.ModuloSistema.Contabil
-                Me._BDados = New BancoDeDados(ModuloSistema:=Enumerador.ModuloSistema.Contabil, BDadosNome:="")
+                Me._BDados = New BancoDeDados(NoModuloSistema:=Enumerador.ModuloSistema.Contabil, DsConexao:="")
             Case Enumerador.ModuloSistema.Fiscal
-                Me._BDados = New BancoDeDados(ModuloSistema:=Enumerador.ModuloSistema.Fiscal, BDadosNome:="")
+                Me._BDados = New BancoDeDados(NoModuloSistema:=Enumerador.ModuloSistema.Fiscal, DsConexao:="")
             Case Enumerador.ModuloSistema.Geral
-                Me._BDados = New BancoDeDados(ModuloSistema:=Enumerador.ModuloSistema.Geral, BDadosNome:="")
+                Me._BDados = New BancoDeDados(NoModuloSistema:=Enumerador.ModuloSistema.Geral, DsConexao:="")
             Case Enumerador.ModuloSistema.DataWarehouser
-                Me._BDados = New BancoDeDados(ModuloSistema:=Enumerador.ModuloSistema.DataWarehouser, BDadosNome:="")
+                Me._BDados = New BancoDeDados(NoModuloSistema:=Enumerador.ModuloSistema.DataWarehouser, DsConexao:="")
             Case Enumerador.ModuloSistema.TI
-                Me._BDados = New BancoDeDados(ModuloSistema:=Enumerador.ModuloSistema.TI, BDadosNome:="")
+                Me._BDados = New BancoDeDados(NoModuloSistema:=Enumerador.ModuloSistema.TI, DsConexao:="")
             Case Enumerador.ModuloSistema.PontoDeVenda
-                Me._BDados = New BancoDeDados(ModuloSistema:=Enumerador.ModuloSistema.PontoDeVenda, BDadosNome:="")
+                Me._BDados = New BancoDeDados(NoModuloSistema:=Enumerador.ModuloSistema.PontoDeVenda, DsConexao:="")
 
         End Select
         Me._usuarioVO = UsuarioVO

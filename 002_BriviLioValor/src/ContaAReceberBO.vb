@@ -1957,17 +1957,17 @@ Public Class ContaAReceberBO
         'valida credito pessoa
         If VlSaldo = 0 Then
             ' The situation is derived from the balance alone. With VlDebito 100, a VlSaldo of 0
-            ' gives ParcelaPaga and 40 gives Abatimento. A VlSaldo of 100, of more than 100, or of
-            ' any negative amount gives ParcelaAberto.
-            NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.ParcelaPaga
+            ' gives Liquidado and 40 gives PagoParcialmente. A VlSaldo of 100, of more than 100, or of
+            ' any negative amount gives Pendente.
+            NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.Liquidado
         ElseIf VlSaldo > 0 AndAlso VlSaldo < VlDebito Then
-            NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.Abatimento
+            NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.PagoParcialmente
         Else
-            NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.ParcelaAberto
+            NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.Pendente
         End If
 
         ' A paid installment never keeps a credit-block date.
-        If NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.ParcelaPaga Then
+        If NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.Liquidado Then
             DtBloqueioCredito = Nothing
 
         Else

@@ -888,13 +888,13 @@ Public Class CorrecaoCteBO
           ' The environment follows the machine name: a fixed set of names goes to homologation
           ' and every other name goes to production.
           If My.Computer.Name = "estacao1.example" Then
-            TpAmb = BriviLio.ValorCTe.TipoAmbiente.taHomologacao
+            TpAmb = BriviLio.ValorCTe.TipoAmbiente.Homologacao
           ElseIf My.Computer.Name.Length < 8 Then
-            TpAmb = BriviLio.ValorCTe.TipoAmbiente.taProducao
+            TpAmb = BriviLio.ValorCTe.TipoAmbiente.Producao
           ElseIf My.Computer.Name = "estacao2.example" OrElse My.Computer.Name = "estacao3.example" OrElse My.Computer.Name.Substring(0, 8) = "estacao4.example" OrElse My.Computer.Name = "estacao5.example" OrElse My.Computer.Name = "estacao6.example" Then
-            TpAmb = BriviLio.ValorCTe.TipoAmbiente.taHomologacao
+            TpAmb = BriviLio.ValorCTe.TipoAmbiente.Homologacao
           Else
-            TpAmb = BriviLio.ValorCTe.TipoAmbiente.taProducao
+            TpAmb = BriviLio.ValorCTe.TipoAmbiente.Producao
           End If
 
           ' The user company's person, city and state must all resolve. Each missing link throws
@@ -930,7 +930,7 @@ Public Class CorrecaoCteBO
                Pessoa.CdCgcCpf.Replace(".", "").Replace("/", "").Replace("-", ""),
                Me._obterCTeBO(False).DsChaveCTe,
                Eventos,
-               IIf(TpAmb = BriviLio.ValorCTe.TipoAmbiente.taProducao, BriviLio.ValorCTe.XML.TAmb.Producao, BriviLio.ValorCTe.XML.TAmb.Homologacao),
+               IIf(TpAmb = BriviLio.ValorCTe.TipoAmbiente.Producao, BriviLio.ValorCTe.XML.TAmb.Item1, BriviLio.ValorCTe.XML.TAmb.Item2),
                Me.NoSequencialCorrecao,
                Contexto.CertificadoBO.DsCertificado)
           ' The event is written to local storage before it is sent, so it is kept even when

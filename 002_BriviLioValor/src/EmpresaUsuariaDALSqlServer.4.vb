@@ -482,7 +482,7 @@ Partial Public Class EmpresaUsuariaDALSqlServer : Implements IEmpresaUsuariaDAL
     ''' </summary>
     Private Function _consultarIntegracaoAserco(ByRef BDados As BancoDeDados, ByVal CdPessoaUsuaria As Integer, DtInicio As Date, DtFinal As Date) As Common.DbDataReader Implements IEmpresaUsuariaDAL._consultarIntegracaoAserco
         Dim strSQL As String
-        strSQL = EmpresaUsuariaDALSQL._consultarIntegracaoAsercoSQL()
+        strSQL = EmpresaUsuariaDALSQL._consultarIntegracaoFenlezoSQL()
         Dim Comm As SqlCommand = New SqlCommand(strSQL, BDados.Conexao)
 
         With Comm

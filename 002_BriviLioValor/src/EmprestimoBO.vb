@@ -384,7 +384,7 @@ Private _BDados as BancoDeDados
             Dim Leitor As Common.DbDataReader = Nothing
 
             Try
-                Leitor = EmprestimoDAL._consultar(BDados, TipoConsulta.NaoInformado, Me.CdEmprestimo, Me.CdPessoaUsuaria, Date.MinValue, Date.MinValue, Date.MinValue, Date.MinValue, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, "")
+                Leitor = EmprestimoDAL._consultar(BDados, Constantes.CdInexistente, Me.CdEmprestimo, Me.CdPessoaUsuaria, Date.MinValue, Date.MinValue, Date.MinValue, Date.MinValue, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, "")
                 ' Only the first row is read. If there is none, the fields keep their previous
                 ' values.
                 If Leitor.Read Then

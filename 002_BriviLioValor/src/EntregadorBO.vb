@@ -621,7 +621,7 @@ Public Class EntregadorBO
             Throw New Exception("Erro na consulta da Entregador, não foi informado o código para pesquisa")
         End If
 
-        Dim iDAL As IEntregadorDAL = BriviLio.Valor.DAL.FabricaDeDados.FabricarEntregadorDAL()
+        Dim iDAL As IEntregadorDAL = FabricaDeDados.FabricarEntregadorDAL()
 
         Dim dr As System.Data.Common.DbDataReader = Nothing
 
@@ -867,7 +867,7 @@ Public Class EntregadorBO
             ElseIf NoEdicaoObjeto = Comum.Enumerador.TipoEdicao.EmAlteracao Then
                  _alterar()        
             Else            
-                Dim iDAL As IEntregadorDAL = BriviLio.Valor.DAL.FabricaDeDados.FabricarEntregadorDAL()        
+                Dim iDAL As IEntregadorDAL = FabricaDeDados.FabricarEntregadorDAL()        
                 If iDAL._existe(BDados, CdEntregador, CdPessoaUsuaria) Then
                     _alterar()
                 Else
@@ -890,7 +890,7 @@ Public Class EntregadorBO
 
         Try
 
-            Dim iDAL As IEntregadorDAL = BriviLio.Valor.DAL.FabricaDeDados.FabricarEntregadorDAL()
+            Dim iDAL As IEntregadorDAL = FabricaDeDados.FabricarEntregadorDAL()
 
             CdEntregador = CdPessoa
             If CdEntregador = 0 Then
@@ -937,7 +937,7 @@ Public Class EntregadorBO
 
             _validar()
 
-            Dim iDAL As IEntregadorDAL = BriviLio.Valor.DAL.FabricaDeDados.FabricarEntregadorDAL()
+            Dim iDAL As IEntregadorDAL = FabricaDeDados.FabricarEntregadorDAL()
 
             ' Nothing is written unless _registroFoiAlterado reports a difference from the stored
             ' row. The person row is written before the courier row.
@@ -958,7 +958,7 @@ Public Class EntregadorBO
 
         Try
 
-            Dim iDAL As IEntregadorDAL = BriviLio.Valor.DAL.FabricaDeDados.FabricarEntregadorDAL()
+            Dim iDAL As IEntregadorDAL = FabricaDeDados.FabricarEntregadorDAL()
 
             iDAL._excluir(BDados, CdEntregador , CdPessoaUsuaria)
 
@@ -1062,7 +1062,7 @@ Public Class EntregadorBO
     ''' </summary>
     Private Sub _validar()
 
-	    Dim iDAL As IEntregadorDAL = BriviLio.Valor.DAL.FabricaDeDados.FabricarEntregadorDAL()
+	    Dim iDAL As IEntregadorDAL = FabricaDeDados.FabricarEntregadorDAL()
 
 	    Dim Erros As List(Of ExceptionValidacaoVO) = New List(Of ExceptionValidacaoVO)
 	    Dim TeveErro As Boolean = False

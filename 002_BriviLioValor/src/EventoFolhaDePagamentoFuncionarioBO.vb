@@ -607,7 +607,7 @@ Public Class EventoFolhaDePagamentoFuncionarioBO
 			' The type code is held as text on the loaded event and converted to Integer here; a
 			' non-numeric value throws an InvalidCastException.
 			Dim NoTipoEventoFolhaDePagamento As Integer = _obterEventoFolhaDePagamento().NoTipoEventoFolhaDePagamento
-			If NoTipoEventoFolhaDePagamento = Comum.Enumerador.TipoEventoFolhaDePagamento.desconto Then
+			If NoTipoEventoFolhaDePagamento = Comum.Enumerador.TipoEventoFolhaDePagamento.EstornoDeDespesa Then
 				' A discount must be strictly negative; zero is rejected as well as positive
 				' values, e.g. -150.00 passes and 0.00 fails.
 				If VlEvento >= 0.00 Then
@@ -624,7 +624,7 @@ Public Class EventoFolhaDePagamentoFuncionarioBO
 
 			' A credit must point to a receivable; every other type must carry a managerial
 			' account instead.
-			If NoTipoEventoFolhaDePagamento = Comum.Enumerador.TipoEventoFolhaDePagamento.credito Then
+			If NoTipoEventoFolhaDePagamento = Comum.Enumerador.TipoEventoFolhaDePagamento.RecebimentoDeConta Then
 				If CdContaAReceber = Nothing Then
 					ListaDeExcecoesValidacao.Add(New ExceptionValidacaoVO("CdContaAReceber", "Obrigatório CdContaAReceber"))
 					TeveErros = True
@@ -667,7 +667,7 @@ Public Class EventoFolhaDePagamentoFuncionarioBO
 	Friend Sub _baixarContaAReceberNaExclusao(IcSincronizando As Boolean)
 		' Only credit events touch a receivable; the account is reopened before its receipt is
 		' deleted.
-		If NoTipoEventoFolhaDePagamento = Comum.Enumerador.TipoEventoFolhaDePagamento.credito Then
+		If NoTipoEventoFolhaDePagamento = Comum.Enumerador.TipoEventoFolhaDePagamento.RecebimentoDeConta Then
 			_alterarContaAReceber(CdPessoaUsuaria, CdContaAReceber)
 			_excluirRecebimento(CdPessoaUsuaria, NoRecebimento)
 		End If
@@ -685,9 +685,9 @@ Public Class EventoFolhaDePagamentoFuncionarioBO
 			' remain: 3 receipts counted, deleting one leaves 2, giving ParcialPago. With one or
 			' none the account goes back to unpaid and its balance is reset to the full debit.
 			If qtPagamentos > 1 Then
-				.NoSituacaoPagamento = Comum.Enumerador.SituacaoContaAReceberPagar.ParcialPago
+				.NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.PagoParcialmente
 			Else
-				.NoSituacaoPagamento = Comum.Enumerador.SituacaoContaAReceberPagar.NaoPago
+				.NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.Pendente
 				.VlSaldo = .VlDebito
 			End If
 			.VlPagamentos = 0

@@ -375,7 +375,7 @@ Public Class EventoFolhaDePagamentoFuncionarioBP
 #Region "Metodos Privados"
     Private Function _acessoPermitido(ByVal dsMetodo As String) As Boolean
         Dim acessoPermitido As Boolean = False
-        Dim oUsuarioBO As BriviLio.Valor.UsuarioBO = Controlador.Contexto._obterUsuario(usuarioVO, BDados)
+        Dim oUsuarioBO As BriviLio.Valor.UsuarioBO = Contexto._obterUsuario(usuarioVO, BDados)
         Select Case dsMetodo
             Case "Consultar"
                 acessoPermitido = True

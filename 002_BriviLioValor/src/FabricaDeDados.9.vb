@@ -198,7 +198,7 @@ Partial Public Class FabricaDeDados
         ' The whole configuration must sit on one encrypted line. Later lines are never read.
         Dim LinhaEncriptada As String = _lerLinhaArquivoTexto(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\" + NomeArquivoConfig.ToString())
 
-        Dim LinhaDesencriptada As String = Cripto.DesCriptografar(LinhaEncriptada, "CHAVE_CRIPTOGRAFIA")
+        Dim LinhaDesencriptada As String = Comum.Seguranca.Cripto.DesCriptografar(LinhaEncriptada, "CHAVE_CRIPTOGRAFIA")
         ' With CRLF separators each entry after the first starts with LF, which is stripped item
         ' by item below.
         Dim DsConexoes() As String = LinhaDesencriptada.Split(Chr(13))

@@ -150,7 +150,7 @@ Public Class FiltroRelatorioBO
         End If
 
         Dim FiltroRelatorioDAL As IFiltroRelatorioDAL = FabricaDeDados.FabricarFiltroRelatorioDAL
-        Dim FiltroRelatorio As Common.Database.DbDataReader = Nothing
+        Dim FiltroRelatorio As Common.DbDataReader = Nothing
         Try
 
             FiltroRelatorio = FiltroRelatorioDAL._consultar(BDados,Me.CdFiltroRelatorio,"","")

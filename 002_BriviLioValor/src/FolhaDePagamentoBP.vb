@@ -570,7 +570,7 @@ Public Class FolhaDePagamentoBP
                 _atualizarFolhaDePagamento(Me.BDados, CdPessoaUsuaria, CdFolhaDePagamento, CdFuncionario, BriviLio.Valor.Comum.PrimeiroUltimoDiaDoMes.ObterPrimeiroDiaDoMes.UltimoDataDoMes(NoAnoReferencia, NoMesReferencia))
                 _atualizarStatusFolhaDePagamentoSql(Me.BDados, CdPessoaUsuaria, CdFolhaDePagamento, False)
 
-                If NoTipoEventoFolhaDePagamento = BancoDeDados.Enumerador.TipoEventoFolhaDePagamento.DiferencaCaixa Then
+                If NoTipoEventoFolhaDePagamento = Enumerador.TipoEventoFolhaDePagamento.DiferencaDeCaixa Then
                     _caixaBP._atualizaCaixaComFolhaDePagamento(CdPessoaUsuaria, CdFuncionario, CdFolhaDePagamento, NoAnoReferencia, NoMesReferencia)
                 End If
 

@@ -65,7 +65,7 @@ Public Class HorarioTrabalhoBP
 	''' <param name="CdHorarioTrabalho">Código do HorarioTrabalho</param>
 	Public Function Consultar(Optional ByVal CdHorarioTrabalho As Integer = Nothing,
 							  Optional ByVal CdPessoaUsuaria As Integer = Nothing) As List(Of HorarioTrabalhoBO)
-		Dim IHorarioTrabalhoDAL As IHorarioTrabalhoDAL = DAL.FabricaDeDados.FabricarHorarioTrabalhoDAL()
+		Dim IHorarioTrabalhoDAL As IHorarioTrabalhoDAL = FabricaDeDados.FabricarHorarioTrabalhoDAL()
 		Dim RsHorarioTrabalho As Data.Common.DbDataReader = Nothing
 		Dim ListaHorarioTrabalho As List(Of HorarioTrabalhoBO) = New List(Of HorarioTrabalhoBO)
 
@@ -166,7 +166,7 @@ Public Class HorarioTrabalhoBP
 			Throw New Exception("Erro na consulta da HorarioTrabalho, não foi informado o código para pesquisa")
 		End If
 
-		Dim IHorarioTrabalhoDAL As IHorarioTrabalhoDAL = DAL.FabricaDeDados.FabricarHorarioTrabalhoDAL()
+		Dim IHorarioTrabalhoDAL As IHorarioTrabalhoDAL = FabricaDeDados.FabricarHorarioTrabalhoDAL()
 		Dim RsHorarioTrabalho As Data.Common.DbDataReader = Nothing
 		Dim HorarioTrabalhoBO As HorarioTrabalhoBO = Nothing
 		Try
@@ -267,7 +267,7 @@ Public Class HorarioTrabalhoBP
 	''' <param name="CdHorarioTrabalho">Código do HorarioTrabalho</param>
 	Friend Function _consultar(Optional ByVal CdHorarioTrabalho As Integer = Nothing,
 							   Optional ByVal CdPessoaUsuaria As Integer = Nothing) As List(Of HorarioTrabalhoBO)
-		Dim IHorarioTrabalhoDAL As IHorarioTrabalhoDAL = DAL.FabricaDeDados.FabricarHorarioTrabalhoDAL()
+		Dim IHorarioTrabalhoDAL As IHorarioTrabalhoDAL = FabricaDeDados.FabricarHorarioTrabalhoDAL()
 		Dim RsHorarioTrabalho As Data.Common.DbDataReader = Nothing
 		Dim ListaHorarioTrabalho As List(Of HorarioTrabalhoBO) = New List(Of HorarioTrabalhoBO)
 
@@ -366,7 +366,7 @@ Public Class HorarioTrabalhoBP
 			Throw New Exception("Erro na consulta da HorarioTrabalho, não foi informado o código para pesquisa")
 		End If
 
-		Dim IHorarioTrabalhoDAL As IHorarioTrabalhoDAL = DAL.FabricaDeDados.FabricarHorarioTrabalhoDAL()
+		Dim IHorarioTrabalhoDAL As IHorarioTrabalhoDAL = FabricaDeDados.FabricarHorarioTrabalhoDAL()
 		Dim RsHorarioTrabalho As Data.Common.DbDataReader = Nothing
 		Dim HorarioTrabalhoBO As HorarioTrabalhoBO = Nothing
 		Try

@@ -568,7 +568,7 @@ Public Class ImportacaoXMLBP
                 .CdPessoaUsuaria = ImportacaoXMLBO.CdPessoaUsuaria
                 .NoNota = ImportacaoXMLBO.NoNota
                 .CdFornecedor = ImportacaoXMLBO.CdPessoaRemetente
-                .CdTipoNF = Enumerador.TipoNota.Entrada
+                .CdTipoNF = Enumerador.TipoNF.NFeEmissaoTerceiro
                 .[_consultar]()
                 .DsChaveNfe = ImportacaoXMLBO.DsChaveNfe
                 .DtEmissao = ImportacaoXMLBO.DtEmissao
@@ -617,7 +617,7 @@ Public Class ImportacaoXMLBP
                 CdUsuarioImportadoXML = ImportacaoXMLBO.CdPessoaUsuaria
                 NoNotaImportadoXML = ImportacaoXMLBO.NoNota
                 CdPessoaRemetenteNotaXML = ImportacaoXMLBO.CdPessoaRemetente
-                CdTipoNotaXML = Enumerador.TipoNota.Entrada
+                CdTipoNotaXML = Enumerador.TipoNF.NFeEmissaoTerceiro
             End With
 
             ListItemNotaEntradaBO = New List(Of ItemNotaEntradaBO)()
@@ -665,7 +665,7 @@ Public Class ImportacaoXMLBP
                     .TxIcmsRegistroEntrada = TxIcmsRegistroEntrada
                     .VlIsentasOuNaoTributadaRegistroEntrada = VlIsentasOuNaoTributadaRegistroEntrada
                     .VlOutrasRegistroEntrada = VlOutrasRegistroEntrada
-                    If _ImportacaoItemXMLBO.CdOperacao = Enumerador.CdOperacao.EntradaFaturada Then VlFaturadoNotaXML += .VlTotalItem - _ImportacaoItemXMLBO.vDesc + _ImportacaoItemXMLBO.vFrete + _ImportacaoItemXMLBO.vOutro + _ImportacaoItemXMLBO.vIPI + _ImportacaoItemXMLBO.vFCPST + .VlIcmsSTItem
+                    If _ImportacaoItemXMLBO.CdOperacao = Enumerador.OperacaoNotaItemEntrada.CompraParaRevenda Then VlFaturadoNotaXML += .VlTotalItem - _ImportacaoItemXMLBO.vDesc + _ImportacaoItemXMLBO.vFrete + _ImportacaoItemXMLBO.vOutro + _ImportacaoItemXMLBO.vIPI + _ImportacaoItemXMLBO.vFCPST + .VlIcmsSTItem
 
                 End With
                 ListItemNotaEntradaBO.Add(itemNotaEntradaBO)
@@ -680,7 +680,7 @@ Public Class ImportacaoXMLBP
                         .NoContasAPagar = 0
                         .CdPessoaUsuaria = ImportacaoXMLBO.CdPessoaUsuaria
                         .CdFornecedor = ImportacaoXMLBO.CdPessoaRemetente
-                        .CdTipoNF = Enumerador.TipoNota.Entrada
+                        .CdTipoNF = Enumerador.TipoNF.NFeEmissaoTerceiro
                         .NoNota = ImportacaoXMLBO.NoNota
                         .IdDocumentoFornecedor = Faturado.DsDuplicata
                         .DtVencimento = Faturado.DtVencimento
@@ -693,7 +693,7 @@ Public Class ImportacaoXMLBP
                     .NoContasAPagar = 0
                     .CdPessoaUsuaria = ImportacaoXMLBO.CdPessoaUsuaria
                     .CdFornecedor = ImportacaoXMLBO.CdPessoaRemetente
-                    .CdTipoNF = Enumerador.TipoNota.Entrada
+                    .CdTipoNF = Enumerador.TipoNF.NFeEmissaoTerceiro
                     .NoNota = ImportacaoXMLBO.NoNota
                     .IdDocumentoFornecedor = ImportacaoXMLBO.NoNota
                     .DtVencimento = Now.Date
@@ -864,13 +864,13 @@ Public Class ImportacaoXMLBP
                 With NotaSaidaBO
                     If ._existe Then
                         ._consultar()
-                        If .NoAndamentoVenda = Enumerador.AndamentoVenda.Baixado Then
+                        If .NoAndamentoVenda = Enumerador.NoAndamentoVenda.Baixado Then
                             Throw New Exception("Este xml da nota de chave : " & NotaSaidaBO.DsChaveNfe & " já foi importado")
                         End If
                     End If
 
                     NotaSaidaBO.CdTipoVenda = Enumerador.TipoVenda.ImportadoXML
-                    NotaSaidaBO.NoAndamentoVenda = Enumerador.AndamentoVenda.AguardandoBaixa
+                    NotaSaidaBO.NoAndamentoVenda = Enumerador.NoAndamentoVenda.AguardandoBaixa
                     NotaSaidaBO.NmComputador = NmComputador
                     NotaSaidaBO.DsSerieComputador = DsSerieComputador
                     retorno = ._salvar()
@@ -878,7 +878,7 @@ Public Class ImportacaoXMLBP
 
                 For Each _itemNotaSaidaBO As ItemNotaSaidaBO In ItemNotaSaidaListBO
                     With _itemNotaSaidaBO
-                        .CdOperacao = Enumerador.CdOperacao.SaidaFaturada
+                        .CdOperacao = Enumerador.OperacaoNotaSaida.OperacaoVendaComercializacao
                         .CdProduto = .ObterProdutoPeloEAN13(False)
                         .QtUnidade = Math.Round(.VlTotalItem / .VlUnitTabela, 4)
                         If .CdProduto = 0 Then
@@ -958,14 +958,14 @@ Public Class ImportacaoXMLBP
                                                     NotaSaidaBO.NoNota = e4.InnerText
                                                 ElseIf e4.Name = "natOp" Then
 
-                                                    NotaSaidaBO.CdOperacao = Enumerador.CdOperacao.SaidaFaturada
+                                                    NotaSaidaBO.CdOperacao = Enumerador.OperacaoNotaSaida.OperacaoVendaComercializacao
 
                                                 ElseIf e4.Name = "indPag" Then
                                                 ElseIf e4.Name = "mod" Then
                                                     Dim DsModeloEsperado As String = String.Empty
-                                                    If CdTipoNF = Enumerador.TipoNota.SaidaModelo2 Then
+                                                    If CdTipoNF = Enumerador.TipoNF.NFeEmissaoPropria Then
                                                         DsModeloEsperado = "55"
-                                                    ElseIf CdTipoNF = Enumerador.TipoNota.SaidaModelo3 OrElse CdTipoNF = Enumerador.TipoNota.SaidaModelo4 Then
+                                                    ElseIf CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropria OrElse CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropriaJetOil Then
                                                         DsModeloEsperado = "65"
                                                     End If
                                                     If e4.InnerText <> DsModeloEsperado Then
@@ -1413,14 +1413,14 @@ Public Class ImportacaoXMLBP
                                             ElseIf e4.Name = "natOp" Then
 
 
-                                                NotaSaidaBO.CdOperacao = Enumerador.CdOperacao.SaidaFaturada
+                                                NotaSaidaBO.CdOperacao = Enumerador.OperacaoNotaSaida.OperacaoVendaComercializacao
 
                                             ElseIf e4.Name = "indPag" Then
                                             ElseIf e4.Name = "mod" Then
                                                 Dim DsModeloEsperado As String = String.Empty
-                                                If CdTipoNF = Enumerador.TipoNota.SaidaModelo2 Then
+                                                If CdTipoNF = Enumerador.TipoNF.NFeEmissaoPropria Then
                                                     DsModeloEsperado = "55"
-                                                ElseIf CdTipoNF = Enumerador.TipoNota.SaidaModelo3 OrElse CdTipoNF = Enumerador.TipoNota.SaidaModelo4 Then
+                                                ElseIf CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropria OrElse CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropriaJetOil Then
                                                     DsModeloEsperado = "65"
                                                 End If
                                                 If e4.InnerText <> DsModeloEsperado Then
@@ -1845,9 +1845,9 @@ Public Class ImportacaoXMLBP
                                     For Each e4 In e3
                                         If e4.Name = "mod" Then
                                             Dim DsModeloEsperado As String = String.Empty
-                                            If CdTipoNF = Enumerador.TipoNota.SaidaModelo2 Then
+                                            If CdTipoNF = Enumerador.TipoNF.NFeEmissaoPropria Then
                                                 DsModeloEsperado = "55"
-                                            ElseIf CdTipoNF = Enumerador.TipoNota.SaidaModelo3 OrElse CdTipoNF = Enumerador.TipoNota.SaidaModelo4 Then
+                                            ElseIf CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropria OrElse CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropriaJetOil Then
                                                 DsModeloEsperado = "65"
                                             End If
                                             If e4.InnerText <> DsModeloEsperado Then

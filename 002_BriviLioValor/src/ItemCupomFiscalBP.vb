@@ -1210,7 +1210,7 @@ Public Class ItemCupomFiscalBP
   ''' <param name="dsMetodo">nome do método, Ex: buscar, novo, salvar, incluir, alterar, excluir</param>
   Private Function _acessoPermitido(ByVal dsMetodo As String) As Boolean
     Dim AcessoPermitido As Boolean = False
-    Dim UsuarioBO As UsuarioBO = Controlador.Contexto._obterUsuario(usuarioVO, BDados)
+    Dim UsuarioBO As UsuarioBO = Contexto._obterUsuario(usuarioVO, BDados)
     Select Case dsMetodo
       Case "Consultar"
         AcessoPermitido = True

@@ -16,23 +16,23 @@ Public Class ItemInsumoProducaoBP
 
         Select Case NoModuloSistema
             Case Comum.Enumerador.ModuloSistema.ValorVBS
-                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.ValorVBS, DsBilhetador:="")
+                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.ValorVBS, DsConexao:="")
             Case Comum.Enumerador.ModuloSistema.ValorTMS
-                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.ValorTMS, DsBilhetador:="")
+                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.ValorTMS, DsConexao:="")
             Case Comum.Enumerador.ModuloSistema.ValorWEB
-                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.ValorWEB, DsBilhetador:="")
+                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.ValorWEB, DsConexao:="")
             Case Comum.Enumerador.ModuloSistema.SAC
-                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.SAC, DsBilhetador:="")
+                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.SAC, DsConexao:="")
             Case Comum.Enumerador.ModuloSistema.BPE
-                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.BPE, DsBilhetador:="")
+                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.BPE, DsConexao:="")
             Case Comum.Enumerador.ModuloSistema.NFCe
-                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.NFCe, DsBilhetador:="")
+                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.NFCe, DsConexao:="")
             Case Comum.Enumerador.ModuloSistema.ControlePonto
-                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.ControlePonto, DsBilhetador:="")
+                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.ControlePonto, DsConexao:="")
             Case Comum.Enumerador.ModuloSistema.PDV
-                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.PDV, DsBilhetador:="")
+                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.PDV, DsConexao:="")
             Case Comum.Enumerador.ModuloSistema.SPE
-                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.SPE, DsBilhetador:="")
+                _BDados = New BancoDeDados(NoModuloSistema:=Comum.Enumerador.ModuloSistema.SPE, DsConexao:="")
         End Select
 
         _usuarioVO = UsuarioVO

@@ -1704,7 +1704,7 @@ Public Class ItemNotaEntradaBP
 
         Dim odUsuarioBO As UsuarioBO
 
-        odUsuarioBO = _obterUsuario(Me.usuarioVO, Me.BDados)
+        odUsuarioBO = Contexto._obterUsuario(Me.usuarioVO, Me.BDados)
 
         Select Case dsMetodo
             Case "Consultar"

@@ -553,8 +553,8 @@ Public Class ItemTransfEmbalagemBO
             ' The movement is dated with today's date and no time part.
             .DtMovimento = Now.Date
             .CdAlmoxarifado = Comum.Enumerador.SisAlmoxarifado.Estoque
-            .CdTipoMovimentoKardex = Comum.Enumerador.SisTipoMovimentoKardex.Transferência
-            .CdTipoKardex = Comum.Enumerador.SisTipoKardex.Sintetico
+            .CdTipoMovimentoKardex = Comum.Enumerador.TipoMovimentoKardex.SaidaTransferenciaEmbalagem
+            .CdTipoKardex = Comum.Enumerador.TipoKardex.ProdutoPVenda
             .CdSisTubulacao = Comum.Enumerador.SisTubulacao.DaPropriedade
             .CdProduto = CdProdutoBaixa
             .QtUnidade = QtUnidadeBaixa
@@ -590,8 +590,8 @@ Public Class ItemTransfEmbalagemBO
             .DtMovimento = Now.Date
             .CdAlmoxarifado = Comum.Enumerador.SisAlmoxarifado.Estoque
             ' This movement type marks the incoming side. The outgoing side uses Transferência.
-            .CdTipoMovimentoKardex = Comum.Enumerador.SisTipoMovimentoKardex.RetornoDeTransfEmbalagem
-            .CdTipoKardex = Comum.Enumerador.SisTipoKardex.Sintetico
+            .CdTipoMovimentoKardex = Comum.Enumerador.TipoMovimentoKardex.EntradaTransferenciaEmbalagem
+            .CdTipoKardex = Comum.Enumerador.TipoKardex.ProdutoPVenda
             .CdSisTubulacao = Comum.Enumerador.SisTubulacao.DaPropriedade
             .CdProduto = CdProdutoEntrada
             .QtUnidade = QtUnidadeEntrada

@@ -500,7 +500,7 @@ Partial Public Class LmcBP
                             .CdTipoMovimentoKardex = 11
                             .QtUnidade = LmcEmAndamentoBO.QtDiferenca
                             .VlUnitario = 0
-                            .CdTipoKardex = TipoCadernoEstoque.Entrada
+                            .CdTipoKardex = Enumerador.TipoKardex.ProdutoPVenda
 
                             If LmcEmAndamentoBO.CdKardex = 0 Then
                                 LmcEmAndamentoBO.CdKardex = ._incluir()
@@ -521,7 +521,7 @@ Partial Public Class LmcBP
                             .CdTipoMovimentoKardex = 21
                             .QtUnidade = LmcEmAndamentoBO.QtDiferenca * -1
                             .VlUnitario = 0
-                            .CdTipoKardex = TipoCadernoEstoque.Entrada
+                            .CdTipoKardex = Enumerador.TipoKardex.ProdutoPVenda
                             If LmcEmAndamentoBO.CdKardex = 0 Then
                                 LmcEmAndamentoBO.CdKardex = ._incluir()
                             Else

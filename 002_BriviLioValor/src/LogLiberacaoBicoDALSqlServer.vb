@@ -1,6 +1,7 @@
 Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports BriviLio.Valor.Comum
+Imports BriviLio.Valor.LogLiberacaoBicoDALSQL
 
 ''' <summary>
 ''' SQL Server data access for the pump-release log. Every member is Private and implements

@@ -764,7 +764,7 @@ Public Class ManifestacaoNFeBO
                                 Try
                                     NotaDownload = Util.Deserializar(Of TNfeProc)(XmlNfe)
                                     NotaDownload.SalvarBancoHospedadoBriviLio(tipoAmbiente,
-                                                                            Comum.Enumerador.TipoNota.ENTRADA)
+                                                                            Comum.Enumerador.TipoNF.NFeEmissaoTerceiro)
                                 Catch ex As Exception
                                     'Ja deve ter sido baixado a nota no ambiente de producao bem como ja deve estar no banco hospedado
                                 End Try
@@ -774,7 +774,7 @@ Public Class ManifestacaoNFeBO
                             Case "procNFe_v3.10.xsd"
                                 Dim NotaDownload As TNfeProc = Util.Deserializar(Of TNfeProc)(XmlNfe)
                                 NotaDownload.SalvarBancoHospedadoBriviLio(tipoAmbiente,
-                                                                        Comum.Enumerador.TipoNota.ENTRADA)
+                                                                        Comum.Enumerador.TipoNF.NFeEmissaoTerceiro)
 
                             ' The "resEvento_1.00" and "resEvento_v1.00" spellings are handled the
                             ' same way.
@@ -883,7 +883,7 @@ Public Class ManifestacaoNFeBO
     ''' outcome is written back through _alterar, and only the first entry of retEvento is read.
     ''' </summary>
     Friend Function _manifestarSefaz(Evento As TEventoInfEventoDetEventoDescEvento) As Boolean
-        Dim tipoAmbiente = TipoAmbiente.Producao
+        Dim tipoAmbiente = BriviLio.ValorNFe.TipoAmbiente.Producao
 
         Dim EmitenteNota As PessoaBO = Contexto.EmpresaUsuariaBO._obterPessoa(False)
         If (EmitenteNota Is Nothing) Then
@@ -958,7 +958,7 @@ Public Class ManifestacaoNFeBO
     ''' object's own fields.
     ''' </summary>
     Friend Function _manifestarSefaz(Evento As TEventoInfEventoDetEventoDescEvento, DsChave As String) As Boolean
-        Dim tipoAmbiente = TipoAmbiente.Producao
+        Dim tipoAmbiente = BriviLio.ValorNFe.TipoAmbiente.Producao
 
         Dim EmitenteNota As PessoaBO = Contexto.EmpresaUsuariaBO._obterPessoa(False)
         If (EmitenteNota Is Nothing) Then
@@ -1090,7 +1090,7 @@ Public Class ManifestacaoNFeBO
         Dim NotaDownload As TNfeProc = Util.Deserializar(Of TNfeProc)(MeuXml)
 
         NotaDownload.SalvarBancoHospedadoBriviLio(tipoAmbiente,
-                                                Comum.Enumerador.TipoNota.ENTRADA)
+                                                Comum.Enumerador.TipoNF.NFeEmissaoTerceiro)
 
         Return True
     End Function
@@ -1192,7 +1192,7 @@ Public Class ManifestacaoNFeBO
                             XML = Unzip(RetornoDistDFe.loteDistDFeInt.docZip(I).Value)
                             Try
                                 Dim Xmlzinho As TNfeProc = Util.Deserializar(Of TNfeProc)(XML)
-                                Xmlzinho.SalvarBancoHospedadoBriviLio(TipoAmbienteEmUso, Comum.Enumerador.TipoNota.ENTRADA)
+                                Xmlzinho.SalvarBancoHospedadoBriviLio(TipoAmbienteEmUso, Comum.Enumerador.TipoNF.NFeEmissaoTerceiro)
                                 If Not Xmlzinho.protNFe.infProt.chNFe.ToString = String.Empty Then
                                     With Me
                                         .CdPessoaUsuaria = CdPessoaUsuaria

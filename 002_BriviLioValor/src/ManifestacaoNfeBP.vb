@@ -761,7 +761,7 @@ Public Class ManifestacaoNFeBP
     ''' </summary>
     Private Function _acessoPermitido(ByVal dsMetodo As String) As Boolean
         _acessoPermitido = False
-        Dim UsuarioBO As UsuarioBO = BriviLio.Valor.Comum.Contexto._obterUsuario(Me.usuarioVO, BDados)
+        Dim UsuarioBO As UsuarioBO = Contexto._obterUsuario(Me.usuarioVO, BDados)
 
         Select Case dsMetodo
             Case "Consultar"
@@ -803,13 +803,13 @@ Public Class ManifestacaoNFeBP
                     ' sent.
                     ._consultar()
                     Select Case NoTipoEvento
-                        Case Enumerador.EventoDeManifestacao.CienciaDaOperacao
+                        Case Enumerador.EventoDeManifestacao.Ciencia
                             bSucesso = ._manifestarSefaz(TEventoInfEventoDetEventoDescEvento.Ciência)
-                        Case Enumerador.EventoDeManifestacao.ConfirmacaoDaOperacao
+                        Case Enumerador.EventoDeManifestacao.Confirmada
                             bSucesso = ._manifestarSefaz(TEventoInfEventoDetEventoDescEvento.Confirmação)
-                        Case Enumerador.EventoDeManifestacao.DesconhecimentoDaOperacao
+                        Case Enumerador.EventoDeManifestacao.Desconhecida
                             bSucesso = ._manifestarSefaz(TEventoInfEventoDetEventoDescEvento.Desconhecimento)
-                        Case Enumerador.EventoDeManifestacao.OperacaoNaoRealizada
+                        Case Enumerador.EventoDeManifestacao.NaoRealizada
                             ' The previous justification is offered as the default text for
                             ' the next prompt.
                             .DsJustificativa = InputBox("Digite a justificativa com no minimo de 15 caracteres para Nsu : " & .NoNsu, "Digite a Justificativa", dsJustificativa)
@@ -856,13 +856,13 @@ Public Class ManifestacaoNFeBP
                 .DsChaveNfe = DsChave
                 ._consultar()
                 Select Case NoTipoEvento
-                    Case Enumerador.EventoDeManifestacao.CienciaDaOperacao
+                    Case Enumerador.EventoDeManifestacao.Ciencia
                         bSucesso = ._manifestarSefaz(TEventoInfEventoDetEventoDescEvento.Ciência, DsChave)
-                    Case Enumerador.EventoDeManifestacao.ConfirmacaoDaOperacao
+                    Case Enumerador.EventoDeManifestacao.Confirmada
                         bSucesso = ._manifestarSefaz(TEventoInfEventoDetEventoDescEvento.Confirmação, DsChave)
-                    Case Enumerador.EventoDeManifestacao.DesconhecimentoDaOperacao
+                    Case Enumerador.EventoDeManifestacao.Desconhecida
                         bSucesso = ._manifestarSefaz(TEventoInfEventoDetEventoDescEvento.Desconhecimento, DsChave)
-                    Case Enumerador.EventoDeManifestacao.OperacaoNaoRealizada
+                    Case Enumerador.EventoDeManifestacao.NaoRealizada
                         .DsJustificativa = InputBox("Digite a justificativa com no minimo de 15 caracteres para Nsu : " & .NoNsu, "Digite a Justificativa", dsJustificativa)
                         dsJustificativa = .DsJustificativa
                         ' An empty answer, including a cancelled prompt, returns False without

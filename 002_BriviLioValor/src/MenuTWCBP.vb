@@ -449,7 +449,7 @@ Public Class MenuTWCBP
     ''' </summary>
     Private Function _acessoPermitido(ByVal dsMetodo As String) As Boolean
         Dim rtn As Boolean = False
-        Dim UsuarioBO As UsuarioBO = Controlador.Contexto._obterUsuario(usuarioVO, BDados)
+        Dim UsuarioBO As UsuarioBO = Contexto._obterUsuario(usuarioVO, BDados)
         Select Case dsMetodo
             Case "Consultar" : rtn = True
             Case "Incluir" : rtn = True

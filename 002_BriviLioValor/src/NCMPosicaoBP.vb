@@ -334,7 +334,7 @@ Public Class NCMPosicaoBP
 
                 Me.BDados.AbrirConexao()
 
-                For Each VO In NCMPosicaoBO
+                For Each VO As NCMPosicaoBO In NCMPosicaoBO
                     If VO.FoiAtualizado Then
                         VO.DefinirBDados(Me.BDados)
                         VO._salvar()
@@ -476,7 +476,7 @@ Public Class NCMPosicaoBP
 
                 Me.BDados.AbrirConexao()
 
-                For Each VO In NCMPosicaoBO
+                For Each VO As NCMPosicaoBO In NCMPosicaoBO
                     VO.DefinirBDados(Me.BDados)
                     VO._excluir()
                 Next

@@ -538,7 +538,7 @@ Public Class NCMSubPosicaoCESTBP
     ''' </summary>
     Private Function _acessoPermitido(ByVal dsMetodo As String) As Boolean
         Dim acessoPermitido As Boolean = False
-        Dim oUsuario As UsuarioBO = _obterUsuario(Me.usuarioVO, BDados)
+        Dim oUsuario As UsuarioBO = Contexto._obterUsuario(Me.usuarioVO, BDados)
         Select Case dsMetodo
             Case "Consultar"
                 acessoPermitido = True

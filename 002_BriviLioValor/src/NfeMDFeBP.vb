@@ -489,7 +489,7 @@ Public Class NfeMDFeBP
 
     Private Function _acessoPermitido(ByVal dsMetodo As String) As Boolean
         Dim blnPermite As Boolean = False
-        Dim UsuarioVO As UsuarioBO = Contexto._obterUsuario(usuarioVO, BDados)
+        Dim UsuarioVO As UsuarioBO = Contexto._obterUsuario(Me.usuarioVO, BDados)
         Select Case dsMetodo
             Case "Consultar"
                 blnPermite = True

@@ -3014,6 +3014,94 @@ Public Class NotaEntradaBO
 		Return tempTotalNfe
 	End Function
 
+	''' <summary>
+	''' Issues this entry note online as the company's own NF-e (tpNF 0): the company is the
+	''' issuer, the supplier the recipient, each item a product line with its ICMS, IPI and
+	''' PIS/COFINS, and there is no payment. The signed XML is kept under Xml310, where
+	''' _verificarStatusDaNFNoSefaz looks for it when an answer is lost. An authorization (100, or
+	''' 150 out of time) is stored as _verificarStatusDaNFNoSefaz stores it and returns True; any
+	''' other answer is recorded as the rejection reason and returns False.
+	''' </summary>
+	Friend Function _enviarParaSefaz() As Boolean
+		' Same machine names as _verificarStatusDaNFNoSefaz: these get homologation (2).
+		Dim TipoAmbiente As BriviLio.ValorNFe.TipoAmbiente = 1
+		If My.Computer.Name = "devpc01.example" OrElse (My.Computer.Name.Length >= 8 AndAlso (My.Computer.Name = "devpc02.example" OrElse My.Computer.Name = "devpc03.example" OrElse My.Computer.Name.Substring(0, 8) = "devbox04" OrElse My.Computer.Name = "devpc05.example" OrElse My.Computer.Name = "staging.example")) Then TipoAmbiente = 2
+
+		Dim Emitente As PessoaBO = Contexto.EmpresaUsuariaBO._obterPessoa
+		Dim Fornecedor As PessoaBO = _obterPessoa()
+		Dim TipoNFBO As TipoNFBO = _obtertipoNF()
+		If Emitente Is Nothing OrElse Fornecedor Is Nothing OrElse TipoNFBO Is Nothing Then Throw New Exception("Não foi possivel obter o emitente, o fornecedor ou o Tipo Nfe da Nota de Entrada")
+		If Contexto.CertificadoBO.DsCertificado = Nothing Then Throw New Exception("Não foi encontrado valor no campo DsCertificado na tabela Certificado")
+		Dim UFEmitente As UFBO = Emitente._obterCidade._obterUF
+
+		Dim NF As New BriviLio.ValorNFe.Model.NFCapa With {
+			.NumeroNF = NoNota, .Modelo = TipoNFBO.DsModeloNF, .Serie = Int16.Parse(TipoNFBO.DsSerie), .Sequencial = NoEntrada,
+			.Ambiente = TipoAmbiente, .UF = UFEmitente.CdUfIBGE, .cMunFG = Emitente._obterCidade.CdCidadeIBGE,
+			.TipoEmissao = BriviLio.ValorNFe.XML.TNFeInfNFeIdeTpEmis.Normal, .TipoOperacao = BriviLio.ValorNFe.XML.TNFeInfNFeIdeTpNF._0__Entrada,
+			.finNFe = BriviLio.ValorNFe.XML.TFinNFe._0__Normal, .indPres = BriviLio.ValorNFe.XML.TNFeInfNFeIdeIndPres._0__Não_se_aplica,
+			.NaturezaOpercao = ValidarCampo.RemoveAcentos(DsOperacao.Trim), .DataEmissao = DtEmissao, .DataSaidaEntrada = DtEntrega,
+			.modFrete = NoTipoFrete, .DsInformacaoAdicional = NmObservacao,
+			.EmissorCNPJ = ValidarCampo.RetirarMarcadores(Emitente.CdCgcCpf), .EmissorRazaoSocial = Emitente.NmPessoa.Trim, .EmissorNomeFantasia = Emitente.NmFantasia,
+			.EmissorInscricaoEstadual = ValidarCampo.RetirarMarcadores(Emitente.CdIEstRg), .EmissorRegimeTributario = If(Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = 1, 1, 3),
+			.EmissorLogradouro = Emitente.NmLogradouro, .EmissorNumLogradouro = Emitente.NoImovel, .EmissorBairro = Emitente.NmBairro,
+			.EmissorCodigoCidade = Emitente._obterCidade.CdCidadeIBGE, .EmissorCidade = Emitente.NmCidade, .EmissorUF = UFEmitente.DsSiglaUF.Trim, .EmissorCEP = ValidarCampo.RetirarMarcadores(Emitente.CdEp),
+			.DestCNPJ = ValidarCampo.RetirarMarcadores(Fornecedor.CdCgcCpf), .DestRazaoSocial = Fornecedor.NmPessoa,
+			.DestInscricaoEstadual = If(Fornecedor.NoTipoPessoa = 1 OrElse Fornecedor.CdIEstRg = Nothing OrElse Fornecedor.CdIEstRg.Trim = "ISENTO", Nothing, ValidarCampo.RetirarMarcadores(Fornecedor.CdIEstRg)),
+			.DestLogradouro = Fornecedor.NmLogradouro, .DestNumLogradouro = Fornecedor.NoImovel, .DestBairro = Fornecedor.NmBairro,
+			.DestCodigoMunIBGE = Fornecedor._obterCidade.CdCidadeIBGE, .DestNomCid = Fornecedor.NmCidade, .DestUF = Fornecedor._obterCidade._obterUF.DsSiglaUF.Trim, .DestCEP = ValidarCampo.RetirarMarcadores(Fornecedor.CdEp),
+			.NFIten = New List(Of BriviLio.ValorNFe.Model.NFIten),
+			.Pagamento = New List(Of BriviLio.ValorNFe.Model.NFPagamento) From {New BriviLio.ValorNFe.Model.NFPagamento With {.tPag = BriviLio.ValorNFe.XML.TNFeInfNFePagTPag.SemPagamento, .vPag = 0}}}
+
+		For Each Item As ItemNotaEntradaBO In _obterItens()
+			Dim Produto As ProdutoBO = Item._obterProdutoBO()
+			' NoSitTributaria is origin + CST, e.g. "060" is origin 0 and CST 60.
+			Dim SitTributaria As String = Item.NoSitTributaria.PadLeft(3, "0"c)
+			NF.NFIten.Add(New BriviLio.ValorNFe.Model.NFIten With {
+				.OrdemItem = Item.NoItem, .cProd = Item.CdProdutoItem.ToString, .xProd = Item.NmProdutoItem.Trim, .NCM = Item.DsClassificacaoFiscal, .CFOP = Item.CdCfopItem,
+				.cEAN = If(Produto.IcSemGTIN OrElse Len(Produto.CdCodBarras) < 8, "SEM GTIN", Produto.CdCodBarras), .CEST = Produto.CdCEST,
+				.cProdANP = If(Produto.CdProdutoANP = 0, Nothing, Produto.CdProdutoANP.ToString), .descANP = Produto.NmProdutoANP, .DsModeloNF = NF.Modelo,
+				.uCom = Item.CdUnidade, .qCom = Item.QtUnidadeItem, .vUnCom = Item.VlUnitNota, .vProd = Item.VlTotalItem, .indTot = BriviLio.ValorNFe.XML.TNFeInfNFeDetProdIndTot.Item1,
+				.vDesc = Item.VlDescontoItem, .vFrete = Item.VlFrete, .vOutro = Item.VlDespesas,
+				.ICMSorig = CShort(SitTributaria.Substring(0, 1)), .ICMSCodigo = CShort(SitTributaria.Substring(1)), .ICMSCST = CShort(SitTributaria.Substring(1)),
+				.ICMSvBC = Item.VlBaseCalculoIcms, .ICMSpICMS = Item.TxIcms, .ICMSvICMS = Math.Round(Item.VlBaseCalculoIcms * Item.TxIcms / 100, 2),
+				.ICMSpRedBC = If(Item.VlTotalItem > 0 AndAlso Item.VlBaseCalculoIcms > 0, Math.Round(100 - Item.VlBaseCalculoIcms / Item.VlTotalItem * 100, 4), 0),
+				.ICMSvBCST = Item.VlBaseCalculoIcmsSt, .ICMSvICMSST = Item.VlIcmsSTItem, .ICMSpICMSST = If(Item.VlBaseCalculoIcmsSt <> 0, Math.Round(Item.VlIcmsSTItem / Item.VlBaseCalculoIcmsSt * 100, 2), 0),
+				.IPIcEnq = 999, .IPICST = If(Item.VlIpiItem > 0, "49", "03"), .IPIvBC = Item.VlTotalItem, .IPIpIPI = Item.TxIPI, .IPIvIPI = Item.VlIpiItem,
+				.PISCST = Item.NoCstPisCofins, .PISvBC = Item.VlBCPis, .PISpPIS = Item.TxAliquotaPIS, .PISvPIS = Item.VlPIS,
+				.COFINSCST = Item.NoCstPisCofins, .COFINSvBC = Item.VlBCCofins, .COFINSpCOFINS = Item.TxAliquotaCofins, .COFINSvCOFINS = Item.VlCofins})
+		Next
+
+		' idDest is the first CFOP digit of an entry: 1 same state, 2 another state, 3 abroad.
+		Dim NFe As New BriviLio.ValorNFe.XML.TNFe(NF, Contexto.CertificadoBO.DsCertificado, CInt(NF.NFIten(0).CFOP.Substring(0, 1)), Contexto.IcNaoGerarGrupoPartilhaICMSUFDestino)
+		Dim Arquivo As String = Constante.CAMIMHO_ARQUIVOS_COMUNS & "\Xml310\" & NFe.infNFe.Id.Replace("NFe", "") & ".xml"
+		NFe.Salvar(Arquivo)
+		Dim Envio As New BriviLio.ValorNFe.XML.TEnviNFe With {.indSinc = BriviLio.ValorNFe.XML.TEnviNFeIndSinc.Sincrono, .NFe = {NFe}}
+		Dim Ret As BriviLio.ValorNFe.XML.TRetEnviNFe = Envio.Enviar(UFEmitente.CdUfIBGE, TipoAmbiente, False, Contexto.CertificadoBO.DsCertificado, Contexto.CertificadoBO.NoVersaoTLS, NoNota, False)
+		Dim Protocolo As BriviLio.ValorNFe.XML.TProtNFe = TryCast(Ret.Item, BriviLio.ValorNFe.XML.TProtNFe)
+		' A batch only received (103) carries a receipt; its protocol is asked for after the average time.
+		If TypeOf Ret.Item Is BriviLio.ValorNFe.XML.TRetEnviNFeInfRec Then
+			Dim Recibo As BriviLio.ValorNFe.XML.TRetEnviNFeInfRec = CType(Ret.Item, BriviLio.ValorNFe.XML.TRetEnviNFeInfRec)
+			Threading.Thread.Sleep(If(String.IsNullOrEmpty(Recibo.tMed), 10, Convert.ToInt32(Recibo.tMed) + 1) * 1000)
+			Dim RetLote As BriviLio.ValorNFe.XML.TRetConsReciNFe = New BriviLio.ValorNFe.XML.TConsReciNFe(Recibo.nRec).Consultar(UFEmitente.CdUfIBGE, TipoAmbiente, False, Contexto.CertificadoBO.DsCertificado, False)
+			If RetLote.protNFe IsNot Nothing Then Protocolo = RetLote.protNFe(0)
+		End If
+
+		If Protocolo IsNot Nothing AndAlso (Protocolo.infProt.cStat = "100" OrElse Protocolo.infProt.cStat = "150") Then
+			Dim MyProc As New BriviLio.ValorNFe.XML.TNfeProc(NFe, Protocolo)
+			Try
+				MyProc.SalvarBancoHospedadoBriviLio(TipoAmbiente, CdTipoNF)
+			Catch ex As Exception
+				Comum.LogErrosEmTxt.Escrever(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroHospedadoXmlNfe", ex.Message, ex, Contexto.IdClienteBD)
+			End Try
+			MyProc.SalvarNotaSaidaBancoLocal(BDados.Conexao, CdPessoaUsuaria, CdTipoNF, NoNota)
+			_atualizarAndamentoDaNotaDeEntrada(CdPessoaUsuaria, NoNota, " ", Protocolo.infProt.chNFe, Protocolo.infProt.nProt, "", Enumerador.StatusNFE.NFeAutorizada)
+			File.Delete(Arquivo)
+			Return True
+		End If
+		_atualizarAndamentoDaNotaDeEntrada(CdPessoaUsuaria, NoNota, If(Protocolo Is Nothing, Ret.xMotivo & " - Status " & Ret.cStat, Protocolo.infProt.xMotivo & " - Status " & Protocolo.infProt.cStat))
+		Return False
+	End Function
+
 	Friend Function _imprimirDanfe(CdTipoNF As Integer, IcNotaDeEntrada As Boolean) As Boolean
 		Dim bolConsegiuImpNfe As Boolean = False
 		Dim MyDanfe As New BriviLio.ValorNFe.PDF.DANFe

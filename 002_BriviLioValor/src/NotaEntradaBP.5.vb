@@ -35,12 +35,12 @@ Partial Public Class NotaEntradaBP
                     .CdPessoaUsuaria = Contexto.CdPessoaUsuaria
                     .CdTipoNF = CType(oNota, NotaFiscalVO).CdTipoNF
                     .NoNota = CType(oNota, NotaFiscalVO).NoNota
-                    .Consultar()
-                    .Consultar()
+                    ._consultar()
+                    ._consultar()
                     RaiseEvent ProcessandoNotaDeEntrada()
                     ' A note with no access key is never sent to the tax authority.
                     If .DsChaveNfe <> String.Empty Then
-                        blnRet = .VerificarStatusDaNFNoSefaz(.DsChaveNfe)
+                        blnRet = ._verificarStatusDaNFNoSefaz(.DsChaveNfe)
                     Else
                         blnRet = "0*Não existe chave para essa nota"
                     End If
@@ -78,7 +78,7 @@ Partial Public Class NotaEntradaBP
                     .CdPessoaUsuaria = Contexto.CdPessoaUsuaria
                     .CdTipoNF = CType(oNota, NotaFiscalVO).CdTipoNF
                     .NoNota = CType(oNota, NotaFiscalVO).NoNota
-                    .Consultar()
+                    ._consultar()
 
                     ' The previous note's text is offered as the default, so one justification can
                     ' be confirmed for every note. On the first note the default is empty because
@@ -99,7 +99,7 @@ Partial Public Class NotaEntradaBP
 
                     ' A single failure makes the method return False, but the loop still goes on
                     ' to the remaining notes. Once blnRet is False it never goes back to True.
-                    blnRetItem = .InutilizarSefaz()
+                    blnRetItem = ._inutilizarSefaz()
                     If Not blnRetItem Then
                         blnRet = blnRetItem
                     End If
@@ -132,9 +132,9 @@ Partial Public Class NotaEntradaBP
                     .CdPessoaUsuaria = Contexto.CdPessoaUsuaria
                     .CdTipoNF = CType(oNota, NotaFiscalVO).CdTipoNF
                     .NoNota = CType(oNota, NotaFiscalVO).NoNota
-                    .Consultar()
+                    ._consultar()
                     .NoStatusNFe = 3 ' Denegada 
-                    .Alterar()
+                    ._alterar()
                 End With
                 Threading.Thread.Sleep(1000)
                 RaiseEvent ProcessandoNotaDeEntrada()
@@ -168,7 +168,7 @@ Partial Public Class NotaEntradaBP
                     .CdPessoaUsuaria = Contexto.CdPessoaUsuaria
                     .CdTipoNF = CType(oNota, NotaFiscalVO).CdTipoNF
                     .NoNota = CType(oNota, NotaFiscalVO).NoNota
-                    .Consultar()
+                    ._consultar()
                     .DsJustificativa = InputBox("Digite a justificativa com no minimo de 15 caracteres para Nota : " & .NoNota, "Digite a Justificativa", DsJustificativa)
                     DsJustificativa = .DsJustificativa
                     If .DsJustificativa.Length = 0 Then
@@ -182,7 +182,7 @@ Partial Public Class NotaEntradaBP
 
                     ' The result is collected per note. One False result makes the whole call
                     ' return False without stopping the loop.
-                    blnRetItem = .CancelarSefaz()
+                    blnRetItem = ._cancelarSefaz()
                     If Not blnRetItem Then
                         blnRet = blnRetItem
                     End If
@@ -214,8 +214,8 @@ Partial Public Class NotaEntradaBP
                     .CdPessoaUsuaria = Contexto.CdPessoaUsuaria
                     .CdTipoNF = CType(oNota, NotaFiscalVO).CdTipoNF
                     .NoNota = CType(oNota, NotaFiscalVO).NoNota
-                    .Consultar()
-                    .EnviarEmail(IcEnviarEmailDoFormulario)
+                    ._consultar()
+                    ._enviarEmail(IcEnviarEmailDoFormulario)
                 End With
                 Threading.Thread.Sleep(1000)
                 RaiseEvent ProcessandoNotaDeEntrada()
@@ -241,10 +241,10 @@ Partial Public Class NotaEntradaBP
                     .CdPessoaUsuaria = Contexto.CdPessoaUsuaria
                     .CdTipoNF = CType(oNota, NotaFiscalVO).CdTipoNF
                     .NoNota = CType(oNota, NotaFiscalVO).NoNota
-                    .Consultar()
+                    ._consultar()
                     ' The PDF is generated for the note's own CdTipoNF, which Consultar has just
                     ' loaded.
-                    .ImprimirDanfe(.CdTipoNF, False)
+                    ._imprimirDanfe(.CdTipoNF, False)
 
                     DsArquivoDanfeNota = Constante.CAMIMHO_ARQUIVOS_COMUNS & "\Danfe\" & .DsChaveNfe & "-Nfe.pdf"
                 End With
@@ -272,10 +272,10 @@ Partial Public Class NotaEntradaBP
                     .CdPessoaUsuaria = Contexto.CdPessoaUsuaria
                     .CdTipoNF = CType(oNota, NotaFiscalVO).CdTipoNF
                     .NoNota = CType(oNota, NotaFiscalVO).NoNota
-                    .Consultar()
+                    ._consultar()
                     ' ImprimirDanfe must run before Process.Start, because the file opened below
                     ' is the one it is expected to produce.
-                    .ImprimirDanfe(.CdTipoNF, False)
+                    ._imprimirDanfe(.CdTipoNF, False)
 
                     ' The path is built from the access key. For key K the file is
                     ' CAMIMHO_ARQUIVOS_COMUNS\Danfe\K-Nfe.pdf. A note with an empty key gives
@@ -317,11 +317,11 @@ Partial Public Class NotaEntradaBP
                         .CdPessoaUsuaria = Contexto.CdPessoaUsuaria
                         .CdTipoNF = CType(oNota, NotaFiscalVO).CdTipoNF
                         .NoNota = CType(oNota, NotaFiscalVO).NoNota
-                        .Consultar()
+                        ._consultar()
 
                         ' A note whose key is Nothing is not downloaded.
                         If .DsChaveNfe IsNot Nothing Then
-                            blnRetItem = .BaixarXml(BDados.Conexao, DsCaminho & "\" & .DsChaveNfe & ".xml")
+                            blnRetItem = ._baixarXml(BDados.Conexao, DsCaminho & "\" & .DsChaveNfe & ".xml")
                         End If
 
                         If Not blnRetItem Then

@@ -14,7 +14,7 @@ Partial Public Class NotaEntradaDALSqlServer
     ''' value. SqlClient binds by name, so order does not matter, but a missing or renamed entry
     ''' fails when the indexer looks it up.
     ''' </summary>
-    Private Function _consultarComandoIncluir(ByRef conexao As Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _consultarComandoIncluir(ByRef conexao As Common.DbConnection) As SqlClient.SqlCommand
         Dim cmdSQL As String = NotaEntradaDALSQL._consultarSQLInsert()
         _consultarComandoIncluir = New SqlClient.SqlCommand(cmdSQL, conexao)
 
@@ -83,7 +83,7 @@ Partial Public Class NotaEntradaDALSqlServer
     ''' INotaEntradaDAL_alterar can fill it the same way. A column added here must also be added to
     ''' the INSERT builder and to both fill methods.
     ''' </summary>
-    Private Function _consultarComandoAtualizar(ByRef conexao As Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _consultarComandoAtualizar(ByRef conexao As Common.DbConnection) As SqlClient.SqlCommand
         Dim cmdSQL As String = NotaEntradaDALSQL._consultarSQLUpdate()
         _consultarComandoAtualizar = New SqlClient.SqlCommand(cmdSQL, conexao)
 
@@ -143,7 +143,7 @@ Partial Public Class NotaEntradaDALSqlServer
     ''' Together these four columns identify an invoice entry here. INotaEntradaDAL_excluir assigns
     ''' their values after this returns.
     ''' </summary>
-    Private Function _consultarComandoExcluir(ByRef conexao As Common.DbConnection, ByRef CdFornecedor As Int32, ByRef CdPessoaUsuaria As Int32, ByRef CdTipoNF As Int32, ByRef NoNota As Int32) As System.Data.Common.DbCommand
+    Private Function _consultarComandoExcluir(ByRef conexao As Common.DbConnection, ByRef CdFornecedor As Int32, ByRef CdPessoaUsuaria As Int32, ByRef CdTipoNF As Int32, ByRef NoNota As Int32) As SqlClient.SqlCommand
         Dim cmdSQL As String = NotaEntradaDALSQL._consultarSQLDelete
         _consultarComandoExcluir = New SqlClient.SqlCommand(cmdSQL, conexao)
 
@@ -163,7 +163,7 @@ Partial Public Class NotaEntradaDALSqlServer
     ''' four-column key as the delete. INotaEntradaDAL_atualizarCheckSumDeRegistroPAF assigns the
     ''' values.
     ''' </summary>
-    Private Function _obterComandoCheckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoCheckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As SqlClient.SqlCommand
         Dim cmdSQL As String = NotaEntradaDALSQL._selectUpDateCheckSumDeRegistroPAFSQL()
         _obterComandoCheckSumDeRegistroPAF = New SqlClient.SqlCommand(cmdSQL, conexao)
 

@@ -28,9 +28,11 @@ Partial Public Class NotaSaidaBO
     ''' <summary>
     ''' Builds the NFC-e from the emitter, customer, items and payments, saves it as offline
     ''' contingency XML and marks the note offline. It returns True on success; every failure
-    ''' surfaces as an exception.
+    ''' surfaces as an exception. With IcEnviarOnLine (from _enviarParaSefaz) it builds the note for
+    ''' the online send instead: normal emission, or SVC-AN with IcContingenciaSVC; it saves the XML
+    ''' the same way, leaves the note's status alone and hands the signed note back in NFeGerada.
     ''' </summary>
-    Friend Function _salvarNFCeOffLine() As Boolean
+    Friend Function _salvarNFCeOffLine(Optional ByVal IcEnviarOnLine As Boolean = False, Optional ByVal IcContingenciaSVC As Boolean = False, Optional ByRef NFeGerada As BriviLio.ValorNFe.XML.TNFe = Nothing) As Boolean
 
         Dim daoCupomFiscal As ICupomFiscalDAL
         daoCupomFiscal = FabricaDeDados.FabricarCupomFiscalDAL
@@ -112,10 +114,18 @@ Partial Public Class NotaSaidaBO
         NFCapa.cMunFG = _cidadeUsuario.CdCidadeIBGE
         NFCapa.UF = _cidadeUsuario._obterUF(False).CdUfIBGE
         ' Offline contingency requires a justification and a contingency time. The time is taken
-        ' at save time, not from dtEmission.
-        NFCapa.TipoEmissao = BriviLio.ValorNFe.XML.TNFeInfNFeIdeTpEmis._9__Contingência_Off_Line_da_NFC_e
-        NFCapa.JustificativaContingencia = "Não existe internet no momento da transmissão da nota"
-        NFCapa.DataContingencia = Date.Now
+        ' at save time, not from dtEmission. SVC-AN needs them too; normal emission takes neither.
+        If Not IcEnviarOnLine Then
+            NFCapa.TipoEmissao = BriviLio.ValorNFe.XML.TNFeInfNFeIdeTpEmis._9__Contingência_Off_Line_da_NFC_e
+            NFCapa.JustificativaContingencia = "Não existe internet no momento da transmissão da nota"
+            NFCapa.DataContingencia = Date.Now
+        ElseIf IcContingenciaSVC Then
+            NFCapa.TipoEmissao = BriviLio.ValorNFe.XML.TNFeInfNFeIdeTpEmis.SVC_AN
+            NFCapa.JustificativaContingencia = "O serviço da Sefaz autorizadora não esta respondendo"
+            NFCapa.DataContingencia = Date.Now
+        Else
+            NFCapa.TipoEmissao = BriviLio.ValorNFe.XML.TNFeInfNFeIdeTpEmis.Normal
+        End If
         NFCapa.indPres = BriviLio.ValorNFe.XML.TNFeInfNFeIdeIndPres._1__Operação_presencial
         ' With a carrier, the note's own freight mode is used; without one, mode 5 is fixed.
         If CdTransportador > 0 Then
@@ -887,12 +897,17 @@ Partial Public Class NotaSaidaBO
         Try
             ' The file is named after the access key with its "NFe" prefix removed, under
             ' XmlOffLine in the shared folder. The offline status 3 is recorded only after the
-            ' save returns, and _consultar then reloads the note.
+            ' save returns, and _consultar then reloads the note. The online send records nothing
+            ' here; _enviarParaSefazOffLine records its answer.
+            IO.Directory.CreateDirectory(BriviLio.Valor.Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlOffLine")
             tnfe.Salvar(BriviLio.Valor.Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlOffLine\" & tnfe.infNFe.Id.Replace("NFe", "") & ".xml", BDados.Conexao, CdPessoaUsuaria, CdTipoNF, Me.NoNota)
+            NFeGerada = tnfe
 
-            Me._atualizarAndamentoNotaDeSaida(Contexto.CdPessoaUsuaria, Me.CdTipoNF, Me.NoNota, "A NFC-e foi feita no modo Off-Line", False, 3, tnfe.infNFe.Id.Replace("NFe", ""), "", Comum.Enumerador.StatusNFE.Normal, -1, Now, False, "")
+            If Not IcEnviarOnLine Then
+                Me._atualizarAndamentoNotaDeSaida(Contexto.CdPessoaUsuaria, Me.CdTipoNF, Me.NoNota, "A NFC-e foi feita no modo Off-Line", False, 3, tnfe.infNFe.Id.Replace("NFe", ""), "", Comum.Enumerador.StatusNFE.Normal, -1, Now, False, "")
 
-            Me._consultar()
+                Me._consultar()
+            End If
             _situacao = True
         Catch ex As Exception
             Throw ex

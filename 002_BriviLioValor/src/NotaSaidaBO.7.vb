@@ -8,9 +8,11 @@ Partial Public Class NotaSaidaBO
     ''' <summary>
     ''' Sends one offline-issued NFe read from disk and records the outcome. Returns True only when
     ''' an authorization (status 100 or 150) was saved and recorded, either directly or found
-    ''' through the duplicate-key lookup. Every other outcome returns False or throws.
+    ''' through the duplicate-key lookup. Every other outcome returns False or throws. The online
+    ''' send (_enviarParaSefaz) hands in the note it just built as NfeGerada, so nothing is read, and
+    ''' IcContingencia sends it and its queries to the SVC service.
     ''' </summary>
-    Friend Function _enviarParaSefazOffLine(DsChave As String, NoStatusNF As StatusNFE) As Boolean
+    Friend Function _enviarParaSefazOffLine(DsChave As String, NoStatusNF As StatusNFE, Optional NfeGerada As ValorNFe.XML.TNFe = Nothing, Optional IcContingencia As Boolean = False) As Boolean
 
         Dim Tipo As ValorNFe.TipoAmbiente
         Dim oCliente As PessoaBO = Contexto.EmpresaUsuariaBO._obterPessoa(False)
@@ -44,16 +46,18 @@ Partial Public Class NotaSaidaBO
             Throw New Exception("Não foi encontrado valor no campo DsCertificado na tabela Certificado")
         End If
 
-        Dim Nfe As New ValorNFe.XML.TNFe
+        Dim Nfe As ValorNFe.XML.TNFe = NfeGerada
         Dim Envio As New ValorNFe.XML.TEnviNFe
 
-        ' The XML comes from XmlOffLine\<DsChave>.xml under the application folder.
-        Nfe = ValorNFe.XML.TNFe.LerArqvuivo(BDados.Conexao, CdPessoaUsuaria, CdTipoNF, DsChaveNfe, My.Application.Info.DirectoryPath & "\XmlOffLine\" & DsChave & ".xml")
+        If Nfe Is Nothing Then
+            ' The XML comes from XmlOffLine\<DsChave>.xml under the application folder.
+            Nfe = ValorNFe.XML.TNFe.LerArqvuivo(BDados.Conexao, CdPessoaUsuaria, CdTipoNF, DsChaveNfe, My.Application.Info.DirectoryPath & "\XmlOffLine\" & DsChave & ".xml")
 
-        ' The QR code is rebuilt only for invoices issued on or before the cutoff date. Later
-        ' invoices are sent with the QR code already in the file.
-        If Not (dtEmissao.Date > CDate("2018/10/03")) Then
-            Nfe.GeraQrCode(ValorNFe.XML.TNFeInfNFeIdeTpEmis.Item9, CStr(Tipo), Contexto.CertificadoBO.DsToken1, Contexto.CertificadoBO.DsToken2)
+            ' The QR code is rebuilt only for invoices issued on or before the cutoff date. Later
+            ' invoices are sent with the QR code already in the file.
+            If Not (dtEmissao.Date > CDate("2018/10/03")) Then
+                Nfe.GeraQrCode(ValorNFe.XML.TNFeInfNFeIdeTpEmis.Item9, CStr(Tipo), Contexto.CertificadoBO.DsToken1, Contexto.CertificadoBO.DsToken2)
+            End If
         End If
 
         With Envio
@@ -65,7 +69,7 @@ Partial Public Class NotaSaidaBO
         End With
         Dim Ret As ValorNFe.XML.TRetEnviNFe
         Try
-            Ret = Envio.Enviar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, False, Contexto.CertificadoBO.DsCertificado, Contexto.CertificadoBO.NoVersaoTLS, NoNota, CdTipoNF = 104)
+            Ret = Envio.Enviar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, IcContingencia, Contexto.CertificadoBO.DsCertificado, Contexto.CertificadoBO.NoVersaoTLS, NoNota, CdTipoNF = 104)
         Catch ex As Exception
             Throw ex
         End Try
@@ -86,7 +90,7 @@ Partial Public Class NotaSaidaBO
                     End If
                     Dim ConsLote As New ValorNFe.XML.TConsReciNFe(infRec.nRec)
 
-                    Dim oRetLote As ValorNFe.XML.TRetConsReciNFe = ConsLote.Consultar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, False, Contexto.CertificadoBO.DsCertificado, CdTipoNF = 104)
+                    Dim oRetLote As ValorNFe.XML.TRetConsReciNFe = ConsLote.Consultar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, IcContingencia, Contexto.CertificadoBO.DsCertificado, CdTipoNF = 104)
 
                     If oRetLote.cStat = "104" Then
                         If Not oRetLote.protNFe Is Nothing Then
@@ -160,7 +164,7 @@ Partial Public Class NotaSaidaBO
                         ' The key from the return carries an "NFe" prefix. The situation query
                         ' needs the bare key.
                         Dim conSefaz As New ValorNFe.XML.TConsSitNFe(CType(Ret.Item, ValorNFe.XML.TProtNFe).infProt.chNFe.Replace("NFe", ""))
-                        Dim oRetCons As ValorNFe.XML.TRetConsSitNFe = conSefaz.Consultar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, False, Contexto.CertificadoBO.DsCertificado, CdTipoNF = 104)
+                        Dim oRetCons As ValorNFe.XML.TRetConsSitNFe = conSefaz.Consultar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, IcContingencia, Contexto.CertificadoBO.DsCertificado, CdTipoNF = 104)
 
                         If Not oRetCons.protNFe Is Nothing Then
 
@@ -285,7 +289,7 @@ Partial Public Class NotaSaidaBO
                         ' the query.
                         Dim ConsLote As New ValorNFe.XML.TConsReciNFe(infRec.nRec)
 
-                        Dim oRetLote As ValorNFe.XML.TRetConsReciNFe = ConsLote.Consultar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, False, Contexto.CertificadoBO.DsCertificado, CdTipoNF = 104)
+                        Dim oRetLote As ValorNFe.XML.TRetConsReciNFe = ConsLote.Consultar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, IcContingencia, Contexto.CertificadoBO.DsCertificado, CdTipoNF = 104)
 
                         If oRetLote.cStat = "104" Then
                             If Not oRetLote.protNFe Is Nothing Then
@@ -327,6 +331,18 @@ Partial Public Class NotaSaidaBO
         End Select
 
 
+    End Function
+
+    ''' <summary>
+    ''' Online send of this note: _salvarNFCeOffLine builds and signs it with normal emission (an
+    ''' NF-e in contingency through SVC-AN; an NFC-e has no SVC, its contingency is the offline
+    ''' mode) and saves its XML, then _enviarParaSefazOffLine sends it and records the answer.
+    ''' </summary>
+    Friend Function _enviarParaSefaz(ByVal IcContingencia As Boolean) As Boolean
+        Dim IcContingenciaSVC As Boolean = IcContingencia AndAlso _obtertipoNF(False).DsModeloNF = "55"
+        Dim Nfe As ValorNFe.XML.TNFe = Nothing
+        _salvarNFCeOffLine(True, IcContingenciaSVC, Nfe)
+        Return _enviarParaSefazOffLine(Nfe.infNFe.Id.Replace("NFe", ""), NoStatusNFe, Nfe, IcContingenciaSVC)
     End Function
 
 #End Region

@@ -132,12 +132,12 @@ Partial Public Class NotaSaidaBP
                 ' A customer in the company's own state gets the product nature's in-state sale
                 ' CFOP, any other state the interstate one; type 104 always takes the in-state
                 ' CFOP here.
-                If EmpresaUsuariaBO._obterPessoa().CdUF = ItemNotaSaidaBO.CdUFCliente Then
+                If Contexto.EmpresaUsuariaBO._obterPessoa().CdUF = ItemNotaSaidaBO.CdUFCliente Then
                     If .CdTipoNF = 104 Then 'Esta nota fiscal somente gera pagamento, não uma venda
                         .CdCfopItem = ItemNotaSaidaBO.ObterProdutoBO()._obterNaturezaProduto().CdCFOPVendaEstadual
                         .CdCompCFOP = ItemNotaSaidaBO.ObterProdutoBO()._obterNaturezaProduto().CdCFOPVendaEstadual
                     Else
-                        If EmpresaUsuariaBO._obterPessoa().CdUF = ItemNotaSaidaBO.CdUFCliente Then
+                        If Contexto.EmpresaUsuariaBO._obterPessoa().CdUF = ItemNotaSaidaBO.CdUFCliente Then
                             .CdCfopItem = ItemNotaSaidaBO.ObterProdutoBO()._obterNaturezaProduto().CdCFOPVendaEstadual
                             .CdCompCFOP = ItemNotaSaidaBO.ObterProdutoBO()._obterNaturezaProduto().CdCFOPVendaEstadual
                         Else
@@ -170,7 +170,7 @@ Partial Public Class NotaSaidaBP
 
             ' Under federal tax regime 1 the product's tax situation is prefixed with "0" and the
             ' flag is not consulted; a product value "10" is saved as "010".
-            If EmpresaUsuariaBO.NoTipoTributacaoFederal = 1 Then 'Adicionado para o simples nacional
+            If Contexto.EmpresaUsuariaBO.NoTipoTributacaoFederal = 1 Then 'Adicionado para o simples nacional
                 .NoSitTributaria = "0" & ItemNotaSaidaBO.ObterProdutoBO().NoSitTributaria
             Else
                 If Not ItemNotaSaidaBO.IcNaoAlterarDadosComBaseNoCadastroDoProduto Then

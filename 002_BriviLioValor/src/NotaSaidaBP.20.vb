@@ -691,7 +691,7 @@ Partial Public Class NotaSaidaBP
 
         ' The reply is saved before it is checked, so Retorno.xml stays on disk for the error
         ' message to point to. Each call overwrites it.
-        GravaArquivoTexto(CAMIMHO_ARQUIVOS_COMUNS & "\VendaConciflex\Retorno.xml", tet)
+        Texto.GravaLinhaArquivoTexto(CAMIMHO_ARQUIVOS_COMUNS & "\VendaConciflex\Retorno.xml", tet)
 
         Return validarXmlDeRetorno()
 

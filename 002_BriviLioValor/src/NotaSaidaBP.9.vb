@@ -6,6 +6,7 @@ Imports System.Data.Common
 Imports System.Transactions
 Imports BriviLio.Valor.Comum
 Imports BriviLio.Valor.Comum.VO
+Imports BriviLio.Valor.Comum.Enumerador
 
 
 Partial Public Class NotaSaidaBP

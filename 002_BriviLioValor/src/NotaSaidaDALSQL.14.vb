@@ -1,3 +1,4 @@
+Imports BriviLio.Valor.Comum.Enumerador
 Partial Class NotaSaidaDALSQL
 
     Friend Shared Function _recriarUmaNovaNotaSaidaQuandoEntrarEmOffLineSQL() As String

@@ -1,6 +1,7 @@
 Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports BriviLio.Valor.Comum.Conversor
+Imports BriviLio.Valor.ParametroDALSQL
 
 Partial Public Class ParametroDALSqlServer
     Implements IParametroDAL

@@ -21,16 +21,16 @@ Public Class ParametroRecebimentoTEFBP
         ' Only these module numbers create a BancoDeDados. Any other value leaves BDados as
         ' Nothing, and every later method then fails when it calls AbrirConexao.
         Select Case NoModuloSistema
-            Case 1 : Me._BDados = New BancoDeDados(1, "")
-            Case 2 : Me._BDados = New BancoDeDados(2, "")
-            Case 3 : Me._BDados = New BancoDeDados(3, "")
-            Case 4 : Me._BDados = New BancoDeDados(4, "")
-            Case 5 : Me._BDados = New BancoDeDados(5, "")
-            Case 11 : Me._BDados = New BancoDeDados(11, "")
-            Case 16 : Me._BDados = New BancoDeDados(16, "")
-            Case 17 : Me._BDados = New BancoDeDados(17, "")
-            Case 18 : Me._BDados = New BancoDeDados(18, "")
-            Case 19 : Me._BDados = New BancoDeDados(19, "")
+            Case 1 : Me._BDados = New BancoDeDados(NoModuloSistema, "")
+            Case 2 : Me._BDados = New BancoDeDados(NoModuloSistema, "")
+            Case 3 : Me._BDados = New BancoDeDados(NoModuloSistema, "")
+            Case 4 : Me._BDados = New BancoDeDados(NoModuloSistema, "")
+            Case 5 : Me._BDados = New BancoDeDados(NoModuloSistema, "")
+            Case 11 : Me._BDados = New BancoDeDados(NoModuloSistema, "")
+            Case 16 : Me._BDados = New BancoDeDados(NoModuloSistema, "")
+            Case 17 : Me._BDados = New BancoDeDados(NoModuloSistema, "")
+            Case 18 : Me._BDados = New BancoDeDados(NoModuloSistema, "")
+            Case 19 : Me._BDados = New BancoDeDados(NoModuloSistema, "")
         End Select
         Me._usuarioVO = UsuarioVO
     End Sub

@@ -1,3 +1,4 @@
+Imports e = BriviLio.Valor.Comum.Enumerador
 ''' <summary>
 ''' Holds the query text for nozzle communication-loss records, including the batches that find
 ''' nozzles to open and to close records for.

@@ -83,102 +83,102 @@ Public Class PontoFuncionarioBP
                   Dim  PontoFuncionarioBO As PontoFuncionarioBO = New PontoFuncionarioBO(BDados)
                   With PontoFuncionarioBO
 	                       
-	               If !Cd_Funcionario Is DBNull.Value Then
+	               If _DbReader!Cd_Funcionario Is DBNull.Value Then
 		               .CdFuncionario = 0
 	               Else
-		               .CdFuncionario = !Cd_Funcionario
+		               .CdFuncionario = _DbReader!Cd_Funcionario
 	               End If
 
-                      If !Cd_PessoaUsuaria Is DBNull.Value Then
+                      If _DbReader!Cd_PessoaUsuaria Is DBNull.Value Then
                           .CdPessoaUsuaria = 0
                       Else
-                          .CdPessoaUsuaria = !Cd_PessoaUsuaria
+                          .CdPessoaUsuaria = _DbReader!Cd_PessoaUsuaria
                       End If
 	
 
-	               If !Dt_Entrada1 Is DBNull.Value Then
+	               If _DbReader!Dt_Entrada1 Is DBNull.Value Then
 		               .DtEntrada1 = #12:00:00 AM#
 	               Else
-		               .DtEntrada1 = !Dt_Entrada1
+		               .DtEntrada1 = _DbReader!Dt_Entrada1
 	               End If
 	
 
-	               If !Dt_Entrada2 Is DBNull.Value Then
+	               If _DbReader!Dt_Entrada2 Is DBNull.Value Then
 		               .DtEntrada2 = #12:00:00 AM#
 	               Else
-		               .DtEntrada2 = !Dt_Entrada2
+		               .DtEntrada2 = _DbReader!Dt_Entrada2
 	               End If
 	
 
-	               If !Dt_Ponto Is DBNull.Value Then
+	               If _DbReader!Dt_Ponto Is DBNull.Value Then
 		               .DtPonto = #12:00:00 AM#
 	               Else
-		               .DtPonto = !Dt_Ponto
+		               .DtPonto = _DbReader!Dt_Ponto
 	               End If
 	
 
-	               If !Dt_Saida1 Is DBNull.Value Then
+	               If _DbReader!Dt_Saida1 Is DBNull.Value Then
 		               .DtSaida1 = #12:00:00 AM#
 	               Else
-		               .DtSaida1 = !Dt_Saida1
+		               .DtSaida1 = _DbReader!Dt_Saida1
 	               End If
 	
 
-	               If !Dt_Saida2 Is DBNull.Value Then
+	               If _DbReader!Dt_Saida2 Is DBNull.Value Then
 		               .DtSaida2 = #12:00:00 AM#
 	               Else
-		               .DtSaida2 = !Dt_Saida2
+		               .DtSaida2 = _DbReader!Dt_Saida2
 	               End If
 	
 
-	               If !Ic_Sincronizado Is DBNull.Value Then
+	               If _DbReader!Ic_Sincronizado Is DBNull.Value Then
 		               .IcSincronizado = false
 	               Else
-		               .IcSincronizado = !Ic_Sincronizado
+		               .IcSincronizado = _DbReader!Ic_Sincronizado
 	               End If
 
-                      If !No_ProximoAndamento Is DBNull.Value Then
+                      If _DbReader!No_ProximoAndamento Is DBNull.Value Then
                           .NoProximoAndamento = 0
                       Else
-                          .NoProximoAndamento = !No_ProximoAndamento
+                          .NoProximoAndamento = _DbReader!No_ProximoAndamento
                       End If
 
-                      If !Qt_MinutosDevidosNaEscala Is DBNull.Value Then
+                      If _DbReader!Qt_MinutosDevidosNaEscala Is DBNull.Value Then
                           .QtMinutosDevidosNaEscala = 0
                       Else
-                          .QtMinutosDevidosNaEscala = !Qt_MinutosDevidosNaEscala
+                          .QtMinutosDevidosNaEscala = _DbReader!Qt_MinutosDevidosNaEscala
                       End If
 
-                      If !Qt_MinutosIntervaloDiluido Is DBNull.Value Then
+                      If _DbReader!Qt_MinutosIntervaloDiluido Is DBNull.Value Then
                           .QtMinutosIntervaloDiluido = 0
                       Else
-                          .QtMinutosIntervaloDiluido = !Qt_MinutosIntervaloDiluido
+                          .QtMinutosIntervaloDiluido = _DbReader!Qt_MinutosIntervaloDiluido
                       End If
 
-                      If !Qt_MinutosPermanenciaEmpresa Is DBNull.Value Then
+                      If _DbReader!Qt_MinutosPermanenciaEmpresa Is DBNull.Value Then
                           .QtMinutosPermanenciaEmpresa = 0
                       Else
-                          .QtMinutosPermanenciaEmpresa = !Qt_MinutosPermanenciaEmpresa
+                          .QtMinutosPermanenciaEmpresa = _DbReader!Qt_MinutosPermanenciaEmpresa
                       End If
 
-                      If !Qt_MinutosTrabalhado Is DBNull.Value Then
+                      If _DbReader!Qt_MinutosTrabalhado Is DBNull.Value Then
                           .QtMinutosTrabalhado = 0
                       Else
-                          .QtMinutosTrabalhado = !Qt_MinutosTrabalhado
+                          .QtMinutosTrabalhado = _DbReader!Qt_MinutosTrabalhado
                       End If
 
 
 
-                      If !Qt_SaldoParaBancoHoras Is DBNull.Value Then
+                      If _DbReader!Qt_SaldoParaBancoHoras Is DBNull.Value Then
                           .QtSaldoParaBancoHoras = 0
                       Else
-                          .QtSaldoParaBancoHoras = !Qt_SaldoParaBancoHoras
+                          .QtSaldoParaBancoHoras = _DbReader!Qt_SaldoParaBancoHoras
                       End If
 
-                      If !No_CheckSum Is DBNull.Value Then
+                      If _DbReader!No_CheckSum Is DBNull.Value Then
                           .NoCheckSum = 0
                       Else
-                          .NoCheckSum = !No_CheckSum
+                          .NoCheckSum = _DbReader!No_CheckSum
                       End If
 
 
@@ -224,102 +224,102 @@ Public Class PontoFuncionarioBP
                    With  _DbReader
 		            Dim  PontoFuncionario As  new PontoFuncionarioBO(BDados)
 		            With PontoFuncionario
-						If !Cd_Funcionario Is DBNull.Value Then
+						If _DbReader!Cd_Funcionario Is DBNull.Value Then
 							.CdFuncionario = 0
 						Else
-							.CdFuncionario = !Cd_Funcionario
+							.CdFuncionario = _DbReader!Cd_Funcionario
 						End If
 
-                           If !Cd_PessoaUsuaria Is DBNull.Value Then
+                           If _DbReader!Cd_PessoaUsuaria Is DBNull.Value Then
                                .CdPessoaUsuaria = 0
                            Else
-                               .CdPessoaUsuaria = !Cd_PessoaUsuaria
+                               .CdPessoaUsuaria = _DbReader!Cd_PessoaUsuaria
                            End If
 						
 
-						If !Dt_Entrada1 Is DBNull.Value Then
+						If _DbReader!Dt_Entrada1 Is DBNull.Value Then
 							.DtEntrada1 = #12:00:00 AM#
 						Else
-							.DtEntrada1 = !Dt_Entrada1
+							.DtEntrada1 = _DbReader!Dt_Entrada1
 						End If
 						
 
-						If !Dt_Entrada2 Is DBNull.Value Then
+						If _DbReader!Dt_Entrada2 Is DBNull.Value Then
 							.DtEntrada2 = #12:00:00 AM#
 						Else
-							.DtEntrada2 = !Dt_Entrada2
+							.DtEntrada2 = _DbReader!Dt_Entrada2
 						End If
 						
 
-						If !Dt_Ponto Is DBNull.Value Then
+						If _DbReader!Dt_Ponto Is DBNull.Value Then
 							.DtPonto = #12:00:00 AM#
 						Else
-							.DtPonto = !Dt_Ponto
+							.DtPonto = _DbReader!Dt_Ponto
 						End If
 						
 
-						If !Dt_Saida1 Is DBNull.Value Then
+						If _DbReader!Dt_Saida1 Is DBNull.Value Then
 							.DtSaida1 = #12:00:00 AM#
 						Else
-							.DtSaida1 = !Dt_Saida1
+							.DtSaida1 = _DbReader!Dt_Saida1
 						End If
 						
 
-						If !Dt_Saida2 Is DBNull.Value Then
+						If _DbReader!Dt_Saida2 Is DBNull.Value Then
 							.DtSaida2 = #12:00:00 AM#
 						Else
-							.DtSaida2 = !Dt_Saida2
+							.DtSaida2 = _DbReader!Dt_Saida2
 						End If
 						
 
-						If !Ic_Sincronizado Is DBNull.Value Then
+						If _DbReader!Ic_Sincronizado Is DBNull.Value Then
 							.IcSincronizado = false
 						Else
-							.IcSincronizado = !Ic_Sincronizado
+							.IcSincronizado = _DbReader!Ic_Sincronizado
 						End If
 
-                           If !No_ProximoAndamento Is DBNull.Value Then
+                           If _DbReader!No_ProximoAndamento Is DBNull.Value Then
                                .NoProximoAndamento = 0
                            Else
-                               .NoProximoAndamento = !No_ProximoAndamento
+                               .NoProximoAndamento = _DbReader!No_ProximoAndamento
                            End If
 
-                           If !Qt_MinutosDevidosNaEscala Is DBNull.Value Then
+                           If _DbReader!Qt_MinutosDevidosNaEscala Is DBNull.Value Then
                                .QtMinutosDevidosNaEscala = 0
                            Else
-                               .QtMinutosDevidosNaEscala = !Qt_MinutosDevidosNaEscala
+                               .QtMinutosDevidosNaEscala = _DbReader!Qt_MinutosDevidosNaEscala
                            End If
 
-                           If !Qt_MinutosIntervaloDiluido Is DBNull.Value Then
+                           If _DbReader!Qt_MinutosIntervaloDiluido Is DBNull.Value Then
                                .QtMinutosIntervaloDiluido = 0
                            Else
-                               .QtMinutosIntervaloDiluido = !Qt_MinutosIntervaloDiluido
+                               .QtMinutosIntervaloDiluido = _DbReader!Qt_MinutosIntervaloDiluido
                            End If
 
-                           If !Qt_MinutosPermanenciaEmpresa Is DBNull.Value Then
+                           If _DbReader!Qt_MinutosPermanenciaEmpresa Is DBNull.Value Then
                                .QtMinutosPermanenciaEmpresa = 0
                            Else
-                               .QtMinutosPermanenciaEmpresa = !Qt_MinutosPermanenciaEmpresa
+                               .QtMinutosPermanenciaEmpresa = _DbReader!Qt_MinutosPermanenciaEmpresa
                            End If
 
-                           If !Qt_MinutosTrabalhado Is DBNull.Value Then
+                           If _DbReader!Qt_MinutosTrabalhado Is DBNull.Value Then
                                .QtMinutosTrabalhado = 0
                            Else
-                               .QtMinutosTrabalhado = !Qt_MinutosTrabalhado
+                               .QtMinutosTrabalhado = _DbReader!Qt_MinutosTrabalhado
                            End If
 
 
 
-                           If !Qt_SaldoParaBancoHoras Is DBNull.Value Then
+                           If _DbReader!Qt_SaldoParaBancoHoras Is DBNull.Value Then
                                .QtSaldoParaBancoHoras = 0
                            Else
-                               .QtSaldoParaBancoHoras = !Qt_SaldoParaBancoHoras
+                               .QtSaldoParaBancoHoras = _DbReader!Qt_SaldoParaBancoHoras
                            End If
 
-                           If !No_CheckSum Is DBNull.Value Then
+                           If _DbReader!No_CheckSum Is DBNull.Value Then
                                .NoCheckSum = 0
                            Else
-                               .NoCheckSum = !No_CheckSum
+                               .NoCheckSum = _DbReader!No_CheckSum
                            End If
 
                        End With
@@ -360,102 +360,102 @@ Public Class PontoFuncionarioBP
                   Dim  PontoFuncionarioBO As PontoFuncionarioBO = New PontoFuncionarioBO(BDados)
                   With PontoFuncionarioBO
 	                       
-	               If !Cd_Funcionario Is DBNull.Value Then
+	               If _DbReader!Cd_Funcionario Is DBNull.Value Then
 		               .CdFuncionario = 0
 	               Else
-		               .CdFuncionario = !Cd_Funcionario
+		               .CdFuncionario = _DbReader!Cd_Funcionario
 	               End If
 
-                      If !Cd_PessoaUsuaria Is DBNull.Value Then
+                      If _DbReader!Cd_PessoaUsuaria Is DBNull.Value Then
                           .CdPessoaUsuaria = 0
                       Else
-                          .CdPessoaUsuaria = !Cd_PessoaUsuaria
+                          .CdPessoaUsuaria = _DbReader!Cd_PessoaUsuaria
                       End If
 	
 
-	               If !Dt_Entrada1 Is DBNull.Value Then
+	               If _DbReader!Dt_Entrada1 Is DBNull.Value Then
 		               .DtEntrada1 = #12:00:00 AM#
 	               Else
-		               .DtEntrada1 = !Dt_Entrada1
+		               .DtEntrada1 = _DbReader!Dt_Entrada1
 	               End If
 	
 
-	               If !Dt_Entrada2 Is DBNull.Value Then
+	               If _DbReader!Dt_Entrada2 Is DBNull.Value Then
 		               .DtEntrada2 = #12:00:00 AM#
 	               Else
-		               .DtEntrada2 = !Dt_Entrada2
+		               .DtEntrada2 = _DbReader!Dt_Entrada2
 	               End If
 	
 
-	               If !Dt_Ponto Is DBNull.Value Then
+	               If _DbReader!Dt_Ponto Is DBNull.Value Then
 		               .DtPonto = #12:00:00 AM#
 	               Else
-		               .DtPonto = !Dt_Ponto
+		               .DtPonto = _DbReader!Dt_Ponto
 	               End If
 	
 
-	               If !Dt_Saida1 Is DBNull.Value Then
+	               If _DbReader!Dt_Saida1 Is DBNull.Value Then
 		               .DtSaida1 = #12:00:00 AM#
 	               Else
-		               .DtSaida1 = !Dt_Saida1
+		               .DtSaida1 = _DbReader!Dt_Saida1
 	               End If
 	
 
-	               If !Dt_Saida2 Is DBNull.Value Then
+	               If _DbReader!Dt_Saida2 Is DBNull.Value Then
 		               .DtSaida2 = #12:00:00 AM#
 	               Else
-		               .DtSaida2 = !Dt_Saida2
+		               .DtSaida2 = _DbReader!Dt_Saida2
 	               End If
 	
 
-	               If !Ic_Sincronizado Is DBNull.Value Then
+	               If _DbReader!Ic_Sincronizado Is DBNull.Value Then
 		               .IcSincronizado = false
 	               Else
-		               .IcSincronizado = !Ic_Sincronizado
+		               .IcSincronizado = _DbReader!Ic_Sincronizado
 	               End If
 
-                      If !No_ProximoAndamento Is DBNull.Value Then
+                      If _DbReader!No_ProximoAndamento Is DBNull.Value Then
                           .NoProximoAndamento = 0
                       Else
-                          .NoProximoAndamento = !No_ProximoAndamento
+                          .NoProximoAndamento = _DbReader!No_ProximoAndamento
                       End If
 
-                      If !Qt_MinutosDevidosNaEscala Is DBNull.Value Then
+                      If _DbReader!Qt_MinutosDevidosNaEscala Is DBNull.Value Then
                           .QtMinutosDevidosNaEscala = 0
                       Else
-                          .QtMinutosDevidosNaEscala = !Qt_MinutosDevidosNaEscala
+                          .QtMinutosDevidosNaEscala = _DbReader!Qt_MinutosDevidosNaEscala
                       End If
 
-                      If !Qt_MinutosIntervaloDiluido Is DBNull.Value Then
+                      If _DbReader!Qt_MinutosIntervaloDiluido Is DBNull.Value Then
                           .QtMinutosIntervaloDiluido = 0
                       Else
-                          .QtMinutosIntervaloDiluido = !Qt_MinutosIntervaloDiluido
+                          .QtMinutosIntervaloDiluido = _DbReader!Qt_MinutosIntervaloDiluido
                       End If
 
-                      If !Qt_MinutosPermanenciaEmpresa Is DBNull.Value Then
+                      If _DbReader!Qt_MinutosPermanenciaEmpresa Is DBNull.Value Then
                           .QtMinutosPermanenciaEmpresa = 0
                       Else
-                          .QtMinutosPermanenciaEmpresa = !Qt_MinutosPermanenciaEmpresa
+                          .QtMinutosPermanenciaEmpresa = _DbReader!Qt_MinutosPermanenciaEmpresa
                       End If
 
-                      If !Qt_MinutosTrabalhado Is DBNull.Value Then
+                      If _DbReader!Qt_MinutosTrabalhado Is DBNull.Value Then
                           .QtMinutosTrabalhado = 0
                       Else
-                          .QtMinutosTrabalhado = !Qt_MinutosTrabalhado
+                          .QtMinutosTrabalhado = _DbReader!Qt_MinutosTrabalhado
                       End If
 
 
 
-                      If !Qt_SaldoParaBancoHoras Is DBNull.Value Then
+                      If _DbReader!Qt_SaldoParaBancoHoras Is DBNull.Value Then
                           .QtSaldoParaBancoHoras = 0
                       Else
-                          .QtSaldoParaBancoHoras = !Qt_SaldoParaBancoHoras
+                          .QtSaldoParaBancoHoras = _DbReader!Qt_SaldoParaBancoHoras
                       End If
 
-                      If !No_CheckSum Is DBNull.Value Then
+                      If _DbReader!No_CheckSum Is DBNull.Value Then
                           .NoCheckSum = 0
                       Else
-                          .NoCheckSum = !No_CheckSum
+                          .NoCheckSum = _DbReader!No_CheckSum
                       End If
 
 
@@ -504,102 +504,102 @@ Public Class PontoFuncionarioBP
                    With  _DbReader
 		            Dim  PontoFuncionario As  new PontoFuncionarioBO(BDados)
 		            With PontoFuncionario
-						If !Cd_Funcionario Is DBNull.Value Then
+						If _DbReader!Cd_Funcionario Is DBNull.Value Then
 							.CdFuncionario = 0
 						Else
-							.CdFuncionario = !Cd_Funcionario
+							.CdFuncionario = _DbReader!Cd_Funcionario
 						End If
 
-                           If !Cd_PessoaUsuaria Is DBNull.Value Then
+                           If _DbReader!Cd_PessoaUsuaria Is DBNull.Value Then
                                .CdPessoaUsuaria = 0
                            Else
-                               .CdPessoaUsuaria = !Cd_PessoaUsuaria
+                               .CdPessoaUsuaria = _DbReader!Cd_PessoaUsuaria
                            End If
 						
 
-						If !Dt_Entrada1 Is DBNull.Value Then
+						If _DbReader!Dt_Entrada1 Is DBNull.Value Then
 							.DtEntrada1 = #12:00:00 AM#
 						Else
-							.DtEntrada1 = !Dt_Entrada1
+							.DtEntrada1 = _DbReader!Dt_Entrada1
 						End If
 						
 
-						If !Dt_Entrada2 Is DBNull.Value Then
+						If _DbReader!Dt_Entrada2 Is DBNull.Value Then
 							.DtEntrada2 = #12:00:00 AM#
 						Else
-							.DtEntrada2 = !Dt_Entrada2
+							.DtEntrada2 = _DbReader!Dt_Entrada2
 						End If
 						
 
-						If !Dt_Ponto Is DBNull.Value Then
+						If _DbReader!Dt_Ponto Is DBNull.Value Then
 							.DtPonto = #12:00:00 AM#
 						Else
-							.DtPonto = !Dt_Ponto
+							.DtPonto = _DbReader!Dt_Ponto
 						End If
 						
 
-						If !Dt_Saida1 Is DBNull.Value Then
+						If _DbReader!Dt_Saida1 Is DBNull.Value Then
 							.DtSaida1 = #12:00:00 AM#
 						Else
-							.DtSaida1 = !Dt_Saida1
+							.DtSaida1 = _DbReader!Dt_Saida1
 						End If
 						
 
-						If !Dt_Saida2 Is DBNull.Value Then
+						If _DbReader!Dt_Saida2 Is DBNull.Value Then
 							.DtSaida2 = #12:00:00 AM#
 						Else
-							.DtSaida2 = !Dt_Saida2
+							.DtSaida2 = _DbReader!Dt_Saida2
 						End If
 						
 
-						If !Ic_Sincronizado Is DBNull.Value Then
+						If _DbReader!Ic_Sincronizado Is DBNull.Value Then
 							.IcSincronizado = false
 						Else
-							.IcSincronizado = !Ic_Sincronizado
+							.IcSincronizado = _DbReader!Ic_Sincronizado
 						End If
 
-                           If !No_ProximoAndamento Is DBNull.Value Then
+                           If _DbReader!No_ProximoAndamento Is DBNull.Value Then
                                .NoProximoAndamento = 0
                            Else
-                               .NoProximoAndamento = !No_ProximoAndamento
+                               .NoProximoAndamento = _DbReader!No_ProximoAndamento
                            End If
 
-                           If !Qt_MinutosDevidosNaEscala Is DBNull.Value Then
+                           If _DbReader!Qt_MinutosDevidosNaEscala Is DBNull.Value Then
                                .QtMinutosDevidosNaEscala = 0
                            Else
-                               .QtMinutosDevidosNaEscala = !Qt_MinutosDevidosNaEscala
+                               .QtMinutosDevidosNaEscala = _DbReader!Qt_MinutosDevidosNaEscala
                            End If
 
-                           If !Qt_MinutosIntervaloDiluido Is DBNull.Value Then
+                           If _DbReader!Qt_MinutosIntervaloDiluido Is DBNull.Value Then
                                .QtMinutosIntervaloDiluido = 0
                            Else
-                               .QtMinutosIntervaloDiluido = !Qt_MinutosIntervaloDiluido
+                               .QtMinutosIntervaloDiluido = _DbReader!Qt_MinutosIntervaloDiluido
                            End If
 
-                           If !Qt_MinutosPermanenciaEmpresa Is DBNull.Value Then
+                           If _DbReader!Qt_MinutosPermanenciaEmpresa Is DBNull.Value Then
                                .QtMinutosPermanenciaEmpresa = 0
                            Else
-                               .QtMinutosPermanenciaEmpresa = !Qt_MinutosPermanenciaEmpresa
+                               .QtMinutosPermanenciaEmpresa = _DbReader!Qt_MinutosPermanenciaEmpresa
                            End If
 
-                           If !Qt_MinutosTrabalhado Is DBNull.Value Then
+                           If _DbReader!Qt_MinutosTrabalhado Is DBNull.Value Then
                                .QtMinutosTrabalhado = 0
                            Else
-                               .QtMinutosTrabalhado = !Qt_MinutosTrabalhado
+                               .QtMinutosTrabalhado = _DbReader!Qt_MinutosTrabalhado
                            End If
 
 
 
-                           If !Qt_SaldoParaBancoHoras Is DBNull.Value Then
+                           If _DbReader!Qt_SaldoParaBancoHoras Is DBNull.Value Then
                                .QtSaldoParaBancoHoras = 0
                            Else
-                               .QtSaldoParaBancoHoras = !Qt_SaldoParaBancoHoras
+                               .QtSaldoParaBancoHoras = _DbReader!Qt_SaldoParaBancoHoras
                            End If
 
-                           If !No_CheckSum Is DBNull.Value Then
+                           If _DbReader!No_CheckSum Is DBNull.Value Then
                                .NoCheckSum = 0
                            Else
-                               .NoCheckSum = !No_CheckSum
+                               .NoCheckSum = _DbReader!No_CheckSum
                            End If
 
                        End With

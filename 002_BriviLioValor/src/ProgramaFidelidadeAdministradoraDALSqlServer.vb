@@ -113,7 +113,7 @@ Public Class ProgramaFidelidadeAdministradoraDALSqlServer
             ' A SqlException is wrapped in ExecuteSqlException, whose text merges the command and
             ' the error, with the original kept as inner exception. Any other exception
             ' propagates.
-            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comm:=Comm, ex:=ex), ex)
+            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comm, ex), ex)
         Catch ex As System.Exception
             Throw ex
         End Try
@@ -152,7 +152,7 @@ Public Class ProgramaFidelidadeAdministradoraDALSqlServer
             Dim dr As SqlDataReader = Comm.ExecuteReader()
             Return dr
         Catch ex As System.Data.SqlClient.SqlException
-            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comm:=Comm, ex:=ex), ex)
+            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comm, ex), ex)
         Catch ex As System.Exception
             Throw ex
         End Try
@@ -202,7 +202,7 @@ Public Class ProgramaFidelidadeAdministradoraDALSqlServer
         Try
             Comm.ExecuteNonQuery()
         Catch ex As System.Data.SqlClient.SqlException
-            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comm:=Comm, ex:=ex), ex)
+            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comm, ex), ex)
         Catch ex As System.Exception
             Throw ex
         End Try
@@ -244,7 +244,7 @@ Public Class ProgramaFidelidadeAdministradoraDALSqlServer
         Try
             Comm.ExecuteNonQuery()
         Catch ex As System.Data.SqlClient.SqlException
-            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comm:=Comm, ex:=ex), ex)
+            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comm, ex), ex)
         Catch ex As System.Exception
             Throw ex
         End Try
@@ -265,7 +265,7 @@ Public Class ProgramaFidelidadeAdministradoraDALSqlServer
         Try
             Comm.ExecuteNonQuery()
         Catch ex As System.Data.SqlClient.SqlException
-            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comm:=Comm, ex:=ex), ex)
+            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comm, ex), ex)
         Catch ex As System.Exception
             Throw ex
         End Try
@@ -305,7 +305,7 @@ Public Class ProgramaFidelidadeAdministradoraDALSqlServer
             'se Retorno for vazio quer dizer que o indivíduo não existe
             If RetorNo <> String.Empty Then Return True Else Return False
         Catch ex As System.Data.SqlClient.SqlException
-            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comm:=Comm, ex:=ex), ex)
+            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comm, ex), ex)
         Catch ex As System.Exception
             Throw ex
         End Try
@@ -327,7 +327,7 @@ Public Class ProgramaFidelidadeAdministradoraDALSqlServer
         Try
             RetorNo = CType(Comm.ExecuteScalar(), Integer)
         Catch ex As System.Data.SqlClient.SqlException
-            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comm:=Comm, ex:=ex), ex)
+            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comm, ex), ex)
         Catch ex As System.Exception
             Throw ex
         End Try
@@ -375,7 +375,7 @@ Public Class ProgramaFidelidadeAdministradoraDALSqlServer
                 Return CType(Comm.ExecuteScalar(), Integer)
             End If
         Catch ex As System.Data.SqlClient.SqlException
-            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comm:=Comm, ex:=ex), ex)
+            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comm, ex), ex)
         Catch ex As System.Exception
             Throw ex
         End Try
@@ -412,7 +412,7 @@ Public Class ProgramaFidelidadeAdministradoraDALSqlServer
                 Return True
             End If
         Catch ex As System.Data.SqlClient.SqlException
-            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comm:=Comm, ex:=ex), ex)
+            Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comm, ex), ex)
         Catch ex As System.Exception
             Throw ex
         End Try

@@ -1,5 +1,6 @@
 Imports System.Data.SqlClient
 Imports BriviLio.Valor.Comum
+Imports BriviLio.Valor.PromocaoDALSQL
 
 ''' <summary>
 ''' SQL Server implementation of IPromocaoDAL. Every method runs on BDados.Conexao as given and

@@ -4,6 +4,7 @@ Imports BriviLio.Valor.Comum
 Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports BriviLio.Valor.Comum.Validador.CMC7
+Imports BriviLio.Valor.Comum.Enumerador
 
 Public Class RecebimentoBO
 

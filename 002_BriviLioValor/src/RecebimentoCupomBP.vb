@@ -617,7 +617,7 @@ Public Class RecebimentoCupomBP
         Dim ic_PermissaoUsuario As Boolean = False
         ' Loads the user through BDados, which is why every public method opens the connection
         ' before calling this.
-        Dim _UsuarioBO As UsuarioBO = Comum.Contexto._obterUsuario(Me.usuarioVO, BDados)
+        Dim _UsuarioBO As UsuarioBO = Contexto._obterUsuario(Me.usuarioVO, BDados)
 
         Select Case dsMetodo
             Case "Consultar"

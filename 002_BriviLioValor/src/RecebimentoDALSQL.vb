@@ -1,4 +1,5 @@
 Imports System.Text
+Imports BriviLio.Valor.Comum.Enumerador
 
 
 Friend Class RecebimentoDALSQL

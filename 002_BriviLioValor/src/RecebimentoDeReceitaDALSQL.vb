@@ -1,4 +1,5 @@
 Imports System.Text
+Imports BriviLio.Valor.Comum.Enumerador
 
 ''' <summary>
 ''' SQL text for the links between receipts and revenue entries. A row is identified by

@@ -1,4 +1,5 @@
 Imports System.Text
+Imports BriviLio.Valor.Comum.Enumerador
 
 ''' <summary>
 ''' Builds SQL text for ResgateFidelidadeAdministradora. Values travel as @ parameters that the

@@ -778,7 +778,7 @@ End Property
       Private Function _acessoPermitido(ByVal dsMetodo As String) As Boolean
 
           Dim permitido As Boolean = False
-          Dim usuarioBO = Comum.Contexto._obterUsuario(usuarioVO, BDados)
+          Dim usuarioBO = Contexto._obterUsuario(usuarioVO, BDados)
 
           Select Case dsMetodo
               Case "Consultar"

@@ -301,7 +301,7 @@ Public Class ServicoCTeBP
     End Sub
     Private Function _acessoPermitido(dsMetodo As String) As Boolean
         Dim _permitido As Boolean = False
-        Dim _usuario As UsuarioBO = Controlador.Contexto._obterUsuario(usuarioVO, BDados)
+        Dim _usuario As UsuarioBO = Contexto._obterUsuario(usuarioVO, BDados)
         Select Case dsMetodo
             Case "Consultar"
                 _permitido = True

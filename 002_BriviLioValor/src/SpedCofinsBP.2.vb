@@ -439,7 +439,7 @@ Partial Public Class SpedCofinsBP
             Next
             ' The whole file is built in memory and written to the stream once. An exception
             ' in any step means nothing is written.
-            GravaArquivoTexto(ArquivoStream, Texto.ToString)
+            Comum.Texto.GravaArquivoTexto(ArquivoStream, Texto.ToString)
         Catch ex As Exception
             ' On error the head office connection is restored before rethrowing, so the caller
             ' is not left on an establishment's database.

@@ -262,4 +262,228 @@ Partial Class SpedCofinsDALSQL
         Return lSql.ToString
     End Function
 
+    ''' <summary>
+    ''' PIS credits to be spent in the assessment of @NoAno/@NoMes, oldest credit period first: what the
+    ''' previous assessment (@NoAnoAnterior/@NoMesAnterior) carried forward, then this period's own
+    ''' credit from ApuracaoPIS. Read by SpedCofinsBP into Registro1100CofinsVO.
+    ''' </summary>
+    Friend Shared Function _ConsultaCreditoPIS() As String
+        Dim lSql As New StringBuilder
+
+        lSql.AppendLine("SELECT   No_AnoCredito, No_MesCredito, Vl_Credito, Vl_CreditoExtemporaneo,")
+        lSql.AppendLine("         Vl_CreditoUtilizadoEmPeriodosAnteriores, Vl_CreditoDisponivelParaUtilizacao,")
+        lSql.AppendLine("         Vl_CreditoUtilizadoNessePeriodo, Vl_CreditoPeriodoFuturo")
+        lSql.AppendLine("FROM     (SELECT   CreditoPIS.No_AnoCredito,")
+        lSql.AppendLine("                   CreditoPIS.No_MesCredito,")
+        lSql.AppendLine("                   CreditoPIS.Vl_Credito,")
+        lSql.AppendLine("                   IsNull(CreditoPIS.Vl_CreditoExtemporaneo, 0) As Vl_CreditoExtemporaneo,")
+        lSql.AppendLine("                   IsNull(CreditoPIS.Vl_CreditoUtilizadoEmPeriodosAnteriores, 0) + IsNull(CreditoPIS.Vl_CreditoUtilizadoNessePeriodo, 0) As Vl_CreditoUtilizadoEmPeriodosAnteriores,")
+        lSql.AppendLine("                   CreditoPIS.Vl_CreditoPeriodoFuturo As Vl_CreditoDisponivelParaUtilizacao,")
+        lSql.AppendLine("                   0 As Vl_CreditoUtilizadoNessePeriodo,")
+        lSql.AppendLine("                   CreditoPIS.Vl_CreditoPeriodoFuturo")
+        lSql.AppendLine("          FROM     CreditoPIS")
+        lSql.AppendLine("          WHERE    CreditoPIS.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        lSql.AppendLine("                   And CreditoPIS.No_AnoApuracao = @NoAnoAnterior")
+        lSql.AppendLine("                   And CreditoPIS.No_MesApuracao = @NoMesAnterior")
+        lSql.AppendLine("                   And CreditoPIS.Vl_CreditoPeriodoFuturo > 0")
+        lSql.AppendLine("                   And Not (CreditoPIS.No_AnoCredito = @NoAno And CreditoPIS.No_MesCredito = @NoMes)")
+        lSql.AppendLine("          UNION ALL")
+        lSql.AppendLine("          SELECT   ApuracaoPIS.No_Ano,")
+        lSql.AppendLine("                   ApuracaoPIS.No_Mes,")
+        lSql.AppendLine("                   IsNull(ApuracaoPIS.Vl_CreditoOperacoesPropriasComercializacao, 0) + IsNull(ApuracaoPIS.Vl_CreditoOperacoesPropriasDespesa, 0),")
+        lSql.AppendLine("                   0,")
+        lSql.AppendLine("                   0,")
+        lSql.AppendLine("                   IsNull(ApuracaoPIS.Vl_CreditoOperacoesPropriasComercializacao, 0) + IsNull(ApuracaoPIS.Vl_CreditoOperacoesPropriasDespesa, 0),")
+        lSql.AppendLine("                   0,")
+        lSql.AppendLine("                   IsNull(ApuracaoPIS.Vl_CreditoOperacoesPropriasComercializacao, 0) + IsNull(ApuracaoPIS.Vl_CreditoOperacoesPropriasDespesa, 0)")
+        lSql.AppendLine("          FROM     ApuracaoPIS")
+        lSql.AppendLine("          WHERE    ApuracaoPIS.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        lSql.AppendLine("                   And ApuracaoPIS.No_Ano = @NoAno")
+        lSql.AppendLine("                   And ApuracaoPIS.No_Mes = @NoMes) Creditos")
+        lSql.AppendLine("ORDER BY No_AnoCredito, No_MesCredito")
+
+        Return lSql.ToString
+    End Function
+
+    ''' <summary>
+    ''' Records what the assessment of @NoAnoApuracao/@NoMesApuracao used of the credit of
+    ''' @NoAnoCredito/@NoMesCredito and what it carries forward: updates that row or inserts it, taking the
+    ''' credit's original amount from its earlier rows.
+    ''' </summary>
+    Friend Shared Function _AtualizarCreditoPIS() As String
+        Dim lSql As New StringBuilder
+
+        lSql.AppendLine("IF EXISTS (SELECT 1 FROM CreditoPIS")
+        lSql.AppendLine("           WHERE  Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        lSql.AppendLine("                  And No_AnoApuracao = @NoAnoApuracao And No_MesApuracao = @NoMesApuracao")
+        lSql.AppendLine("                  And No_AnoCredito = @NoAnoCredito And No_MesCredito = @NoMesCredito)")
+        lSql.AppendLine("    UPDATE CreditoPIS")
+        lSql.AppendLine("    SET    Vl_CreditoUtilizadoNessePeriodo = @VlCreditoUtilizadoNessePeriodo,")
+        lSql.AppendLine("           Vl_CreditoPeriodoFuturo = @VlCreditoPeriodoFuturo,")
+        lSql.AppendLine("           Vl_CreditoDisponivelParaUtilizacao = @VlCreditoUtilizadoNessePeriodo + @VlCreditoPeriodoFuturo,")
+        lSql.AppendLine("           Ic_Sincronizado = 0")
+        lSql.AppendLine("    WHERE  Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        lSql.AppendLine("           And No_AnoApuracao = @NoAnoApuracao And No_MesApuracao = @NoMesApuracao")
+        lSql.AppendLine("           And No_AnoCredito = @NoAnoCredito And No_MesCredito = @NoMesCredito")
+        lSql.AppendLine("ELSE")
+        lSql.AppendLine("    INSERT INTO CreditoPIS (Cd_PessoaUsuaria, No_AnoApuracao, No_MesApuracao, No_AnoCredito, No_MesCredito,")
+        lSql.AppendLine("                Vl_Credito, Vl_CreditoExtemporaneo, Vl_CreditoUtilizadoEmPeriodosAnteriores,")
+        lSql.AppendLine("                Vl_CreditoDisponivelParaUtilizacao, Vl_CreditoUtilizadoNessePeriodo, Vl_CreditoPeriodoFuturo, Ic_Sincronizado)")
+        lSql.AppendLine("    SELECT @CdPessoaUsuaria, @NoAnoApuracao, @NoMesApuracao, @NoAnoCredito, @NoMesCredito,")
+        lSql.AppendLine("           Credito.Vl_Credito, 0, Credito.Vl_Credito - (@VlCreditoUtilizadoNessePeriodo + @VlCreditoPeriodoFuturo),")
+        lSql.AppendLine("           @VlCreditoUtilizadoNessePeriodo + @VlCreditoPeriodoFuturo, @VlCreditoUtilizadoNessePeriodo, @VlCreditoPeriodoFuturo, 0")
+        lSql.AppendLine("    FROM   (SELECT IsNull((SELECT TOP 1 Anterior.Vl_Credito FROM CreditoPIS Anterior")
+        lSql.AppendLine("                           WHERE  Anterior.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        lSql.AppendLine("                                  And Anterior.No_AnoCredito = @NoAnoCredito And Anterior.No_MesCredito = @NoMesCredito")
+        lSql.AppendLine("                           ORDER BY Anterior.No_AnoApuracao, Anterior.No_MesApuracao),")
+        lSql.AppendLine("                          @VlCreditoUtilizadoNessePeriodo + @VlCreditoPeriodoFuturo) As Vl_Credito) Credito")
+
+        Return lSql.ToString
+    End Function
+
+    ''' <summary>
+    ''' Totals on ApuracaoPIS of @NoAno/@NoMes what its CreditoPIS rows used: of this period's own credit and of
+    ''' credit from earlier periods.
+    ''' </summary>
+    Friend Shared Function _AtualizarApuracaoPIS() As String
+        Dim lSql As New StringBuilder
+
+        lSql.AppendLine("UPDATE ApuracaoPIS")
+        lSql.AppendLine("SET    Vl_CreditoUtilizadoDessePeriodo = IsNull((SELECT Sum(CreditoPIS.Vl_CreditoUtilizadoNessePeriodo) FROM CreditoPIS")
+        lSql.AppendLine("                      WHERE CreditoPIS.Cd_PessoaUsuaria = ApuracaoPIS.Cd_PessoaUsuaria")
+        lSql.AppendLine("                            And CreditoPIS.No_AnoApuracao = ApuracaoPIS.No_Ano And CreditoPIS.No_MesApuracao = ApuracaoPIS.No_Mes")
+        lSql.AppendLine("                            And CreditoPIS.No_AnoCredito = ApuracaoPIS.No_Ano And CreditoPIS.No_MesCredito = ApuracaoPIS.No_Mes), 0),")
+        lSql.AppendLine("       Vl_CreditoUtilizadoDePeriodoAnterior = IsNull((SELECT Sum(CreditoPIS.Vl_CreditoUtilizadoNessePeriodo) FROM CreditoPIS")
+        lSql.AppendLine("                      WHERE CreditoPIS.Cd_PessoaUsuaria = ApuracaoPIS.Cd_PessoaUsuaria")
+        lSql.AppendLine("                            And CreditoPIS.No_AnoApuracao = ApuracaoPIS.No_Ano And CreditoPIS.No_MesApuracao = ApuracaoPIS.No_Mes")
+        lSql.AppendLine("                            And (CreditoPIS.No_AnoCredito <> ApuracaoPIS.No_Ano Or CreditoPIS.No_MesCredito <> ApuracaoPIS.No_Mes)), 0),")
+        lSql.AppendLine("       Ic_Sincronizado = 0")
+        lSql.AppendLine("WHERE  ApuracaoPIS.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        lSql.AppendLine("       And ApuracaoPIS.No_Ano = @NoAno")
+        lSql.AppendLine("       And ApuracaoPIS.No_Mes = @NoMes")
+
+        Return lSql.ToString
+    End Function
+
+    ''' <summary>
+    ''' Cofins credits to be spent in the assessment of @NoAno/@NoMes, oldest credit period first: what the
+    ''' previous assessment (@NoAnoAnterior/@NoMesAnterior) carried forward, then this period's own
+    ''' credit from ApuracaoCofins. Read by SpedCofinsBP into Registro1100CofinsVO.
+    ''' </summary>
+    Friend Shared Function _ConsultaCreditoCofins() As String
+        Dim lSql As New StringBuilder
+
+        lSql.AppendLine("SELECT   No_AnoCredito, No_MesCredito, Vl_Credito, Vl_CreditoExtemporaneo,")
+        lSql.AppendLine("         Vl_CreditoUtilizadoEmPeriodosAnteriores, Vl_CreditoDisponivelParaUtilizacao,")
+        lSql.AppendLine("         Vl_CreditoUtilizadoNessePeriodo, Vl_CreditoPeriodoFuturo")
+        lSql.AppendLine("FROM     (SELECT   CreditoCofins.No_AnoCredito,")
+        lSql.AppendLine("                   CreditoCofins.No_MesCredito,")
+        lSql.AppendLine("                   CreditoCofins.Vl_Credito,")
+        lSql.AppendLine("                   IsNull(CreditoCofins.Vl_CreditoExtemporaneo, 0) As Vl_CreditoExtemporaneo,")
+        lSql.AppendLine("                   IsNull(CreditoCofins.Vl_CreditoUtilizadoEmPeriodosAnteriores, 0) + IsNull(CreditoCofins.Vl_CreditoUtilizadoNessePeriodo, 0) As Vl_CreditoUtilizadoEmPeriodosAnteriores,")
+        lSql.AppendLine("                   CreditoCofins.Vl_CreditoPeriodoFuturo As Vl_CreditoDisponivelParaUtilizacao,")
+        lSql.AppendLine("                   0 As Vl_CreditoUtilizadoNessePeriodo,")
+        lSql.AppendLine("                   CreditoCofins.Vl_CreditoPeriodoFuturo")
+        lSql.AppendLine("          FROM     CreditoCofins")
+        lSql.AppendLine("          WHERE    CreditoCofins.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        lSql.AppendLine("                   And CreditoCofins.No_AnoApuracao = @NoAnoAnterior")
+        lSql.AppendLine("                   And CreditoCofins.No_MesApuracao = @NoMesAnterior")
+        lSql.AppendLine("                   And CreditoCofins.Vl_CreditoPeriodoFuturo > 0")
+        lSql.AppendLine("                   And Not (CreditoCofins.No_AnoCredito = @NoAno And CreditoCofins.No_MesCredito = @NoMes)")
+        lSql.AppendLine("          UNION ALL")
+        lSql.AppendLine("          SELECT   ApuracaoCofins.No_Ano,")
+        lSql.AppendLine("                   ApuracaoCofins.No_Mes,")
+        lSql.AppendLine("                   IsNull(ApuracaoCofins.Vl_CreditoOperacoesPropriasComercializacao, 0) + IsNull(ApuracaoCofins.Vl_CreditoOperacoesPropriasDespesa, 0),")
+        lSql.AppendLine("                   0,")
+        lSql.AppendLine("                   0,")
+        lSql.AppendLine("                   IsNull(ApuracaoCofins.Vl_CreditoOperacoesPropriasComercializacao, 0) + IsNull(ApuracaoCofins.Vl_CreditoOperacoesPropriasDespesa, 0),")
+        lSql.AppendLine("                   0,")
+        lSql.AppendLine("                   IsNull(ApuracaoCofins.Vl_CreditoOperacoesPropriasComercializacao, 0) + IsNull(ApuracaoCofins.Vl_CreditoOperacoesPropriasDespesa, 0)")
+        lSql.AppendLine("          FROM     ApuracaoCofins")
+        lSql.AppendLine("          WHERE    ApuracaoCofins.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        lSql.AppendLine("                   And ApuracaoCofins.No_Ano = @NoAno")
+        lSql.AppendLine("                   And ApuracaoCofins.No_Mes = @NoMes) Creditos")
+        lSql.AppendLine("ORDER BY No_AnoCredito, No_MesCredito")
+
+        Return lSql.ToString
+    End Function
+
+    ''' <summary>
+    ''' Records what the assessment of @NoAnoApuracao/@NoMesApuracao used of the credit of
+    ''' @NoAnoCredito/@NoMesCredito and what it carries forward: updates that row or inserts it, taking the
+    ''' credit's original amount from its earlier rows.
+    ''' </summary>
+    Friend Shared Function _AtualizarCreditoCofins() As String
+        Dim lSql As New StringBuilder
+
+        lSql.AppendLine("IF EXISTS (SELECT 1 FROM CreditoCofins")
+        lSql.AppendLine("           WHERE  Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        lSql.AppendLine("                  And No_AnoApuracao = @NoAnoApuracao And No_MesApuracao = @NoMesApuracao")
+        lSql.AppendLine("                  And No_AnoCredito = @NoAnoCredito And No_MesCredito = @NoMesCredito)")
+        lSql.AppendLine("    UPDATE CreditoCofins")
+        lSql.AppendLine("    SET    Vl_CreditoUtilizadoNessePeriodo = @VlCreditoUtilizadoNessePeriodo,")
+        lSql.AppendLine("           Vl_CreditoPeriodoFuturo = @VlCreditoPeriodoFuturo,")
+        lSql.AppendLine("           Vl_CreditoDisponivelParaUtilizacao = @VlCreditoUtilizadoNessePeriodo + @VlCreditoPeriodoFuturo,")
+        lSql.AppendLine("           Ic_Sincronizado = 0")
+        lSql.AppendLine("    WHERE  Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        lSql.AppendLine("           And No_AnoApuracao = @NoAnoApuracao And No_MesApuracao = @NoMesApuracao")
+        lSql.AppendLine("           And No_AnoCredito = @NoAnoCredito And No_MesCredito = @NoMesCredito")
+        lSql.AppendLine("ELSE")
+        lSql.AppendLine("    INSERT INTO CreditoCofins (Cd_PessoaUsuaria, No_AnoApuracao, No_MesApuracao, No_AnoCredito, No_MesCredito,")
+        lSql.AppendLine("                Vl_Credito, Vl_CreditoExtemporaneo, Vl_CreditoUtilizadoEmPeriodosAnteriores,")
+        lSql.AppendLine("                Vl_CreditoDisponivelParaUtilizacao, Vl_CreditoUtilizadoNessePeriodo, Vl_CreditoPeriodoFuturo, Ic_Sincronizado)")
+        lSql.AppendLine("    SELECT @CdPessoaUsuaria, @NoAnoApuracao, @NoMesApuracao, @NoAnoCredito, @NoMesCredito,")
+        lSql.AppendLine("           Credito.Vl_Credito, 0, Credito.Vl_Credito - (@VlCreditoUtilizadoNessePeriodo + @VlCreditoPeriodoFuturo),")
+        lSql.AppendLine("           @VlCreditoUtilizadoNessePeriodo + @VlCreditoPeriodoFuturo, @VlCreditoUtilizadoNessePeriodo, @VlCreditoPeriodoFuturo, 0")
+        lSql.AppendLine("    FROM   (SELECT IsNull((SELECT TOP 1 Anterior.Vl_Credito FROM CreditoCofins Anterior")
+        lSql.AppendLine("                           WHERE  Anterior.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        lSql.AppendLine("                                  And Anterior.No_AnoCredito = @NoAnoCredito And Anterior.No_MesCredito = @NoMesCredito")
+        lSql.AppendLine("                           ORDER BY Anterior.No_AnoApuracao, Anterior.No_MesApuracao),")
+        lSql.AppendLine("                          @VlCreditoUtilizadoNessePeriodo + @VlCreditoPeriodoFuturo) As Vl_Credito) Credito")
+
+        Return lSql.ToString
+    End Function
+
+    ''' <summary>
+    ''' Totals on ApuracaoCofins of @NoAno/@NoMes what its CreditoCofins rows used: of this period's own credit and of
+    ''' credit from earlier periods.
+    ''' </summary>
+    Friend Shared Function _AtualizarApuracaoCofins() As String
+        Dim lSql As New StringBuilder
+
+        lSql.AppendLine("UPDATE ApuracaoCofins")
+        lSql.AppendLine("SET    Vl_CreditoUtilizadoDessePeriodo = IsNull((SELECT Sum(CreditoCofins.Vl_CreditoUtilizadoNessePeriodo) FROM CreditoCofins")
+        lSql.AppendLine("                      WHERE CreditoCofins.Cd_PessoaUsuaria = ApuracaoCofins.Cd_PessoaUsuaria")
+        lSql.AppendLine("                            And CreditoCofins.No_AnoApuracao = ApuracaoCofins.No_Ano And CreditoCofins.No_MesApuracao = ApuracaoCofins.No_Mes")
+        lSql.AppendLine("                            And CreditoCofins.No_AnoCredito = ApuracaoCofins.No_Ano And CreditoCofins.No_MesCredito = ApuracaoCofins.No_Mes), 0),")
+        lSql.AppendLine("       Vl_CreditoUtilizadoDePeriodoAnterior = IsNull((SELECT Sum(CreditoCofins.Vl_CreditoUtilizadoNessePeriodo) FROM CreditoCofins")
+        lSql.AppendLine("                      WHERE CreditoCofins.Cd_PessoaUsuaria = ApuracaoCofins.Cd_PessoaUsuaria")
+        lSql.AppendLine("                            And CreditoCofins.No_AnoApuracao = ApuracaoCofins.No_Ano And CreditoCofins.No_MesApuracao = ApuracaoCofins.No_Mes")
+        lSql.AppendLine("                            And (CreditoCofins.No_AnoCredito <> ApuracaoCofins.No_Ano Or CreditoCofins.No_MesCredito <> ApuracaoCofins.No_Mes)), 0),")
+        lSql.AppendLine("       Ic_Sincronizado = 0")
+        lSql.AppendLine("WHERE  ApuracaoCofins.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        lSql.AppendLine("       And ApuracaoCofins.No_Ano = @NoAno")
+        lSql.AppendLine("       And ApuracaoCofins.No_Mes = @NoMes")
+
+        Return lSql.ToString
+    End Function
+
+    ''' <summary>
+    ''' The companies (EmpresaUsuaria) whose CNPJ has the same 8-digit root as @CdCgcCpfMatriz: the head
+    ''' office and its branches.
+    ''' </summary>
+    Friend Shared Function _ObterPessoaUsuariaMesmaEmpresaSQL() As String
+        Dim lSql As New StringBuilder
+
+        lSql.AppendLine("SELECT   EmpresaUsuaria.Cd_PessoaUsuaria,")
+        lSql.AppendLine("         Pessoa.Cd_CgcCpf")
+        lSql.AppendLine("FROM     EmpresaUsuaria")
+        lSql.AppendLine("         INNER JOIN Pessoa ON Pessoa.Cd_Pessoa = EmpresaUsuaria.Cd_PessoaUsuaria")
+        lSql.AppendLine("WHERE    Left(Replace(Replace(Replace(Pessoa.Cd_CgcCpf,'.',''),'-',''),'/',''), 8) =")
+        lSql.AppendLine("         Left(Replace(Replace(Replace(@CdCgcCpfMatriz,'.',''),'-',''),'/',''), 8)")
+        lSql.AppendLine("ORDER BY EmpresaUsuaria.Cd_PessoaUsuaria")
+
+        Return lSql.ToString
+    End Function
+
 End Class

@@ -520,7 +520,7 @@ Public Class SpedCofinsDALSqlServer
         End Try
     End Function
     Private Function _registroSped0190(ByRef BDados As BancoDeDados, CdPessoaUsuaria As Integer, DtInicio As Date, DtFinal As Date, NoTipoSped As Integer) As Data.Common.DbDataReader Implements ISpedCofinsDAL._registroSped0190
-        Dim SQL As String = SpedCofinsDALSQL._registroSped0190SQL(NoTipoSped)
+        Dim SQL As String = SpedCofinsDALSQL._registroSped0190SQL(NoTipoSped, Nothing)
         Dim cmd As New SqlCommand(SQL, BDados.Conexao)
         With cmd
             .Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int)
@@ -549,7 +549,7 @@ Public Class SpedCofinsDALSqlServer
     ''' parameter.
     ''' </summary>
     Private Function _registroSped0200SpedPisCofins(ByRef BDados As BancoDeDados, CdPessoaUsuaria As Integer, NotipoSped As Integer, DtInicio As Date, DtFinal As Date) As Data.Common.DbDataReader Implements ISpedCofinsDAL._registroSped0200SpedPisCofins
-        Dim SQL As String = SpedCofinsDALSQL._registroSped0200SpedPisCofinsSQL(NotipoSped)
+        Dim SQL As String = SpedCofinsDALSQL._registroSped0200SpedPisCofinsSQL(NotipoSped, Nothing)
         Dim cmd As New SqlCommand(SQL, BDados.Conexao)
         With cmd
             .Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int)

@@ -100,6 +100,15 @@ Public Class TEFHouseBO
         End Get
     End Property
 
+    ''' <summary>
+    ''' The object itself, so a "With New TEFHouseBO(...)" block can hand it on (TEFHouseBP).
+    ''' </summary>
+    Friend ReadOnly Property Self As TEFHouseBO
+        Get
+            Return Me
+        End Get
+    End Property
+
 #End Region
 
 #End Region

@@ -603,7 +603,7 @@ ByRef TermoLMCBO As TermoLMCBO) As Boolean Implements ITermoLMCDAL._validarCheck
 
         Dim strSQL As String = TermoLMCDALSQL._consultarSQLInsert()
 
-        Dim cmd As DbCommand = New SqlCommand(strSQL, conexao)
+        Dim cmd As SqlCommand = New SqlCommand(strSQL, conexao)
 
         With cmd
 
@@ -642,7 +642,7 @@ ByRef TermoLMCBO As TermoLMCBO) As Boolean Implements ITermoLMCDAL._validarCheck
 
         Dim strSQL As String = TermoLMCDALSQL._consultarSQLUpdate()
 
-        Dim cmd As DbCommand = New SqlCommand(strSQL, conexao)
+        Dim cmd As SqlCommand = New SqlCommand(strSQL, conexao)
 
         With cmd
 
@@ -680,7 +680,7 @@ ByRef TermoLMCBO As TermoLMCBO) As Boolean Implements ITermoLMCDAL._validarCheck
 
         Dim strSQL As String = TermoLMCDALSQL._consultarSQLDelete()
 
-        Dim cmd As DbCommand = New SqlCommand(strSQL, conexao)
+        Dim cmd As SqlCommand = New SqlCommand(strSQL, conexao)
 
         With cmd
             ' Declared by name only, and the caller sets the value. The DsTermo argument is not
@@ -699,7 +699,7 @@ ByRef TermoLMCBO As TermoLMCBO) As Boolean Implements ITermoLMCDAL._validarCheck
 
         Dim strSQL As String = TermoLMCDALSQL._selectUpDateCheckSumDeRegistroPAFSQL()
 
-        Dim cmd As DbCommand = New SqlCommand(strSQL, conexao)
+        Dim cmd As SqlCommand = New SqlCommand(strSQL, conexao)
 
         With cmd
             ' Same 40-character key as the insert and delete commands. The value is set by

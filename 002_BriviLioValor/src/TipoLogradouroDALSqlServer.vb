@@ -1,6 +1,7 @@
 Option Explicit On
 Option Infer Off
 Imports BriviLio.Valor.Comum
+Imports BriviLio.Valor.TipoLogradouroDALSQL
 
 Imports System.Data.SqlClient
 

@@ -247,6 +247,7 @@ Partial Public Class UsuarioBO
     Private _icEtiquetaRFIDA As String
     Private _icEtiquetaRFIDC As String
     Private _icSincronizando As Boolean
+    Private _BDados As BancoDeDados
     Private _icEtiquetaRFIDE As String
     Private _icPontosFidelidadeI As String
     Private _icPontosFidelidadeA As String

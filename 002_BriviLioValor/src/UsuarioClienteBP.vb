@@ -59,7 +59,7 @@ Public Class UsuarioClienteBP
                               Optional ByVal CdPessoaUsuaria As Int32 = 0, _
                               Optional ByVal DsEmail As String = "") As List(Of UsuarioClienteBO)
 
-        Dim usuarioClienteDAL As IUsuarioClienteDAL = Comum.FabricaDeDados.FabricarUsuarioClienteDAL()
+        Dim usuarioClienteDAL As IUsuarioClienteDAL = FabricaDeDados.FabricarUsuarioClienteDAL()
         Dim dr As System.Data.Common.DbDataReader = Nothing
         Dim listaUsuarioClienteBO As List(Of UsuarioClienteBO) = New List(Of UsuarioClienteBO)()
         Dim usuarioClienteBO As UsuarioClienteBO
@@ -104,7 +104,7 @@ Public Class UsuarioClienteBP
         If CdCliente = Nothing And CdPessoaUsuaria = Nothing And DsEmail = String.Empty Then
             Throw New System.Exception("Erro na consulta da UsuarioCliente, não foi informado o código para pesquisa")
         End If
-        Dim usuarioClienteDAL As IUsuarioClienteDAL = Comum.FabricaDeDados.FabricarUsuarioClienteDAL
+        Dim usuarioClienteDAL As IUsuarioClienteDAL = FabricaDeDados.FabricarUsuarioClienteDAL
         Dim dr As System.Data.Common.DbDataReader
         Dim usuarioClienteBO As UsuarioClienteBO = Nothing
         Dim usuarioClienteBOAux As UsuarioClienteBO
@@ -150,7 +150,7 @@ Public Class UsuarioClienteBP
                                Optional ByVal CdPessoaUsuaria As Int32 = 0, _
                                Optional ByVal DsEmail As String = "") As List(Of UsuarioClienteBO)
 
-        Dim usuarioClienteDAL As IUsuarioClienteDAL = Comum.FabricaDeDados.FabricarUsuarioClienteDAL()
+        Dim usuarioClienteDAL As IUsuarioClienteDAL = FabricaDeDados.FabricarUsuarioClienteDAL()
         Dim dr As System.Data.Common.DbDataReader = Nothing
         Dim listaUsuarioClienteBO As List(Of UsuarioClienteBO) = New List(Of UsuarioClienteBO)()
         Dim usuarioClienteBO As UsuarioClienteBO
@@ -196,7 +196,7 @@ Public Class UsuarioClienteBP
         If CdCliente = Nothing And CdPessoaUsuaria = Nothing And DsEmail = String.Empty Then
             Throw New System.Exception("Erro na consulta da UsuarioCliente, não foi informado o código para pesquisa")
         End If
-        Dim usuarioClienteDAL As IUsuarioClienteDAL = Comum.FabricaDeDados.FabricarUsuarioClienteDAL
+        Dim usuarioClienteDAL As IUsuarioClienteDAL = FabricaDeDados.FabricarUsuarioClienteDAL
         Dim dr As System.Data.Common.DbDataReader
         Dim usuarioClienteBO As UsuarioClienteBO = Nothing
         Dim usuarioClienteBOAux As UsuarioClienteBO

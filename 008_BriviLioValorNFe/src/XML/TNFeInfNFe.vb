@@ -70,6 +70,7 @@ Namespace XML
     ''' </summary>
     Public Enum TNFeInfNFeIdeTpEmis
         <XmlEnum("1")> Normal = 1
+        <XmlEnum("6")> SVC_AN = 6
         <XmlEnum("9")> OFFLINE = 9
         <XmlIgnore()> Item9 = OFFLINE
         <XmlIgnore()> _9__Contingência_Off_Line_da_NFC_e = OFFLINE
@@ -88,6 +89,7 @@ Namespace XML
     End Enum
 
     Public Enum TNFeInfNFeIdeIndPres
+        <XmlEnum("0")> _0__Não_se_aplica = 0
         <XmlEnum("1")> _1__Operação_presencial = 1
         <XmlEnum("4")> _4_NFC_e_em_operação_com_entrega_a_domicílio = 4
     End Enum

@@ -1,0 +1,7 @@
+''' <summary>
+''' Base class named by LmcBP. Each BP keeps its own BancoDeDados, user and permission check,
+''' so the base adds nothing to them.
+''' </summary>
+Public Class ValidacaoBP
+
+End Class

@@ -38,6 +38,8 @@ Public Class AbastecimentoBP
         ' argument. A module value not listed leaves _BDados as Nothing, and the first call that
         ' opens a connection then fails.
         Select Case NoModuloSistema
+            Case Enumerador.ModuloSistema.ValorPosSitef
+                Me._BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.ValorPosSitef, "")
             Case Enumerador.ModuloSistema.ControleVeicular
                 Me._BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.ControleVeicular, "")
             Case Enumerador.ModuloSistema.WebService

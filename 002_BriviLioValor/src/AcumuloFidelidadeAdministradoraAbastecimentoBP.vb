@@ -14,6 +14,8 @@ Public Class AcumuloFidelidadeAdministradoraAbastecimentoBP
         ' A module value not listed here leaves _BDados as Nothing, and every later method then
         ' fails when it opens the connection.
         Select Case NoModuloSistema
+            Case Comum.Enumerador.ModuloSistema.ValorPosSitef
+                _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.ValorPosSitef)
             Case Comum.Enumerador.ModuloSistema.BP
                 _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.BP)
             Case Comum.Enumerador.ModuloSistema.CTE

@@ -35,6 +35,8 @@ Public Class AcumuloFidelidadeAdministradoraBP
         ' Each listed module gets its own BancoDeDados. A value outside these cases leaves
         ' _BDados as Nothing.
         Select Case NoModuloSistema
+            Case Comum.Enumerador.ModuloSistema.ValorPosSitef
+                _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.ValorPosSitef, "")
             Case Comum.Enumerador.ModuloSistema.POSTO
                 _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.POSTO, "")
             Case Comum.Enumerador.ModuloSistema.LOJA

@@ -24,6 +24,8 @@ Public Class AutomacaoBombaBP
 
     Public Sub New(ByRef NoModuloSistema As BriviLio.Valor.Comum.Enumerador.ModuloSistema, ByRef UsuarioVO As BriviLio.Valor.Comum.UsuarioVO)
         Select Case NoModuloSistema
+            Case Comum.Enumerador.ModuloSistema.ValorPosSitef
+                _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.ValorPosSitef, "")
             Case Comum.Enumerador.ModuloSistema.Super
                 _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Super, "")
             Case Comum.Enumerador.ModuloSistema.Componente '09/08/2011

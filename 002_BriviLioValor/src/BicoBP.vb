@@ -34,6 +34,8 @@ Public Class BicoBP
     Public Sub New(ByRef NoModuloSistema As ModuloSistema, ByRef UsuarioVO As UsuarioVO)
 
         Select Case NoModuloSistema
+            Case ModuloSistema.ValorPosSitef
+                _BDados = New BancoDeDados(ModuloSistema.ValorPosSitef, "")
             Case ModuloSistema.ClienteVendas
                 _BDados = New BancoDeDados(ModuloSistema.ClienteVendas, "")
             Case ModuloSistema.CCBrasil

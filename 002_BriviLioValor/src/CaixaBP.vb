@@ -27,6 +27,8 @@ Partial Public Class CaixaBP
         ' Each branch passes the same enum value it matched, so adding a module means adding a
         ' Case here as well as to the enumerator.
         Select Case NoModuloSistema
+            Case BriviLio.Valor.Comum.Enumerador.ModuloSistema.ValorPosSitef
+                Me._BDados = New BancoDeDados(BriviLio.Valor.Comum.Enumerador.ModuloSistema.ValorPosSitef)
             Case BriviLio.Valor.Comum.Enumerador.ModuloSistema.Administrativo
                 Me._BDados = New BancoDeDados(BriviLio.Valor.Comum.Enumerador.ModuloSistema.Administrativo)
             Case BriviLio.Valor.Comum.Enumerador.ModuloSistema.Frente_de_Caixa

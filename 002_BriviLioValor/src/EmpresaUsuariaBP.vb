@@ -28,6 +28,8 @@ Partial Public Class EmpresaUsuariaBP
         ' case matches, _BDados stays Nothing, and BDados returns Nothing, while the user is still
         ' stored.
         Select Case NoModuloSistema
+            Case Comum.Enumerador.ModuloSistema.ValorPosSitef
+                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.ValorPosSitef, "")
             Case Comum.Enumerador.ModuloSistema.Faturamento
                 Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Faturamento, "")
             Case Comum.Enumerador.ModuloSistema.Valor

@@ -21,6 +21,8 @@ Public Class LogSitefPosBP
         ' Each listed module gets a BancoDeDados for that module. For a module not listed here,
         ' _BDados stays unset, so callers must pass one of these values.
         Select Case NoModuloSistema
+            Case ModuloSistema.ValorPosSitef
+                _BDados = New BancoDeDados(ModuloSistema.ValorPosSitef, String.Empty)
             Case ModuloSistema.AdmBriviLio
                 _BDados = New BancoDeDados(ModuloSistema.AdmBriviLio, String.Empty)
             Case ModuloSistema.IntegradorContabil

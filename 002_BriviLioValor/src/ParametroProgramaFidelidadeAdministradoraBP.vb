@@ -21,6 +21,8 @@ Public Class ParametroProgramaFidelidadeAdministradoraBP
 	''' </summary>
 	Public Sub New(ByRef NoModuloSistema As BriviLio.Valor.Comum.Enumerador.ModuloSistema, ByRef UsuarioVO As BriviLio.Valor.Comum.UsuarioVO)
 		Select Case NoModuloSistema
+			Case Comum.Enumerador.ModuloSistema.ValorPosSitef
+				Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.ValorPosSitef, "")
 			Case Comum.Enumerador.ModuloSistema.DFe
 				Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.DFe, "")
 			Case Comum.Enumerador.ModuloSistema.Pdv

@@ -23,6 +23,8 @@ Public Class ParametroTerminalTEFBP
     ''' </summary>
     Public Sub New(ByRef NoModuloSistema As BriviLio.Valor.Comum.Enumerador.ModuloSistema, ByRef UsuarioVO As UsuarioVO)
         Select Case NoModuloSistema
+            Case ModuloSistema.ValorPosSitef
+                _BDados = New BancoDeDados(ModuloSistema.ValorPosSitef, "")
             Case ModuloSistema.CAIXALOJAFRENTE
                 _BDados = New BancoDeDados(ModuloSistema.CAIXALOJAFRENTE, "")
             Case ModuloSistema.CONTASAPAGAR

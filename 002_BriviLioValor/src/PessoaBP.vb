@@ -23,6 +23,8 @@ Public Class PessoaBP
 
         Select Case NoModuloSistema
 
+            Case comum.Enumerador.ModuloSistema.ValorPosSitef
+                _BDados = New BancoDeDados(comum.Enumerador.ModuloSistema.ValorPosSitef, "")
             Case comum.Enumerador.ModuloSistema.Fiscal
                 _BDados = New BancoDeDados(comum.Enumerador.ModuloSistema.Fiscal, "")
 

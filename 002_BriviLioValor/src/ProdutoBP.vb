@@ -31,6 +31,7 @@ Public Class ProdutoBP
 		' argument. A module not listed here leaves _BDados as Nothing, and the first use of
 		' BDados then throws.
 		Select Case NoModuloSistema
+			Case Enumerador.ModuloSistema.ValorPosSitef : _BDados = New BancoDeDados(Enumerador.ModuloSistema.ValorPosSitef, "")
 			Case Enumerador.ModuloSistema.Administracao : _BDados = New BancoDeDados(Enumerador.ModuloSistema.Administracao, "")
 			Case Enumerador.ModuloSistema.RestauranteCliente : _BDados = New BancoDeDados(Enumerador.ModuloSistema.RestauranteCliente, "")
 			Case Enumerador.ModuloSistema.PontoVenda : _BDados = New BancoDeDados(Enumerador.ModuloSistema.PontoVenda, "")

@@ -44,6 +44,8 @@ Public Class ProgramaFidelidadeAdministradoraBP
     ''' </summary>
     Public Sub New(ByRef NoModuloSistema As Enumerador.ModuloSistema, ByRef UsuarioVO As UsuarioVO)
         Select Case NoModuloSistema
+            Case Enumerador.ModuloSistema.ValorPosSitef
+                _BDados = New BancoDeDados(Enumerador.ModuloSistema.ValorPosSitef)
             Case Enumerador.ModuloSistema.CRMOBILE
                 _BDados = New BancoDeDados(Enumerador.ModuloSistema.CRMOBILE)
             Case Enumerador.ModuloSistema.INFRA

@@ -13,6 +13,8 @@ Public Class RecebimentoBP
 
    Public Sub New(ByRef NoModuloSistema As Comum.Enumerador.ModuloSistema, ByRef UsuarioVO As Comum.UsuarioVO)
       Select Case NoModuloSistema
+         Case BriviLio.Valor.Comum.Enumerador.ModuloSistema.ValorPosSitef
+            _BDados = New BancoDeDados(BriviLio.Valor.Comum.Enumerador.ModuloSistema.ValorPosSitef)
          Case BriviLio.Valor.Comum.Enumerador.ModuloSistema.sdwCaixa
             _BDados = New BancoDeDados(BriviLio.Valor.Comum.Enumerador.ModuloSistema.sdwCaixa)
          Case BriviLio.Valor.Comum.Enumerador.ModuloSistema.Posto

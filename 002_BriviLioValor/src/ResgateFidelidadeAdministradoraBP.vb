@@ -18,6 +18,8 @@ Public Class ResgateFidelidadeAdministradoraBP
     ''' </summary>
     Public Sub New(ByRef NoModuloSistema As Comum.Enumerador.ModuloSistema, ByRef UsuarioVO As Comum.UsuarioVO)
         Select Case NoModuloSistema
+            Case Comum.Enumerador.ModuloSistema.ValorPosSitef
+                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.ValorPosSitef, "")
             Case Comum.Enumerador.ModuloSistema.Compartilhamento
                 Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Compartilhamento, "")
             Case Comum.Enumerador.ModuloSistema.Financeiro

@@ -15,6 +15,8 @@ Public Class TerminalTEFBP
     Public Sub New(ByRef NoModuloSistema As Enumerador.ModuloSistema, ByRef UsuarioVO As UsuarioVO)
 
         Select Case NoModuloSistema
+            Case Enumerador.ModuloSistema.ValorPosSitef
+                _BDados = New BancoDeDados(Enumerador.ModuloSistema.ValorPosSitef)
             Case Enumerador.ModuloSistema.RateioDespesa
                 _BDados = New BancoDeDados(Enumerador.ModuloSistema.RateioDespesa)
             Case Enumerador.ModuloSistema.Plano

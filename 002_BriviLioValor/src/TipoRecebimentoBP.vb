@@ -19,6 +19,8 @@ Public Class TipoRecebimentoBP
 	''' </summary>
 	Public Sub New(ByRef NoModuloSistema As Enumerador.ModuloSistema, ByRef UsuarioVO As UsuarioVO)
 		Select Case NoModuloSistema
+			Case Enumerador.ModuloSistema.ValorPosSitef
+				_BDados = New BancoDeDados(Enumerador.ModuloSistema.ValorPosSitef, "")
 			Case Enumerador.ModuloSistema.Administrativo
 				_BDados = New BancoDeDados(Enumerador.ModuloSistema.Administrativo, "")
 			Case Enumerador.ModuloSistema.LeitorOFX

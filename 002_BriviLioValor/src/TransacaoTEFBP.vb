@@ -24,6 +24,7 @@ Public Class TransacaoTEFBP
     ''' </summary>
     Sub New(ByRef NoModuloSistema As Comum.Enumerador.ModuloSistema, ByRef UsuarioVO As Comum.UsuarioVO)
         Select Case NoModuloSistema
+            Case Comum.Enumerador.ModuloSistema.ValorPosSitef : _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.ValorPosSitef, "")
             Case Comum.Enumerador.ModuloSistema.GERENCIAL : _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.GERENCIAL, "")
             Case Comum.Enumerador.ModuloSistema.Arrecada : _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Arrecada, "")
             Case Comum.Enumerador.ModuloSistema.Cadastro : _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Cadastro, "")

@@ -56,7 +56,7 @@ Partial Public Class HomeController
                 Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemErro})
             End If
 
-            Dim ResultadoInclusaoTransacaoTEF = IncluirOuAlterarTransacaoTEF(Contexto.CdPessoaUsuaria, 0, TransacaoTEFBO.Situacao.Pendente, 0, Now, 0, CdRecebimento, ListaCaixa(0).CdCaixa, True)
+            Dim ResultadoInclusaoTransacaoTEF = IncluirOuAlterarTransacaoTEF(Contexto.CdPessoaUsuaria, 0, Enumerador.AndamentoTransacaoTEF.Pendente, 0, Now, 0, CdRecebimento, ListaCaixa(0).CdCaixa, True)
             If ResultadoInclusaoTransacaoTEF = 0 Then
                 MensagemErro = "Nao foi possivel incluir o registro na tabela TransacaoTEF com NoTransacaoTEF = 0"
                 Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemErro})
@@ -73,7 +73,7 @@ Partial Public Class HomeController
                 Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemErro})
             End If
 
-            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL, TransacaoPosSitefBO.Status.Selecionado_venda, "", "", "", 0, 0, ListaCaixa(0).CdCaixa, 0, "", ResultadoInclusaoTransacaoTEF, 0)
+            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL, Enumerador.NoAndamentoPosSitef.PreAbastecimento, "", "", "", 0, 0, ListaCaixa(0).CdCaixa, 0, "", ResultadoInclusaoTransacaoTEF, 0)
 
             Return View()
 
@@ -141,7 +141,7 @@ Partial Public Class HomeController
                 Return RedirectToAction("mensagem", New With {.DsMensagem = ErroAbastecimento})
             End If
 
-            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL, TransacaoPosSitefBO.Status.Selecionado_abastecimento, "", "", "", CdFuncionario, 0, 0, 0, "", Nothing, Nothing)
+            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL, Enumerador.NoAndamentoPosSitef.Abastecimento, "", "", "", CdFuncionario, 0, 0, 0, "", Nothing, Nothing)
 
             If ListaBico(0).NoTipoControleResponsabilidade = 1 Then
                 Dim ListaAutomacaoBombaBO = New List(Of AutomacaoBombaBO)()
@@ -152,7 +152,7 @@ Partial Public Class HomeController
                     Return RedirectToAction("mensagem", New With {.TERMINAL = TERMINAL, .DsMensagem = ErroAbastecimento})
                 End If
 
-                If Contexto.ParametroTerminalTEFBO.NoModoIdentificarFrentista = ParametroTerminalTEFBO.ModoIdentificarFrentista.PistaComDados AndAlso (ListaAutomacaoBombaBO(0).CdModeloAutomacaoBombas = 3 OrElse ListaAutomacaoBombaBO(0).CdModeloAutomacaoBombas = 10) Then
+                If Contexto.ParametroTerminalTEFBO.NoModoIdentificarFrentista = Enumerador.NoModoIdentificarFrentista.Rfid AndAlso (ListaAutomacaoBombaBO(0).CdModeloAutomacaoBombas = 3 OrElse ListaAutomacaoBombaBO(0).CdModeloAutomacaoBombas = 10) Then
                     AbastecimentoModel.ListAbastecimentos = AbastecimentoBP.Consultar(0, Contexto.CdPessoaUsuaria, Nothing, Nothing, "", "", "", 0, 0, -1, Nothing, AbastecimentoModel.CdFuncionario, 0, 0, 0, True, AbastecimentoModel.Terminal, "", False, True)
                 Else
                     AbastecimentoModel.ListAbastecimentos = AbastecimentoBP.Consultar(0, Contexto.CdPessoaUsuaria, Nothing, Nothing, "", "", "", 0, 0, -1, Nothing, Nothing, 0, CdCaixa, 0, True, AbastecimentoModel.Terminal, "", False, True)
@@ -161,7 +161,7 @@ Partial Public Class HomeController
                 AbastecimentoModel.ListAbastecimentos = AbastecimentoBP.Consultar(0, Contexto.CdPessoaUsuaria, Nothing, Nothing, "", "", "", 0, 0, -1, Nothing, AbastecimentoModel.CdFuncionario, 0, 0, 0, True, AbastecimentoModel.Terminal, "", False, True)
             End If
 
-            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, AbastecimentoModel.Terminal, TransacaoPosSitefBO.Status.Selecionado_abastecimento, "", "", "", 0, 0, 0, 0, "", 0, 0)
+            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, AbastecimentoModel.Terminal, Enumerador.NoAndamentoPosSitef.Abastecimento, "", "", "", 0, 0, 0, 0, "", 0, 0)
 
 
             Return View(AbastecimentoModel)
@@ -243,7 +243,7 @@ Partial Public Class HomeController
             ViewData("CdAbastecimento") = CdAbastecimento.ToString()
 
 
-            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, Terminal, TransacaoPosSitefBO.Status.Selecionado_recebimento, "", "", "", CdFuncionario, CdAbastecimento, CdCaixa, 0, "", ResultadoInclusaoTransacaoTEF, 0)
+            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, Terminal, Enumerador.NoAndamentoPosSitef.Recebimento, "", "", "", CdFuncionario, CdAbastecimento, CdCaixa, 0, "", ResultadoInclusaoTransacaoTEF, 0)
 
             If Not AbastecimentoBP.VerificaSeAbastecimentoEstaPendente(Contexto.CdPessoaUsuaria, CdAbastecimento) Then
                 Dim mensagem = "O abastecimento : " & CdAbastecimento.ToString() & " ja foi baixado"

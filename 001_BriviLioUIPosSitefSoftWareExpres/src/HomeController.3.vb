@@ -65,11 +65,11 @@ Partial Public Class HomeController
                 .DATAHORASITEF = DATAHORA_SITEF
                 .PANCARTAOMASCARADO = PAN_CARTAO_MASCARADO
                 .VENCIMENTOCARTAO = VENCIMENTO_CARTAO
-                .NOMEPORTADOR = Request.Form.Item(NOME_PORTADOR)
-                .SUBNOMEFANTASIA = Request.Form.Item(SUB_NOME_FANTASIA)
+                .NOMEPORTADOR = Request.Form.Item("NOME_PORTADOR")
+                .SUBNOMEFANTASIA = Request.Form.Item("SUB_NOME_FANTASIA")
                 If REENVIO IsNot Nothing Then
-                    If Request.Form.Item(REENVIO) Then
-                        .REENVIO = CInt(Request.Form.Item(REENVIO))
+                    If Request.Form.Item("REENVIO") Then
+                        .REENVIO = CInt(Request.Form.Item("REENVIO"))
                     End If
                 End If
             End With

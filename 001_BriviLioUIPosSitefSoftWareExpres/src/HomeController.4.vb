@@ -166,7 +166,7 @@ Partial Public Class HomeController
         End Try
     End Sub
 
-    Private Sub SalvarArquivoDeAcumoloBeBlue(ByVal DsIdentificadorTerminalTEF As String, ByVal BeBlue As Beblue, ByVal Payment As Payment, ByVal Info As Info, ByVal BeBlueRetorno As BeblueRetorno, ByVal CdAcumuloFidelidadeAdministradora As Integer)
+    Private Sub SalvarArquivoDeAcumoloBeBlue(ByVal DsIdentificadorTerminalTEF As String, ByVal BeBlue As Beblue, ByVal Payment As Payment, ByVal Info As Info, ByVal BeBlueRetorno As BeblueRetorno, ByVal CdAcumuloFidelidadeAdministradora As String)
         Dim fic As StringBuilder = New StringBuilder()
         Dim NmDiretorio As String = String.Empty
         Dim NmArquivo As String = String.Empty

@@ -1007,15 +1007,16 @@ Public Class ResgateFidelidadeAdministradoraBP
                     .NoNota = NoNota
 
                     ' The record to work on is chosen in one of two ways. A positive key loads
-                    ' that record through ._consultar(). A key of 0 or less searches instead for
-                    ' an in-progress record. That search takes no arguments, so the user, invoice
-                    ' type and note number must already be set, as they are just above. If it
-                    ' finds nothing, CdResgateFidelidadeAdministradora stays 0 and the record is
-                    ' inserted further down.
+                    ' that record through ._consultar(). A key of 0 or less with a note searches
+                    ' instead for an in-progress record. That search takes no arguments, so the
+                    ' user, invoice type and note number must already be set, as they are just
+                    ' above. If it finds nothing, or there is no note yet (a sale started on the
+                    ' POS), CdResgateFidelidadeAdministradora stays 0 and the record is inserted
+                    ' further down.
                     If CdResgateFidelidadeAdministradora > 0 Then
                         .CdResgateFidelidadeAdministradora = CdResgateFidelidadeAdministradora
                         ._consultar()
-                    Else
+                    ElseIf NoNota <> 0 Then
                         ._consultarResgateFidelidadeAdministradoraEmAndamento()
                     End If
 

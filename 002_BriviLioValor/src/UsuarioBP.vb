@@ -24,6 +24,8 @@ Partial Public Class UsuarioBP
         ' A module value not listed here leaves _BDados as Nothing, and BDados then returns
         ' Nothing.
         Select Case NoModuloSistema
+            Case ModuloSistema.ValorPosSitef
+                _BDados = New BancoDeDados(ModuloSistema.ValorPosSitef, "")
             Case ModuloSistema.Cte
                 _BDados = New BancoDeDados(ModuloSistema.Cte, "")
             Case ModuloSistema.NFe

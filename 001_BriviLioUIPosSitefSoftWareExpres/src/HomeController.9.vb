@@ -241,10 +241,10 @@ Partial Public Class HomeController
                 If Not ObterConexaoServidorBrivilio() Then
 
                     If (Not Contexto.CdPessoaUsuaria = 0) Then
-                        LogErrosEmTxt.Escrever(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF, "POSTEF", "Entre em contato com suporte técnico e informe o número :" & BriviLio.Valor.FabricaDeDados._obterNumeroDoSerieHd("C") & " ,Computador :" & My.Computer.Name & " ,Modulo Sistema 'ValorPosSitef'", Nothing, Contexto.IdClienteBD)
+                        LogErrosEmTxt.Escrever(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF, "POSTEF", "Entre em contato com suporte técnico e informe o número :" & BriviLio.Valor.Comum.Computador.ObterNumeroDoSerieHd("C") & " ,Computador :" & My.Computer.Name & " ,Modulo Sistema 'ValorPosSitef'", Nothing, Contexto.IdClienteBD)
                     Else
 
-                        LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroDoPOSTEF", "Entre em contato com suporte técnico e informe o número :" & BriviLio.Valor.FabricaDeDados._obterNumeroDoSerieHd("C") & " ,Computador :" & My.Computer.Name & " ,Modulo Sistema 'ValorPosSitef'", Nothing, Contexto.IdClienteBD)
+                        LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroDoPOSTEF", "Entre em contato com suporte técnico e informe o número :" & BriviLio.Valor.Comum.Computador.ObterNumeroDoSerieHd("C") & " ,Computador :" & My.Computer.Name & " ,Modulo Sistema 'ValorPosSitef'", Nothing, Contexto.IdClienteBD)
                     End If
                 End If
             End If
@@ -255,10 +255,10 @@ Partial Public Class HomeController
                 ' Exceptions with this HResult are not logged here.
                 If ex.HResult <> -2146232060 Then
                     If (Not Contexto.CdPessoaUsuaria = 0) Then
-                        LogErrosEmTxt.Escrever(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF, "POSTEF", "Entre em contato com suporte técnico é informa o número :" & BriviLio.Valor.FabricaDeDados._obterNumeroDoSerieHd("C") & " ,Computador :" & My.Computer.Name & " ,Modulo Sistema 'ValorPosSitef'", Nothing, Contexto.IdClienteBD)
+                        LogErrosEmTxt.Escrever(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF, "POSTEF", "Entre em contato com suporte técnico é informa o número :" & BriviLio.Valor.Comum.Computador.ObterNumeroDoSerieHd("C") & " ,Computador :" & My.Computer.Name & " ,Modulo Sistema 'ValorPosSitef'", Nothing, Contexto.IdClienteBD)
                     Else
 
-                        LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroDoPOSTEF", "Entre em contato com suporte técnico é informa o número :" & BriviLio.Valor.FabricaDeDados._obterNumeroDoSerieHd("C") & " ,Computador :" & My.Computer.Name & " ,Modulo Sistema 'ValorPosSitef'", Nothing, Contexto.IdClienteBD)
+                        LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroDoPOSTEF", "Entre em contato com suporte técnico é informa o número :" & BriviLio.Valor.Comum.Computador.ObterNumeroDoSerieHd("C") & " ,Computador :" & My.Computer.Name & " ,Modulo Sistema 'ValorPosSitef'", Nothing, Contexto.IdClienteBD)
                     End If
                 End If
             End If
@@ -304,7 +304,7 @@ Partial Public Class HomeController
             Dim ConexaoBP As New BriviLio.Valor.Controlador.ConexaoBP(UsuarioVO)
             Dim ConexaoLista As New List(Of BriviLio.Valor.Controlador.ConexaoBO)
 
-            ConexaoLista = ConexaoBP.ConsultarConexao(0, 0, 16, 0, My.Computer.Name, BriviLio.Valor.FabricaDeDados._obterNumeroDoSerieHd("C"), "", "")
+            ConexaoLista = ConexaoBP.ConsultarConexao(0, 0, 16, 0, My.Computer.Name, BriviLio.Valor.Comum.Computador.ObterNumeroDoSerieHd("C"), "", "")
 
             If ConexaoLista.Count = 1 Then
                 Contexto.IdConexao = ConexaoLista(0).IdConexao
@@ -325,10 +325,10 @@ Partial Public Class HomeController
                 Return True
             ElseIf ConexaoLista.Count >= 2 Then
                 If (Not Contexto.CdPessoaUsuaria = 0) Then
-                    LogErrosEmTxt.Escrever(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF, "POSTEF", "Entre em contato com suporte técnico é informa o número :" & BriviLio.Valor.FabricaDeDados._obterNumeroDoSerieHd("C") & " ,computador :" & My.Computer.Name & " ,Modulo Sistema 'ValorPosSitef' esta com mais de uma configuração", Nothing, Contexto.IdClienteBD)
+                    LogErrosEmTxt.Escrever(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF, "POSTEF", "Entre em contato com suporte técnico é informa o número :" & BriviLio.Valor.Comum.Computador.ObterNumeroDoSerieHd("C") & " ,computador :" & My.Computer.Name & " ,Modulo Sistema 'ValorPosSitef' esta com mais de uma configuração", Nothing, Contexto.IdClienteBD)
                 Else
 
-                    LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroDoPOSTEF", "Entre em contato com suporte técnico é informa o número :" & BriviLio.Valor.FabricaDeDados._obterNumeroDoSerieHd("C") & " ,computador :" & My.Computer.Name & " ,Modulo Sistema 'ValorPosSitef' esta com mais de uma configuração", Nothing, Contexto.IdClienteBD)
+                    LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroDoPOSTEF", "Entre em contato com suporte técnico é informa o número :" & BriviLio.Valor.Comum.Computador.ObterNumeroDoSerieHd("C") & " ,computador :" & My.Computer.Name & " ,Modulo Sistema 'ValorPosSitef' esta com mais de uma configuração", Nothing, Contexto.IdClienteBD)
                 End If
 
 

@@ -6,15 +6,35 @@ Imports System.Security.Cryptography.X509Certificates
 ''' A throwaway self-signed certificate made with openssl and put in the current user's personal
 ''' store for the test, where certificado.GetCertificado looks it up by serial number. Under Mono
 ''' the store keeps only the certificate, so the key pair is also kept in Mono's key store under the
-''' container name Mono gives the certificate. Dispose removes both.
+''' container name Mono gives the certificate. Mono's store leaves the key off some of openssl's key
+''' pairs (always the same ones); such a certificate is removed and made again. Dispose removes both.
 ''' </summary>
 Public NotInheritable Class CertificadoDeTeste
     Implements IDisposable
 
-    Public ReadOnly Certificado As X509Certificate2
-    Private ReadOnly Chave As RSACryptoServiceProvider
+    Public Certificado As X509Certificate2
+    Private Chave As RSACryptoServiceProvider
 
     Public Sub New()
+        For Tentativa As Integer = 1 To 10
+            Criar()
+            If Armazenado().HasPrivateKey Then Return
+            Dispose()
+        Next
+        Throw New Exception("O repositório do Mono não guardou a chave de nenhum certificado de teste.")
+    End Sub
+
+    Private Function Armazenado() As X509Certificate2
+        Dim Repositorio As New X509Store(StoreName.My, StoreLocation.CurrentUser)
+        Repositorio.Open(OpenFlags.ReadOnly)
+        Try
+            Return Repositorio.Certificates.Find(X509FindType.FindBySerialNumber, Certificado.SerialNumber, False)(0)
+        Finally
+            Repositorio.Close()
+        End Try
+    End Function
+
+    Private Sub Criar()
         Dim Pasta As String = Path.Combine(Path.GetTempPath(), "nfe-teste-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Pasta)
         Try

@@ -3,11 +3,10 @@ Imports System.Xml.Serialization
 Namespace XML
 
     ''' <summary>
-    ''' Namespaces of the CT-e 3.00 layout and of its XML-DSig signature.
+    ''' Namespace of the CT-e 3.00 layout.
     ''' </summary>
     Friend Module Esquema
         Friend Const NS_CTE As String = "http://www.portalfiscal.inf.br/cte"
-        Friend Const NS_DSIG As String = "http://www.w3.org/2000/09/xmldsig#"
     End Module
 
     ''' <summary>

@@ -316,7 +316,8 @@ Partial Public Class FabricaDeDados
 
   ''' <summary>
   ''' Maps a module to its connection. DsConexao is passed on only for ValorWindows and is ignored
-  ''' for every other module. Modules without a case, or whose type is not SQL Server, give
+  ''' for every other module. The screens of the suite's programs (every module without a case of
+  ''' its own) work on the back-office database of ValorWindows. A type other than SQL Server gives
   ''' Nothing. The module is taken ByRef but is never assigned here.
   ''' </summary>
   Public Shared Function ObterConexao(ByRef NoModuloSistema As Enumerador.ModuloSistema, Optional DsConexao As String = "") As DbConnection
@@ -350,8 +351,9 @@ Partial Public Class FabricaDeDados
         Return ConexaoValorPDV5
       Case Enumerador.ModuloSistema.ValorGAB5
         Return ConexaoValorGAB5
+      Case Else
+        Return ConexaoValorWindowns(DsConexao)
     End Select
-    Return Nothing
   End Function
 
   ''' <summary>

@@ -28,7 +28,8 @@ Public Class WS
     ''' this process.
     ''' </summary>
     Public Shared Function Consulta(ByVal UF As TipoUF, ByVal Ambiente As TipoAmbiente, ByVal Contingencia As Boolean, CertificadoSerialNumber As String, ByVal NFCe As Boolean) As wsConsulta.NFeConsultaProtocolo4SoapClient
-        Dim wsConsulta As New wsConsulta.NFeConsultaProtocolo4SoapClient(BindingPadrao, New EndpointAddress(GetURL(UF, TipoServico.Consulta, Ambiente, Contingencia, NFCe)))
+        Dim Url As String = GetURL(UF, TipoServico.Consulta, Ambiente, Contingencia, NFCe)
+        Dim wsConsulta As New wsConsulta.NFeConsultaProtocolo4SoapClient(BindingPadrao(Url), New EndpointAddress(Url))
         wsConsulta.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, "", "")
         Return wsConsulta
     End Function
@@ -39,7 +40,8 @@ Public Class WS
     ''' Every other combination throws NotImplementedException.
     ''' </summary>
     Public Shared Function ConsultaCadastro(ByVal UF As TipoUF, ByVal Ambiente As TipoAmbiente, ByVal Contingencia As Boolean, ByRef Cabecalho As wsConsultaCadastro.nfeCabecMsg, CertificadoSerialNumber As String, ByVal NFCe As Boolean) As wsConsultaCadastro.CadConsultaCadastro2Soap12Client
-        Dim wsConsultaCadastro As New wsConsultaCadastro.CadConsultaCadastro2Soap12Client(BindingPadrao, New EndpointAddress(GetURL(UF, TipoServico.ConsultaCadastro, Ambiente, Contingencia, NFCe)))
+        Dim Url As String = GetURL(UF, TipoServico.ConsultaCadastro, Ambiente, Contingencia, NFCe)
+        Dim wsConsultaCadastro As New wsConsultaCadastro.CadConsultaCadastro2Soap12Client(BindingPadrao(Url), New EndpointAddress(Url))
         wsConsultaCadastro.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, "", "")
         ' Taking cUF from the same UF that picked the endpoint keeps header and address
         ' consistent.
@@ -54,7 +56,8 @@ Public Class WS
     ''' test environment and contingency both throw NotImplementedException.
     ''' </summary>
     Public Shared Function DownloadNFe(ByVal UF As TipoUF, ByVal Ambiente As TipoAmbiente, ByVal Contingencia As Boolean, ByRef Cabecalho As wsDownloadNF.nfeCabecMsg, CertificadoSerialNumber As String, ByVal NFCe As Boolean) As wsDownloadNF.NfeDownloadNFSoap12Client
-        Dim wsDownloadNFe As New wsDownloadNF.NfeDownloadNFSoap12Client(BindingPadrao, New EndpointAddress(GetURL(UF, TipoServico.DownloadNFe, Ambiente, Contingencia, NFCe)))
+        Dim Url As String = GetURL(UF, TipoServico.DownloadNFe, Ambiente, Contingencia, NFCe)
+        Dim wsDownloadNFe As New wsDownloadNF.NfeDownloadNFSoap12Client(BindingPadrao(Url), New EndpointAddress(Url))
         wsDownloadNFe.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, "", "")
         Cabecalho.cUF = UF
         Cabecalho.versaoDados = "1.00"
@@ -65,7 +68,8 @@ Public Class WS
     ''' client is returned.
     ''' </summary>
     Public Shared Function InutilizaNFe(ByVal UF As TipoUF, ByVal Ambiente As TipoAmbiente, ByVal Contingencia As Boolean, CertificadoSerialNumber As String, ByVal NoVersaoTLS As Integer, ByVal NFCe As Boolean) As wsInutilizacao.NFeInutilizacao4SoapClient
-        Dim wsInutilizacao As New wsInutilizacao.NFeInutilizacao4SoapClient(BindingPadrao, New EndpointAddress(GetURL(UF, TipoServico.Inutilizacao, Ambiente, Contingencia, NFCe)))
+        Dim Url As String = GetURL(UF, TipoServico.Inutilizacao, Ambiente, Contingencia, NFCe)
+        Dim wsInutilizacao As New wsInutilizacao.NFeInutilizacao4SoapClient(BindingPadrao(Url), New EndpointAddress(Url))
         wsInutilizacao.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, "", "")
         ' SecurityProtocol on ServicePointManager is process-wide. It changes every HTTPS
         ' connection opened afterwards in the application, including clients from the other
@@ -80,7 +84,8 @@ Public Class WS
         Return wsInutilizacao
     End Function
     Public Shared Function Recepcao(ByVal UF As TipoUF, ByVal Ambiente As TipoAmbiente, ByVal Contingencia As Boolean, CertificadoSerialNumber As String, ByVal NoVersaoTLS As Integer, ByVal NFCe As Boolean) As wsRecepcao.NFeAutorizacao4SoapClient
-        Dim wsRecepcao As New wsRecepcao.NFeAutorizacao4SoapClient(BindingPadrao, New EndpointAddress(GetURL(UF, TipoServico.Recepcao, Ambiente, Contingencia, NFCe)))
+        Dim Url As String = GetURL(UF, TipoServico.Recepcao, Ambiente, Contingencia, NFCe)
+        Dim wsRecepcao As New wsRecepcao.NFeAutorizacao4SoapClient(BindingPadrao(Url), New EndpointAddress(Url))
         wsRecepcao.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, "", "")
         If NoVersaoTLS = 11 Then
             System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls11
@@ -94,7 +99,8 @@ Public Class WS
     ''' through this factory.
     ''' </summary>
     Public Shared Function RecepcaoEvento(ByVal UF As TipoUF, ByVal Ambiente As TipoAmbiente, ByVal Contingencia As Boolean, CertificadoSerialNumber As String, ByVal NoVersaoTLS As Integer, ByVal NFCe As Boolean) As wsRecepcaoEvento.NFeRecepcaoEvento4SoapClient
-        Dim wsRecepcaoEvento As New wsRecepcaoEvento.NFeRecepcaoEvento4SoapClient(BindingPadrao, New EndpointAddress(GetURL(UF, TipoServico.RecepcaoEvento, Ambiente, Contingencia, NFCe)))
+        Dim Url As String = GetURL(UF, TipoServico.RecepcaoEvento, Ambiente, Contingencia, NFCe)
+        Dim wsRecepcaoEvento As New wsRecepcaoEvento.NFeRecepcaoEvento4SoapClient(BindingPadrao(Url), New EndpointAddress(Url))
         wsRecepcaoEvento.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, "", "")
 
         If NoVersaoTLS = 11 Then
@@ -114,7 +120,8 @@ Public Class WS
     ''' factory.
     ''' </summary>
     Public Shared Function RetRecepcao(ByVal UF As TipoUF, ByVal Ambiente As TipoAmbiente, ByVal Contingencia As Boolean, CertificadoSerialNumber As String, ByVal NFCe As Boolean) As wsRetRecepcao.NFeRetAutorizacao4SoapClient
-        Dim wsRetRecepcao As New wsRetRecepcao.NFeRetAutorizacao4SoapClient(BindingPadrao, New EndpointAddress(GetURL(UF, TipoServico.RetRecepcao, Ambiente, Contingencia, NFCe)))
+        Dim Url As String = GetURL(UF, TipoServico.RetRecepcao, Ambiente, Contingencia, NFCe)
+        Dim wsRetRecepcao As New wsRetRecepcao.NFeRetAutorizacao4SoapClient(BindingPadrao(Url), New EndpointAddress(Url))
         wsRetRecepcao.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, "", "")
         Return wsRetRecepcao
     End Function
@@ -123,7 +130,8 @@ Public Class WS
     ''' nfce one. SecurityProtocol is not set here.
     ''' </summary>
     Public Shared Function StatusServico(ByVal UF As TipoUF, ByVal Ambiente As TipoAmbiente, ByVal Contingencia As Boolean, CertificadoSerialNumber As String) As wsStatusServico.NfeStatusServico4SoapClient
-        Dim wsStatusServico As New wsStatusServico.NfeStatusServico4SoapClient(BindingPadrao, New EndpointAddress(GetURL(UF, TipoServico.Status, Ambiente, Contingencia, False)))
+        Dim Url As String = GetURL(UF, TipoServico.Status, Ambiente, Contingencia, False)
+        Dim wsStatusServico As New wsStatusServico.NfeStatusServico4SoapClient(BindingPadrao(Url), New EndpointAddress(Url))
         wsStatusServico.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, "", "")
         Return wsStatusServico
     End Function
@@ -133,7 +141,8 @@ Public Class WS
     ''' return the production address. AN has no DFe case and throws.
     ''' </summary>
     Public Shared Function NFeDistribuicaoDFe(ByVal UF As TipoUF, ByVal Ambiente As TipoAmbiente, CertificadoSerialNumber As String) As wsNFeDistribuicaoDFe.NFeDistribuicaoDFeSoapClient
-        Dim wsStatusServico As New wsNFeDistribuicaoDFe.NFeDistribuicaoDFeSoapClient(BindingPadrao, New EndpointAddress(GetURL(UF, TipoServico.DFe, Ambiente, False, False)))
+        Dim Url As String = GetURL(UF, TipoServico.DFe, Ambiente, False, False)
+        Dim wsStatusServico As New wsNFeDistribuicaoDFe.NFeDistribuicaoDFeSoapClient(BindingPadrao(Url), New EndpointAddress(Url))
         wsStatusServico.ClientCredentials.ClientCertificate.Certificate = certificado.GetCertificado(CertificadoSerialNumber, "", "")
         Return wsStatusServico
     End Function
@@ -141,13 +150,14 @@ Public Class WS
     ''' <summary>
     ''' A new binding is built on every call, so no binding state is shared between clients.
     ''' </summary>
-    Private Shared Function BindingPadrao() As Channels.Binding
+    Private Shared Function BindingPadrao(ByVal Url As String) As Channels.Binding
         Dim strBinding As New CustomBinding
 
         ' In a CustomBinding the transport must be the last element, so encoding is added first.
-        ' Swapping the two makes channel creation fail.
+        ' Swapping the two makes channel creation fail. An http address (from a setting: the
+        ' stand-in on this machine) goes over plain http.
         strBinding.Elements.Add(TextMessageEncodingElement)
-        strBinding.Elements.Add(HttpsTransportElement)
+        strBinding.Elements.Add(If(Url.StartsWith("https:", StringComparison.OrdinalIgnoreCase), HttpsTransportElement(), New HttpTransportBindingElement()))
 
         ' The same 3-minute limit applies to open, send, receive and close. A response slower than
         ' this raises a TimeoutException.
@@ -212,6 +222,10 @@ Public Class WS
     ''' non-contingency tables; GO, AN and the contingency tables ignore it.
     ''' </summary>
     Private Shared Function GetURL(ByVal UF As TipoUF, ByVal Servico As TipoServico, ByVal Ambiente As TipoAmbiente, ByVal Contingencia As Boolean, Optional ByVal NFCe As Boolean = False) As String
+        ' An address in the settings, keyed "wsNFe" + the service (wsNFeRecepcao, wsNFeConsulta,
+        ' wsNFeStatus, wsNFeDFe...), takes the place of SEFAZ's: the stand-in on this machine.
+        Dim Configurado As String = System.Configuration.ConfigurationManager.AppSettings("wsNFe" & Servico.ToString())
+        If Not String.IsNullOrEmpty(Configurado) Then Return Configurado
         Select Case UF
             Case TipoUF.MG
                 If Ambiente = TipoAmbiente.Producao Then 'PROD

@@ -413,11 +413,11 @@ Namespace XML
 
             versao = "3.00"
             Me.infInut = New TInutCTeInfInut
-            ' Id is "ID" + cUF + CNPJ + model "57" + series padded to 3 + first and last number
-            ' each padded to 9. For example, UF code 31, series 1 and range 10 to 20 give "ID31" &
-            ' CNPJ & "57001000000010000000020". A series above 999 or numbers above nine digits
-            ' are not cut, so the Id gets longer.
-            Me.infInut.Id = "ID" + CInt(IdUF).ToString + CNPJ + "57" + Serie.ToString().PadLeft(3, "0") + CTInicial.ToString().PadLeft(9, "0") + CTFinal.ToString().PadLeft(9, "0")
+            ' Id is "ID" + cUF + two-digit year + CNPJ + model "57" + series padded to 3 + first
+            ' and last number each padded to 9. For example, UF code 31 in 2024, series 1 and
+            ' range 10 to 20 give "ID3124" & CNPJ & "57001000000010000000020", 43 characters. A
+            ' series above 999 or numbers above nine digits are not cut, so the Id gets longer.
+            Me.infInut.Id = "ID" + CInt(IdUF).ToString + DateTime.Now.ToString("yy") + CNPJ + "57" + Serie.ToString().PadLeft(3, "0") + CTInicial.ToString().PadLeft(9, "0") + CTFinal.ToString().PadLeft(9, "0")
             Me.infInut.tpAmb = IIf(Ambiente = TipoAmbiente.Producao, TAmb.Item1, TAmb.Item2)
             Me.infInut.xServ = "INUTILIZAR"
             Me.infInut.cUF = CType(IdUF, Integer)

@@ -121,7 +121,7 @@ sealed class Sefaz
             case "consSitNFe": case "consSitCTe": case "consSitMDFe": return Situacao(f, x);
             case "consStatServ": case "consStatServCte": case "consStatServMDFe": return Status(f, x, V(x, "cUF") ?? CUFCabecalho);
             case "envEvento": return LoteDeEventos(x, raiz);
-            case "eventoCTe": case "eventoMDFe": return E(f, "ret" + raiz.LocalName, new XAttribute("versao", f.Versao), Evento(f, raiz));
+            case "eventoCTe": case "eventoMDFe": return E(f, "retEvento" + f.Doc, new XAttribute("versao", f.Versao), Evento(f, raiz));
             case "inutNFe": case "inutCTe": return Inutilizar(f, raiz, x);
             case "distDFeInt": return Distribuir(x);
             case "downloadNFe": return Baixar(x);

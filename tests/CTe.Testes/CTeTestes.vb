@@ -69,73 +69,47 @@ Public Class CTeTestes
     End Function
 
     ''' <summary>
-    ''' The job as CTeBO._enviarParaSefaz does it: a signed CT-e from DadosConhecimento in an enviCTe
-    ''' batch, sent to SEFAZ (here a stand-in on this machine, see App.config) and its answer read.
-    ''' The document SEFAZ received is read back: fields and a signature that checks.
+    ''' The CT-e cycle as CTeBO and CorrecaoCteBP run it, against the SEFAZ stand-in the settings point
+    ''' at (App.config): the signed batch gets a receipt, the receipt the protocol (its key and the
+    ''' signature's digest), then situation, correction letter, cancellation and voiding of the next
+    ''' number (its Id with the year: 43 characters). The same number again is refused (241).
     ''' </summary>
     <Fact>
-    Public Sub CTeAssinadoEnviadoNoLote()
-        Dim xmlCT As New TCTe(TipoUF.MG, Conhecimento(TipoAmbiente.Homologacao), "", ArquivoPfx, "senha")
-        Dim enviCT As New TEnviCTe("123", TipoUF.MG, TipoAmbiente.Homologacao, "", ArquivoPfx, "senha")
-        Assert.True(enviCT.AddCTE(xmlCT))
+    Public Sub CTeAutorizadoConsultadoCorrigidoCanceladoEInutilizado()
+        Using sefaz As New SefazDeTeste(New Uri(System.Configuration.ConfigurationManager.AppSettings("wsCteRecepcao")).Port), cert As New CertificadoDeTeste()
+            Dim dados As DadosConhecimento = Conhecimento(TipoAmbiente.Homologacao)
+            dados.NumeroCTe = New Random().Next(1000, 900000)
+            Dim xmlCT As New TCTe(TipoUF.MG, dados, cert.SerialNumber, "", "")
+            Dim chave As String = xmlCT.infCte.Id.Replace("CTe", "")
+            Dim enviCT As New TEnviCTe("123", TipoUF.MG, TipoAmbiente.Homologacao, cert.SerialNumber, "", "")
+            Assert.True(enviCT.AddCTE(xmlCT))
 
-        Dim ouvinte As New HttpListener()
-        ouvinte.Prefixes.Add("http://127.0.0.1:18457/cte/services/")
-        ouvinte.Start()
-        Dim recebido As Task(Of String) = Task.Run(Function() Responder(ouvinte))
-        Dim retorno As TRetEnviCTe
-        Try
-            retorno = enviCT.Enviar(False)
-        Finally
-            ouvinte.Stop()
-        End Try
+            Dim recibo As TRetEnviCTe = enviCT.Enviar(False)
+            Assert.Equal("103", recibo.cStat)
+            Dim lote As TRetConsReciCTe = New TConsReciCTe(recibo.infRec.nRec, TipoUF.MG, TipoAmbiente.Homologacao, cert.SerialNumber, "", "").Enviar(False)
+            Assert.Equal("104", lote.cStat)
+            Dim prot As TProtCTe = lote.protCTe(0)
+            Assert.Equal({"100", chave}, {prot.infProt.cStat, prot.infProt.chCTe})
+            Assert.Equal(xmlCT.Signature.SignedInfo.Reference.DigestValue, prot.infProt.digVal)
 
-        Assert.Equal("103", retorno.cStat)
-        Assert.Equal("311000000012345", retorno.infRec.nRec)
+            Dim situacao As TRetConsSitCTe = New TConsSitCTe(chave, TipoUF.MG, TipoAmbiente.Homologacao, cert.SerialNumber, "", "").Consultar(False)
+            Assert.Equal({"100", prot.infProt.nProt}, {situacao.cStat, situacao.protCTe.infProt.nProt})
 
-        Dim soap As New XmlDocument()
-        soap.LoadXml(recebido.Result)
-        Dim lote As XmlNode = soap.GetElementsByTagName("enviCTe", NS)(0)
-        Assert.Equal("cteDadosMsg", lote.ParentNode.LocalName)
-        Dim doc As New XmlDocument()
-        doc.LoadXml(lote.OuterXml)
+            Dim correcoes As New List(Of evCCeCTeInfCorrecao) From {New evCCeCTeInfCorrecao With {.grupoAlterado = "rem", .campoAlterado = "nro", .valorAlterado = "170", .nroItemAlterado = "1"}}
+            Dim carta As TRetEvento = New TEvento("11222333000181", chave, correcoes, TAmb.Item2, 1, cert.SerialNumber).Enviar(False, cert.SerialNumber)
+            Assert.Equal({"135", chave, "110110"}, {carta.infEvento.cStat, carta.infEvento.chCTe, carta.infEvento.tpEvento})
 
-        Assert.Equal("123", Texto(doc, "/c:enviCTe/c:idLote"))
-        Assert.Equal("CTe31240511222333000181570010000001231123456783", doc.SelectSingleNode("//*[local-name()='infCte']/@Id").Value)
-        Assert.Equal("2", Texto(doc, "//c:ide/c:tpAmb"))
-        Assert.Equal("CT-E EMITIDO EM AMBIENTE DE HOMOLOGACAO - SEM VALOR FISCAL", Texto(doc, "//c:dest/c:xNome"))
-        Assert.Equal("44555666000172", Texto(doc, "//c:dest/c:CNPJ"))
-        Assert.Equal("12345678909", Texto(doc, "//c:rem/c:CPF"))
-        Assert.Equal("1500.00", Texto(doc, "//c:vPrest/c:vTPrest"))
-        Assert.Equal("180.00", Texto(doc, "//c:ICMS00/c:vICMS"))
-        Assert.Equal("04", Texto(doc, "//c:infQ[2]/c:cUnid"))
-        Assert.Equal("12345678", Texto(doc, "//c:infModal/c:rodo/c:RNTRC"))
+            Dim proc As New cteProc With {.versao = "3.00", .CTe = xmlCT, .protCTe = prot}
+            Dim cancelado As TRetEvento = New TEvento("11222333000181", proc, "Prestacao de servico nao realizada", 31, cert.SerialNumber).Enviar(False, cert.SerialNumber)
+            Assert.Equal({"135", "110111"}, {cancelado.infEvento.cStat, cancelado.infEvento.tpEvento})
+            Assert.Equal("101", New TConsSitCTe(chave, TipoUF.MG, TipoAmbiente.Homologacao, cert.SerialNumber, "", "").Consultar(False).cStat)
 
-        Dim assinatura As XmlElement = CType(doc.GetElementsByTagName("Signature", SignedXml.XmlDsigNamespaceUrl)(0), XmlElement)
-        Assert.Equal("CTe", assinatura.ParentNode.LocalName)
-        Dim conferencia As New SignedXml(doc)
-        conferencia.LoadXml(assinatura)
-        Assert.True(conferencia.CheckSignature(New X509Certificate2(ArquivoPfx, "senha"), True))
+            Dim inutilizacao As New TInutCTe(TipoUF.MG, "11222333000181", 1, TipoAmbiente.Homologacao, cert.SerialNumber, dados.NumeroCTe + 1, dados.NumeroCTe + 1, "Numeracao pulada por falha do sistema")
+            Assert.Equal(43, inutilizacao.infInut.Id.Length)
+            Assert.Equal("102", inutilizacao.Enviar(TipoUF.MG, TipoAmbiente.Homologacao, False, cert.SerialNumber).infInut.cStat)
+            Assert.Equal("241", New TInutCTe(TipoUF.MG, "11222333000181", 1, TipoAmbiente.Homologacao, cert.SerialNumber, dados.NumeroCTe, dados.NumeroCTe, "Numeracao usada por engano no sistema").Enviar(TipoUF.MG, TipoAmbiente.Homologacao, False, cert.SerialNumber).infInut.cStat)
+        End Using
     End Sub
-
-    ''' <summary>
-    ''' SEFAZ's side of one exchange: keeps the SOAP request and answers "lote recebido".
-    ''' </summary>
-    Private Shared Function Responder(ByVal Ouvinte As HttpListener) As String
-        Dim contexto As HttpListenerContext = Ouvinte.GetContext()
-        Dim pedido As String = New StreamReader(contexto.Request.InputStream).ReadToEnd()
-        Dim resposta As Byte() = Text.Encoding.UTF8.GetBytes(
-            "<soap12:Envelope xmlns:soap12=""http://www.w3.org/2003/05/soap-envelope""><soap12:Header>" &
-            "<cteCabecMsg xmlns=""http://www.portalfiscal.inf.br/cte/wsdl/CteRecepcao""><cUF>31</cUF><versaoDados>3.00</versaoDados></cteCabecMsg>" &
-            "</soap12:Header><soap12:Body><cteRecepcaoLoteResult xmlns=""http://www.portalfiscal.inf.br/cte/wsdl/CteRecepcao"">" &
-            "<retEnviCte versao=""3.00"" xmlns=""http://www.portalfiscal.inf.br/cte""><tpAmb>2</tpAmb><cUF>31</cUF><verAplic>MG-3.00</verAplic>" &
-            "<cStat>103</cStat><xMotivo>Lote recebido com sucesso</xMotivo><infRec><nRec>311000000012345</nRec>" &
-            "<dhRecbto>2024-05-10T14:30:05-03:00</dhRecbto><tMed>1</tMed></infRec></retEnviCte></cteRecepcaoLoteResult></soap12:Body></soap12:Envelope>")
-        contexto.Response.ContentType = "application/soap+xml; charset=utf-8"
-        contexto.Response.OutputStream.Write(resposta, 0, resposta.Length)
-        contexto.Response.Close()
-        Return pedido
-    End Function
 
     ''' <summary>
     ''' In production the real names go out and the QR code says tpAmb=1.

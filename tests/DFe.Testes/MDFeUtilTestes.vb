@@ -1,85 +1,50 @@
 Imports System.IO
-Imports System.Net
-Imports System.Security.Cryptography.Xml
-Imports System.Xml
-Imports BriviLio.Valor.Comum
 Imports BriviLio.Valor.DFe
-Imports DFe.Classes.Entidades
 Imports DFe.Classes.Flags
 Imports DFe.Utils
-Imports MDFe.Classes.Servicos.Autorizacao
 Imports MDFe.Utils.Configuracoes
 Imports Xunit
 
 Public Class MDFeUtilTestes
 
-    Private Const NsMDFe As String = "http://www.portalfiscal.inf.br/mdfe"
     Private Const ChaveNFe As String = "35240512345678000195550010000004561000004567"
 
+    ''' <summary>
+    ''' The MDF-e cycle as MDFeBO runs it, against the SEFAZ stand-in: the manifest signed and checked
+    ''' against the schema the project ships (ArquivosComuns\XSDMDFe), its receipt, the protocol (its
+    ''' key), the process XML MDFeBO keeps, a driver included, the open manifests of the issuer, the
+    ''' closing, which reads the protocol from that XML, and a cancellation the closed manifest refuses.
+    ''' </summary>
     <Fact>
-    Public Sub EnviarAssinaOManifestoEDevolveORecibo()
-        Using sefaz As New SefazDeTeste("<retEnviMDFe xmlns=""" & NsMDFe & """ versao=""3.00""><tpAmb>2</tpAmb><cUF>35</cUF><verAplic>teste</verAplic>" &
-                                        "<cStat>103</cStat><xMotivo>Arquivo recebido com sucesso</xMotivo><infRec><nRec>351000000000123</nRec>" &
-                                        "<dhRecbto>2024-05-10T08:00:05-03:00</dhRecbto><tMed>1</tMed></infRec></retEnviMDFe>")
-            ' Built as MDFeBO._enviarParaSefaz does: the certificate settings, environment and state
-            ' go to MDFeUtil, which signs, validates against the schema folder and sends.
+    Public Sub ManifestoAutorizadoComCondutorEncerrado()
+        Using sefaz As New SefazDeTeste()
             Dim mdfeUtil As New MDFeUtil("senha", CriarCertificado(), "", TipoAmbiente.Homologacao, 35, True)
-            MDFeConfiguracao.UrlWebService = sefaz.Url
-            EscreverSchema()
+            MDFeConfiguracao.UrlWebService = sefaz.Url & "mdfe/"
             Dim objNota = MontarMDFe()
 
             Dim retorno = mdfeUtil.Enviar(objNota)
-
-            Assert.Equal("351000000000123", retorno.InfRec.NRec)
+            Assert.Equal(103, retorno.CStat)
             ' MDFeBO cuts the access key from the exchange after "Id=".
             Dim chave As String = retorno.RetornoCompleto.Substring(retorno.RetornoCompleto.IndexOf("Id=") + 8, 44)
             Assert.Equal("MDFe" & chave, objNota.InfMDFe.Id)
-            Assert.StartsWith("3524051234567800019558000000000123100000123", chave)
 
-            ' What SEFAZ received reads back into the same manifest, and its signature holds.
-            Dim soap As New XmlDocument With {.PreserveWhitespace = True}
-            soap.LoadXml(sefaz.Recebido)
-            Dim lote As New XmlDocument With {.PreserveWhitespace = True}
-            lote.LoadXml(soap.GetElementsByTagName("enviMDFe", NsMDFe)(0).OuterXml)
-            Dim lido = MDFeEnviMDFe.LoadXmlString(lote.OuterXml)
-            Assert.Equal("12345678000195", lido.MDFe.InfMDFe.Emit.CNPJ)
-            Assert.Equal(123, lido.MDFe.InfMDFe.Ide.NMDF)
-            Assert.Equal(Estado.MG, lido.MDFe.InfMDFe.Ide.UFFim)
-            Assert.Equal("ABC1D23", CType(lido.MDFe.InfMDFe.InfModal.Modal, MDFe.Classes.Informacoes.MDFeRodo).VeicTracao.Placa)
-            Assert.Equal(ChaveNFe, lido.MDFe.InfMDFe.InfDoc.InfMunDescarga(0).InfNFe(0).ChNFe)
-            Assert.Equal(2, lido.MDFe.InfMDFe.Tot.CUnid)
+            Dim recibo = mdfeUtil.ConsultaPorRecibo(retorno.InfRec.NRec)
+            Assert.Equal(104, recibo.CStat)
+            Assert.Equal({"100", chave}, {recibo.ProtMDFe.InfProt.CStat.ToString(), recibo.ProtMDFe.InfProt.ChMDFe})
+            Dim proc As New MDFe.Classes.Retorno.MDFeProcMDFe With {.MDFe = objNota, .ProtMDFe = recibo.ProtMDFe}
+            Dim xmlProc As String = FuncoesXml.ClasseParaXmlString(proc)
 
-            Dim assinatura As New SignedXml(lote)
-            assinatura.LoadXml(CType(lote.GetElementsByTagName("Signature", SignedXml.XmlDsigNamespaceUrl)(0), XmlElement))
-            Assert.True(assinatura.CheckSignature())
-        End Using
-    End Sub
+            Dim condutor = mdfeUtil.IncluirCondutor(xmlProc, "MARIA MOTORISTA", "52998224725")
+            Assert.Equal({"135", "110114"}, {condutor.InfEvento.CStat.ToString(), condutor.InfEvento.TpEvento})
 
-    <Fact>
-    Public Sub EncerrarEnviaOProtocoloDoXmlAutorizado()
-        Const Chave As String = "35240512345678000195580000000001231000001234"
-        Using sefaz As New SefazDeTeste("<retEventoMDFe xmlns=""" & NsMDFe & """ versao=""3.00""><infEvento><tpAmb>2</tpAmb><verAplic>teste</verAplic>" &
-                                        "<cOrgao>35</cOrgao><cStat>135</cStat><xMotivo>Evento registrado e vinculado a MDF-e</xMotivo>" &
-                                        "<chMDFe>" & Chave & "</chMDFe><tpEvento>110112</tpEvento><nSeqEvento>1</nSeqEvento>" &
-                                        "<nProt>935240000000077</nProt></infEvento></retEventoMDFe>")
-            Dim mdfeUtil As New MDFeUtil("senha", CriarCertificado(), "", TipoAmbiente.Homologacao, 35, True)
-            MDFeConfiguracao.UrlWebService = sefaz.Url
-            ' The authorized process XML, as MDFeBO stores it in DsXML.
-            Dim proc As New MDFe.Classes.Retorno.MDFeProcMDFe
-            proc.MDFe = MontarMDFe()
-            proc.MDFe.InfMDFe.Id = "MDFe" & Chave
-            proc.ProtMDFe = New MDFe.Classes.Retorno.MDFeRetRecepcao.MDFeProtMDFe With {
-                .InfProt = New MDFe.Classes.Retorno.MDFeRetRecepcao.MDFeInfProt With {.TpAmb = TipoAmbiente.Homologacao, .ChMDFe = Chave, .NProt = "935240000000011", .CStat = 100}
-            }
+            Dim abertos = mdfeUtil.ConsultaNaoEncerrados("12345678000195")
+            Assert.Equal(111, abertos.CStat)
+            Assert.Equal(recibo.ProtMDFe.InfProt.NProt, abertos.InfMDFe.Single(Function(m) m.ChMDFe = chave).NProt)
 
-            Dim retorno = mdfeUtil.Encerrar(FuncoesXml.ClasseParaXmlString(proc))
-
-            Assert.Equal(135, retorno.InfEvento.CStat)
-            ' The closing event names the manifest and the authorization protocol of the process XML;
-            ' MDFeBO reads the protocol back from the sent XML after "<nProt>".
-            Dim evento = FuncoesXml.XmlStringParaClasse(Of MDFe.Classes.Informacoes.Evento.MDFeEventoMDFe)(retorno.EnvioXmlString)
-            Assert.Equal(Chave, evento.InfEvento.ChMDFe)
-            Assert.Equal("935240000000011", retorno.EnvioXmlString.Substring(retorno.EnvioXmlString.IndexOf("<nProt>") + 7, 15))
+            Dim encerrado = mdfeUtil.Encerrar(xmlProc)
+            Assert.Equal({"135", "110112", chave}, {encerrado.InfEvento.CStat.ToString(), encerrado.InfEvento.TpEvento, encerrado.InfEvento.ChMDFe})
+            Assert.Equal(112, mdfeUtil.ConsultaNaoEncerrados("12345678000195").CStat)
+            Assert.Equal(609, mdfeUtil.Cancelar(xmlProc, "Viagem cancelada pelo contratante").InfEvento.CStat)
         End Using
     End Sub
 
@@ -165,63 +130,5 @@ Public Class MDFeUtilTestes
             Assert.Equal(0, processo.ExitCode)
         End Using
     End Sub
-
-    ''' <summary>The schema folder MDFeUtil points at holds a small schema for the manifest: any
-    ''' infMDFe content, and the signature required.</summary>
-    Private Shared Sub EscreverSchema()
-        Dim pasta = Path.Combine(Constante.CAMIMHO_ARQUIVOS_COMUNS, "XSDMDFe")
-        Directory.CreateDirectory(pasta)
-        File.WriteAllText(Path.Combine(pasta, "mdfe_v3.00.xsd"),
-            "<xs:schema xmlns:xs=""http://www.w3.org/2001/XMLSchema"" targetNamespace=""" & NsMDFe & """ elementFormDefault=""qualified"">" &
-            "<xs:element name=""MDFe""><xs:complexType><xs:sequence>" &
-            "<xs:element name=""infMDFe""><xs:complexType><xs:sequence><xs:any processContents=""skip"" maxOccurs=""unbounded""/></xs:sequence>" &
-            "<xs:anyAttribute processContents=""skip""/></xs:complexType></xs:element>" &
-            "<xs:element name=""infMDFeSupl"" minOccurs=""0""><xs:complexType><xs:sequence><xs:any processContents=""skip""/></xs:sequence></xs:complexType></xs:element>" &
-            "<xs:any namespace=""http://www.w3.org/2000/09/xmldsig#"" processContents=""skip""/>" &
-            "</xs:sequence></xs:complexType></xs:element></xs:schema>")
-    End Sub
-
-    ''' <summary>Plays SEFAZ for one call on this machine: answers the SOAP post with the given
-    ''' return and keeps the body it received.</summary>
-    Private Class SefazDeTeste
-        Implements IDisposable
-
-        Private ReadOnly _ouvinte As New HttpListener
-        Private ReadOnly _atendimento As Task(Of String)
-        Public ReadOnly Url As String
-
-        Public Sub New(ByVal Retorno As String)
-            Dim livre As New Sockets.TcpListener(IPAddress.Loopback, 0)
-            livre.Start()
-            Dim porta As Integer = CType(livre.LocalEndpoint, IPEndPoint).Port
-            livre.Stop()
-            Url = "http://127.0.0.1:" & porta & "/mdfe/"
-            _ouvinte.Prefixes.Add(Url)
-            _ouvinte.Start()
-            _atendimento = Task.Run(Function()
-                                        Dim contexto = _ouvinte.GetContext()
-                                        Dim recebido As String
-                                        Using leitor As New StreamReader(contexto.Request.InputStream)
-                                            recebido = leitor.ReadToEnd()
-                                        End Using
-                                        Dim resposta = Text.Encoding.UTF8.GetBytes("<soap12:Envelope xmlns:soap12=""http://www.w3.org/2003/05/soap-envelope"">" &
-                                                                                   "<soap12:Body><mdfeResult>" & Retorno & "</mdfeResult></soap12:Body></soap12:Envelope>")
-                                        contexto.Response.ContentType = "application/soap+xml; charset=utf-8"
-                                        contexto.Response.OutputStream.Write(resposta, 0, resposta.Length)
-                                        contexto.Response.Close()
-                                        Return recebido
-                                    End Function)
-        End Sub
-
-        Public ReadOnly Property Recebido As String
-            Get
-                Return _atendimento.Result
-            End Get
-        End Property
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _ouvinte.Close()
-        End Sub
-    End Class
 
 End Class

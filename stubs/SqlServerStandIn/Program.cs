@@ -94,9 +94,9 @@ void Serve(TcpClient client)
                     break;
                 case PacketType.Login7:
                 {
-                    var (version, packetSize, database) = ReadLogin(data);
+                    var (version, packetSize, database, user) = ReadLogin(data);
                     tds.PacketSize = Math.Clamp(packetSize, 512, 32767);
-                    session = new Session(dbPath, database);
+                    session = new Session(dbPath, database) { LoginName = string.IsNullOrEmpty(user) ? "sa" : user };
                     var w = session.Out;
                     w.EnvChange(1, session.Database, "master");
                     w.EnvChangeBytes(7, TokenWriter.Collation, []);
@@ -167,7 +167,7 @@ static byte[] PreLoginReply()
     return ms.ToArray();
 }
 
-static (uint Version, int PacketSize, string Database) ReadLogin(byte[] d)
+static (uint Version, int PacketSize, string Database, string User) ReadLogin(byte[] d)
 {
     var r = new PayloadReader(d);
     r.Int();
@@ -181,5 +181,5 @@ static (uint Version, int PacketSize, string Database) ReadLogin(byte[] d)
         return r.Unicode(len);
     }
     // LOGIN7 sends the version little-endian (0x74000004 arrives as 04 00 00 74).
-    return (version, packetSize, Field(68));
+    return (version, packetSize, Field(68), Field(40));
 }

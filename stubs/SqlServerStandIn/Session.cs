@@ -13,7 +13,7 @@ public class Var(SqlType type, object value)
     public object Value = value;
 }
 
-public class Session : IDisposable
+public partial class Session : IDisposable
 {
     static int nextSpid = 50;
     static long nextTranId;
@@ -25,6 +25,8 @@ public class Session : IDisposable
     readonly sqlite3 db;
     public TokenWriter Out = new();
     public string Database;
+    /// <summary>The login of the connection (SYSTEM_USER).</summary>
+    public string LoginName = "sa";
     readonly string loginDatabase;
 
     public int TranCount;
@@ -52,21 +54,22 @@ public class Session : IDisposable
         Functions.Register(Conn);
         Run("PRAGMA busy_timeout = 15000");
         Run("CREATE TABLE IF NOT EXISTS __standin_procedures (name TEXT PRIMARY KEY COLLATE NOCASE, definition TEXT)");
-        const string objs = "SELECT name, ts_objid(name) AS id, CASE type WHEN 'view' THEN 'V' ELSE 'U' END AS xtype, CASE type WHEN 'view' THEN 'V' ELSE 'U' END AS type " +
+        CreateCatalog();
+        const string objs = "SELECT name, ts_objid(name) AS id, CASE type WHEN 'view' THEN 'V' ELSE 'U' END AS xtype, CASE type WHEN 'view' THEN 'V' ELSE 'U' END AS type, 0 AS parent_obj " +
                             "FROM sqlite_master WHERE type IN ('table','view') AND name NOT LIKE 'sqlite%' AND name NOT LIKE '\\_\\_standin%' ESCAPE '\\' " +
-                            "UNION ALL SELECT name, ts_objid(name), 'P', 'P' FROM __standin_procedures";
+                            "UNION ALL SELECT name, ts_objid(name), 'P', 'P', 0 FROM __standin_procedures UNION ALL SELECT name, ts_objid(name), xtype, xtype, parent FROM __standin_objects";
         const string cols = "FROM sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type IN ('table','view') AND m.name NOT LIKE 'sqlite%'";
         foreach (var v in new[]
         {
             "sysobjects AS " + objs,
             "tempdb_sysobjects AS SELECT name, ts_objid(name) AS id, 'U' AS xtype, 'U' AS type FROM sqlite_temp_master WHERE type = 'table'",
-            "sys_objects AS SELECT name, id AS object_id, type, 'dbo' AS schema_name FROM (" + objs + ")",
+            "sys_objects AS SELECT name, id AS object_id, type, 'dbo' AS schema_name, parent_obj AS parent_object_id FROM (" + objs + ")",
             "sys_all_objects AS SELECT * FROM sys_objects",
             "sys_tables AS SELECT name, id AS object_id FROM (" + objs + ") WHERE type = 'U'",
             "sys_columns AS SELECT ts_objid(m.name) AS object_id, p.name AS name, p.cid + 1 AS column_id " + cols,
             "sys_all_columns AS SELECT * FROM sys_columns",
             "syscolumns AS SELECT ts_objid(m.name) AS id, p.name AS name, p.cid + 1 AS colid " + cols,
-            "information_schema_tables AS SELECT 'dbo' AS TABLE_SCHEMA, name AS TABLE_NAME, CASE type WHEN 'V' THEN 'VIEW' ELSE 'BASE TABLE' END AS TABLE_TYPE FROM (" + objs + ") WHERE type <> 'P'",
+            "information_schema_tables AS SELECT 'dbo' AS TABLE_SCHEMA, name AS TABLE_NAME, CASE type WHEN 'V' THEN 'VIEW' ELSE 'BASE TABLE' END AS TABLE_TYPE FROM (" + objs + ") WHERE type IN ('U', 'V')",
             "information_schema_columns AS SELECT 'dbo' AS TABLE_SCHEMA, m.name AS TABLE_NAME, p.name AS COLUMN_NAME, p.cid + 1 AS ORDINAL_POSITION, " +
             "ts_typename(p.type) AS DATA_TYPE, CASE p.\"notnull\" WHEN 1 THEN 'NO' ELSE 'YES' END AS IS_NULLABLE " + cols,
         })
@@ -185,7 +188,7 @@ public class Session : IDisposable
         if (errs.Count > 0 || n == null) return null;
         string b = n.BaseIdentifier.Value;
         string master = b.StartsWith('#') ? "sqlite_temp_master" : "sqlite_master";
-        bool exists = Run($"SELECT 1 FROM {master} WHERE type IN ('table','view') AND name = @n COLLATE NOCASE UNION ALL SELECT 1 FROM __standin_procedures WHERE name = @n",
+        bool exists = Run($"SELECT 1 FROM {master} WHERE type IN ('table','view') AND name = @n COLLATE NOCASE UNION ALL SELECT 1 FROM __standin_procedures WHERE name = @n UNION ALL SELECT 1 FROM __standin_objects WHERE name = @n",
             new() { ["@n"] = b }).Rows.Count > 0;
         return exists ? Functions.ObjectId(b) : null;
     }
@@ -511,6 +514,7 @@ public class Session : IDisposable
             {
                 string name = Translator.TableName(ct.SchemaObjectName);
                 foreach (var sql in new Translator(this).CreateTable(name, ct.Definition, name.StartsWith('#'))) Run(sql);
+                KeepConstraints(name, ct.Definition);
                 SchemaChanged();
                 break;
             }
@@ -520,6 +524,7 @@ public class Session : IDisposable
                     string name = Translator.TableName(o);
                     if (!dt.IsIfExists && TableColumns(name) == null) throw new SqlError(3701, $"Cannot drop the table '{name}', because it does not exist or you do not have permission.");
                     Run("DROP TABLE IF EXISTS " + (name.StartsWith('#') ? "temp." : "") + Translator.Q(name));
+                    ForgetTable(name);
                 }
                 SchemaChanged();
                 break;
@@ -538,11 +543,25 @@ public class Session : IDisposable
                 break;
             case AlterTableAddTableElementStatement at: AlterAdd(at); break;
             case AlterTableDropTableElementStatement ad:
-                foreach (var el in ad.AlterTableDropTableElements.Where(e => e.TableElementType == TableElementType.Column))
-                    Run($"ALTER TABLE {Translator.Q(Translator.TableName(ad.SchemaObjectName))} DROP COLUMN {Translator.Q(el.Name.Value)}");
+                foreach (var el in ad.AlterTableDropTableElements)
+                    if (el.TableElementType == TableElementType.Column)
+                        Run($"ALTER TABLE {Translator.Q(Translator.TableName(ad.SchemaObjectName))} DROP COLUMN {Translator.Q(el.Name.Value)}");
+                    else if (el.TableElementType is TableElementType.Constraint or TableElementType.NotSpecified)
+                        DropConstraint(Translator.TableName(ad.SchemaObjectName), el.Name.Value);
                 SchemaChanged();
                 break;
-            case AlterTableConstraintModificationStatement or AlterTableTriggerModificationStatement: break;
+            case AlterTableAlterColumnStatement ac: AlterColumn(ac); break;
+            case AlterTableTriggerModificationStatement tm:
+                EnableTriggers(Translator.TableName(tm.SchemaObjectName), tm.All, tm.TriggerNames.Select(n => n.Value), tm.TriggerEnforcement == TriggerEnforcement.Enable);
+                break;
+            case EnableDisableTriggerStatement ed:
+                EnableTriggers(ed.TriggerObject == null ? null : Translator.TableName(ed.TriggerObject.Name), ed.All, ed.TriggerNames.Select(Translator.TableName),
+                    ed.TriggerEnforcement == TriggerEnforcement.Enable);
+                break;
+            case TriggerStatementBody tb: CreateTrigger(tb); break;
+            case DropTriggerStatement dtr: DropTrigger(dtr); break;
+            case CreateLoginStatement cl: CreateLogin(cl); break;
+            case AlterTableConstraintModificationStatement: break;
             case ViewStatementBody vs:
             {
                 string name = Translator.TableName(vs.SchemaObjectName);
@@ -661,18 +680,30 @@ public class Session : IDisposable
         var tr = new Translator(this);
         string prefix = tr.Ctes(with);
         var (sql, table) = build(tr);
-        var r = Run(prefix + sql, tr.Binds);
-        RowCount = r.Changes;
-        if (cmd == TokenWriter.CmdInsert && r.Changes > 0)
+        var triggers = TriggersOf(table, cmd);
+        if (triggers.Count > 0) { Capture(table); Run("SAVEPOINT __standin_trigger"); }
+        try
         {
-            var id = TableColumns(table)?.Find(c => c.Identity);
-            if (id != null)
+            var r = Run(prefix + sql, tr.Binds);
+            RowCount = r.Changes;
+            if (cmd == TokenWriter.CmdInsert && r.Changes > 0)
             {
-                long rowid = raw.sqlite3_last_insert_rowid(db);
-                LastIdentity = id.RowidAlias ? rowid : Run($"SELECT {Translator.Q(id.Name)} FROM {Translator.Q(table)} WHERE rowid = {rowid}").Rows.FirstOrDefault()?[0];
+                var id = TableColumns(table)?.Find(c => c.Identity);
+                if (id != null)
+                {
+                    long rowid = raw.sqlite3_last_insert_rowid(db);
+                    LastIdentity = id.RowidAlias ? rowid : Run($"SELECT {Translator.Q(id.Name)} FROM {Translator.Q(table)} WHERE rowid = {rowid}").Rows.FirstOrDefault()?[0];
+                }
             }
+            if (triggers.Count > 0) { Fire(table, triggers, r.Changes); Run("RELEASE __standin_trigger"); }
+            Done(cmd, r.Changes);
         }
-        Done(cmd, r.Changes);
+        catch (SqlError) when (triggers.Count > 0)
+        {
+            Run("ROLLBACK TO __standin_trigger");
+            Run("RELEASE __standin_trigger");
+            throw;
+        }
     }
 
     void AlterAdd(AlterTableAddTableElementStatement at)
@@ -684,9 +715,7 @@ public class Session : IDisposable
             var t = tr.TypeOf(c.DataType, false);
             Run($"ALTER TABLE {Translator.Q(table)} ADD COLUMN {Translator.Q(c.ColumnIdentifier.Value)} {t.SqliteDecl}{tr.ColumnRest(c, t, forAdd: true)}");
         }
-        foreach (var u in at.Definition.TableConstraints.OfType<UniqueConstraintDefinition>())
-            Run($"CREATE UNIQUE INDEX IF NOT EXISTS {Translator.Q(table + "." + (u.ConstraintIdentifier?.Value ?? "pk"))} ON {Translator.Q(table)} (" +
-                string.Join(", ", u.Columns.Select(x => Translator.Q(x.Column.MultiPartIdentifier.Identifiers.Last().Value))) + ")");
+        AddConstraints(table, at.Definition);
         SchemaChanged();
     }
 

@@ -335,7 +335,12 @@ public class Translator(Session s)
                 return new E("(" + sql + ")", cols.Count > 0 ? cols[0].Type : SqlType.Unknown);
             }
             case ParameterlessCall pc:
-                return pc.ParameterlessCallType == ParameterlessCallType.CurrentTimestamp ? new E("ts_getdate()", SqlType.DateTime) : new E("'sa'", new SqlType(K.NVarChar, 128));
+                return pc.ParameterlessCallType switch
+                {
+                    ParameterlessCallType.CurrentTimestamp => new E("ts_getdate()", SqlType.DateTime),
+                    ParameterlessCallType.SystemUser => new E(Bind("SYSTEM_USER", s.LoginName), new SqlType(K.NVarChar, 128)),
+                    _ => new E("'sa'", new SqlType(K.NVarChar, 128)),
+                };
             case FunctionCall fc: return Function(fc);
             default: throw NotSupported(e);
         }
@@ -539,11 +544,12 @@ public class Translator(Session s)
             case "IDENT_CURRENT": return new E(Bind("IDENT_CURRENT", s.IdentCurrent(((StringLiteral)ps[0]).Value)), SqlType.Identity);
             case "NEWID": return new E("ts_newid()", SqlType.Guid);
             case "OBJECT_ID": return new E(s.ObjectId(((StringLiteral)ps[0]).Value)?.ToString(Inv) ?? "NULL", SqlType.Int);
-            case "OBJECT_NAME": return new E("NULL", new SqlType(K.NVarChar, 128));
+            case "OBJECT_NAME": return new E($"(SELECT name FROM sys_objects WHERE object_id = {P(0).Sql})", new SqlType(K.NVarChar, 128));
             case "COL_LENGTH":
                 return new E(s.TableColumns(((StringLiteral)ps[0]).Value)?.Find(c => Eq(c.Name, ((StringLiteral)ps[1]).Value)) is { } col ? (col.Type.Len != 0 ? col.Type.Len : 8).ToString(Inv) : "NULL", new SqlType(K.SmallInt));
             case "DB_NAME": return new E("'" + s.Database.Replace("'", "''") + "'", new SqlType(K.NVarChar, 128));
-            case "USER_NAME": case "SUSER_NAME": case "SUSER_SNAME": case "HOST_NAME": case "APP_NAME": case "CURRENT_USER": case "SYSTEM_USER":
+            case "SUSER_NAME": case "SUSER_SNAME": case "SYSTEM_USER": return new E(Bind("SYSTEM_USER", s.LoginName), new SqlType(K.NVarChar, 128));
+            case "USER_NAME": case "HOST_NAME": case "APP_NAME": case "CURRENT_USER":
                 return new E("'sa'", new SqlType(K.NVarChar, 128));
             case "ERROR_MESSAGE": return new E(Bind("ERROR_MESSAGE()", s.CatchError?.Message), new SqlType(K.NVarChar, 4000));
             case "ERROR_NUMBER": return new E(Bind("ERROR_NUMBER()", (long?)s.CatchError?.Number), SqlType.Int);
@@ -605,14 +611,17 @@ public class Translator(Session s)
         {
             case BooleanComparisonExpression c:
             {
-                var (x, y) = Harmonize(Expr(c.FirstExpression), Expr(c.SecondExpression));
+                var (ex, ey) = (Expr(c.FirstExpression), Expr(c.SecondExpression));
+                var (x, y) = Harmonize(ex, ey);
                 string op = c.ComparisonType switch
                 {
                     BooleanComparisonType.Equals => "=", BooleanComparisonType.GreaterThan => ">", BooleanComparisonType.LessThan => "<",
                     BooleanComparisonType.GreaterThanOrEqualTo or BooleanComparisonType.NotLessThan => ">=",
                     BooleanComparisonType.LessThanOrEqualTo or BooleanComparisonType.NotGreaterThan => "<=", _ => "<>",
                 };
-                return $"{x} {op} {y}";
+                // Text compares as the database's case- and accent-insensitive collation says, also where neither side is a
+                // column that carries it (a literal, SYSTEM_USER, a catalog view).
+                return $"{x} {op} {y}" + (ex.T.IsString || ey.T.IsString ? " COLLATE CIAI" : "");
             }
             case BooleanBinaryExpression bb:
                 return Bool(bb.FirstExpression) + (bb.BinaryExpressionType == BooleanBinaryExpressionType.And ? " AND " : " OR ") + Bool(bb.SecondExpression);
@@ -629,9 +638,11 @@ public class Translator(Session s)
             case InPredicate ip:
             {
                 var a = Expr(ip.Expression);
+                var values = ip.Subquery != null ? null : ip.Values.Select(Expr).ToList();
                 string list = ip.Subquery != null ? Query(ip.Subquery.QueryExpression, null).Sql
-                    : string.Join(", ", ip.Values.Select(v => Harmonize(a, Expr(v)).Item2));
-                return $"{a.Sql}{(ip.NotDefined ? " NOT" : "")} IN ({list})";
+                    : string.Join(", ", values.Select(v => Harmonize(a, v).Item2));
+                bool text = a.T.IsString || values != null && values.Any(v => v.T.IsString);
+                return $"{a.Sql}{(text ? " COLLATE CIAI" : "")}{(ip.NotDefined ? " NOT" : "")} IN ({list})";
             }
             case LikePredicate lp:
                 return $"{Expr(lp.FirstExpression).Sql}{(lp.NotDefined ? " NOT" : "")} LIKE {Expr(lp.SecondExpression).Sql}" +

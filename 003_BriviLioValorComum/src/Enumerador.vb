@@ -4124,6 +4124,9 @@ Public Class Enumerador
         ValorDispositivoMovel = ValorDispMovel
         Nenhum = Indefinido
         PosSitef = ValorPosSitef
+        ' The sync program's two databases (AtualizacaoBP): its own, local one and the server's.
+        Principal = ValorSincronizadorLocal
+        Servidor = ValorSincronizadorServidor
 
         ' Modules of the suite whose programs are not in this repository.
         AC = 20
@@ -4157,7 +4160,6 @@ Public Class Enumerador
         POS = 48
         CTe = 49
         ValorClient = 50
-        Servidor = 51
         ValorWeb = 52
         ValorWebPadraoCidade = 53
         ValorWebDashboardCoordenador = 54
@@ -4625,7 +4627,6 @@ Public Class Enumerador
         ValorXML = 516
         GestaoEquipamentos = 517
         APPValor = 518
-        Principal = 519
         RECEPTIVO = 520
         AGENCIAMENTO = 521
         PROVISAO = 522

@@ -34,6 +34,7 @@ Public Class BancoFixture
     ''' </summary>
     Public ReadOnly ErrosDaCarga As String
     Private ReadOnly _servidor As Process
+    Private ReadOnly _outrosServidores As New List(Of Process)
 
     Public Sub New()
         Directory.CreateDirectory(Pasta)
@@ -75,7 +76,23 @@ Public Class BancoFixture
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Another database with the same schema and first rows, served on its own free port until the
+    ''' fixture ends (the local and server databases of the sync); returns the port.
+    ''' </summary>
+    Public Function OutroBanco(ByVal NmArquivo As String) As Integer
+        Dim PortaOutro As Integer
+        Dim Erros As String = CarregarBanco(NmArquivo)
+        If Erros <> "" Then Throw New Exception(Erros)
+        _outrosServidores.Add(IniciarSqlServer(PortaOutro, NmArquivo))
+        Return PortaOutro
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
+        For Each Outro As Process In _outrosServidores
+            Outro.Kill()
+            Outro.WaitForExit()
+        Next
         If _servidor IsNot Nothing Then
             _servidor.Kill()
             _servidor.WaitForExit()
@@ -93,8 +110,8 @@ Public Class BancoFixture
         Return pasta.FullName
     End Function
 
-    Private Function Servidor(ByVal Argumentos As String) As Process
-        Dim info As New ProcessStartInfo("dotnet", "stubs/SqlServerStandIn/bin/Debug/net10.0/SqlServerStandIn.dll --db """ & Path.Combine(Pasta, "banco.db") & """ " & Argumentos) With {
+    Private Function Servidor(ByVal Argumentos As String, Optional ByVal NmArquivo As String = "banco.db") As Process
+        Dim info As New ProcessStartInfo("dotnet", "stubs/SqlServerStandIn/bin/Debug/net10.0/SqlServerStandIn.dll --db """ & Path.Combine(Pasta, NmArquivo) & """ " & Argumentos) With {
             .WorkingDirectory = Raiz(), .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         Return Process.Start(info)
     End Function
@@ -103,8 +120,8 @@ Public Class BancoFixture
     ''' Loads the schema and its first rows into a new database file, as the README's start command
     ''' does, and returns what the stand-in reported as failed.
     ''' </summary>
-    Private Function CarregarBanco() As String
-        Using carga As Process = Servidor("--fresh --no-serve --load 002_BriviLioValor/sql/BriviLio.sql --load 002_BriviLioValor/sql/DadosIniciais.sql")
+    Private Function CarregarBanco(Optional ByVal NmArquivo As String = "banco.db") As String
+        Using carga As Process = Servidor("--fresh --no-serve --load 002_BriviLioValor/sql/BriviLio.sql --load 002_BriviLioValor/sql/DadosIniciais.sql", NmArquivo)
             Dim erros As Task(Of String) = carga.StandardError.ReadToEndAsync()
             carga.StandardOutput.ReadToEnd()
             carga.WaitForExit()
@@ -115,12 +132,12 @@ Public Class BancoFixture
     ''' <summary>
     ''' Serves that database file on a free loopback port.
     ''' </summary>
-    Private Function IniciarSqlServer(ByRef Porta As Integer) As Process
+    Private Function IniciarSqlServer(ByRef Porta As Integer, Optional ByVal NmArquivo As String = "banco.db") As Process
         Dim livre As New Sockets.TcpListener(IPAddress.Loopback, 0)
         livre.Start()
         Porta = CType(livre.LocalEndpoint, IPEndPoint).Port
         livre.Stop()
-        Dim processo As Process = Servidor("--port " & Porta)
+        Dim processo As Process = Servidor("--port " & Porta, NmArquivo)
         Do
             Dim linha As String = processo.StandardOutput.ReadLine()
             If linha Is Nothing Then

@@ -543,13 +543,20 @@ public partial class Session : IDisposable
                 break;
             case AlterTableAddTableElementStatement at: AlterAdd(at); break;
             case AlterTableDropTableElementStatement ad:
+            {
+                // An element without its kind is of the kind before it ("DROP COLUMN a, b"); the first one is a constraint.
+                var kind = TableElementType.Constraint;
                 foreach (var el in ad.AlterTableDropTableElements)
-                    if (el.TableElementType == TableElementType.Column)
+                {
+                    if (el.TableElementType != TableElementType.NotSpecified) kind = el.TableElementType;
+                    if (kind == TableElementType.Column)
                         Run($"ALTER TABLE {Translator.Q(Translator.TableName(ad.SchemaObjectName))} DROP COLUMN {Translator.Q(el.Name.Value)}");
-                    else if (el.TableElementType is TableElementType.Constraint or TableElementType.NotSpecified)
+                    else if (kind == TableElementType.Constraint)
                         DropConstraint(Translator.TableName(ad.SchemaObjectName), el.Name.Value);
+                }
                 SchemaChanged();
                 break;
+            }
             case AlterTableAlterColumnStatement ac: AlterColumn(ac); break;
             case AlterTableTriggerModificationStatement tm:
                 EnableTriggers(Translator.TableName(tm.SchemaObjectName), tm.All, tm.TriggerNames.Select(n => n.Value), tm.TriggerEnforcement == TriggerEnforcement.Enable);

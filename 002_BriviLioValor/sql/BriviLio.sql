@@ -6572,6 +6572,7 @@ CREATE TABLE Relatorio (
     Cd_Relatorio int NOT NULL,
     Ds_Agrupamento varchar(200) NULL,
     Ds_Aplicacao varchar(200) NULL,
+    Ds_Relatorio varchar(200) NULL,
     Ic_Ativo bit NULL,
     Ic_Sincronizado bit NULL,
     Nm_ArquivoRelatorio varchar(200) NULL,

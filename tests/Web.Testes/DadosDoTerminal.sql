@@ -36,19 +36,18 @@ INSERT INTO Abastecimento (Cd_Abastecimento, Cd_PessoaUsuaria, Cd_Bico, Cd_Caixa
 INSERT INTO Abastecimento (Cd_Abastecimento, Cd_PessoaUsuaria, Cd_Bico, Cd_Caixa, Cd_Produto, Cd_FuncionarioAbasteceu, No_Bomba, No_Mangueira, Qt_Litros, Vl_Preco, Vl_Total, Dt_Termino, Ic_Baixado, Ic_Afericao, Ic_MarcadoPOS, Tp_OrigemRegistro)
   VALUES (103, 1, 1, 1, 1, 10, 1, 1, 5, 5.50, 27.50, GETDATE(), 0, 0, 0, 1);
 
-INSERT INTO GrupoTipoRecebimento (Cd_GrupoTipoRecebimento, Ds_GrupoTipoRecebimento) VALUES (1, 'A VISTA');
--- 5 cash, 20 card (Sitef: the generic TEF type, authorisation mode 5), 197 the pre-receipt the terminal opens before it is paid, 198 Beblue cashback.
-INSERT INTO TipoRecebimento (Cd_PessoaUsuaria, Cd_GrupoTipoRecebimento, Cd_TipoRecebimento, Nm_TipoRecebimento, Ic_AceitoPOS, Fl_AceitarValorPositivo, Fl_AceitarDataAtual, Fl_PermitidoTroco) VALUES (1, 1, 5, 'DINHEIRO', 1, 1, 1, 1);
-INSERT INTO TipoRecebimento (Cd_PessoaUsuaria, Cd_GrupoTipoRecebimento, Cd_TipoRecebimento, Nm_TipoRecebimento, Ic_AceitoPOS, Fl_AceitarValorPositivo, Fl_AceitarDataAtual, Ic_eGeradoDeTefOuTecban, Cd_ModoAutorizacaoRecebimento) VALUES (1, 1, 20, 'SITEF', 1, 1, 1, 1, 5);
-INSERT INTO TipoRecebimento (Cd_PessoaUsuaria, Cd_GrupoTipoRecebimento, Cd_TipoRecebimento, Nm_TipoRecebimento, Ic_AceitoPOS, Fl_AceitarValorPositivo, Fl_AceitarDataAtual) VALUES (1, 1, 197, 'PRE-RECEBIMENTO POS', 0, 1, 1);
-INSERT INTO TipoRecebimento (Cd_PessoaUsuaria, Cd_GrupoTipoRecebimento, Cd_TipoRecebimento, Nm_TipoRecebimento, Ic_AceitoPOS, Fl_AceitarValorPositivo, Fl_AceitarDataAtual, Ic_EResgateFidelidade) VALUES (1, 1, 198, 'CASHBACK BEBLUE', 1, 1, 1, 1);
+-- 5 cash, 20 card (Sitef: the generic TEF type, authorisation mode 5); 197 (Sitef, the pre-receipt the terminal opens before it
+-- is paid) and 198 (Beblue cashback) come with the first rows (DadosIniciais.sql), as the upgrade scripts insert them.
+INSERT INTO TipoRecebimento (Cd_PessoaUsuaria, Cd_GrupoTipoRecebimento, Cd_TipoRecebimento, Nm_TipoRecebimento, Ic_AceitoPOS, Fl_AceitarValorPositivo, Fl_AceitarDataAtual, Fl_PermitidoTroco) VALUES (1, 9, 5, 'DINHEIRO', 1, 1, 1, 1);
+INSERT INTO TipoRecebimento (Cd_PessoaUsuaria, Cd_GrupoTipoRecebimento, Cd_TipoRecebimento, Nm_TipoRecebimento, Ic_AceitoPOS, Fl_AceitarValorPositivo, Fl_AceitarDataAtual, Ic_eGeradoDeTefOuTecban, Cd_ModoAutorizacaoRecebimento) VALUES (1, 2, 20, 'SITEF', 1, 1, 1, 1, 5);
 
+-- Program 2: program 1 is the POSTOAKI one the 1655 upgrade script adds (first rows).
 INSERT INTO ProgramaFidelidadeAdministradora (Cd_PessoaUsuaria, Cd_ProgramaFidelidadeAdministradora, Nm_ProgramaFidelidadeAdministradora, Ds_Url, Ds_ChaveLoja, Cd_TipoRecebimento, Ic_UtilizaAcumulo, Ic_UtilizaResgateComoRecebimento, Qt_AcumuloPermitidoPorDia, Qt_AcumuloPermitidoPorMes, Qt_MaximaDeItemPermitido)
-  VALUES (1, 1, 'BEBLUE', 'http://127.0.0.1:8091', 'loja-posto-de-teste', 5, 1, 1, 2, 10, 5);
-INSERT INTO ParametroProgramaFidelidadeAdministradora (Cd_PessoaUsuaria, Cd_ProgramaFidelidadeAdministradora, Ic_AceitoEmRecebimentoCartaoPOS, Ic_AceitoEmRecebimentoDinheiro, No_RegraAcumulo) VALUES (1, 1, 1, 1, 1);
+  VALUES (1, 2, 'BEBLUE', 'http://127.0.0.1:8091', 'loja-posto-de-teste', 5, 1, 1, 2, 10, 5);
+INSERT INTO ParametroProgramaFidelidadeAdministradora (Cd_PessoaUsuaria, Cd_ProgramaFidelidadeAdministradora, Ic_AceitoEmRecebimentoCartaoPOS, Ic_AceitoEmRecebimentoDinheiro, No_RegraAcumulo) VALUES (1, 2, 1, 1, 1);
 
 -- A customer who already had two Beblue accumulations today (the BEBLUE row above allows two a day).
 INSERT INTO AcumuloFidelidadeAdministradora (Cd_AcumuloFidelidadeAdministradora, Cd_PessoaUsuaria, Cd_ProgramaFidelidadeAdministradora, Ds_CPFCliente, Ds_IdentificacaoVenda, Dt_AcumuloFidelidadeAdministradora, No_Andamento, Vl_Compra)
-  VALUES (9001, 1, 1, '11144477735', 'venda-anterior-1', GETDATE(), 2, 40.00);
+  VALUES (9001, 1, 2, '11144477735', 'venda-anterior-1', GETDATE(), 2, 40.00);
 INSERT INTO AcumuloFidelidadeAdministradora (Cd_AcumuloFidelidadeAdministradora, Cd_PessoaUsuaria, Cd_ProgramaFidelidadeAdministradora, Ds_CPFCliente, Ds_IdentificacaoVenda, Dt_AcumuloFidelidadeAdministradora, No_Andamento, Vl_Compra)
-  VALUES (9002, 1, 1, '11144477735', 'venda-anterior-2', GETDATE(), 2, 60.00);
+  VALUES (9002, 1, 2, '11144477735', 'venda-anterior-2', GETDATE(), 2, 60.00);

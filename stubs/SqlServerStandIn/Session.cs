@@ -13,7 +13,7 @@ public class Var(SqlType type, object value)
     public object Value = value;
 }
 
-public class Session : IDisposable
+public partial class Session : IDisposable
 {
     static int nextSpid = 50;
     static long nextTranId;
@@ -236,7 +236,7 @@ public class Session : IDisposable
         try
         {
             if (Verbose) Console.WriteLine($"[{Spid}] batch: {text.Trim()}");
-            foreach (var st in Parse(text)) Exec(st);
+            ExecList(Parse(text));
             return false;
         }
         catch (ReturnSignal) { return false; }
@@ -404,10 +404,7 @@ public class Session : IDisposable
     void Done(ushort cmd, long rows) =>
         Out.Done(inProc ? (byte)0xFF : (byte)0xFD, (ushort)(TokenWriter.DoneMore | (noCount ? 0 : TokenWriter.DoneCount)), cmd, rows);
 
-    void ExecList(IEnumerable<TSqlStatement> list)
-    {
-        foreach (var st in list) Exec(st);
-    }
+    void ExecList(IEnumerable<TSqlStatement> list) => ExecListWithLabels(list as IList<TSqlStatement> ?? list.ToList());
 
     void Exec(TSqlStatement st)
     {
@@ -462,6 +459,7 @@ public class Session : IDisposable
                 break;
             case BreakStatement: throw new BreakSignal();
             case ContinueStatement: throw new ContinueSignal();
+            case DeclareCursorStatement or CursorStatement or GoToStatement or LabelStatement: ExecCursorOrGoto(st); break;
             case BeginEndBlockStatement be: ExecList(be.StatementList.Statements); break;
             case TryCatchStatement tc:
                 try { ExecList(tc.TryStatements.Statements); }
@@ -538,8 +536,11 @@ public class Session : IDisposable
                 break;
             case AlterTableAddTableElementStatement at: AlterAdd(at); break;
             case AlterTableDropTableElementStatement ad:
-                foreach (var el in ad.AlterTableDropTableElements.Where(e => e.TableElementType == TableElementType.Column))
-                    Run($"ALTER TABLE {Translator.Q(Translator.TableName(ad.SchemaObjectName))} DROP COLUMN {Translator.Q(el.Name.Value)}");
+                // "DROP COLUMN a, b": the names after the first carry no element type of their own
+                var kind = TableElementType.NotSpecified;
+                foreach (var el in ad.AlterTableDropTableElements)
+                    if ((kind = el.TableElementType == TableElementType.NotSpecified ? kind : el.TableElementType) == TableElementType.Column)
+                        Run($"ALTER TABLE {Translator.Q(Translator.TableName(ad.SchemaObjectName))} DROP COLUMN {Translator.Q(el.Name.Value)}");
                 SchemaChanged();
                 break;
             case AlterTableConstraintModificationStatement or AlterTableTriggerModificationStatement: break;
@@ -771,9 +772,11 @@ public class Session : IDisposable
         vars = frame;
         inProc = true;
         int status = 0;
+        var tempTables = TempTables();
         try { ExecList(body.StatementList?.Statements ?? []); }
         catch (ReturnSignal ret) { status = ret.Value; }
-        finally { vars = savedVars; inProc = savedProc; noCount = savedNoCount; }
+        catch (GotoSignal g) { throw new SqlError(133, $"A GOTO statement references the label '{g.Label}' but the label has not been declared."); }
+        finally { vars = savedVars; inProc = savedProc; noCount = savedNoCount; DropTempTablesSince(tempTables); }
         outputs = body.Parameters.Where(p => p.Modifier == ParameterModifier.Output && bound.ContainsKey(p.VariableName.Value) && args[bound[p.VariableName.Value]].Output)
             .Select(p => (bound[p.VariableName.Value], args[bound[p.VariableName.Value]] with { Type = frame[p.VariableName.Value].Type }, frame[p.VariableName.Value].Value)).ToList();
         return status;

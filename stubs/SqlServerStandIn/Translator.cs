@@ -354,7 +354,7 @@ public class Translator(Session s)
         "@@TRANCOUNT" => new E(s.TranCount.ToString(Inv), SqlType.Int),
         "@@ERROR" => new E(s.LastErrorNumber.ToString(Inv), SqlType.Int),
         "@@SPID" => new E(s.Spid.ToString(Inv), new SqlType(K.SmallInt)),
-        "@@FETCH_STATUS" => new E("-1", SqlType.Int),
+        "@@FETCH_STATUS" => new E(s.FetchStatus.ToString(Inv), SqlType.Int),
         "@@VERSION" => new E("'Microsoft SQL Server 2016 (SQL Server stand-in on SQLite)'", new SqlType(K.NVarChar, 300)),
         "@@SERVERNAME" => new E("'SqlServerStandIn'", new SqlType(K.NVarChar, 128)),
         _ => throw new SqlError(137, $"Must declare the scalar variable \"{name}\"."),

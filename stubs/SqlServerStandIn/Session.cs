@@ -239,7 +239,7 @@ public partial class Session : IDisposable
         try
         {
             if (Verbose) Console.WriteLine($"[{Spid}] batch: {text.Trim()}");
-            foreach (var st in Parse(text)) Exec(st);
+            ExecList(Parse(text));
             return false;
         }
         catch (ReturnSignal) { return false; }
@@ -407,10 +407,7 @@ public partial class Session : IDisposable
     void Done(ushort cmd, long rows) =>
         Out.Done(inProc ? (byte)0xFF : (byte)0xFD, (ushort)(TokenWriter.DoneMore | (noCount ? 0 : TokenWriter.DoneCount)), cmd, rows);
 
-    void ExecList(IEnumerable<TSqlStatement> list)
-    {
-        foreach (var st in list) Exec(st);
-    }
+    void ExecList(IEnumerable<TSqlStatement> list) => ExecListWithLabels(list as IList<TSqlStatement> ?? list.ToList());
 
     void Exec(TSqlStatement st)
     {
@@ -465,6 +462,7 @@ public partial class Session : IDisposable
                 break;
             case BreakStatement: throw new BreakSignal();
             case ContinueStatement: throw new ContinueSignal();
+            case DeclareCursorStatement or CursorStatement or GoToStatement or LabelStatement: ExecCursorOrGoto(st); break;
             case BeginEndBlockStatement be: ExecList(be.StatementList.Statements); break;
             case TryCatchStatement tc:
                 try { ExecList(tc.TryStatements.Statements); }
@@ -807,9 +805,11 @@ public partial class Session : IDisposable
         vars = frame;
         inProc = true;
         int status = 0;
+        var tempTables = TempTables();
         try { ExecList(body.StatementList?.Statements ?? []); }
         catch (ReturnSignal ret) { status = ret.Value; }
-        finally { vars = savedVars; inProc = savedProc; noCount = savedNoCount; }
+        catch (GotoSignal g) { throw new SqlError(133, $"A GOTO statement references the label '{g.Label}' but the label has not been declared."); }
+        finally { vars = savedVars; inProc = savedProc; noCount = savedNoCount; DropTempTablesSince(tempTables); }
         outputs = body.Parameters.Where(p => p.Modifier == ParameterModifier.Output && bound.ContainsKey(p.VariableName.Value) && args[bound[p.VariableName.Value]].Output)
             .Select(p => (bound[p.VariableName.Value], args[bound[p.VariableName.Value]] with { Type = frame[p.VariableName.Value].Type }, frame[p.VariableName.Value].Value)).ToList();
         return status;

@@ -5565,7 +5565,7 @@ CREATE TABLE ParametroEMail (
 );
 
 CREATE TABLE ParametroEmpresaUsuaria (
-    Cd_ParametroEmpresaUsuaria int NOT NULL,
+    Cd_ParametroEmpresaUsuaria int IDENTITY(1,1) NOT NULL,
     Cd_PessoaUsuaria int NULL,
     Cd_TipoParametroEmpresaUsuaria int NULL,
     Ds_ValorParametroEmpresaUsuaria varchar(50) NULL,
@@ -8051,23 +8051,24 @@ CREATE TABLE Vale (
     PRIMARY KEY (Cd_PessoaUsuaria, Cd_Vale)
 );
 
+-- Veiculo's columns in the table's order (1654's INSERT INTO Veiculo SELECT names them all).
 CREATE TABLE Veiculo (
-    Cd_Cliente int NULL,
     Cd_PessoaUsuaria int NOT NULL,
     Cd_Veiculo varchar(8) NOT NULL,
-    Ds_SituacaoCredito varchar(50) NULL,
-    Fl_AbastecerSomento1VezDia int NULL,
-    Ic_Sincronizado bit NULL,
-    Nm_Cor varchar(30) NULL,
-    Nm_IdCliente varchar(30) NULL,
-    Nm_InfFreAba varchar(64) NULL,
     Nm_Marca varchar(30) NULL,
+    Nm_IdCliente varchar(30) NULL,
+    Nm_Cor varchar(30) NULL,
+    Cd_Cliente int NULL,
+    Nm_InfFreAba varchar(64) NULL,
     No_SituacaoCredito int NULL,
+    Ds_SituacaoCredito varchar(50) NULL,
     Tx_DesPag decimal(18,4) NULL,
     Vl_Limite decimal(18,4) NULL,
+    Fl_AbastecerSomento1VezDia int NULL,
+    Ic_Sincronizado bit NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
     Cd_CentroDeCustoCliente int NULL,
-    Id int NULL,
-    No_CheckSumPAF int NULL,
     PRIMARY KEY (Cd_PessoaUsuaria, Cd_Veiculo)
 );
 

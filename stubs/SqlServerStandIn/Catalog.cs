@@ -253,6 +253,12 @@ public partial class Session
         SchemaChanged();
     }
 
+    /// <summary>The system procedures that put logins and users in roles: every login already has every right here.</summary>
+    static readonly HashSet<string> ServerRoleProcedures = new(StringComparer.OrdinalIgnoreCase)
+    {
+        "sp_addsrvrolemember", "sys_sp_addsrvrolemember", "sp_addrolemember", "sys_sp_addrolemember", "sp_droprolemember", "sp_dropsrvrolemember",
+    };
+
     /// <summary>CREATE LOGIN: the stand-in lets every login in; the name goes into SYS.SYSLOGINS.</summary>
     void CreateLogin(CreateLoginStatement cl)
     {

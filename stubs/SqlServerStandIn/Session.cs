@@ -566,6 +566,8 @@ public partial class Session : IDisposable
             case TriggerStatementBody tb: CreateTrigger(tb); break;
             case DropTriggerStatement dtr: DropTrigger(dtr); break;
             case CreateLoginStatement cl: CreateLogin(cl); break;
+            // Every login is let in with every right: users, roles and permissions change nothing here.
+            case SecurityStatement or SecurityStatementBody80 or UserStatement or DropUserStatement: break;
             case AlterTableConstraintModificationStatement: break;
             case ViewStatementBody vs:
             {
@@ -767,6 +769,7 @@ public partial class Session : IDisposable
                     finally { vars = saved; }
                     break;
                 }
+                if (ServerRoleProcedures.Contains(proc)) break;
                 int status = CallProc(proc, args, out var outs);
                 foreach (var (i, _, value) in outs)
                     if (ps[i].ParameterValue is VariableReference target) { var v = GetVar(target.Name); v.Value = v.Type.Coerce(value); }

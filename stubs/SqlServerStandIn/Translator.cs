@@ -370,6 +370,8 @@ public class Translator(Session s)
         if (c.ColumnType == ColumnType.Wildcard) return new E("*", SqlType.Unknown);
         var ids = c.MultiPartIdentifier.Identifiers;
         string name = ids.Last().Value, qual = ids.Count >= 2 ? ids[^2].Value : null;
+        // sys.foreign_keys.parent_object_id: the view's name is the table's name in the FROM clause
+        if (ids.Count >= 3 && (Eq(ids[^3].Value, "sys") || Eq(ids[^3].Value, "information_schema"))) qual = (ids[^3].Value + "_" + qual).ToLowerInvariant();
         for (var sc = scope; sc != null; sc = sc.Parent)
             foreach (var src in sc.Sources)
             {

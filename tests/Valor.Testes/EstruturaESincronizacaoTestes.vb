@@ -139,6 +139,8 @@ Public Class EstruturaESincronizacaoTestes
             File.Delete(Arquivo)
         Next
         FabricaDeDados.LimpararStringDeConexao()
+        ' The database type is read again from the fixture's connection, as the web app's first BP reads it.
+        Dim NoTipoBD As Enumerador.TipoBD = FabricaDeDados.NoTipoBD(Enumerador.ModuloSistema.ValorPosSitef)
     End Sub
 
 End Class

@@ -13,7 +13,7 @@ public class Var(SqlType type, object value)
     public object Value = value;
 }
 
-public class Session : IDisposable
+public partial class Session : IDisposable
 {
     static int nextSpid = 50;
     static long nextTranId;
@@ -25,6 +25,8 @@ public class Session : IDisposable
     readonly sqlite3 db;
     public TokenWriter Out = new();
     public string Database;
+    /// <summary>The login of the connection (SYSTEM_USER).</summary>
+    public string LoginName = "sa";
     readonly string loginDatabase;
 
     public int TranCount;
@@ -52,21 +54,22 @@ public class Session : IDisposable
         Functions.Register(Conn);
         Run("PRAGMA busy_timeout = 15000");
         Run("CREATE TABLE IF NOT EXISTS __standin_procedures (name TEXT PRIMARY KEY COLLATE NOCASE, definition TEXT)");
-        const string objs = "SELECT name, ts_objid(name) AS id, CASE type WHEN 'view' THEN 'V' ELSE 'U' END AS xtype, CASE type WHEN 'view' THEN 'V' ELSE 'U' END AS type " +
+        CreateCatalog();
+        const string objs = "SELECT name, ts_objid(name) AS id, CASE type WHEN 'view' THEN 'V' ELSE 'U' END AS xtype, CASE type WHEN 'view' THEN 'V' ELSE 'U' END AS type, 0 AS parent_obj " +
                             "FROM sqlite_master WHERE type IN ('table','view') AND name NOT LIKE 'sqlite%' AND name NOT LIKE '\\_\\_standin%' ESCAPE '\\' " +
-                            "UNION ALL SELECT name, ts_objid(name), 'P', 'P' FROM __standin_procedures";
+                            "UNION ALL SELECT name, ts_objid(name), 'P', 'P', 0 FROM __standin_procedures UNION ALL SELECT name, ts_objid(name), xtype, xtype, parent FROM __standin_objects";
         const string cols = "FROM sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type IN ('table','view') AND m.name NOT LIKE 'sqlite%'";
         foreach (var v in new[]
         {
             "sysobjects AS " + objs,
             "tempdb_sysobjects AS SELECT name, ts_objid(name) AS id, 'U' AS xtype, 'U' AS type FROM sqlite_temp_master WHERE type = 'table'",
-            "sys_objects AS SELECT name, id AS object_id, type, 'dbo' AS schema_name FROM (" + objs + ")",
+            "sys_objects AS SELECT name, id AS object_id, type, 'dbo' AS schema_name, parent_obj AS parent_object_id FROM (" + objs + ")",
             "sys_all_objects AS SELECT * FROM sys_objects",
             "sys_tables AS SELECT name, id AS object_id FROM (" + objs + ") WHERE type = 'U'",
             "sys_columns AS SELECT ts_objid(m.name) AS object_id, p.name AS name, p.cid + 1 AS column_id " + cols,
             "sys_all_columns AS SELECT * FROM sys_columns",
             "syscolumns AS SELECT ts_objid(m.name) AS id, p.name AS name, p.cid + 1 AS colid " + cols,
-            "information_schema_tables AS SELECT 'dbo' AS TABLE_SCHEMA, name AS TABLE_NAME, CASE type WHEN 'V' THEN 'VIEW' ELSE 'BASE TABLE' END AS TABLE_TYPE FROM (" + objs + ") WHERE type <> 'P'",
+            "information_schema_tables AS SELECT 'dbo' AS TABLE_SCHEMA, name AS TABLE_NAME, CASE type WHEN 'V' THEN 'VIEW' ELSE 'BASE TABLE' END AS TABLE_TYPE FROM (" + objs + ") WHERE type IN ('U', 'V')",
             "information_schema_columns AS SELECT 'dbo' AS TABLE_SCHEMA, m.name AS TABLE_NAME, p.name AS COLUMN_NAME, p.cid + 1 AS ORDINAL_POSITION, " +
             "ts_typename(p.type) AS DATA_TYPE, CASE p.\"notnull\" WHEN 1 THEN 'NO' ELSE 'YES' END AS IS_NULLABLE " + cols,
         })
@@ -185,7 +188,7 @@ public class Session : IDisposable
         if (errs.Count > 0 || n == null) return null;
         string b = n.BaseIdentifier.Value;
         string master = b.StartsWith('#') ? "sqlite_temp_master" : "sqlite_master";
-        bool exists = Run($"SELECT 1 FROM {master} WHERE type IN ('table','view') AND name = @n COLLATE NOCASE UNION ALL SELECT 1 FROM __standin_procedures WHERE name = @n",
+        bool exists = Run($"SELECT 1 FROM {master} WHERE type IN ('table','view') AND name = @n COLLATE NOCASE UNION ALL SELECT 1 FROM __standin_procedures WHERE name = @n UNION ALL SELECT 1 FROM __standin_objects WHERE name = @n",
             new() { ["@n"] = b }).Rows.Count > 0;
         return exists ? Functions.ObjectId(b) : null;
     }
@@ -236,7 +239,7 @@ public class Session : IDisposable
         try
         {
             if (Verbose) Console.WriteLine($"[{Spid}] batch: {text.Trim()}");
-            foreach (var st in Parse(text)) Exec(st);
+            ExecList(Parse(text));
             return false;
         }
         catch (ReturnSignal) { return false; }
@@ -404,10 +407,7 @@ public class Session : IDisposable
     void Done(ushort cmd, long rows) =>
         Out.Done(inProc ? (byte)0xFF : (byte)0xFD, (ushort)(TokenWriter.DoneMore | (noCount ? 0 : TokenWriter.DoneCount)), cmd, rows);
 
-    void ExecList(IEnumerable<TSqlStatement> list)
-    {
-        foreach (var st in list) Exec(st);
-    }
+    void ExecList(IEnumerable<TSqlStatement> list) => ExecListWithLabels(list as IList<TSqlStatement> ?? list.ToList());
 
     void Exec(TSqlStatement st)
     {
@@ -462,6 +462,7 @@ public class Session : IDisposable
                 break;
             case BreakStatement: throw new BreakSignal();
             case ContinueStatement: throw new ContinueSignal();
+            case DeclareCursorStatement or CursorStatement or GoToStatement or LabelStatement: ExecCursorOrGoto(st); break;
             case BeginEndBlockStatement be: ExecList(be.StatementList.Statements); break;
             case TryCatchStatement tc:
                 try { ExecList(tc.TryStatements.Statements); }
@@ -511,6 +512,7 @@ public class Session : IDisposable
             {
                 string name = Translator.TableName(ct.SchemaObjectName);
                 foreach (var sql in new Translator(this).CreateTable(name, ct.Definition, name.StartsWith('#'))) Run(sql);
+                KeepConstraints(name, ct.Definition);
                 SchemaChanged();
                 break;
             }
@@ -520,6 +522,7 @@ public class Session : IDisposable
                     string name = Translator.TableName(o);
                     if (!dt.IsIfExists && TableColumns(name) == null) throw new SqlError(3701, $"Cannot drop the table '{name}', because it does not exist or you do not have permission.");
                     Run("DROP TABLE IF EXISTS " + (name.StartsWith('#') ? "temp." : "") + Translator.Q(name));
+                    ForgetTable(name);
                 }
                 SchemaChanged();
                 break;
@@ -538,11 +541,34 @@ public class Session : IDisposable
                 break;
             case AlterTableAddTableElementStatement at: AlterAdd(at); break;
             case AlterTableDropTableElementStatement ad:
-                foreach (var el in ad.AlterTableDropTableElements.Where(e => e.TableElementType == TableElementType.Column))
-                    Run($"ALTER TABLE {Translator.Q(Translator.TableName(ad.SchemaObjectName))} DROP COLUMN {Translator.Q(el.Name.Value)}");
+            {
+                // An element without its kind is of the kind before it ("DROP COLUMN a, b"); the first one is a constraint.
+                var kind = TableElementType.Constraint;
+                foreach (var el in ad.AlterTableDropTableElements)
+                {
+                    if (el.TableElementType != TableElementType.NotSpecified) kind = el.TableElementType;
+                    if (kind == TableElementType.Column)
+                        Run($"ALTER TABLE {Translator.Q(Translator.TableName(ad.SchemaObjectName))} DROP COLUMN {Translator.Q(el.Name.Value)}");
+                    else if (kind == TableElementType.Constraint)
+                        DropConstraint(Translator.TableName(ad.SchemaObjectName), el.Name.Value);
+                }
                 SchemaChanged();
                 break;
-            case AlterTableConstraintModificationStatement or AlterTableTriggerModificationStatement: break;
+            }
+            case AlterTableAlterColumnStatement ac: AlterColumn(ac); break;
+            case AlterTableTriggerModificationStatement tm:
+                EnableTriggers(Translator.TableName(tm.SchemaObjectName), tm.All, tm.TriggerNames.Select(n => n.Value), tm.TriggerEnforcement == TriggerEnforcement.Enable);
+                break;
+            case EnableDisableTriggerStatement ed:
+                EnableTriggers(ed.TriggerObject == null ? null : Translator.TableName(ed.TriggerObject.Name), ed.All, ed.TriggerNames.Select(Translator.TableName),
+                    ed.TriggerEnforcement == TriggerEnforcement.Enable);
+                break;
+            case TriggerStatementBody tb: CreateTrigger(tb); break;
+            case DropTriggerStatement dtr: DropTrigger(dtr); break;
+            case CreateLoginStatement cl: CreateLogin(cl); break;
+            // Every login is let in with every right: users, roles and permissions change nothing here.
+            case SecurityStatement or SecurityStatementBody80 or UserStatement or DropUserStatement: break;
+            case AlterTableConstraintModificationStatement: break;
             case ViewStatementBody vs:
             {
                 string name = Translator.TableName(vs.SchemaObjectName);
@@ -661,18 +687,30 @@ public class Session : IDisposable
         var tr = new Translator(this);
         string prefix = tr.Ctes(with);
         var (sql, table) = build(tr);
-        var r = Run(prefix + sql, tr.Binds);
-        RowCount = r.Changes;
-        if (cmd == TokenWriter.CmdInsert && r.Changes > 0)
+        var triggers = TriggersOf(table, cmd);
+        if (triggers.Count > 0) { Capture(table); Run("SAVEPOINT __standin_trigger"); }
+        try
         {
-            var id = TableColumns(table)?.Find(c => c.Identity);
-            if (id != null)
+            var r = Run(prefix + sql, tr.Binds);
+            RowCount = r.Changes;
+            if (cmd == TokenWriter.CmdInsert && r.Changes > 0)
             {
-                long rowid = raw.sqlite3_last_insert_rowid(db);
-                LastIdentity = id.RowidAlias ? rowid : Run($"SELECT {Translator.Q(id.Name)} FROM {Translator.Q(table)} WHERE rowid = {rowid}").Rows.FirstOrDefault()?[0];
+                var id = TableColumns(table)?.Find(c => c.Identity);
+                if (id != null)
+                {
+                    long rowid = raw.sqlite3_last_insert_rowid(db);
+                    LastIdentity = id.RowidAlias ? rowid : Run($"SELECT {Translator.Q(id.Name)} FROM {Translator.Q(table)} WHERE rowid = {rowid}").Rows.FirstOrDefault()?[0];
+                }
             }
+            if (triggers.Count > 0) { Fire(table, triggers, r.Changes); Run("RELEASE __standin_trigger"); }
+            Done(cmd, r.Changes);
         }
-        Done(cmd, r.Changes);
+        catch (SqlError) when (triggers.Count > 0)
+        {
+            Run("ROLLBACK TO __standin_trigger");
+            Run("RELEASE __standin_trigger");
+            throw;
+        }
     }
 
     void AlterAdd(AlterTableAddTableElementStatement at)
@@ -684,9 +722,7 @@ public class Session : IDisposable
             var t = tr.TypeOf(c.DataType, false);
             Run($"ALTER TABLE {Translator.Q(table)} ADD COLUMN {Translator.Q(c.ColumnIdentifier.Value)} {t.SqliteDecl}{tr.ColumnRest(c, t, forAdd: true)}");
         }
-        foreach (var u in at.Definition.TableConstraints.OfType<UniqueConstraintDefinition>())
-            Run($"CREATE UNIQUE INDEX IF NOT EXISTS {Translator.Q(table + "." + (u.ConstraintIdentifier?.Value ?? "pk"))} ON {Translator.Q(table)} (" +
-                string.Join(", ", u.Columns.Select(x => Translator.Q(x.Column.MultiPartIdentifier.Identifiers.Last().Value))) + ")");
+        AddConstraints(table, at.Definition);
         SchemaChanged();
     }
 
@@ -733,6 +769,7 @@ public class Session : IDisposable
                     finally { vars = saved; }
                     break;
                 }
+                if (ServerRoleProcedures.Contains(proc)) break;
                 int status = CallProc(proc, args, out var outs);
                 foreach (var (i, _, value) in outs)
                     if (ps[i].ParameterValue is VariableReference target) { var v = GetVar(target.Name); v.Value = v.Type.Coerce(value); }
@@ -771,9 +808,11 @@ public class Session : IDisposable
         vars = frame;
         inProc = true;
         int status = 0;
+        var tempTables = TempTables();
         try { ExecList(body.StatementList?.Statements ?? []); }
         catch (ReturnSignal ret) { status = ret.Value; }
-        finally { vars = savedVars; inProc = savedProc; noCount = savedNoCount; }
+        catch (GotoSignal g) { throw new SqlError(133, $"A GOTO statement references the label '{g.Label}' but the label has not been declared."); }
+        finally { vars = savedVars; inProc = savedProc; noCount = savedNoCount; DropTempTablesSince(tempTables); }
         outputs = body.Parameters.Where(p => p.Modifier == ParameterModifier.Output && bound.ContainsKey(p.VariableName.Value) && args[bound[p.VariableName.Value]].Output)
             .Select(p => (bound[p.VariableName.Value], args[bound[p.VariableName.Value]] with { Type = frame[p.VariableName.Value].Type }, frame[p.VariableName.Value].Value)).ToList();
         return status;

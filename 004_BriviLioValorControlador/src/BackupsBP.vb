@@ -722,7 +722,7 @@ Public Class BackupsBP
         Try
             BDados.AbrirConexao()
             daoBackups._inserirDadosNaTabelaBackupComBaseNoArquivoLocal(Me.BDados, IdBackup, IdCliente, IdDispositivo, NoPlanoDeBackup, DsCaminhoBackupLocal, DsCaminhoBackupEspelho1, DsCaminhoBackupEspelho2,
-                                NmEstanciaBD, NmBD, NmDispositivo, NmDispositivo)
+                                NmEstanciaBD, NmBD, DsSerie, NmDispositivo)
         Catch ex As Exception
             Throw ex
         Finally

@@ -959,7 +959,7 @@ Public Class MonitoramentoBP
             Case "Consultar"
                 lbPermitido = oGrupoUsuarioBO.MonitoramentoConsultar
             Case "Incluir"
-                lbPermitido = oGrupoUsuarioBO.ModuloSistemaIncluir
+                lbPermitido = oGrupoUsuarioBO.MonitoramentoIncluir
             Case "Alterar"
                 lbPermitido = oGrupoUsuarioBO.MonitoramentoAlterar
             Case "Excluir"

@@ -251,22 +251,8 @@ Friend Class TarefaBDDALSQL
         End If
         Return slSQL.ToString
     End Function
-    ''' <summary>
-    ''' The two cleanups run before the insert. Inserting any task therefore also clears pending
-    ''' type 1 and 2 tasks and purges old concluded ones, even when the new task has another type.
-    ''' </summary>
     Friend Shared Function _consultarSQLInsert() As String
         Dim slSQL As New StringBuilder
-        slSQL.AppendLine("DELETE")
-        slSQL.AppendLine("FROM   TarefaBD")
-        slSQL.AppendLine("WHERE  NoTipoTarefa In (1,2)")
-        slSQL.AppendLine("       And (IcConcluido = 0)")
-        slSQL.AppendLine("")
-        slSQL.AppendLine("DELETE")
-        slSQL.AppendLine("FROM   TarefaBD")
-        slSQL.AppendLine("WHERE  NoTipoTarefa In (1,2)")
-        slSQL.AppendLine("       And DATEDIFF(DAY,DtConclusao,GetDate()) > 30")
-        slSQL.AppendLine("")
         slSQL.AppendLine("INSERT INTO TarefaBD")
         slSQL.AppendLine("           (IdTarefaBD")
         slSQL.AppendLine("           ,DsTarefaBD")

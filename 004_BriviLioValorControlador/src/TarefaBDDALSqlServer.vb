@@ -96,7 +96,7 @@ Public Class TarefaBDDALSqlServer
 
 		' IcConcluido uses -1 as "no filter" because 0 is a real value (not concluded). The other
 		' filters use 0, or DateTime.MinValue for the date, as "not given".
-		Dim sql As String = TarefaBDDAlSql._consultarSQLSelect(IdTarefaBD, DtConclusao, IcConcluido, IdBD, Nothing)
+		Dim sql As String = TarefaBDDAlSql._consultarSQLSelect(IdTarefaBD, DtConclusao, IcConcluido, IdBD, IdCliente)
 		Dim cmd As New SqlClient.SqlCommand(sql, BDados.Conexao)
 
 		If IdTarefaBD <> Nothing Then

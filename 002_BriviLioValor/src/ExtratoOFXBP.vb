@@ -876,9 +876,10 @@ Public Class ExtratoOFXBP
         Dim ExtratoOFXDAL As IExtratoOFXDAL = FabricaDeDados.FabricarExtratoOFXDAL()
         Try
 
-            ' This UTF-7 read is only used as-is when the file already closes its TRNAMT tags. The
-            ' repair path re-reads the file through StreamReader and uses that text instead.
-            Dim ArquivoOFX As String = File.ReadAllText(DsCaminho, Encoding.UTF7)
+            ' This UTF-8 read (the XML form's encoding) is only used as-is when the file already
+            ' closes its TRNAMT tags. The repair path re-reads the file through StreamReader in
+            ' the code page its header declares (CHARSET:1252) and uses that text instead.
+            Dim ArquivoOFX As String = File.ReadAllText(DsCaminho, Encoding.UTF8)
             Dim ArquivoLido As StreamReader = Nothing
             Dim LinhaArquivo As String = String.Empty
             Dim ArquivoNovo As String = String.Empty
@@ -888,7 +889,7 @@ Public Class ExtratoOFXBP
             ' unclosed. Only then is it rebuilt line by line.
             If ArquivoOFX.IndexOf("</TRNAMT>") = "-1" Then
 
-                ArquivoLido = New StreamReader(DsCaminho)
+                ArquivoLido = New StreamReader(DsCaminho, Encoding.GetEncoding(1252))
                 LinhaArquivo = ArquivoLido.ReadLine()
 
                 ' Each line is tested by substring, so branch order matters and the first match
@@ -1015,6 +1016,11 @@ Public Class ExtratoOFXBP
             ' External resources referenced by the document are not fetched while loading.
             xmlDoc.XmlResolver = Nothing
             xmlDoc.LoadXml(ArquivoOFX)
+            ' Marks each STMTTRN as a JSON array item, so a statement with a single transaction
+            ' still gives a list.
+            For Each Transacao As XmlElement In xmlDoc.GetElementsByTagName("STMTTRN")
+                Transacao.SetAttribute("Array", "http://james.newtonking.com/projects/json", "true")
+            Next
             ' The XML is turned into JSON and then into the typed OFX.Root model, so tag names
             ' must match that model's property names.
             Dim jsonText As String = JsonConvert.SerializeXmlNode(xmlDoc)
@@ -1080,11 +1086,9 @@ Public Class ExtratoOFXBP
                 'Função para converter as datas do arquivo OFX para o banco de dados
                 ExtratoOFXBO.DtTransacao = BriviLio.Valor.Comum.Conversor.ConverterStringParaData.ConverterParaData(Registro.DTPOSTED,
                                                                                                                   "AAAAMMDD")
-                ' All dots and commas are removed and the result is divided by 100, so the file
-                ' must give exactly two decimal places. For example, "-1234.56" becomes -123456 /
-                ' 100 = -1234.56, and "1,234.56" becomes 1234.56. However, "50.5" gives 5.05 and
-                ' "50" gives 0.50. A doubled minus sign is collapsed to one.
-                ExtratoOFXBO.VlTransacao = CDec(Registro.TRNAMT.Replace(".", "").Replace(",", "").Replace("--", "-")) / 100
+                ' The decimal mark may be a dot or a comma, so "-35.5", "-35,50" and "50" give
+                ' -35.50, -35.50 and 50.00. A doubled minus sign is collapsed to one.
+                ExtratoOFXBO.VlTransacao = Decimal.Parse(Registro.TRNAMT.Replace(",", ".").Replace("--", "-"), Globalization.CultureInfo.InvariantCulture)
                 ExtratoOFXBO.DsIdentificacaoTransacao = Registro.FITID.Trim.ToUpper
                 ' CHECKNUM takes precedence over REFNUM. When neither is numeric, the document
                 ' number is 0.

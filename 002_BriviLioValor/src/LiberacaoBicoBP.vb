@@ -812,7 +812,8 @@ Public Class LiberacaoBicoBP
         Dim CdLiberacaoBico As Integer = Nothing
         Try
             Using scope As New TransactionScope(TransactionScopeOption.RequiresNew)
-                ' The connection is opened inside the scope and is not closed in this method.
+                ' The connection is opened inside the scope and closed in Finally, once the scope
+                ' has ended.
                 BDados.AbrirConexao()
                 For Each Abastecimento As Comum.AbastecimentoTWCVO In ListAbastecimentoTWC
                     Dim _liberacaoBicoBo As LiberacaoBicoBO
@@ -844,6 +845,7 @@ Public Class LiberacaoBicoBP
                         .VlLimite = Abastecimento.VlLimite
                         .VlSaldo = Abastecimento.VlSaldo
 
+                        CdLiberacaoBico = ._incluir()
                     End With
                 Next
 
@@ -851,6 +853,8 @@ Public Class LiberacaoBicoBP
             End Using
         Catch ex As Exception
             Throw ex
+        Finally
+            BDados.FecharConexao()
         End Try
         Return CdLiberacaoBico
     End Function

@@ -1159,7 +1159,7 @@ Public Class TransacaoTEFDALSqlServer
             ' Resultado is a late-bound Object. No row gives Nothing, which compares equal to
             ' String.Empty, so the answer is False. Any non-empty first column means the fueling
             ' is already held by a transaction.
-            If Resultado <> String.Empty Then
+            If CStr(Resultado) <> String.Empty Then
                 Return True
             Else
                 Return False

@@ -1,0 +1,88 @@
+Imports System.IO
+Imports System.Text
+Imports BriviLio.Valor
+Imports BriviLio.Valor.Comum
+Imports Xunit
+
+''' <summary>
+''' Issue 19: jobs of the back-office screens on the stand-in database (nozzle releases, TEF
+''' transactions, OFX statements, bank slips).
+''' </summary>
+<Collection("Banco")>
+Public Class BackOfficeTestes
+
+    Private ReadOnly Banco As BancoFixture
+
+    Public Sub New(ByVal Banco As BancoFixture)
+        Me.Banco = Banco
+    End Sub
+
+    ''' <summary>
+    ''' Item 2: each received fuelling becomes a saved release, whose code is returned.
+    ''' </summary>
+    <Fact>
+    Public Sub SalvarLiberacaoBicoGravaALiberacao()
+        Dim BP As New LiberacaoBicoBP(Enumerador.ModuloSistema.PDV, BancoFixture.Usuario())
+        Dim Abastecimento As New AbastecimentoTWCVO With {.DsBico = "7", .DsIdentificacaoRFIDFrentista = "000123", .DsIdentificacaoRFIDVeiculo = "456",
+            .CdVeiculo = 12, .CdFuncionario = 3, .CdCliente = 4, .NoHodometro = 1234, .QtVolume = 20.5D, .VlTotalAbastecer = 120.75D, .VlLimite = 500D, .VlSaldo = 379.25D}
+
+        Dim CdLiberacaoBico As Integer = BP.SalvarLiberacaoBico(New List(Of AbastecimentoTWCVO) From {Abastecimento})
+
+        Assert.NotEqual(0, CdLiberacaoBico)
+        Dim Lida As LiberacaoBicoBO = Assert.Single(BP.Consultar(CdLiberacaoBico:=CdLiberacaoBico))
+        Assert.Equal(CByte(7), Lida.CdBico)
+        Assert.Equal("123", Lida.DsIdentificadorRFIDFrentista)
+        Assert.Equal("12", Lida.CdVeiculo)
+        Assert.Equal(1234, Lida.NoKm)
+        Assert.Equal(120.75D, Lida.VlTotal)
+    End Sub
+
+    ''' <summary>
+    ''' Item 3: a fuelling held by a TEF transaction answers True, another one False.
+    ''' </summary>
+    <Fact>
+    Public Sub AbastecimentoEmUmaTransacaoTEF()
+        Banco.Executar("INSERT INTO TransacaoTEF (Cd_PessoaUsuaria, No_TransacaoTEF, Cd_Abastecimento) VALUES (1, 900, 77)")
+        Dim BP As New TransacaoTEFBP(Enumerador.ModuloSistema.ValorPosSitef, BancoFixture.Usuario())
+
+        Assert.True(BP.VerificarSeAbastecimentoJaEstaEmUmaTransacao(1, 77))
+        Assert.False(BP.VerificarSeAbastecimentoJaEstaEmUmaTransacao(1, 78))
+    End Sub
+
+    ''' <summary>
+    ''' Item 5: a bank's SGML statement in code page 1252 with one transaction, and the XML form
+    ''' (UTF-8) with two, are stored with their amounts and texts.
+    ''' </summary>
+    <Fact>
+    Public Sub SalvarArquivoOFXGravaOsLancamentos()
+        Banco.Executar("INSERT INTO Banco (Cd_Banco, Nm_Banco) VALUES (1, 'BANCO DO BRASIL')")
+        Banco.Executar("INSERT INTO ConBan (Cd_PessoaUsuaria, Cd_Banco, Cd_Agencia, Cd_Conta) VALUES (1, 1, 1234, 123456)")
+        Dim Conta As String = "<BANKACCTFROM>" & vbLf & "<BANKID>001" & vbLf & "<ACCTID>12345-6" & vbLf & "<ACCTTYPE>CHECKING" & vbLf & "</BANKACCTFROM>" & vbLf
+        Dim Sgml As String = Path.Combine(Banco.Pasta, "extrato.ofx")
+        File.WriteAllText(Sgml, "OFXHEADER:100" & vbLf & "DATA:OFXSGML" & vbLf & "VERSION:102" & vbLf & "SECURITY:NONE" & vbLf & "ENCODING:USASCII" & vbLf &
+            "CHARSET:1252" & vbLf & "COMPRESSION:NONE" & vbLf & "OLDFILEUID:NONE" & vbLf & "NEWFILEUID:NONE" & vbLf & vbLf &
+            "<OFX>" & vbLf & "<BANKMSGSRSV1>" & vbLf & "<STMTTRNRS>" & vbLf & "<TRNUID>1" & vbLf & "<STMTRS>" & vbLf & "<CURDEF>BRL" & vbLf & Conta &
+            "<BANKTRANLIST>" & vbLf & "<STMTTRN>" & vbLf & "<TRNTYPE>DEBIT" & vbLf & "<DTPOSTED>20240505120000[-3:BRT]" & vbLf & "<TRNAMT>-35.5" & vbLf &
+            "<FITID>A1" & vbLf & "<CHECKNUM>778" & vbLf & "<MEMO>Depósito em cheque" & vbLf & "</STMTTRN>" & vbLf & "</BANKTRANLIST>" & vbLf &
+            "</STMTRS>" & vbLf & "</STMTTRNRS>" & vbLf & "</BANKMSGSRSV1>" & vbLf & "</OFX>" & vbLf, Encoding.GetEncoding(1252))
+        Dim Xml As String = Path.Combine(Banco.Pasta, "extrato.xml.ofx")
+        File.WriteAllText(Xml, "<?xml version=""1.0"" encoding=""UTF-8""?>" & vbLf & "<?OFX OFXHEADER=""200"" VERSION=""211""?>" & vbLf &
+            "<OFX><BANKMSGSRSV1><STMTTRNRS><STMTRS><BANKACCTFROM><BANKID>001</BANKID><ACCTID>12345-6</ACCTID></BANKACCTFROM><BANKTRANLIST>" &
+            "<STMTTRN><TRNTYPE>CREDIT</TRNTYPE><DTPOSTED>20240506</DTPOSTED><TRNAMT>1200,00</TRNAMT><FITID>B1</FITID><REFNUM>55</REFNUM><MEMO>TED+DOC Crédito</MEMO></STMTTRN>" &
+            "<STMTTRN><TRNTYPE>FEE</TRNTYPE><DTPOSTED>20240507</DTPOSTED><TRNAMT>-8.9</TRNAMT><FITID>B2</FITID><MEMO>Tarifa</MEMO></STMTTRN>" &
+            "</BANKTRANLIST></STMTRS></STMTTRNRS></BANKMSGSRSV1></OFX>" & vbLf, New UTF8Encoding(False))
+        Dim BP As New ExtratoOFXBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario())
+
+        BP.SalvarArquivoOFX(Sgml)
+        BP.SalvarArquivoOFX(Xml)
+
+        Dim Lancamentos As List(Of ExtratoOFXBO) = BP.Consultar(CdBanco:=1, CdPessoaUsuaria:=1).OrderBy(Function(L) L.DtTransacao).ToList()
+        Assert.Equal({"DEBIT", "CREDIT", "FEE"}, Lancamentos.Select(Function(L) L.DsTipoTransacao))
+        Assert.Equal({-35.5D, 1200D, -8.9D}, Lancamentos.Select(Function(L) L.VlTransacao))
+        Assert.Equal({"DEPOSITO EM CHEQUE", "TED+DOC CREDITO", "TARIFA"}, Lancamentos.Select(Function(L) L.DsHistorico))
+        Assert.Equal({New Date(2024, 5, 5), New Date(2024, 5, 6), New Date(2024, 5, 7)}, Lancamentos.Select(Function(L) L.DtTransacao))
+        Assert.Equal({778L, 55L, 0L}, Lancamentos.Select(Function(L) L.NoDocumento))
+        Assert.All(Lancamentos, Sub(L) Assert.Equal(123456, L.CdConta))
+    End Sub
+
+End Class

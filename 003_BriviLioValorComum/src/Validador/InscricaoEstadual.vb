@@ -641,10 +641,10 @@ Public Class InscricaoEstadual
                     vBase3 = Mid(vBase, 2, 8)
                     vSoma = 0
                     vPos = 1
-                    ' Weights run 1, 3, 4, 5, 6, 7, 8, 10 over the first eight characters,
+                    ' Weights run 1, 3, 4, 5, 6, 7, 8, 10 over the eight digits after the P,
                     ' skipping 2 and 9.
                     For vCont = 1 To 8
-                        vNum = Val(Mid(vBase, vCont, 1))
+                        vNum = Val(Mid(vBase3, vCont, 1))
                         vProduto = vNum * vPos
                         vSoma = vSoma + vProduto
                         vPos = vPos + 1
@@ -655,7 +655,7 @@ Public Class InscricaoEstadual
                     ' The remainder is the check digit; Right keeps only its last character, so a
                     ' remainder of 10 gives "0".
                     vDV1 = Right(Str(vDivisao), 1)
-                    vResult = Left(vBase, 8) & vDV1 & Mid(vBase, 11, 3)
+                    vResult = Left(vBase, 9) & vDV1 & Mid(vBase, 11, 3)
                 Else
                     vBase = Left(Trim(vInscr) & "000000000000", 12)
                     vSoma = 0
@@ -711,8 +711,6 @@ Public Class InscricaoEstadual
                         Exit Function
                     End If
                 End If
-                ChecaInscrEstadual = True
-                Exit Function
             Case Else
         End Select
         ChecaInscrEstadual = False

@@ -982,8 +982,8 @@ Public Class ConexaoBP
             BDados.AbrirConexao()
 
             'verifica se o usuario tem permissão de ...
-            If Not (Me._acessoPermitido("Alterar")) Then
-                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
+            If Not (Me._acessoPermitido("Incluir")) Then
+                Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
 
             Return New ConexaoBO(BDados)

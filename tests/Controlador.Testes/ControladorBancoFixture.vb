@@ -5,10 +5,6 @@ Imports BriviLio.Valor.Comum
 Imports BriviLio.Valor.Controlador
 Imports Xunit
 
-' FabricaDeDados, Contexto and BancoDeDados keep their state in Shared members, one set per
-' process: the tests run one at a time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 <CollectionDefinition("Controlador")>
 Public Class ControladorColecao
     Implements ICollectionFixture(Of ControladorBancoFixture)
@@ -42,9 +38,12 @@ Public Class ControladorBancoFixture
     End Sub
 
     ''' <summary>
-    ''' As the program does at start, the controller's connections come from its FabricaDeDados.
+    ''' As the program does at start, the controller's connections come from its FabricaDeDados;
+    ''' the user signs in anew (Contexto keeps the last user and group it read).
     ''' </summary>
     Public Sub Preparar()
+        Contexto.UsuarioBO = Nothing
+        Contexto.GrupoUsuarioBO = Nothing
         BancoDeDados.ObterConexaoDoControlador = Function(NmControlador, DsConexao) FabricaDeDados.ObterConexao(NmControlador, If(DsConexao = "", Conexao, DsConexao))
     End Sub
 

@@ -1,0 +1,46 @@
+Imports System.Data.SqlClient
+Imports BriviLio.Valor
+Imports BriviLio.Valor.Comum
+Imports Xunit
+
+''' <summary>
+''' Issue 23: a task the controller queues for a station's database (TarefaBD of its BD) is run on
+''' that database by ParametroBP.ExecutaQueryTarefaBD and marked concluded. The controller's
+''' database is the same stand-in here, reached through the Controlador's FabricaDeDados.
+''' </summary>
+<Collection("Banco")>
+Public Class TarefaBDTestes
+
+    Private ReadOnly Banco As BancoFixture
+
+    Public Sub New(ByVal Banco As BancoFixture)
+        Me.Banco = Banco
+    End Sub
+
+    <Fact>
+    Public Sub TarefaPendenteDoBancoERodadaEConcluida()
+        Dim DsConexao As String = "Data Source=127.0.0.1," & Banco.Porta & ";Initial Catalog=BriviLio;User ID=sa;Password=x;Pooling=false"
+        Banco.Executar("INSERT INTO Cliente (IdCliente, NmApelido, NoSituacao, NoInterface) VALUES (23, 'POSTO 23', 1, 1)")
+        Banco.Executar("INSERT INTO BD (IdBD, IdCliente, NmBD) VALUES (23, 23, 'BriviLio')")
+        Banco.Executar("INSERT INTO Computador (Cd_PessoaUsuaria, Nm_Computador, Ds_Serie) VALUES (1, 'CAIXA23', 'HD23')")
+        Dim ConexaoDoControlador = BancoDeDados.ObterConexaoDoControlador
+        BancoDeDados.ObterConexaoDoControlador = Function(NmControlador, Ds) Controlador.FabricaDeDados.ObterConexao(NmControlador, DsConexao)
+        Try
+            ' The controller puts the NFC-e of its posts (interface 1) offline for 90 minutes.
+            Call New Controlador.TarefaBDBP(BancoFixture.Usuario()).IncluirTarefaEmLote(1, 1, 90)
+            Contexto.IdBD = 23
+            Call New ParametroBP(Enumerador.ModuloSistema.PDV, BancoFixture.Usuario()).ExecutaQueryTarefaBD()
+        Finally
+            BancoDeDados.ObterConexaoDoControlador = ConexaoDoControlador
+            Contexto.IdBD = 0
+        End Try
+
+        Using cnn As New SqlConnection(DsConexao)
+            cnn.Open()
+            Dim Minutos As Object = New SqlCommand("SELECT DATEDIFF(MINUTE, GETDATE(), Dt_MaximaEnvioNfeOffLine) FROM Computador WHERE Nm_Computador = 'CAIXA23'", cnn).ExecuteScalar()
+            Assert.InRange(CInt(Minutos), 89, 90)
+            Assert.Equal(True, New SqlCommand("SELECT IcConcluido FROM TarefaBD WHERE IdBD = 23", cnn).ExecuteScalar())
+        End Using
+    End Sub
+
+End Class

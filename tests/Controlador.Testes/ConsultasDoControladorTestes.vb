@@ -18,7 +18,6 @@ Public Class ConsultasDoControladorTestes
     End Sub
 
     Private Sub Cliente(ByVal IdCliente As Integer)
-        _banco.Executar("DELETE FROM Cliente WHERE IdCliente = " & IdCliente)
         _banco.Executar("INSERT INTO Cliente (IdCliente, NmApelido, NmCliente, NoPortaHospedado, NoSituacao, NoInterface) VALUES (" & IdCliente & ", 'POSTO " & IdCliente & "', 'POSTO " & IdCliente & " LTDA', 1500, 1, 1)")
     End Sub
 

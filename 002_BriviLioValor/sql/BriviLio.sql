@@ -8116,3 +8116,4122 @@ CREATE TABLE VendaCartaoPorCupomFiscal (
     No_CheckSumPAF int NULL,
     PRIMARY KEY (Cd_Cartao, Cd_PessoaUsuaria, Cd_TipoCartao, Dt_Emissao, No_CupomFiscal, No_Impressora)
 );
+
+-- Stored procedures the DAL code calls (CommandType.StoredProcedure), each from the newest upgrade script that
+-- (re)defines it (ParametroDALSQL.*.vb, function _obterComandoAtualizarEstruturaDoBancoParaVersao<version>...), its
+-- ALTER PROCEDURE written as CREATE PROCEDURE. Each CREATE PROCEDURE opens its own batch (GO).
+GO
+-- Estoque_AtualizarEstoque: script 1666 part 4
+-- ============================================================
+-- Author:		Fulano de Tal
+-- Alter date: 19/10/2020
+-- Description:	Alterada
+-- ============================================================
+
+CREATE PROCEDURE [dbo].[Estoque_AtualizarEstoque]
+   @Cd_PessoaUsuaria As integer,
+   @Dt_Inicio As Date,
+   @No_Retorno as integer OUTPUT,
+   @Ds_Erro as Varchar(300) OUTPUT
+AS
+   --BEGIN TRAN
+   DECLARE @Cd_Produto As integer
+   DECLARE @Cd_TipoKardex As integer
+   DECLARE @Qt_Entradas Numeric(15,3)
+   DECLARE @Vl_CustoMedioEntrada Money
+   DECLARE @Qt_Saidas Numeric(15,3)
+   DECLARE @Qt_EstoqueInicialCalculado Numeric(15,3)
+   DECLARE @Vl_CustoMedioInicialCalculado Money
+   DECLARE @Qt_EstoqueFinalCalculado Numeric(15,3)
+   DECLARE @Vl_CustoMedioFinalCalculado Money
+   DECLARE @Dt_Movimento As Date
+   
+   -- **************************************************************************************************************************
+   -- INICIO: Para as sobras e as perdas, atribui ao Vl_Unitário o valor de custo da última compra
+   Update Kardex
+   SET    Vl_Unitario = IsNull((SELECT   TOP 1
+                                         KardexUltimoCusto.Vl_Unitario
+                                FROM     Kardex As KardexUltimoCusto
+                                Where    KardexUltimoCusto.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria
+                                         And KardexUltimoCusto.Cd_TipoMovimentoKardex = 10
+                                         And KardexUltimoCusto.Cd_Produto = Kardex.Cd_Produto
+                                         And KardexUltimoCusto.Dt_Movimento <= Kardex.Dt_Movimento
+                                ORDER BY KardexUltimoCusto.Dt_Movimento Desc),0)
+   FROM   Kardex
+          INNER JOIN Estoque ON Estoque.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria
+                     And Estoque.Cd_Produto = Kardex.Cd_Produto
+                     And Estoque.Dt_Movimento = Kardex.Dt_Movimento
+                     And Estoque.Cd_TipoKardex = Kardex.Cd_TipoKardex
+   WHERE  Kardex.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+          And Kardex.Cd_TipoMovimentoKardex IN (11,14,21,24)
+          And Kardex.Vl_Unitario <> IsNull((SELECT   TOP 1
+                                                     KardexUltimoCusto.Vl_Unitario
+                                            FROM     Kardex As KardexUltimoCusto
+                                            Where    KardexUltimoCusto.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria
+                                                     And KardexUltimoCusto.Cd_TipoMovimentoKardex = 10
+                                                     And KardexUltimoCusto.Cd_Produto = Kardex.Cd_Produto
+                                                     And KardexUltimoCusto.Dt_Movimento <= Kardex.Dt_Movimento
+                                            ORDER BY KardexUltimoCusto.Dt_Movimento Desc),0)
+   -- FIM: Para as sobras e as perdas, atribui ao Vl_Unitário o valor de custo da última compra
+   -- **************************************************************************************************************************
+   
+   -- **************************************************************************************************************************
+   -- INICIO Tranferencia dos dados entre a tabela Kardex e Estoque, os dados são transferidos somados por dia e tipo de estoque
+   
+   -- Excluir os Estoques sem Kardex
+   BEGIN TRY
+
+      DELETE IcmsStDoEstoque
+	  FROM     Estoque
+	           INNER JOIN IcmsStDoEstoque ON IcmsStDoEstoque.Cd_PessoaUsuaria = Estoque.Cd_PessoaUsuaria
+			              And IcmsStDoEstoque.Cd_Produto = Estoque.Cd_Produto
+						  And IcmsStDoEstoque.Dt_Movimento = Estoque.Dt_Movimento
+						  And IcmsStDoEstoque.Cd_TipoKardex = Estoque.Cd_TipoKardex
+               LEFT JOIN Kardex ON Kardex.Cd_PessoaUsuaria = Estoque.Cd_PessoaUsuaria
+                         And Kardex.Cd_Produto = Estoque.Cd_Produto
+                         And Kardex.Dt_Movimento = Estoque.Dt_Movimento
+                         And Kardex.Cd_TipoKardex = Estoque.Cd_TipoKardex
+      WHERE    Estoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+               And Estoque.Dt_Movimento >= @Dt_Inicio
+               And Kardex.Dt_Movimento IS NULL
+
+      DELETE   Estoque
+      FROM     Estoque
+               LEFT JOIN Kardex ON Kardex.Cd_PessoaUsuaria = Estoque.Cd_PessoaUsuaria
+                         And Kardex.Cd_Produto = Estoque.Cd_Produto
+                         And Kardex.Dt_Movimento = Estoque.Dt_Movimento
+                         And Kardex.Cd_TipoKardex = Estoque.Cd_TipoKardex
+      WHERE    Estoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+               And Estoque.Dt_Movimento >= @Dt_Inicio
+               And Kardex.Dt_Movimento IS NULL
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao excluir estoque sem Kardex (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH
+       
+   -- Alterar o estoque, nos casos em que já existe a linha no Estoque
+   BEGIN TRY
+      SELECT   Kardex.Cd_PessoaUsuaria
+              ,Kardex.Cd_Produto
+              ,Kardex.Dt_Movimento
+              ,Kardex.Cd_TipoKardex
+              ,0 As Qt_EstoqueInicial
+              ,0 As Vl_CustoMedioInicial
+              ,Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade
+                        Else 0
+                   End) As Qt_Entradas
+              ,Case When Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade Else 0 End) > 0 Then 
+                                       Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Round(Kardex.Qt_Unidade * Kardex.Vl_Unitario,6)
+                                  Else 0
+                                  End) /
+                             Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade
+                                      Else 0
+                                 End)
+                    Else 0
+               End As Vl_CustoMedioEntrada
+              ,Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 20 and 29 Then Kardex.Qt_Unidade
+                        Else 0
+                   End) As Qt_Saidas
+              ,0 As Qt_EstoqueFinal
+              ,0 As Vl_CustoMedioFinal
+      INTO     #EstoqueAlterar
+      FROM     Kardex
+               INNER JOIN Estoque ON Estoque.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria
+                          And Estoque.Cd_Produto = Kardex.Cd_Produto
+                          And Estoque.Dt_Movimento = Kardex.Dt_Movimento
+                          And Estoque.Cd_TipoKardex = Kardex.Cd_TipoKardex
+      WHERE    Kardex.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+               And Kardex.Dt_Movimento >= @Dt_Inicio
+      GROUP BY Kardex.Cd_PessoaUsuaria
+              ,Kardex.Cd_Produto
+              ,Kardex.Dt_Movimento
+              ,Kardex.Cd_TipoKardex
+              ,Estoque.Qt_Entradas
+              ,Estoque.Vl_CustoMedioEntrada
+              ,Estoque.Qt_Saidas
+      HAVING  (Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade
+                        Else 0
+                   End)) <> Estoque.Qt_Entradas
+                   Or Convert(Money,(Case When Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade Else 0 End) > 0 Then 
+                                                  Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Round(Kardex.Qt_Unidade * Kardex.Vl_Unitario,6)
+                                                           Else 0
+                                                      End) /
+                                                  Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade
+                                                           Else 0
+                                                      End)
+                                          Else 0
+                                     End)) <> Estoque.Vl_CustoMedioEntrada
+                  Or (Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 20 and 29 Then Kardex.Qt_Unidade
+                               Else 0
+                          End)) <> Estoque.Qt_Saidas
+        
+      UPDATE   Estoque
+      SET      Qt_EstoqueInicial = #EstoqueAlterar.Qt_EstoqueInicial,
+               Vl_CustoMedioInicial = #EstoqueAlterar.Vl_CustoMedioInicial,
+               Qt_Entradas = #EstoqueAlterar.Qt_Entradas,
+               Vl_CustoMedioEntrada = #EstoqueAlterar.Vl_CustoMedioEntrada,
+               Qt_Saidas = #EstoqueAlterar.Qt_Saidas,
+               Qt_EstoqueFinal = #EstoqueAlterar.Qt_EstoqueFinal,
+               Vl_CustoMedioFinal = #EstoqueAlterar.Vl_CustoMedioFinal
+      FROM     #EstoqueAlterar
+               INNER JOIN Estoque ON Estoque.Cd_PessoaUsuaria = #EstoqueAlterar.Cd_PessoaUsuaria
+                          And Estoque.Cd_Produto = #EstoqueAlterar.Cd_Produto
+                          And Estoque.Dt_Movimento = #EstoqueAlterar.Dt_Movimento
+                          And Estoque.Cd_TipoKardex = #EstoqueAlterar.Cd_TipoKardex
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao alterar o estoque (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH
+      
+   -- Incluir o que não existe em Estoque
+   BEGIN TRY
+      INSERT INTO Estoque (
+               Kardex.Cd_PessoaUsuaria
+              ,Cd_Produto
+              ,Dt_Movimento
+              ,Cd_TipoKardex
+              ,Qt_EstoqueInicial
+              ,Vl_CustoMedioInicial
+              ,Qt_Entradas
+              ,Vl_CustoMedioEntrada
+              ,Qt_Saidas
+              ,Qt_EstoqueFinal
+              ,Vl_CustoMedioFinal)
+      SELECT   Kardex.Cd_PessoaUsuaria
+              ,Kardex.Cd_Produto
+              ,Kardex.Dt_Movimento
+              ,Kardex.Cd_TipoKardex
+              ,0 As Qt_EstoqueInicial
+              ,0 As Vl_CustoMedioInicial
+              ,Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade
+                        Else 0
+                   End) As Qt_Entradas
+              ,Case When Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade Else 0 End) > 0 Then 
+                                  Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Round(Kardex.Qt_Unidade * Kardex.Vl_Unitario,6)
+                                           Else 0
+                                      End) /
+                                  Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade
+                                           Else 0
+                                      End)
+                    Else 0
+               End As Vl_CustoMedioEntrada
+              ,Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 20 and 29 Then Kardex.Qt_Unidade
+                        Else 0
+                   End) As Qt_Saidas
+              ,0 As Qt_EstoqueFinal
+              ,0 As Vl_CustoMedioFinal
+      FROM     Kardex
+               LEFT JOIN Estoque ON Estoque.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria
+                         And Estoque.Cd_Produto = Kardex.Cd_Produto
+                         And Estoque.Dt_Movimento = Kardex.Dt_Movimento
+                         And Estoque.Cd_TipoKardex = Kardex.Cd_TipoKardex
+      WHERE    Kardex.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+               And Kardex.Dt_Movimento >= @Dt_Inicio
+               And Estoque.Dt_Movimento IS NULL
+      GROUP BY Kardex.Cd_PessoaUsuaria
+              ,Kardex.Cd_Produto
+              ,Kardex.Dt_Movimento
+              ,Kardex.Cd_TipoKardex
+      
+      DROP TABLE #EstoqueAlterar
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao incluir estoque (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH
+   
+   -- FIM Tranferencia dos dados entre a tabela Kardex e Estoque, os dados são transferidos somados por dia e tipo de estoque
+   -- **************************************************************************************************************************
+   
+   -- **************************************************************************************************************************
+   -- INICIO Calculo do estoque e do custo médio
+   BEGIN TRY
+
+      -- Obtém um combinação de produto e tipo Kardex que existe no banco de dados, mais abaixo vai ter um laça onde vai varrer
+   -- cada uma dessas linhas para atualizar o estoque
+      DECLARE Db_Cursor01 CURSOR FOR
+                SELECT   Kardex.Cd_Produto,
+                         Kardex.Cd_TipoKardex
+                FROM     Kardex
+                WHERE    Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                         And Dt_Movimento >= @Dt_Inicio
+                GROUP BY Kardex.Cd_PessoaUsuaria,
+                         Kardex.Cd_Produto,
+                         Kardex.Cd_TipoKardex
+                ORDER BY 1,2
+
+      OPEN Db_Cursor01
+      
+      FETCH NEXT FROM Db_Cursor01 INTO @Cd_Produto, @Cd_TipoKardex
+      WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
+          BEGIN
+              DECLARE Db_Cursor02 CURSOR FOR
+                      SELECT   Dt_Movimento,
+                               Qt_Entradas,
+                               Vl_CustoMedioEntrada,
+                               Qt_Saidas
+                      FROM     Estoque
+                      WHERE    Estoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                               And Estoque.Cd_Produto = @Cd_Produto
+                               And Estoque.Cd_TipoKardex = @Cd_TipoKardex
+                               And Dt_Movimento >= @Dt_Inicio
+                      ORDER BY Estoque.Dt_Movimento
+      
+              OPEN Db_Cursor02
+              
+              SET @Qt_EstoqueInicialCalculado = 0
+              SET @Vl_CustoMedioInicialCalculado = 0
+              SET @Qt_EstoqueFinalCalculado = 0
+              SET @Vl_CustoMedioFinalCalculado = 0
+      
+              If Exists(SELECT TOP 1 
+                                 Estoque.Qt_EstoqueFinal
+                        FROM     Estoque
+                        WHERE    Estoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                 And Estoque.Cd_Produto = @Cd_Produto
+                                 And Estoque.Cd_TipoKardex = @Cd_TipoKardex
+                                 And Dt_Movimento < @Dt_Inicio
+                        ORDER BY Dt_Movimento Desc)
+                        SET @Qt_EstoqueFinalCalculado = (SELECT TOP 1 
+                                                                  Estoque.Qt_EstoqueFinal
+                                                         FROM     Estoque
+                                                         WHERE    Estoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                                                  And Estoque.Cd_Produto = @Cd_Produto
+                                                                  And Estoque.Cd_TipoKardex = @Cd_TipoKardex
+                                                                  And Dt_Movimento < @Dt_Inicio
+                                                         ORDER BY Dt_Movimento Desc) 
+             
+             If Exists(SELECT TOP 1 
+                                Estoque.Vl_CustoMedioFinal
+                       FROM     Estoque
+                       WHERE    Estoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                And Estoque.Cd_Produto = @Cd_Produto
+                                And Estoque.Cd_TipoKardex = @Cd_TipoKardex
+                                And Dt_Movimento < @Dt_Inicio
+                       ORDER BY Dt_Movimento Desc)
+                       SET @Vl_CustoMedioFinalCalculado = (SELECT TOP 1 
+                                                                    Estoque.Vl_CustoMedioFinal
+                                                           FROM     Estoque
+                                                           WHERE    Estoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                                                    And Estoque.Cd_Produto = @Cd_Produto
+                                                                    And Estoque.Cd_TipoKardex = @Cd_TipoKardex
+                                                                    And Dt_Movimento < @Dt_Inicio
+                                                           ORDER BY Dt_Movimento Desc) 
+             
+             FETCH NEXT FROM Db_Cursor02 INTO @Dt_Movimento, @Qt_Entradas, @Vl_CustoMedioEntrada, @Qt_Saidas
+                  WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
+                      BEGIN
+                          SET @Qt_EstoqueInicialCalculado    = @Qt_EstoqueFinalCalculado
+                          SET @Vl_CustoMedioInicialCalculado = @Vl_CustoMedioFinalCalculado
+                          SET @Qt_EstoqueFinalCalculado      = @Qt_EstoqueInicialCalculado + @Qt_Entradas - @Qt_Saidas
+                          
+                          IF @Qt_EstoqueFinalCalculado > 0
+                              If @Qt_Entradas > 0
+                                 BEGIN
+                                     SET @Vl_CustoMedioFinalCalculado = Convert(Money,((@Qt_EstoqueInicialCalculado * @Vl_CustoMedioInicialCalculado) + (@Qt_Entradas * @Vl_CustoMedioEntrada)) /  (@Qt_EstoqueInicialCalculado + @Qt_Entradas))
+                                     IF @Qt_EstoqueInicialCalculado < 0 Or (@Qt_EstoqueInicialCalculado * @Vl_CustoMedioInicialCalculado) < 0
+                                        BEGIN
+                                           SET @Vl_CustoMedioFinalCalculado = @Vl_CustoMedioEntrada --@Vl_CustoMedioEntrada
+                                        End
+                                 End
+                              Else
+                                  SET @Vl_CustoMedioFinalCalculado = @Vl_CustoMedioInicialCalculado
+                          Else
+                           If @Qt_Entradas > 0
+                              SET @Vl_CustoMedioFinalCalculado = @Vl_CustoMedioEntrada
+                          
+                          UPDATE Estoque
+                          SET    Qt_EstoqueInicial = @Qt_EstoqueInicialCalculado,
+                                 Vl_CustoMedioInicial = @Vl_CustoMedioInicialCalculado,
+                                 Qt_EstoqueFinal = @Qt_EstoqueFinalCalculado,
+                                 Vl_CustoMedioFinal = @Vl_CustoMedioFinalCalculado,
+                                 Ic_Sincronizado = 0
+                          WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                 And Cd_Produto = @Cd_Produto
+                                 And Dt_Movimento = @Dt_Movimento
+                                 And Cd_TipoKardex = @Cd_TipoKardex
+                                 And (Qt_EstoqueFinal <> @Qt_EstoqueFinalCalculado
+                                      Or Vl_CustoMedioFinal <> @Vl_CustoMedioFinalCalculado
+                                      Or Qt_EstoqueInicial <> @Qt_EstoqueInicialCalculado
+                                      Or Vl_CustoMedioInicial <> @Vl_CustoMedioInicialCalculado)
+                 
+                          FETCH NEXT FROM Db_Cursor02 INTO @Dt_Movimento, @Qt_Entradas, @Vl_CustoMedioEntrada, @Qt_Saidas
+                      END
+           
+             CLOSE Db_Cursor02 --FECHA E LIMPA O CURSOR.
+             DEALLOCATE Db_Cursor02
+           
+             FETCH NEXT FROM Db_Cursor01 INTO @Cd_Produto, @Cd_TipoKardex
+          END   
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao calcular o estoque (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH
+   -- FIM Calculo do estoque e do custo médio
+   -- **************************************************************************************************************************
+   
+   -- **************************************************************************************************************************
+   -- INICIO Atualização do custo médio e do último custo no cadastro do produto
+   BEGIN TRY
+      Create Table #Custo(Cd_Produto int NOT NULL,
+                          Vl_CustoMedio Money NOT NULL,
+                          Vl_UltimoCusto Money NOT NULL)
+      
+      INSERT INTO #Custo
+      SELECT InsumoProducao.Cd_Produto,
+              InsumoProducao.Qt_Unidade * IsNull((SELECT   TOP 1
+                                                           Case When Estoque.Vl_CustoMedioFinal > 0 Then Estoque.Vl_CustoMedioFinal
+                                                                Else Estoque.Vl_CustoMedioInicial
+                                                           End
+                                                  FROM     Estoque
+                                                  WHERE    Estoque.Cd_PessoaUsuaria = InsumoProducao.Cd_PessoaUsuaria
+                                                           And Estoque.Cd_Produto = InsumoProducao.Cd_ProdutoInsumo
+                                                           And Estoque.Cd_TipoKardex = 1
+                                                  ORDER BY Estoque.Dt_Movimento Desc),0) As Vl_CustoMedio,
+              InsumoProducao.Qt_Unidade * IsNull((SELECT   TOP 1
+                                                           Kardex.Vl_Unitario
+                                                  FROM     Kardex
+                                                  WHERE    Kardex.Cd_PessoaUsuaria = InsumoProducao.Cd_PessoaUsuaria
+                                                           And Kardex.Cd_Produto = InsumoProducao.Cd_ProdutoInsumo
+                                                           And Kardex.Cd_TipoKardex = 1
+                                                           And Kardex.Cd_TipoMovimentoKardex = 10
+                                                  ORDER BY Kardex.Dt_Movimento Desc),0) As Vl_UltimoCusto
+      FROM   InsumoProducao
+      WHERE  InsumoProducao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+      
+      INSERT INTO #Custo
+      SELECT Produto.Cd_Produto,
+              IsNull((SELECT   TOP 1
+                               Case When Estoque.Vl_CustoMedioFinal > 0 Then Estoque.Vl_CustoMedioFinal
+                                    Else Estoque.Vl_CustoMedioInicial
+                               End
+                      FROM     Estoque
+                      WHERE    Estoque.Cd_PessoaUsuaria = Produto.Cd_PessoaUsuaria
+                               And Estoque.Cd_Produto = Produto.Cd_Produto
+                               And Estoque.Cd_TipoKardex = 1
+                      ORDER BY Estoque.Dt_Movimento Desc),0) As Vl_CustoMedio,
+              IsNull((SELECT   TOP 1
+                               Kardex.Vl_Unitario
+                      FROM     Kardex
+                      WHERE    Kardex.Cd_PessoaUsuaria = Produto.Cd_PessoaUsuaria
+                               And Kardex.Cd_Produto = Produto.Cd_Produto
+                               And Kardex.Cd_TipoKardex = 1
+                               And Kardex.Cd_TipoMovimentoKardex = 10
+                      ORDER BY Kardex.Dt_Movimento Desc),0) As Vl_UltimoCusto
+      FROM   Produto
+      WHERE  Produto.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+      
+      SELECT Cd_Produto,
+             (SELECT   Sum(#Custo.Vl_CustoMedio) 
+              FROM     #Custo
+              WHERE    #Custo.Cd_Produto = Produto.Cd_Produto) As Vl_CustoMedio,
+             (SELECT   Sum(#Custo.Vl_UltimoCusto) 
+              FROM     #Custo
+              WHERE    #Custo.Cd_Produto = Produto.Cd_Produto) As Vl_UltimoCusto,
+             (SELECT   TOP 1 Qt_EstoqueFinal
+              FROM     Estoque
+              WHERE    Estoque.Cd_PessoaUsuaria = Produto.Cd_PessoaUsuaria
+                       And Estoque.Cd_Produto = Produto.Cd_Produto
+                       And Estoque.Cd_TipoKardex = 1
+              ORDER BY Dt_Movimento Desc) As Qt_Estoque
+      INTO   #CustoSomado
+      FROM   Produto
+      WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+      
+      UPDATE Produto
+      SET    Vl_CustoMedio  =  #CustoSomado.Vl_CustoMedio,
+             Vl_UltimoCusto = #CustoSomado.Vl_UltimoCusto,
+             Qt_Estoque     = #CustoSomado.Qt_Estoque
+      FROM   Produto
+             INNER JOIN #CustoSomado ON #CustoSomado.Cd_Produto = Produto.Cd_Produto
+      WHERE  Produto.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+             And (IsNull(Produto.Vl_CustoMedio,0) <>  #CustoSomado.Vl_CustoMedio
+                  Or IsNull(Produto.Vl_UltimoCusto,0) <> #CustoSomado.Vl_UltimoCusto
+                  Or IsNull(Produto.Qt_Estoque,0) <> #CustoSomado.Qt_Estoque)
+      
+      DROP TABLE #Custo
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao calcular do custo médio (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH
+   -- FIM Atualização do custo médio e do último custo no cadastro do produto
+   -- **************************************************************************************************************************
+
+   --COMMIT
+   SET @Ds_Erro = ''
+   SET @No_Retorno = 0
+   GOTO FIM
+ERROS:
+   --ROLLBACK
+   SET @No_Retorno = 1
+
+FIM:
+   CLOSE Db_Cursor01 --FECHA E LIMPA O CURSOR.
+   DEALLOCATE Db_Cursor01
+GO
+-- Estoque_AtualizarEstoquePorProduto: script 1442 part 3
+-- ============================================================
+-- Author:		Fulano Exemplo
+-- Create date: 05/09/2019
+-- Description:	Criada
+-- ============================================================
+
+CREATE PROCEDURE Estoque_AtualizarEstoquePorProduto
+   @Cd_PessoaUsuaria As integer,
+   @Cd_Produto As integer,
+   @Qt_Estoque As Numeric(15,3) OUTPUT,
+   @No_Retorno as integer OUTPUT,
+   @Ds_Erro as Varchar(300) OUTPUT
+AS
+   --BEGIN TRAN
+   DECLARE @Dt_Inicio As Date
+   DECLARE @Cd_TipoKardex As integer
+   DECLARE @Qt_Entradas Numeric(15,3)
+   DECLARE @Vl_CustoMedioEntrada Money
+   DECLARE @Qt_Saidas Numeric(15,3)
+   DECLARE @Qt_EstoqueInicialCalculado Numeric(15,3)
+   DECLARE @Vl_CustoMedioInicialCalculado Money
+   DECLARE @Qt_EstoqueFinalCalculado Numeric(15,3)
+   DECLARE @Vl_CustoMedioFinalCalculado Money
+   DECLARE @Dt_Movimento As Date
+
+   -- Fixa o tipo de Kardex que seerá atualizado, somente 1 (Mercadoria para revenda)
+   SET @Cd_TipoKardex = 1
+
+   -- Obtem a data de inicio
+   SELECT @Dt_Inicio = DateAdd(day,1,Dt_UltimoFechamentoFiscal)
+   FROM   EmpresaUsuaria with (nolock) 
+   WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+   
+   -- **************************************************************************************************************************
+   -- INICIO Tranferencia dos dados entre a tabela Kardex e Estoque, os dados são transferidos somados por dia e tipo de estoque
+   
+   -- Excluir os Estoques sem Kardex
+   BEGIN TRY
+      DELETE   Estoque
+      FROM     Estoque
+               LEFT JOIN Kardex ON Kardex.Cd_PessoaUsuaria = Estoque.Cd_PessoaUsuaria
+                         And Kardex.Cd_Produto = Estoque.Cd_Produto
+                         And Kardex.Dt_Movimento = Estoque.Dt_Movimento
+                         And Kardex.Cd_TipoKardex = Estoque.Cd_TipoKardex
+      WHERE    Estoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+	           And Estoque.Cd_Produto = @Cd_Produto
+               And Estoque.Dt_Movimento >= @Dt_Inicio
+               And Kardex.Dt_Movimento IS NULL
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao excluir estoque sem Kardex (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH
+       
+   -- Alterar o estoque, nos casos em que já existe a linha no Estoque
+   BEGIN TRY
+      SELECT   Kardex.Cd_PessoaUsuaria,
+               Kardex.Cd_Produto,
+               Kardex.Dt_Movimento,
+               Kardex.Cd_TipoKardex,
+               0 As Qt_EstoqueInicial,
+               0 As Vl_CustoMedioInicial,
+               Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade
+                        Else 0
+                   End) As Qt_Entradas,
+               Case When Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade Else 0 End) > 0 Then 
+                                       Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Round(Kardex.Qt_Unidade * Kardex.Vl_Unitario,6)
+                                  Else 0
+                                  End) /
+                             Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade
+                                      Else 0
+                                 End)
+                    Else 0
+               End As Vl_CustoMedioEntrada,
+               Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 20 and 29 Then Kardex.Qt_Unidade
+                        Else 0
+                   End) As Qt_Saidas,
+               0 As Qt_EstoqueFinal,
+               0 As Vl_CustoMedioFinal
+      INTO     #EstoqueAlterar
+      FROM     Kardex
+               INNER JOIN Estoque ON Estoque.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria
+                          And Estoque.Cd_Produto = Kardex.Cd_Produto
+                          And Estoque.Dt_Movimento = Kardex.Dt_Movimento
+                          And Estoque.Cd_TipoKardex = Kardex.Cd_TipoKardex
+      WHERE    Kardex.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+	           And Kardex.Cd_Produto = @Cd_Produto
+               And Kardex.Dt_Movimento >= @Dt_Inicio
+      GROUP BY Kardex.Cd_PessoaUsuaria,
+               Kardex.Cd_Produto,
+               Kardex.Dt_Movimento,
+               Kardex.Cd_TipoKardex,
+               Estoque.Qt_Entradas,
+               Estoque.Vl_CustoMedioEntrada,
+               Estoque.Qt_Saidas
+      HAVING  (Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade
+                        Else 0
+                   End)) <> Estoque.Qt_Entradas
+                   Or Convert(Money,(Case When Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade Else 0 End) > 0 Then 
+                                                  Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Round(Kardex.Qt_Unidade * Kardex.Vl_Unitario,6)
+                                                           Else 0
+                                                      End) /
+                                                  Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade
+                                                           Else 0
+                                                      End)
+                                          Else 0
+                                     End)) <> Estoque.Vl_CustoMedioEntrada
+                  Or (Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 20 and 29 Then Kardex.Qt_Unidade
+                               Else 0
+                          End)) <> Estoque.Qt_Saidas
+        
+      UPDATE   Estoque
+      SET      Qt_EstoqueInicial = #EstoqueAlterar.Qt_EstoqueInicial,
+               Vl_CustoMedioInicial = #EstoqueAlterar.Vl_CustoMedioInicial,
+               Qt_Entradas = #EstoqueAlterar.Qt_Entradas,
+               Vl_CustoMedioEntrada = #EstoqueAlterar.Vl_CustoMedioEntrada,
+               Qt_Saidas = #EstoqueAlterar.Qt_Saidas,
+               Qt_EstoqueFinal = #EstoqueAlterar.Qt_EstoqueFinal,
+               Vl_CustoMedioFinal = #EstoqueAlterar.Vl_CustoMedioFinal
+      FROM     #EstoqueAlterar
+               INNER JOIN Estoque ON Estoque.Cd_PessoaUsuaria = #EstoqueAlterar.Cd_PessoaUsuaria
+                          And Estoque.Cd_Produto = #EstoqueAlterar.Cd_Produto
+                          And Estoque.Dt_Movimento = #EstoqueAlterar.Dt_Movimento
+                          And Estoque.Cd_TipoKardex = #EstoqueAlterar.Cd_TipoKardex
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao alterar o estoque (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH
+      
+   -- Incluir o que não existe em Estoque
+   BEGIN TRY
+      INSERT INTO Estoque (
+               Kardex.Cd_PessoaUsuaria
+              ,Cd_Produto
+              ,Dt_Movimento
+              ,Cd_TipoKardex
+              ,Qt_EstoqueInicial
+              ,Vl_CustoMedioInicial
+              ,Qt_Entradas
+              ,Vl_CustoMedioEntrada
+              ,Qt_Saidas
+              ,Qt_EstoqueFinal
+              ,Vl_CustoMedioFinal)
+      SELECT   Kardex.Cd_PessoaUsuaria
+              ,Kardex.Cd_Produto
+              ,Kardex.Dt_Movimento
+              ,Kardex.Cd_TipoKardex
+              ,0 As Qt_EstoqueInicial
+              ,0 As Vl_CustoMedioInicial
+              ,Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade
+                        Else 0
+                   End) As Qt_Entradas
+              ,Case When Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade Else 0 End) > 0 Then 
+                                  Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Round(Kardex.Qt_Unidade * Kardex.Vl_Unitario,6)
+                                           Else 0
+                                      End) /
+                                  Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 10 and 19 Then Kardex.Qt_Unidade
+                                           Else 0
+                                      End)
+                    Else 0
+               End As Vl_CustoMedioEntrada
+              ,Sum(Case When Kardex.Cd_TipoMovimentoKardex Between 20 and 29 Then Kardex.Qt_Unidade
+                        Else 0
+                   End) As Qt_Saidas
+              ,0 As Qt_EstoqueFinal
+              ,0 As Vl_CustoMedioFinal
+      FROM     Kardex
+               LEFT JOIN Estoque ON Estoque.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria
+                         And Estoque.Cd_Produto = Kardex.Cd_Produto
+                         And Estoque.Dt_Movimento = Kardex.Dt_Movimento
+                         And Estoque.Cd_TipoKardex = Kardex.Cd_TipoKardex
+      WHERE    Kardex.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+	           And Kardex.Cd_Produto = @Cd_Produto
+               And Kardex.Dt_Movimento >= @Dt_Inicio
+               And Estoque.Dt_Movimento IS NULL
+      GROUP BY Kardex.Cd_PessoaUsuaria
+              ,Kardex.Cd_Produto
+              ,Kardex.Dt_Movimento
+              ,Kardex.Cd_TipoKardex
+      
+      DROP TABLE #EstoqueAlterar
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao incluir estoque (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH
+   
+   -- FIM Tranferencia dos dados entre a tabela Kardex e Estoque, os dados são transferidos somados por dia e tipo de estoque
+   -- **************************************************************************************************************************
+   
+   -- **************************************************************************************************************************
+   -- INICIO Calculo do estoque e do custo médio
+   BEGIN TRY
+      BEGIN
+         DECLARE Db_Cursor02 CURSOR FOR
+                 SELECT   Dt_Movimento,
+                          Qt_Entradas,
+                          Vl_CustoMedioEntrada,
+                          Qt_Saidas
+                 FROM     Estoque
+                 WHERE    Estoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                          And Estoque.Cd_Produto = @Cd_Produto
+                          And Estoque.Cd_TipoKardex = @Cd_TipoKardex
+                          And Dt_Movimento >= @Dt_Inicio
+                 ORDER BY Estoque.Dt_Movimento
+      
+         OPEN Db_Cursor02
+          
+         SET @Qt_EstoqueInicialCalculado = 0
+         SET @Vl_CustoMedioInicialCalculado = 0
+         SET @Qt_EstoqueFinalCalculado = 0
+         SET @Vl_CustoMedioFinalCalculado = 0
+      
+          If Exists(SELECT TOP 1 
+                             Estoque.Qt_EstoqueFinal
+                    FROM     Estoque
+                    WHERE    Estoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                             And Estoque.Cd_Produto = @Cd_Produto
+                             And Estoque.Cd_TipoKardex = @Cd_TipoKardex
+                             And Dt_Movimento < @Dt_Inicio
+                    ORDER BY Dt_Movimento Desc)
+                    SET @Qt_EstoqueFinalCalculado = (SELECT TOP 1 
+                                                              Estoque.Qt_EstoqueFinal
+                                                     FROM     Estoque
+                                                     WHERE    Estoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                                              And Estoque.Cd_Produto = @Cd_Produto
+                                                              And Estoque.Cd_TipoKardex = @Cd_TipoKardex
+                                                              And Dt_Movimento < @Dt_Inicio
+                                                     ORDER BY Dt_Movimento Desc) 
+         
+         If Exists(SELECT TOP 1 
+                            Estoque.Vl_CustoMedioFinal
+                   FROM     Estoque
+                   WHERE    Estoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                            And Estoque.Cd_Produto = @Cd_Produto
+                            And Estoque.Cd_TipoKardex = @Cd_TipoKardex
+                            And Dt_Movimento < @Dt_Inicio
+                   ORDER BY Dt_Movimento Desc)
+                   SET @Vl_CustoMedioFinalCalculado = (SELECT TOP 1 
+                                                                Estoque.Vl_CustoMedioFinal
+                                                       FROM     Estoque
+                                                       WHERE    Estoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                                                And Estoque.Cd_Produto = @Cd_Produto
+                                                                And Estoque.Cd_TipoKardex = @Cd_TipoKardex
+                                                                And Dt_Movimento < @Dt_Inicio
+                                                       ORDER BY Dt_Movimento Desc) 
+         
+         FETCH NEXT FROM Db_Cursor02 INTO @Dt_Movimento, @Qt_Entradas, @Vl_CustoMedioEntrada, @Qt_Saidas
+              WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
+                  BEGIN
+                      SET @Qt_EstoqueInicialCalculado    = @Qt_EstoqueFinalCalculado
+                      SET @Vl_CustoMedioInicialCalculado = @Vl_CustoMedioFinalCalculado
+                      SET @Qt_EstoqueFinalCalculado      = @Qt_EstoqueInicialCalculado + @Qt_Entradas - @Qt_Saidas
+                      
+                      IF @Qt_EstoqueFinalCalculado > 0
+                          If @Qt_Entradas > 0
+                             BEGIN
+                                 SET @Vl_CustoMedioFinalCalculado = Convert(Money,((@Qt_EstoqueInicialCalculado * @Vl_CustoMedioInicialCalculado) + (@Qt_Entradas * @Vl_CustoMedioEntrada)) /  (@Qt_EstoqueInicialCalculado + @Qt_Entradas))
+                                 IF @Qt_EstoqueInicialCalculado < 0 Or (@Qt_EstoqueInicialCalculado * @Vl_CustoMedioInicialCalculado) < 0
+                                    BEGIN
+                                       SET @Vl_CustoMedioFinalCalculado = @Vl_CustoMedioEntrada --@Vl_CustoMedioEntrada
+                                    End
+                             End
+                          Else
+                              SET @Vl_CustoMedioFinalCalculado = @Vl_CustoMedioInicialCalculado
+                      Else
+                       If @Qt_Entradas > 0
+                          SET @Vl_CustoMedioFinalCalculado = @Vl_CustoMedioEntrada
+                      
+                      UPDATE Estoque
+                      SET    Qt_EstoqueInicial = @Qt_EstoqueInicialCalculado,
+                             Vl_CustoMedioInicial = @Vl_CustoMedioInicialCalculado,
+                             Qt_EstoqueFinal = @Qt_EstoqueFinalCalculado,
+                             Vl_CustoMedioFinal = @Vl_CustoMedioFinalCalculado,
+                             Ic_Sincronizado = 0
+                      WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                             And Cd_Produto = @Cd_Produto
+                             And Dt_Movimento = @Dt_Movimento
+                             And Cd_TipoKardex = @Cd_TipoKardex
+                             And (Qt_EstoqueFinal <> @Qt_EstoqueFinalCalculado
+                                  Or Vl_CustoMedioFinal <> @Vl_CustoMedioFinalCalculado
+                                  Or Qt_EstoqueInicial <> @Qt_EstoqueInicialCalculado
+                                  Or Vl_CustoMedioInicial <> @Vl_CustoMedioInicialCalculado)
+             
+                      FETCH NEXT FROM Db_Cursor02 INTO @Dt_Movimento, @Qt_Entradas, @Vl_CustoMedioEntrada, @Qt_Saidas
+                  END
+       
+         CLOSE Db_Cursor02 --FECHA E LIMPA O CURSOR.
+         DEALLOCATE Db_Cursor02
+      END   
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao calcular o estoque (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH
+   -- FIM Calculo do estoque e do custo médio
+   -- **************************************************************************************************************************
+   
+   -- **************************************************************************************************************************
+   -- INICIO Atualização do custo médio e do último custo no cadastro do produto
+   BEGIN TRY
+      Create Table #Custo(Cd_Produto int NOT NULL,
+                          Vl_CustoMedio Money NOT NULL,
+                          Vl_UltimoCusto Money NOT NULL)
+      
+      INSERT INTO #Custo
+      SELECT InsumoProducao.Cd_Produto,
+             InsumoProducao.Qt_Unidade * IsNull((SELECT   TOP 1
+                                                           Case When Estoque.Vl_CustoMedioFinal > 0 Then Estoque.Vl_CustoMedioFinal
+                                                                Else Estoque.Vl_CustoMedioInicial
+                                                           End
+                                                  FROM     Estoque
+                                                  WHERE    Estoque.Cd_PessoaUsuaria = InsumoProducao.Cd_PessoaUsuaria
+                                                           And Estoque.Cd_Produto = InsumoProducao.Cd_ProdutoInsumo
+                                                           And Estoque.Cd_TipoKardex = 1
+                                                  ORDER BY Estoque.Dt_Movimento Desc),0) As Vl_CustoMedio,
+              InsumoProducao.Qt_Unidade * IsNull((SELECT   TOP 1
+                                                           Kardex.Vl_Unitario
+                                                  FROM     Kardex
+                                                  WHERE    Kardex.Cd_PessoaUsuaria = InsumoProducao.Cd_PessoaUsuaria
+                                                           And Kardex.Cd_Produto = InsumoProducao.Cd_ProdutoInsumo
+                                                           And Kardex.Cd_TipoKardex = 1
+                                                           And Kardex.Cd_TipoMovimentoKardex = 10
+                                                  ORDER BY Kardex.Dt_Movimento Desc),0) As Vl_UltimoCusto
+      FROM   InsumoProducao
+      WHERE  InsumoProducao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+	         And InsumoProducao.Cd_Produto = @Cd_Produto
+      
+      INSERT INTO #Custo
+      SELECT Produto.Cd_Produto,
+              IsNull((SELECT   TOP 1
+                               Case When Estoque.Vl_CustoMedioFinal > 0 Then Estoque.Vl_CustoMedioFinal
+                                    Else Estoque.Vl_CustoMedioInicial
+                               End
+                      FROM     Estoque
+                      WHERE    Estoque.Cd_PessoaUsuaria = Produto.Cd_PessoaUsuaria
+                               And Estoque.Cd_Produto = Produto.Cd_Produto
+                               And Estoque.Cd_TipoKardex = 1
+                      ORDER BY Estoque.Dt_Movimento Desc),0) As Vl_CustoMedio,
+              IsNull((SELECT   TOP 1
+                               Kardex.Vl_Unitario
+                      FROM     Kardex
+                      WHERE    Kardex.Cd_PessoaUsuaria = Produto.Cd_PessoaUsuaria
+                               And Kardex.Cd_Produto = Produto.Cd_Produto
+                               And Kardex.Cd_TipoKardex = 1
+                               And Kardex.Cd_TipoMovimentoKardex = 10
+                      ORDER BY Kardex.Dt_Movimento Desc),0) As Vl_UltimoCusto
+      FROM   Produto
+      WHERE  Produto.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+	         And Produto.Cd_Produto = @Cd_Produto
+      
+      SELECT Cd_Produto,
+             (SELECT   Sum(#Custo.Vl_CustoMedio) 
+              FROM     #Custo
+              WHERE    #Custo.Cd_Produto = Produto.Cd_Produto) As Vl_CustoMedio,
+             (SELECT   Sum(#Custo.Vl_UltimoCusto) 
+              FROM     #Custo
+              WHERE    #Custo.Cd_Produto = Produto.Cd_Produto) As Vl_UltimoCusto,
+             (SELECT   TOP 1 Qt_EstoqueFinal
+              FROM     Estoque
+              WHERE    Estoque.Cd_PessoaUsuaria = Produto.Cd_PessoaUsuaria
+                       And Estoque.Cd_Produto = Produto.Cd_Produto
+                       And Estoque.Cd_TipoKardex = 1
+              ORDER BY Dt_Movimento Desc) As Qt_Estoque
+      INTO   #CustoSomado
+      FROM   Produto
+      WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+	         And Cd_Produto = @Cd_Produto
+      
+      UPDATE Produto
+      SET    Vl_CustoMedio  =  #CustoSomado.Vl_CustoMedio,
+             Vl_UltimoCusto = #CustoSomado.Vl_UltimoCusto,
+             Qt_Estoque     = #CustoSomado.Qt_Estoque
+      FROM   Produto
+             INNER JOIN #CustoSomado ON #CustoSomado.Cd_Produto = Produto.Cd_Produto
+      WHERE  Produto.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+             And (IsNull(Produto.Vl_CustoMedio,0) <>  #CustoSomado.Vl_CustoMedio
+                  Or IsNull(Produto.Vl_UltimoCusto,0) <> #CustoSomado.Vl_UltimoCusto
+                  Or IsNull(Produto.Qt_Estoque,0) <> #CustoSomado.Qt_Estoque)
+      
+      DROP TABLE #Custo
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao calcular do custo médio (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH
+   -- FIM Atualização do custo médio e do último custo no cadastro do produto
+   -- **************************************************************************************************************************
+   
+   --Define o retorno, quantidade em estoque
+   SELECT @Qt_Estoque = Qt_Estoque
+   FROM   Produto
+   WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+          And Cd_Produto = @Cd_Produto
+
+   --COMMIT
+   SET @Ds_Erro = ''
+   SET @No_Retorno = 0
+   GOTO FIM
+ERROS:
+   --ROLLBACK
+   SET @No_Retorno = 1
+
+FIM:
+GO
+-- pLmc_CalcularEstoqueSistemaTubulacao: script 1644 part 1
+CREATE PROCEDURE pLmc_CalcularEstoqueSistemaTubulacao
+   @Cd_PessoaUsuaria As integer,
+   @Dt_Inicio As Date,
+   @Fl_CalcFecDiario As int,
+   @Dt_FechamentoDiario As date,
+   @No_Retorno as integer OUTPUT,
+   @Ds_Erro as Varchar(300) OUTPUT
+AS
+BEGIN
+   --1) Declara as variaveis
+   DECLARE @Dt_Estoque As Date
+   DECLARE @Qt_EstoqueAnt As Decimal(18,3)
+   DECLARE @Cd_SisTubulacao As integer
+   DECLARE @Dt_EstoqueNulo As Date
+   DECLARE @Cd_SisTubulacaoNulo as Integer
+   DECLARE @Qt_EstoqueAntNulo As Decimal(18,3)
+   DECLARE @Dt_Referencia As Date
+   
+   --2) Salva as descarga na tabela temporária #Descarga
+   BEGIN TRY
+      SELECT   Descarga.Cd_ProdutoDescarga,
+               NotaEntrada.Dt_Entrega,
+               Descarga.Cd_SisTubulacao,
+               Sum(Descarga.Qt_UnidadeDescarga) As SomaDeQt_Unidade
+      INTO     #Descarga
+      FROM     Descarga
+               INNER JOIN NotaEntrada On Descarga.Cd_PessoaUsuaria = NotaEntrada.Cd_PessoaUsuaria
+                          And Descarga.No_Entrada = NotaEntrada.No_Entrada
+               INNER JOIN Tanque On Descarga.Cd_PessoaUsuaria = Tanque.Cd_PessoaUsuaria
+                          And Descarga.No_Tanque = Tanque.No_Tanque
+      WHERE    Descarga.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+               And NotaEntrada.Dt_Entrega >= @Dt_Inicio
+      GROUP BY Descarga.Cd_ProdutoDescarga,
+               NotaEntrada.Dt_Entrega,
+               Descarga.Cd_SisTubulacao
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao obter as descargas (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH        
+   
+   --3) Salva as Sobras na tabela temporária #Sobras
+   BEGIN TRY
+      SELECT   Kardex.Cd_Produto,
+               Kardex.Dt_Movimento, 
+               Kardex.Cd_SisTubulacao,
+               Sum(Kardex.Qt_Unidade) As SomaDeQt_Unidade
+      INTO     #Sobras
+      FROM     Kardex
+      WHERE    Kardex.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+               And Kardex.Dt_Movimento >= @Dt_Inicio
+               And Kardex.Cd_TipoMovimentoKardex = 11
+      GROUP BY Kardex.Cd_Produto,
+               Kardex.Dt_Movimento, 
+               Kardex.Cd_SisTubulacao
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao obter as sobras (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH        
+   
+   --4) Salva as Perdas na tabela temporária #Perdas
+   BEGIN TRY
+      SELECT   Kardex.Cd_Produto,
+               Kardex.Dt_Movimento, 
+               Kardex.Cd_SisTubulacao,
+               Sum(Kardex.Qt_Unidade) As SomaDeQt_Unidade
+      INTO     #Perdas
+      FROM     Kardex
+      WHERE    Kardex.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+               And Kardex.Dt_Movimento >= @Dt_Inicio
+               And Kardex.Cd_TipoMovimentoKardex IN(21,25)
+      GROUP BY Kardex.Cd_Produto,
+               Kardex.Dt_Movimento, 
+               Kardex.Cd_SisTubulacao
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao obter as perdas (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH        
+   
+   --5) Salva as Vendas na tabela temporária #Venda2
+   BEGIN TRY
+      SELECT   Abastecimento.Cd_Produto As Cd_Produto,
+               CONVERT(Date,Abastecimento.Dt_Termino) As Dt_Termino,
+               Abastecimento.Cd_SisTubulacao,
+               Sum(Abastecimento.Qt_Litros) As Qt_Litros
+      INTO     #Venda2
+      FROM     Abastecimento
+      WHERE    Abastecimento.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+               And Convert(Date,Abastecimento.Dt_Termino) >= @Dt_Inicio
+               And Abastecimento.Ic_Afericao = 0
+               And Abastecimento.Qt_Litros > 0
+      GROUP BY Abastecimento.Cd_Produto,
+               CONVERT(Date,Abastecimento.Dt_Termino),
+               Abastecimento.Cd_SisTubulacao
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao obter as vendas (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH        
+   
+   --6) Salva em tabela temporária #TodoMovimento, todos os registros que tenha descarga, sobra, perda ou venda
+   BEGIN TRY
+      --6.1) Cria a tabela temporária #TodoMovimento
+      CREATE Table #TodoMovimento (Cd_Produto int,
+                                   Dt_Estoque date,
+                                   Cd_SisTubulacao tinyint)
+      
+      --6.2) Insere os dias em que houve 'descarga' na tabela temporária #TodoMovimento
+      INSERT INTO #TodoMovimento
+      SELECT   Cd_ProdutoDescarga As Cd_Produto,
+               Dt_Entrega As Dt_Estoque,
+               Cd_SisTubulacao
+      FROM     #Descarga
+      
+      --6.3) Insere os dias em que houve 'sobras' na tabela temporária #TodoMovimento
+      INSERT INTO #TodoMovimento
+      SELECT   Cd_Produto,
+               Dt_Movimento As Dt_Estoque, 
+               Cd_SisTubulacao
+      FROM     #Sobras
+      
+      --6.4) Insere os dias em que houve 'perdas' na tabela temporária #TodoMovimento
+      INSERT INTO #TodoMovimento
+      SELECT   Cd_Produto,
+               Dt_Movimento, 
+               Cd_SisTubulacao
+      FROM     #Perdas
+      
+      --6.5) Insere os dias em que houve 'venda' na tabela temporária #TodoMovimento
+      INSERT INTO #TodoMovimento
+      SELECT   Cd_Produto,
+               Dt_Termino,
+               Cd_SisTubulacao
+      FROM     #Venda2
+      
+      --6.6) Define data de inicio do lanço
+      Set @Dt_Referencia = @Dt_Inicio
+      
+      --6.7 Faz um lanço, passado por cada dia entre a data de inicio até o dia atual
+      --    insere para cada um desse dia, um registro para cada sistema de tubulação
+      --    na tabela temporária 'TodoMovimento'
+      WHILE (@Dt_Referencia <= Convert(date,getdate()))
+         BEGIN 
+            INSERT INTO #TodoMovimento
+            SELECT   SisTubulacao.Cd_Produto,
+                     @Dt_Referencia,
+                     SisTubulacao.Cd_SisTubulacao
+            FROM     SisTubulacao
+            WHERE    SisTubulacao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                     And Ic_Ativo <> 0
+            
+            Set @Dt_Referencia = DateAdd(day,1,@Dt_Referencia)
+         END
+      
+      --6.8) Insere todos os dias que estão data tabela temporária 'TodoMovimento' na tabela 'Data'
+      SELECT   Distinct
+               Dt_Estoque
+      INTO     #Data
+      FROM     #TodoMovimento
+      
+      --6.9 Insere os registro na tabela 'SistemaComMovimento', eliminado duplicidades, lendo a tabela 'TodoMovimento'
+      SELECT   Distinct
+               Cd_Produto,
+               Cd_SisTubulacao
+      INTO     #SistemaComMovimento
+      FROM     #TodoMovimento
+      
+      --6.10) Faz um cartesiano, insere na tabela 'DiaESistemaComMovimento', um registro para cada combinação de sistema de tubulação + data
+      SELECT   Distinct
+               #Data.Dt_Estoque,
+               #SistemaComMovimento.Cd_Produto,
+               #SistemaComMovimento.Cd_SisTubulacao
+      INTO     #DiaESistemaComMovimento
+      FROM     #Data,#SistemaComMovimento
+      ORDER BY #Data.Dt_Estoque
+
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao obter as datas de movimento (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH        
+
+   --7) Insere na tabela temporária, 'EstoqueCalculado', os novos valores, essa tabela será utilizada
+   --   posteriormente para atualizar a tabela 'EstoqueSisTubulacao'
+   BEGIN TRY
+      SELECT   @Cd_PessoaUsuaria As Cd_PessoaUsuaria,
+               #DiaESistemaComMovimento.Dt_Estoque,
+               #DiaESistemaComMovimento.Cd_SisTubulacao,
+               #DiaESistemaComMovimento.Cd_Produto,
+               (SELECT Sum(Qt_Estoque)
+                FROM   EstoqueLMC
+                WHERE  EstoqueLMC.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                       And EstoqueLMC.Dt_Lmc = DATEADD(day,-1,#DiaESistemaComMovimento.Dt_Estoque)
+                       And EstoqueLMC.Cd_Produto = #DiaESistemaComMovimento.Cd_Produto
+                       And EstoqueLMC.Cd_SisTubulacao = #DiaESistemaComMovimento.Cd_SisTubulacao) As Qt_EstoqueAnt,
+               IsNull(#Descarga.SomaDeQt_Unidade,0) As Qt_Entradas,
+               IsNull(#Sobras.SomaDeQt_Unidade,0) As Qt_Sobras,
+               IsNull(#Venda2.Qt_Litros,0) As Qt_Saidas,
+               IsNull(#Perdas.SomaDeQt_Unidade,0) As Qt_Perdas,
+               (SELECT Sum(Qt_Estoque)
+                FROM   EstoqueLMC
+                WHERE  EstoqueLMC.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                       And EstoqueLMC.Dt_Lmc = #DiaESistemaComMovimento.Dt_Estoque
+                       And EstoqueLMC.Cd_Produto = #DiaESistemaComMovimento.Cd_Produto
+                       And EstoqueLMC.Cd_SisTubulacao = #DiaESistemaComMovimento.Cd_SisTubulacao)  As Qt_Estoque
+      INTO     #EstoqueCalculado
+      FROM     #DiaESistemaComMovimento
+               LEFT JOIN #Descarga ON #Descarga.Dt_Entrega = #DiaESistemaComMovimento.Dt_Estoque
+                         And #Descarga.Cd_SisTubulacao = #DiaESistemaComMovimento.Cd_SisTubulacao
+                         And #Descarga.Cd_ProdutoDescarga = #DiaESistemaComMovimento.Cd_Produto
+               LEFT JOIN #Sobras ON #Sobras.Dt_Movimento = #DiaESistemaComMovimento.Dt_Estoque
+                         And #Sobras.Cd_SisTubulacao = #DiaESistemaComMovimento.Cd_SisTubulacao
+                         And #Sobras.Cd_Produto = #DiaESistemaComMovimento.Cd_Produto
+               LEFT JOIN #Venda2 ON #Venda2.Dt_Termino = #DiaESistemaComMovimento.Dt_Estoque
+                         And #Venda2.Cd_SisTubulacao = #DiaESistemaComMovimento.Cd_SisTubulacao
+                         And #Venda2.Cd_Produto = #DiaESistemaComMovimento.Cd_Produto
+               LEFT JOIN #Perdas ON #Perdas.Dt_Movimento = #DiaESistemaComMovimento.Dt_Estoque
+                         And #Perdas.Cd_SisTubulacao = #DiaESistemaComMovimento.Cd_SisTubulacao
+                         And #Perdas.Cd_Produto = #DiaESistemaComMovimento.Cd_Produto
+      WHERE    (NOT #DiaESistemaComMovimento.Cd_SisTubulacao IS NULL)
+      ORDER BY #DiaESistemaComMovimento.Dt_Estoque,
+               #DiaESistemaComMovimento.Cd_SisTubulacao
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao obter inserir estoque na tabela temporária EstoqueCalculado (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH
+   
+   --8) Atualiza o 'EstoqueSisTubulação', se o registro correspondente for diferente na tabela '#EstoqueCalculado'
+   BEGIN TRY
+      UPDATE EstoqueSisTubulacao
+      SET    Qt_EstoqueAnt = #EstoqueCalculado.Qt_EstoqueAnt,
+             Qt_Entradas   = #EstoqueCalculado.Qt_Entradas,
+             Qt_Sobras     = #EstoqueCalculado.Qt_Sobras,
+             Qt_Saidas     = #EstoqueCalculado.Qt_Saidas,
+             Qt_Perdas     = #EstoqueCalculado.Qt_Perdas,
+             Qt_Estoque    = #EstoqueCalculado.Qt_Estoque
+      FROM   #EstoqueCalculado
+             INNER JOIN EstoqueSisTubulacao ON EstoqueSisTubulacao.Cd_PessoaUsuaria = #EstoqueCalculado.Cd_PessoaUsuaria
+                        And EstoqueSisTubulacao.Dt_Estoque = #EstoqueCalculado.Dt_Estoque
+                        And EstoqueSisTubulacao.Cd_SisTubulacao = #EstoqueCalculado.Cd_SisTubulacao
+      WHERE  Abs(IsNull(#EstoqueCalculado.Qt_EstoqueAnt,0) - IsNull(EstoqueSisTubulacao.Qt_EstoqueAnt,0)) > 0.001
+             Or Abs(IsNull(#EstoqueCalculado.Qt_Entradas,0) - IsNull(EstoqueSisTubulacao.Qt_Entradas,0)) > 0.001
+             Or Abs(IsNull(#EstoqueCalculado.Qt_Sobras,0) - IsNull(EstoqueSisTubulacao.Qt_Sobras,0)) > 0.001
+             Or Abs(IsNull(#EstoqueCalculado.Qt_Saidas,0) - IsNull(EstoqueSisTubulacao.Qt_Saidas,0)) > 0.001
+             Or Abs(IsNull(#EstoqueCalculado.Qt_Perdas,0) - IsNull(EstoqueSisTubulacao.Qt_Perdas,0)) > 0.001
+             Or Abs(IsNull(#EstoqueCalculado.Qt_Estoque,0) - IsNull(EstoqueSisTubulacao.Qt_Estoque,0)) > 0.001
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao atualizar EstoqueSisTubulacao com base na tabela EstoqueCalculado (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH
+
+   --9) Verifica e exclui os registros que existem na tabela 'EstoqueSisTubulacao', mas que não foram geradas na tabela #EstoqueCalculado
+   BEGIN TRY
+      DELETE EstoqueSisTubulacao
+      FROM   EstoqueSisTubulacao
+             LEFT JOIN  #EstoqueCalculado ON #EstoqueCalculado.Cd_PessoaUsuaria = EstoqueSisTubulacao.Cd_PessoaUsuaria
+                        And #EstoqueCalculado.Dt_Estoque = EstoqueSisTubulacao.Dt_Estoque
+                        And #EstoqueCalculado.Cd_SisTubulacao = EstoqueSisTubulacao.Cd_SisTubulacao
+      WHERE  EstoqueSisTubulacao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+             And EstoqueSisTubulacao.Dt_Estoque >= @Dt_Inicio
+             And  #EstoqueCalculado.Dt_Estoque IS NULL
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao excluir EstoqueSisTubulacao com base na tabela EstoqueCalculado (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH
+
+   --10) Insere na tabela 'EstoqueSisTubulacao', caso exista na tabela '#EstoqueCalculado' e não exista na tabela 'EstoqueSisTubulacao'
+   BEGIN TRY
+      INSERT INTO EstoqueSisTubulacao (Cd_PessoaUsuaria,Dt_Estoque,Cd_SisTubulacao,Cd_Produto,Qt_EstoqueAnt,Qt_Entradas,Qt_Sobras,Qt_Saidas,Qt_Perdas,Qt_Estoque)
+      SELECT #EstoqueCalculado.Cd_PessoaUsuaria,
+             #EstoqueCalculado.Dt_Estoque,
+             #EstoqueCalculado.Cd_SisTubulacao,
+             #EstoqueCalculado.Cd_Produto,
+             #EstoqueCalculado.Qt_EstoqueAnt,
+             #EstoqueCalculado.Qt_Entradas,
+             #EstoqueCalculado.Qt_Sobras,
+             #EstoqueCalculado.Qt_Saidas,
+             #EstoqueCalculado.Qt_Perdas,
+             #EstoqueCalculado.Qt_Estoque
+      FROM   #EstoqueCalculado
+             LEFT JOIN  EstoqueSisTubulacao ON EstoqueSisTubulacao.Cd_PessoaUsuaria = #EstoqueCalculado.Cd_PessoaUsuaria
+                           And EstoqueSisTubulacao.Dt_Estoque = #EstoqueCalculado.Dt_Estoque
+                           And EstoqueSisTubulacao.Cd_SisTubulacao = #EstoqueCalculado.Cd_SisTubulacao
+      WHERE  EstoqueSisTubulacao.Dt_Estoque IS NULL
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao incluir EstoqueSisTubulacao com base na tabela EstoqueCalculado (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH
+
+   --11) Corrige um erro, Atualiza os registros que estão com Estoque Nulo
+   BEGIN TRY
+      --11.1) Obterm os registro que estão com Estoque Nulo
+      DECLARE Db_CursorNulo CURSOR FOR
+      SELECT   EstoqueSisTubulacao.Dt_Estoque,
+               EstoqueSisTubulacao.Cd_SisTubulacao
+      FROM     EstoqueSisTubulacao
+      WHERE    EstoqueSisTubulacao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+               And Qt_Estoque Is Null
+      ORDER BY EstoqueSisTubulacao.Dt_Estoque,
+               EstoqueSisTubulacao.Cd_SisTubulacao
+      
+      OPEN Db_CursorNulo
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao preparar os registros para atualização do estoque (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH    
+   
+   --11.2) Varre todoss registro que estão com Estoque Nulo
+   FETCH NEXT FROM Db_CursorNulo INTO @Dt_EstoqueNulo, @Cd_SisTubulacaoNulo
+   WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
+      BEGIN
+         BEGIN TRY
+            --11.2.1) Obterm o último estoque, com base no registro anterior
+            SET @Qt_EstoqueAntNulo = IsNull((SELECT   TOP 1 Qt_Estoque
+                                             FROM     EstoqueSisTubulacao
+                                             WHERE    EstoqueSisTubulacao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                                      And EstoqueSisTubulacao.Cd_SisTubulacao = @Cd_SisTubulacaoNulo
+                                                      And EstoqueSisTubulacao.Dt_Estoque < @Dt_EstoqueNulo
+                                             ORDER BY Dt_Estoque Desc),0)
+            
+            --11.2.2) Atualiza o registro que está com estoque nulo
+            UPDATE   EstoqueSisTubulacao
+            SET      Qt_EstoqueAnt = @Qt_EstoqueAntNulo,
+                     Qt_Estoque = @Qt_EstoqueAntNulo + Qt_Entradas + Qt_Sobras - Qt_Saidas - Qt_Perdas
+            WHERE    EstoqueSisTubulacao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                     And EstoqueSisTubulacao.Cd_SisTubulacao = @Cd_SisTubulacaoNulo
+                     And EstoqueSisTubulacao.Dt_Estoque = @Dt_EstoqueNulo
+            
+             FETCH NEXT FROM Db_CursorNulo INTO @Dt_EstoqueNulo, @Cd_SisTubulacaoNulo
+         END TRY
+         BEGIN CATCH
+            SET @Ds_Erro = 'Erro na atualização do estoque (' + ERROR_MESSAGE() + ')'
+            GOTO Erros
+         END CATCH    
+      END
+
+   BEGIN TRY
+      --12) Atualiza o estoque, caso não seja igual ao cálculo      
+      Update EstoqueSisTubulacao
+      Set    Qt_Estoque = Qt_EstoqueAnt + Qt_Entradas + Qt_Sobras - Qt_Saidas - Qt_Perdas
+      WHERE  EstoqueSisTubulacao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+             And EstoqueSisTubulacao.Dt_Estoque >= @Dt_Inicio
+             And Qt_Estoque <> (Qt_EstoqueAnt + Qt_Entradas + Qt_Sobras - Qt_Saidas - Qt_Perdas)
+         
+      --13) Atualiza os registro, setando que foi feito fechamento diário, case sejam anteriores a data de fechamento diário
+      If @Fl_CalcFecDiario = 1
+         BEGIN
+            UPDATE   EstoqueSisTubulacao
+            SET      Fl_CalcFecDiario = 1
+            WHERE    Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                     And Dt_Estoque <= @Dt_FechamentoDiario
+                     And Fl_CalcFecDiario = 0
+         END
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro na atualização final do estoque (' + ERROR_MESSAGE() + ')'
+      GOTO Erros
+   END CATCH    
+   
+   SET @Ds_Erro = ''
+   SET @No_Retorno = 0
+   GOTO fim
+
+Erros:
+   SET @No_Retorno = 1
+Fim:
+   DROP TABLE #DiaESistemaComMovimento
+   DROP TABLE #Descarga
+   DROP TABLE #Sobras
+   DROP TABLE #Venda2
+   DROP TABLE #Perdas
+   DROP TABLE #Todomovimento
+   DROP TABLE #Data
+   DROP TABLE #SistemaComMovimento
+   DROP TABLE #EstoqueCalculado
+
+   CLOSE Db_CursorNulo --FECHA E LIMPA O CURSOR.
+   DEALLOCATE Db_CursorNulo
+END
+GO
+-- ExtratoEletronicoCartaoEDI_Processar: script 1664 part 1
+CREATE PROCEDURE ExtratoEletronicoCartaoEDI_Processar
+   @Cd_PessoaUsuaria As integer,
+   @No_Retorno as integer OUTPUT,
+   @Ds_Erro as Varchar(300) OUTPUT
+AS 
+   DECLARE @No_LanCcBancaria integer
+   DECLARE @Cd_AdministradoraCartaoEDI integer
+   DECLARE @Nm_AdministradoraCartaoEDI Varchar(50)
+   DECLARE @Cd_BandeiraCartaoEDI integer
+   DECLARE @Nm_BandeiraCartaoEDI Varchar(50)
+   DECLARE @No_Banco int
+   DECLARE @No_Agencia int
+   DECLARE @No_Conta bigint
+   DECLARE @Dt_Credito datetime
+   DECLARE @Vl_Liquido money
+   DECLARE @Qt_ConBan int
+   DECLARE @Qt_ExtratoSemParametro as int
+   DECLARE @Id_ResumoEletronicoCartaoEDI As integer
+   DECLARE @No_ResumoDeVenda As Integer
+   DECLARE @Vl_Recebido As Money
+   DECLARE @Vl_Desconto As Money
+   DECLARE @Vl_Ajuste As Money
+   DECLARE @Vl_JurosAntecipacao As Money  
+   DECLARE @Id_ResumoEletronicoCartaoEDIRecebido int 
+    
+    BEGIN TRANSACTION
+    
+    --Obtem todas as contas que terão lançamentos, isso é importante para que no final dos lançamentos o sistema
+    --atualize o saldo
+    BEGIN TRY
+        DECLARE DbCursorContas CURSOR FOR
+                SELECT   ResumoEletronicoCartaoEDI.No_Banco,
+                         ResumoEletronicoCartaoEDI.No_Agencia,
+                         ResumoEletronicoCartaoEDI.No_Conta
+                FROM     ResumoEletronicoCartaoEDI
+                         INNER JOIN AdministradoraCartaoEDI ON AdministradoraCartaoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
+                         INNER JOIN BandeiraCartaoEDI ON BandeiraCartaoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
+                         LEFT  JOIN AjusteEDI ON AjusteEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                               And AjusteEDI.Id_ResumoEletronicoCartaoEDI = ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI
+                WHERE    ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                         And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3,5)
+                         And ResumoEletronicoCartaoEDI.No_LanCcBancaria IS NULL
+                         And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0
+                         And IsNull(BandeiraCartaoEDI.Cd_BandeiraCartaoEDI,0) <> 0
+                         And AjusteEDI.Id_AjusteEDI IS NULL
+                GROUP BY ResumoEletronicoCartaoEDI.No_Banco,
+                         ResumoEletronicoCartaoEDI.No_Agencia,
+                         ResumoEletronicoCartaoEDI.No_Conta
+                OPEN DbCursorContas
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao obter as contas que deverão atualizar saldo(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    --Obtem todos os lançamentos, agrupando por administradora, bandeira, conta banco e data do crédito
+    BEGIN TRY
+        DECLARE DbCursorLancamentos CURSOR FOR
+                SELECT   0 As Id_ResumoEletronicoCartaoEDI,  -- Como é uma soma, ele traz zero no Id do Resumo
+                      ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI,
+                         AdministradoraCartaoEDI.Nm_AdministradoraCartaoEDI,
+                         ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI,
+                         BandeiraCartaoEDI.Nm_BandeiraCartaoEDI,
+                         ResumoEletronicoCartaoEDI.No_Banco,
+                         ResumoEletronicoCartaoEDI.No_Agencia,
+                         ResumoEletronicoCartaoEDI.No_Conta,
+                         ResumoEletronicoCartaoEDI.Dt_Credito,
+                         Sum(ResumoEletronicoCartaoEDI.Vl_Liquido) As Vl_Liquido
+                FROM     ResumoEletronicoCartaoEDI
+                         INNER JOIN AdministradoraCartaoEDI ON AdministradoraCartaoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
+                         INNER JOIN BandeiraCartaoEDI ON BandeiraCartaoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
+                         LEFT  JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+						            And ContratoEDI.Cd_AdministradoraCartaoEDI = AdministradoraCartaoEDI.Cd_AdministradoraCartaoEDI
+                                    And ContratoEDI.Cd_BandeiraCartaoEDI = BandeiraCartaoEDI.Cd_BandeiraCartaoEDI
+                         LEFT  JOIN AjusteEDI ON AjusteEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                                    And AjusteEDI.Id_ResumoEletronicoCartaoEDI = ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI
+                WHERE    ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                         And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3,5)
+                         And ResumoEletronicoCartaoEDI.No_LanCcBancaria IS NULL
+                         And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0
+                         And IsNull(BandeiraCartaoEDI.Cd_BandeiraCartaoEDI,0) <> 0
+                         And (ResumoEletronicoCartaoEDI.Dt_ResumoVenda >= ContratoEDI.Dt_InicioUtilizacaoEDI
+                              Or ContratoEDI.Dt_InicioUtilizacaoEDI IS NULL)
+                         And AjusteEDI.Id_AjusteEDI IS NULL
+                GROUP BY ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI,
+                         AdministradoraCartaoEDI.Nm_AdministradoraCartaoEDI,
+                         ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI,
+                         BandeiraCartaoEDI.Nm_BandeiraCartaoEDI,
+                         ResumoEletronicoCartaoEDI.No_Banco,
+                         ResumoEletronicoCartaoEDI.No_Agencia,
+                         ResumoEletronicoCartaoEDI.No_Conta,
+                         ResumoEletronicoCartaoEDI.Dt_Credito,
+                      -- Coloquei isso no groupbox, para separar um valor debitado (aluguel de pos, etc)
+                      -- em um lançamento separado do crédito do cartão, se não existisse isso, iria somar, por exemplo
+                      -- se houve um débito de -50,00 e uma pagamento de venda no valor de 1.000,00, se não existia esse
+                      -- 'case' abaixo, o valor apareceria somado 950,00. O ideal é que saiam 2 lançamentos para que
+                      -- fique claro para o usuário que houve um desconto                         
+                         Case When BandeiraCartaoEDI.Nm_BandeiraCartaoEDI = 'OUTRAS' Then ResumoEletronicoCartaoEDI.No_ResumoDeVenda
+                              Else 0
+                         End
+                UNION
+                SELECT   ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI,
+                      ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI,
+                         AdministradoraCartaoEDI.Nm_AdministradoraCartaoEDI,
+                         ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI,
+                         BandeiraCartaoEDI.Nm_BandeiraCartaoEDI + ' (' + Upper(AjusteEDI.Ds_TipoAjusteEDI) + ')' As Nm_BandeiraCartaoEDI,
+                         ResumoEletronicoCartaoEDI.No_Banco,
+                         ResumoEletronicoCartaoEDI.No_Agencia,
+                         ResumoEletronicoCartaoEDI.No_Conta,
+                         ResumoEletronicoCartaoEDI.Dt_Credito,
+                         ResumoEletronicoCartaoEDI.Vl_Liquido
+                FROM     ResumoEletronicoCartaoEDI
+                         INNER JOIN AdministradoraCartaoEDI ON AdministradoraCartaoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
+                         LEFT  JOIN BandeiraCartaoEDI ON BandeiraCartaoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
+                         LEFT  JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+						            And ContratoEDI.Cd_AdministradoraCartaoEDI = AdministradoraCartaoEDI.Cd_AdministradoraCartaoEDI
+                                    And ContratoEDI.Cd_BandeiraCartaoEDI = BandeiraCartaoEDI.Cd_BandeiraCartaoEDI
+                         INNER JOIN AjusteEDI ON AjusteEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                                    And AjusteEDI.Id_ResumoEletronicoCartaoEDI = ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI
+                WHERE    ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                         And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (5)
+                         And ResumoEletronicoCartaoEDI.No_LanCcBancaria IS NULL
+                         And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0
+                         And (ResumoEletronicoCartaoEDI.Dt_ResumoVenda >= ContratoEDI.Dt_InicioUtilizacaoEDI
+                              Or ContratoEDI.Dt_InicioUtilizacaoEDI IS NULL)
+                ORDER BY Dt_Credito,
+                         Nm_AdministradoraCartaoEDI,
+                         Nm_BandeiraCartaoEDI
+                OPEN DbCursorLancamentos
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao obter lançamentos agrupado por: administradora, bandeira, conta banco e data do crédito(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    --Varre todos os registros encontrados carregados no cursor, relação dos créditos por: administradora, bandeira, conta banco e data de crédito
+    FETCH NEXT FROM DbCursorLancamentos INTO @Id_ResumoEletronicoCartaoEDI, @Cd_AdministradoraCartaoEDI, @Nm_AdministradoraCartaoEDI, @Cd_BandeiraCartaoEDI, @Nm_BandeiraCartaoEDI, @No_Banco, @No_Agencia, @No_Conta, @Dt_Credito, @Vl_Liquido
+        WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
+            BEGIN
+                --Verifica se a conta onde será feito o lançamento, existe na tabeerla ConBan
+                SET @Qt_ConBan = (SELECT Count(*)
+                                  FROM   ConBan
+                                  WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                         And Cd_Banco     = @No_Banco
+                                         And Cd_Agencia   = @No_Agencia
+                                         And Cd_Conta     = @No_Conta)
+                BEGIN TRY
+                    IF @Qt_ConBan = 0
+                        BEGIN
+                           SET @Ds_Erro = 'Conta bancária de crédito não foi cadastrada, banco:' + Convert(Varchar,@No_Banco) + ', agencia:' + Convert(Varchar,@No_Agencia) + ', conta:' + Convert(Varchar,@No_Conta) + '.'
+                           GOTO Erros
+                        END
+                END TRY
+                BEGIN CATCH
+                    CLOSE DbCursorLancamentos;
+                    DEALLOCATE DbCursorLancamentos;
+                END CATCH
+                
+                --Obtem o número do lançamento bancário que será inserido
+                BEGIN TRY
+                    SET @No_LanCcBancaria = (SELECT Convert(integer, Convert(Varchar,No_Sequencial) + Convert(Varchar,Parametro.No_BD))
+                                             FROM   SequenciadorGeral, Parametro
+                                             WHERE  Nm_Atributo = 'No_LanCcBancaria')
+                    If @No_LanCcBancaria IS NULL 
+                    BEGIN
+                       SET @Ds_Erro = 'Numero do lançamento bancário não pode ser nulo'
+                       GOTO Erros
+                    END
+                    
+                    UPDATE SequenciadorGeral
+                    SET    No_Sequencial = No_Sequencial + 1
+                    WHERE  Nm_Atributo = 'No_LanCcBancaria'
+                    
+                END TRY
+                BEGIN CATCH
+                    CLOSE DbCursorLancamentos 
+                    DEALLOCATE DbCursorLancamentos
+                    SET @Ds_Erro = 'Ocorreu um erro ao obter o número do lançamento bancário em sequenciador geral(' + ERROR_MESSAGE() + ')'
+                    GOTO Erros
+                END CATCH
+                
+                --Insere o lançamento bancário
+                BEGIN TRY
+                    INSERT INTO  LanCcBancaria
+                                (Cd_PessoaUsuaria
+                                ,No_LanCcBancaria
+                                ,Cd_Banco
+                                ,Cd_Agencia
+                                ,Cd_Conta
+                                ,Cd_TipoLanCCBancaria
+                                ,Ic_Conciliado
+                                ,Dt_LanRealizado
+                                ,Dt_LanPrevisto
+                                ,Vl_Saldo
+                                ,Vl_Lancamento
+                                ,Id_Lancamento
+                                ,Ds_Historico
+                                ,Nm_Favorecido
+                                ,Ic_LancamentoFeitoPeloSistema)
+                            VALUES
+                                (@Cd_PessoaUsuaria --Cd_PessoaUsuaria
+                                ,@No_LanCcBancaria --No_LanCcBancaria
+                                ,@No_Banco         --Cd_Banco
+                                ,@No_Agencia       --Cd_Agencia
+                                ,@No_Conta         --Cd_Conta
+                                ,97                --Cd_TipoLanCCBancaria
+                                ,0                 --Ic_Conciliado
+                                ,NULL              --Dt_LanRealizado
+                                ,@Dt_Credito       --Dt_LanPrevisto
+                                ,0                 --Vl_Saldo
+                                ,@Vl_Liquido       --Vl_Lancamento
+                                ,''                --Id_Lancamento
+                                ,Substring('EE.' + @Nm_AdministradoraCartaoEDI + ' - ' + @Nm_BandeiraCartaoEDI,1,200) --Ds_Historico
+                                ,''                --Nm_Favorecido
+                                ,1)                --Ic_LancamentoFeitoPeloSistema
+                    
+                    UPDATE   ResumoEletronicoCartaoEDI
+                    SET      No_LanCcBancaria = @No_LanCcBancaria
+                    FROM     ResumoEletronicoCartaoEDI
+                    WHERE    ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                             And ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI = @Cd_AdministradoraCartaoEDI
+                             And ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI = @Cd_BandeiraCartaoEDI
+                             And ResumoEletronicoCartaoEDI.No_Banco = @No_Banco
+                             And ResumoEletronicoCartaoEDI.No_Agencia = @No_Agencia
+                             And ResumoEletronicoCartaoEDI.No_Conta = @No_Conta
+                             And ResumoEletronicoCartaoEDI.Dt_Credito = @Dt_Credito
+                             And (ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI = @Id_ResumoEletronicoCartaoEDI
+                               Or @Id_ResumoEletronicoCartaoEDI = 0) -- Quanto é soma ele traz o ID com valor zero
+                END TRY
+                BEGIN CATCH
+                    CLOSE DbCursorLancamentos 
+                    DEALLOCATE DbCursorLancamentos
+                    SET @Ds_Erro = 'Erro ao inclui o lançamento bancário(' + ERROR_MESSAGE() + ')'
+                    GOTO Erros
+                END CATCH
+                
+                FETCH NEXT FROM DbCursorLancamentos INTO @Id_ResumoEletronicoCartaoEDI, @Cd_AdministradoraCartaoEDI, @Nm_AdministradoraCartaoEDI, @Cd_BandeiraCartaoEDI, @Nm_BandeiraCartaoEDI, @No_Banco, @No_Agencia, @No_Conta, @Dt_Credito, @Vl_Liquido
+            END
+    CLOSE DbCursorLancamentos 
+    DEALLOCATE DbCursorLancamentos
+    
+    -- Varre todas as conta em que houve lançamento para atualizar o saldo
+    --Varre todos os registros encontrados carregados no cursor, relação dos créditos por: administradora, bandeira, conta banco e data de crédito
+    FETCH NEXT FROM DbCursorContas INTO @No_Banco, @No_Agencia, @No_Conta
+        WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
+            BEGIN
+                BEGIN TRY
+                    DECLARE @Dt_UltimoFechamento As date
+                    SET @Dt_UltimoFechamento = (SELECT Dt_UltimoFechamento
+                                                FROM   EmpresaUsuaria
+                                                WHERE  EmpresaUsuaria.Cd_PessoaUsuaria = @Cd_PessoaUsuaria)
+                    DECLARE @return_value int
+                    
+                    EXEC    @return_value = pConBan_AtualizaSaldo
+                            @CD_PESSOAUSUARIA =  @CD_PESSOAUSUARIA,
+                            @CD_BANCO =  @No_Banco,
+                            @CD_AGENCIA =  @No_Agencia,
+                            @CD_CONTA =  @No_Conta,
+                            @DT_BASEATUALIZACAOSALDO = @Dt_UltimoFechamento,
+                            @No_Retorno = @No_Retorno OUTPUT,
+                            @Ds_Erro = @Ds_Erro OUTPUT
+                    
+                    SET @Ds_Erro = (SELECT  @Ds_Erro as N'@Ds_Erro')
+                    If @Ds_Erro <> '' GOTO ERROS
+                END TRY
+                BEGIN CATCH
+                    CLOSE DbCursorContas;
+                    DEALLOCATE DbCursorContas;
+                    SET @Ds_Erro = 'Erro na atualização do saldo da conta corrente bancária(' + ERROR_MESSAGE() + ')'
+                    GOTO Erros
+                END CATCH
+                
+                FETCH NEXT FROM DbCursorContas INTO @No_Banco, @No_Agencia, @No_Conta
+            END
+    CLOSE DbCursorContas 
+    DEALLOCATE DbCursorContas
+    
+    -- Cria os contratos EDI que não existem
+    INSERT INTO ContratoEDI (Cd_PessoaUsuaria,Cd_AdministradoraCartaoEDI,Cd_BandeiraCartaoEDI,Dt_InicioUtilizacaoEDI,Tx_Administracao)
+    SELECT   ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria,
+             ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI,
+             ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI,
+             Min(ResumoEletronicoCartaoEDI.Dt_Credito) As Dt_InicioUtilizacaoEDI,
+             Min(ResumoEletronicoCartaoEDI.Tx_Comissao) As Tx_Administracao
+    FROM     ResumoEletronicoCartaoEDI
+             LEFT JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+			           And ContratoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
+                       And ContratoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
+    WHERE    ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+             And ContratoEDI.Cd_AdministradoraCartaoEDI IS NULL
+             And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)
+    GROUP BY ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria,
+             ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI,
+             ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
+    
+    COMMIT TRANSACTION
+    SET @Ds_Erro = ''
+    SET @No_Retorno = 0
+ GOTO FIM
+ 
+ ERROS:
+    ROLLBACK
+    SET @No_Retorno = 1
+ 
+ FIM:
+ BEGIN TRY
+     CLOSE DbCursorContas;
+ END TRY
+ BEGIN CATCH
+ END CATCH
+ 
+ BEGIN TRY
+     DEALLOCATE DbCursorContas;
+ END TRY
+ BEGIN CATCH
+ END CATCH
+ 
+ BEGIN TRY
+     CLOSE DbCursorResumoRecebido;
+ END TRY
+ BEGIN CATCH
+ END CATCH
+ 
+ BEGIN TRY
+     DEALLOCATE DbCursorResumoRecebido;
+ END TRY
+ BEGIN CATCH
+ END CATCH
+ 
+ BEGIN TRY
+     CLOSE DbCursorLancamentos;
+ END TRY
+ BEGIN CATCH
+ END CATCH
+ 
+ BEGIN TRY
+     DEALLOCATE DbCursorLancamentos;
+ END TRY
+ BEGIN CATCH
+ END CATCH
+GO
+-- Abastecimento_CalcularConsumo: script 1528 part 2
+-- ============================================================
+-- Author:		Carlos Pereira Lima
+-- ALTER date: 22/02/2020
+-- Description	Alterada
+-- ============================================================
+CREATE PROCEDURE [dbo].[Abastecimento_CalcularConsumo]
+   @Cd_PessoaUsuaria As integer,
+   @Cd_Cliente as integer,
+   @No_Retorno as integer OUTPUT,
+   @Ds_Erro as Varchar(300) OUTPUT
+AS
+BEGIN
+    SET NOCOUNT ON;
+
+    DECLARE @Cd_Veiculo as Varchar(8)
+    DECLARE @Dt_Emissao As date
+    DECLARE @No_Km As Integer
+    DECLARE @No_KmAnterior as Integer
+    DECLARE @Qt_KmRodado As Money
+    DECLARE @Qt_MediaKmPorLitro As Money
+    DECLARE @Qt_Unidade As Money
+    DECLARE @Qt_AbastecidaCupom As Integer
+	DECLARE @Qt_AbastecidaNfce As Integer
+
+    --BEGIN TRANSACTION
+
+    BEGIN TRY
+
+        --1) Apaga a tabela temporária, caso exista
+        if object_id('tempdb..#Placas') is not null
+           drop table #Placas
+
+        if object_id('tempdb..#Abastecidas') is not null
+           drop table #Abastecidas
+
+	    --2) Cria a tabela temporária
+        --2.1) Tabela que vai guardar os cupons fiscais e nfce
+        CREATE TABLE #Placas(
+                     Cd_Veiculo Varchar(8) NOT NULL)
+        --2.2) Tabela que vai guardar os cupons fiscais e nfce
+        CREATE TABLE #Abastecidas(
+                     Dt_Emissao datetime NOT NULL,
+                     No_Km int NOT NULL,
+                     Qt_Unidade float NULL,
+                     Qt_AbastecidaCupom int NULL,
+                     Qt_AbastecidaNfce int NULL)
+
+        --3) Insere as placas do cliente, nas quais deverá ser calculado a média
+        --3.1) Verifica as placas de cupom fiscal
+        INSERT INTO #Placas
+        SELECT Distinct
+               Cd_Veiculo
+        FROM   CupomFiscal
+        WHERE  CupomFiscal.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+               And CupomFiscal.Cd_Cliente = @Cd_Cliente
+               And IsNull(CupomFiscal.Ic_Excluido,0) = 0
+               And CupomFiscal.Cd_Veiculo IS NOT NULL
+               And CupomFiscal.Dt_Emissao >= DateAdd(day,-181,Convert(date,Getdate()))
+
+        --3.2) Verifica as placas de nfce
+        INSERT INTO #Placas
+        SELECT Distinct 
+               Cd_Veiculo
+        FROM   NotaSaida
+        WHERE  NotaSaida.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+               And NotaSaida.Cd_Pessoa = @Cd_Cliente
+               And NotaSaida.No_StatusNFe IN (0,1,4)
+               And NotaSaida.Cd_Veiculo IS NOT NULL
+               And Convert(Date,NotaSaida.Dt_Emissao) >= DateAdd(day,-181,Convert(date,Getdate()))
+        ORDER BY 1
+
+        --4) Obtem as placas dos veículos que abasteceram no período, depois ele varre 1 por 1 para ir calculando as médias
+        BEGIN TRY
+            DECLARE Db_Cursor01 CURSOR FOR 
+                    SELECT Distinct 
+                           Cd_Veiculo
+                    FROM   #Placas
+            OPEN Db_Cursor01
+            FETCH NEXT FROM Db_Cursor01 INTO @Cd_Veiculo
+        END TRY
+        BEGIN CATCH
+            SET @Ds_Erro = 'Erro ao obter relação de placas que deverá calcular média (' + ERROR_MESSAGE() + ')'
+            GOTO erro
+        END CATCH
+
+        --5) Varre todos os veiculos para calcular a média
+        WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
+        BEGIN
+            --5.1 Apaga todas as linhda da tabela temporária, porque mudou de placa
+            DELETE #Abastecidas
+
+            --5.2) Insere as abastecidas emitidas por cupom fiscal
+            BEGIN TRY
+               INSERT INTO #Abastecidas
+               SELECT   CupomFiscal.Dt_Emissao,
+                        IsNull(CupomFiscal.No_Km,0) As No_Km,
+                        Sum(ItemCupomFiscal.Qt_Unidade) As Qt_Unidade,
+                        Count(1) As Qt_AbastecidaCupom,
+                        0 As Qt_AbastecidaNfce
+               FROM     CupomFiscal
+                        INNER JOIN ItemCupomFiscal ON ItemCupomFiscal.Cd_PessoaUsuaria = CupomFiscal.Cd_PessoaUsuaria
+                                   And ItemCupomFiscal.No_Impressora = CupomFiscal.No_Impressora
+                                   And ItemCupomFiscal.No_CupomFiscal = CupomFiscal.No_CupomFiscal
+                                   And ItemCupomFiscal.Dt_Emissao = CupomFiscal.Dt_Emissao
+                        INNER JOIN Produto ON Produto.Cd_PessoaUsuaria = ItemCupomFiscal.Cd_PessoaUsuaria
+                                   And Produto.Cd_Produto = ItemCupomFiscal.Cd_Produto
+               WHERE    CupomFiscal.Cd_Veiculo = @Cd_Veiculo
+                        And Produto.Fl_VendBomba <> 0
+                        And IsNull(CupomFiscal.Ic_Excluido,0) = 0
+                        And IsNull(ItemCupomFiscal.Ic_Excluido,0) = 0
+                        And CupomFiscal.Dt_Emissao >= DateAdd(day,-181,Convert(date,Getdate()))
+               GROUP BY CupomFiscal.Dt_Emissao,
+                        CupomFiscal.No_Km
+               ORDER BY 1,2
+            END TRY
+            BEGIN CATCH
+                SET @Ds_Erro = 'Erro ao obter os registros (de cupom fiscal) por calculo da média (' + ERROR_MESSAGE() + ')'
+                GOTO erro
+            END CATCH
+
+            --5.3) Insere as abastecidas emitidas por nfce
+            BEGIN TRY
+               INSERT INTO #Abastecidas
+               SELECT   Convert(Date,NotaSaida.Dt_Emissao) As Dt_Emissao,
+                        IsNull(NotaSaida.No_Km,0) As No_Km,
+                        Sum(ItemNotaSaida.Qt_Unidade) As Qt_Unidade,
+                        0 As Qt_AbastecidaCupom,
+                        Count(1) As Qt_AbastecidaNfce
+               FROM     NotaSaida
+                        INNER JOIN ItemNotaSaida ON ItemNotaSaida.Cd_PessoaUsuaria = NotaSaida.Cd_PessoaUsuaria
+                                   And ItemNotaSaida.Cd_TipoNF = NotaSaida.Cd_TipoNF
+                                   And ItemNotaSaida.No_Nota = NotaSaida.No_Nota
+                        INNER JOIN Produto ON Produto.Cd_PessoaUsuaria = ItemNotaSaida.Cd_PessoaUsuaria
+                                   And Produto.Cd_Produto = ItemNotaSaida.Cd_Produto
+               WHERE    NotaSaida.Cd_Veiculo = @Cd_Veiculo
+                        And Produto.Fl_VendBomba <> 0
+                        And NotaSaida.No_StatusNFe IN (0,1,4)
+                        And Convert(Date,NotaSaida.Dt_Emissao) >= DateAdd(day,-181,Convert(date,Getdate()))
+               GROUP BY Convert(Date,NotaSaida.Dt_Emissao),
+                        NotaSaida.No_Km
+               ORDER BY 1,2
+            END TRY
+            BEGIN CATCH
+                SET @Ds_Erro = 'Erro ao obter os registros (de NFCE) por calculo da média (' + ERROR_MESSAGE() + ')'
+                GOTO erro
+            END CATCH
+
+            --5.4) Dentro do veículo declara o cursor para query que obtem a soma do que foi abatecido, agrupado por dia e km            
+            BEGIN TRY
+                DECLARE Db_Cursor02 CURSOR FOR
+                                    SELECT   Dt_Emissao,
+                                             IsNull(No_Km,0) As No_Km,
+                                             Sum(Qt_Unidade) As Qt_Unidade,
+                                             Sum(Qt_AbastecidaCupom) As Qt_AbastecidaCupom,
+                                             Sum(Qt_AbastecidaNfce) As Qt_AbastecidaNfce
+                                    FROM     #Abastecidas
+                                    GROUP BY Dt_Emissao,
+                                             No_Km
+                                    ORDER BY 1,2
+            END TRY
+            BEGIN CATCH
+                SET @Ds_Erro = 'Erro ao obter os registros por calculo da média (' + ERROR_MESSAGE() + ')'
+                GOTO erro
+            END CATCH
+
+            --5.5) Abre o cursor com os registros
+            BEGIN TRY
+                OPEN Db_Cursor02
+                FETCH NEXT FROM Db_Cursor02 INTO @Dt_Emissao,@No_Km,@Qt_Unidade,@Qt_AbastecidaCupom,@Qt_AbastecidaNfce
+            END TRY
+            BEGIN CATCH
+                SET @Ds_Erro = 'Erro ao carregar os registros por data (' + ERROR_MESSAGE() + ')'
+                GOTO erro
+            END CATCH
+
+            --5.6) Varre os registros para calculo da média
+            SET @No_KmAnterior = 0
+            WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
+            BEGIN 
+                --5.6.1 Faz dos Kms percorridos
+                BEGIN TRY
+                    SET @Qt_KmRodado = IsNull(@No_Km,0) - IsNull(@No_KmAnterior,0)
+                    If @Qt_KmRodado < 0 SET @Qt_KmRodado = 0
+                    IF @No_KmAnterior <= 0 SET @Qt_KmRodado = 0
+                END TRY
+                BEGIN CATCH
+                    SET @Ds_Erro = 'Erro no cálculo dos Km rodado (' + ERROR_MESSAGE() + ')'
+                    GOTO erro
+                END CATCH
+
+                --5.6.2 Faz o cálculo da média
+                BEGIN TRY
+                    SET @Qt_MediaKmPorLitro = @Qt_KmRodado / @Qt_Unidade
+                END TRY
+                BEGIN CATCH
+                    SET @Ds_Erro = 'Erro no cálculo da média (' + ERROR_MESSAGE() + ')'
+                    GOTO erro
+                END CATCH
+
+                -- 5.6.3 Grava a média na tabela de cupom fiscal
+                BEGIN TRY
+                    If @Qt_AbastecidaCupom > 0 
+                       BEGIN
+                          UPDATE   CupomFiscal
+                          SET      No_KmAnterior = IsNull(@No_KmAnterior,0),
+                                   Qt_MediaKmPorLitro = IsNull(@Qt_MediaKmPorLitro,0)
+                          FROM     CupomFiscal
+                                   INNER JOIN ItemCupomFiscal ON ItemCupomFiscal.Cd_PessoaUsuaria = CupomFiscal.Cd_PessoaUsuaria
+                                              And ItemCupomFiscal.No_Impressora = CupomFiscal.No_Impressora
+                                              And ItemCupomFiscal.No_CupomFiscal = CupomFiscal.No_CupomFiscal
+                                              And ItemCupomFiscal.Dt_Emissao = CupomFiscal.Dt_Emissao
+                                   INNER JOIN Produto ON Produto.Cd_PessoaUsuaria = ItemCupomFiscal.Cd_PessoaUsuaria
+                                              And Produto.Cd_Produto = ItemCupomFiscal.Cd_Produto
+                          WHERE    CupomFiscal.Cd_Veiculo = @Cd_Veiculo
+                                   And CupomFiscal.Dt_Emissao = @Dt_Emissao
+                                   And CupomFiscal.No_Km = @No_Km
+                                   And IsNull(Produto.Fl_VendBomba,0) <> 0
+                                   And IsNull(CupomFiscal.Ic_Excluido,0) = 0
+                                   And (IsNull(No_KmAnterior,0) <> IsNull(@No_KmAnterior,0)
+                                        Or IsNull(Qt_MediaKmPorLitro,0) <> IsNull(@Qt_MediaKmPorLitro,0))
+                       END
+                END TRY
+                BEGIN CATCH
+                    SET @Ds_Erro = 'Erro ao atualizar o consumo na tabela de cupom fiscal (' + ERROR_MESSAGE() + ')'
+                    GOTO erro
+                END CATCH
+
+                -- 5.6.4 Grava a média na tabela de nfce
+                BEGIN TRY
+                    If @Qt_AbastecidaNfce > 0 
+                       BEGIN
+                          UPDATE   NotaSaida
+                          SET      No_KmAnterior = IsNull(@No_KmAnterior,0),
+                                   Qt_MediaKmPorLitro = IsNull(@Qt_MediaKmPorLitro,0)
+                          FROM     NotaSaida
+                                   INNER JOIN ItemNotaSaida ON ItemNotaSaida.Cd_PessoaUsuaria = NotaSaida.Cd_PessoaUsuaria
+                                              And ItemNotaSaida.Cd_TipoNF = NotaSaida.Cd_TipoNF
+                                              And ItemNotaSaida.No_Nota = NotaSaida.No_Nota
+                                   INNER JOIN Produto ON Produto.Cd_PessoaUsuaria = ItemNotaSaida.Cd_PessoaUsuaria
+                                              And Produto.Cd_Produto = ItemNotaSaida.Cd_Produto
+                          WHERE    NotaSaida.Cd_Veiculo = @Cd_Veiculo
+                                   And Convert(Date,NotaSaida.Dt_Emissao) = @Dt_Emissao
+                                   And NotaSaida.No_Km = @No_Km
+                                   And IsNull(Produto.Fl_VendBomba,0) <> 0
+                                   And NotaSaida.No_StatusNFe IN (0,1,4)
+                                   And (IsNull(No_KmAnterior,0) <> IsNull(@No_KmAnterior,0)
+                                        Or IsNull(Qt_MediaKmPorLitro,0) <> IsNull(@Qt_MediaKmPorLitro,0))                       END
+                END TRY
+                BEGIN CATCH
+                    SET @Ds_Erro = 'Erro ao atualizar o consumo na tabela de nota saida (' + ERROR_MESSAGE() + ')'
+                    GOTO erro
+                END CATCH
+
+                -- 5.6.5 Atribui o Km desse registro para o Km Anterior
+                BEGIN TRY
+                    SET @No_KmAnterior = IsNull(@No_Km,0)
+                END TRY
+                BEGIN CATCH
+                    SET @Ds_Erro = 'Erro ao transferir o Km atual para o anterior (' + ERROR_MESSAGE() + ')'
+                    GOTO erro
+                END CATCH
+                
+                FETCH NEXT FROM Db_Cursor02 INTO @Dt_Emissao,@No_Km,@Qt_Unidade,@Qt_AbastecidaCupom,@Qt_AbastecidaNfce
+            END
+
+            --5.7) Limpa o cursor Db_Cursor02
+            BEGIN TRY
+                CLOSE Db_Cursor02 --FECHA E LIMPA O CURSOR.
+                DEALLOCATE Db_Cursor02
+            END TRY
+            BEGIN CATCH
+                SET @Ds_Erro = 'Erro ao desalocar o cursor 2 (' + ERROR_MESSAGE() + ')'
+                GOTO erro
+            END CATCH
+            
+            --5.8) Move para a próxima linha
+            FETCH NEXT FROM Db_Cursor01 INTO @Cd_Veiculo
+        END  
+
+        --6) Apaga a tabela temporária
+        if object_id('tempdb..#Abastecidas') is not null
+           drop table #Abastecidas
+        
+        --7) Limpa o cursor Db_Cursor01
+        BEGIN TRY
+            CLOSE Db_Cursor01 --FECHA E LIMPA O CURSOR.
+            DEALLOCATE Db_Cursor01
+        END TRY
+        BEGIN CATCH
+            SET @Ds_Erro = 'Erro ao desalocar o cursor 1 (' + ERROR_MESSAGE() + ')'
+            GOTO erro
+        END CATCH
+        
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao processar o calculo do consumo (' + ERROR_MESSAGE() + ')'
+        GOTO erro
+    END CATCH
+    
+    --COMMIT TRANSACTION
+    SET @Ds_Erro = ''
+    SET @No_Retorno = 0
+    Return 
+    
+Erro:
+    CLOSE Db_Cursor01
+    DEALLOCATE Db_Cursor01
+
+    CLOSE Db_Cursor02
+    DEALLOCATE Db_Cursor02
+
+    --ROLLBACK;
+    SET @No_Retorno = 1
+END
+GO
+-- BaixaRecebivelCartao_AtualizarDeParcelaFechamentoCartaoBandeira: script 1541 part 2
+-- ============================================================
+-- Author:		Joana Ribeiro Prado
+-- Create date: 30/03/2020
+-- Description:	Alterada
+-- ============================================================
+CREATE PROCEDURE BaixaRecebivelCartao_AtualizarDeParcelaFechamentoCartaoBandeira
+    @Cd_PessoaUsuaria As integer,
+    @No_Retorno as integer OUTPUT,
+    @Ds_Erro as Varchar(300) OUTPUT,
+    @Ds_Aviso As Varchar(5000) OUTPUT
+AS  
+    BEGIN TRANSACTION
+    
+    DECLARE @Dt_InicioControle As Date
+    SET @Dt_InicioControle = (SELECT   TOP 1
+                                       Convert(Date,ParametroModoControleVendaCartao.Dt_Inicial)
+                              FROM     ParametroModoControleVendaCartao
+                              WHERE    ParametroModoControleVendaCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                       And ParametroModoControleVendaCartao.No_ModoControleVendaCartao = 2 -- Nesse modo controla os recebiveis pelo ResumoEletronicoCartaoEDI e Fechamento Cartão
+                                       And ParametroModoControleVendaCartao.Dt_Final Is NULL
+                              ORDER BY ParametroModoControleVendaCartao.Dt_Inicial Desc)
+    
+    -- 1) Inclue registros na tabela ParcelaFechamentoCartaoBandeira (recebido), sem correspondencia na tabela RecebivelCartao
+    
+    -- 1.1) Grava em tabela temporária, os registros de recebimento, da tabela ParcelaFechamentoCartaoBandeira
+    --      que não existe na tabela RecebivelCartao
+    BEGIN TRY
+       SELECT   ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria,
+                Convert(Varchar,SequenciadorGeral.No_Sequencial + ROW_NUMBER() OVER(ORDER BY ParcelaFechamentoCartaoBandeira.Cd_FechamentoCartao ASC)) + Convert(Varchar,Parametro.No_BD) As Cd_BaixaRecebivelCartao,
+                1 As No_TipoBaixaRecebivelCartao,
+                RecebivelCartao.Cd_RecebivelCartao,
+                ParcelaFechamentoCartaoBandeira.Dt_CreditoBanco As Dt_Recebimento,
+                LanCcBancaria.Vl_Lancamento As Vl_Recebido,
+                ParcelaFechamentoCartaoBandeira.Vl_Venda - LanCcBancaria.Vl_Lancamento As Vl_Desconto,
+                0 As Vl_JurosAntecipacao,
+                0 As Vl_Ajuste,
+                1 As Ic_Atualizar,
+                ParcelaFechamentoCartaoBandeira.Cd_FechamentoCartao,
+                ParcelaFechamentoCartaoBandeira.Cd_BandeiraCartao,
+                ParcelaFechamentoCartaoBandeira.No_Parcela
+       INTO     #BaixaRecebivelCartao
+       FROM     ParcelaFechamentoCartaoBandeira
+                INNER JOIN FechamentoCartaoBandeira ON FechamentoCartaoBandeira.Cd_PessoaUsuaria = ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria
+                           And FechamentoCartaoBandeira.Cd_FechamentoCartao = ParcelaFechamentoCartaoBandeira.Cd_FechamentoCartao
+                           And FechamentoCartaoBandeira.Cd_BandeiraCartao = ParcelaFechamentoCartaoBandeira.Cd_BandeiraCartao
+                INNER JOIN FechamentoCartao ON FechamentoCartao.Cd_PessoaUsuaria = FechamentoCartaoBandeira.Cd_PessoaUsuaria
+                           And FechamentoCartao.Cd_FechamentoCartao = FechamentoCartaoBandeira.Cd_FechamentoCartao
+                LEFT  JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria
+                           And RecebivelCartao.Cd_RecebivelCartao = ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao
+                INNER JOIN LanCCBancaria ON LanCCBancaria.Cd_PessoaUsuaria = ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria
+                           And LanCCBancaria.No_LanCcBancaria = ParcelaFechamentoCartaoBandeira.No_LanCcBancaria
+                CROSS JOIN Parametro
+                INNER JOIN SequenciadorGeral ON SequenciadorGeral.Nm_Atributo = 'Cd_BaixaRecebivelCartao'
+       WHERE    ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                And ParcelaFechamentoCartaoBandeira.Dt_CreditoBanco >= @Dt_InicioControle
+                And ParcelaFechamentoCartaoBandeira.Cd_BaixaRecebivelCartao IS NULL
+       ORDER BY ParcelaFechamentoCartaoBandeira.Cd_FechamentoCartao    
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao obter os registros de parcela fechamento cartao, sem correspondencia em recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 1.2) Insere os registros na tabela BaixaRecebivelCartao
+    BEGIN TRY
+        INSERT INTO BaixaRecebivelCartao (
+                 Cd_PessoaUsuaria,
+                 Cd_BaixaRecebivelCartao,
+                 No_TipoBaixaRecebivelCartao,
+                 Cd_RecebivelCartao,
+                 Dt_Recebimento,
+                 Vl_Recebido,
+                 Vl_Desconto,
+                 Vl_JurosAntecipacao,
+                 Vl_Ajuste,
+                 Ic_Atualizar)
+        SELECT   Cd_PessoaUsuaria,
+                 Cd_BaixaRecebivelCartao,
+                 No_TipoBaixaRecebivelCartao,
+                 Cd_RecebivelCartao,
+                 Dt_Recebimento,
+                 Vl_Recebido,
+                 Vl_Desconto,
+                 Vl_JurosAntecipacao,
+                 Vl_Ajuste,
+                 Ic_Atualizar
+        FROM     #BaixaRecebivelCartao
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao incluir os recebíveis cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH       
+    
+    -- 1.3) Atualizar o valor do campo: Cd_BaixaRecebivelCartao
+    --      esse campo relaciona as tabelas: ParcelaFechamentoCartaoBandeira e BaixaRecebivelCartao 
+    BEGIN TRY
+        UPDATE   ParcelaFechamentoCartaoBandeira
+        SET      Cd_BaixaRecebivelCartao = #BaixaRecebivelCartao.Cd_BaixaRecebivelCartao
+        FROM     #BaixaRecebivelCartao
+                 INNER JOIN ParcelaFechamentoCartaoBandeira ON ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria = #BaixaRecebivelCartao.Cd_PessoaUsuaria
+                            And ParcelaFechamentoCartaoBandeira.Cd_FechamentoCartao = #BaixaRecebivelCartao.Cd_FechamentoCartao
+                            And ParcelaFechamentoCartaoBandeira.Cd_BandeiraCartao = #BaixaRecebivelCartao.Cd_BandeiraCartao
+                            And ParcelaFechamentoCartaoBandeira.No_Parcela = #BaixaRecebivelCartao.No_Parcela
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao associar o resumo eletrônico ao recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 1.4) Atualizar o sequenciador geral, para considerar os registros que foram incluídos
+    BEGIN TRY
+        UPDATE   SequenciadorGeral
+        SET      No_Sequencial = IsNull((SELECT   Max(Cd_BaixaRecebivelCartao / 10)
+                                         FROM     BaixaRecebivelCartao
+                                                  CROSS JOIN Parametro
+                                         WHERE    Cd_BaixaRecebivelCartao % 10 = Parametro.No_BD),1)
+        WHERE    Nm_Atributo = 'Cd_BaixaRecebivelCartao'
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao atualziar o sequenciador geral (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 2) Atualiza registros caso data de venda, data de recebimento, ou valor esteja diferente entre Parcela e Recebível
+    BEGIN TRY
+       UPDATE   BaixaRecebivelCartao
+       SET      No_TipoBaixaRecebivelCartao = 1,
+                Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao,
+                Dt_Recebimento = ParcelaFechamentoCartaoBandeira.Dt_CreditoBanco,
+                Vl_Recebido = LanCcBancaria.Vl_Lancamento,
+                Vl_Desconto = ParcelaFechamentoCartaoBandeira.Vl_Venda - LanCcBancaria.Vl_Lancamento,
+                Vl_JurosAntecipacao = 0,
+                Vl_Ajuste = 0
+       FROM     ParcelaFechamentoCartaoBandeira
+                INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria
+                           And RecebivelCartao.Cd_RecebivelCartao = ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao
+                INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria
+                           And BaixaRecebivelCartao.Cd_BaixaRecebivelCartao = ParcelaFechamentoCartaoBandeira.Cd_BaixaRecebivelCartao
+                INNER JOIN LanCCBancaria ON LanCCBancaria.Cd_PessoaUsuaria = ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria
+                           And LanCCBancaria.No_LanCcBancaria = ParcelaFechamentoCartaoBandeira.No_LanCcBancaria
+       WHERE    ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                And ParcelaFechamentoCartaoBandeira.Cd_BaixaRecebivelCartao IS NOT NULL
+                And (BaixaRecebivelCartao.No_TipoBaixaRecebivelCartao <> 1
+                     Or BaixaRecebivelCartao.Cd_RecebivelCartao <> RecebivelCartao.Cd_RecebivelCartao
+                     Or BaixaRecebivelCartao.Dt_Recebimento <> ParcelaFechamentoCartaoBandeira.Dt_CreditoBanco
+                     Or BaixaRecebivelCartao.Vl_Recebido <> LanCcBancaria.Vl_Lancamento
+                     Or BaixaRecebivelCartao.Vl_Desconto <> (ParcelaFechamentoCartaoBandeira.Vl_Venda - LanCcBancaria.Vl_Lancamento)
+                     Or BaixaRecebivelCartao.Vl_JurosAntecipacao <> 0
+                     Or BaixaRecebivelCartao.Vl_Ajuste <> 0)
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao atualizar recebível cartão (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH        
+                
+    -- 3) Excluir recebível sem correspondencia resumo
+    BEGIN TRY
+        DELETE   BaixaRecebivelCartao
+        FROM     RecebivelCartao
+                 INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                            And BaixaRecebivelCartao.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+                 LEFT  JOIN ParcelaFechamentoCartaoBandeira ON ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                            And ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+        WHERE    RecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                 And RecebivelCartao.No_TipoRecebivelCartao = 1
+                 And ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao IS NULL
+        
+        DELETE   RecebivelCartao
+        FROM     RecebivelCartao
+                 LEFT JOIN ParcelaFechamentoCartaoBandeira ON ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                           And ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+        WHERE    RecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                 And RecebivelCartao.No_TipoRecebivelCartao = 1
+                 And ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao IS NULL
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao excluir recebível cartão (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 4) Atualizar o Vl_Saldo da tabela RecebivelCartao
+    BEGIN TRY
+       SELECT   Recebivelcartao.Cd_PessoaUsuaria,
+                Recebivelcartao.Cd_RecebivelCartao,
+                Recebivelcartao.Vl_AReceber,
+                Sum(BaixaRecebivelCartao.Vl_Recebido) As Vl_Recebido,
+                Sum(BaixaRecebivelCartao.Vl_Desconto) As Vl_Desconto,
+                Sum(BaixaRecebivelCartao.Vl_JurosAntecipacao) As Vl_JurosAntecipacao,
+                Sum(BaixaRecebivelCartao.Vl_Ajuste) As Vl_Ajuste
+       INTO     #SomaRecebido
+       FROM     Recebivelcartao 
+                INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria
+                           And BaixaRecebivelCartao.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao
+       WHERE    Recebivelcartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                And (Recebivelcartao.Ic_Atualizar <> 0 Or BaixaRecebivelCartao.Ic_Atualizar <> 0)
+       GROUP BY Recebivelcartao.Cd_PessoaUsuaria,
+                Recebivelcartao.Cd_RecebivelCartao,
+                Recebivelcartao.Vl_AReceber
+       
+       UPDATE   RecebivelCartao
+       SET      Vl_Recebido = #SomaRecebido.Vl_Recebido,
+                Vl_Desconto = #SomaRecebido.Vl_Desconto,
+                Vl_JurosAntecipacao = #SomaRecebido.Vl_JurosAntecipacao,
+                Vl_Ajuste = #SomaRecebido.Vl_Ajuste,
+                Vl_Saldo = #SomaRecebido.Vl_AReceber - #SomaRecebido.Vl_Recebido - #SomaRecebido.Vl_Desconto - #SomaRecebido.Vl_JurosAntecipacao - #SomaRecebido.Vl_Ajuste,
+                Ic_Atualizar = 0
+       FROM     #SomaRecebido
+                INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = #SomaRecebido.Cd_PessoaUsuaria
+                           And RecebivelCartao.Cd_RecebivelCartao = #SomaRecebido.Cd_RecebivelCartao
+       
+       UPDATE   BaixaRecebivelCartao
+       SET      Ic_Atualizar = 0
+       FROM     #SomaRecebido
+                INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = #SomaRecebido.Cd_PessoaUsuaria
+                           And BaixaRecebivelCartao.Cd_RecebivelCartao = #SomaRecebido.Cd_RecebivelCartao
+    
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao associar o resumo eletrônico ao recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 5) Apaga a tabela temporária
+    BEGIN TRY
+        If object_id('tempdb..#BaixaRecebivelCartao') is not null
+           DROP TABLE #BaixaRecebivelCartao
+        
+        If object_id('tempdb..#SomaRecebido') is not null
+           DROP TABLE #SomaRecebido
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao atualziar o sequenciador geral (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH        
+    
+    COMMIT TRANSACTION
+    SET @Ds_Erro = ''
+    SET @No_Retorno = 0
+    If @Ds_Aviso IS NULL SET @Ds_Aviso = ''
+ GOTO FIM
+    
+ ERROS:
+    ROLLBACK
+    SET @No_Retorno = 1
+    If @Ds_Aviso IS NULL SET @Ds_Aviso = ''
+ FIM:
+GO
+-- BaixaRecebivelCartao_AtualizarDeResumoEletronicoCartaoEDI: script 1671 part 1
+-- ============================================================
+-- Author:		Fulano de Tal
+-- UPDATE date: 16/04/2021
+-- Description:	Alterada
+-- ============================================================
+CREATE PROCEDURE BaixaRecebivelCartao_AtualizarDeResumoEletronicoCartaoEDI
+    @Cd_PessoaUsuaria As integer,
+    @No_Retorno as integer OUTPUT,
+    @Ds_Erro as Varchar(300) OUTPUT,
+    @Ds_Aviso As Varchar(5000) OUTPUT
+AS  
+    BEGIN TRANSACTION
+    
+    -- Declara as variaveis
+    DECLARE @Cd_AdministradoraCartaoEDI As Integer
+    DECLARE @Cd_BandeiraCartaoEDI As Integer
+    DECLARE @No_ResumoDeVenda As Bigint
+    DECLARE @Vl_Liquido As Money
+    DECLARE @Vl_Bruto As Money
+    DECLARE @Dt_Credito As Date
+    DECLARE @Cd_BaixaRecebivelCartao As Integer
+    DECLARE @Cd_RecebivelCartao As Integer
+    DECLARE @Dt_InicioControle As Date
+    
+	-- 1) Obtem a data de inicio do controle
+    SET @Dt_InicioControle = (SELECT   TOP 1
+                                       Convert(Date,ParametroModoControleVendaCartao.Dt_Inicial)
+                              FROM     ParametroModoControleVendaCartao
+                              WHERE    ParametroModoControleVendaCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                       And ParametroModoControleVendaCartao.No_ModoControleVendaCartao = 2 -- Nesse modo controla os recebiveis pelo ResumoEletronicoCartaoEDI e Fechamento Cartão
+                                       And ParametroModoControleVendaCartao.Dt_Final IS NULL
+                              ORDER BY ParametroModoControleVendaCartao.Dt_Inicial Desc)
+    
+	-- 2) Verifica se o modo de controle configurado correponde a ParametroModoControleVendaCartao.No_ModoControleVendaCartao = 2
+	IF @Dt_InicioControle IS NULL
+	   BEGIN
+          SET @Ds_Erro = 'Não encontrada ParametroModoControleVendaCartao com No_ModoControleVendaCartao = 2'
+          GOTO Erros
+	   END
+
+    -- 3) Inclue registros, são casos em tabela ResumoEletronicoCartaoEDI não tem associação a tabela BaixaRecebivelCartao
+    
+    -- 3.1) Grava em tabela temporária, os registros de venda, da tabela ResumoEletronicoCartaoEDI
+    --      que não existe na tabela BaixaRecebivelCartao
+    BEGIN TRY
+       SELECT   ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria,
+                Convert(Integer,Convert(Varchar,SequenciadorGeral.No_Sequencial + ROW_NUMBER() OVER(ORDER BY ResumoEletronicoCartaoEDI.Cd_RecebivelCartao ASC)) + Convert(Varchar,Parametro.No_BD)) As Cd_BaixaRecebivelCartao,
+                2 As No_TipoBaixaRecebivelCartao,
+                NULL As Cd_RecebivelCartao,
+                ResumoEletronicoCartaoEDI.Dt_Credito As Dt_Recebimento,
+                Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then 0
+                     Else ResumoEletronicoCartaoEDI.Vl_Liquido
+                End As Vl_Recebido,
+                ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido As Vl_Desconto,
+                Convert(Money,0) As Vl_JurosAntecipacao,
+                Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then Convert(Money,ResumoEletronicoCartaoEDI.Vl_Liquido)
+                     Else Convert(Money,0)
+                End As Vl_Ajuste,
+                ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI
+       INTO     #NovoBaixaRecebivelCartao
+       FROM     ResumoEletronicoCartaoEDI
+                CROSS JOIN Parametro
+                INNER JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                           And ContratoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
+                           And ContratoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
+                LEFT  JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                           And BaixaRecebivelCartao.Cd_BaixaRecebivelCartao = ResumoEletronicoCartaoEDI.Cd_BaixaRecebivelCartao
+                INNER JOIN SequenciadorGeral ON SequenciadorGeral.Nm_Atributo = 'Cd_BaixaRecebivelCartao'
+       WHERE    ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)
+                And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0
+                And ResumoEletronicoCartaoEDI.Cd_BaixaRecebivelCartao IS NULL
+                And ResumoEletronicoCartaoEDI.Dt_ResumoVenda >= @Dt_InicioControle
+                And (ResumoEletronicoCartaoEDI.Dt_ResumoVenda >= ContratoEDI.Dt_InicioUtilizacaoEDI
+                     Or ContratoEDI.Dt_InicioUtilizacaoEDI IS NULL)
+       ORDER BY ResumoEletronicoCartaoEDI.Dt_Credito
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao obter os registros de resumo eletronico sem correspondencia em recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 3.2) Insere os registros na tabela BaixaRecebivelCartao
+    BEGIN TRY
+        INSERT   INTO BaixaRecebivelCartao (
+                 Cd_PessoaUsuaria,
+                 Cd_BaixaRecebivelCartao,
+                 No_TipoBaixaRecebivelCartao,
+                 Cd_RecebivelCartao,
+                 Dt_Recebimento,
+                 Vl_Recebido,
+                 Vl_Desconto,
+                 Vl_JurosAntecipacao,
+                 Vl_Ajuste,
+                 Ic_Atualizar,
+                 Id_ResumoEletronicoCartaoEDI)
+        SELECT   Cd_PessoaUsuaria,
+                 Cd_BaixaRecebivelCartao,
+                 No_TipoBaixaRecebivelCartao,
+                 Cd_RecebivelCartao,
+                 Dt_Recebimento,
+                 Vl_Recebido,
+                 Vl_Desconto,
+                 Vl_JurosAntecipacao,
+                 Vl_Ajuste,
+                 1,
+                 Id_ResumoEletronicoCartaoEDI
+        FROM     #NovoBaixaRecebivelCartao
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao incluir os recebíveis cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH       
+    
+    -- 3.3) Faz associação do BaixaRecebivelCartao ao RecebivelCartao corespondente
+    
+    -- 3.3.1) Obterm todas as baixas de recebivel cartão que ainda não foi associada a um recebibel cartão
+    BEGIN TRY
+        DECLARE DbCursorBaixaRecebivelCartao CURSOR FOR
+                SELECT    BaixaRecebivelCartao.Cd_BaixaRecebivelCartao,
+                          ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI,
+                          ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI,
+                          ResumoEletronicoCartaoEDI.No_ResumoDeVenda,
+                          ResumoEletronicoCartaoEDI.Vl_Liquido,
+                          ResumoEletronicoCartaoEDI.Vl_Bruto,
+                          ResumoEletronicoCartaoEDI.Dt_Credito
+                FROM      BaixaRecebivelCartao
+                          INNER JOIN ResumoEletronicoCartaoEDI ON ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria
+                                     And ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI = BaixaRecebivelCartao.Id_ResumoEletronicoCartaoEDI
+                WHERE     BaixaRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+				          And BaixaRecebivelCartao.Cd_RecebivelCartao IS NULL
+				          And ResumoEletronicoCartaoEDI.Ic_Duplicado = 0
+				          And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)
+						  And ResumoEletronicoCartaoEDI.Dt_ResumoVenda >= @Dt_InicioControle
+                ORDER BY  ResumoEletronicoCartaoEDI.Dt_Credito
+                
+                OPEN DbCursorBaixaRecebivelCartao
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao obter os resumos de pagamento que ainda não foram processados(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH        
+    
+    -- 3.3.2) Varre todas as baixas sem associacao
+    FETCH NEXT FROM DbCursorBaixaRecebivelCartao INTO @Cd_BaixaRecebivelCartao, @Cd_AdministradoraCartaoEDI,@Cd_BandeiraCartaoEDI,@No_ResumoDeVenda,@Vl_Liquido,@Vl_Bruto,@Dt_Credito
+        WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
+            BEGIN
+                -- 3.3.2.1 Como está varendo os recebimentos, para cada recebimento tenta encontra a venda correspondente
+				--         Inicialmente tenta com todos os campos de comparação
+                SET @Cd_RecebivelCartao = IsNull((SELECT    TOP 1
+                                                            RecebivelCartao.Cd_RecebivelCartao
+                                                  FROM      ResumoEletronicoCartaoEDI As ResumoVenda
+                                                            INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = ResumoVenda.Cd_PessoaUsuaria
+                                                                       And RecebivelCartao.Cd_RecebivelCartao = ResumoVenda.Cd_RecebivelCartao
+                                                            LEFT  JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                                                                       And BaixaRecebivelCartao.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+                                                  WHERE     ResumoVenda.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                                            And ResumoVenda.Cd_AdministradoraCartaoEDI = @Cd_AdministradoraCartaoEDI
+                                                            And ResumoVenda.Cd_BandeiraCartaoEDI = @Cd_BandeiraCartaoEDI
+                                                            And ResumoVenda.No_TipoResumoVenda = 1 -- Fixo, referente a venda
+                                                            And IsNull(ResumoVenda.Ic_Duplicado,0) = 0
+                                                            And RecebivelCartao.Vl_Saldo > 0
+                                                            And ResumoVenda.No_ResumoDeVenda = @No_ResumoDeVenda
+                                                            And ResumoVenda.Vl_Bruto = @Vl_Bruto
+                                                            And ResumoVenda.Dt_Credito = @Dt_Credito
+                                                            And BaixaRecebivelCartao.Cd_RecebivelCartao IS NULL
+                                                  ORDER BY  ResumoVenda.Dt_Credito),0)
+                                               
+                -- 3.3.2.2 Se não econtrou acima, que seria com a mesma data de crédito, tenta abaixo onde é 
+				--         admitido diferente de 10 dias entre a data de crédito
+                If @Cd_RecebivelCartao = 0 
+                BEGIN                                         
+                   SET @Cd_RecebivelCartao = IsNull((SELECT    TOP 1
+                                                               RecebivelCartao.Cd_RecebivelCartao
+                                                     FROM      ResumoEletronicoCartaoEDI As ResumoVenda
+                                                               INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = ResumoVenda.Cd_PessoaUsuaria
+                                                                          And RecebivelCartao.Cd_RecebivelCartao = ResumoVenda.Cd_RecebivelCartao
+                                                               LEFT  JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                                                                          And BaixaRecebivelCartao.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+                                                     WHERE     ResumoVenda.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                                               And ResumoVenda.Cd_AdministradoraCartaoEDI = @Cd_AdministradoraCartaoEDI
+                                                               And ResumoVenda.Cd_BandeiraCartaoEDI = @Cd_BandeiraCartaoEDI
+                                                               And ResumoVenda.No_TipoResumoVenda = 1 -- Fixo, referente a venda
+                                                               And IsNull(ResumoVenda.Ic_Duplicado,0) = 0
+                                                               And RecebivelCartao.Vl_Saldo > 0
+                                                               And ResumoVenda.No_ResumoDeVenda = @No_ResumoDeVenda
+                                                               And ResumoVenda.Vl_Bruto = @Vl_Bruto
+                                                               And Abs(DateDiff(day,ResumoVenda.Dt_Credito,@Dt_Credito)) <= 10
+                                                               And BaixaRecebivelCartao.Cd_RecebivelCartao IS NULL
+                                                     ORDER BY  ResumoVenda.Dt_Credito),0)
+                END
+
+                -- 3.3.2.3 Se não econtrou acima, faz uma nova tentativa onde não exige a mesma data de crédito e
+				--         aceita diferença no valor de até 0.02
+                If @Cd_RecebivelCartao = 0 
+                BEGIN                                         
+                   SET @Cd_RecebivelCartao = IsNull((SELECT    TOP 1
+                                                               RecebivelCartao.Cd_RecebivelCartao
+                                                     FROM      ResumoEletronicoCartaoEDI As ResumoVenda
+                                                               INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = ResumoVenda.Cd_PessoaUsuaria
+                                                                          And RecebivelCartao.Cd_RecebivelCartao = ResumoVenda.Cd_RecebivelCartao
+                                                               LEFT  JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                                                                          And BaixaRecebivelCartao.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+                                                     WHERE     ResumoVenda.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                                               And ResumoVenda.Cd_AdministradoraCartaoEDI = @Cd_AdministradoraCartaoEDI
+                                                               And ResumoVenda.Cd_BandeiraCartaoEDI = @Cd_BandeiraCartaoEDI
+                                                               And ResumoVenda.No_TipoResumoVenda = 1 -- Fixo, referente a venda
+                                                               And IsNull(ResumoVenda.Ic_Duplicado,0) = 0
+                                                               And RecebivelCartao.Vl_Saldo > 0
+                                                               And ResumoVenda.No_ResumoDeVenda = @No_ResumoDeVenda
+                                                               And Abs(ResumoVenda.Vl_Bruto - @Vl_Bruto) <= 0.03
+                                                               And BaixaRecebivelCartao.Cd_RecebivelCartao IS NULL
+                                                     ORDER BY  ResumoVenda.Dt_Credito),0)
+                END
+
+                -- 3.3.2.4 Se não econtrou acima, faz uma nova tentativa onde não ao inves de olhar o valor bruto, 
+				--         olha pelo valor líquido
+                If @Cd_RecebivelCartao = 0 
+                BEGIN                                         
+                   SET @Cd_RecebivelCartao = IsNull((SELECT    TOP 1
+                                                               RecebivelCartao.Cd_RecebivelCartao
+                                                     FROM      ResumoEletronicoCartaoEDI As ResumoVenda
+                                                               INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = ResumoVenda.Cd_PessoaUsuaria
+                                                                          And RecebivelCartao.Cd_RecebivelCartao = ResumoVenda.Cd_RecebivelCartao
+                                                               LEFT  JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                                                                          And BaixaRecebivelCartao.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+                                                     WHERE     ResumoVenda.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                                               And ResumoVenda.Cd_AdministradoraCartaoEDI = @Cd_AdministradoraCartaoEDI
+                                                               And ResumoVenda.Cd_BandeiraCartaoEDI = @Cd_BandeiraCartaoEDI
+                                                               And ResumoVenda.No_TipoResumoVenda = 1 -- Fixo, referente a venda
+                                                               And IsNull(ResumoVenda.Ic_Duplicado,0) = 0
+                                                               And RecebivelCartao.Vl_Saldo > 0
+                                                               And ResumoVenda.No_ResumoDeVenda = @No_ResumoDeVenda
+                                                               And ResumoVenda.Vl_Liquido = @Vl_Liquido
+                                                               And BaixaRecebivelCartao.Cd_RecebivelCartao IS NULL
+                                                     ORDER BY  ResumoVenda.Dt_Credito),0)
+                END
+                                
+                -- 3.3.2.2 Grava o código do recebível 
+                If @Cd_RecebivelCartao > 0 
+                BEGIN
+                    --3.3.2.2.1 - Faz associação entre BaixaRecebivelCartao e RecebivelCartao
+                    BEGIN TRY
+                       UPDATE BaixaRecebivelCartao
+                       SET    Cd_RecebivelCartao = @Cd_RecebivelCartao,
+                              Ic_Atualizar = 1
+                       WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+              And Cd_BaixaRecebivelCartao = @Cd_BaixaRecebivelCartao
+                    END TRY
+                    BEGIN CATCH
+                       SET @Ds_Erro = 'Erro associar baixa recebivel e recebivel (' + ERROR_MESSAGE() + ')'
+                       GOTO Erros
+                    END CATCH
+                END
+                
+                FETCH NEXT FROM DbCursorBaixaRecebivelCartao INTO @Cd_BaixaRecebivelCartao, @Cd_AdministradoraCartaoEDI,@Cd_BandeiraCartaoEDI,@No_ResumoDeVenda,@Vl_Liquido,@Vl_Bruto,@Dt_Credito
+            END
+    CLOSE DbCursorBaixaRecebivelCartao 
+    DEALLOCATE DbCursorBaixaRecebivelCartao
+    
+    --3.4 Faz associação entre BaixaRecebivelCartao e ResumoEletronicoCartaoEDI
+    BEGIN TRY
+       UPDATE ResumoEletronicoCartaoEDI
+       SET    Cd_BaixaRecebivelCartao = #NovoBaixaRecebivelCartao.Cd_BaixaRecebivelCartao
+       FROM   #NovoBaixaRecebivelCartao
+              INNER JOIN ResumoEletronicoCartaoEDI ON ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = #NovoBaixaRecebivelCartao.Cd_PessoaUsuaria
+                         And ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI = #NovoBaixaRecebivelCartao.Id_ResumoEletronicoCartaoEDI
+    END TRY
+    BEGIN CATCH
+       SET @Ds_Erro = 'Erro associar baixa recebivel e resumo (' + ERROR_MESSAGE() + ')'
+       GOTO Erros
+    END CATCH
+    
+    -- 3.5) Atualizar o sequenciador geral, para considerar os registros que foram incluídos
+    BEGIN TRY
+        UPDATE   SequenciadorGeral
+        SET      No_Sequencial = IsNull((SELECT   Max(Cd_BaixaRecebivelCartao / 10)
+                                         FROM     BaixaRecebivelCartao
+                                                  CROSS JOIN Parametro
+                                         WHERE    Cd_BaixaRecebivelCartao % 10 = Parametro.No_BD),1)
+        WHERE    Nm_Atributo = 'Cd_BaixaRecebivelCartao'
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao atualziar o sequenciador geral (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    --4) Atualiza registros caso data de venda, data de recebimento, ou valor esteja diferente entre Resumo e Recebível
+    BEGIN TRY
+        UPDATE   BaixaRecebivelCartao
+        SET      Dt_Recebimento = ResumoEletronicoCartaoEDI.Dt_Credito,
+                 Vl_Recebido = ResumoEletronicoCartaoEDI.Vl_Liquido,
+                 Vl_Desconto = (ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido),
+                 Vl_JurosAntecipacao = 0,
+                 Vl_Ajuste = 0,
+                 Ic_Atualizar = 1
+        FROM     ResumoEletronicoCartaoEDI
+                 INNER JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                            And ContratoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
+                            And ContratoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
+                 INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                            And BaixaRecebivelCartao.Cd_BaixaRecebivelCartao = ResumoEletronicoCartaoEDI.Cd_BaixaRecebivelCartao
+       WHERE     ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                 And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)
+                 And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0
+                 And (BaixaRecebivelCartao.Dt_Recebimento <> ResumoEletronicoCartaoEDI.Dt_Credito
+                      Or BaixaRecebivelCartao.Vl_Recebido <> ResumoEletronicoCartaoEDI.Vl_Liquido
+                      Or BaixaRecebivelCartao.Vl_Desconto <> ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido)
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao atualizar recebível cartão (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH        
+           
+    --5) Excluir recebível sem correspondencia resumo
+    BEGIN TRY
+        DELETE   BaixaRecebivelCartao
+        FROM     BaixaRecebivelCartao
+                 LEFT JOIN ResumoEletronicoCartaoEDI ON ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria
+                           And ResumoEletronicoCartaoEDI.Cd_BaixaRecebivelCartao = BaixaRecebivelCartao.Cd_BaixaRecebivelCartao
+        WHERE    BaixaRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                 And BaixaRecebivelCartao.No_TipoBaixaRecebivelCartao = 2
+                 And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0         
+                 And ResumoEletronicoCartaoEDI.Cd_BaixaRecebivelCartao IS NULL
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao excluir recebível cartão (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH        
+        
+    --6) Atualizar o Vl_Saldo da tabela RecebivelCartao
+    BEGIN TRY
+       SELECT   Recebivelcartao.Cd_PessoaUsuaria,
+                Recebivelcartao.Cd_RecebivelCartao,
+                Recebivelcartao.Vl_AReceber,
+                Sum(BaixaRecebivelCartao.Vl_Recebido) As Vl_Recebido,
+                Sum(BaixaRecebivelCartao.Vl_Desconto) As Vl_Desconto,
+                Sum(BaixaRecebivelCartao.Vl_JurosAntecipacao) As Vl_JurosAntecipacao,
+                Sum(BaixaRecebivelCartao.Vl_Ajuste) As Vl_Ajuste
+       INTO     #SomaRecebido
+       FROM     Recebivelcartao 
+                INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria
+                           And BaixaRecebivelCartao.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao
+       WHERE    Recebivelcartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                And (Recebivelcartao.Ic_Atualizar <> 0 
+                     Or BaixaRecebivelCartao.Ic_Atualizar <> 0
+                     Or Recebivelcartao.Vl_Recebido = 0)
+       GROUP BY Recebivelcartao.Cd_PessoaUsuaria,
+                Recebivelcartao.Cd_RecebivelCartao,
+                Recebivelcartao.Vl_AReceber
+       
+       UPDATE   RecebivelCartao
+       SET      Vl_Recebido = #SomaRecebido.Vl_Recebido,
+                Vl_Desconto = #SomaRecebido.Vl_Desconto,
+                Vl_JurosAntecipacao = #SomaRecebido.Vl_JurosAntecipacao,
+                Vl_Ajuste = #SomaRecebido.Vl_Ajuste,
+                Vl_Saldo = #SomaRecebido.Vl_AReceber - #SomaRecebido.Vl_Recebido - #SomaRecebido.Vl_Desconto - #SomaRecebido.Vl_JurosAntecipacao - #SomaRecebido.Vl_Ajuste,
+                Ic_Atualizar = 0
+       FROM     #SomaRecebido
+                INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = #SomaRecebido.Cd_PessoaUsuaria
+                           And RecebivelCartao.Cd_RecebivelCartao = #SomaRecebido.Cd_RecebivelCartao
+       
+       UPDATE   BaixaRecebivelCartao
+       SET      Ic_Atualizar = 0
+       FROM     #SomaRecebido
+                INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = #SomaRecebido.Cd_PessoaUsuaria
+                           And BaixaRecebivelCartao.Cd_RecebivelCartao = #SomaRecebido.Cd_RecebivelCartao
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao associar o resumo eletrônico ao recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 7) Apaga a tabela temporária
+    BEGIN TRY
+        If object_id('tempdb..#NovoBaixaRecebivelCartao') is not null
+           DROP TABLE #NovoBaixaRecebivelCartao
+        If object_id('tempdb..#SomaRecebido') is not null
+           DROP TABLE #SomaRecebido
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao atualziar o sequenciador geral (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH        
+    
+    COMMIT TRANSACTION
+    SET @Ds_Erro = ''
+    SET @No_Retorno = 0
+    If @Ds_Aviso IS NULL SET @Ds_Aviso = ''
+ GOTO FIM
+ 
+ ERROS:
+    ROLLBACK
+    SET @No_Retorno = 1
+     If @Ds_Aviso IS NULL SET @Ds_Aviso = ''
+ FIM:
+GO
+-- MovimentoDiarioRecebivelCartao_Atualizar: script 1541 part 5
+-- ============================================================
+-- Author:		Carlos Exemplo Souto
+-- Create date: 30/03/2020
+-- Description:	Alterada
+-- ============================================================
+CREATE PROCEDURE MovimentoDiarioRecebivelCartao_Atualizar
+    @Cd_PessoaUsuaria As integer,
+    @No_Retorno as integer OUTPUT,
+    @Ds_Erro as Varchar(300) OUTPUT,
+    @Ds_Aviso As Varchar(5000) OUTPUT
+AS  
+    BEGIN TRANSACTION
+    
+    DECLARE @Cd_AdministradoraCartao As integer
+    DECLARE @Cd_BandeiraCartao As integer
+    DECLARE @Dt_Movimento As Date
+    DECLARE @Vl_SaldoInicial As Money
+    DECLARE @Vl_SaldoInicialCalculado aS Money
+    DECLARE @Vl_VendaLiquida As Money
+    DECLARE @Vl_BaixaVenda As Money
+    DECLARE @Vl_SaldoFinal As Money
+    DECLARE @Vl_SaldoFinalCalculado As Money
+    DECLARE @Dt_InicioControle As Date
+    
+    SET @Dt_InicioControle = (SELECT   TOP 1
+                                       Convert(Date,ParametroModoControleVendaCartao.Dt_Inicial)
+                              FROM     ParametroModoControleVendaCartao
+                              WHERE    ParametroModoControleVendaCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                       And ParametroModoControleVendaCartao.No_ModoControleVendaCartao = 2 -- Nesse modo controla os recebiveis pelo ResumoEletronicoCartaoEDI e Fechamento Cartão
+                                       And ParametroModoControleVendaCartao.Dt_Final IS NULL
+                              ORDER BY ParametroModoControleVendaCartao.Dt_Inicial Desc)
+    
+    -- 1) Cria a tabela temporária: #MovimentoASomar, várias consultas serão incluidas nessa tabela que será totalizada no final
+    BEGIN TRY
+        CREATE TABLE #MovimentoASomar(
+            Cd_PessoaUsuaria               int      NOT NULL,
+            No_QueryInsert                 int      NOT NULL,
+            Cd_AdministradoraCartao        int      NOT NULL,
+            Cd_BandeiraCartao              int      NOT NULL,
+            Dt_Movimento                   datetime NOT NULL,
+            Vl_Venda                       money    NOT NULL,
+            Vl_DescontoVenda               money    NOT NULL,
+            Vl_JurosAntecipacaoVenda       money    NOT NULL,
+            Vl_AjusteVenda                 money    NOT NULL,
+            Vl_TotalRecebidoNaData         money    NOT NULL,
+            Vl_TotalRecebidoAntecipado     money    NOT NULL,
+            Vl_RecebidoSemVenda            money    NOT NULL,
+            Vl_DescontoRecebimento         money    NOT NULL,
+            Vl_JurosAntecipacaoRecebimento money    NOT NULL,
+            Vl_AjusteRecebimento           money    NOT NULL)
+        END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao criar a tabela para soma do movimento (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    --2) Insere as vendas na tabela temporária
+    BEGIN TRY
+        INSERT INTO #MovimentoASomar
+        SELECT   RecebivelCartao.Cd_PessoaUsuaria,
+                 1 As No_QueryInsert,
+                 RecebivelCartao.Cd_AdministradoraCartao,
+                 RecebivelCartao.Cd_BandeiraCartao,
+                 RecebivelCartao.Dt_Venda As Dt_Movimento,
+                 Sum(RecebivelCartao.Vl_AReceber) As Vl_Venda,
+                 Sum(RecebivelCartao.Vl_Desconto) As Vl_DescontoVenda,
+                 Sum(RecebivelCartao.Vl_JurosAntecipacao) As Vl_JurosAntecipacaoVenda,
+                 Sum(RecebivelCartao.Vl_Ajuste) As Vl_AjusteVenda,
+                 0 As Vl_TotalRecebidoNaData,
+                 0 As Vl_TotalRecebidoAntecipado,
+                 0 As Vl_RecebidoSemVenda,
+                 0 As Vl_DescontoRecebimento,
+                 0 As Vl_JurosAntecipacaoRecebimento,
+                 0 As Vl_AjusteRecebimento
+        FROM     RecebivelCartao
+        WHERE    RecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+        GROUP BY RecebivelCartao.Cd_PessoaUsuaria,
+                 RecebivelCartao.Cd_AdministradoraCartao,
+                 RecebivelCartao.Cd_BandeiraCartao,
+                 RecebivelCartao.Dt_Venda
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao incluir a soma das vendas na tabela de movimento (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    --3) Inclue as baixas na tabela temporária
+    
+    --3.1) Inclue na tabela temporária, os registros de baixa de extrato eletrônico que tenham recebível
+    BEGIN TRY
+        INSERT INTO #MovimentoASomar
+        SELECT   RecebivelCartao.Cd_PessoaUsuaria,
+                 2 As No_QueryInsert,
+                 RecebivelCartao.Cd_AdministradoraCartao,
+                 RecebivelCartao.Cd_BandeiraCartao,
+                 BaixaRecebivelCartao.Dt_Recebimento As Dt_Movimento,
+                 0 As Vl_Venda,
+                 0 As Vl_DescontoVenda,
+                 0 As Vl_JurosAntecipacaoVenda,
+                 0 As Vl_AjusteVenda,
+                 Sum(Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 2 Then  BaixaRecebivelCartao.Vl_Recebido 
+                          Else 0
+                     End) As Vl_TotalRecebidoNaData,
+                 Sum(Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then  BaixaRecebivelCartao.Vl_Recebido 
+                          Else 0
+                     End) As Vl_TotalRecebidoAntecipado,
+                 0 As Vl_RecebidoSemVenda,
+                 Sum(BaixaRecebivelCartao.Vl_Desconto) As Vl_DescontoRecebimento,
+                 Sum(BaixaRecebivelCartao.Vl_JurosAntecipacao) As Vl_JurosAntecipacaoRecebimento,
+                 Sum(BaixaRecebivelCartao.Vl_Ajuste) As Vl_AjusteRecebimento
+        FROM     BaixaRecebivelCartao
+                 INNER JOIN ResumoEletronicoCartaoEDI ON ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria
+                            And ResumoEletronicoCartaoEDI.Cd_BaixaRecebivelCartao = BaixaRecebivelCartao.Cd_BaixaRecebivelCartao
+                 INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria
+                            And RecebivelCartao.Cd_RecebivelCartao = BaixaRecebivelCartao.Cd_RecebivelCartao
+        WHERE    BaixaRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                 And No_TipoBaixaRecebivelCartao = 2 --ResumoEletronicoCartaoEDI
+        GROUP BY RecebivelCartao.Cd_PessoaUsuaria,
+                 RecebivelCartao.Cd_AdministradoraCartao,
+                 RecebivelCartao.Cd_BandeiraCartao,
+                 BaixaRecebivelCartao.Dt_Recebimento
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao incluir a soma das baixas de extrato eletrônico com recebível (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    --3.2) Inclue na tabela temporária, os registros de baixa de extrato eletrônico que NÃO tenham recebível
+    BEGIN TRY
+        INSERT INTO #MovimentoASomar
+        SELECT   BaixaRecebivelCartao.Cd_PessoaUsuaria,
+                 3 As No_QueryInsert,
+                 IsNull((SELECT TOP 1 -- Opção por utilizar subquery e não INNER JOIN com a query de fora, 
+                                      -- porque pode existir duplicidade do campo Cd_BandeiraCartao na tabela BandeiraCartaoContratoEDI
+                                BandeiraCartao.Cd_AdministradoraCartao
+                         FROM   BandeiraCartaoContratoEDI 
+                                INNER JOIN BandeiraCartao ON BandeiraCartao.Cd_BandeiraCartao = BandeiraCartaoContratoEDI.Cd_BandeiraCartao
+                         WHERE  BandeiraCartaoContratoEDI.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria
+                                And BandeiraCartaoContratoEDI.Cd_AdministradoraCartaoEDI = ContratoEDI.Cd_AdministradoraCartaoEDI
+                                And BandeiraCartaoContratoEDI.Cd_BandeiraCartaoEDI = ContratoEDI.Cd_BandeiraCartaoEDI),0) As Cd_AdministradoraCartao,
+                                  IsNull((SELECT TOP 1 -- Opção por utilizar subquery e não INNER JOIN com a query de fora, 
+                                      -- porque pode existir duplicidade do campo Cd_BandeiraCartao na tabela BandeiraCartaoContratoEDI
+                                Cd_BandeiraCartao
+                         FROM   BandeiraCartaoContratoEDI 
+                         WHERE  BandeiraCartaoContratoEDI.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria
+                                And BandeiraCartaoContratoEDI.Cd_AdministradoraCartaoEDI = ContratoEDI.Cd_AdministradoraCartaoEDI
+                                And BandeiraCartaoContratoEDI.Cd_BandeiraCartaoEDI = ContratoEDI.Cd_BandeiraCartaoEDI),0) As Cd_BandeiraCartao,
+                 BaixaRecebivelCartao.Dt_Recebimento As Dt_Movimento,
+                 0 As Vl_Venda,
+                 0 As Vl_DescontoVenda,
+                 0 As Vl_JurosAntecipacaoVenda,
+                 0 As Vl_AjusteVenda,
+                 Sum(Case When ResumoEletronicoCartaoEDI.Dt_ResumoVenda < ContratoEDI.Dt_InicioUtilizacaoEDI 
+				               Or ResumoEletronicoCartaoEDI.Dt_ResumoVenda < @Dt_InicioControle Then 0
+				          When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 2 Then  BaixaRecebivelCartao.Vl_Recebido 
+                          Else 0
+                     End) As Vl_TotalRecebidoNaData,
+                 Sum(Case When ResumoEletronicoCartaoEDI.Dt_ResumoVenda < ContratoEDI.Dt_InicioUtilizacaoEDI 
+				               Or ResumoEletronicoCartaoEDI.Dt_ResumoVenda < @Dt_InicioControle Then 0
+					      When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then  BaixaRecebivelCartao.Vl_Recebido 
+                          Else 0
+                     End) As Vl_TotalRecebidoAntecipado,
+                 Sum(Case When ResumoEletronicoCartaoEDI.Dt_ResumoVenda < ContratoEDI.Dt_InicioUtilizacaoEDI 
+				               Or ResumoEletronicoCartaoEDI.Dt_ResumoVenda < @Dt_InicioControle Then BaixaRecebivelCartao.Vl_Recebido
+					 Else 0
+					 End) As Vl_RecebidoSemVenda,
+                 0 As Vl_DescontoRecebimento,
+                 0 As Vl_JurosAntecipacaoRecebimento,
+                 0 As Vl_AjusteRecebimento
+        FROM     BaixaRecebivelCartao
+                 INNER JOIN ResumoEletronicoCartaoEDI ON ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria
+                            And ResumoEletronicoCartaoEDI.Cd_BaixaRecebivelCartao = BaixaRecebivelCartao.Cd_BaixaRecebivelCartao
+                 INNER JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                            And ContratoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
+                            And ContratoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
+                 LEFT  JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria
+                            And RecebivelCartao.Cd_RecebivelCartao = BaixaRecebivelCartao.Cd_RecebivelCartao
+        WHERE    BaixaRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                 And No_TipoBaixaRecebivelCartao = 2 --ResumoEletronicoCartaoEDI
+                 And RecebivelCartao.Cd_RecebivelCartao IS NULL
+        GROUP BY BaixaRecebivelCartao.Cd_PessoaUsuaria,
+                 RecebivelCartao.Cd_AdministradoraCartao,
+                 RecebivelCartao.Cd_BandeiraCartao,
+                 BaixaRecebivelCartao.Dt_Recebimento,
+                 ContratoEDI.Cd_AdministradoraCartaoEDI,
+                 ContratoEDI.Cd_BandeiraCartaoEDI
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao incluir a soma das baixas de extrato eletrônico sem recebível (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    --3.3) Inclue na tabela temporária, os registros de baixa de parcela fechamento cartão que tenham recebível
+    BEGIN TRY
+        INSERT INTO #MovimentoASomar
+        SELECT   RecebivelCartao.Cd_PessoaUsuaria,
+                 4 As No_QueryInsert,
+                 RecebivelCartao.Cd_AdministradoraCartao,
+                 RecebivelCartao.Cd_BandeiraCartao,
+                 BaixaRecebivelCartao.Dt_Recebimento As Dt_Movimento,
+                 0 As Vl_Venda,
+                 0 As Vl_DescontoVenda,
+                 0 As Vl_JurosAntecipacaoVenda,
+                 0 As Vl_AjusteVenda,
+                 Sum(BaixaRecebivelCartao.Vl_Recebido) As Vl_TotalRecebidoNaData,
+                 0 As Vl_TotalRecebidoAntecipado,
+                 0 As Vl_RecebidoSemVenda,
+                 Sum(BaixaRecebivelCartao.Vl_Desconto) As Vl_DescontoRecebimento,
+                 Sum(BaixaRecebivelCartao.Vl_JurosAntecipacao) As Vl_JurosAntecipacaoRecebimento,
+                 Sum(BaixaRecebivelCartao.Vl_Ajuste) As Vl_AjusteRecebimento
+        FROM     BaixaRecebivelCartao
+                 INNER JOIN ParcelaFechamentoCartaoBandeira ON ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria
+                           And ParcelaFechamentoCartaoBandeira.Cd_BaixaRecebivelCartao = BaixaRecebivelCartao.Cd_BaixaRecebivelCartao
+                 INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria
+                           And RecebivelCartao.Cd_RecebivelCartao = BaixaRecebivelCartao.Cd_RecebivelCartao
+        WHERE    BaixaRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria 
+                 And No_TipoBaixaRecebivelCartao = 1 --CreditoBancarioConformeAgendamento
+        GROUP BY RecebivelCartao.Cd_PessoaUsuaria,
+                 RecebivelCartao.Cd_AdministradoraCartao,
+                 RecebivelCartao.Cd_BandeiraCartao,
+                 BaixaRecebivelCartao.Dt_Recebimento
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao incluir a soma das baixas de parcela fechamento cartão que tenha recebível relacionado (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    --3.4) Inclue na tabela temporária, os registros de baixa de parcela fechamento cartão que NÃO tenham recebível
+    --      que não existe na tabela RecebivelCartao
+    BEGIN TRY
+        INSERT INTO #MovimentoASomar
+        SELECT   BaixaRecebivelCartao.Cd_PessoaUsuaria,
+                 5 As No_QueryInsert,
+                 FechamentoCartao.Cd_AdministradoraCartao,
+                 FechamentoCartaoBandeira.Cd_BandeiraCartao,
+                 BaixaRecebivelCartao.Dt_Recebimento As Dt_Movimento,
+                 0 As Vl_Venda,
+                 0 As Vl_DescontoVenda,
+                 0 As Vl_JurosAntecipacaoVenda,
+                 0 As Vl_AjusteVenda,
+                 0 As Vl_TotalRecebidoNaData,
+                 0 As Vl_TotalRecebidoAntecipado,
+                 Sum(BaixaRecebivelCartao.Vl_Recebido) As Vl_RecebidoSemVenda,
+                 0 As Vl_DescontoRecebimento,
+                 0 As Vl_JurosAntecipacaoRecebimento,
+                 0 As Vl_AjusteRecebimento
+        FROM     BaixaRecebivelCartao
+                 INNER JOIN ParcelaFechamentoCartaoBandeira ON ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria
+                            And ParcelaFechamentoCartaoBandeira.Cd_BaixaRecebivelCartao = BaixaRecebivelCartao.Cd_BaixaRecebivelCartao
+                 INNER JOIN FechamentoCartaoBandeira ON FechamentoCartaoBandeira.Cd_PessoaUsuaria = ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria
+                            And FechamentoCartaoBandeira.Cd_FechamentoCartao = ParcelaFechamentoCartaoBandeira.Cd_FechamentoCartao
+                            And FechamentoCartaoBandeira.Cd_BandeiraCartao = ParcelaFechamentoCartaoBandeira.Cd_BandeiraCartao
+                 INNER JOIN FechamentoCartao ON FechamentoCartao.Cd_PessoaUsuaria = FechamentoCartaoBandeira.Cd_PessoaUsuaria
+                            And FechamentoCartao.Cd_FechamentoCartao = FechamentoCartaoBandeira.Cd_FechamentoCartao
+                 LEFT  JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria
+                            And RecebivelCartao.Cd_RecebivelCartao = BaixaRecebivelCartao.Cd_RecebivelCartao
+        WHERE    BaixaRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                 And No_TipoBaixaRecebivelCartao = 1 --CreditoBancarioConformeAgendamento
+                 And RecebivelCartao.Cd_RecebivelCartao IS NULL
+        GROUP BY BaixaRecebivelCartao.Cd_PessoaUsuaria,
+                 FechamentoCartao.Cd_AdministradoraCartao,
+                 FechamentoCartaoBandeira.Cd_BandeiraCartao,
+                 BaixaRecebivelCartao.Dt_Recebimento
+        
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao incluir a soma das baixas de parcela fechamento cartão que NÃO tenha recebível relacionado (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    --4) Como o objetivo é somar as vendas por dia, cria uma tabela temporária com a soma
+    BEGIN TRY
+        SELECT   Cd_PessoaUsuaria,
+                 Cd_AdministradoraCartao,
+                 Cd_BandeiraCartao,
+                 Dt_Movimento,
+                 Sum(Vl_Venda) As Vl_Venda,
+                 Sum(Vl_DescontoVenda) As Vl_DescontoVenda,
+                 Sum(Vl_JurosAntecipacaoVenda) As Vl_JurosAntecipacaoVenda,
+                 Sum(Vl_AjusteVenda) As Vl_AjusteVenda,
+                 Sum(Vl_TotalRecebidoNaData) As Vl_TotalRecebidoNaData,
+                 Sum(Vl_TotalRecebidoAntecipado) As Vl_TotalRecebidoAntecipado,
+                 Sum(Vl_RecebidoSemVenda) As Vl_RecebidoSemVenda,
+                 Sum(Vl_DescontoRecebimento) As Vl_DescontoRecebimento,
+                 Sum(Vl_JurosAntecipacaoRecebimento) As Vl_JurosAntecipacaoRecebimento,
+                 Sum(Vl_AjusteRecebimento) As Vl_AjusteRecebimento
+        INTO     #MovimentoTotal
+        FROM     #MovimentoASomar
+        WHERE    Cd_AdministradoraCartao <> 0
+                 And Cd_BandeiraCartao <> 0
+        GROUP BY Cd_PessoaUsuaria,
+                 Cd_AdministradoraCartao,
+                 Cd_BandeiraCartao,
+                 Dt_Movimento    
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao somar os valores de venda e baixa (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    --5) Atualiza a tabela MovimentoDiarioRecebivelCartao com os valores somados no passo anterior
+    
+    --5.1) Insere as somas na tabela MovimentoDiarioRecebivelCartao, para os casos em que não existe registro na tabela MovimentoDiarioRecebivelCartao
+    BEGIN TRY
+        INSERT INTO MovimentoDiarioRecebivelCartao (
+                 Cd_PessoaUsuaria,
+                 Cd_AdministradoraCartao,
+                 Cd_BandeiraCartao,
+                 Dt_Movimento,
+                 Vl_SaldoInicial,
+                 Vl_Venda,
+                 Vl_DescontoVenda,
+                 Vl_JurosAntecipacaoVenda,
+                 Vl_AjusteVenda,
+                 Vl_SaldoFinal,
+                 Vl_TotalRecebidoNaData,
+                 Vl_TotalRecebidoAntecipado,
+                 Vl_RecebidoSemVenda,
+                 Vl_DescontoRecebimento,
+                 Vl_JurosAntecipacaoRecebimento,
+                 Vl_AjusteRecebimento,
+                 Ic_Atualizar)
+        SELECT   #MovimentoTotal.Cd_PessoaUsuaria,
+                 #MovimentoTotal.Cd_AdministradoraCartao,
+                 #MovimentoTotal.Cd_BandeiraCartao,
+                 #MovimentoTotal.Dt_Movimento,
+                 0 As Vl_SaldoInicial,
+                 #MovimentoTotal.Vl_Venda,
+                 #MovimentoTotal.Vl_DescontoVenda,
+                 #MovimentoTotal.Vl_JurosAntecipacaoVenda,
+                 #MovimentoTotal.Vl_AjusteVenda,
+                 0 As Vl_SaldoFinal,
+                 #MovimentoTotal.Vl_TotalRecebidoNaData,
+                 #MovimentoTotal.Vl_TotalRecebidoAntecipado,
+                 #MovimentoTotal.Vl_RecebidoSemVenda,
+                 #MovimentoTotal.Vl_DescontoRecebimento,
+                 #MovimentoTotal.Vl_JurosAntecipacaoRecebimento,
+                 #MovimentoTotal.Vl_AjusteRecebimento,
+                 Ic_Atualizar = 1
+        FROM     #MovimentoTotal
+                 LEFT JOIN MovimentoDiarioRecebivelCartao ON MovimentoDiarioRecebivelCartao.Cd_PessoaUsuaria = #MovimentoTotal.Cd_PessoaUsuaria
+                           And MovimentoDiarioRecebivelCartao.Cd_AdministradoraCartao = #MovimentoTotal.Cd_AdministradoraCartao
+                           And MovimentoDiarioRecebivelCartao.Cd_BandeiraCartao = #MovimentoTotal.Cd_BandeiraCartao
+                           And MovimentoDiarioRecebivelCartao.Dt_Movimento = #MovimentoTotal.Dt_Movimento
+        WHERE    MovimentoDiarioRecebivelCartao.Cd_BandeiraCartao IS NULL
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao obter os registros de parcela fechamento cartao, sem correspondencia em recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    --5.2) atualiza tabela MovimentoDiarioRecebivelCartao, para os casos em que existe registro na tabela MovimentoDiarioRecebivelCartao
+    BEGIN TRY
+        UPDATE   MovimentoDiarioRecebivelCartao
+        SET      Vl_Venda = #MovimentoTotal.Vl_Venda,
+                 Vl_DescontoVenda = #MovimentoTotal.Vl_DescontoVenda,
+                 Vl_JurosAntecipacaoVenda = #MovimentoTotal.Vl_JurosAntecipacaoVenda,
+                 Vl_AjusteVenda = #MovimentoTotal.Vl_AjusteVenda,
+                 Vl_TotalRecebidoNaData = #MovimentoTotal.Vl_TotalRecebidoNaData,
+                 Vl_TotalRecebidoAntecipado = #MovimentoTotal.Vl_TotalRecebidoAntecipado,
+                 Vl_RecebidoSemVenda = #MovimentoTotal.Vl_RecebidoSemVenda,
+                 Vl_DescontoRecebimento = #MovimentoTotal.Vl_DescontoRecebimento,
+                 Vl_JurosAntecipacaoRecebimento = #MovimentoTotal.Vl_JurosAntecipacaoRecebimento,
+                 Vl_AjusteRecebimento = #MovimentoTotal.Vl_AjusteRecebimento,
+                 Ic_Atualizar = 1
+        FROM     #MovimentoTotal
+                 INNER JOIN MovimentoDiarioRecebivelCartao ON MovimentoDiarioRecebivelCartao.Cd_PessoaUsuaria = #MovimentoTotal.Cd_PessoaUsuaria
+                            And MovimentoDiarioRecebivelCartao.Cd_AdministradoraCartao = #MovimentoTotal.Cd_AdministradoraCartao
+                            And MovimentoDiarioRecebivelCartao.Cd_BandeiraCartao = #MovimentoTotal.Cd_BandeiraCartao
+                            And MovimentoDiarioRecebivelCartao.Dt_Movimento = #MovimentoTotal.Dt_Movimento
+        WHERE    MovimentoDiarioRecebivelCartao.Vl_Venda <> #MovimentoTotal.Vl_Venda
+                 Or MovimentoDiarioRecebivelCartao.Vl_DescontoVenda <> #MovimentoTotal.Vl_DescontoVenda
+                 Or MovimentoDiarioRecebivelCartao.Vl_JurosAntecipacaoVenda <> #MovimentoTotal.Vl_JurosAntecipacaoVenda
+                 Or MovimentoDiarioRecebivelCartao.Vl_AjusteVenda <> #MovimentoTotal.Vl_AjusteVenda
+                 Or MovimentoDiarioRecebivelCartao.Vl_TotalRecebidoNaData <> #MovimentoTotal.Vl_TotalRecebidoNaData
+                 Or MovimentoDiarioRecebivelCartao.Vl_TotalRecebidoAntecipado <> #MovimentoTotal.Vl_TotalRecebidoAntecipado
+                 Or MovimentoDiarioRecebivelCartao.Vl_RecebidoSemVenda <> #MovimentoTotal.Vl_RecebidoSemVenda
+                 Or MovimentoDiarioRecebivelCartao.Vl_DescontoRecebimento <> #MovimentoTotal.Vl_DescontoRecebimento
+                 Or MovimentoDiarioRecebivelCartao.Vl_JurosAntecipacaoRecebimento <> #MovimentoTotal.Vl_JurosAntecipacaoRecebimento
+                 Or MovimentoDiarioRecebivelCartao.Vl_AjusteRecebimento <> #MovimentoTotal.Vl_AjusteRecebimento
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao obter os registros de parcela fechamento cartao, sem correspondencia em recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    --5.3) exclui da tabela MovimentoDiarioRecebivelCartao, os registros que não tem correspondencia na tabela temporária
+    BEGIN TRY
+        DELETE   MovimentoDiarioRecebivelCartao 
+        FROM     MovimentoDiarioRecebivelCartao 
+                 LEFT JOIN #MovimentoTotal ON #MovimentoTotal.Cd_PessoaUsuaria = MovimentoDiarioRecebivelCartao.Cd_PessoaUsuaria
+                           And #MovimentoTotal.Cd_AdministradoraCartao = MovimentoDiarioRecebivelCartao.Cd_AdministradoraCartao
+                           And #MovimentoTotal.Cd_BandeiraCartao = MovimentoDiarioRecebivelCartao.Cd_BandeiraCartao
+                           And #MovimentoTotal.Dt_Movimento = MovimentoDiarioRecebivelCartao.Dt_Movimento
+        WHERE    #MovimentoTotal.Cd_BandeiraCartao IS NULL
+        
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao obter os registros de parcela fechamento cartao, sem correspondencia em recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 6) Atualizar saldo inicial e final da tabela MovimentoDiarioRecebivelCartao 
+    
+    -- 6.1) Obtem a combinação: Administradora + Bandeira, para iniciar o processo de atualização do saldo
+    BEGIN TRY
+        DECLARE DbAdministradoraBandeiraProcessar CURSOR FOR
+                SELECT   Cd_AdministradoraCartao,
+                         Cd_BandeiraCartao
+                FROM     MovimentoDiarioRecebivelCartao
+                WHERE    Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                GROUP BY Cd_AdministradoraCartao,
+                         Cd_BandeiraCartao
+                OPEN DbAdministradoraBandeiraProcessar
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao obter os registros de parcela fechamento cartao, sem correspondencia em recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 6.2) Varre cada combinação de Administrador + Bandeira para atualizar o saldo
+    BEGIN TRY
+        FETCH NEXT FROM DbAdministradoraBandeiraProcessar INTO @Cd_AdministradoraCartao,@Cd_BandeiraCartao
+            WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
+            BEGIN
+                -- 6.2.1) Zera o saldo porque mudou a combinação de Administradora + Bandeira
+                SET @Vl_SaldoInicialCalculado = 0
+                
+                -- 6.2.2) Obtem todos os lançamento para combinação: Administradora + Bandeira
+                BEGIN TRY
+                    DECLARE DbMovimento CURSOR FOR
+                            SELECT   Dt_Movimento,
+                                     Vl_SaldoInicial,
+                                     Vl_Venda - Vl_DescontoVenda As Vl_VendaLiquida,
+                                     Vl_TotalRecebidoNaData + Vl_TotalRecebidoAntecipado As Vl_BaixaVenda,
+                                     Vl_SaldoFinal
+                            FROM     MovimentoDiarioRecebivelCartao
+                            WHERE    Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                     And Cd_AdministradoraCartao = @Cd_AdministradoraCartao
+                                     And Cd_BandeiraCartao = @Cd_BandeiraCartao
+                            ORDER BY Dt_Movimento
+                            OPEN DbMovimento
+                    END TRY
+                BEGIN CATCH
+                    SET @Ds_Erro = 'Erro ao obter os registros de movimento da combinação: administradora e bandeira (' + ERROR_MESSAGE() + ')'
+                    CLOSE DbAdministradoraBandeiraProcessar
+                    DEALLOCATE DbAdministradoraBandeiraProcessar    
+                    GOTO Erros
+                END CATCH
+                
+                -- 6.2.3) Varre cada combinação de Administrador + Bandeira para atualizar o saldo
+                BEGIN TRY
+                    FETCH NEXT FROM DbMovimento INTO @Dt_Movimento, @Vl_SaldoInicial, @Vl_VendaLiquida, @Vl_BaixaVenda, @Vl_SaldoFinal
+                        WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
+                        BEGIN
+                            SET @Vl_SaldoFinalCalculado = @Vl_SaldoInicialCalculado + @Vl_VendaLiquida - @Vl_BaixaVenda
+                            
+                            -- 6.2.3.1) Atualiza o registro no banco de dados
+                            UPDATE MovimentoDiarioRecebivelCartao
+                            SET    Vl_SaldoInicial = @Vl_SaldoInicialCalculado,
+                                   Vl_SaldoFinal = @Vl_SaldoFinalCalculado
+                            WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                   And Cd_AdministradoraCartao = @Cd_AdministradoraCartao
+                                   And Cd_BandeiraCartao = @Cd_BandeiraCartao
+                                   And Dt_Movimento = @Dt_Movimento
+                                   And (Vl_SaldoInicial <> @Vl_SaldoInicialCalculado
+                                        Or Vl_SaldoFinal <> @Vl_SaldoFinalCalculado)
+                            
+                            -- 6.2.3.2) Atualiza os valores das variaveis de controle
+                            SET @Vl_SaldoInicialCalculado = @Vl_SaldoFinalCalculado
+                            SET @Vl_SaldoFinalCalculado = 0
+                            
+                            FETCH NEXT FROM DbMovimento INTO @Dt_Movimento, @Vl_SaldoInicial, @Vl_VendaLiquida, @Vl_BaixaVenda, @Vl_SaldoFinal
+                        END
+                    CLOSE DbMovimento
+                    DEALLOCATE DbMovimento
+                END TRY
+                BEGIN CATCH
+                    SET @Ds_Erro = 'Erro ao processar a atualização do saldo (' + ERROR_MESSAGE() + ')'
+                    CLOSE DbAdministradoraBandeiraProcessar
+                    DEALLOCATE DbAdministradoraBandeiraProcessar    
+                    CLOSE DbMovimento
+                    DEALLOCATE DbMovimento
+                    GOTO Erros
+                END CATCH
+                
+                FETCH NEXT FROM DbAdministradoraBandeiraProcessar INTO @Cd_AdministradoraCartao,@Cd_BandeiraCartao
+            END
+        CLOSE DbAdministradoraBandeiraProcessar
+        DEALLOCATE DbAdministradoraBandeiraProcessar    
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao processar a atualização do saldo (' + ERROR_MESSAGE() + ')'
+        CLOSE DbAdministradoraBandeiraProcessar
+        DEALLOCATE DbAdministradoraBandeiraProcessar    
+        GOTO Erros
+    END CATCH            
+    
+   --7) Apaga as tabelas temporárias
+   if object_id('tempdb..#MovimentoASomar') is not null
+   Drop Table #MovimentoASomar
+   
+   if object_id('tempdb..#MovimentoTotal') is not null
+   Drop Table #MovimentoTotal
+   
+   --8) Grava as transações
+    COMMIT TRANSACTION
+    SET @Ds_Erro = ''
+    SET @No_Retorno = 0
+    If @Ds_Aviso IS NULL SET @Ds_Aviso = ''
+ GOTO FIM
+    
+ ERROS:
+    ROLLBACK
+    SET @No_Retorno = 1
+    If @Ds_Aviso IS NULL SET @Ds_Aviso = ''
+ FIM:
+GO
+-- RecebivelCartao_AtualizarDeParcelaFechamentoCartaoBandeira: script 1588 part 2
+-- ============================================================
+-- Author:		Pedro Almeida Silva
+-- Create date: 04/08/2020
+-- Description:	Alterada
+-- ============================================================
+CREATE PROCEDURE RecebivelCartao_AtualizarDeParcelaFechamentoCartaoBandeira
+    @Cd_PessoaUsuaria As integer,
+    @No_Retorno as integer OUTPUT,
+    @Ds_Erro as Varchar(300) OUTPUT,
+    @Ds_Aviso As Varchar(5000) OUTPUT
+AS  
+    BEGIN TRANSACTION
+    
+    DECLARE @Dt_InicioControle As Date
+    SET @Dt_InicioControle = (SELECT   TOP 1
+                                       Convert(Date,ParametroModoControleVendaCartao.Dt_Inicial)
+                              FROM     ParametroModoControleVendaCartao
+                              WHERE    ParametroModoControleVendaCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                       And ParametroModoControleVendaCartao.No_ModoControleVendaCartao = 2 -- Nesse modo controla os recebiveis pelo ResumoEletronicoCartaoEDI e Fechamento Cartão
+                                       And ParametroModoControleVendaCartao.Dt_Final IS NULL
+                              ORDER BY ParametroModoControleVendaCartao.Dt_Inicial Desc)
+        
+    -- 1) Inclue registros na tabela ParcelaFechamentoCartaoBandeira, sem correspondencia na tabela RecebivelCartao
+    
+    -- 1.1) Grava em tabela temporária, os registros de venda, da tabela ParcelaFechamentoCartaoBandeira
+    --      que não existe na tabela RecebivelCartao
+    BEGIN TRY
+       SELECT   ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria,
+                Convert(Varchar,SequenciadorGeral.No_Sequencial + ROW_NUMBER() OVER(ORDER BY ParcelaFechamentoCartaoBandeira.Cd_FechamentoCartao ASC)) + Convert(Varchar,Parametro.No_BD) As Cd_RecebivelCartao,
+                1 As No_TipoRecebivelCartao,
+                FechamentoCartao.Cd_AdministradoraCartao,
+                ParcelaFechamentoCartaoBandeira.Cd_BandeiraCartao,
+                FechamentoCartao.Dt_FechamentoCartao As Dt_Venda,
+                ParcelaFechamentoCartaoBandeira.Dt_CreditoBanco As Dt_Vencimento,
+                ParcelaFechamentoCartaoBandeira.Vl_Venda As Vl_AReceber,
+                0 As Vl_Recebido,
+                IsNull(ItemDespesa.Vl_Lancamento,0) Vl_Desconto,
+                0 As Vl_JurosAntecipacao,
+                0 As Vl_Ajuste,
+                ParcelaFechamentoCartaoBandeira.Vl_Venda - IsNull(ItemDespesa.Vl_Lancamento,0) As Vl_Saldo,
+                ParcelaFechamentoCartaoBandeira.Cd_FechamentoCartao,
+                ParcelaFechamentoCartaoBandeira.No_Parcela
+       INTO     #NovoRecebivelCartao
+       FROM     ParcelaFechamentoCartaoBandeira
+                INNER JOIN FechamentoCartaoBandeira ON FechamentoCartaoBandeira.Cd_PessoaUsuaria = ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria
+                           And FechamentoCartaoBandeira.Cd_FechamentoCartao = ParcelaFechamentoCartaoBandeira.Cd_FechamentoCartao
+                           And FechamentoCartaoBandeira.Cd_BandeiraCartao = ParcelaFechamentoCartaoBandeira.Cd_BandeiraCartao
+                INNER JOIN FechamentoCartao ON FechamentoCartao.Cd_PessoaUsuaria = FechamentoCartaoBandeira.Cd_PessoaUsuaria
+                           And FechamentoCartao.Cd_FechamentoCartao = FechamentoCartaoBandeira.Cd_FechamentoCartao
+                LEFT  JOIN ItemDespesa ON ItemDespesa.Cd_PessoaUsuaria = ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria
+                           And ItemDespesa.No_ItemDespesa = ParcelaFechamentoCartaoBandeira.No_ItemDespesa
+                           And ItemDespesa.Cd_SeqDespesa = ParcelaFechamentoCartaoBandeira.Cd_SeqDespesa
+                CROSS JOIN Parametro
+                INNER JOIN SequenciadorGeral ON SequenciadorGeral.Nm_Atributo = 'Cd_RecebivelCartao'
+       WHERE    ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                And ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao IS NULL
+                And FechamentoCartao.Dt_FechamentoCartao >= @Dt_InicioControle
+       ORDER BY ParcelaFechamentoCartaoBandeira.Cd_FechamentoCartao
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao obter os registros de resumo eletronico sem correspondencia em recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 1.2) Apaga registros da tabela temporária que esteja sem informações de administradora e bandeira
+    BEGIN TRY
+       DELETE   #NovoRecebivelCartao
+       WHERE    Cd_AdministradoraCartao IS NULL
+                Or Cd_BandeiraCartao IS NULL
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao excluir registros sem administradora ou bandeira(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH       
+       
+    -- 1.3) Insere os registros na tabela RecebivelCartao
+    BEGIN TRY
+        INSERT   INTO RecebivelCartao (
+                 Cd_PessoaUsuaria,
+                 Cd_RecebivelCartao,
+                 No_TipoRecebivelCartao,
+                 Cd_AdministradoraCartao,
+                 Cd_BandeiraCartao,
+                 Dt_Venda,
+                 Dt_Vencimento,
+                 Vl_AReceber,
+                 Vl_Recebido,
+                 Vl_Desconto,
+                 Vl_JurosAntecipacao,
+                 Vl_Ajuste,
+                 Vl_Saldo,
+                 Ic_Atualizar)
+        SELECT   Cd_PessoaUsuaria,
+                 Cd_RecebivelCartao,
+                 No_TipoRecebivelCartao,
+                 Cd_AdministradoraCartao,
+                 Cd_BandeiraCartao,
+                 Dt_Venda,
+                 Dt_Vencimento,
+                 Vl_AReceber,
+                 Vl_Recebido,
+                 Vl_Desconto,
+                 Vl_JurosAntecipacao,
+                 Vl_Ajuste,
+                 Vl_Saldo,
+                 1
+        FROM     #NovoRecebivelCartao
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao incluir os recebíveis cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH       
+    
+    -- 1.4) Atualizar o valor do campo: Cd_RecebivelCartao
+    --      esse campo relaciona as tabelas: ParcelaFechamentoCartaoBandeira e RecebivelCartao 
+    BEGIN TRY
+        UPDATE   ParcelaFechamentoCartaoBandeira
+        SET      Cd_RecebivelCartao = #NovoRecebivelCartao.Cd_RecebivelCartao
+        FROM     #NovoRecebivelCartao
+                 INNER JOIN ParcelaFechamentoCartaoBandeira ON ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria = #NovoRecebivelCartao.Cd_PessoaUsuaria
+                            And ParcelaFechamentoCartaoBandeira.Cd_FechamentoCartao = #NovoRecebivelCartao.Cd_FechamentoCartao
+                            And ParcelaFechamentoCartaoBandeira.Cd_BandeiraCartao = #NovoRecebivelCartao.Cd_BandeiraCartao
+                            And ParcelaFechamentoCartaoBandeira.No_Parcela = #NovoRecebivelCartao.No_Parcela
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao associar o resumo eletrônico ao recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 1.5) Atualizar o sequenciador geral, para considerar os registros que foram incluídos
+    BEGIN TRY
+        UPDATE   SequenciadorGeral
+        SET      No_Sequencial = IsNull((SELECT   Max(Cd_RecebivelCartao / 10)
+                                         FROM     RecebivelCartao
+                                                  CROSS JOIN Parametro
+                                         WHERE    Cd_RecebivelCartao % 10 = Parametro.No_BD),1)
+        WHERE    Nm_Atributo = 'Cd_RecebivelCartao'
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao atualizar o sequenciador geral (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 2) Atualiza registros caso data de venda, data de recebimento, ou valor esteja diferente entre Parcela e Recebível
+    BEGIN TRY
+        UPDATE   RecebivelCartao
+        SET      Dt_Venda = FechamentoCartao.Dt_FechamentoCartao,
+                 Dt_Vencimento = ParcelaFechamentoCartaoBandeira.Dt_CreditoBanco,
+                 Vl_AReceber = ParcelaFechamentoCartaoBandeira.Vl_Venda,
+                 Vl_Desconto = IsNull(ItemDespesa.Vl_Lancamento,0),
+                 Vl_Saldo = IsNull(ParcelaFechamentoCartaoBandeira.Vl_Venda,0) - IsNull(ItemDespesa.Vl_Lancamento,0),
+                 Ic_Atualizar = 1
+        FROM     RecebivelCartao
+                 INNER JOIN ParcelaFechamentoCartaoBandeira ON ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                            And ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+                 INNER JOIN FechamentoCartaoBandeira ON FechamentoCartaoBandeira.Cd_PessoaUsuaria = ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria
+                            And FechamentoCartaoBandeira.Cd_FechamentoCartao = ParcelaFechamentoCartaoBandeira.Cd_FechamentoCartao
+                            And FechamentoCartaoBandeira.Cd_BandeiraCartao = ParcelaFechamentoCartaoBandeira.Cd_BandeiraCartao
+                 INNER JOIN FechamentoCartao ON FechamentoCartao.Cd_PessoaUsuaria = FechamentoCartaoBandeira.Cd_PessoaUsuaria
+                            And FechamentoCartao.Cd_FechamentoCartao = FechamentoCartaoBandeira.Cd_FechamentoCartao
+                 LEFT  JOIN ItemDespesa ON ItemDespesa.Cd_PessoaUsuaria = ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria
+                            And ItemDespesa.No_ItemDespesa = ParcelaFechamentoCartaoBandeira.No_ItemDespesa
+                             And ItemDespesa.Cd_SeqDespesa = ParcelaFechamentoCartaoBandeira.Cd_SeqDespesa
+        WHERE    ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                 And (FechamentoCartao.Dt_FechamentoCartao <> RecebivelCartao.Dt_Venda
+                      Or ParcelaFechamentoCartaoBandeira.Dt_CreditoBanco <> RecebivelCartao.Dt_Vencimento
+                      Or ParcelaFechamentoCartaoBandeira.Vl_Venda <> RecebivelCartao.Vl_AReceber
+                      Or ItemDespesa.Vl_Lancamento <> RecebivelCartao.Vl_Desconto)
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao atualizar recebível cartão (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH        
+                
+    -- 3) Excluir recebível sem correspondencia resumo
+    BEGIN TRY
+        DELETE   BaixaRecebivelCartao
+        FROM     RecebivelCartao
+                 INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                            And BaixaRecebivelCartao.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+                 LEFT  JOIN ParcelaFechamentoCartaoBandeira ON ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                            And ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+        WHERE    RecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                 And RecebivelCartao.No_TipoRecebivelCartao = 1
+                 And ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao IS NULL
+        
+        DELETE   RecebivelCartao
+        FROM     RecebivelCartao
+                 LEFT JOIN ParcelaFechamentoCartaoBandeira ON ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                           And ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+        WHERE    RecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                 And RecebivelCartao.No_TipoRecebivelCartao = 1
+                 And ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao IS NULL
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao excluir recebível cartão (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 4) Atualizar o Vl_Saldo da tabela RecebivelCartao
+    BEGIN TRY
+       SELECT   Recebivelcartao.Cd_PessoaUsuaria,
+                Recebivelcartao.Cd_RecebivelCartao,
+                Recebivelcartao.Vl_AReceber,
+                Sum(BaixaRecebivelCartao.Vl_Recebido) As Vl_Recebido,
+                Sum(BaixaRecebivelCartao.Vl_Desconto) As Vl_Desconto,
+                Sum(BaixaRecebivelCartao.Vl_JurosAntecipacao) As Vl_JurosAntecipacao,
+                Sum(BaixaRecebivelCartao.Vl_Ajuste) As Vl_Ajuste
+       INTO     #SomaRecebido
+       FROM     Recebivelcartao 
+                INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria
+                           And BaixaRecebivelCartao.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao
+       WHERE    Recebivelcartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                And (Recebivelcartao.Ic_Atualizar <> 0 Or BaixaRecebivelCartao.Ic_Atualizar <> 0)
+       GROUP BY Recebivelcartao.Cd_PessoaUsuaria,
+                Recebivelcartao.Cd_RecebivelCartao,
+                Recebivelcartao.Vl_AReceber
+       
+       UPDATE   RecebivelCartao
+       SET      Vl_Recebido = #SomaRecebido.Vl_Recebido,
+                Vl_Desconto = #SomaRecebido.Vl_Desconto,
+                Vl_JurosAntecipacao = #SomaRecebido.Vl_JurosAntecipacao,
+                Vl_Ajuste = #SomaRecebido.Vl_Ajuste,
+                Vl_Saldo = #SomaRecebido.Vl_AReceber - #SomaRecebido.Vl_Recebido - #SomaRecebido.Vl_Desconto - #SomaRecebido.Vl_JurosAntecipacao - #SomaRecebido.Vl_Ajuste,
+                Ic_Atualizar = 0
+       FROM     #SomaRecebido
+                INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = #SomaRecebido.Cd_PessoaUsuaria
+                           And RecebivelCartao.Cd_RecebivelCartao = #SomaRecebido.Cd_RecebivelCartao
+       
+       UPDATE   BaixaRecebivelCartao
+       SET      Ic_Atualizar = 0
+       FROM     #SomaRecebido
+                INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = #SomaRecebido.Cd_PessoaUsuaria
+                           And BaixaRecebivelCartao.Cd_RecebivelCartao = #SomaRecebido.Cd_RecebivelCartao
+    
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao associar o resumo eletrônico ao recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 5) Apaga a tabela temporária
+    BEGIN TRY
+        If object_id('tempdb..#NovoRecebivelCartao') is not null
+           DROP TABLE #NovoRecebivelCartao
+        
+        If object_id('tempdb..#SomaRecebido') is not null
+           DROP TABLE #SomaRecebido
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao apagar tabela temporária (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH        
+    
+    COMMIT TRANSACTION
+    SET @Ds_Erro = ''
+    SET @No_Retorno = 0
+    If @Ds_Aviso IS NULL SET @Ds_Aviso = ''
+ GOTO FIM
+ 
+ ERROS:
+    ROLLBACK
+    SET @No_Retorno = 1
+    If @Ds_Aviso IS NULL SET @Ds_Aviso = ''
+ FIM:
+GO
+-- RecebivelCartao_AtualizarDeResumoEletronicoCartaoEDI: script 1576 part 2
+-- ============================================================
+-- Author:		Carlos Pereira Lima
+-- UPDATE date: 07/07/2020
+-- Description:	Alterada
+-- ============================================================
+ CREATE PROCEDURE RecebivelCartao_AtualizarDeResumoEletronicoCartaoEDI
+    @Cd_PessoaUsuaria As integer,
+    @No_Retorno as integer OUTPUT,
+    @Ds_Erro as Varchar(300) OUTPUT,
+    @Ds_Aviso As Varchar(5000) OUTPUT
+AS  
+    BEGIN TRANSACTION
+    
+    DECLARE @Nm_BandeiraCartaoEDI As Varchar(50)
+    DECLARE @Dt_InicioControle As Date
+    
+    SET @Dt_InicioControle = (SELECT   TOP 1
+                                       ParametroModoControleVendaCartao.Dt_Inicial
+                              FROM     ParametroModoControleVendaCartao
+                              WHERE    ParametroModoControleVendaCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                       And ParametroModoControleVendaCartao.No_ModoControleVendaCartao = 2 -- Nesse modo controla os recebiveis pelo ResumoEletronicoCartaoEDI e Fechamento Cartão
+                                       And ParametroModoControleVendaCartao.Dt_Final IS NULL
+                              ORDER BY ParametroModoControleVendaCartao.Dt_Inicial Desc)
+
+    
+    -- 1) Inclue registros na tabela ResumoEletronicoCartaoEDI, sem correspondencia na tabela RecebivelCartao
+    
+    -- 1.1) Grava em tabela temporária, os registros de venda, da tabela ResumoEletronicoCartaoEDI
+    --      que não existe na tabela RecebivelCartao
+    BEGIN TRY
+       SELECT   ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria,
+                Convert(Varchar,SequenciadorGeral.No_Sequencial + ROW_NUMBER() OVER(ORDER BY ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI ASC)) + Convert(Varchar,Parametro.No_BD) As Cd_RecebivelCartao,
+                2 As No_TipoRecebivelCartao,
+                (SELECT TOP 1 -- Opção por utilizar subquery e não INNER JOIN com a query de fora, 
+                              -- porque pode existir duplicidade do campo Cd_BandeiraCartao na tabela BandeiraCartaoContratoEDI
+                        BandeiraCartao.Cd_AdministradoraCartao
+                 FROM   BandeiraCartaoContratoEDI 
+                        INNER JOIN BandeiraCartao ON BandeiraCartao.Cd_BandeiraCartao = BandeiraCartaoContratoEDI.Cd_BandeiraCartao
+                 WHERE  BandeiraCartaoContratoEDI.Cd_PessoaUsuaria = ContratoEDI.Cd_PessoaUsuaria
+                        And BandeiraCartaoContratoEDI.Cd_AdministradoraCartaoEDI = ContratoEDI.Cd_AdministradoraCartaoEDI
+                        And BandeiraCartaoContratoEDI.Cd_BandeiraCartaoEDI = ContratoEDI.Cd_BandeiraCartaoEDI) As Cd_AdministradoraCartao,
+                (SELECT TOP 1 -- Opção por utilizar subquery e não INNER JOIN com a query de fora, 
+                              -- porque pode existir duplicidade do campo Cd_BandeiraCartao na tabela BandeiraCartaoContratoEDI
+                        Cd_BandeiraCartao
+                 FROM   BandeiraCartaoContratoEDI 
+                 WHERE  BandeiraCartaoContratoEDI.Cd_PessoaUsuaria = ContratoEDI.Cd_PessoaUsuaria
+                        And BandeiraCartaoContratoEDI.Cd_AdministradoraCartaoEDI = ContratoEDI.Cd_AdministradoraCartaoEDI
+                        And BandeiraCartaoContratoEDI.Cd_BandeiraCartaoEDI = ContratoEDI.Cd_BandeiraCartaoEDI) As Cd_BandeiraCartao,
+                ResumoEletronicoCartaoEDI.Dt_CapturaTransacao As Dt_Venda,
+                ResumoEletronicoCartaoEDI.Dt_Credito As Dt_Vencimento,
+                ResumoEletronicoCartaoEDI.Vl_Bruto As Vl_AReceber,
+                0 As Vl_Recebido,
+                ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido As Vl_Desconto,
+                0 As Vl_JurosAntecipacao,
+                0 As Vl_Ajuste,
+                ResumoEletronicoCartaoEDI.Vl_Liquido As Vl_Saldo,
+                ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI
+       INTO     #NovoRecebivelCartao
+       FROM     ResumoEletronicoCartaoEDI
+                CROSS JOIN Parametro
+                INNER JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                           And ContratoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
+                           And ContratoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
+                LEFT  JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                           And RecebivelCartao.Cd_RecebivelCartao = ResumoEletronicoCartaoEDI.Cd_RecebivelCartao
+                INNER JOIN SequenciadorGeral ON SequenciadorGeral.Nm_Atributo = 'Cd_RecebivelCartao'
+       WHERE    ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (1)
+                And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0
+                And ResumoEletronicoCartaoEDI.Cd_RecebivelCartao IS NULL
+                And ResumoEletronicoCartaoEDI.Dt_CapturaTransacao >= @Dt_InicioControle
+                And (ResumoEletronicoCartaoEDI.Dt_ResumoVenda >= ContratoEDI.Dt_InicioUtilizacaoEDI
+                     Or ContratoEDI.Dt_InicioUtilizacaoEDI IS NULL)
+       ORDER BY ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao obter os registros de resumo eletronico sem correspondencia em recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 1.2) Verificar se existem registros da tabela temporária que esteja sem informações de administradora e bandeira
+    --      caso exista, inclui o nome das bandeiras no campo de avisos (retornado pela procedure)
+    BEGIN TRY
+       DECLARE DbResumoSemBandeira CURSOR FOR
+               SELECT   Distinct 
+                        AdministradoraCartaoEDI.Nm_AdministradoraCartaoEDI + ' - ' +
+                        BandeiraCartaoEDI.Nm_BandeiraCartaoEDI As Nm_BandeiraCartaoEDI
+               FROM     #NovoRecebivelCartao
+                        INNER JOIN ResumoEletronicoCartaoEDI ON ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = #NovoRecebivelCartao.Cd_PessoaUsuaria
+                                   And ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI = #NovoRecebivelCartao.Id_ResumoEletronicoCartaoEDI
+                        INNER JOIN BandeiraCartaoEDI ON BandeiraCartaoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
+                        INNER JOIN AdministradoraCartaoEDI ON AdministradoraCartaoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
+               WHERE    Cd_AdministradoraCartao IS NULL
+                        Or Cd_BandeiraCartao IS NULL
+       OPEN DbResumoSemBandeira
+       FETCH NEXT FROM DbResumoSemBandeira INTO @Nm_BandeiraCartaoEDI
+           WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
+           BEGIN
+               If @Ds_Aviso IS NULL SET @Ds_Aviso = 'Ignorado processamento de algumas vendas, não foi(ram) configurado(s) contrato EDI para a(s) bandeira(s):'
+               Set @Ds_Aviso = @Ds_Aviso + @Nm_BandeiraCartaoEDI + ','
+               FETCH NEXT FROM DbResumoSemBandeira INTO @Nm_BandeiraCartaoEDI
+           END
+       CLOSE DbResumoSemBandeira
+       DEALLOCATE DbResumoSemBandeira
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao mostrar venda ignoradas (' + ERROR_MESSAGE() + ')'
+        CLOSE DbResumoSemBandeira
+        DEALLOCATE DbResumoSemBandeira
+        GOTO Erros
+    END CATCH       
+    
+    -- 1.3) Apaga registros da tabela temporária que esteja sem informações de administradora e bandeira
+    BEGIN TRY
+       DELETE   #NovoRecebivelCartao
+       WHERE    Cd_AdministradoraCartao IS NULL
+                Or Cd_BandeiraCartao IS NULL
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao excluir registros sem administradora ou bandeira(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH       
+       
+    -- 1.4) Insere os registros na tabela RecebivelCartao
+    BEGIN TRY
+        INSERT   INTO RecebivelCartao (
+                 Cd_PessoaUsuaria,
+                 Cd_RecebivelCartao,
+                 No_TipoRecebivelCartao,
+                 Cd_AdministradoraCartao,
+                 Cd_BandeiraCartao,
+                 Dt_Venda,
+                 Dt_Vencimento,
+                 Vl_AReceber,
+                 Vl_Recebido,
+                 Vl_Desconto,
+                 Vl_JurosAntecipacao,
+                 Vl_Ajuste,
+                 Vl_Saldo,
+                 Ic_Atualizar,
+              Id_ResumoEletronicoCartaoEDI)
+        SELECT   Cd_PessoaUsuaria,
+                 Cd_RecebivelCartao,
+                 No_TipoRecebivelCartao,
+                 Cd_AdministradoraCartao,
+                 Cd_BandeiraCartao,
+                 Dt_Venda,
+                 Dt_Vencimento,
+                 Vl_AReceber,
+                 Vl_Recebido,
+                 Vl_Desconto,
+                 Vl_JurosAntecipacao,
+                 Vl_Ajuste,
+                 Vl_Saldo,
+                 1,
+              Id_ResumoEletronicoCartaoEDI
+        FROM     #NovoRecebivelCartao
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao incluir os recebíveis cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH       
+    
+    -- 1.5) Atualizar o valor do campo: Cd_RecebivelCartao
+    --      esse campo relaciona as tabelas: ResumoEletronicoCartaoEDI e RecebivelCartao 
+    BEGIN TRY
+        UPDATE   ResumoEletronicoCartaoEDI
+        SET      Cd_RecebivelCartao = #NovoRecebivelCartao.Cd_RecebivelCartao
+        FROM     #NovoRecebivelCartao
+                 INNER JOIN ResumoEletronicoCartaoEDI ON ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = #NovoRecebivelCartao.Cd_PessoaUsuaria
+                            And ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI = #NovoRecebivelCartao.Id_ResumoEletronicoCartaoEDI
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao associar o resumo eletrônico ao recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 1.6) Atualizar o sequenciador geral, para considerar os registros que foram incluídos
+    BEGIN TRY
+        UPDATE   SequenciadorGeral
+        SET      No_Sequencial = IsNull((SELECT   Max(Cd_RecebivelCartao / 10)
+                                         FROM     RecebivelCartao
+                                                  CROSS JOIN Parametro
+                                         WHERE    Cd_RecebivelCartao % 10 = Parametro.No_BD),1)
+        WHERE    Nm_Atributo = 'Cd_RecebivelCartao'
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao atualziar o sequenciador geral (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 2) Atualiza registros caso data de venda, data de recebimento, ou valor esteja diferente entre Resumo e Recebível
+    BEGIN TRY
+        UPDATE   RecebivelCartao
+        SET      Dt_Venda = ResumoEletronicoCartaoEDI.Dt_CapturaTransacao,
+                 Dt_Vencimento = ResumoEletronicoCartaoEDI.Dt_Credito,
+                 Vl_AReceber = ResumoEletronicoCartaoEDI.Vl_Bruto,
+                 Vl_Desconto = (ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido),
+                 Ic_Atualizar = 1
+        FROM     ResumoEletronicoCartaoEDI
+                 INNER JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                            And ContratoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
+                            And ContratoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
+                 INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                            And RecebivelCartao.Cd_RecebivelCartao = ResumoEletronicoCartaoEDI.Cd_RecebivelCartao
+        WHERE    ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                 And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (1)
+                 And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0
+                 And (ResumoEletronicoCartaoEDI.Dt_CapturaTransacao <> RecebivelCartao.Dt_Venda
+                      Or ResumoEletronicoCartaoEDI.Dt_Credito <> RecebivelCartao.Dt_Vencimento
+                      Or ResumoEletronicoCartaoEDI.Vl_Bruto <> RecebivelCartao.Vl_AReceber
+                      Or (ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido) <> RecebivelCartao.Vl_Desconto)
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao atualizar recebível cartão (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH        
+                
+    -- 3) Excluir recebível sem correspondencia resumo
+    BEGIN TRY
+        DELETE   BaixaRecebivelCartao
+        FROM     RecebivelCartao
+                 INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                            And BaixaRecebivelCartao.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+                 LEFT  JOIN ParcelaFechamentoCartaoBandeira ON ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                            And ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+        WHERE    RecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                 And RecebivelCartao.No_TipoRecebivelCartao = 1
+                 And ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao IS NULL
+        
+        DELETE   RecebivelCartao
+        FROM     RecebivelCartao
+                 LEFT JOIN ResumoEletronicoCartaoEDI As ResumoRecebivel ON ResumoRecebivel.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                           And ResumoRecebivel.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+                 LEFT JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria
+                                And BaixaRecebivelCartao.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao
+                 LEFT JOIN ResumoEletronicoCartaoEDI As ResumoBaixa ON ResumoBaixa.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria
+                           And ResumoBaixa.Cd_BaixaRecebivelCartao = BaixaRecebivelCartao.Cd_BaixaRecebivelCartao
+        WHERE    RecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                 And RecebivelCartao.No_TipoRecebivelCartao = 2
+                 And IsNull(ResumoRecebivel.Ic_Duplicado,0) = 0         
+                 And ResumoRecebivel.Cd_RecebivelCartao IS NULL
+                 And BaixaRecebivelCartao.Cd_RecebivelCartao IS NULL
+                 And ResumoBaixa.Cd_BaixaRecebivelCartao IS NULL
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao excluir recebível cartão (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH        
+        
+    -- 4) Atualizar o Vl_Saldo da tabela RecebivelCartao
+    BEGIN TRY
+       SELECT   Recebivelcartao.Cd_PessoaUsuaria,
+                Recebivelcartao.Cd_RecebivelCartao,
+                Recebivelcartao.Vl_AReceber,
+                Sum(BaixaRecebivelCartao.Vl_Recebido) As Vl_Recebido,
+                Sum(BaixaRecebivelCartao.Vl_Desconto) As Vl_Desconto,
+                Sum(BaixaRecebivelCartao.Vl_JurosAntecipacao) As Vl_JurosAntecipacao,
+                Sum(BaixaRecebivelCartao.Vl_Ajuste) As Vl_Ajuste
+       INTO     #SomaRecebido
+       FROM     Recebivelcartao 
+                INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria
+                           And BaixaRecebivelCartao.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao
+       WHERE    Recebivelcartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                And (Recebivelcartao.Ic_Atualizar <> 0 Or BaixaRecebivelCartao.Ic_Atualizar <> 0)
+       GROUP BY Recebivelcartao.Cd_PessoaUsuaria,
+                Recebivelcartao.Cd_RecebivelCartao,
+                Recebivelcartao.Vl_AReceber
+       
+       UPDATE   RecebivelCartao
+       SET      Vl_Recebido = #SomaRecebido.Vl_Recebido,
+                Vl_Desconto = #SomaRecebido.Vl_Desconto,
+                Vl_JurosAntecipacao = #SomaRecebido.Vl_JurosAntecipacao,
+                Vl_Ajuste = #SomaRecebido.Vl_Ajuste,
+                Vl_Saldo = #SomaRecebido.Vl_AReceber - #SomaRecebido.Vl_Recebido - #SomaRecebido.Vl_Desconto - #SomaRecebido.Vl_JurosAntecipacao - #SomaRecebido.Vl_Ajuste,
+                Ic_Atualizar = 0
+       FROM     #SomaRecebido
+                INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = #SomaRecebido.Cd_PessoaUsuaria
+                           And RecebivelCartao.Cd_RecebivelCartao = #SomaRecebido.Cd_RecebivelCartao
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao associar o resumo eletrônico ao recebível cartão(' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 5) Limpa o campo Ic_Atualizar, esse campo é gravado nos registros novos, tem como objetivo marcar os registros que precisam ser totalizados
+    BEGIN TRY
+       UPDATE   RecebivelCartao
+       SET      Ic_Atualizar = 0
+       WHERE    Ic_Atualizar = 1
+       
+       UPDATE   BaixaRecebivelCartao
+       SET      Ic_Atualizar = 0
+       WHERE    Ic_Atualizar = 1
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao limpar o campo atualizar para os registros em baixa (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    -- 6) Apaga a tabela temporária
+    BEGIN TRY
+        If object_id('tempdb..#NovoRecebivelCartao') is not null
+           DROP TABLE #NovoRecebivelCartao
+           
+        If object_id('tempdb..#SomaRecebido') is not null
+           DROP TABLE #SomaRecebido
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao atualziar o sequenciador geral (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH        
+    
+    COMMIT TRANSACTION
+    SET @Ds_Erro = ''
+    SET @No_Retorno = 0
+    If @Ds_Aviso IS NULL SET @Ds_Aviso = ''
+ GOTO FIM
+ 
+ ERROS:
+    ROLLBACK
+    SET @No_Retorno = 1
+     If @Ds_Aviso IS NULL SET @Ds_Aviso = ''
+ FIM:
+GO
+-- pGerarVendaCartaoEmpresaUsuaria: script 1419 part 1
+-- ============================================================
+-- Author:		Joao Pereira Santos
+-- Create date: 24/07/2019
+-- Description:	Adicionou a EmpresaUsuaria como chave
+--              no TipoRecebimento E BandeiraCartao
+-- ============================================================
+CREATE PROCEDURE [dbo].[pGerarVendaCartaoEmpresaUsuaria]
+    @Cd_PessoaUsuaria As int,
+    @No_Impressora As tinyint,
+    @No_CupomFiscal As int,
+    @Dt_Emissao As date,
+    @No_Retorno as integer OUTPUT,
+    @Ds_Erro as Varchar(300) OUTPUT
+AS  
+BEGIN
+    SET NOCOUNT ON;
+    
+    DECLARE @No_Recebimento As int
+    DECLARE @Cd_BandeiraCartao As int
+    DECLARE @Dt_Vencimento As Date
+    DECLARE @Dt_Fechamento As Date
+    DECLARE @Ic_Fechada As Bit
+    DECLARE @Vl_Recebimento As Money
+    DECLARE @Qt_Parcelas As int
+    
+    DECLARE @No_Parcela As int
+    DECLARE @Vl_DemaisParcelas As Money
+    DECLARE @Vl_PrimeiraParcela as Money
+
+	DECLARE @Cd_VendaCartaoSequenciador As Int
+	DECLARE @Cd_MaiorVendaCartao As Int
+
+	-- Corrige problema no sequenciador geral, estava perdendo o sequenciador
+	SELECT @Cd_VendaCartaoSequenciador = No_Sequencial
+    FROM   SequenciadorGeral
+    WHERE  Nm_Atributo = 'Cd_VendaCartao'
+
+	Select @Cd_MaiorVendaCartao = MAX(Cd_VendaCartao)
+    FROM   VendaCartao
+
+	If @Cd_VendaCartaoSequenciador <= @Cd_MaiorVendaCartao
+	   BEGIN
+	      UPDATE SequenciadorGeral
+		  SET    No_Sequencial = @Cd_MaiorVendaCartao + 1
+		  WHERE  Nm_Atributo = 'Cd_VendaCartao'
+	   END
+
+    BEGIN TRANSACTION
+
+    -- Obtém todos os recebimento que ainda não foi gerado registro na tabela 'VendaCartao'
+    BEGIN TRY
+        DECLARE DbCursorRecebimentoSemVendaCartao CURSOR FOR
+                SELECT   Recebimento.No_Recebimento,
+                         BandeiraCartao.Cd_BandeiraCartao,
+                         Recebimento.Dt_Recebimento + BandeiraCartao.Qt_PrazoRecebimento As Dt_Vencimento,
+                         Recebimento.Dt_Recebimento + BandeiraCartao.Qt_PrazoRecebimento As Dt_Fechamento,
+                         0 As Ic_Fechada,
+                         Recebimento.Vl_Recebimento,
+                         BandeiraCartao.Qt_Parcelas
+                FROM     Recebimento
+                         INNER JOIN RecebimentoCupom ON RecebimentoCupom.Cd_PessoaUsuaria = Recebimento.Cd_PessoaUsuaria
+                                    And RecebimentoCupom.No_Recebimento = Recebimento.No_Recebimento
+                         INNER JOIN CupomFiscal ON CupomFiscal.Cd_PessoaUsuaria = RecebimentoCupom.Cd_PessoaUsuaria
+                                    And CupomFiscal.No_Impressora = RecebimentoCupom.No_Impressora
+                                    And CupomFiscal.No_CupomFiscal = RecebimentoCupom.No_CupomFiscal
+                                    And CupomFiscal.Dt_Emissao = RecebimentoCupom.Dt_Emissao
+                         INNER JOIN TipoRecebimento On TipoRecebimento.Cd_PessoaUsuaria = Recebimento.Cd_PessoaUsuaria
+						                           And TipoRecebimento.Cd_TipoRecebimento = Recebimento.Cd_TipoRecebimento
+                         INNER JOIN BandeiraCartao On BandeiraCartao.Cd_PessoaUsuaria = TipoRecebimento.Cd_PessoaUsuaria
+						                          And BandeiraCartao.Cd_BandeiraCartao = TipoRecebimento.Cd_BandeiraCartao
+                         LEFT  JOIN VendaCartao ON VendaCartao.Cd_PessoaUsuaria = Recebimento.Cd_PessoaUsuaria
+                                    And VendaCartao.No_Recebimento = Recebimento.No_Recebimento
+                WHERE    RecebimentoCupom.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                      And CupomFiscal.No_Impressora = @No_Impressora
+                      And CupomFiscal.No_CupomFiscal = @No_CupomFiscal
+                      And CupomFiscal.Dt_Emissao = @Dt_Emissao
+                         And VendaCartao.No_Recebimento Is Null
+                         And Recebimento.Vl_Recebimento > 0
+                         And CupomFiscal.Ic_CupomConcluido <> 0
+                ORDER BY RecebimentoCupom.Dt_Emissao Desc
+                OPEN DbCursorRecebimentoSemVendaCartao
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao obter os os recebimentos sem venda cartão (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    FETCH NEXT FROM DbCursorRecebimentoSemVendaCartao INTO @No_Recebimento, @Cd_BandeiraCartao, @Dt_Vencimento, @Dt_Fechamento, @Ic_Fechada, @Vl_Recebimento, @Qt_Parcelas
+       WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
+       BEGIN
+             BEGIN TRY
+                
+                SET @No_Parcela = 1
+                SET @Vl_DemaisParcelas = Round(@Vl_Recebimento / @Qt_Parcelas,2,1)
+                SET @Vl_PrimeiraParcela = @Vl_Recebimento - (@Vl_DemaisParcelas * (@Qt_Parcelas - 1))
+                
+                WHILE @No_Parcela <= @Qt_Parcelas
+                BEGIN
+                    
+                    --Se for a primeira parcela
+                    If @No_Parcela = 1
+                    BEGIN
+                       INSERT INTO VendaCartao
+                                  (No_Recebimento
+                                  ,Cd_PessoaUsuaria
+                                  ,Cd_BandeiraCartao
+                                  ,Cd_VendaCartao
+                                  ,Dt_Vencimento
+                                  ,Dt_Fechamento
+                                  ,Ic_Fechada
+                                  ,Vl_VendaCartao
+                                  ,No_Parcela)
+                            VALUES
+                                  (@No_Recebimento
+                                  ,@Cd_PessoaUsuaria
+                                  ,@Cd_BandeiraCartao
+                                  ,(SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Cd_VendaCartao')
+                                  ,@Dt_Vencimento
+                                  ,@Dt_Fechamento
+                                  ,@Ic_Fechada
+                                  ,@Vl_PrimeiraParcela
+                                  ,@No_Parcela)
+                    END
+                    Else
+                    BEGIN
+                       INSERT INTO VendaCartao
+                                  (No_Recebimento
+                                  ,Cd_PessoaUsuaria
+                                  ,Cd_BandeiraCartao
+                                  ,Cd_VendaCartao
+                                  ,Dt_Vencimento
+                                  ,Dt_Fechamento
+                                  ,Ic_Fechada
+                                  ,Vl_VendaCartao
+                                  ,No_Parcela)
+                            VALUES
+                                  (@No_Recebimento
+                                  ,@Cd_PessoaUsuaria
+                                  ,@Cd_BandeiraCartao
+                                  ,(SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Cd_VendaCartao')
+                                  ,@Dt_Vencimento
+                                  ,@Dt_Fechamento
+                                  ,@Ic_Fechada
+                                  ,@Vl_DemaisParcelas
+                                  ,@No_Parcela)
+                    END
+                    
+                    --Incrementa o sequenciador
+                    Update   SequenciadorGeral
+                    SET      No_Sequencial = (SELECT IsNull(MAX(Cd_VendaCartao),0) + 1 FROM VendaCartao)
+                    WHERE    Nm_Atributo = 'Cd_VendaCartao'
+                    
+                    --Incrementa a vária que conta as parcelas
+                    SET @No_Parcela = @No_Parcela + 1
+                    SET @Dt_Vencimento = DATEADD(Day,30,@Dt_Vencimento)
+                    SET @Dt_Fechamento = DATEADD(Day,30,@Dt_Fechamento)
+                END
+             END TRY
+             BEGIN CATCH
+                 SET @Ds_Erro = 'Erro na geração da venda cartão (' + ERROR_MESSAGE() + ')'
+                 GOTO Erros
+             END CATCH
+          FETCH NEXT FROM DbCursorRecebimentoSemVendaCartao INTO @No_Recebimento, @Cd_BandeiraCartao, @Dt_Vencimento, @Dt_Fechamento, @Ic_Fechada, @Vl_Recebimento, @Qt_Parcelas
+       END      
+    
+    COMMIT TRANSACTION
+    SET @Ds_Erro = ''
+    SET @No_Retorno = 0
+ GOTO FIM
+ 
+ ERROS:
+    ROLLBACK
+    SET @No_Retorno = 1
+    
+ FIM:
+    --Fecha o cursor
+    BEGIN TRY
+        CLOSE DbCursorRecebimentoSemVendaCartao 
+    END TRY
+    BEGIN CATCH
+        --Se der errado, não tem tratamento do erro
+    END CATCH
+    
+    --Desaloca o cursor
+    BEGIN TRY
+        DEALLOCATE DbCursorRecebimentoSemVendaCartao
+    END TRY
+    BEGIN CATCH
+        --Se der errado, não tem tratamento do erro
+    END CATCH
+    
+END
+GO
+-- pGerarVendaCartaoNotaSaidaEmpresaUsuaria: script 1457 part 5
+-- ============================================================
+-- Author:		Marcos Oliveira
+-- Create date: 19/09/2019
+-- Description:	Adicionou a EmpresaUsuaria como chave
+--              no TipoRecebimento E BandeiraCartao
+-- ============================================================
+CREATE PROCEDURE pGerarVendaCartaoNotaSaidaEmpresaUsuaria
+    @Cd_PessoaUsuaria As int,
+    @Cd_TipoNF As tinyint,
+    @No_Nota As int,
+    @No_Retorno as integer OUTPUT,
+    @Ds_Erro as Varchar(300) OUTPUT
+AS  
+BEGIN
+    SET NOCOUNT ON;
+    
+    DECLARE @No_Recebimento As int
+    DECLARE @Cd_BandeiraCartao As int
+    DECLARE @Dt_Vencimento As Date
+    DECLARE @Dt_Fechamento As Date
+    DECLARE @Ic_Fechada As Bit
+    DECLARE @Vl_Recebimento As Money
+    DECLARE @Qt_Parcelas As int
+    
+    DECLARE @No_Parcela As int
+    DECLARE @Vl_DemaisParcelas As Money
+    DECLARE @Vl_PrimeiraParcela as Money
+
+	DECLARE @Cd_VendaCartaoSequenciador As Int
+	DECLARE @Cd_MaiorVendaCartao As Int
+
+	-- Corrige problema no sequenciador geral, estava perdendo o sequenciador
+	SELECT @Cd_VendaCartaoSequenciador = No_Sequencial
+    FROM   SequenciadorGeral
+    WHERE  Nm_Atributo = 'Cd_VendaCartao'
+
+	Select @Cd_MaiorVendaCartao = MAX(Cd_VendaCartao)
+    FROM   VendaCartao
+
+	If @Cd_VendaCartaoSequenciador <= @Cd_MaiorVendaCartao
+	   BEGIN
+	      UPDATE SequenciadorGeral
+		  SET    No_Sequencial = @Cd_MaiorVendaCartao + 1
+		  WHERE  Nm_Atributo = 'Cd_VendaCartao'
+	   END
+
+    BEGIN TRANSACTION
+
+    -- Obtém todos os recebimento que ainda não foi gerado registro na tabela 'VendaCartao'
+    BEGIN TRY
+        DECLARE DbCursorRecebimentoSemVendaCartao CURSOR FOR
+                SELECT   Recebimento.No_Recebimento,
+                         BandeiraCartao.Cd_BandeiraCartao,
+                         Recebimento.Dt_Recebimento + BandeiraCartao.Qt_PrazoRecebimento As Dt_Vencimento,
+                         Recebimento.Dt_Recebimento + BandeiraCartao.Qt_PrazoRecebimento As Dt_Fechamento,
+                         0 As Ic_Fechada,
+                         Recebimento.Vl_Recebimento,
+                         BandeiraCartao.Qt_Parcelas
+                FROM     Recebimento
+                         INNER JOIN RecebimentoNotaSaida ON RecebimentoNotaSaida.Cd_PessoaUsuaria = Recebimento.Cd_PessoaUsuaria
+                                    And RecebimentoNotaSaida.No_Recebimento = Recebimento.No_Recebimento
+                         INNER JOIN NotaSaida ON NotaSaida.Cd_PessoaUsuaria = RecebimentoNotaSaida.Cd_PessoaUsuaria
+                                    And NotaSaida.Cd_TipoNF  = RecebimentoNotaSaida.Cd_TipoNF 
+                                    And NotaSaida.No_Nota  = RecebimentoNotaSaida.No_Nota 
+                         INNER JOIN TipoRecebimento On TipoRecebimento.Cd_PessoaUsuaria = Recebimento.Cd_PessoaUsuaria
+						                           And TipoRecebimento.Cd_TipoRecebimento = Recebimento.Cd_TipoRecebimento
+                         INNER JOIN BandeiraCartao On BandeiraCartao.Cd_PessoaUsuaria = TipoRecebimento.Cd_PessoaUsuaria
+						                          And BandeiraCartao.Cd_BandeiraCartao = TipoRecebimento.Cd_BandeiraCartao
+                         LEFT  JOIN VendaCartao ON VendaCartao.Cd_PessoaUsuaria = Recebimento.Cd_PessoaUsuaria
+                                    And VendaCartao.No_Recebimento = Recebimento.No_Recebimento
+                WHERE    RecebimentoNotaSaida.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                      And NotaSaida.Cd_TipoNF = @Cd_TipoNF
+                      And NotaSaida.No_Nota = @No_Nota
+                      And VendaCartao.No_Recebimento Is Null
+                      And Recebimento.Vl_Recebimento > 0
+                      And NotaSaida.No_StatusNFe In (0,1,4)
+                ORDER BY NotaSaida.Dt_Emissao Desc
+                OPEN DbCursorRecebimentoSemVendaCartao
+    END TRY
+    BEGIN CATCH
+        SET @Ds_Erro = 'Erro ao obter os os recebimentos sem venda cartão (' + ERROR_MESSAGE() + ')'
+        GOTO Erros
+    END CATCH
+    
+    FETCH NEXT FROM DbCursorRecebimentoSemVendaCartao INTO @No_Recebimento, @Cd_BandeiraCartao, @Dt_Vencimento, @Dt_Fechamento, @Ic_Fechada, @Vl_Recebimento, @Qt_Parcelas
+       WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
+       BEGIN
+             BEGIN TRY
+                
+                SET @No_Parcela = 1
+                SET @Vl_DemaisParcelas = Round(@Vl_Recebimento / @Qt_Parcelas,2,1)
+                SET @Vl_PrimeiraParcela = @Vl_Recebimento - (@Vl_DemaisParcelas * (@Qt_Parcelas - 1))
+                
+                WHILE @No_Parcela <= @Qt_Parcelas
+                BEGIN
+                    
+                    --Se for a primeira parcela
+                    If @No_Parcela = 1
+                    BEGIN
+                       INSERT INTO VendaCartao
+                                  (No_Recebimento
+                                  ,Cd_PessoaUsuaria
+                                  ,Cd_BandeiraCartao
+                                  ,Cd_VendaCartao
+                                  ,Dt_Vencimento
+                                  ,Dt_Fechamento
+                                  ,Ic_Fechada
+                                  ,Vl_VendaCartao
+                                  ,No_Parcela)
+                            VALUES
+                                  (@No_Recebimento
+                                  ,@Cd_PessoaUsuaria
+                                  ,@Cd_BandeiraCartao
+                                  ,(SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Cd_VendaCartao')
+                                  ,@Dt_Vencimento
+                                  ,@Dt_Fechamento
+                                  ,@Ic_Fechada
+                                  ,@Vl_PrimeiraParcela
+                                  ,@No_Parcela)
+                    END
+                    Else
+                    BEGIN
+                       INSERT INTO VendaCartao
+                                  (No_Recebimento
+                                  ,Cd_PessoaUsuaria
+                                  ,Cd_BandeiraCartao
+                                  ,Cd_VendaCartao
+                                  ,Dt_Vencimento
+                                  ,Dt_Fechamento
+                                  ,Ic_Fechada
+                                  ,Vl_VendaCartao
+                                  ,No_Parcela)
+                            VALUES
+                                  (@No_Recebimento
+                                  ,@Cd_PessoaUsuaria
+                                  ,@Cd_BandeiraCartao
+                                  ,(SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Cd_VendaCartao')
+                                  ,@Dt_Vencimento
+                                  ,@Dt_Fechamento
+                                  ,@Ic_Fechada
+                                  ,@Vl_DemaisParcelas
+                                  ,@No_Parcela)
+                    END
+                    
+                    --Incrementa o sequenciador
+                    Update   SequenciadorGeral
+                    SET      No_Sequencial = (SELECT IsNull(MAX(Cd_VendaCartao),0) + 1 FROM VendaCartao)
+                    WHERE    Nm_Atributo = 'Cd_VendaCartao'
+                    
+                    --Incrementa a vária que conta as parcelas
+                    SET @No_Parcela = @No_Parcela + 1
+                    SET @Dt_Vencimento = DATEADD(Day,30,@Dt_Vencimento)
+                    SET @Dt_Fechamento = DATEADD(Day,30,@Dt_Fechamento)
+                END
+             END TRY
+             BEGIN CATCH
+                 SET @Ds_Erro = 'Erro na geração da venda cartão (' + ERROR_MESSAGE() + ')'
+                 GOTO Erros
+             END CATCH
+          FETCH NEXT FROM DbCursorRecebimentoSemVendaCartao INTO @No_Recebimento, @Cd_BandeiraCartao, @Dt_Vencimento, @Dt_Fechamento, @Ic_Fechada, @Vl_Recebimento, @Qt_Parcelas
+       END      
+    
+    COMMIT TRANSACTION
+    SET @Ds_Erro = ''
+    SET @No_Retorno = 0
+ GOTO FIM
+ 
+ ERROS:
+    ROLLBACK
+    SET @No_Retorno = 1
+    
+ FIM:
+    --Fecha o cursor
+    BEGIN TRY
+        CLOSE DbCursorRecebimentoSemVendaCartao 
+    END TRY
+    BEGIN CATCH
+        --Se der errado, não tem tratamento do erro
+    END CATCH
+    
+    --Desaloca o cursor
+    BEGIN TRY
+        DEALLOCATE DbCursorRecebimentoSemVendaCartao
+    END TRY
+    BEGIN CATCH
+        --Se der errado, não tem tratamento do erro
+    END CATCH
+    
+END
+GO
+-- pConBan_AtualizaSaldo: no upgrade script holds its text; written from its callers (ConBanDALSqlServer._AtualizaSaldoConBan,
+-- ExtratoEletronicoCartaoEDI_Processar): from @Dt_BaseAtualizacaoSaldo on (all of them when it is NULL), each entry of the
+-- account gets as Vl_Saldo the balance after it, in the order of the account's statement (Dt_LanPrevisto, then number),
+-- starting from the balance of the last entry before that date. @No_Retorno 0 and @Ds_Erro '' on success, 1 and the
+-- message on failure.
+CREATE PROCEDURE pConBan_AtualizaSaldo
+   @Cd_PessoaUsuaria As integer,
+   @Cd_Banco As smallint,
+   @Cd_Agencia As smallint,
+   @Cd_Conta As integer,
+   @Dt_BaseAtualizacaoSaldo As Date,
+   @No_Retorno as integer OUTPUT,
+   @Ds_Erro as Varchar(300) OUTPUT
+AS
+   DECLARE @No_LanCcBancaria integer
+   DECLARE @Vl_Lancamento decimal(18,4)
+   DECLARE @Vl_Saldo decimal(18,4)
+
+   BEGIN TRY
+      SET @Vl_Saldo = IsNull((SELECT   TOP 1 Vl_Saldo
+                              FROM     LanCcBancaria
+                              WHERE    Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                       And Cd_Banco = @Cd_Banco
+                                       And Cd_Agencia = @Cd_Agencia
+                                       And Cd_Conta = @Cd_Conta
+                                       And Dt_LanPrevisto < @Dt_BaseAtualizacaoSaldo
+                              ORDER BY Dt_LanPrevisto Desc, No_LanCcBancaria Desc),0)
+
+      DECLARE DbCursorSaldo CURSOR FOR
+              SELECT   No_LanCcBancaria,
+                       IsNull(Vl_Lancamento,0)
+              FROM     LanCcBancaria
+              WHERE    Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                       And Cd_Banco = @Cd_Banco
+                       And Cd_Agencia = @Cd_Agencia
+                       And Cd_Conta = @Cd_Conta
+                       And (Dt_LanPrevisto >= @Dt_BaseAtualizacaoSaldo Or @Dt_BaseAtualizacaoSaldo IS NULL)
+              ORDER BY Dt_LanPrevisto, No_LanCcBancaria
+      OPEN DbCursorSaldo
+
+      FETCH NEXT FROM DbCursorSaldo INTO @No_LanCcBancaria, @Vl_Lancamento
+      WHILE @@FETCH_STATUS = 0
+          BEGIN
+              SET @Vl_Saldo = @Vl_Saldo + @Vl_Lancamento
+
+              UPDATE LanCcBancaria
+              SET    Vl_Saldo = @Vl_Saldo,
+                     Ic_Sincronizado = 0
+              WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                     And No_LanCcBancaria = @No_LanCcBancaria
+                     And IsNull(Vl_Saldo,0) <> @Vl_Saldo
+
+              FETCH NEXT FROM DbCursorSaldo INTO @No_LanCcBancaria, @Vl_Lancamento
+          END
+      CLOSE DbCursorSaldo
+      DEALLOCATE DbCursorSaldo
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao atualizar o saldo da conta bancária (' + ERROR_MESSAGE() + ')'
+      SET @No_Retorno = 1
+      RETURN
+   END CATCH
+
+   SET @Ds_Erro = ''
+   SET @No_Retorno = 0
+GO

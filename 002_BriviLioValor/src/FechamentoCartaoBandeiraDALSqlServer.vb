@@ -395,7 +395,7 @@ Private Function _baixaRecebivelCartaoAtualizarDeParcelaFechamentoCartaoBandeira
 Private Function _baixaRecebivelCartaoAtualizarDeResumoEletronicoCartaoEDI(ByRef BDados As BancoDeDados, ByVal CdPessoaUsuaria As Integer, ByRef DsAviso As String) As Boolean Implements IFechamentoCartaoBandeiraDAL._baixaRecebivelCartaoAtualizarDeResumoEletronicoCartaoEDI
     
         ' Same parameters, warning handling and return-code rule as the procedure calls above.
-        Dim comando As New SqlCommand("BaixaRecebivelCartao_AtualizarDeParcelaFechamentoCartaoBandeira", BDados.Conexao)
+        Dim comando As New SqlCommand("BaixaRecebivelCartao_AtualizarDeResumoEletronicoCartaoEDI", BDados.Conexao)
 
         With comando
             .CommandType = CommandType.StoredProcedure

@@ -4457,7 +4457,7 @@ CREATE TABLE LogSiTefConvencional (
 );
 
 CREATE TABLE LogSitefPos (
-    BANDEIRA varchar(5) NULL,
+    BANDEIRA varchar(30) NULL, -- the brand name the web app writes (HomeController ObterBandeira, up to 29 characters)
     Cd_PessoaUsuaria int NOT NULL,
     COD_AUTORIZACAO varchar(15) NULL,
     COD_CLIENTE varchar(20) NULL,
@@ -4481,7 +4481,7 @@ CREATE TABLE LogSitefPos (
     NSU_SITEF_RECARGA varchar(6) NULL,
     NUM_PARC int NULL,
     PAN_CARTAO_MASCARADO varchar(25) NULL,
-    REDE_AUT varchar(5) NULL,
+    REDE_AUT varchar(20) NULL, -- the network name the web app writes (HomeController ObterRedeAutorizadora, up to 18)
     REENVIO int NULL,
     SUB_NOME_FANTASIA varchar(22) NULL,
     TERMINAL varchar(8) NULL,

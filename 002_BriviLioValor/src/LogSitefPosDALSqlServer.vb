@@ -1063,9 +1063,9 @@ Public Class LogSitefPosDALSqlServer
         Dim cmd As New SqlCommand(SQLString, DirectCast(conexao, SqlConnection))
 
         ' A VarChar Size caps what SqlParameter sends, and longer values are cut without error.
-        ' For example, a 7-character BANDEIRA "ABCDEFG" is sent as "ABCDE", and a 10-character
-        ' TERMINAL keeps only its first 8.
-        cmd.Parameters.Add("@BANDEIRA", SqlDbType.VarChar, 5, "BANDEIRA")
+        ' For example, a 10-character TERMINAL keeps only its first 8. BANDEIRA and REDE_AUT hold
+        ' the brand and network names the web app writes (up to 29 and 18 characters).
+        cmd.Parameters.Add("@BANDEIRA", SqlDbType.VarChar, 30, "BANDEIRA")
         cmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
         cmd.Parameters.Add("@COD_AUTORIZACAO", SqlDbType.VarChar, 15, "COD_AUTORIZACAO")
         cmd.Parameters.Add("@COD_CLIENTE", SqlDbType.VarChar, 20, "COD_CLIENTE")
@@ -1090,7 +1090,7 @@ Public Class LogSitefPosDALSqlServer
         cmd.Parameters.Add("@NSU_SITEF_RECARGA", SqlDbType.VarChar, 6, "NSU_SITEF_RECARGA")
         cmd.Parameters.Add("@NUM_PARC", SqlDbType.Int, 10, "NUM_PARC")
         cmd.Parameters.Add("@PAN_CARTAO_MASCARADO", SqlDbType.VarChar, 25, "PAN_CARTAO_MASCARADO")
-        cmd.Parameters.Add("@REDE_AUT", SqlDbType.VarChar, 5, "REDE_AUT")
+        cmd.Parameters.Add("@REDE_AUT", SqlDbType.VarChar, 20, "REDE_AUT")
         cmd.Parameters.Add("@REENVIO", SqlDbType.Int, 10, "REENVIO")
         cmd.Parameters.Add("@SUB_NOME_FANTASIA", SqlDbType.VarChar, 22, "SUB_NOME_FANTASIA")
         cmd.Parameters.Add("@TERMINAL", SqlDbType.VarChar, 8, "TERMINAL")
@@ -1112,7 +1112,7 @@ Public Class LogSitefPosDALSqlServer
 
         Dim cmd As New SqlCommand(SQLString, DirectCast(conexao, SqlConnection))
 
-        cmd.Parameters.Add("@BANDEIRA", SqlDbType.VarChar, 5, "BANDEIRA")
+        cmd.Parameters.Add("@BANDEIRA", SqlDbType.VarChar, 30, "BANDEIRA")
         cmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
         cmd.Parameters.Add("@COD_AUTORIZACAO", SqlDbType.VarChar, 15, "COD_AUTORIZACAO")
         cmd.Parameters.Add("@COD_CLIENTE", SqlDbType.VarChar, 20, "COD_CLIENTE")
@@ -1136,7 +1136,7 @@ Public Class LogSitefPosDALSqlServer
         cmd.Parameters.Add("@NSU_SITEF_RECARGA", SqlDbType.VarChar, 6, "NSU_SITEF_RECARGA")
         cmd.Parameters.Add("@NUM_PARC", SqlDbType.Int, 10, "NUM_PARC")
         cmd.Parameters.Add("@PAN_CARTAO_MASCARADO", SqlDbType.VarChar, 25, "PAN_CARTAO_MASCARADO")
-        cmd.Parameters.Add("@REDE_AUT", SqlDbType.VarChar, 5, "REDE_AUT")
+        cmd.Parameters.Add("@REDE_AUT", SqlDbType.VarChar, 20, "REDE_AUT")
         cmd.Parameters.Add("@REENVIO", SqlDbType.Int, 10, "REENVIO")
         cmd.Parameters.Add("@SUB_NOME_FANTASIA", SqlDbType.VarChar, 22, "SUB_NOME_FANTASIA")
         cmd.Parameters.Add("@TERMINAL", SqlDbType.VarChar, 8, "TERMINAL")

@@ -36,10 +36,9 @@ INSERT INTO Abastecimento (Cd_Abastecimento, Cd_PessoaUsuaria, Cd_Bico, Cd_Caixa
 INSERT INTO Abastecimento (Cd_Abastecimento, Cd_PessoaUsuaria, Cd_Bico, Cd_Caixa, Cd_Produto, Cd_FuncionarioAbasteceu, No_Bomba, No_Mangueira, Qt_Litros, Vl_Preco, Vl_Total, Dt_Termino, Ic_Baixado, Ic_Afericao, Ic_MarcadoPOS, Tp_OrigemRegistro)
   VALUES (103, 1, 1, 1, 1, 10, 1, 1, 5, 5.50, 27.50, GETDATE(), 0, 0, 0, 1);
 
--- 5 cash, 20 card (Sitef: the generic TEF type, authorisation mode 5); 197 (Sitef, the pre-receipt the terminal opens before it
--- is paid) and 198 (Beblue cashback) come with the first rows (DadosIniciais.sql), as the upgrade scripts insert them.
+-- 5 cash; 197 (SITEF: the card type, also the pre-receipt the terminal opens before it is paid) and 198 (Beblue cashback)
+-- come with the first rows (DadosIniciais.sql), as the upgrade scripts insert them.
 INSERT INTO TipoRecebimento (Cd_PessoaUsuaria, Cd_GrupoTipoRecebimento, Cd_TipoRecebimento, Nm_TipoRecebimento, Ic_AceitoPOS, Fl_AceitarValorPositivo, Fl_AceitarDataAtual, Fl_PermitidoTroco) VALUES (1, 9, 5, 'DINHEIRO', 1, 1, 1, 1);
-INSERT INTO TipoRecebimento (Cd_PessoaUsuaria, Cd_GrupoTipoRecebimento, Cd_TipoRecebimento, Nm_TipoRecebimento, Ic_AceitoPOS, Fl_AceitarValorPositivo, Fl_AceitarDataAtual, Ic_eGeradoDeTefOuTecban, Cd_ModoAutorizacaoRecebimento) VALUES (1, 2, 20, 'SITEF', 1, 1, 1, 1, 5);
 
 -- Program 2: program 1 is the POSTOAKI one the 1655 upgrade script adds (first rows).
 INSERT INTO ProgramaFidelidadeAdministradora (Cd_PessoaUsuaria, Cd_ProgramaFidelidadeAdministradora, Nm_ProgramaFidelidadeAdministradora, Ds_Url, Ds_ChaveLoja, Cd_TipoRecebimento, Ic_UtilizaAcumulo, Ic_UtilizaResgateComoRecebimento, Qt_AcumuloPermitidoPorDia, Qt_AcumuloPermitidoPorMes, Qt_MaximaDeItemPermitido)

@@ -77,7 +77,8 @@ Public Class TerminalPosSitefTestes
         ' The TEF transaction is confirmed at the PDV (11) with the card's data, and its receipt is the card's.
         Assert.Equal(11, CInt(App.Consultar("SELECT No_AndamentoTransacaoTEF FROM TransacaoTEF WHERE No_TransacaoTEF = " & NoTransacaoTEF)))
         Assert.Equal("VISA CREDIT", CStr(App.Consultar("SELECT Nm_Bandeira FROM TransacaoTEF WHERE No_TransacaoTEF = " & NoTransacaoTEF)))
-        Assert.Equal(110D, CDec(App.Consultar("SELECT r.Vl_Recebimento FROM Recebimento r JOIN TransacaoTEF t ON t.No_Recebimento = r.No_Recebimento WHERE t.No_TransacaoTEF = " & NoTransacaoTEF & " AND r.Cd_TipoRecebimento = 20")))
+        Assert.Equal("Redecard VISA CREDIT", CStr(App.Consultar("SELECT REDE_AUT + ' ' + BANDEIRA FROM LogSitefPos WHERE No_TransacaoTEF = " & NoTransacaoTEF)))
+        Assert.Equal(110D, CDec(App.Consultar("SELECT r.Vl_Recebimento FROM Recebimento r JOIN TransacaoTEF t ON t.No_Recebimento = r.No_Recebimento WHERE t.No_TransacaoTEF = " & NoTransacaoTEF & " AND r.Cd_TipoRecebimento = 197")))
         ' The Sitef data is kept in the terminals' folder, moved to ProcessamentoConcluido once recorded.
         Assert.Contains("NSU_HOST =987654321", IO.File.ReadAllText(IO.Path.Combine(App.PastaTerminais, "POS", "ProcessamentoConcluido", NoTransacaoTEF & ".txt")))
     End Sub

@@ -34,7 +34,7 @@ for (int i = 0; i < args.Length; i++)
 dbPath = Path.GetFullPath(dbPath);
 Directory.CreateDirectory(Path.GetDirectoryName(dbPath)!);
 if (fresh)
-    foreach (var f in new[] { dbPath, dbPath + "-wal", dbPath + "-shm" })
+    foreach (var f in new[] { dbPath, dbPath + "-wal", dbPath + "-shm" }.Concat(Session.CatalogFiles(dbPath)))
         if (File.Exists(f)) File.Delete(f);
 using (var c = new SqliteConnection("Data Source=" + dbPath))
 {

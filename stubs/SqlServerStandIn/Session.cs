@@ -21,8 +21,8 @@ public partial class Session : IDisposable
     public static bool Verbose;
 
     public readonly int Spid = Interlocked.Increment(ref nextSpid);
-    public readonly SqliteConnection Conn;
-    readonly sqlite3 db;
+    public SqliteConnection Conn;
+    sqlite3 db;
     public TokenWriter Out = new();
     public string Database;
     readonly string loginDatabase;
@@ -46,7 +46,7 @@ public partial class Session : IDisposable
     public Session(string path, string database)
     {
         Database = loginDatabase = string.IsNullOrEmpty(database) ? "master" : database;
-        Conn = new SqliteConnection(new SqliteConnectionStringBuilder { DataSource = path, Pooling = false }.ToString());
+        Conn = new SqliteConnection(new SqliteConnectionStringBuilder { DataSource = FileOf(path, Database), Pooling = false }.ToString());
         Conn.Open();
         db = Conn.Handle;
         Functions.Register(Conn);
@@ -352,7 +352,7 @@ public partial class Session : IDisposable
         SchemaChanged();
         vars = new(StringComparer.OrdinalIgnoreCase);
         noCount = false;
-        Database = loginDatabase;
+        UseCatalog(Database = loginDatabase);
     }
 
     // ---------------- transactions ----------------
@@ -460,6 +460,7 @@ public partial class Session : IDisposable
             case BreakStatement: throw new BreakSignal();
             case ContinueStatement: throw new ContinueSignal();
             case DeclareCursorStatement or CursorStatement or GoToStatement or LabelStatement: ExecCursorOrGoto(st); break;
+            case CreateDatabaseStatement cd: CreateCatalog(cd.DatabaseName.Value); break;
             case BeginEndBlockStatement be: ExecList(be.StatementList.Statements); break;
             case TryCatchStatement tc:
                 try { ExecList(tc.TryStatements.Statements); }
@@ -502,6 +503,7 @@ public partial class Session : IDisposable
                 or SetRowCountStatement or SetStatisticsStatement or SetOffsetsStatement or WaitForStatement:
                 break;
             case UseStatement use:
+                UseCatalog(use.DatabaseName.Value);
                 Out.EnvChange(1, use.DatabaseName.Value, Database);
                 Database = use.DatabaseName.Value;
                 break;

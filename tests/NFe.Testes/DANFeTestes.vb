@@ -40,7 +40,7 @@ Public Class DANFeTestes
     ''' <summary>
     ''' 1000 L of diesel at 5.40 to a company in homologation.
     ''' </summary>
-    Private Shared Function NovaNFe() As NFCapa
+    Friend Shared Function NovaNFe() As NFCapa
         Dim NF As New NFCapa With {
             .UF = 31, .Sequencial = 87654321, .NaturezaOpercao = "VENDA DE COMBUSTIVEL", .Modelo = "55", .Serie = 1, .NumeroNF = 320,
             .cMunFG = "3106200", .DataEmissao = Now, .TipoOperacao = TNFeInfNFeIdeTpNF._1__Saida,

@@ -357,9 +357,9 @@ Partial Public Class FabricaDeDados
   End Function
 
   ''' <summary>
-  ''' Maps a module to its database helper. ValorPosSitef, ValorGerencial5, ValorPDV5 and
-  ''' ValorGAB5 have no case and give Nothing. Their helpers, where they exist, are reached
-  ''' through their own properties.
+  ''' Maps a module to its database helper. Every other module (ValorPosSitef, ValorGerencial5,
+  ''' ValorPDV5, ValorGAB5 and the screens of the suite's programs) gets a new helper on the
+  ''' connection ObterConexao gives it.
   ''' </summary>
   Public Shared Function ObterBancoDeDados(ByRef NoModuloSistema As Enumerador.ModuloSistema) As BancoDeDados
     Select Case NoModuloSistema
@@ -383,8 +383,9 @@ Partial Public Class FabricaDeDados
         Return BancoDeDadosSatServico
       Case Enumerador.ModuloSistema.SatDispositivoMovel
         Return BancoDeDadosSatDispositivoMovel
+      Case Else
+        Return New BancoDeDados(NoModuloSistema)
     End Select
-    Return Nothing
   End Function
 
 

@@ -632,9 +632,9 @@ Public Class AutomacaoFusion
 
                     .QtTempoSegundos = 0
 
-                    ' CDec parses with the current culture. Swapping "." for "," relies on a
-                    ' culture whose decimal separator is a comma. Under a dot culture, "12.34"
-                    ' would become "12,34" and parse as 1234.
+                    ' CDec parses with the current culture, pt-BR as the program runs (001's
+                    ' Web.config), whose decimal separator is the comma "." is swapped for:
+                    ' "12.34" becomes "12,34", read as 12.34.
                     .VlTotal = CDec(Venda.GetAmount().Replace(".", ","))
 
                     .VlPreco = CDec(Venda.GetPPU().Replace(".", ","))

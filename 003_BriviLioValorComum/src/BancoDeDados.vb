@@ -41,6 +41,22 @@ Public Class BancoDeDados
             If Conexao.State <> ConnectionState.Open Then
                 Conexao.Open()
                 _aberturas(Conexao) = 1
+                If Transactions.Transaction.Current IsNot Nothing Then
+                    ' Under Mono a connection still open when its TransactionScope ends stays bound to
+                    ' the ended transaction and refuses every later command, so it is opened again
+                    ' outside it (as .NET unbinds it), for the sessions that go on using it.
+                    Dim ConexaoAlistada As DbConnection = Conexao
+                    AddHandler Transactions.Transaction.Current.TransactionCompleted,
+                        Sub()
+                            SyncLock _aberturas
+                                If Not _aberturas.ContainsKey(ConexaoAlistada) Then Return
+                                ConexaoAlistada.Close()
+                                Using New Transactions.TransactionScope(Transactions.TransactionScopeOption.Suppress)
+                                    ConexaoAlistada.Open()
+                                End Using
+                            End SyncLock
+                        End Sub
+                End If
             ElseIf _aberturas.ContainsKey(Conexao) Then
                 _aberturas(Conexao) += 1
             End If

@@ -4,7 +4,8 @@
 // inputs, separated by tabs - and reads one line back: its outputs, separated by tabs, the first being
 // the call's result. Whatever plays the controller (a test, a device bridge) answers; nothing is made
 // up here. For GetSale the reply fields are: sale id, date (yyyyMMdd), time (HHmmss), amount, unit
-// price, volume, initial volume, pump, hose, payment info.
+// price, volume, initial volume, pump, hose, payment info. Without that setting the port is taken from
+// the environment variable FUSIONCLASS_PORTA (a test playing the controller on a free port).
 using System;
 using System.Configuration;
 using System.IO;
@@ -25,6 +26,7 @@ namespace FusionClass
             try
             {
                 var porta = ConfigurationManager.AppSettings["FusionClass.Porta"];
+                if (string.IsNullOrEmpty(porta)) porta = Environment.GetEnvironmentVariable("FUSIONCLASS_PORTA");
                 _conexao = new TcpClient();
                 _conexao.ReceiveTimeout = 10000;
                 _conexao.Connect(ip, string.IsNullOrEmpty(porta) ? 3011 : int.Parse(porta));

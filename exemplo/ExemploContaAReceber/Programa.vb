@@ -9,8 +9,8 @@ Imports BriviLio.Valor.Comum.Seguranca
 ''' <summary>
 ''' Exemplo de um programa da suíte que usa a biblioteca (002 a 004): faz o que o programa faz ao
 ''' iniciar e grava uma conta a receber com ContaAReceberBP, que lista de volta. O banco é o SQL
-''' Server de 127.0.0.1 na porta dada no primeiro argumento (no README, o substituto de
-''' stubs/SqlServerStandIn carregado com Dados.sql).
+''' Server de 127.0.0.1 na porta dada no primeiro argumento (o substituto de stubs/SqlServerStandIn
+''' carregado com Dados.sql, que executar inicia e onde grava as configurações, AppSettings.config).
 ''' </summary>
 Module Programa
 
@@ -21,15 +21,10 @@ Module Programa
         Thread.CurrentThread.CurrentCulture = New CultureInfo("pt-BR")
         Thread.CurrentThread.CurrentUICulture = New CultureInfo("pt-BR")
 
-        ' As configurações desta máquina, antes da primeira leitura delas: o banco do Controlador, onde
-        ' a conexão do módulo é procurada primeiro, e ValorWindowns.Config, a conexão do banco da
-        ' retaguarda que os módulos das telas usam (uma linha cifrada: IdConexao, NoTipoBD 1 = SQL
-        ' Server e DsConexao, onde USUARIO e SENHA são as marcas que o programa troca).
-        ' (O Mono procura o arquivo de appSettings file= na pasta corrente: a do programa.)
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
-        File.WriteAllText("AppSettings.config",
-            "<appSettings><add key=""DSCONEXAOBDBYTEONSQLSERVER"" value=""" &
-            Cripto.Criptografar("Conexao=Data Source=127.0.0.1," & Porta & ";Initial Catalog=BriviLio;User ID=sa;Password=x", "exemplo") & """ /></appSettings>")
+        ' A conexão do banco da retaguarda, que os módulos das telas usam, em ValorWindowns.Config
+        ' (procurada depois do Controlador, que executar aponta para o mesmo banco): uma linha cifrada
+        ' com IdConexao, NoTipoBD 1 = SQL Server e DsConexao, onde USUARIO e SENHA são as marcas que o
+        ' programa troca.
         Directory.CreateDirectory(Constante.CAMIMHO_ARQUIVOS_COMUNS)
         File.WriteAllText(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorWindowns.Config",
             Cripto.Criptografar("IdConexao=1|NoTipoBD=1|DsConexao=Data Source=127.0.0.1," & Porta & ";Initial Catalog=BriviLio;User ID=USUARIO;Password=SENHA", "CHAVE_CRIPTOGRAFIA"))

@@ -194,6 +194,7 @@ Partial Public Class HomeController
                     Dim Resultado As BeblueRetorno = realizarpagamentocomcashBackBeblue(Terminal, CPFBeblue, CodeBeblue)
 
                     If Resultado.status <> "PENDING" Then
+                        FinalizarVendaBeblue(Terminal, CPFBeblue)
                         Return RedirectToAction("")
                     Else
                         Throw New Exception("saleId : " & Resultado.saleId & "status : " & Resultado.status)

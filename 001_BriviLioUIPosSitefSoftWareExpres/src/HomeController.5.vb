@@ -321,7 +321,7 @@ Partial Public Class HomeController
                                                                               0,
                                                                               ValidarCampo.RetirarMarcadores(CPFCliente),
                                                                               0,
-                                                                              0,
+                                                                              ForPagamento.amount,
                                                                               RetornoBeblue.saleId,
                                                                               RetornoBeblue.nsu,
                                                                               String.Empty,

@@ -9,7 +9,7 @@ Partial Public Class HomeController
 #Region "Propriedades"
 #End Region
     ''' <summary>
-    ''' Sends the finished sale (PUT) for a cashback redemption, then records a zero-amount
+    ''' Sends the finished sale (PUT) for a cashback redemption, then records the fuel sale's
     ''' "CASHBACK BEBLUE" receipt in the till. Exactly one BEBLUE program row is required.
     ''' </summary>
     Private Function FinalizarVendaBeblue(TERMINAL As String, CPFCliente As String) As BeblueRetorno
@@ -99,10 +99,10 @@ Partial Public Class HomeController
         Dim EnviarJson As New EnviarJson()
         ' The request is saved to disk before it is sent.
         SalvarArquivoDeAcumoloBeBlue(TERMINAL, Nothing, Nothing, Info, Nothing, "FinalizarVenda")
-        Dim BeblueRetorno As BeblueRetorno = EnviarJson.Enviar(Of BeblueRetorno)(Info, "PUT", Global.BriviLio.Valor.Comum.BeBlue.DsChaveSistemaNaBeblue, ListaProgramaFidelidadeAdministradoraBO(0).DsUrl & "/sales/{{00000000-0000-0000-0000-000000000000}}", Constante.CAMIMHO_ARQUIVOS_COMUNS & "\POS\BeBlueErro", Contexto.IdClienteBD, "BEBLUE", False)
+        Dim BeblueRetorno As BeblueRetorno = EnviarJson.Enviar(Of BeblueRetorno)(Info, "PUT", Global.BriviLio.Valor.Comum.BeBlue.DsChaveSistemaNaBeblue, ListaProgramaFidelidadeAdministradoraBO(0).DsUrl & "/sales/" & ResgateFidelidadeAdministradoraBP.Obter(PosSitefVO.CdPessoaUsuaria, PosSitefVO.CdResgateFidelidadeAdministradora).DsIdentificacaoVenda, Constante.CAMIMHO_ARQUIVOS_COMUNS & "\POS\BeBlueErro", Contexto.IdClienteBD, "BEBLUE", False)
         ' This runs only after Enviar returns, so an exception from the send leaves the till
         ' unchanged.
-        CaixaBP.IncluirOuAlterarRecebimentoFeitoNoSitefPos(Contexto.CdPessoaUsuaria, TERMINAL, PosSitefVO.CdCaixa, PosSitefVO.CdAbastecimento, PosSitefVO.CdFuncionario.ToString.Trim, PosSitefVO.CdTipoRecebimento, "CASHBACK BEBLUE", CDec(0), Nothing, 0, PosSitefVO.CdResgateFidelidadeAdministradora, False, 0, 0, 0)
+        CaixaBP.IncluirOuAlterarRecebimentoFeitoNoSitefPos(Contexto.CdPessoaUsuaria, TERMINAL, PosSitefVO.CdCaixa, PosSitefVO.CdAbastecimento, PosSitefVO.CdFuncionario.ToString.Trim, PosSitefVO.CdTipoRecebimento, "CASHBACK BEBLUE", AbastecimentoBO.VlTotal * 100, Nothing, 0, PosSitefVO.CdResgateFidelidadeAdministradora, False, 0, 0, 0)
         Return BeblueRetorno
     End Function
 

@@ -135,6 +135,7 @@ class Handler(BaseHTTPRequestHandler):
             return self.reply(409, {"message": "sale %s is CANCELED" % sale_id})
         sale["info"] = data
         sale["status"] = "FINALIZED"
+        print("sale %s %s reference %s amount %s" % (sale_id, sale["status"], sale["saleReference"], data.get("netAmount")), flush=True)
         return self.reply(200, self.view(sale))
 
     def cancel(self, sale_id, payment_id):

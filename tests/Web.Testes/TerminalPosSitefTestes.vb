@@ -98,6 +98,11 @@ Public Class TerminalPosSitefTestes
         Dim Pagamentos = Regex.Matches(App.LogBeblue(), "payment \S+ of sale (\S+) amount 27.5 by CPF 39053344705")
         Assert.NotEqual(0, Pagamentos.Count)
         Assert.Equal(Pagamentos(Pagamentos.Count - 1).Groups(1).Value, CStr(App.Consultar("SELECT Ds_IdentificacaoVenda FROM ResgateFidelidadeAdministradora WHERE Ds_CPFCliente = '39053344705'")))
+        ' The sale is closed at Beblue, and the fueling is paid in the open cashier by a CASHBACK BEBLUE
+        ' receipt that the redemption holds with its amount.
+        Assert.Matches("sale " & Pagamentos(Pagamentos.Count - 1).Groups(1).Value & " FINALIZED", App.LogBeblue())
+        Dim NoRecebimento As Integer = CInt(App.Consultar("SELECT r.No_Recebimento FROM Recebimento r JOIN Abastecimento a ON a.No_Recebimento = r.No_Recebimento JOIN Caixa c ON c.Cd_Caixa = r.Cd_Caixa WHERE a.Cd_Abastecimento = 103 AND r.Cd_TipoRecebimento = 198 AND r.Vl_Recebimento = 27.5 AND c.Cd_Situacao = 1"))
+        Assert.Equal(27.5D, CDec(App.Consultar("SELECT Vl_ResgateFidelidadeAdministradora FROM ResgateFidelidadeAdministradora WHERE Ds_CPFCliente = '39053344705' AND No_Recebimento = " & NoRecebimento)))
     End Sub
 
     <Fact>

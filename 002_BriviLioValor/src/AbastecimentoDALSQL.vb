@@ -1385,6 +1385,7 @@ Friend Class AbastecimentoDALSQL
         ' only digits and a sign reach the text.
         sql.AppendLine("WHERE    Abastecimento.Cd_PessoaUsuaria = ").Append(CdPessoaUsuaria)
         sql.AppendLine("         And Abastecimento.Cd_Abastecimento IN (").Append(dsListaSegura.ToString()).Append(")")
+        sql.AppendLine("         And Abastecimento.Ic_Afericao = 1")
         sql.AppendLine("ORDER BY Bico.Cd_Bico,")
         sql.AppendLine("         Abastecimento.Dt_Termino")
 

@@ -1626,10 +1626,8 @@ Public Class AbastecimentoDALSqlServer
 
         Try
 
-            ' Only a DBNull scalar gives False. When no row matches, ExecuteScalar returns
-            ' Nothing, which is not DBNull, so the result is True. Any non-NULL value also gives
-            ' True, whatever the value is.
-            If IsDBNull(obCommand.ExecuteScalar()) Then
+            ' No matching row (ExecuteScalar gives Nothing) means the record is not pending.
+            If obCommand.ExecuteScalar() Is Nothing Then
                 Return False
             Else
                 Return True
@@ -1925,7 +1923,7 @@ Public Class AbastecimentoDALSqlServer
         End If
 
         Try
-            obCommand.ExecuteNonQuery()
+            Return CInt(obCommand.ExecuteScalar())
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(obCommand, ex), ex)
         Catch ex As Exception

@@ -131,6 +131,7 @@ Partial Public Class CaixaBP
                 .CdSangria = CdSangria
                 ._consultar()
                 .VlSangria = VlSangria
+                ._alterar()
             End With
         Catch ex As Exception
             Throw ex

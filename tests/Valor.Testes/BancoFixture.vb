@@ -28,7 +28,11 @@ Public Class BancoFixture
     Public Const CdProduto As Integer = 10
     Public ReadOnly Pasta As String = Path.Combine(Path.GetTempPath(), "valor-testes-" & Guid.NewGuid().ToString("N"))
     Public ReadOnly Arquivo As String = Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorPosSitef.Config"
-    Public ReadOnly ArquivoValorWindows As String = Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorWindowns.Config"
+    ''' <summary>
+    ''' The back-office database of the suite's other modules (FabricaDeDados.ConexaoValorWindowns):
+    ''' the same stand-in, as connection IdConexao 0.
+    ''' </summary>
+    Public ReadOnly ArquivoValorWindowns As String = Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorWindowns.Config"
     Public ReadOnly Porta As Integer
     ''' <summary>
     ''' What the stand-in reported while loading the schema and its first rows ("N batch(es) of F failed").
@@ -51,9 +55,7 @@ Public Class BancoFixture
 
     Private Sub Preparar()
         File.WriteAllText(Arquivo, Cripto.Criptografar("DsConexao=Data Source=127.0.0.1," & Porta & ";Initial Catalog=BriviLio;User ID=USUARIO;Password=SENHA|NoTipoBD=1", "CHAVE_CRIPTOGRAFIA") & vbCrLf)
-        ' The screens' modules (CAIXA, PDV ...) reach it as the back office's (ValorWindows) connection,
-        ' the one of the file's entries chosen at login (Contexto.IdConexao, 0 here).
-        File.WriteAllText(ArquivoValorWindows, Cripto.Criptografar("IdConexao=0|DsConexao=Data Source=127.0.0.1," & Porta & ";Initial Catalog=BriviLio;User ID=USUARIO;Password=SENHA|NoTipoBD=1", "CHAVE_CRIPTOGRAFIA") & vbCrLf)
+        File.WriteAllText(ArquivoValorWindowns, Cripto.Criptografar("IdConexao=0|DsConexao=Data Source=127.0.0.1," & Porta & ";Initial Catalog=BriviLio;User ID=USUARIO;Password=SENHA|NoTipoBD=1", "CHAVE_CRIPTOGRAFIA") & vbCrLf)
 
         BancoDeDados.ObterConexaoDoModulo = Function(Modulo, DsConexao) FabricaDeDados.ObterConexao(Modulo, DsConexao)
         BancoDeDados.ObterConexaoDoControlador = Function(NmControlador, DsConexao) Controlador.FabricaDeDados.ObterConexao(NmControlador, DsConexao)
@@ -86,7 +88,7 @@ Public Class BancoFixture
             _servidor.Dispose()
         End If
         File.Delete(Arquivo)
-        File.Delete(ArquivoValorWindows)
+        File.Delete(ArquivoValorWindowns)
         Directory.Delete(Pasta, True)
     End Sub
 

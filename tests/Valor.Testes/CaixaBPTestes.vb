@@ -5,7 +5,7 @@ Imports BriviLio.Valor.Comum.VO
 Imports Xunit
 
 ''' <summary>
-''' Issue 21: the cash desk of a station of our own (nozzle 6 on piping system 1 with tank 2,
+''' Issue 21: the cash desk of a station of our own (nozzle 6 on piping system 1 with tank 3,
 ''' fuel sales, attendants), as the program's screens run it on the POS web app's database: a
 ''' shift opened by CaixaBP.AbrirCaixa, fuel sales paid in it, a withdrawal, the posting to the
 ''' general cash book and the closing, the daily closing. Each job opens its own attendant's shift.
@@ -21,9 +21,11 @@ Public Class CaixaBPTestes
         If _postoCadastrado Then Return
         _postoCadastrado = True
         ' The station's own rows, as its user enters them (see the README, Database).
-        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Nm_Fantasia, Cd_CgcCpf, No_TipoPessoa) VALUES (1, 'POSTO DE TESTE LTDA', 'POSTO DE TESTE', '11222333000181', 2)")
-        Banco.Executar("INSERT INTO AtividadeEconomica (Cd_AtividadeEconomica, Nm_AtividadeEconomica, Ic_VendeCombustiveis) VALUES ('4731800', 'COMERCIO VAREJISTA DE COMBUSTIVEIS', 1)")
-        Banco.Executar("INSERT INTO EmpresaUsuaria (Cd_PessoaUsuaria, Cd_AtividadeEconomica, Dt_UltimoFechamento) VALUES (1, '4731800', '2020-01-01')")
+        ' The company may already be there from another job's tests of the same database.
+        Banco.Executar("IF NOT EXISTS (SELECT * FROM EmpresaUsuaria WHERE Cd_PessoaUsuaria = 1) BEGIN " &
+                       "INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, No_TipoPessoa) VALUES (1, 'POSTO DE TESTE LTDA', '11222333000181', 2) " &
+                       "INSERT INTO AtividadeEconomica (Cd_AtividadeEconomica, Nm_AtividadeEconomica, Ic_VendeCombustiveis) VALUES ('4731800', 'COMERCIO VAREJISTA DE COMBUSTIVEIS', 1) " &
+                       "INSERT INTO EmpresaUsuaria (Cd_PessoaUsuaria, Cd_AtividadeEconomica, Dt_UltimoFechamento) VALUES (1, '4731800', '2020-01-01') END")
         For Each CdFuncionario In {21, 22, 23, 24}
             Banco.Executar(String.Format("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, No_TipoPessoa) VALUES ({0}, 'FRENTISTA {0}', 1)", CdFuncionario))
             Banco.Executar(String.Format("INSERT INTO Funcionario (Cd_Funcionario, Cd_PessoaUsuaria, Dt_Admissao) VALUES ({0}, 1, '2020-01-01')", CdFuncionario))
@@ -31,7 +33,7 @@ Public Class CaixaBPTestes
         Banco.Executar("INSERT INTO TipoRecebimento (Cd_PessoaUsuaria, Cd_GrupoTipoRecebimento, Cd_TipoRecebimento, Nm_TipoRecebimento, Fl_AceitarValorPositivo, Fl_AceitarDataAtual, Fl_PermitidoTroco) VALUES (1, 9, 5, 'DINHEIRO', 1, 1, 1)")
         Banco.Executar("INSERT INTO TipoSangria (Cd_PessoaUsuaria, Cd_TipoSangria, Nm_TipoSangria, Ic_Ativo, Ic_PermitidoEspecie) VALUES (1, 1, 'COFRE', 1, 1)")
         Banco.Executar("INSERT INTO SisTubulacao (Cd_PessoaUsuaria, Cd_SisTubulacao, Nm_SisTubulacao, Cd_Produto) VALUES (1, 1, 'GASOLINA', 10)")
-        Banco.Executar("INSERT INTO Tanque (Cd_PessoaUsuaria, No_Tanque, Cd_SisTubulacao, Cd_Produto) VALUES (1, 2, 1, 10)")
+        Banco.Executar("INSERT INTO Tanque (Cd_PessoaUsuaria, No_Tanque, Cd_SisTubulacao, Cd_Produto) VALUES (1, 3, 1, 10)")
         Banco.Executar("INSERT INTO Bico (Cd_Bico, Cd_PessoaUsuaria, Cd_Produto, Cd_SisTubulacao, Ds_Bico, De_EnderecoLogicoBico, No_TipoControleResponsabilidade) VALUES (6, 1, 10, 1, '06', '06', 2)")
     End Sub
 

@@ -25,7 +25,7 @@ Public Class CaixaBPTestes
         Banco.Executar("IF NOT EXISTS (SELECT * FROM EmpresaUsuaria WHERE Cd_PessoaUsuaria = 1) BEGIN " &
                        "INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, No_TipoPessoa) VALUES (1, 'POSTO DE TESTE LTDA', '11222333000181', 2) " &
                        "INSERT INTO AtividadeEconomica (Cd_AtividadeEconomica, Nm_AtividadeEconomica, Ic_VendeCombustiveis) VALUES ('4731800', 'COMERCIO VAREJISTA DE COMBUSTIVEIS', 1) " &
-                       "INSERT INTO EmpresaUsuaria (Cd_PessoaUsuaria, Cd_AtividadeEconomica, Dt_UltimoFechamento) VALUES (1, '4731800', '2020-01-01') END")
+                       "INSERT INTO EmpresaUsuaria (Cd_PessoaUsuaria, Cd_AtividadeEconomica, Tx_MaxPerdaSobra, Dt_UltimoFechamento, Dt_UltimoFechamentoFiscal) VALUES (1, '4731800', 0.6, '2024-04-30', '2024-04-30') END")
         For Each CdFuncionario In {21, 22, 23, 24}
             Banco.Executar(String.Format("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, No_TipoPessoa) VALUES ({0}, 'FRENTISTA {0}', 1)", CdFuncionario))
             Banco.Executar(String.Format("INSERT INTO Funcionario (Cd_Funcionario, Cd_PessoaUsuaria, Dt_Admissao) VALUES ({0}, 1, '2020-01-01')", CdFuncionario))

@@ -72,7 +72,9 @@ Public Class IntegracaoFirebirdTestes
         ProdutoBP.Incluir(Produto)
 
         Dim Atualizacao As New AtualizacaoBP(Enumerador.ModuloSistema.Principal, Usuario)
-        Assert.True(Atualizacao.Atualizar("", 1))
+        Dim Erros As New List(Of String)
+        AddHandler Atualizacao.Andamento, Sub(No, DsAndamento, DsErro, NoStatus, Qt) If NoStatus = Enumerador.AndamentoProcessamento.Erro Then Erros.Add(DsAndamento & ": " & DsErro)
+        Assert.True(Atualizacao.Atualizar("", 1), String.Join(" | ", Erros))
 
         Assert.Equal({"101;1;4455;0;2;29.45;OLEO 20W50;3", "102;1;4455;7001;1;29.45;OLEO 20W50;3"},
                      Ler("SELECT NROCUPOM, NROITEM, CODPRODUTO, CODPARCEIRO, QTDE, VRVENDA, DESCRICAO, IDEMPRESA FROM VENDAS ORDER BY NROCUPOM"))
@@ -85,8 +87,6 @@ Public Class IntegracaoFirebirdTestes
         Banco.Executar("INSERT INTO Integracao (Id_Integracao, Ds_Evento, Nm_Tabela, Ds_Chave) VALUES (103, 'A', 'NotaSaida', '1;65;101')")
         Parametro.DsConexao = "DataSource=127.0.0.1;Port=1;Database=" & ArquivoFirebird & ";User=SYSDBA;Password=" & Senha
         ParametroBP.Alterar(Parametro)
-        Dim Erros As New List(Of String)
-        AddHandler Atualizacao.Andamento, Sub(No, DsAndamento, DsErro, NoStatus, Qt) If NoStatus = Enumerador.AndamentoProcessamento.Erro Then Erros.Add(DsAndamento & ": " & DsErro)
         Assert.False(Atualizacao.Atualizar("", 1))
         Assert.Equal("Enviando para Servidor da Tabela NotaSaida: Unable to complete network request to host ""127.0.0.1"".", Assert.Single(Erros))
         Assert.Single(New IntegracaoBP(Enumerador.ModuloSistema.ValorFISCAL, Usuario).Consultar())

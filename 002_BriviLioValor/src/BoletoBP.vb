@@ -1105,6 +1105,37 @@ Public Class BoletoBP
         Return _boletoBO
     End Function
 
+    ''' <summary>
+    ''' Generates one batch of slips (as Consultar returns them, of one bank) through the one
+    ''' BoletoBO that keeps the batch: each slip is handed to it with the batch's size and the
+    ''' slip's own document, place of payment, message flag and agreement, so the last one writes
+    ''' the remittance file to ArquivoStream and the PDF of every slip.
+    ''' </summary>
+    Public Function Gerar(ByVal ListBoletoBO As List(Of BoletoBO), ByVal ArquivoStream As IO.Stream) As Boolean
+        Try
+            BDados.AbrirConexao()
+
+            If (_acessoPermitido("Imprimir") = False) Then
+                Throw New ErroGenericoException("Usuário não tem permissão para Imprimir")
+            End If
+
+            For Each Boleto As BoletoBO In ListBoletoBO
+                With BoletoBO()
+                    .DsDocumento = Boleto.DsDocumento
+                    .DsLocalPagamento = Boleto.DsLocalPagamento
+                    .IcGerarMensagemVariavelRemessa = Boleto.IcGerarMensagemVariavelRemessa
+                    .DsNumeroConvenio = Boleto.DsNumeroConvenio
+                    If Not ._gerar(Boleto, ArquivoStream, ListBoletoBO.Count) Then Return False
+                End With
+            Next
+        Catch ex As Exception
+            Throw ex
+        Finally
+            BDados.FecharConexao()
+        End Try
+        Return True
+    End Function
+
 #Region " Metodos de Controle de Acesso da Classe"
 
     Private Function _acessoPermitido(ByVal dsMetodo As String) As Boolean

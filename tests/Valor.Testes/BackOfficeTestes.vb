@@ -85,4 +85,42 @@ Public Class BackOfficeTestes
         Assert.All(Lancamentos, Sub(L) Assert.Equal(123456, L.CdConta))
     End Sub
 
+    ''' <summary>
+    ''' Item 7: an Itaú slip (portfolio 109) of a receivable comes out as its PDF, with the typed
+    ''' line worked out by the FEBRABAN rules, and as a CNAB 400 remittance file.
+    ''' </summary>
+    <Fact>
+    Public Sub GerarBoletoItau()
+        For Each Comando As String In {
+            "INSERT INTO UF (Cd_UF, Ds_SiglaUF) VALUES (35, 'SP')", "INSERT INTO Cidade (Cd_Cidade, Nm_Cidade, Cd_UF) VALUES (3550308, 'SAO PAULO', 35)",
+            "INSERT INTO Bairro (Cd_Bairro, Nm_Bairro, Cd_Cidade) VALUES (1, 'CENTRO', 3550308)",
+            "INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, Nm_Logradouro, No_Imovel, Cd_Ep, Cd_UF, Cd_Cidade, Cd_Bairro) VALUES (1, 'POSTO BRIVILIO LTDA', '11222333000181', 'RUA DAS BOMBAS', 100, '01001000', 35, 3550308, 1)",
+            "INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, Nm_Logradouro, No_Imovel, Cd_Ep, Cd_UF, Cd_Cidade, Cd_Bairro) VALUES (20, 'TRANSPORTES ALFA LTDA', '22333444000155', 'AV DO CAMINHAO', 2000, '01002000', 35, 3550308, 1)",
+            "INSERT INTO ContaAReceber (Cd_PessoaUsuaria, Cd_ContaAReceber, Cd_Pessoa, Vl_Debito, Dt_Vencimento) VALUES (1, 4521, 20, 250, '2025-06-30')",
+            "INSERT INTO ConBan (Cd_PessoaUsuaria, Cd_Banco, Cd_Agencia, Cd_Conta, Dv_Conta) VALUES (1, 341, 1234, 56789, '7')",
+            "INSERT INTO CarteiraBoleto (Cd_PessoaUsuaria, Cd_Banco, Cd_Agencia, Cd_Conta, Cd_CarteiraBoleto, Nm_CarteiraBoleto, Ds_NumeroConvenio, Ds_PrimeiraInstrucaoBoleto, Ds_SegundaInstrucaoBoleto, Ds_LocalPagamento, Ic_GerarMensagemVariavelRemessa, Tx_DeJurosAposVencimento, Tx_DeMultaAposVencimento) VALUES (1, 341, 1234, 56789, 109, 'ITAU 109', '123456', 'JUROS DE', 'MULTA DE', 'PAGAVEL EM QUALQUER BANCO', 0, 3, 2)",
+            "INSERT INTO Boleto (Cd_PessoaUsuaria, Cd_ContaAReceber, Cd_Banco, Cd_Agencia, Cd_Conta, Cd_CarteiraBoleto, Dt_GeracaoBoleto, Dt_Vencimento, Ds_NossoNumero, Ds_Documento, No_Situacao, No_AndamentoBoleto, Ic_Aceite) VALUES (1, 4521, 341, 1234, 56789, 109, '2025-06-01', '2025-06-30', '00004521', '0000004521', 1, 1, 0)"}
+            Banco.Executar(Comando)
+        Next
+        Directory.CreateDirectory(Path.Combine(Constante.CAMIMHO_ARQUIVOS_COMUNS, "Boleto"))
+        Dim BP As New BoletoBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario())
+        Dim Remessa As String = Path.Combine(Banco.Pasta, "remessa.rem")
+
+        Using Arquivo As New FileStream(Remessa, FileMode.Create)
+            Assert.True(BP.Gerar(BP.Consultar(CdContaAReceber:=4521, CdPessoaUsuaria:=1), Arquivo))
+        End Using
+
+        Dim Texto As New ProcessStartInfo("pdftotext", """" & Path.Combine(Constante.CAMIMHO_ARQUIVOS_COMUNS, "Boleto", "0000004521.pdf") & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Assert.Contains("34191.09008 00452.131238 45678.970000 5 11280000025000", Process.Start(Texto).StandardOutput.ReadToEnd())
+        Dim Linhas As String() = File.ReadAllLines(Remessa)
+        Assert.All(Linhas, Sub(L) Assert.Equal(400, L.Length))
+        Assert.StartsWith("01REMESSA01COBRANCA", Linhas(0))
+        ' Detail: agency, account and its digit, "nosso número", portfolio, due date and amount.
+        Assert.Equal("123400567897", Linhas(1).Substring(17, 12))
+        Assert.Equal("00004521", Linhas(1).Substring(62, 8))
+        Assert.Equal("109", Linhas(1).Substring(83, 3))
+        Assert.Equal("3006250000000025000341", Linhas(1).Substring(120, 22))
+        Assert.StartsWith("9", Linhas.Last())
+    End Sub
+
 End Class

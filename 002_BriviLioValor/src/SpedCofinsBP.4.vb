@@ -80,13 +80,13 @@ Partial Public Class SpedCofinsBP
         If ConexaoBO Is Nothing Then
 
             FabricaDeDados.LimpararStringDeConexao()
-            _BDados = New BancoDeDados(Contexto.NoModuloSistema, DsConexao)
+            _BDados = New BancoDeDados(CType(Contexto.NoModuloSistema, ModuloSistema), DsConexao)
 
         Else
 
             'Conectando na filial
             FabricaDeDados.LimpararStringDeConexao()
-            _BDados = New BancoDeDados(Contexto.NoModuloSistema, ConexaoBO.DsConexao)
+            _BDados = New BancoDeDados(CType(Contexto.NoModuloSistema, ModuloSistema), ConexaoBO.DsConexao)
 
         End If
 

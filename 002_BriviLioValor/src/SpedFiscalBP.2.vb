@@ -38,7 +38,7 @@ Partial Public Class SpedFiscalBP
 
         ' Every record writer that takes a TipoSped receives this fixed value. It does not
         ' come from the parameters.
-        Dim TipoSped As Enumerador.tipoSped = Enumerador.tipoSped.ECF_RJ
+        Dim TipoSped As Enumerador.tipoSped = Enumerador.tipoSped.fiscal
         ' Record counters are fields incremented with +=. They must be zeroed before each run,
         ' or a second run on the same instance would add to the previous counts.
         LimparQtRegistros()

@@ -50,8 +50,8 @@ Partial Public Class NotaSaidaBO
         Dim Envio As New ValorNFe.XML.TEnviNFe
 
         If Nfe Is Nothing Then
-            ' The XML comes from XmlOffLine\<DsChave>.xml under the application folder.
-            Nfe = ValorNFe.XML.TNFe.LerArqvuivo(BDados.Conexao, CdPessoaUsuaria, CdTipoNF, DsChaveNfe, My.Application.Info.DirectoryPath & "\XmlOffLine\" & DsChave & ".xml")
+            ' The XML comes from XmlOffLine\<DsChave>.xml in the shared folder, where _salvarNFCeOffLine saved it.
+            Nfe = ValorNFe.XML.TNFe.LerArqvuivo(BDados.Conexao, CdPessoaUsuaria, CdTipoNF, DsChaveNfe, Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlOffLine\" & DsChave & ".xml")
 
             ' The QR code is rebuilt only for invoices issued on or before the cutoff date. Later
             ' invoices are sent with the QR code already in the file.

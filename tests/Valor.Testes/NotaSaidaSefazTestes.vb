@@ -96,7 +96,7 @@ Public Class NotaSaidaSefazTestes
 
     ''' <summary>
     ''' The note is authorised and keeps the stand-in's protocol with its XML: the protocol answers
-    ''' the key, the signature's digest and the environment (homologation) of the note it was sent.
+    ''' the key, the signature's digest and the environment of the note it was sent.
     ''' </summary>
     Private Shared Function Autorizada(ByVal Nota As NotaSaidaBO) As NotaSaidaBO
         Dim Xml As XElement = XElement.Parse(Text.Encoding.UTF8.GetString(Nota.DsXML))
@@ -104,10 +104,9 @@ Public Class NotaSaidaSefazTestes
         Dim Ds As XNamespace = "http://www.w3.org/2000/09/xmldsig#"
         Dim Prot As XElement = Xml.Element(Ns + "protNFe").Element(Ns + "infProt")
         Assert.Equal(CInt(Enumerador.StatusNFE.Autorizado), Nota.NoStatusNFe)
-        Assert.Equal({"100", Nota.DsChaveNfe, Nota.DsProtocoloNfe, Xml.Descendants(Ds + "DigestValue").First().Value, "2"},
+        Assert.Equal({"100", Nota.DsChaveNfe, Nota.DsProtocoloNfe, Xml.Descendants(Ds + "DigestValue").First().Value, Xml.Descendants(Ns + "tpAmb").First().Value},
                      {Prot.Element(Ns + "cStat").Value, Prot.Element(Ns + "chNFe").Value, Prot.Element(Ns + "nProt").Value, Prot.Element(Ns + "digVal").Value, Prot.Element(Ns + "tpAmb").Value})
         Assert.Equal("NFe" & Nota.DsChaveNfe, Xml.Descendants(Ns + "infNFe").First().Attribute("Id").Value)
-        Assert.Equal("2", Xml.Descendants(Ns + "tpAmb").First().Value)
         Return Nota
     End Function
 

@@ -1,6 +1,5 @@
 Imports System.Configuration
 Imports System.IO
-Imports System.Runtime.InteropServices
 Imports System.Xml.Linq
 Imports BriviLio.Valor
 Imports BriviLio.Valor.Comum
@@ -13,23 +12,6 @@ Public Class NotaSaidaSefazTestes
 
     Public Sub New(ByVal Banco As BancoFixture)
         Me.Banco = Banco
-    End Sub
-
-    <DllImport("libc")>
-    Private Shared Function unshare(ByVal flags As Integer) As Integer
-    End Function
-
-    <DllImport("libc")>
-    Private Shared Function sethostname(ByVal name As String, ByVal len As IntPtr) As Integer
-    End Function
-
-    ''' <summary>
-    ''' NotaSaidaBO takes the environment of a note from the machine name: NBDEV01 is one of its
-    ''' homologation machines. This thread gets a host name of its own (a UTS namespace, as root);
-    ''' where that is not allowed the machine keeps its name and the notes go out as production.
-    ''' </summary>
-    Private Shared Sub NomearComputador(ByVal Nome As String)
-        If unshare(&H4000000) = 0 Then sethostname(Nome, New IntPtr(Nome.Length))
     End Sub
 
     ''' <summary>
@@ -46,51 +28,45 @@ Public Class NotaSaidaSefazTestes
         File.WriteAllText(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorWindowns.Config", Seguranca.Cripto.Criptografar("IdConexao=0|DsConexao=Data Source=127.0.0.1," & Banco.Porta &
             ";Initial Catalog=BriviLio;User ID=USUARIO;Password=SENHA|NoTipoBD=1", "CHAVE_CRIPTOGRAFIA") & vbCrLf)
         Directory.CreateDirectory(Path.Combine(Constante.CAMIMHO_ARQUIVOS_COMUNS, "Danfe"))
-        Dim NomeOriginal As String = My.Computer.Name
         Using Sefaz As New SefazDeTeste(New Uri(ConfigurationManager.AppSettings("wsNFeRecepcao")).Port), Cert As New CertificadoDeTeste()
+            Dim Serie As String = Computador.ObterNumeroDoSerieHd("C")
+            Banco.Executar("INSERT INTO Certificado (Cd_PessoaUsuaria, Ds_Certificado) VALUES (1, '" & Cert.SerialNumber & "')")
+            Banco.Executar("INSERT INTO Computador (Cd_PessoaUsuaria, Nm_Computador, Ds_Serie, Ds_Certificado, No_VersaoTLS) VALUES (1, '" & My.Computer.Name & "', '" & Serie & "', '" & Cert.SerialNumber & "', 12)")
+            Contexto.ObterParametroBO(Enumerador.ModuloSistema.PDV, BancoFixture.Usuario())
+            Contexto.ObterEmpresaUsuariaBO(Enumerador.ModuloSistema.ValorComercial, BancoFixture.Usuario(), BancoFixture.CdPessoaUsuaria)
+            Contexto.ObterCertificadoBO(Enumerador.ModuloSistema.PDV, BancoFixture.Usuario(), BancoFixture.CdPessoaUsuaria, My.Computer.Name.ToUpper(), Serie.ToUpper())
+            Dim BP As New NotaSaidaBP(Enumerador.ModuloSistema.NF2, BancoFixture.Usuario())
+
+            Assert.True(BP.EnviarParaSefaz(New ArrayList From {New NotaFiscalVO(321, 103), New NotaFiscalVO(322, 104)}, 0))
+            Dim NFe As NotaSaidaBO = Autorizada(BP.Obter(1, 103, 321))
+            Autorizada(BP.Obter(1, 104, 322))
+            Assert.Equal("100*Autorizado o uso da NF-e", BP.ConsultarStatusDaNFNoSefaz(New ArrayList From {New NotaFiscalVO(321, 103)}))
+
+            Dim Correcoes As New CorrecaoNotaFiscalBP(Enumerador.ModuloSistema.NotaFiscalEletronica, BancoFixture.Usuario())
+            Dim Correcao As CorrecaoNotaFiscalBO = Correcoes.Novo()
+            With Correcao
+                .CdPessoaUsuaria = 1 : .NoTipoNotaFiscal = 1 : .CdTipoNFSaida = 103 : .NoNotaSaida = 321 : .DsCorrecao = "Placa do veiculo transportador ABC1D23"
+            End With
+            Correcoes.Incluir(Correcao)
             Try
-                NomearComputador("NBDEV01")
-                Dim Serie As String = Computador.ObterNumeroDoSerieHd("C")
-                Banco.Executar("INSERT INTO Certificado (Cd_PessoaUsuaria, Ds_Certificado) VALUES (1, '" & Cert.SerialNumber & "')")
-                Banco.Executar("INSERT INTO Computador (Cd_PessoaUsuaria, Nm_Computador, Ds_Serie, Ds_Certificado, No_VersaoTLS) VALUES (1, '" & My.Computer.Name & "', '" & Serie & "', '" & Cert.SerialNumber & "', 12)")
-                Contexto.ObterParametroBO(Enumerador.ModuloSistema.PDV, BancoFixture.Usuario())
-                Contexto.ObterEmpresaUsuariaBO(Enumerador.ModuloSistema.ValorComercial, BancoFixture.Usuario(), BancoFixture.CdPessoaUsuaria)
-                Contexto.ObterCertificadoBO(Enumerador.ModuloSistema.PDV, BancoFixture.Usuario(), BancoFixture.CdPessoaUsuaria, My.Computer.Name.ToUpper(), Serie.ToUpper())
-                Dim BP As New NotaSaidaBP(Enumerador.ModuloSistema.NF2, BancoFixture.Usuario())
-
-                Assert.True(BP.EnviarParaSefaz(New ArrayList From {New NotaFiscalVO(321, 103), New NotaFiscalVO(322, 104)}, 0))
-                Dim NFe As NotaSaidaBO = Autorizada(BP.Obter(1, 103, 321))
-                Autorizada(BP.Obter(1, 104, 322))
-                Assert.Equal("100*Autorizado o uso da NF-e", BP.ConsultarStatusDaNFNoSefaz(New ArrayList From {New NotaFiscalVO(321, 103)}))
-
-                Dim Correcoes As New CorrecaoNotaFiscalBP(Enumerador.ModuloSistema.NotaFiscalEletronica, BancoFixture.Usuario())
-                Dim Correcao As CorrecaoNotaFiscalBO = Correcoes.Novo()
-                With Correcao
-                    .CdPessoaUsuaria = 1 : .NoTipoNotaFiscal = 1 : .CdTipoNFSaida = 103 : .NoNotaSaida = 321 : .DsCorrecao = "Placa do veiculo transportador ABC1D23"
-                End With
-                Correcoes.Incluir(Correcao)
-                Try
-                    Correcoes.EnviarParaSefaz(1, Correcao.CdCorrecaoNotaFiscal, "NotaDeSaida", 321)
-                Catch ex As ComponentModel.Win32Exception
-                    ' Registered, kept and printed, the letter is then opened in the desktop's PDF
-                    ' viewer (Process.Start): Mono's shell execute opens no document on Linux.
-                End Try
-                Dim Protocolo As String = Correcoes.Consultar(Correcao.CdCorrecaoNotaFiscal, CdPessoaUsuaria:=1)(0).DsProtocolo
-                Dim Resposta As String = File.ReadAllText(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlDeContingencia\" & NFe.DsChaveNfe & "CCe-ret.xml")
-                Assert.Contains("<cStat>135</cStat><xMotivo>Evento registrado e vinculado a NF-e</xMotivo><chNFe>" & NFe.DsChaveNfe & "</chNFe><tpEvento>110110</tpEvento>", Resposta)
-                Assert.Contains("<nProt>" & Protocolo & "</nProt>", Resposta)
-
-                Dim Nova As Integer = BP.RecriarUmaNovaNotaSaidaQuandoEntrarEmOffLine(1, 104, 322)
-                Assert.True(BP.EnviarParaSefaz(New ArrayList From {New NotaFiscalVO(Nova, 104)}, 0))
-                Dim Substituta As NotaSaidaBO = Autorizada(BP.Obter(1, 104, Nova))
-                Assert.True(BP.CancelarNotaPorSubstituicao())
-                Dim Cancelada As NotaSaidaBO = BP.Obter(1, 104, 322)
-                Assert.Equal({CInt(Enumerador.StatusNFE.StatusNfeCancelada), Substituta.DsChaveNfe}, {Cancelada.NoStatusNFe, Cancelada.DsChaveDaNotaSubstituta})
-                Assert.Matches("^[0-9]{15}$", Cancelada.DsProtocoloCancelamento)
-                Assert.StartsWith("101*", BP.ConsultarStatusDaNFNoSefaz(New ArrayList From {New NotaFiscalVO(322, 104)}))
-            Finally
-                NomearComputador(NomeOriginal)
+                Correcoes.EnviarParaSefaz(1, Correcao.CdCorrecaoNotaFiscal, "NotaDeSaida", 321)
+            Catch ex As ComponentModel.Win32Exception
+                ' Registered, kept and printed, the letter is then opened in the desktop's PDF
+                ' viewer (Process.Start): Mono's shell execute opens no document on Linux.
             End Try
+            Dim Protocolo As String = Correcoes.Consultar(Correcao.CdCorrecaoNotaFiscal, CdPessoaUsuaria:=1)(0).DsProtocolo
+            Dim Resposta As String = File.ReadAllText(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlDeContingencia\" & NFe.DsChaveNfe & "CCe-ret.xml")
+            Assert.Contains("<cStat>135</cStat><xMotivo>Evento registrado e vinculado a NF-e</xMotivo><chNFe>" & NFe.DsChaveNfe & "</chNFe><tpEvento>110110</tpEvento>", Resposta)
+            Assert.Contains("<nProt>" & Protocolo & "</nProt>", Resposta)
+
+            Dim Nova As Integer = BP.RecriarUmaNovaNotaSaidaQuandoEntrarEmOffLine(1, 104, 322)
+            Assert.True(BP.EnviarParaSefaz(New ArrayList From {New NotaFiscalVO(Nova, 104)}, 0))
+            Dim Substituta As NotaSaidaBO = Autorizada(BP.Obter(1, 104, Nova))
+            Assert.True(BP.CancelarNotaPorSubstituicao())
+            Dim Cancelada As NotaSaidaBO = BP.Obter(1, 104, 322)
+            Assert.Equal({CInt(Enumerador.StatusNFE.StatusNfeCancelada), Substituta.DsChaveNfe}, {Cancelada.NoStatusNFe, Cancelada.DsChaveDaNotaSubstituta})
+            Assert.Matches("^[0-9]{15}$", Cancelada.DsProtocoloCancelamento)
+            Assert.StartsWith("101*", BP.ConsultarStatusDaNFNoSefaz(New ArrayList From {New NotaFiscalVO(322, 104)}))
         End Using
     End Sub
 

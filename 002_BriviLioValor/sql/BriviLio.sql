@@ -12236,3 +12236,571 @@ AS
    SET @Ds_Erro = ''
    SET @No_Retorno = 0
 GO
+-- ProducaoProduto_IncluirDeVendaCaixa: no upgrade script holds its text; written from its caller (CaixaDALSqlServer
+-- AtualizarEstoqueDaProducaoEInsumos, run by CaixaBP.AlterarCaixa on each change of a shift's situation): each product
+-- sold in the shift's notes that has a recipe (InsumoProducao) becomes one production of the shift (ProducaoProduto,
+-- ItemProduzido with the quantity sold, ItemInsumoProducao with the inputs it took), and its stock moves in the Kardex:
+-- the inputs go out (27) and the product comes in (17), so the sale's own exit (20) leaves the product where it was and
+-- takes the inputs from stock. 17 and 27 are codes the enumerations leave free, in the ranges the stock procedures count
+-- as entries (10-19) and exits (20-29); 13/23 belong to packaging transfers (KardexBP deletes those without their
+-- ItemTransfEmbalagem) and 20 to sales. The inputs are valued at their last purchase cost, the product at the cost of
+-- its inputs. What an earlier call registered for the shift is undone first.
+-- @No_Retorno 0 and @Ds_Erro '' on success, 1 and the message on failure.
+CREATE PROCEDURE ProducaoProduto_IncluirDeVendaCaixa
+   @Cd_PessoaUsuaria As integer,
+   @Cd_Caixa As integer,
+   @No_Retorno as integer OUTPUT,
+   @Ds_Erro as Varchar(300) OUTPUT
+AS
+   DECLARE @Cd_Funcionario integer
+   DECLARE @Dt_Producao date
+   DECLARE @Cd_ProducaoProduto integer
+   DECLARE @Cd_Kardex integer
+   DECLARE @Cd_Produto integer
+   DECLARE @Qt_Produzida decimal(18,4)
+   DECLARE @Vl_CustoProduto decimal(18,4)
+   DECLARE @Cd_ProdutoInsumo integer
+   DECLARE @Qt_Insumo decimal(18,4)
+   DECLARE @Vl_CustoInsumo decimal(18,4)
+
+   BEGIN TRY
+      SELECT @Cd_Funcionario = Cd_Funcionario,
+             @Dt_Producao = Convert(Date, Dt_Abertura)
+      FROM   Caixa
+      WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+             And Cd_Caixa = @Cd_Caixa
+
+      -- Desfaz a produção já registrada para o caixa
+      DELETE FROM Kardex
+      WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+             And (Cd_Kardex IN (SELECT ItemInsumoProducao.Cd_Kardex
+                                FROM   ItemInsumoProducao
+                                       INNER JOIN ProducaoProduto ON ProducaoProduto.Cd_PessoaUsuaria = ItemInsumoProducao.Cd_PessoaUsuaria
+                                                  And ProducaoProduto.Cd_ProducaoProduto = ItemInsumoProducao.Cd_ProducaoProduto
+                                WHERE  ProducaoProduto.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                       And ProducaoProduto.Cd_Caixa = @Cd_Caixa)
+                  Or Cd_Kardex IN (SELECT ItemProduzido.Cd_Kardex
+                                   FROM   ItemProduzido
+                                          INNER JOIN ProducaoProduto ON ProducaoProduto.Cd_PessoaUsuaria = ItemProduzido.Cd_PessoaUsuaria
+                                                     And ProducaoProduto.Cd_ProducaoProduto = ItemProduzido.Cd_ProducaoProduto
+                                   WHERE  ProducaoProduto.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                          And ProducaoProduto.Cd_Caixa = @Cd_Caixa))
+      DELETE FROM ItemInsumoProducao
+      WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+             And Cd_ProducaoProduto IN (SELECT Cd_ProducaoProduto FROM ProducaoProduto WHERE Cd_PessoaUsuaria = @Cd_PessoaUsuaria And Cd_Caixa = @Cd_Caixa)
+      DELETE FROM ItemProduzido
+      WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+             And Cd_ProducaoProduto IN (SELECT Cd_ProducaoProduto FROM ProducaoProduto WHERE Cd_PessoaUsuaria = @Cd_PessoaUsuaria And Cd_Caixa = @Cd_Caixa)
+      DELETE FROM ProducaoProduto
+      WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+             And Cd_Caixa = @Cd_Caixa
+
+      -- Os produtos com receita vendidos nas notas do caixa que não foram canceladas
+      DECLARE DbCursorProduzido CURSOR LOCAL FOR
+              SELECT   ItemNotaSaida.Cd_Produto,
+                       Sum(ItemNotaSaida.Qt_Unidade)
+              FROM     NotaSaida
+                       INNER JOIN ItemNotaSaida ON ItemNotaSaida.Cd_PessoaUsuaria = NotaSaida.Cd_PessoaUsuaria
+                                  And ItemNotaSaida.Cd_TipoNF = NotaSaida.Cd_TipoNF
+                                  And ItemNotaSaida.No_Nota = NotaSaida.No_Nota
+              WHERE    NotaSaida.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                       And NotaSaida.Cd_Caixa = @Cd_Caixa
+                       And IsNull(NotaSaida.Ic_Cancelada,0) = 0
+                       And IsNull(NotaSaida.No_StatusNFe,0) NOT IN (2,3,5,9,10)
+                       And IsNull(ItemNotaSaida.Ic_Excluido,0) = 0
+                       And Exists(SELECT * FROM InsumoProducao
+                                  WHERE  InsumoProducao.Cd_PessoaUsuaria = ItemNotaSaida.Cd_PessoaUsuaria
+                                         And InsumoProducao.Cd_Produto = ItemNotaSaida.Cd_Produto)
+              GROUP BY ItemNotaSaida.Cd_Produto
+              HAVING   Sum(ItemNotaSaida.Qt_Unidade) > 0
+              ORDER BY ItemNotaSaida.Cd_Produto
+      OPEN DbCursorProduzido
+      FETCH NEXT FROM DbCursorProduzido INTO @Cd_Produto, @Qt_Produzida
+      WHILE @@FETCH_STATUS = 0
+          BEGIN
+              SET @Cd_ProducaoProduto = (SELECT Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Replicate('0',2 - Len(Convert(Varchar,Parametro.No_BD))) + Convert(Varchar,Parametro.No_BD))
+                                         FROM   SequenciadorGeral, Parametro
+                                         WHERE  Nm_Atributo = 'Cd_ProducaoProduto')
+              UPDATE SequenciadorGeral SET No_Sequencial = No_Sequencial + 1 WHERE Nm_Atributo = 'Cd_ProducaoProduto'
+
+              INSERT INTO ProducaoProduto (Cd_PessoaUsuaria, Cd_ProducaoProduto, Cd_Caixa, Cd_Funcionario, Dt_ProducaoProduto, Ic_Sincronizado)
+              VALUES (@Cd_PessoaUsuaria, @Cd_ProducaoProduto, @Cd_Caixa, @Cd_Funcionario, @Dt_Producao, 0)
+
+              SET @Vl_CustoProduto = 0
+              DECLARE DbCursorInsumo CURSOR LOCAL FOR
+                      SELECT InsumoProducao.Cd_ProdutoInsumo,
+                             InsumoProducao.Qt_Unidade * @Qt_Produzida,
+                             IsNull((SELECT   TOP 1 Kardex.Vl_Unitario
+                                     FROM     Kardex
+                                     WHERE    Kardex.Cd_PessoaUsuaria = InsumoProducao.Cd_PessoaUsuaria
+                                              And Kardex.Cd_Produto = InsumoProducao.Cd_ProdutoInsumo
+                                              And Kardex.Cd_TipoMovimentoKardex = 10
+                                     ORDER BY Kardex.Dt_Movimento Desc, Kardex.Cd_Kardex Desc),0)
+                      FROM   InsumoProducao
+                      WHERE  InsumoProducao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                             And InsumoProducao.Cd_Produto = @Cd_Produto
+              OPEN DbCursorInsumo
+              FETCH NEXT FROM DbCursorInsumo INTO @Cd_ProdutoInsumo, @Qt_Insumo, @Vl_CustoInsumo
+              WHILE @@FETCH_STATUS = 0
+                  BEGIN
+                      SET @Cd_Kardex = (SELECT Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD))
+                                        FROM   SequenciadorGeral, Parametro
+                                        WHERE  Nm_Atributo = 'Cd_Kardex')
+                      UPDATE SequenciadorGeral SET No_Sequencial = No_Sequencial + 1 WHERE Nm_Atributo = 'Cd_Kardex'
+
+                      INSERT INTO Kardex (Cd_Almoxarifado, Cd_Kardex, Cd_PessoaUsuaria, Cd_Produto, Cd_TipoKardex, Cd_TipoMovimentoKardex, Dt_Movimento, Ic_Sincronizado, Qt_Unidade, Vl_Unitario)
+                      VALUES (1, @Cd_Kardex, @Cd_PessoaUsuaria, @Cd_ProdutoInsumo, 1, 27, @Dt_Producao, 0, @Qt_Insumo, @Vl_CustoInsumo)
+                      INSERT INTO ItemInsumoProducao (Cd_PessoaUsuaria, Cd_ProducaoProduto, Cd_Produto, Cd_ProdutoProduzido, Cd_Kardex, Qt_Unidade, Ic_Sincronizado)
+                      VALUES (@Cd_PessoaUsuaria, @Cd_ProducaoProduto, @Cd_ProdutoInsumo, @Cd_Produto, @Cd_Kardex, @Qt_Insumo, 0)
+
+                      SET @Vl_CustoProduto = @Vl_CustoProduto + @Qt_Insumo * @Vl_CustoInsumo
+                      FETCH NEXT FROM DbCursorInsumo INTO @Cd_ProdutoInsumo, @Qt_Insumo, @Vl_CustoInsumo
+                  END
+              CLOSE DbCursorInsumo
+              DEALLOCATE DbCursorInsumo
+
+              SET @Cd_Kardex = (SELECT Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD))
+                                FROM   SequenciadorGeral, Parametro
+                                WHERE  Nm_Atributo = 'Cd_Kardex')
+              UPDATE SequenciadorGeral SET No_Sequencial = No_Sequencial + 1 WHERE Nm_Atributo = 'Cd_Kardex'
+
+              INSERT INTO Kardex (Cd_Almoxarifado, Cd_Kardex, Cd_PessoaUsuaria, Cd_Produto, Cd_TipoKardex, Cd_TipoMovimentoKardex, Dt_Movimento, Ic_Sincronizado, Qt_Unidade, Vl_Unitario)
+              VALUES (1, @Cd_Kardex, @Cd_PessoaUsuaria, @Cd_Produto, 1, 17, @Dt_Producao, 0, @Qt_Produzida, @Vl_CustoProduto / @Qt_Produzida)
+              INSERT INTO ItemProduzido (Cd_PessoaUsuaria, Cd_ProducaoProduto, Cd_Produto, Cd_Kardex, Qt_Unidade, Ic_Sincronizado)
+              VALUES (@Cd_PessoaUsuaria, @Cd_ProducaoProduto, @Cd_Produto, @Cd_Kardex, @Qt_Produzida, 0)
+
+              FETCH NEXT FROM DbCursorProduzido INTO @Cd_Produto, @Qt_Produzida
+          END
+      CLOSE DbCursorProduzido
+      DEALLOCATE DbCursorProduzido
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao incluir a produção dos produtos vendidos no caixa (' + ERROR_MESSAGE() + ')'
+      SET @No_Retorno = 1
+      RETURN
+   END CATCH
+
+   SET @Ds_Erro = ''
+   SET @No_Retorno = 0
+GO
+-- pLanCaixaGeral_AtualizaSaldo: no upgrade script holds its text; written from its callers (LanCaixaGeralDALSqlServer,
+-- through CaixaBP.LancarValoresNoCaixaGeral when it reconciles and LanCaixaGeralBP.AtualizaSaldoCaixaGeral): each entry
+-- of the company's general cash book gets as Vl_Saldo the balance after it. The reconciled entries come first, in the
+-- order the cash book's balance is read (Dt_Conciliacao, then number: the last one holds the balance in the cash),
+-- then the entries not yet reconciled, by date and number, as what the cash will hold once they are.
+-- @No_Retorno 0 and @Ds_Erro '' on success, 1 and the message on failure.
+CREATE PROCEDURE pLanCaixaGeral_AtualizaSaldo
+   @Cd_PessoaUsuaria As integer,
+   @No_Retorno as integer OUTPUT,
+   @Ds_Erro as Varchar(300) OUTPUT
+AS
+   DECLARE @No_LancamentoCaixaGeral integer
+   DECLARE @Vl_Lancamento decimal(18,4)
+   DECLARE @Vl_Saldo decimal(18,4)
+
+   BEGIN TRY
+      SET @Vl_Saldo = 0
+      DECLARE DbCursorSaldo CURSOR LOCAL FOR
+              SELECT   No_LancamentoCaixaGeral,
+                       IsNull(Vl_Lancamento,0)
+              FROM     LanCaixaGeral
+              WHERE    Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+              ORDER BY IsNull(Ic_Conciliado,0) Desc,
+                       Case When IsNull(Ic_Conciliado,0) = 1 Then Dt_Conciliacao Else Dt_Lancamento End,
+                       No_LancamentoCaixaGeral
+      OPEN DbCursorSaldo
+
+      FETCH NEXT FROM DbCursorSaldo INTO @No_LancamentoCaixaGeral, @Vl_Lancamento
+      WHILE @@FETCH_STATUS = 0
+          BEGIN
+              SET @Vl_Saldo = @Vl_Saldo + @Vl_Lancamento
+
+              UPDATE LanCaixaGeral
+              SET    Vl_Saldo = @Vl_Saldo,
+                     Ic_Sincronizado = 0
+              WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                     And No_LancamentoCaixaGeral = @No_LancamentoCaixaGeral
+                     And IsNull(Vl_Saldo,0) <> @Vl_Saldo
+
+              FETCH NEXT FROM DbCursorSaldo INTO @No_LancamentoCaixaGeral, @Vl_Lancamento
+          END
+      CLOSE DbCursorSaldo
+      DEALLOCATE DbCursorSaldo
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao atualizar o saldo do caixa geral (' + ERROR_MESSAGE() + ')'
+      SET @No_Retorno = 1
+      RETURN
+   END CATCH
+
+   SET @Ds_Erro = ''
+   SET @No_Retorno = 0
+GO
+-- AtualizaSaldo: no upgrade script holds its text; written from its caller (LanCaixaGeralDALSqlServer, through
+-- LanCaixaGeralBP.AtualizaSaldo): the same balance of the general cash book as pLanCaixaGeral_AtualizaSaldo, which
+-- it runs.
+CREATE PROCEDURE AtualizaSaldo
+   @Cd_PessoaUsuaria As integer,
+   @No_Retorno as integer OUTPUT,
+   @Ds_Erro as Varchar(300) OUTPUT
+AS
+   EXEC pLanCaixaGeral_AtualizaSaldo
+        @Cd_PessoaUsuaria = @Cd_PessoaUsuaria,
+        @No_Retorno = @No_Retorno OUTPUT,
+        @Ds_Erro = @Ds_Erro OUTPUT
+GO
+-- pSaldoDiarioContaGerencial_AtualizaSaldo: no upgrade script holds its text; written from its caller
+-- (ContaGerencialDALSqlServer, through ContaGerencialBP.AtualizaSaldoContaGerencialComStoreProcedure, which deletes the
+-- company's rows first): one SaldoDiarioContaGerencial row per management account and day with entries
+-- (LanContaGerencial), its credits (the positive entries), its debits (the negative ones, as a positive amount), and
+-- the account's balance before and after the day. @No_Retorno 0 and @Ds_Erro '' on success, 1 and the message on failure.
+CREATE PROCEDURE pSaldoDiarioContaGerencial_AtualizaSaldo
+   @Cd_PessoaUsuaria As integer,
+   @No_Retorno as integer OUTPUT,
+   @Ds_Erro as Varchar(300) OUTPUT
+AS
+   DECLARE @Cd_ContaGerencial integer
+   DECLARE @Cd_ContaAnterior integer
+   DECLARE @Dt_Lancamento date
+   DECLARE @Vl_Credito decimal(18,4)
+   DECLARE @Vl_Debito decimal(18,4)
+   DECLARE @Vl_Saldo decimal(18,4)
+
+   BEGIN TRY
+      DELETE FROM SaldoDiarioContaGerencial WHERE Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+
+      SET @Cd_ContaAnterior = NULL
+      SET @Vl_Saldo = 0
+      DECLARE DbCursorDia CURSOR LOCAL FOR
+              SELECT   Cd_ContaGerencial,
+                       Convert(Date, Dt_Lancamento),
+                       Sum(Case When Vl_Lancamento > 0 Then Vl_Lancamento Else 0 End),
+                       Sum(Case When Vl_Lancamento < 0 Then Vl_Lancamento * -1 Else 0 End)
+              FROM     LanContaGerencial
+              WHERE    Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                       And Dt_Lancamento IS NOT NULL
+              GROUP BY Cd_ContaGerencial,
+                       Convert(Date, Dt_Lancamento)
+              ORDER BY Cd_ContaGerencial,
+                       Convert(Date, Dt_Lancamento)
+      OPEN DbCursorDia
+
+      FETCH NEXT FROM DbCursorDia INTO @Cd_ContaGerencial, @Dt_Lancamento, @Vl_Credito, @Vl_Debito
+      WHILE @@FETCH_STATUS = 0
+          BEGIN
+              IF @Cd_ContaAnterior IS NULL Or @Cd_ContaAnterior <> @Cd_ContaGerencial
+                 SET @Vl_Saldo = 0
+              SET @Cd_ContaAnterior = @Cd_ContaGerencial
+
+              INSERT INTO SaldoDiarioContaGerencial (Cd_ContaGerencial, Cd_PessoaUsuaria, Dt_Lancamento, Ic_Sincronizado, Vl_Credito, Vl_Debito, Vl_SaldoInicial, Vl_SaldoFinal)
+              VALUES (@Cd_ContaGerencial, @Cd_PessoaUsuaria, @Dt_Lancamento, 0, @Vl_Credito, @Vl_Debito, @Vl_Saldo, @Vl_Saldo + @Vl_Credito - @Vl_Debito)
+              SET @Vl_Saldo = @Vl_Saldo + @Vl_Credito - @Vl_Debito
+
+              FETCH NEXT FROM DbCursorDia INTO @Cd_ContaGerencial, @Dt_Lancamento, @Vl_Credito, @Vl_Debito
+          END
+      CLOSE DbCursorDia
+      DEALLOCATE DbCursorDia
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao atualizar o saldo diário das contas gerenciais (' + ERROR_MESSAGE() + ')'
+      SET @No_Retorno = 1
+      RETURN
+   END CATCH
+
+   SET @Ds_Erro = ''
+   SET @No_Retorno = 0
+GO
+-- pLancamentoPontoProgramaFidelidade_AtualizaSaldo: no upgrade script holds its text; written from its callers
+-- (LancamentoPontoProgramaFidelidadeDALSqlServer, after NotaSaidaBP.IncluirPontoProgramaFidelidadePorPlaca and
+-- ResgateProgramaFidelidadeBP.IncluirResgateProgramaFidelidade post points, which hand on the vehicle's account): each
+-- points entry of the loyalty account gets as Qt_Saldo the points balance after it (purchases add, redemptions are
+-- negative), in the order they were posted. @No_Retorno 0 and @Ds_Erro '' on success, 1 and the message on failure.
+CREATE PROCEDURE pLancamentoPontoProgramaFidelidade_AtualizaSaldo
+   @Cd_ContaFidelidade As integer,
+   @No_Retorno as integer OUTPUT,
+   @Ds_Erro as Varchar(300) OUTPUT
+AS
+   BEGIN TRY
+      UPDATE LancamentoPontoProgramaFidelidade
+      SET    Qt_Saldo = (SELECT Sum(IsNull(Anterior.Qt_Ponto,0))
+                         FROM   LancamentoPontoProgramaFidelidade As Anterior
+                         WHERE  Anterior.Cd_ContaFidelidade = @Cd_ContaFidelidade
+                                And (Anterior.Hr_Lancamento < LancamentoPontoProgramaFidelidade.Hr_Lancamento
+                                     Or (Anterior.Hr_Lancamento = LancamentoPontoProgramaFidelidade.Hr_Lancamento
+                                         And Anterior.No_LancamentoPontoProgramaFidelidade <= LancamentoPontoProgramaFidelidade.No_LancamentoPontoProgramaFidelidade))),
+             Ic_Sincronizado = 0
+      WHERE  Cd_ContaFidelidade = @Cd_ContaFidelidade
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao atualizar o saldo de pontos da conta de fidelidade (' + ERROR_MESSAGE() + ')'
+      SET @No_Retorno = 1
+      RETURN
+   END CATCH
+
+   SET @Ds_Erro = ''
+   SET @No_Retorno = 0
+GO
+-- MovimentoDiario_Validar: no upgrade script holds its text; written from its caller (FechamentoDiarioDALSqlServer,
+-- through FechamentoDiarioBP.MovimentoDiarioValidar, before the daily closing): checks the days from @Dt_Inicial to
+-- @Dt_Final for each closing asked and records what it did in AndamentoFechamentoDiario (one step per closing:
+-- 1 cash, 2 fiscal, 3 management; the company's earlier steps are cleared) and each fault found in
+-- ErroAndamentoFechamentoDiario under its step. Cash: every shift opened in those days is closed (situation 3 or 4)
+-- and no fuel sale of those days is pending. Fiscal: every note issued in those days and not cancelled was sent
+-- (status not 0 "a enviar" or 6 "NFC-e a enviar") and each item of an authorised note has its stock movement
+-- (Cd_Kardex). Management: every shift of those days was checked (situation 4), which posts it to the management
+-- accounts. With faults, @No_Retorno 1 and @Ds_Erro their count and the first; else 0 and ''.
+CREATE PROCEDURE MovimentoDiario_Validar
+   @Cd_PessoaUsuaria As integer,
+   @Dt_Inicial As Date,
+   @Dt_Final As Date,
+   @Ic_RealizarFechamentoFiscal As bit,
+   @Ic_RealizarFechamentoGerencial As bit,
+   @Ic_RealizarFechamentoCaixa As bit,
+   @No_Retorno as integer OUTPUT,
+   @Ds_Erro as Varchar(300) OUTPUT
+AS
+   DECLARE @Ds_Periodo varchar(30)
+   DECLARE @Qt_Erros integer
+
+   BEGIN TRY
+      SET @Ds_Periodo = Convert(Varchar, @Dt_Inicial, 103) + ' A ' + Convert(Varchar, @Dt_Final, 103)
+
+      DELETE FROM ErroAndamentoFechamentoDiario WHERE Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+      DELETE FROM AndamentoFechamentoDiario WHERE Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+
+      IF @Ic_RealizarFechamentoCaixa = 1
+         BEGIN
+            INSERT INTO AndamentoFechamentoDiario (Cd_PessoaUsuaria, No_Sequencia, Ds_Evento)
+            VALUES (@Cd_PessoaUsuaria, 1, 'VALIDAÇÃO DO FECHAMENTO DE CAIXA DE ' + @Ds_Periodo)
+
+            INSERT INTO ErroAndamentoFechamentoDiario (Cd_PessoaUsuaria, No_Sequencia, No_Erro, Ds_Erro)
+            SELECT @Cd_PessoaUsuaria, 1, ROW_NUMBER() OVER (ORDER BY Erros.Dt_Erro, Erros.Ds_Erro), Erros.Ds_Erro
+            FROM   (SELECT Caixa.Dt_Abertura As Dt_Erro,
+                           'CAIXA ' + Convert(Varchar, Caixa.Cd_Caixa) + ' DE ' + IsNull(Pessoa.Nm_Pessoa, Convert(Varchar, Caixa.Cd_Funcionario)) +
+                           ' ABERTO EM ' + Convert(Varchar, Caixa.Dt_Abertura, 103) + ' NÃO FOI FECHADO' As Ds_Erro
+                    FROM   Caixa
+                           LEFT JOIN Pessoa ON Pessoa.Cd_Pessoa = Caixa.Cd_Funcionario
+                    WHERE  Caixa.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                           And Convert(Date, Caixa.Dt_Abertura) Between @Dt_Inicial And @Dt_Final
+                           And IsNull(Caixa.Cd_Situacao,1) < 3
+                    UNION ALL
+                    SELECT Abastecimento.Dt_Termino,
+                           'ABASTECIMENTO ' + Convert(Varchar, Abastecimento.Cd_Abastecimento) + ' DO BICO ' + Convert(Varchar, IsNull(Abastecimento.Cd_Bico,0)) +
+                           ' EM ' + Convert(Varchar, Abastecimento.Dt_Termino, 103) + ' ESTÁ PENDENTE'
+                    FROM   Abastecimento
+                    WHERE  Abastecimento.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                           And Convert(Date, Abastecimento.Dt_Termino) Between @Dt_Inicial And @Dt_Final
+                           And IsNull(Abastecimento.Ic_Baixado,0) = 0
+                           And IsNull(Abastecimento.Ic_Afericao,0) = 0) As Erros
+         END
+
+      IF @Ic_RealizarFechamentoFiscal = 1
+         BEGIN
+            INSERT INTO AndamentoFechamentoDiario (Cd_PessoaUsuaria, No_Sequencia, Ds_Evento)
+            VALUES (@Cd_PessoaUsuaria, 2, 'VALIDAÇÃO DO FECHAMENTO FISCAL DE ' + @Ds_Periodo)
+
+            INSERT INTO ErroAndamentoFechamentoDiario (Cd_PessoaUsuaria, No_Sequencia, No_Erro, Ds_Erro)
+            SELECT @Cd_PessoaUsuaria, 2, ROW_NUMBER() OVER (ORDER BY Erros.Dt_Erro, Erros.Ds_Erro), Erros.Ds_Erro
+            FROM   (SELECT NotaSaida.Dt_Emissao As Dt_Erro,
+                           'NOTA ' + Convert(Varchar, NotaSaida.No_Nota) + ' (TIPO ' + Convert(Varchar, NotaSaida.Cd_TipoNF) + ') DE ' +
+                           Convert(Varchar, NotaSaida.Dt_Emissao, 103) + ' NÃO FOI ENVIADA À SEFAZ' As Ds_Erro
+                    FROM   NotaSaida
+                    WHERE  NotaSaida.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                           And Convert(Date, NotaSaida.Dt_Emissao) Between @Dt_Inicial And @Dt_Final
+                           And IsNull(NotaSaida.Ic_Cancelada,0) = 0
+                           And IsNull(NotaSaida.No_StatusNFe,0) IN (0,6)
+                    UNION ALL
+                    SELECT NotaSaida.Dt_Emissao,
+                           'ITEM ' + Convert(Varchar, ItemNotaSaida.No_Item) + ' DA NOTA ' + Convert(Varchar, NotaSaida.No_Nota) + ' (TIPO ' +
+                           Convert(Varchar, NotaSaida.Cd_TipoNF) + ') SEM MOVIMENTO DE ESTOQUE (KARDEX)'
+                    FROM   NotaSaida
+                           INNER JOIN ItemNotaSaida ON ItemNotaSaida.Cd_PessoaUsuaria = NotaSaida.Cd_PessoaUsuaria
+                                      And ItemNotaSaida.Cd_TipoNF = NotaSaida.Cd_TipoNF
+                                      And ItemNotaSaida.No_Nota = NotaSaida.No_Nota
+                    WHERE  NotaSaida.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                           And Convert(Date, NotaSaida.Dt_Emissao) Between @Dt_Inicial And @Dt_Final
+                           And IsNull(NotaSaida.Ic_Cancelada,0) = 0
+                           And NotaSaida.No_StatusNFe IN (1,4,7,8)
+                           And IsNull(ItemNotaSaida.Ic_Excluido,0) = 0
+                           And IsNull(ItemNotaSaida.Qt_Unidade,0) > 0
+                           And ItemNotaSaida.Cd_Kardex IS NULL) As Erros
+         END
+
+      IF @Ic_RealizarFechamentoGerencial = 1
+         BEGIN
+            INSERT INTO AndamentoFechamentoDiario (Cd_PessoaUsuaria, No_Sequencia, Ds_Evento)
+            VALUES (@Cd_PessoaUsuaria, 3, 'VALIDAÇÃO DO FECHAMENTO GERENCIAL DE ' + @Ds_Periodo)
+
+            INSERT INTO ErroAndamentoFechamentoDiario (Cd_PessoaUsuaria, No_Sequencia, No_Erro, Ds_Erro)
+            SELECT @Cd_PessoaUsuaria, 3, ROW_NUMBER() OVER (ORDER BY Caixa.Dt_Abertura, Caixa.Cd_Caixa),
+                   'CAIXA ' + Convert(Varchar, Caixa.Cd_Caixa) + ' DE ' + IsNull(Pessoa.Nm_Pessoa, Convert(Varchar, Caixa.Cd_Funcionario)) +
+                   ' ABERTO EM ' + Convert(Varchar, Caixa.Dt_Abertura, 103) + ' NÃO FOI CONFERIDO'
+            FROM   Caixa
+                   LEFT JOIN Pessoa ON Pessoa.Cd_Pessoa = Caixa.Cd_Funcionario
+            WHERE  Caixa.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                   And Convert(Date, Caixa.Dt_Abertura) Between @Dt_Inicial And @Dt_Final
+                   And IsNull(Caixa.Cd_Situacao,1) < 4
+         END
+
+      SET @Qt_Erros = (SELECT Count(*) FROM ErroAndamentoFechamentoDiario WHERE Cd_PessoaUsuaria = @Cd_PessoaUsuaria)
+      IF @Qt_Erros > 0
+         BEGIN
+            SET @Ds_Erro = Left('O MOVIMENTO DE ' + @Ds_Periodo + ' TEM ' + Convert(Varchar, @Qt_Erros) + ' ERRO(S): ' +
+                                (SELECT   TOP 1 Ds_Erro
+                                 FROM     ErroAndamentoFechamentoDiario
+                                 WHERE    Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                                 ORDER BY No_Sequencia, No_Erro), 300)
+            SET @No_Retorno = 1
+            RETURN
+         END
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao validar o movimento diário (' + ERROR_MESSAGE() + ')'
+      SET @No_Retorno = 1
+      RETURN
+   END CATCH
+
+   SET @Ds_Erro = ''
+   SET @No_Retorno = 0
+GO
+-- MovimentoDiario_Corrigir: no upgrade script holds its text; written from its caller (FechamentoDiarioDALSqlServer,
+-- through FechamentoDiarioBP.MovimentoDiarioCorrigir): mends, for the closings asked, what the validation finds and
+-- the database itself can put right. Fiscal: the fuel items of the days' notes without a stock movement take their
+-- fuel sale's (as the Kardex correction of KardexBP does), and the stock is calculated again from @Dt_Inicial
+-- (Estoque_AtualizarEstoque). Cash: the balance of the general cash book (pLanCaixaGeral_AtualizaSaldo). Management:
+-- the daily balances of the management accounts (pSaldoDiarioContaGerencial_AtualizaSaldo). Open shifts, pending fuel
+-- sales and notes not sent stay for the user. @No_Retorno 0 and @Ds_Erro '' on success, 1 and the message on failure.
+CREATE PROCEDURE MovimentoDiario_Corrigir
+   @Cd_PessoaUsuaria As integer,
+   @Dt_Inicial As Date,
+   @Dt_Final As Date,
+   @Ic_RealizarFechamentoFiscal As bit,
+   @Ic_RealizarFechamentoGerencial As bit,
+   @Ic_RealizarFechamentoCaixa As bit,
+   @No_Retorno as integer OUTPUT,
+   @Ds_Erro as Varchar(300) OUTPUT
+AS
+   BEGIN TRY
+      SET @No_Retorno = 0
+      SET @Ds_Erro = ''
+
+      IF @Ic_RealizarFechamentoFiscal = 1
+         BEGIN
+            UPDATE ItemNotaSaida
+            SET    Cd_Kardex = Abastecimento.Cd_Kardex
+            FROM   ItemNotaSaida
+                   INNER JOIN NotaSaida ON ItemNotaSaida.Cd_PessoaUsuaria = NotaSaida.Cd_PessoaUsuaria
+                              And ItemNotaSaida.Cd_TipoNF = NotaSaida.Cd_TipoNF
+                              And ItemNotaSaida.No_Nota = NotaSaida.No_Nota
+                   INNER JOIN Abastecimento ON Abastecimento.Cd_PessoaUsuaria = ItemNotaSaida.Cd_PessoaUsuaria
+                              And Abastecimento.Cd_Abastecimento = ItemNotaSaida.Cd_Abastecimento
+            WHERE  NotaSaida.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
+                   And Convert(Date, NotaSaida.Dt_Emissao) Between @Dt_Inicial And @Dt_Final
+                   And ItemNotaSaida.Cd_Kardex IS NULL
+                   And Abastecimento.Cd_Kardex IS NOT NULL
+
+            EXEC Estoque_AtualizarEstoque
+                 @Cd_PessoaUsuaria = @Cd_PessoaUsuaria,
+                 @Dt_Inicio = @Dt_Inicial,
+                 @No_Retorno = @No_Retorno OUTPUT,
+                 @Ds_Erro = @Ds_Erro OUTPUT
+            IF @No_Retorno > 0 RETURN
+         END
+
+      IF @Ic_RealizarFechamentoCaixa = 1
+         BEGIN
+            EXEC pLanCaixaGeral_AtualizaSaldo
+                 @Cd_PessoaUsuaria = @Cd_PessoaUsuaria,
+                 @No_Retorno = @No_Retorno OUTPUT,
+                 @Ds_Erro = @Ds_Erro OUTPUT
+            IF @No_Retorno > 0 RETURN
+         END
+
+      IF @Ic_RealizarFechamentoGerencial = 1
+         BEGIN
+            EXEC pSaldoDiarioContaGerencial_AtualizaSaldo
+                 @Cd_PessoaUsuaria = @Cd_PessoaUsuaria,
+                 @No_Retorno = @No_Retorno OUTPUT,
+                 @Ds_Erro = @Ds_Erro OUTPUT
+            IF @No_Retorno > 0 RETURN
+         END
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao corrigir o movimento diário (' + ERROR_MESSAGE() + ')'
+      SET @No_Retorno = 1
+      RETURN
+   END CATCH
+
+   SET @Ds_Erro = ''
+   SET @No_Retorno = 0
+GO
+-- ProcAssociaRecebimentoAVenda: no upgrade script holds its text; written from its callers (the Controlador's
+-- ArquivoEDIDALSQLServer, through ArquivoEDIBP.AssociarRecebimentoAVenda and ExtratoEDIBP.AssociarRecebimentoAVenda,
+-- "associação de resumo de venda com o recebimento"): every receipt summary of the card statements (ResumoDeVendaEDI
+-- type 2) that has no sale receipts yet takes copies of those of its sale summary (type 1), matched as the import of a
+-- file matches them (ArquivoEDIDALSQL, comprovantes gerados de vendas), now across every file, so a receipt imported
+-- before its sale gets them too. Each copy takes the receipt summary's ids and date and IcGeradoDaVenda 1.
+-- @No_Retorno 0 and @Ds_Erro '' on success, 1 and the message on failure.
+CREATE PROCEDURE ProcAssociaRecebimentoAVenda
+   @No_Retorno as integer OUTPUT,
+   @Ds_Erro as Varchar(300) OUTPUT
+AS
+   BEGIN TRY
+      INSERT INTO ComprovanteDeVendaEDI (IdAdministradoraCartao, NoEstabelecimento, IdArquivoEDI, IdResumoDeVenda, IdComprovanteVenda,
+                                         DtComprovanteVenda, DsNumeroCartao, IdMotivoRejeicao, DsComprovanteVenda, DsAutorizacao, IdTipoCaptura,
+                                         VlComprovanteVenda, VlGorjeta, VlDesconto, VlLiquido, DsTerminal, VlComissao, IcGeradoDaVenda)
+      SELECT ResumoRecebimento.IdAdministradoraCartao,
+             ResumoRecebimento.NoEstabelecimento,
+             ResumoRecebimento.IdArquivoEDI,
+             ResumoRecebimento.IdResumoDeVenda,
+             (SELECT IsNull(Max(IdComprovanteVenda),0) FROM ComprovanteDeVendaEDI) +
+                ROW_NUMBER() OVER (ORDER BY ResumoRecebimento.IdResumoDeVenda, ComprovanteDeVendaEDI.IdComprovanteVenda),
+             ResumoRecebimento.DtResumoVenda,
+             ComprovanteDeVendaEDI.DsNumeroCartao,
+             ComprovanteDeVendaEDI.IdMotivoRejeicao,
+             ComprovanteDeVendaEDI.DsComprovanteVenda,
+             ComprovanteDeVendaEDI.DsAutorizacao,
+             ComprovanteDeVendaEDI.IdTipoCaptura,
+             ComprovanteDeVendaEDI.VlComprovanteVenda,
+             ComprovanteDeVendaEDI.VlGorjeta,
+             ComprovanteDeVendaEDI.VlDesconto,
+             ComprovanteDeVendaEDI.VlLiquido,
+             ComprovanteDeVendaEDI.DsTerminal,
+             ComprovanteDeVendaEDI.VlComissao,
+             1
+      FROM   ResumoDeVendaEDI As ResumoRecebimento
+             INNER JOIN ResumoDeVendaEDI As ResumoDaVenda ON ResumoDaVenda.IdAdministradoraCartao = ResumoRecebimento.IdAdministradoraCartao
+                        And ResumoDaVenda.NoEstabelecimento = ResumoRecebimento.NoEstabelecimento
+                        And ResumoDaVenda.NoResumoDeVenda = ResumoRecebimento.NoResumoDeVenda
+                        And ResumoDaVenda.NoBanco = ResumoRecebimento.NoBanco
+                        And ResumoDaVenda.NoAgencia = ResumoRecebimento.NoAgencia
+                        And ResumoDaVenda.NoConta = ResumoRecebimento.NoConta
+                        And ResumoDaVenda.QtComprovanteVendaAceito = ResumoRecebimento.QtComprovanteVendaAceito
+                        And ResumoDaVenda.QtComprovanteVendaRejeitado = ResumoRecebimento.QtComprovanteVendaRejeitado
+                        And ResumoDaVenda.VlBruto = ResumoRecebimento.VlBruto
+                        And ResumoDaVenda.VlLiquido = ResumoRecebimento.VlLiquido
+                        And ResumoDaVenda.IdBandeira = ResumoRecebimento.IdBandeira
+                        And ResumoDaVenda.NoParcela = ResumoRecebimento.NoParcela
+                        And ResumoDaVenda.QtParcela = ResumoRecebimento.QtParcela
+                        And ResumoDaVenda.NoTipoResumoVenda = 1
+             INNER JOIN ComprovanteDeVendaEDI ON ComprovanteDeVendaEDI.IdAdministradoraCartao = ResumoDaVenda.IdAdministradoraCartao
+                        And ComprovanteDeVendaEDI.NoEstabelecimento = ResumoDaVenda.NoEstabelecimento
+                        And ComprovanteDeVendaEDI.IdArquivoEDI = ResumoDaVenda.IdArquivoEDI
+                        And ComprovanteDeVendaEDI.IdResumoDeVenda = ResumoDaVenda.IdResumoDeVenda
+      WHERE  ResumoRecebimento.NoTipoResumoVenda = 2
+             And Not Exists(SELECT *
+                            FROM   ComprovanteDeVendaEDI As ComprovanteRecebimento
+                            WHERE  ComprovanteRecebimento.IdAdministradoraCartao = ResumoRecebimento.IdAdministradoraCartao
+                                   And ComprovanteRecebimento.NoEstabelecimento = ResumoRecebimento.NoEstabelecimento
+                                   And ComprovanteRecebimento.IdArquivoEDI = ResumoRecebimento.IdArquivoEDI
+                                   And ComprovanteRecebimento.IdResumoDeVenda = ResumoRecebimento.IdResumoDeVenda)
+   END TRY
+   BEGIN CATCH
+      SET @Ds_Erro = 'Erro ao associar os recebimentos às vendas (' + ERROR_MESSAGE() + ')'
+      SET @No_Retorno = 1
+      RETURN
+   END CATCH
+
+   SET @Ds_Erro = ''
+   SET @No_Retorno = 0
+GO

@@ -144,7 +144,7 @@ Public Class CaixaBPTestes
     ''' The shift is closed (situation 3, as the cash screen closes it) and its cash, a fuel sale of
     ''' 80.00 sold on its NFC-e, is posted to the general cash book under the shift.
     ''' </summary>
-    <Fact(Skip:="The closing calls the stored procedure ProducaoProduto_IncluirDeVendaCaixa, which no script of the repository creates (issue 15)")>
+    <Fact>
     Public Sub FecharCaixaELancarNoCaixaGeral()
         Dim Caixa As CaixaBO = AbrirCaixa(24)
         Abastecimento(531, Caixa.CdCaixa, 80D)

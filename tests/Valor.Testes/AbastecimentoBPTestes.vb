@@ -21,7 +21,7 @@ Public Class AbastecimentoBPTestes
     ''' <summary>
     ''' Issue 4: the pending fuelings a POS terminal is offered, asked for as the web app asks
     ''' (HomeController: IcBaixado 0, for sale at the POS, its terminal, newest first), come back from
-    ''' Abastecimento through AbastecimentoDALSqlServer with the product's name. Left out: one ended
+    ''' Abastecimento through AbastecimentoDALSqlServer with the product's name. Of this class's (1xx), left out: one ended
     ''' more than 15 minutes ago and one another terminal has taken.
     ''' </summary>
     <Fact>
@@ -32,7 +32,7 @@ Public Class AbastecimentoBPTestes
         Abastecimento(104, 1, 1, "SE000001")
         Dim BP As New AbastecimentoBP(Enumerador.ModuloSistema.ValorPosSitef, BancoFixture.Usuario())
 
-        Dim Lista As List(Of AbastecimentoBO) = BP.Consultar(0, BancoFixture.CdPessoaUsuaria, Nothing, Nothing, "", "", "", 0, 0, -1, Nothing, 0, 0, 0, 0, True, "SE000001", "", False, True)
+        Dim Lista As List(Of AbastecimentoBO) = BP.Consultar(0, BancoFixture.CdPessoaUsuaria, Nothing, Nothing, "", "", "", 0, 0, -1, Nothing, 0, 0, 0, 0, True, "SE000001", "", False, True).FindAll(Function(A) A.CdAbastecimento \ 100 = 1)
 
         Assert.Equal({104, 101}, Lista.Select(Function(A) A.CdAbastecimento))
         Dim Primeiro As AbastecimentoBO = Lista(0)

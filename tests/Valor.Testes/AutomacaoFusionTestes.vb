@@ -30,9 +30,6 @@ Public Class AutomacaoFusionTestes
         ' Sale 1: 14/12/2026 10:15:30, R$ 120.75 at 5.890 a litre, 20.501 litres from meter 1234.567, pump 14, hose 1.
         Dim Venda As String = String.Join(vbTab, "1", "20261214", "101530", "120.75", "5.890", "20.501", "1234.567", "14", "1", "")
         Dim Pedidos As Task(Of String) = Task.Run(Function() Responder(Controlador, Venda))
-        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa) VALUES (1, 'POSTO DE TESTE LTDA')")
-        Banco.Executar("INSERT INTO AtividadeEconomica (Cd_AtividadeEconomica, Nm_AtividadeEconomica, Ic_VendeCombustiveis) VALUES ('4731800', 'COMERCIO VAREJISTA DE COMBUSTIVEIS', 1)")
-        Banco.Executar("INSERT INTO EmpresaUsuaria (Cd_PessoaUsuaria, Cd_AtividadeEconomica) VALUES (1, '4731800')")
         Banco.Executar("INSERT INTO AutomacaoBomba (Cd_AutomacaoBomba, Cd_PessoaUsuaria, Cd_ModeloAutomacaoBombas, No_IP, No_ContadorAutomacaoBombas, Nm_ComputadorAutomacao) " &
                        "VALUES (1400, 1, 6, '127.0.0.1', 0, '" & My.Computer.Name & "')")
         Banco.Executar("INSERT INTO Bico (Cd_Bico, Cd_PessoaUsuaria, Cd_Produto, Cd_Caixa, Cd_AutomacaoBomba, No_Bomba, No_Mangueira, De_EnderecoLogicoBico, No_SequenciaDeEncerrante, No_TipoControleResponsabilidade, Nm_ComputadorBaixaAutomatica, Ic_Ativo) " &

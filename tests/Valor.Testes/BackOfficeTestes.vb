@@ -42,7 +42,7 @@ Public Class BackOfficeTestes
     ''' </summary>
     <Fact>
     Public Sub AbastecimentoEmUmaTransacaoTEF()
-        Banco.Executar("INSERT INTO TransacaoTEF (Cd_PessoaUsuaria, No_TransacaoTEF, Cd_Abastecimento) VALUES (1, 900, 77)")
+        Banco.Executar("INSERT INTO TransacaoTEF (Cd_PessoaUsuaria, No_TransacaoTEF, Cd_Abastecimento) VALUES (1, 1900, 77)")
         Dim BP As New TransacaoTEFBP(Enumerador.ModuloSistema.ValorPosSitef, BancoFixture.Usuario())
 
         Assert.True(BP.VerificarSeAbastecimentoJaEstaEmUmaTransacao(1, 77))
@@ -92,11 +92,8 @@ Public Class BackOfficeTestes
     <Fact>
     Public Sub GerarBoletoItau()
         For Each Comando As String In {
-            "INSERT INTO UF (Cd_UF, Ds_SiglaUF) VALUES (35, 'SP')", "INSERT INTO Cidade (Cd_Cidade, Nm_Cidade, Cd_UF) VALUES (3550308, 'SAO PAULO', 35)",
-            "INSERT INTO Bairro (Cd_Bairro, Nm_Bairro, Cd_Cidade) VALUES (1, 'CENTRO', 3550308)",
-            "INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, Nm_Logradouro, No_Imovel, Cd_Ep, Cd_UF, Cd_Cidade, Cd_Bairro) VALUES (1, 'POSTO BRIVILIO LTDA', '11222333000181', 'RUA DAS BOMBAS', 100, '01001000', 35, 3550308, 1)",
-            "INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, Nm_Logradouro, No_Imovel, Cd_Ep, Cd_UF, Cd_Cidade, Cd_Bairro) VALUES (20, 'TRANSPORTES ALFA LTDA', '22333444000155', 'AV DO CAMINHAO', 2000, '01002000', 35, 3550308, 1)",
-            "INSERT INTO ContaAReceber (Cd_PessoaUsuaria, Cd_ContaAReceber, Cd_Pessoa, Vl_Debito, Dt_Vencimento) VALUES (1, 4521, 20, 250, '2025-06-30')",
+            "INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, Nm_Logradouro, No_Imovel, Cd_Ep, Cd_UF, Cd_Cidade, Cd_Bairro) VALUES (1920, 'TRANSPORTES ALFA LTDA', '22333444000155', 'AV DO CAMINHAO', 2000, '01002000', 35, 3550308, 1)",
+            "INSERT INTO ContaAReceber (Cd_PessoaUsuaria, Cd_ContaAReceber, Cd_Pessoa, Vl_Debito, Dt_Vencimento) VALUES (1, 4521, 1920, 250, '2025-06-30')",
             "INSERT INTO ConBan (Cd_PessoaUsuaria, Cd_Banco, Cd_Agencia, Cd_Conta, Dv_Conta) VALUES (1, 341, 1234, 56789, '7')",
             "INSERT INTO CarteiraBoleto (Cd_PessoaUsuaria, Cd_Banco, Cd_Agencia, Cd_Conta, Cd_CarteiraBoleto, Nm_CarteiraBoleto, Ds_NumeroConvenio, Ds_PrimeiraInstrucaoBoleto, Ds_SegundaInstrucaoBoleto, Ds_LocalPagamento, Ic_GerarMensagemVariavelRemessa, Tx_DeJurosAposVencimento, Tx_DeMultaAposVencimento) VALUES (1, 341, 1234, 56789, 109, 'ITAU 109', '123456', 'JUROS DE', 'MULTA DE', 'PAGAVEL EM QUALQUER BANCO', 0, 3, 2)",
             "INSERT INTO Boleto (Cd_PessoaUsuaria, Cd_ContaAReceber, Cd_Banco, Cd_Agencia, Cd_Conta, Cd_CarteiraBoleto, Dt_GeracaoBoleto, Dt_Vencimento, Ds_NossoNumero, Ds_Documento, No_Situacao, No_AndamentoBoleto, Ic_Aceite) VALUES (1, 4521, 341, 1234, 56789, 109, '2025-06-01', '2025-06-30', '00004521', '0000004521', 1, 1, 0)"}

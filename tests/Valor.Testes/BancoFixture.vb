@@ -19,7 +19,13 @@ End Class
 ''' The database as the POS web app reaches it: stubs/SqlServerStandIn on a free loopback port with
 ''' the schema and its first rows loaded, ValorPosSitef.Config in CAMIMHO_ARQUIVOS_COMUNS pointing at
 ''' it (one line, encrypted with the program's Cripto), the connection factory handed to BancoDeDados
-''' as Global.asax does, and the user and product the jobs below rest on.
+''' as Global.asax does. Every class of the collection shares it, in any order: the station rows they
+''' all rest on (company 1, user 1, products 10 and 20, keys below 100) are in Posto.sql, loaded once
+''' here; a class inserts only its own rows, keyed in a range of its own (Abastecimento 1xx,
+''' Procedimentos 2xx, Caixa 5xx, LogSitefPos 6xx, ContaAReceber 13xx, AutomacaoFusion 14xx, BackOffice
+''' 19xx, Dispositivos 20xx, TarefaBD 23xx, IntegracaoFirebird 24xx; nozzles, a byte, and codes with a
+''' meaning just distinct), sets itself what its job needs otherwise in a shared row (a closing date,
+''' a flag) and scopes what it reads to its keys.
 ''' </summary>
 Public Class BancoFixture
     Implements IDisposable
@@ -30,9 +36,11 @@ Public Class BancoFixture
     Public ReadOnly Arquivo As String = Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorPosSitef.Config"
     ''' <summary>
     ''' The same database for the screens' modules (PDV, Financeiro ...), which FabricaDeDados maps
-    ''' to ValorWindows: its connection file holds the entry of connection 0.
+    ''' to ValorWindows, and for the sync program's local and server databases (AtualizacaoBP): each
+    ''' connection file holds the entry of connection 0.
     ''' </summary>
     Public ReadOnly ArquivoWindows As String = Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorWindowns.Config"
+    Private ReadOnly ArquivosDosModulos As String() = {ArquivoWindows, Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorSincronizadorLocal.Config", Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorSincronizadorServidor.Config"}
     Public ReadOnly Porta As Integer
     ''' <summary>
     ''' What the stand-in reported while loading the schema and its first rows ("N batch(es) of F failed").
@@ -45,7 +53,7 @@ Public Class BancoFixture
         Directory.CreateDirectory(Pasta)
         Try
             Directory.CreateDirectory(Constante.CAMIMHO_ARQUIVOS_COMUNS)
-            ErrosDaCarga = CarregarBanco()
+            ErrosDaCarga = CarregarBanco(DsCarga:=" --load tests/Valor.Testes/Posto.sql")
             _servidor = IniciarSqlServer(Porta)
             Preparar()
         Catch
@@ -55,17 +63,23 @@ Public Class BancoFixture
     End Sub
 
     Private Sub Preparar()
-        File.WriteAllText(Arquivo, Cripto.Criptografar("DsConexao=Data Source=127.0.0.1," & Porta & ";Initial Catalog=BriviLio;User ID=USUARIO;Password=SENHA|NoTipoBD=1", "CHAVE_CRIPTOGRAFIA") & vbCrLf)
-        File.WriteAllText(ArquivoWindows, Cripto.Criptografar("IdConexao=0|DsConexao=Data Source=127.0.0.1," & Porta & ";Initial Catalog=BriviLio;User ID=USUARIO;Password=SENHA|NoTipoBD=1", "CHAVE_CRIPTOGRAFIA") & vbCrLf)
-
+        EscreverConexoes()
         BancoDeDados.ObterConexaoDoModulo = Function(Modulo, DsConexao) FabricaDeDados.ObterConexao(Modulo, DsConexao)
         BancoDeDados.ObterConexaoDoControlador = Function(NmControlador, DsConexao) Controlador.FabricaDeDados.ObterConexao(NmControlador, DsConexao)
         ' The web host loads every assembly of bin/, the Scripting Runtime's stand-in among them.
         AppDomain.CurrentDomain.Load("ScriptingRuntime")
         Contexto.CdPessoaUsuaria = CdPessoaUsuaria
-        Executar("INSERT INTO Usuario (Cd_PessoaUsuaria, Cd_Usuario, Nm_Usuario, Ds_CriptoSenha) VALUES (1, 1, 'POS', 'SENHA')")
-        Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 10, 'GASOLINA COMUM')")
-        Executar("INSERT INTO PrecoProduto (Cd_PessoaUsuaria, Cd_Produto, Vl_Preco) VALUES (1, 10, 5.89)")
+    End Sub
+
+    ''' <summary>
+    ''' The connection files of the POS app and of the other modules; a test that points them
+    ''' elsewhere writes them back with this when it ends.
+    ''' </summary>
+    Public Sub EscreverConexoes()
+        File.WriteAllText(Arquivo, Cripto.Criptografar("DsConexao=Data Source=127.0.0.1," & Porta & ";Initial Catalog=BriviLio;User ID=USUARIO;Password=SENHA|NoTipoBD=1", "CHAVE_CRIPTOGRAFIA") & vbCrLf)
+        For Each ArquivoDoModulo As String In ArquivosDosModulos
+            File.WriteAllText(ArquivoDoModulo, Cripto.Criptografar("IdConexao=0|DsConexao=Data Source=127.0.0.1," & Porta & ";Initial Catalog=BriviLio;User ID=USUARIO;Password=SENHA|NoTipoBD=1", "CHAVE_CRIPTOGRAFIA") & vbCrLf)
+        Next
     End Sub
 
     Public Shared Function Usuario() As UsuarioVO
@@ -76,7 +90,14 @@ Public Class BancoFixture
     ''' Rows the jobs read but don't write, put in with plain SqlClient.
     ''' </summary>
     Public Sub Executar(ByVal DsComando As String)
-        Using cnn As New SqlConnection("Data Source=127.0.0.1," & Porta & ";Initial Catalog=BriviLio;User ID=sa;Password=x;Pooling=false")
+        Executar(Porta, DsComando)
+    End Sub
+
+    ''' <summary>
+    ''' The same on the database served on that port (OutroBanco).
+    ''' </summary>
+    Public Shared Sub Executar(ByVal PortaDoBanco As Integer, ByVal DsComando As String)
+        Using cnn As New SqlConnection("Data Source=127.0.0.1," & PortaDoBanco & ";Initial Catalog=BriviLio;User ID=sa;Password=x;Pooling=false")
             cnn.Open()
             Call New SqlCommand(DsComando, cnn).ExecuteNonQuery()
         End Using
@@ -105,11 +126,16 @@ Public Class BancoFixture
             _servidor.Dispose()
         End If
         File.Delete(Arquivo)
-        File.Delete(ArquivoWindows)
+        For Each ArquivoDoModulo As String In ArquivosDosModulos
+            File.Delete(ArquivoDoModulo)
+        Next
         Directory.Delete(Pasta, True)
     End Sub
 
-    Private Shared Function Raiz() As String
+    ''' <summary>
+    ''' The repository's folder.
+    ''' </summary>
+    Public Shared Function Raiz() As String
         Dim pasta As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         Do Until File.Exists(Path.Combine(pasta.FullName, "BriviLio.sln"))
             pasta = pasta.Parent
@@ -124,11 +150,11 @@ Public Class BancoFixture
     End Function
 
     ''' <summary>
-    ''' Loads the schema and its first rows into a new database file, as the README's start command
-    ''' does, and returns what the stand-in reported as failed.
+    ''' Loads the schema and its first rows (and DsCarga's scripts) into a new database file, as the
+    ''' README's start command does, and returns what the stand-in reported as failed.
     ''' </summary>
-    Private Function CarregarBanco(Optional ByVal NmArquivo As String = "banco.db") As String
-        Using carga As Process = Servidor("--fresh --no-serve --load 002_BriviLioValor/sql/BriviLio.sql --load 002_BriviLioValor/sql/DadosIniciais.sql", NmArquivo)
+    Private Function CarregarBanco(Optional ByVal NmArquivo As String = "banco.db", Optional ByVal DsCarga As String = "") As String
+        Using carga As Process = Servidor("--fresh --no-serve --load 002_BriviLioValor/sql/BriviLio.sql --load 002_BriviLioValor/sql/DadosIniciais.sql" & DsCarga, NmArquivo)
             Dim erros As Task(Of String) = carga.StandardError.ReadToEndAsync()
             carga.StandardOutput.ReadToEnd()
             carga.WaitForExit()
@@ -137,13 +163,20 @@ Public Class BancoFixture
     End Function
 
     ''' <summary>
+    ''' A loopback port no one listens on.
+    ''' </summary>
+    Public Shared Function PortaLivre() As Integer
+        Dim livre As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        livre.Start()
+        PortaLivre = CType(livre.LocalEndpoint, IPEndPoint).Port
+        livre.Stop()
+    End Function
+
+    ''' <summary>
     ''' Serves that database file on a free loopback port.
     ''' </summary>
     Private Function IniciarSqlServer(ByRef Porta As Integer, Optional ByVal NmArquivo As String = "banco.db") As Process
-        Dim livre As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        livre.Start()
-        Porta = CType(livre.LocalEndpoint, IPEndPoint).Port
-        livre.Stop()
+        Porta = PortaLivre()
         Dim processo As Process = Servidor("--port " & Porta, NmArquivo)
         Do
             Dim linha As String = processo.StandardOutput.ReadLine()

@@ -20,13 +20,8 @@ Public Class CaixaBPTestes
         Me.Banco = Banco
         If _postoCadastrado Then Return
         _postoCadastrado = True
-        ' The station's own rows, as its user enters them (see the README, Database).
-        ' The company may already be there from another job's tests of the same database.
-        Banco.Executar("IF NOT EXISTS (SELECT * FROM EmpresaUsuaria WHERE Cd_PessoaUsuaria = 1) BEGIN " &
-                       "INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, No_TipoPessoa) VALUES (1, 'POSTO DE TESTE LTDA', '11222333000181', 2) " &
-                       "INSERT INTO AtividadeEconomica (Cd_AtividadeEconomica, Nm_AtividadeEconomica, Ic_VendeCombustiveis) VALUES ('4731800', 'COMERCIO VAREJISTA DE COMBUSTIVEIS', 1) " &
-                       "INSERT INTO EmpresaUsuaria (Cd_PessoaUsuaria, Cd_AtividadeEconomica, Tx_MaxPerdaSobra, Dt_UltimoFechamento, Dt_UltimoFechamentoFiscal) VALUES (1, '4731800', 0.6, '2024-04-30', '2024-04-30') END")
-        For Each CdFuncionario In {21, 22, 23, 24}
+        ' The station's cash desk rows, as its user enters them (see the README, Database).
+        For Each CdFuncionario In {521, 522, 523, 524}
             Banco.Executar(String.Format("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, No_TipoPessoa) VALUES ({0}, 'FRENTISTA {0}', 1)", CdFuncionario))
             Banco.Executar(String.Format("INSERT INTO Funcionario (Cd_Funcionario, Cd_PessoaUsuaria, Dt_Admissao) VALUES ({0}, 1, '2020-01-01')", CdFuncionario))
         Next
@@ -75,10 +70,10 @@ Public Class CaixaBPTestes
 
     <Fact>
     Public Sub AbrirCaixa()
-        Dim Caixa As CaixaBO = AbrirCaixa(21)
+        Dim Caixa As CaixaBO = AbrirCaixa(521)
 
         Assert.NotEqual(0, Caixa.CdCaixa)
-        Assert.Equal(1, CInt(Consultar("SELECT Cd_Situacao FROM Caixa WHERE Cd_Funcionario = 21 AND Cd_Caixa = " & Caixa.CdCaixa)))
+        Assert.Equal(1, CInt(Consultar("SELECT Cd_Situacao FROM Caixa WHERE Cd_Funcionario = 521 AND Cd_Caixa = " & Caixa.CdCaixa)))
     End Sub
 
     ''' <summary>
@@ -87,26 +82,26 @@ Public Class CaixaBPTestes
     ''' </summary>
     <Fact>
     Public Sub RecebimentosEmDinheiroECartaoSomamNoCaixa()
-        Dim CdCaixa As Integer = AbrirCaixa(22).CdCaixa
+        Dim CdCaixa As Integer = AbrirCaixa(522).CdCaixa
         Abastecimento(511, CdCaixa, 55D)
         Abastecimento(512, CdCaixa, 110D)
         Dim BP As New CaixaBP(Modulo(), BancoFixture.Usuario())
 
-        BP.IncluirOuAlterarRecebimentoFeitoNoSitefPos(1, "T1", CdCaixa, 511, 22, 5, "DINHEIRO", 5500, Nothing, 0, 0, False, 0, 0, "")
+        BP.IncluirOuAlterarRecebimentoFeitoNoSitefPos(1, "T1", CdCaixa, 511, 522, 5, "DINHEIRO", 5500, Nothing, 0, 0, False, 0, 0, "")
         ' The card: the terminal's pre-receipt and TEF transaction, then Sitef's confirmation.
         Dim NoRecebimento As Integer = New RecebimentoBP(Modulo(), BancoFixture.Usuario()).InluirRecebimentoDoPreAbastecimento(1, CdCaixa, "Pré-Abastecimento")
         Dim NoTransacaoTEF As Integer = New TransacaoTEFBP(Modulo(), BancoFixture.Usuario()).IncluirOuAlterarTransacaoTEF(1, 0, 2, 110D, Now, 512, NoRecebimento, CdCaixa, False)
         Banco.Executar("INSERT INTO LogSitefPos (Cd_PessoaUsuaria, No_LogSitefPos, No_TransacaoTEF, TERMINAL, REDE_AUT, BANDEIRA, NSU_HOST, COD_AUTORIZACAO, DATAHORA_SITEF, NUM_PARC, VALOR, PAN_CARTAO_MASCARADO) " &
-                       "VALUES (1, 900, " & NoTransacaoTEF & ", 'T1', 'CIELO', 'VISA', '987654321', 'A1B2C3', '" & Now.ToString("yyyyMMddHHmmss") & "', 1, 11000, '411111******1111')")
-        Dim Log As LogSitefPosBO = New LogSitefPosBP(Modulo(), BancoFixture.Usuario()).Obter(1, 900)
-        BP.IncluirOuAlterarRecebimentoFeitoNoSitefPos(1, "T1", CdCaixa, 512, 22, 0, "SITEF", 11000, Log, NoTransacaoTEF, 0, False, NoRecebimento, 987654321, "A1B2C3")
+                       "VALUES (1, 590, " & NoTransacaoTEF & ", 'T1', 'CIELO', 'VISA', '987654321', 'A1B2C3', '" & Now.ToString("yyyyMMddHHmmss") & "', 1, 11000, '411111******1111')")
+        Dim Log As LogSitefPosBO = New LogSitefPosBP(Modulo(), BancoFixture.Usuario()).Obter(1, 590)
+        BP.IncluirOuAlterarRecebimentoFeitoNoSitefPos(1, "T1", CdCaixa, 512, 522, 0, "SITEF", 11000, Log, NoTransacaoTEF, 0, False, NoRecebimento, 987654321, "A1B2C3")
 
         Assert.Equal(55D, CDec(Consultar("SELECT r.Vl_Recebimento FROM Recebimento r JOIN Abastecimento a ON a.No_Recebimento = r.No_Recebimento WHERE a.Cd_Abastecimento = 511 AND r.Cd_TipoRecebimento = 5 AND r.Cd_Caixa = " & CdCaixa)))
         Assert.Equal(110D, CDec(Consultar("SELECT r.Vl_Recebimento FROM Recebimento r JOIN Abastecimento a ON a.No_Recebimento = r.No_Recebimento WHERE a.Cd_Abastecimento = 512 AND r.Cd_TipoRecebimento = 197 AND r.Cd_Caixa = " & CdCaixa)))
         Dim Total As TotalRecebidoPorCaixaVO = BP.ObterTotalRecebidoPorCaixa(1, CdCaixa)
         Assert.Equal(165D, CDec(Total.VlRecebimentos))
         ' LogSitefPosBPTestes saves its logs into a table without station 1's logs.
-        Banco.Executar("DELETE FROM LogSitefPos WHERE No_LogSitefPos = 900")
+        Banco.Executar("DELETE FROM LogSitefPos WHERE No_LogSitefPos = 590")
     End Sub
 
     ''' <summary>
@@ -116,10 +111,10 @@ Public Class CaixaBPTestes
     ''' </summary>
     <Fact>
     Public Sub SangriaAlteradaMudaOCaixa()
-        Dim CdCaixa As Integer = AbrirCaixa(23).CdCaixa
+        Dim CdCaixa As Integer = AbrirCaixa(523).CdCaixa
         Abastecimento(521, CdCaixa, 200D)
         Dim BP As New CaixaBP(Modulo(), BancoFixture.Usuario())
-        BP.IncluirOuAlterarRecebimentoFeitoNoSitefPos(1, "T1", CdCaixa, 521, 23, 5, "DINHEIRO", 20000, Nothing, 0, 0, False, 0, 0, "")
+        BP.IncluirOuAlterarRecebimentoFeitoNoSitefPos(1, "T1", CdCaixa, 521, 523, 5, "DINHEIRO", 20000, Nothing, 0, 0, False, 0, 0, "")
         Dim SangriaBP As New SangriaBP(Enumerador.ModuloSistema.Caixa, BancoFixture.Usuario())
         Dim Sangria As SangriaBO = SangriaBP.Novo()
         With Sangria
@@ -146,10 +141,10 @@ Public Class CaixaBPTestes
     ''' </summary>
     <Fact(Skip:="The closing calls the stored procedure ProducaoProduto_IncluirDeVendaCaixa, which no script of the repository creates (issue 15)")>
     Public Sub FecharCaixaELancarNoCaixaGeral()
-        Dim Caixa As CaixaBO = AbrirCaixa(24)
+        Dim Caixa As CaixaBO = AbrirCaixa(524)
         Abastecimento(531, Caixa.CdCaixa, 80D)
         Dim BP As New CaixaBP(Modulo(), BancoFixture.Usuario())
-        Dim NoRecebimento As Integer = BP.IncluirOuAlterarRecebimentoFeitoNoSitefPos(1, "T1", Caixa.CdCaixa, 531, 24, 5, "DINHEIRO", 8000, Nothing, 0, 0, False, 0, 0, "")
+        Dim NoRecebimento As Integer = BP.IncluirOuAlterarRecebimentoFeitoNoSitefPos(1, "T1", Caixa.CdCaixa, 531, 524, 5, "DINHEIRO", 8000, Nothing, 0, 0, False, 0, 0, "")
         ' The sale's NFC-e, as the PDV issues it for the paid fuel sale, which it settles.
         Banco.Executar("INSERT INTO NotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, Cd_Caixa, No_StatusNFe, No_AndamentoVenda, Vl_Total, Vl_TotalLiquido, Ds_XML) " &
                        "VALUES (1, 104, 531, " & Caixa.CdCaixa & ", 1, 3, 80, 80, '<NFe><ide><nNF>531</nNF></ide><total><ICMSTot><vNF>80.00</vNF></ICMSTot></total></NFe>')")
@@ -157,10 +152,10 @@ Public Class CaixaBPTestes
         Banco.Executar("INSERT INTO RecebimentoNotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, No_Recebimento) VALUES (1, 104, 531, " & NoRecebimento & ")")
         Call New AbastecimentoBP(Modulo(), BancoFixture.Usuario()).BaixarAbastecimento(1, 531)
 
-        Caixa = BP.Obter(24, 1, Date.Today, 1)
+        Caixa = BP.Obter(524, 1, Date.Today, 1)
         Caixa.CdSituacao = 3
         BP.AlterarCaixa(Caixa, False, False, "CAIXA")
-        Caixa = BP.Obter(24, 1, Date.Today, 1)
+        Caixa = BP.Obter(524, 1, Date.Today, 1)
         Caixa.DtLancamentoCaixaGeral = Date.Today
         BP.LancarValoresNoCaixaGeral(Caixa, False)
 
@@ -194,7 +189,7 @@ Public Class CaixaBPTestes
         Assert.True(BP.VerificaSeAbastecimentoEstaPendente(1, 541))
 
         BP.BaixarAbastecimento(1, 541)
-        BP.BaixarAbastecimentoComoAfericao(1, 542, 21)
+        BP.BaixarAbastecimentoComoAfericao(1, 542, 521)
 
         Assert.False(BP.VerificaSeAbastecimentoEstaPendente(1, 541))
         Assert.Equal(541, BP.ObterCodigoAbastecimentoPeloEncerrante(1, 6, "1502", "1547.5"))

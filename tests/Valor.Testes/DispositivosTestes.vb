@@ -1,7 +1,6 @@
 Imports System.IO
 Imports BriviLio.Valor
 Imports BriviLio.Valor.Comum
-Imports BriviLio.Valor.Comum.Seguranca
 Imports Xunit
 
 <Collection("Banco")>
@@ -12,14 +11,12 @@ Public Class DispositivosTestes
     ''' <summary>
     ''' The device stand-ins (stubs/Dispositivos) are found through the dllmap of
     ''' BriviLio.Valor.Comum; each test points the one it uses at a file of the fixture's folder. The
-    ''' suite's modules (VALOR, Desktop, PDV, Contabil) reach the back-office database through
-    ''' ValorWindowns.Config, kept like ValorPosSitef.Config and pointing at the same stand-in; the
-    ''' database type is set in Contexto as the web app does once it has its connection.
+    ''' suite's modules (VALOR, Desktop, PDV, Contabil) reach the back-office database through the
+    ''' fixture's ValorWindowns.Config; the database type is set in Contexto as the web app does once it has its connection.
     ''' </summary>
     Public Sub New(ByVal Banco As BancoFixture)
         Me.Banco = Banco
         Contexto.NoTipoBD = Enumerador.TipoBD.SqlServer
-        File.WriteAllText(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorWindowns.Config", Cripto.Criptografar("IdConexao=" & Contexto.IdConexao & "|DsConexao=Data Source=127.0.0.1," & Banco.Porta & ";Initial Catalog=BriviLio;User ID=USUARIO;Password=SENHA|NoTipoBD=1", "CHAVE_CRIPTOGRAFIA") & vbCrLf)
     End Sub
 
     ''' <summary>
@@ -36,7 +33,7 @@ Public Class DispositivosTestes
         Dim BP As New MedidorDeTanqueBP(Enumerador.ModuloSistema.VALOR, BancoFixture.Usuario())
         Dim Medidor As MedidorDeTanqueBO = BP.Novo()
         With Medidor
-            .CdMedidorDeTanque = 1
+            .CdMedidorDeTanque = 2000
             .CdPessoaUsuaria = BancoFixture.CdPessoaUsuaria
             .CdModeloMedidorDeTanque = 2
             .NmComputador = Environment.MachineName
@@ -53,7 +50,7 @@ Public Class DispositivosTestes
         End With
         MensagemBP.Incluir(Mensagem)
 
-        Assert.True(BP.AtenderMesangeModuloSistema(BP.Obter(1, BancoFixture.CdPessoaUsuaria), BancoFixture.CdPessoaUsuaria, Environment.MachineName))
+        Assert.True(BP.AtenderMesangeModuloSistema(BP.Obter(2000, BancoFixture.CdPessoaUsuaria), BancoFixture.CdPessoaUsuaria, Environment.MachineName))
 
         Dim Resposta As String = Assert.Single(MensagemBP.Consultar(Environment.MachineName, "MedidorDeTanque", 1)).DsRespostaMensagem
         Assert.Equal("02", Mid(Resposta, 18, 2))
@@ -70,19 +67,13 @@ Public Class DispositivosTestes
         Dim Registro As String = Path.Combine(Banco.Pasta, "GCPlug.txt")
         Environment.SetEnvironmentVariable("GCPLUG_REGISTRO", Registro)
         Banco.Executar("UPDATE Parametro SET Ic_UtilizaGatecash = 1")
-        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, No_TipoPessoa, Cd_UF) VALUES (1, 'POSTO DE TESTE LTDA', '11222333000181', 2, 26)")
-        Banco.Executar("INSERT INTO AtividadeEconomica (Cd_AtividadeEconomica, Nm_AtividadeEconomica, Ic_VendeCombustiveis) VALUES ('4731800', 'COMERCIO VAREJISTA DE COMBUSTIVEIS', 1)")
-        Banco.Executar("INSERT INTO EmpresaUsuaria (Cd_PessoaUsuaria, Cd_AtividadeEconomica) VALUES (1, '4731800')")
-        Banco.Executar("INSERT INTO Caixa (Cd_Caixa, Cd_Funcionario, Cd_PessoaUsuaria, Cd_Situacao, Cd_TipoCaixa, Dt_Abertura, Hr_Abertura, No_Sequencial) VALUES (1, 10, 1, 1, 1, CAST(GETDATE() AS date), '06:00:00', 1)")
-        Banco.Executar("INSERT INTO NaturezaProduto (Cd_Natureza, Cd_CFOPVendaEstadual) VALUES (5, '5656')")
-        Banco.Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto, Cd_Unidade, Ic_Ativo, No_Tipo, Ds_ClassificacaoFiscal, Cd_CEST, Cd_Natureza, No_SitTributaria, Ic_SemGTIN) VALUES (1, 20, 'OLEO 20W50', 'UN', 1, 1, '27101932', '0600500', 5, '060', 1)")
-        Banco.Executar("INSERT INTO PrecoProduto (Cd_PessoaUsuaria, Cd_Produto, Vl_Preco) VALUES (1, 20, 32.90)")
+        Banco.Executar("INSERT INTO Caixa (Cd_Caixa, Cd_Funcionario, Cd_PessoaUsuaria, Cd_Situacao, Cd_TipoCaixa, Dt_Abertura, Hr_Abertura, No_Sequencial) VALUES (2000, 2010, 1, 1, 1, CAST(GETDATE() AS date), '06:00:00', 1)")
         Contexto.ObterParametroBO(Enumerador.ModuloSistema.PDV, BancoFixture.Usuario())
         Contexto.ObterEmpresaUsuariaBO(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario(), BancoFixture.CdPessoaUsuaria)
 
         Dim BP As New NotaSaidaBP(Enumerador.ModuloSistema.Contabil, BancoFixture.Usuario())
         Dim Item As New ItemVendaVO With {.CdPessoaUsuaria = 1, .CdTipoNF = 104, .CdProduto = 20, .QtUnidade = 2D, .VlUnitVenda = 29.9D}
-        Dim NoNota As Integer = BP.IncluirNotaSaida(1, 1, 10, 0, "", 0, "", New List(Of ItemVendaVO) From {Item}, 59.8D, "", 0, "", 21, 0, 0)
+        Dim NoNota As Integer = BP.IncluirNotaSaida(1, 2000, 2010, 0, "", 0, "", New List(Of ItemVendaVO) From {Item}, 59.8D, "", 0, "", 21, 0, 0)
 
         Assert.Equal({"AbreCupom;" & NoNota, "VendeItemEx;1;20;OLEO 20W50;2.000;29.90;1;0", "DiferencaItem;1;3.00"}, File.ReadAllLines(Registro))
     End Sub

@@ -40,7 +40,7 @@ Public Class EstruturaESincronizacaoTestes
     ''' </summary>
     Private Function NovoBanco(ByVal NmArquivo As String) As Integer
         Dim Porta As Integer = Banco.OutroBanco(NmArquivo)
-        Executar(Porta, "INSERT INTO Usuario (Cd_PessoaUsuaria, Cd_Usuario, Nm_Usuario, Ds_CriptoSenha, FlCProdutos_C, FlCProdutos_I, FlCProdutos_A, FlCProdutos_E) " &
+        BancoFixture.Executar(Porta, "INSERT INTO Usuario (Cd_PessoaUsuaria, Cd_Usuario, Nm_Usuario, Ds_CriptoSenha, FlCProdutos_C, FlCProdutos_I, FlCProdutos_A, FlCProdutos_E) " &
                         "VALUES (1, 1, 'POS', 'SENHA', '1', '1', '1', '1')")
         Return Porta
     End Function
@@ -58,13 +58,6 @@ Public Class EstruturaESincronizacaoTestes
         Return Linhas
     End Function
 
-    Private Shared Sub Executar(ByVal Porta As Integer, ByVal DsComando As String)
-        Using cnn As New SqlConnection("Data Source=127.0.0.1," & Porta & ";Initial Catalog=BriviLio;User ID=sa;Password=x;Pooling=false")
-            cnn.Open()
-            Call New SqlCommand(DsComando, cnn).ExecuteNonQuery()
-        End Using
-    End Sub
-
     ''' <summary>
     ''' 1: with the version row set back to 1600, AtualizarEstruturaDoBanco runs the scripts of 1601 to
     ''' 1674 (the revision of 002's assembly) and records 1674; the objects the scripts create are there.
@@ -72,8 +65,8 @@ Public Class EstruturaESincronizacaoTestes
     <Fact>
     Public Sub AtualizarEstruturaDoBancoDa1600Ate1674()
         Dim Porta As Integer = NovoBanco("versao1600.db")
-        Executar(Porta, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "Versao1600.sql")))
-        Executar(Porta, "UPDATE Parametro SET No_VersaoBD = 1600")
+        BancoFixture.Executar(Porta, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "Versao1600.sql")))
+        BancoFixture.Executar(Porta, "UPDATE Parametro SET No_VersaoBD = 1600")
         Configurar("ValorWindowns", Porta)
 
         Call New ParametroBP(Enumerador.ModuloSistema.Sincronizador, BancoFixture.Usuario()).AtualizarEstruturaDoBanco()
@@ -90,14 +83,14 @@ Public Class EstruturaESincronizacaoTestes
     <Fact>
     Public Sub TriggersDeSincronizacaoRegistramAsAlteracoes()
         Dim Porta As Integer = NovoBanco("triggers.db")
-        Executar(Porta, "UPDATE Parametro SET Ic_UtilizaSinconizacaoDoBancoDeDados = 1")
+        BancoFixture.Executar(Porta, "UPDATE Parametro SET Ic_UtilizaSinconizacaoDoBancoDeDados = 1")
         Configurar("ValorWindowns", Porta)
 
         Call New ParametroBP(Enumerador.ModuloSistema.Sincronizador, BancoFixture.Usuario()).CriarTriggerControleSincronizacao()
-        Executar(Porta, "INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 30, 'DIESEL S10')")
-        Executar(Porta, "UPDATE Produto SET Nm_Produto = 'DIESEL S500' WHERE Cd_Produto = 30")
-        Executar(Porta, "INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 31, 'ARLA 32')")
-        Executar(Porta, "DELETE FROM Produto WHERE Cd_Produto = 31")
+        BancoFixture.Executar(Porta, "INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 30, 'DIESEL S10')")
+        BancoFixture.Executar(Porta, "UPDATE Produto SET Nm_Produto = 'DIESEL S500' WHERE Cd_Produto = 30")
+        BancoFixture.Executar(Porta, "INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 31, 'ARLA 32')")
+        BancoFixture.Executar(Porta, "DELETE FROM Produto WHERE Cd_Produto = 31")
 
         Assert.Equal({"TriggerProduto_AI", "TriggerProduto_E"}, Consultar(Porta, "SELECT name FROM sys.all_objects WHERE type = 'TR' AND name LIKE 'TriggerProduto[_]%' ORDER BY name"))
         Assert.Equal({"AI|Produto|1;30", "E|Produto|1;31"}, Consultar(Porta, "SELECT Ds_Evento, Nm_Tabela, Ds_Chave FROM Sincronizacao ORDER BY Id_Sincronizacao"))
@@ -113,14 +106,14 @@ Public Class EstruturaESincronizacaoTestes
         Dim PortaServidor As Integer = NovoBanco("servidor.db")
         Dim PortaLocal As Integer = NovoBanco("local.db")
         For Each Porta As Integer In {PortaServidor, PortaLocal}
-            Executar(Porta, "INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf) VALUES (1, 'POSTO MODELO', '11.222.333/0001-81')")
-            Executar(Porta, "INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 20, 'ETANOL'), (1, 21, 'QUEROSENE')")
+            BancoFixture.Executar(Porta, "INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf) VALUES (1, 'POSTO MODELO', '11.222.333/0001-81')")
+            BancoFixture.Executar(Porta, "INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 20, 'ETANOL'), (1, 21, 'QUEROSENE')")
         Next
-        Executar(PortaServidor, "UPDATE Parametro SET Ic_UtilizaSinconizacaoDoBancoDeDados = 1")
+        BancoFixture.Executar(PortaServidor, "UPDATE Parametro SET Ic_UtilizaSinconizacaoDoBancoDeDados = 1")
         Configurar("ValorWindowns", PortaServidor)
         Call New ParametroBP(Enumerador.ModuloSistema.Sincronizador, BancoFixture.Usuario()).CriarTriggerControleSincronizacao()
-        Executar(PortaServidor, "UPDATE Produto SET Nm_Produto = 'ETANOL ADITIVADO' WHERE Cd_Produto = 20")
-        Executar(PortaServidor, "DELETE FROM Produto WHERE Cd_Produto = 21")
+        BancoFixture.Executar(PortaServidor, "UPDATE Produto SET Nm_Produto = 'ETANOL ADITIVADO' WHERE Cd_Produto = 20")
+        BancoFixture.Executar(PortaServidor, "DELETE FROM Produto WHERE Cd_Produto = 21")
         Configurar("ValorSincronizadorLocal", PortaLocal)
         Configurar("ValorSincronizadorServidor", PortaServidor)
         ' The sync program logs in again: the user is read from its database, with its rights.
@@ -138,6 +131,7 @@ Public Class EstruturaESincronizacaoTestes
         For Each Arquivo As String In Arquivos
             File.Delete(Arquivo)
         Next
+        Banco.EscreverConexoes()
         FabricaDeDados.LimpararStringDeConexao()
         ' The database type is read again from the fixture's connection, as the web app's first BP reads it.
         Dim NoTipoBD As Enumerador.TipoBD = FabricaDeDados.NoTipoBD(Enumerador.ModuloSistema.ValorPosSitef)

@@ -24,8 +24,6 @@ Public Class IntegracaoFirebirdTestes
 
     Public Sub New(ByVal Banco As BancoFixture)
         Me.Banco = Banco
-        ' The screens of the suite reach the back-office database through ValorWindowns.Config.
-        File.WriteAllText(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorWindowns.Config", Seguranca.Cripto.Criptografar("IdConexao=0|DsConexao=Data Source=127.0.0.1," & Banco.Porta & ";Initial Catalog=BriviLio;User ID=USUARIO;Password=SENHA|NoTipoBD=1", "CHAVE_CRIPTOGRAFIA") & vbCrLf)
         Servidor = IniciarFirebird(Porta)
     End Sub
 
@@ -38,16 +36,13 @@ Public Class IntegracaoFirebirdTestes
     <Fact>
     Public Sub VendasNFCeChegamAoFirebird()
         Dim Usuario As UsuarioVO = BancoFixture.Usuario()
-        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf) VALUES (500, 'TRANSPORTES SOL', '12.345.678/0001-90')")
-        Banco.Executar("INSERT INTO GrupoTributacaoPIS (Cd_GrupoTributacaoPIS, No_CstSaida) VALUES (1, 1)")
-        Banco.Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto, Cd_Unidade, Cd_GrupoTributacaoPIS) VALUES (1, 20, 'OLEO 20W50', 'UN', 1)")
+        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf) VALUES (2450, 'TRANSPORTES SOL', '12.345.678/0001-90')")
         Banco.Executar("INSERT INTO TipoNF (Cd_PessoaUsuaria, Cd_TipoNF, Ds_Serie) VALUES (1, 65, '1')")
-        Banco.Executar("INSERT INTO EmpresaUsuaria (Cd_PessoaUsuaria, Tx_Mora) VALUES (1, 2)")
-        Banco.Executar("INSERT INTO NotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, Dt_Emissao, Hr_Emissao, No_StatusNFe, Vl_Total, Vl_TotalLiquido, Cd_TipoVenda) VALUES (1, 65, 101, '2024-05-10', '14:07:09', 1, 58.9, 58.9, 1)")
-        Banco.Executar("INSERT INTO NotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, Cd_Pessoa, Dt_Emissao, Hr_Emissao, No_StatusNFe, Vl_Total, Vl_TotalLiquido, Cd_TipoVenda, Dt_Vencimento) VALUES (1, 65, 102, 500, '2024-05-10', '15:30:00', 1, 29.45, 29.45, 12, '2024-06-10')")
-        Banco.Executar("INSERT INTO ItemNotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, No_Item, Cd_Produto, Qt_Unidade, Vl_UnitVenda, No_SitTributaria) VALUES (1, 65, 101, 1, 20, 2, 29.45, '060')")
-        Banco.Executar("INSERT INTO ItemNotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, No_Item, Cd_Produto, Qt_Unidade, Vl_UnitVenda, No_SitTributaria) VALUES (1, 65, 102, 1, 20, 1, 29.45, '060')")
-        For Each Nota As Integer In {101, 102}
+        Banco.Executar("INSERT INTO NotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, Dt_Emissao, Hr_Emissao, No_StatusNFe, Vl_Total, Vl_TotalLiquido, Cd_TipoVenda) VALUES (1, 65, 2401, '2024-05-10', '14:07:09', 1, 58.9, 58.9, 1)")
+        Banco.Executar("INSERT INTO NotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, Cd_Pessoa, Dt_Emissao, Hr_Emissao, No_StatusNFe, Vl_Total, Vl_TotalLiquido, Cd_TipoVenda, Dt_Vencimento) VALUES (1, 65, 2402, 2450, '2024-05-10', '15:30:00', 1, 29.45, 29.45, 12, '2024-06-10')")
+        Banco.Executar("INSERT INTO ItemNotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, No_Item, Cd_Produto, Qt_Unidade, Vl_UnitVenda, No_SitTributaria) VALUES (1, 65, 2401, 1, 20, 2, 29.45, '060')")
+        Banco.Executar("INSERT INTO ItemNotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, No_Item, Cd_Produto, Qt_Unidade, Vl_UnitVenda, No_SitTributaria) VALUES (1, 65, 2402, 1, 20, 1, 29.45, '060')")
+        For Each Nota As Integer In {2401, 2402}
             Banco.Executar("INSERT INTO Integracao (Id_Integracao, Ds_Evento, Nm_Tabela, Ds_Chave) VALUES (" & Nota & ", 'A', 'NotaSaida', '1;65;" & Nota & "')")
         Next
 
@@ -61,7 +56,7 @@ Public Class IntegracaoFirebirdTestes
         ParametroBP.Incluir(Parametro)
         Dim PessoaBP As New PessoaIntegracaoBP(Enumerador.ModuloSistema.Admin, Usuario)
         Dim Cliente As PessoaIntegracaoBO = PessoaBP.Novo()
-        Cliente.CdPessoa = 500
+        Cliente.CdPessoa = 2450
         Cliente.CdPessoaIntegracao = 7001
         PessoaBP.Incluir(Cliente)
         Dim ProdutoBP As New ProdutoIntegracaoBP(Enumerador.ModuloSistema.Valor, Usuario)
@@ -76,7 +71,7 @@ Public Class IntegracaoFirebirdTestes
         AddHandler Atualizacao.Andamento, Sub(No, DsAndamento, DsErro, NoStatus, Qt) If NoStatus = Enumerador.AndamentoProcessamento.Erro Then Erros.Add(DsAndamento & ": " & DsErro)
         Assert.True(Atualizacao.Atualizar("", 1), String.Join(" | ", Erros))
 
-        Assert.Equal({"101;1;4455;0;2;29.45;OLEO 20W50;3", "102;1;4455;7001;1;29.45;OLEO 20W50;3"},
+        Assert.Equal({"2401;1;4455;0;2;29.45;OLEO 20W50;3", "2402;1;4455;7001;1;29.45;OLEO 20W50;3"},
                      Ler("SELECT NROCUPOM, NROITEM, CODPRODUTO, CODPARCEIRO, QTDE, VRVENDA, DESCRICAO, IDEMPRESA FROM VENDAS ORDER BY NROCUPOM"))
         Assert.Equal({"7001;29.45;DUPLICATA"}, Ler("SELECT CODPARCEIRO, VALOR, TIPODOC FROM ARECEBER_ENVIA"))
         Assert.Equal({"VENDAS A PRAZO;29.45"}, Ler("SELECT OPERACAO, VALOR FROM CX_VENDAS"))
@@ -84,7 +79,7 @@ Public Class IntegracaoFirebirdTestes
         Assert.Empty(New IntegracaoBP(Enumerador.ModuloSistema.ValorFISCAL, Usuario).Consultar())
 
         ' A database that can't be reached: the sale stays queued and the sync reports the client's error.
-        Banco.Executar("INSERT INTO Integracao (Id_Integracao, Ds_Evento, Nm_Tabela, Ds_Chave) VALUES (103, 'A', 'NotaSaida', '1;65;101')")
+        Banco.Executar("INSERT INTO Integracao (Id_Integracao, Ds_Evento, Nm_Tabela, Ds_Chave) VALUES (2403, 'A', 'NotaSaida', '1;65;2401')")
         Parametro.DsConexao = "DataSource=127.0.0.1;Port=1;Database=" & ArquivoFirebird & ";User=SYSDBA;Password=" & Senha
         ParametroBP.Alterar(Parametro)
         Assert.False(Atualizacao.Atualizar("", 1))
@@ -112,10 +107,7 @@ Public Class IntegracaoFirebirdTestes
     ''' </summary>
     Private Function IniciarFirebird(ByRef Porta As Integer) As Process
         Directory.CreateDirectory(Path.Combine(Pasta, "lock"))
-        Dim livre As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        livre.Start()
-        Porta = CType(livre.LocalEndpoint, IPEndPoint).Port
-        livre.Stop()
+        Porta = BancoFixture.PortaLivre()
         Dim Seguranca As String = Path.Combine(Pasta, "security3.fdb")
         File.WriteAllText(Path.Combine(Pasta, "firebird.conf"), "RemoteServicePort = " & Porta & vbLf & "RemoteBindAddress = 127.0.0.1" & vbLf & "SecurityDatabase = " & Seguranca & vbLf)
         Executar("isql-fb", "-q", "create database '" & Seguranca & "';")
@@ -128,7 +120,7 @@ Public Class IntegracaoFirebirdTestes
             Loop
             Dim Alvo As String = "127.0.0.1/" & Porta & ":" & ArquivoFirebird
             Executar("isql-fb", "-q -b -user SYSDBA -password " & Senha, "create database '" & Alvo & "';")
-            Executar("isql-fb", "-q -b -user SYSDBA -password " & Senha & " -i " & Path.Combine(Raiz(), "002_BriviLioValor/sql/IntegracaoFirebird.sql") & " " & Alvo, "")
+            Executar("isql-fb", "-q -b -user SYSDBA -password " & Senha & " -i " & Path.Combine(BancoFixture.Raiz(), "002_BriviLioValor/sql/IntegracaoFirebird.sql") & " " & Alvo, "")
             Return processo
         Catch
             processo.Kill()
@@ -165,21 +157,12 @@ Public Class IntegracaoFirebirdTestes
         End Try
     End Function
 
-    Private Shared Function Raiz() As String
-        Dim pasta As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until File.Exists(Path.Combine(pasta.FullName, "BriviLio.sln"))
-            pasta = pasta.Parent
-        Loop
-        Return pasta.FullName
-    End Function
-
     Public Sub Dispose() Implements IDisposable.Dispose
         If Servidor IsNot Nothing Then
             Servidor.Kill()
             Servidor.WaitForExit()
         End If
         Directory.Delete(Pasta, True)
-        File.Delete(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorWindowns.Config")
     End Sub
 
 End Class

@@ -58,7 +58,7 @@ Public Class LogSitefPosBPTestes
         Dim BP As New LogSitefPosBP(Enumerador.ModuloSistema.ValorPosSitef, BancoFixture.Usuario())
         Dim Logs As New List(Of LogSitefPosBO) From {Log(BP), Log(BP)}
         For Each LogBO As LogSitefPosBO In Logs
-            LogBO.NoLogSitefPos = 500
+            LogBO.NoLogSitefPos = 600
             LogBO.NoEdicaoObjeto = Enumerador.TipoEdicao.Incluindo
         Next
 
@@ -68,7 +68,7 @@ Public Class LogSitefPosBPTestes
         Assert.Equal(2627, ErroSql.Number)
         Assert.StartsWith("Violation of PRIMARY KEY constraint", ErroSql.Message)
         Assert.StartsWith(ErroSql.Message, Erro.Message)
-        Assert.Null(BP.Obter(BancoFixture.CdPessoaUsuaria, 500))
+        Assert.Null(BP.Obter(BancoFixture.CdPessoaUsuaria, 600))
     End Sub
 
 End Class

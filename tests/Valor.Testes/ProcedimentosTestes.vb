@@ -1,5 +1,4 @@
 Imports System.Data.SqlClient
-Imports System.IO
 Imports BriviLio.Valor
 Imports BriviLio.Valor.Comum
 Imports Xunit
@@ -16,12 +15,6 @@ Public Class ProcedimentosTestes
 
     Public Sub New(ByVal Banco As BancoFixture)
         Me.Banco = Banco
-        File.WriteAllText(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorWindowns.Config", Seguranca.Cripto.Criptografar("IdConexao=" & Contexto.IdConexao &
-            "|DsConexao=Data Source=127.0.0.1," & Banco.Porta & ";Initial Catalog=BriviLio;User ID=USUARIO;Password=SENHA|NoTipoBD=1", "CHAVE_CRIPTOGRAFIA") & vbCrLf)
-        Banco.Executar("IF NOT EXISTS (SELECT * FROM EmpresaUsuaria WHERE Cd_PessoaUsuaria = 1) BEGIN " &
-                       "INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, No_TipoPessoa) VALUES (1, 'POSTO DE TESTE LTDA', '11222333000181', 2) " &
-                       "INSERT INTO AtividadeEconomica (Cd_AtividadeEconomica, Nm_AtividadeEconomica, Ic_VendeCombustiveis) VALUES ('4731800', 'COMERCIO VAREJISTA DE COMBUSTIVEIS', 1) " &
-                       "INSERT INTO EmpresaUsuaria (Cd_PessoaUsuaria, Cd_AtividadeEconomica, Tx_MaxPerdaSobra, Dt_UltimoFechamento, Dt_UltimoFechamentoFiscal) VALUES (1, '4731800', 0.6, '2024-04-30', '2024-04-30') END")
     End Sub
 
     Private Function Consultar(ByVal DsComando As String) As List(Of Object())
@@ -46,18 +39,18 @@ Public Class ProcedimentosTestes
     ''' </summary>
     <Fact>
     Public Sub AtualizaEstoqueKardex()
-        Banco.Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 20, 'ETANOL')")
+        Banco.Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 220, 'ETANOL')")
         Banco.Executar("INSERT INTO Kardex (Cd_Kardex, Cd_PessoaUsuaria, Cd_Produto, Dt_Movimento, Cd_TipoKardex, Cd_TipoMovimentoKardex, Qt_Unidade, Vl_Unitario) VALUES " &
-                       "(201, 1, 20, '2024-05-02', 1, 10, 1000, 5.00), (202, 1, 20, '2024-05-03', 1, 20, 300, 5.89), (203, 1, 20, '2024-05-04', 1, 10, 500, 6.00)")
+                       "(201, 1, 220, '2024-05-02', 1, 10, 1000, 5.00), (202, 1, 220, '2024-05-03', 1, 20, 300, 5.89), (203, 1, 220, '2024-05-04', 1, 10, 500, 6.00)")
 
         Assert.True(New KardexBP(Enumerador.ModuloSistema.Gerencial, BancoFixture.Usuario()).AtualizaEstoqueKardex(1, New Date(2024, 5, 1)))
 
-        Dim Estoque = Consultar("SELECT Qt_EstoqueInicial, Qt_Entradas, Qt_Saidas, Qt_EstoqueFinal, Vl_CustoMedioFinal FROM Estoque WHERE Cd_PessoaUsuaria = 1 AND Cd_Produto = 20 ORDER BY Dt_Movimento")
+        Dim Estoque = Consultar("SELECT Qt_EstoqueInicial, Qt_Entradas, Qt_Saidas, Qt_EstoqueFinal, Vl_CustoMedioFinal FROM Estoque WHERE Cd_PessoaUsuaria = 1 AND Cd_Produto = 220 ORDER BY Dt_Movimento")
         Assert.Equal(3, Estoque.Count)
         Assert.Equal({0D, 1000D, 0D, 1000D, 5D}, Estoque(0).Select(Function(x) CDec(x)))
         Assert.Equal({1000D, 0D, 300D, 700D, 5D}, Estoque(1).Select(Function(x) CDec(x)))
         Assert.Equal({700D, 500D, 0D, 1200D, 5.4167D}, Estoque(2).Select(Function(x) CDec(x)))
-        Assert.Equal({1200D, 5.4167D, 6D}, Consultar("SELECT Qt_Estoque, Vl_CustoMedio, Vl_UltimoCusto FROM Produto WHERE Cd_PessoaUsuaria = 1 AND Cd_Produto = 20")(0).Select(Function(x) CDec(x)))
+        Assert.Equal({1200D, 5.4167D, 6D}, Consultar("SELECT Qt_Estoque, Vl_CustoMedio, Vl_UltimoCusto FROM Produto WHERE Cd_PessoaUsuaria = 1 AND Cd_Produto = 220")(0).Select(Function(x) CDec(x)))
     End Sub
 
     ''' <summary>
@@ -66,13 +59,13 @@ Public Class ProcedimentosTestes
     ''' </summary>
     <Fact>
     Public Sub ContultarEstoquePorProduto()
-        Banco.Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 21, 'DIESEL S10')")
+        Banco.Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 221, 'DIESEL S10')")
         Banco.Executar("INSERT INTO Kardex (Cd_Kardex, Cd_PessoaUsuaria, Cd_Produto, Dt_Movimento, Cd_TipoKardex, Cd_TipoMovimentoKardex, Qt_Unidade, Vl_Unitario) VALUES " &
-                       "(211, 1, 21, '2024-05-02', 1, 10, 100, 4.00), (212, 1, 21, '2024-05-03', 1, 20, 40, 4.99)")
+                       "(211, 1, 221, '2024-05-02', 1, 10, 100, 4.00), (212, 1, 221, '2024-05-03', 1, 20, 40, 4.99)")
 
-        Assert.Equal(60D, New EstoqueBP(Enumerador.ModuloSistema.Estoque, BancoFixture.Usuario()).ContultarEstoquePorProduto(1, 21))
+        Assert.Equal(60D, New EstoqueBP(Enumerador.ModuloSistema.Estoque, BancoFixture.Usuario()).ContultarEstoquePorProduto(1, 221))
 
-        Assert.Equal({100D, 60D}, Consultar("SELECT Qt_EstoqueFinal FROM Estoque WHERE Cd_PessoaUsuaria = 1 AND Cd_Produto = 21 ORDER BY Dt_Movimento").Select(Function(x) CDec(x(0))))
+        Assert.Equal({100D, 60D}, Consultar("SELECT Qt_EstoqueFinal FROM Estoque WHERE Cd_PessoaUsuaria = 1 AND Cd_Produto = 221 ORDER BY Dt_Movimento").Select(Function(x) CDec(x(0))))
     End Sub
 
     ''' <summary>
@@ -84,19 +77,19 @@ Public Class ProcedimentosTestes
     <Fact>
     Public Sub AtualizaExtratoEletronicoCartaoEDI()
         Banco.Executar("UPDATE EmpresaUsuaria SET Dt_UltimoFechamento = '2024-04-30' WHERE Cd_PessoaUsuaria = 1")
-        Banco.Executar("INSERT INTO ConBan (Cd_PessoaUsuaria, Cd_Banco, Cd_Agencia, Cd_Conta, Nm_Correntista) VALUES (1, 341, 1234, 56789, 'POSTO')")
-        Banco.Executar("INSERT INTO LanCcBancaria (Cd_PessoaUsuaria, No_LanCcBancaria, Cd_Banco, Cd_Agencia, Cd_Conta, Cd_TipoLanCCBancaria, Dt_LanPrevisto, Vl_Lancamento, Vl_Saldo) VALUES (1, 901, 341, 1234, 56789, 1, '2024-04-30', 1000, 1000)")
-        For Each Resumo In {"1, 97.50", "2, 195.00"}
+        Banco.Executar("INSERT INTO ConBan (Cd_PessoaUsuaria, Cd_Banco, Cd_Agencia, Cd_Conta, Nm_Correntista) VALUES (1, 341, 1234, 200, 'POSTO')")
+        Banco.Executar("INSERT INTO LanCcBancaria (Cd_PessoaUsuaria, No_LanCcBancaria, Cd_Banco, Cd_Agencia, Cd_Conta, Cd_TipoLanCCBancaria, Dt_LanPrevisto, Vl_Lancamento, Vl_Saldo) VALUES (1, 290, 341, 1234, 200, 1, '2024-04-30', 1000, 1000)")
+        For Each Resumo In {"201, 97.50", "202, 195.00"}
             Banco.Executar("INSERT INTO ResumoEletronicoCartaoEDI (Cd_PessoaUsuaria, Cd_AdministradoraCartaoEDI, Cd_BandeiraCartaoEDI, No_Banco, No_Agencia, No_Conta, No_TipoResumoVenda, Dt_ResumoVenda, Dt_Credito, Tx_Comissao, Id_ResumoEletronicoCartaoEDI, Vl_Liquido) " &
-                           "VALUES (1, 6, 501, 341, 1234, 56789, 2, '2024-05-02', '2024-05-03', 2.5, " & Resumo & ")")
+                           "VALUES (1, 6, 501, 341, 1234, 200, 2, '2024-05-02', '2024-05-03', 2.5, " & Resumo & ")")
         Next
 
         Call New ExtratoEletronicoCartaoEDIBP(Enumerador.ModuloSistema.EDI, BancoFixture.Usuario()).AtualizaExtratoEletronicoCartaoEDI(1)
 
-        Dim Lancamento = Assert.Single(Consultar("SELECT No_LanCcBancaria, Vl_Lancamento, Vl_Saldo, Ds_Historico FROM LanCcBancaria WHERE Cd_PessoaUsuaria = 1 AND No_LanCcBancaria <> 901"))
+        Dim Lancamento = Assert.Single(Consultar("SELECT No_LanCcBancaria, Vl_Lancamento, Vl_Saldo, Ds_Historico FROM LanCcBancaria WHERE Cd_PessoaUsuaria = 1 AND Cd_Conta = 200 AND No_LanCcBancaria <> 290"))
         Assert.Equal({292.5D, 1292.5D}, {CDec(Lancamento(1)), CDec(Lancamento(2))})
         Assert.Equal("EE.SAFRAPAY - ALELO VOUCHER", Lancamento(3))
-        Assert.All(Consultar("SELECT No_LanCcBancaria FROM ResumoEletronicoCartaoEDI WHERE Cd_PessoaUsuaria = 1"), Sub(x) Assert.Equal(Lancamento(0), x(0)))
+        Assert.All(Consultar("SELECT No_LanCcBancaria FROM ResumoEletronicoCartaoEDI WHERE Cd_PessoaUsuaria = 1 AND No_Conta = 200"), Sub(x) Assert.Equal(Lancamento(0), x(0)))
         Assert.Single(Consultar("SELECT * FROM ContratoEDI WHERE Cd_PessoaUsuaria = 1 AND Cd_AdministradoraCartaoEDI = 6 AND Cd_BandeiraCartaoEDI = 501"))
     End Sub
 
@@ -110,20 +103,19 @@ Public Class ProcedimentosTestes
         Dim DtLmc As Date = Date.Today.AddDays(-1)
         Dim Dia = Function(x As Date) "'" & x.ToString("yyyy-MM-dd") & "'"
         Banco.Executar("UPDATE EmpresaUsuaria SET Dt_UltimoFechamento = " & Dia(DtLmc.AddDays(-1)) & " WHERE Cd_PessoaUsuaria = 1")
-        Banco.Executar("UPDATE Usuario SET FlCProdutos_C = '1' WHERE Cd_PessoaUsuaria = 1 AND Cd_Usuario = 1")
-        Banco.Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto, Fl_VendBomba, Ic_Ativo, No_Tipo) VALUES (1, 22, 'GASOLINA ADITIVADA', 1, 1, 2)")
-        Banco.Executar("INSERT INTO SisTubulacao (Cd_PessoaUsuaria, Cd_SisTubulacao, Cd_Produto, Ic_Ativo, Nm_SisTubulacao) VALUES (1, 2, 22, 1, 'GA')")
-        Banco.Executar("INSERT INTO Tanque (Cd_PessoaUsuaria, No_Tanque, Cd_SisTubulacao, Cd_Produto, Qt_Capacidade) VALUES (1, 2, 2, 22, 15000)")
+        Banco.Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto, Fl_VendBomba, Ic_Ativo, No_Tipo) VALUES (1, 222, 'GASOLINA ADITIVADA', 1, 1, 2)")
+        Banco.Executar("INSERT INTO SisTubulacao (Cd_PessoaUsuaria, Cd_SisTubulacao, Cd_Produto, Ic_Ativo, Nm_SisTubulacao) VALUES (1, 220, 222, 1, 'GA')")
+        Banco.Executar("INSERT INTO Tanque (Cd_PessoaUsuaria, No_Tanque, Cd_SisTubulacao, Cd_Produto, Qt_Capacidade) VALUES (1, 220, 220, 222, 15000)")
         Banco.Executar("INSERT INTO Abastecimento (Cd_Abastecimento, Cd_PessoaUsuaria, Cd_Produto, Cd_SisTubulacao, Dt_Termino, Qt_Litros, Vl_Preco, Vl_Total, Ic_Afericao, Ic_Baixado) " &
-                       "VALUES (221, 1, 22, 2, " & Dia(DtLmc) & ", 100, 6.00, 600.00, 0, 1)")
+                       "VALUES (221, 1, 222, 220, " & Dia(DtLmc) & ", 100, 6.00, 600.00, 0, 1)")
 
         Contexto.ObterEmpresaUsuariaBO(Enumerador.ModuloSistema.ValorPostoCombustivel, BancoFixture.Usuario(), 1)
         Assert.True(New LmcBP(Enumerador.ModuloSistema.ModuloBC, BancoFixture.Usuario()).GerarLmcParaTodosProdutos(1, DtLmc, True, False, ""))
 
-        Dim Dia1 = Assert.Single(Consultar("SELECT Qt_EstoqueAnt, Qt_Entradas, Qt_Sobras, Qt_Saidas, Qt_Perdas, Qt_Estoque FROM EstoqueSisTubulacao WHERE Cd_PessoaUsuaria = 1 AND Cd_SisTubulacao = 2 AND Dt_Estoque = " & Dia(DtLmc))).Select(Function(x) CDec(x)).ToArray()
+        Dim Dia1 = Assert.Single(Consultar("SELECT Qt_EstoqueAnt, Qt_Entradas, Qt_Sobras, Qt_Saidas, Qt_Perdas, Qt_Estoque FROM EstoqueSisTubulacao WHERE Cd_PessoaUsuaria = 1 AND Cd_SisTubulacao = 220 AND Dt_Estoque = " & Dia(DtLmc))).Select(Function(x) CDec(x)).ToArray()
         Assert.Equal(100D, Dia1(3))
         Assert.Equal(Dia1(0) + Dia1(1) + Dia1(2) - Dia1(3) - Dia1(4), Dia1(5))
-        Assert.Equal(600D, CDec(Assert.Single(Consultar("SELECT Vl_VendasDia FROM Lmc WHERE Cd_PessoaUsuaria = 1 AND Cd_Produto = 22 AND Dt_Lmc = " & Dia(DtLmc)))(0)))
+        Assert.Equal(600D, CDec(Assert.Single(Consultar("SELECT Vl_VendasDia FROM Lmc WHERE Cd_PessoaUsuaria = 1 AND Cd_Produto = 222 AND Dt_Lmc = " & Dia(DtLmc)))(0)))
     End Sub
 
 End Class

@@ -20,15 +20,15 @@ Public Class TarefaBDTestes
     <Fact>
     Public Sub TarefaPendenteDoBancoERodadaEConcluida()
         Dim DsConexao As String = "Data Source=127.0.0.1," & Banco.Porta & ";Initial Catalog=BriviLio;User ID=sa;Password=x;Pooling=false"
-        Banco.Executar("INSERT INTO Cliente (IdCliente, NmApelido, NoSituacao, NoInterface) VALUES (23, 'POSTO 23', 1, 1)")
-        Banco.Executar("INSERT INTO BD (IdBD, IdCliente, NmBD) VALUES (23, 23, 'BriviLio')")
+        Banco.Executar("INSERT INTO Cliente (IdCliente, NmApelido, NoSituacao, NoInterface) VALUES (2300, 'POSTO 2300', 1, 1)")
+        Banco.Executar("INSERT INTO BD (IdBD, IdCliente, NmBD) VALUES (2300, 2300, 'BriviLio')")
         Banco.Executar("INSERT INTO Computador (Cd_PessoaUsuaria, Nm_Computador, Ds_Serie) VALUES (1, 'CAIXA23', 'HD23')")
         Dim ConexaoDoControlador = BancoDeDados.ObterConexaoDoControlador
         BancoDeDados.ObterConexaoDoControlador = Function(NmControlador, Ds) Controlador.FabricaDeDados.ObterConexao(NmControlador, DsConexao)
         Try
             ' The controller puts the NFC-e of its posts (interface 1) offline for 90 minutes.
             Call New Controlador.TarefaBDBP(BancoFixture.Usuario()).IncluirTarefaEmLote(1, 1, 90)
-            Contexto.IdBD = 23
+            Contexto.IdBD = 2300
             Call New ParametroBP(Enumerador.ModuloSistema.PDV, BancoFixture.Usuario()).ExecutaQueryTarefaBD()
         Finally
             BancoDeDados.ObterConexaoDoControlador = ConexaoDoControlador
@@ -39,7 +39,7 @@ Public Class TarefaBDTestes
             cnn.Open()
             Dim Minutos As Object = New SqlCommand("SELECT DATEDIFF(MINUTE, GETDATE(), Dt_MaximaEnvioNfeOffLine) FROM Computador WHERE Nm_Computador = 'CAIXA23'", cnn).ExecuteScalar()
             Assert.InRange(CInt(Minutos), 89, 90)
-            Assert.Equal(True, New SqlCommand("SELECT IcConcluido FROM TarefaBD WHERE IdBD = 23", cnn).ExecuteScalar())
+            Assert.Equal(True, New SqlCommand("SELECT IcConcluido FROM TarefaBD WHERE IdBD = 2300", cnn).ExecuteScalar())
         End Using
     End Sub
 

@@ -21,6 +21,13 @@ Public Class IntegracaoFirebirdTestes
     Private ReadOnly Pasta As String = Path.Combine(Path.GetTempPath(), "valor-firebird-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Porta As Integer
     Private ReadOnly Servidor As Process
+    ''' <summary>
+    ''' Under Mono, FirebirdClient's first connection asks System.Web for the hosting path, which swaps the
+    ''' process's configuration for ASP.NET's (no appSettings outside a web host): the tests that run after
+    ''' this one get theirs back in Dispose.
+    ''' </summary>
+    Private Shared ReadOnly Configuracao As Reflection.FieldInfo = GetType(System.Configuration.ConfigurationManager).GetField("configSystem", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+    Private ReadOnly ConfiguracaoDoProcesso As Object = Configuracao.GetValue(Nothing)
 
     Public Sub New(ByVal Banco As BancoFixture)
         Me.Banco = Banco
@@ -163,6 +170,7 @@ Public Class IntegracaoFirebirdTestes
             Servidor.WaitForExit()
         End If
         Directory.Delete(Pasta, True)
+        Configuracao.SetValue(Nothing, ConfiguracaoDoProcesso)
     End Sub
 
 End Class

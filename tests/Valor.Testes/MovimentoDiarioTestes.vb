@@ -15,9 +15,6 @@ Public Class MovimentoDiarioTestes
 
     Public Sub New(ByVal Banco As BancoFixture)
         Me.Banco = Banco
-        ' The module PontoDeVenda reaches the back-office database through ValorWindowns.Config.
-        IO.File.WriteAllText(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorWindowns.Config", Seguranca.Cripto.Criptografar("IdConexao=" & Contexto.IdConexao &
-            "|DsConexao=Data Source=127.0.0.1," & Banco.Porta & ";Initial Catalog=BriviLio;User ID=USUARIO;Password=SENHA|NoTipoBD=1", "CHAVE_CRIPTOGRAFIA") & vbCrLf)
     End Sub
 
     <Fact>

@@ -24,9 +24,6 @@ Public Class NotaSaidaSefazTestes
     <Fact>
     Public Sub NFeENFCeDoBancoAutorizadasConsultadasCorrigidasECanceladas()
         Banco.Executar(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "NotaSaidaSefaz.sql")))
-        ' The NF-e screens are modules of the suite: their BPs reach the back-office database through ValorWindowns.Config.
-        File.WriteAllText(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\ValorWindowns.Config", Seguranca.Cripto.Criptografar("IdConexao=0|DsConexao=Data Source=127.0.0.1," & Banco.Porta &
-            ";Initial Catalog=BriviLio;User ID=USUARIO;Password=SENHA|NoTipoBD=1", "CHAVE_CRIPTOGRAFIA") & vbCrLf)
         Directory.CreateDirectory(Path.Combine(Constante.CAMIMHO_ARQUIVOS_COMUNS, "Danfe"))
         Using Sefaz As New SefazDeTeste(New Uri(ConfigurationManager.AppSettings("wsNFeRecepcao")).Port), Cert As New CertificadoDeTeste()
             Dim Serie As String = Computador.ObterNumeroDoSerieHd("C")

@@ -11,8 +11,6 @@ Partial Friend Class SpedFiscalDALSQL
         ' string.
         If NoOperacao = 0 Then
             cSQL.AppendLine("")
-            ' #Temp is created without a prior drop, so running this batch again on the same
-            ' connection fails while #Temp still exists.
             cSQL.AppendLine("Create Table #Temp(")
             cSQL.AppendLine("             No_SitTributaria Varchar(3),")
             cSQL.AppendLine("             Cd_CfopItem Varchar(4),")

@@ -106,10 +106,10 @@ public partial class Session
 
     List<string> TempTables() => Run("SELECT name FROM sqlite_temp_master WHERE type = 'table'").Rows.Select(r => (string)r[0]).ToList();
 
-    /// <summary>Drops the temporary tables a procedure created and left (SQL Server drops them when it ends).</summary>
+    /// <summary>Drops the temporary tables a procedure, sp_executesql or EXEC('...') created and left (SQL Server drops them when it ends); the trigger capture tables (__*) stay for the session.</summary>
     void DropTempTablesSince(List<string> before)
     {
-        var added = TempTables().Except(before, StringComparer.OrdinalIgnoreCase).ToList();
+        var added = TempTables().Except(before, StringComparer.OrdinalIgnoreCase).Where(t => !t.StartsWith("__")).ToList();
         foreach (var t in added) Run("DROP TABLE IF EXISTS temp." + Translator.Q(t));
         if (added.Count > 0) SchemaChanged();
     }

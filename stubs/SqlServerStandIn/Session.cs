@@ -301,7 +301,9 @@ public partial class Session : IDisposable
                 {
                     vars = new(StringComparer.OrdinalIgnoreCase);
                     foreach (var a in args.Skip(2)) vars[a.Name] = new Var(a.Type, a.Value);
-                    failed = RunText((string)args[0].Value);
+                    var tempTables = TempTables();
+                    try { failed = RunText((string)args[0].Value); }
+                    finally { DropTempTablesSince(tempTables); }
                     foreach (var (a, i) in args.Select((a, i) => (a, i)).Where(x => x.a.Output && x.i >= 2))
                         Out.ReturnValue(i, a.Name, a.Type, a.Type.ToClr(vars[a.Name].Value));
                 }
@@ -739,9 +741,10 @@ public partial class Session : IDisposable
                 string text = string.Concat(sl.Strings.Select(x => SqlType.AsText(Eval(x, SqlType.NVarMax))));
                 var saved = vars;
                 vars = new(StringComparer.OrdinalIgnoreCase);
+                var tempTables = TempTables();
                 try { foreach (var st in Parse(text)) Exec(st); }
                 catch (ReturnSignal) { }
-                finally { vars = saved; }
+                finally { vars = saved; DropTempTablesSince(tempTables); }
                 break;
             }
             case ExecutableProcedureReference pr:
@@ -766,9 +769,10 @@ public partial class Session : IDisposable
                         }
                     }
                     vars = frame;
+                    var tempTables = TempTables();
                     try { foreach (var st in Parse(SqlType.AsText(args[0].Value))) Exec(st); }
                     catch (ReturnSignal) { }
-                    finally { vars = saved; }
+                    finally { vars = saved; DropTempTablesSince(tempTables); }
                     break;
                 }
                 if (ServerRoleProcedures.Contains(proc)) break;

@@ -38,6 +38,14 @@ INSERT INTO ItemNotaEntrada (Cd_PessoaUsuaria, No_Entrada, No_Item, Cd_ProdutoIt
   Tx_DescontoItem, Vl_DescontoItem, Vl_RateioDescontoGeral, Vl_RateioAcrescimoGeral, Vl_Despesas, Vl_DespesaTotal, Vl_Frete, Vl_IcmsSTItem, Vl_IpiItem, Vl_FCPSTItem, Tx_Icms, Vl_BaseCalculoIcms,
   Tx_IcmsRegistroEntrada, Vl_BaseCalculoICMSRegistroEntrada, Vl_IsentasOuNaoTributadaRegistroEntrada, Vl_OutrasRegistroEntrada, Vl_BCPis, Vl_BCCofins)
   VALUES (22, 2201, 1, 2210, '1652', 1, '060', 70, 15000, 5.2333, 5.2333, 78500, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 78500, 0, 0);
+-- In again: 10,000 l more on the 23rd (its C190 is made on the same connection as the first one's).
+INSERT INTO NotaEntrada (Cd_PessoaUsuaria, Cd_Fornecedor, Cd_TipoNF, No_Nota, No_Entrada, Ds_Serie, Cd_Cfop, Ds_ChaveNfe, Dt_Emissao, Dt_Entrega, Ic_Concluido, No_StatusNFe, No_TipoFrete,
+  Vl_Total, Vl_TotProd, Vl_BasCalIcms, Vl_Icms, Vl_BasCalIcmsST, Vl_IcmsST, Vl_IPI, Vl_Frete, Vl_Seguro, Vl_OutrasDespesas, Vl_DescontoGeral, Vl_AcrescimoGeral)
+  VALUES (22, 2203, 3, 4580, 2202, '1', '1652', '52240533444555000181550010000045801000045806', '2024-05-22', '2024-05-23', 1, 1, 0, 53000, 53000, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0);
+INSERT INTO ItemNotaEntrada (Cd_PessoaUsuaria, No_Entrada, No_Item, Cd_ProdutoItem, Cd_CfopItem, Cd_Operacao, No_SitTributaria, No_CstPisCofins, Qt_UnidadeItem, Vl_UnitNota, Vl_UnitFinal, Vl_TotalItem,
+  Tx_DescontoItem, Vl_DescontoItem, Vl_RateioDescontoGeral, Vl_RateioAcrescimoGeral, Vl_Despesas, Vl_DespesaTotal, Vl_Frete, Vl_IcmsSTItem, Vl_IpiItem, Vl_FCPSTItem, Tx_Icms, Vl_BaseCalculoIcms,
+  Tx_IcmsRegistroEntrada, Vl_BaseCalculoICMSRegistroEntrada, Vl_IsentasOuNaoTributadaRegistroEntrada, Vl_OutrasRegistroEntrada, Vl_BCPis, Vl_BCCofins)
+  VALUES (22, 2202, 1, 2210, '1652', 1, '060', 70, 10000, 5.3, 5.3, 53000, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 53000, 0, 0);
 -- Out: 500 l sold to a carrier on the station's NF-e, and the line of the exit book its saving writes.
 INSERT INTO NotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, Cd_SequencialNota, Cd_Pessoa, Cd_Destinatario, Cd_Cfop, Cd_Operacao, Ds_ChaveNfe, Dt_Emissao, No_StatusNFe, Ic_Cancelada,
   Vl_Total, Vl_TotalLiquido, Vl_TotProd, Vl_BasCalIcms, Vl_Icms, Vl_BasCalIcmsST, Vl_IcmsST, Vl_IPI, Vl_OutrasDespesas)

@@ -52,6 +52,38 @@ Public Class NFCeTestes
     End Sub
 
     ''' <summary>
+    ''' Issue 29: under pt-BR, as the program runs, the offline NFC-e's thermal slip on the Bematech
+    ''' MP-4200, the MP-4000 and the Epson (the ESC/POS stand-in printing to a file) shows the item's
+    ''' unit price and total of the XML. Type 103 reads the note from its file, with no database.
+    ''' </summary>
+    <Fact>
+    Public Sub CupomTermicoDaNFCeTrazPrecoETotalDoItem()
+        Dim Cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-BR")
+        Directory.CreateDirectory(Path.Combine(Constante.CAMIMHO_ARQUIVOS_COMUNS, "XmlOffLine"))
+        Using Cert As New CertificadoDeTeste()
+            Try
+                Dim NF As NFCapa = NovaNFCe()
+                NF.NumeroNF = 1952
+                With NF.NFIten(0) : .qCom = 20D : .vUnCom = 5.79D : .vProd = 115.8D : End With
+                Dim Nota As New TNFe(NF, Cert.SerialNumber, 1, False, "000001", "TOKENDOCSC")
+                Dim Chave As String = Nota.infNFe.Id.Replace("NFe", "")
+                Dim CaminhoXml As String = Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlOffLine\" & Chave & ".xml"
+                Nota.Salvar(CaminhoXml)
+                For Each Modelo In {Enumerador.ModeloImpressora.Bematech, Enumerador.ModeloImpressora.BematechFiscalModificado, Enumerador.ModeloImpressora.Epson}
+                    Dim Impressao As String = Path.GetTempFileName()
+                    Call New PDF.DANFENFCe().ImprimirDanfeNFCe(Nothing, Chave, True, Modelo, Impressao, CaminhoXml, 1, 103, "CONSUMIDOR", "", "", "", 0, 21, "FRENTISTA", "", 0, 0D, False, False, "")
+                    Dim Linha As String = File.ReadAllLines(Impressao, Text.Encoding.GetEncoding(1252)).First(Function(L) L.Contains(" 20,000 "))
+                    File.Delete(Impressao)
+                    Assert.Matches(" 5,790 +115,80", Linha)
+                Next
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = Cultura
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The access key example of the NF-e integration manual: 43 digits of the note (model in place)
     ''' and the modulo 11 check digit 5.
     ''' </summary>

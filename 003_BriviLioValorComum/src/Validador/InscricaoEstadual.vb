@@ -252,7 +252,7 @@ Public Class InscricaoEstadual
                     Next
                     vDivisao = vSoma Mod 11
                     vDV2 = Right(IIf(vDivisao < 2, "0", Str(11 - vDivisao)), 1)
-                    vResult = Left(vBase, 12) & vDV2
+                    vResult = vResult & vDV2
                     If vResult = vInscr Then
                         ChecaInscrEstadual = True
                         Exit Function
@@ -442,7 +442,7 @@ Public Class InscricaoEstadual
                     vProduto = vNum * vPos
                     vSoma = vSoma + vProduto
                     vPos = vPos + 1
-                    If vPos > 9 Then vPos = 2
+                    If vPos > 9 Then vPos = 1
                 Next
                 vDivisao = vSoma Mod 11
                 vProduto = 11 - vDivisao
@@ -565,7 +565,7 @@ Public Class InscricaoEstadual
                     vSoma = 0
                     For vCont = 1 To 8
                         vNum = Val(Mid(vBase, vCont, 1))
-                        vProduto = vNum * (10 - vCont)
+                        vProduto = vNum * vCont
                         vSoma = vSoma + vProduto
                     Next
                     ' The check digit is the remainder modulo 9, used directly, so it ranges 0..8.

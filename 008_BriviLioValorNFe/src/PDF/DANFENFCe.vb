@@ -607,19 +607,19 @@ Public Class DANFENFCe
 
                 ' Unit price with three decimals. Text of six characters or more keeps only its
                 ' first six.
-                If Not (FormatNumber(nfe.infNFe.det(i).prod.vUnCom, 3).ToString.Length < 6) Then
-                    TextoItem &= FormatNumber(nfe.infNFe.det(i).prod.vUnCom, 3).Substring(0, 6) & " "
+                If Not (FormatNumber(Conversor.ConverterStringParaDecimal.Converter(nfe.infNFe.det(i).prod.vUnCom), 3).ToString.Length < 6) Then
+                    TextoItem &= FormatNumber(Conversor.ConverterStringParaDecimal.Converter(nfe.infNFe.det(i).prod.vUnCom), 3).Substring(0, 6) & " "
                 Else
-                    TextoItem &= FormatNumber(nfe.infNFe.det(i).prod.vUnCom, 3).ToString.PadLeft(6, " ") & " "
+                    TextoItem &= FormatNumber(Conversor.ConverterStringParaDecimal.Converter(nfe.infNFe.det(i).prod.vUnCom), 3).ToString.PadLeft(6, " ") & " "
                 End If
 
 
                 ' Totals of nine characters or more keep their first nine and get a trailing
                 ' space.
-                If Not (FormatNumber(nfe.infNFe.det(i).prod.vProd, 2).ToString.Length < 9) Then
-                    TextoItem &= FormatNumber(nfe.infNFe.det(i).prod.vProd, 2).Substring(0, 9) & " "
+                If Not (FormatNumber(Conversor.ConverterStringParaDecimal.Converter(nfe.infNFe.det(i).prod.vProd), 2).ToString.Length < 9) Then
+                    TextoItem &= FormatNumber(Conversor.ConverterStringParaDecimal.Converter(nfe.infNFe.det(i).prod.vProd), 2).Substring(0, 9) & " "
                 Else
-                    TextoItem &= FormatNumber(nfe.infNFe.det(i).prod.vProd, 2).PadLeft(9, " ")
+                    TextoItem &= FormatNumber(Conversor.ConverterStringParaDecimal.Converter(nfe.infNFe.det(i).prod.vProd), 2).PadLeft(9, " ")
                 End If
 
                 Ds.AppendLine(Texto.FixaTamanhoVariavel(TextoItem, 63, " ", ContentAlignment.MiddleLeft))
@@ -856,15 +856,15 @@ Public Class DANFENFCe
                 End If
 
                 If nfe.infNFe.det(i).prod.vUnCom.ToString.Length > 5 Then
-                    TextoItem &= FormatNumber(nfe.infNFe.det(i).prod.vUnCom, 3).PadLeft(7, " ") & " "
+                    TextoItem &= FormatNumber(Conversor.ConverterStringParaDecimal.Converter(nfe.infNFe.det(i).prod.vUnCom), 3).PadLeft(7, " ") & " "
                 Else
-                    TextoItem &= FormatNumber(nfe.infNFe.det(i).prod.vUnCom, 3).ToString.PadLeft(7, " ") & " "
+                    TextoItem &= FormatNumber(Conversor.ConverterStringParaDecimal.Converter(nfe.infNFe.det(i).prod.vUnCom), 3).ToString.PadLeft(7, " ") & " "
                 End If
 
                 If nfe.infNFe.det(i).prod.vProd.ToString.Length > 7 Then
-                    TextoItem &= FormatNumber(nfe.infNFe.det(i).prod.vProd, 2).PadLeft(8, " ")
+                    TextoItem &= FormatNumber(Conversor.ConverterStringParaDecimal.Converter(nfe.infNFe.det(i).prod.vProd), 2).PadLeft(8, " ")
                 Else
-                    TextoItem &= FormatNumber(nfe.infNFe.det(i).prod.vProd, 2).PadLeft(8, " ")
+                    TextoItem &= FormatNumber(Conversor.ConverterStringParaDecimal.Converter(nfe.infNFe.det(i).prod.vProd), 2).PadLeft(8, " ")
                 End If
 
                 Ds.AppendLine(Texto.FixaTamanhoVariavel(TextoItem, 43, " ", ContentAlignment.MiddleLeft))
@@ -1111,17 +1111,17 @@ Public Class DANFENFCe
                 ' The test looks at the raw string, but both branches format with three decimals
                 ' in seven columns.
                 If nfe.infNFe.det(i).prod.vUnCom.ToString.Length > 5 Then
-                    TextoItem &= FormatNumber(nfe.infNFe.det(i).prod.vUnCom, 3).PadLeft(7, " ") & " "
+                    TextoItem &= FormatNumber(Conversor.ConverterStringParaDecimal.Converter(nfe.infNFe.det(i).prod.vUnCom), 3).PadLeft(7, " ") & " "
                 Else
-                    TextoItem &= FormatNumber(nfe.infNFe.det(i).prod.vUnCom, 3).ToString.PadLeft(7, " ") & " "
+                    TextoItem &= FormatNumber(Conversor.ConverterStringParaDecimal.Converter(nfe.infNFe.det(i).prod.vUnCom), 3).ToString.PadLeft(7, " ") & " "
                 End If
 
                 ' Totals longer than seven characters get a trailing space. Both are right-aligned
                 ' in seven columns.
                 If nfe.infNFe.det(i).prod.vProd.ToString.Length > 7 Then
-                    TextoItem &= FormatNumber(nfe.infNFe.det(i).prod.vProd, 2).PadLeft(7, " ") & " "
+                    TextoItem &= FormatNumber(Conversor.ConverterStringParaDecimal.Converter(nfe.infNFe.det(i).prod.vProd), 2).PadLeft(7, " ") & " "
                 Else
-                    TextoItem &= FormatNumber(nfe.infNFe.det(i).prod.vProd, 2).PadLeft(7, " ")
+                    TextoItem &= FormatNumber(Conversor.ConverterStringParaDecimal.Converter(nfe.infNFe.det(i).prod.vProd), 2).PadLeft(7, " ")
                 End If
 
                 Ds.AppendLine(Texto.FixaTamanhoVariavel(TextoItem, 63, " ", ContentAlignment.MiddleLeft))

@@ -46,10 +46,11 @@ Partial Public Class TNFe
     ''' </summary>
     Sub New(ByRef NF As Model.NFCapa, ByRef SerialNumber As String, NoTipoOperacao As Integer, IcNaoGerarGrupoPartilhaICMSUFDestino As Boolean, Optional cIdToken As String = "", Optional Token As String = "")
 
+        Dim CulturaDoChamador As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         Try
-            ' This changes the culture of the calling thread, and the change stays after the
-            ' constructor returns. The ":" in the date formats below and the decimal separator in
-            ' pesoL/pesoB both come from this culture.
+            ' The note is built under the NF-e's culture; the caller's comes back at the end. The
+            ' ":" in the date formats below and the decimal separator in pesoL/pesoB both come
+            ' from this culture.
             Threading.Thread.CurrentThread.CurrentCulture = Util.GetRegionalizacao
 
             Me.infNFe = New TNFeInfNFe
@@ -429,6 +430,8 @@ Partial Public Class TNFe
 
         Catch ex As Exception
             Throw ex
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = CulturaDoChamador
         End Try
 
     End Sub

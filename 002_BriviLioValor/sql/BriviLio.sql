@@ -256,7 +256,7 @@ CREATE TABLE AndamentoFechamentoDiario (
 
 CREATE TABLE AnexoTarefa (
     IdAnexoTarefa int NOT NULL,
-    ByArquivo varchar(1) NULL,
+    ByArquivo varchar(max) NULL,
     HrAnexoTarefa datetime NULL,
     IdTarefa int NULL,
     NmArquivo varchar(200) NULL,
@@ -1040,6 +1040,8 @@ CREATE TABLE Cidade (
     Nm_Cidade varchar(40) NULL,
     IdCidade int NULL,
     No_CheckSumPAF int NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao int NULL,
     PRIMARY KEY (Cd_Cidade)
 );
 
@@ -1325,6 +1327,9 @@ CREATE TABLE Conexao (
     IdServicoWeb int NULL,
     DsSerieHD varchar(255) NULL,
     NmDispositivo varchar(150) NULL,
+    NmUsuario varchar(50) NULL,
+    DsCriptoSenha varchar(32) NULL,
+    IdCliente int NULL,
     PRIMARY KEY (IdConexao)
 );
 
@@ -1582,7 +1587,7 @@ CREATE TABLE ContaGerencial (
 CREATE TABLE ContaPortalCliente (
     IdContaPortalCliente int NOT NULL,
     CdClienteNoPosto int NULL,
-    DsContaPortalCliente varchar(21) NULL,
+    DsContaPortalCliente varchar(100) NULL,
     IdConexao int NULL,
     CdPessoaUsuaria int NULL,
     PRIMARY KEY (IdContaPortalCliente)

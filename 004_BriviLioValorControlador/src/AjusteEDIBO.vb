@@ -467,6 +467,7 @@ Public Class AjusteEDIBO
         Try
 
             Dim AjusteEDIDAL As IAjusteEDIDAL = FabricaDeDados.FabricarAjusteEDIDAL
+            If IdAjusteEDI = 0 Then IdAjusteEDI = _consultarIdentificadorAjusteEDI(AjusteEDIDAL)
             ' Validation runs before the data layer is called, so a validation failure leaves the
             ' store untouched.
             _validar()

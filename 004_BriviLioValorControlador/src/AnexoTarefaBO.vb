@@ -265,13 +265,14 @@ Public Class AnexoTarefaBO
     Friend Function _incluir() As Integer
         Try
             Dim AnexoTarefaDAL As IAnexoTarefaDAL = FabricaDeDados.FabricarAnexoTarefaDAL
+            If IdAnexoTarefa = 0 Then IdAnexoTarefa = _consultarIdentificadorAnexoTarefa(AnexoTarefaDAL)
 
             Me._validar()
             AnexoTarefaDAL._incluir(BDados, Me)
         Catch ex As Exception
             Throw ex
         End Try
-
+        Return IdAnexoTarefa
 
     End Function
 
@@ -363,7 +364,7 @@ Public Class AnexoTarefaBO
 
         'validar chave primária surrogate
         If IdAnexoTarefa = Nothing Then
-            ' Zero counts as missing, so an insert needs its id set before it is saved.
+            ' Zero counts as missing; _incluir takes the next id before validating.
             erros.Add(New ExceptionValidacaoVO("IdAnexoTarefa", "Obrigatório"))
             haErro = True
         End If

@@ -51,7 +51,7 @@ Friend Class AnexoTarefaDALSQL
         sql.AppendLine("       AnexoTarefa.HrAnexoTarefa,")
         sql.AppendLine("       AnexoTarefa.IdTarefa,")
         sql.AppendLine("       AnexoTarefa.NmArquivo,")
-        sql.AppendLine("       Cliente.NmCliente,")
+        sql.AppendLine("       NULL As NmCliente,")
         sql.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
         sql.AppendLine("FROM   AnexoTarefa With (NoLock)")
 
@@ -116,7 +116,7 @@ Friend Class AnexoTarefaDALSQL
         sql.AppendLine("       AnexoTarefa.HrAnexoTarefa,")
         sql.AppendLine("       AnexoTarefa.IdTarefa,")
         sql.AppendLine("       AnexoTarefa.NmArquivo,")
-        sql.AppendLine("       Cliente.NmCliente,")
+        sql.AppendLine("       NULL As NmCliente,")
         sql.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
         sql.AppendLine("FROM   AnexoTarefa With (NoLock)")
 

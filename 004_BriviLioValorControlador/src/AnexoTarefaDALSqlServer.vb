@@ -291,7 +291,7 @@ Optional ByVal HrAnexoTarefaFinal As Date = Nothing, Optional ByVal IdTarefa As 
         Dim SQL As String = AnexoTarefaDALSQL._consultarSQLInsert()
         Dim Comando As New SqlCommand(SQL, conexao)
 
-        Comando.Parameters.Add("@ByArquivo", SqlDbType.VarChar, 1, "ByArquivo")
+        Comando.Parameters.Add("@ByArquivo", SqlDbType.VarChar, -1, "ByArquivo")
         Comando.Parameters.Add("@HrAnexoTarefa", SqlDbType.DateTime, 10, "HrAnexoTarefa")
         Comando.Parameters.Add("@IdAnexoTarefa", SqlDbType.Int, 10, "IdAnexoTarefa")
         Comando.Parameters.Add("@IdTarefa", SqlDbType.Int, 10, "IdTarefa")
@@ -307,7 +307,7 @@ Optional ByVal HrAnexoTarefaFinal As Date = Nothing, Optional ByVal IdTarefa As 
         Dim SQL As String = AnexoTarefaDALSQL._consultarSQLUpdate()
         Dim Comando As New SqlCommand(SQL, conexao)
 
-        Comando.Parameters.Add("@ByArquivo", SqlDbType.VarChar, 1, "ByArquivo")
+        Comando.Parameters.Add("@ByArquivo", SqlDbType.VarChar, -1, "ByArquivo")
         Comando.Parameters.Add("@HrAnexoTarefa", SqlDbType.DateTime, 10, "HrAnexoTarefa")
         Comando.Parameters.Add("@IdAnexoTarefa", SqlDbType.Int, 10, "IdAnexoTarefa")
         Comando.Parameters.Add("@IdTarefa", SqlDbType.Int, 10, "IdTarefa")

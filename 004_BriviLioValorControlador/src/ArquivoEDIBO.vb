@@ -585,6 +585,7 @@ Public Class ArquivoEDIBO
     Friend Function _incluir() As Integer
         Try
             Dim DALObjeto As IArquivoEDIDAL = FabricaDeDados.FabricarArquivoEDIDAL()
+            If Me.IdArquivoEDI = 0 Then Me.IdArquivoEDI = Me._consultarIdentificadorArquivoEDI(DALObjeto)
 
             ' Validation comes before the insert, so a failing rule leaves the database untouched.
             Me._validar()
@@ -595,6 +596,7 @@ Public Class ArquivoEDIBO
         Catch erro As Exception
             Throw erro
         End Try
+        Return Me.IdArquivoEDI
     End Function
     ''' <summary>
     ''' Método que identifica se alguma alteração foi realizado no objeto na base de dados e em caso afirmitivo procede com a alteração.

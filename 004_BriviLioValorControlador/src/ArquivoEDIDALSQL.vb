@@ -351,8 +351,8 @@ Friend Class ArquivoEDIDALSQL
     End Function
 
     ''' <summary>
-    ''' Removes one file with its details, going from instalments through receipts and summaries to
-    ''' the header, so each row is deleted before the row it belongs to. The four statements form
+    ''' Removes one file with its details, going from instalments through receipts, adjustments and
+    ''' summaries to the header, so each row is deleted before the row it belongs to. The five statements form
     ''' one batch that opens no transaction. If one of them fails, the earlier deletes stay unless
     ''' the caller has a transaction open.
     ''' </summary>
@@ -371,6 +371,11 @@ Friend Class ArquivoEDIDALSQL
         sql.AppendLine("Where ComprovanteDeVendaEDI.IdAdministradoraCartao = @IdAdministradoraCartao")
         sql.AppendLine("And ComprovanteDeVendaEDI.NoEstabelecimento = @NoEstabelecimento")
         sql.AppendLine("And ComprovanteDeVendaEDI.IdArquivoEDI = @IdArquivoEDI")
+        sql.AppendLine("")
+        sql.AppendLine("Delete From AjusteEDI")
+        sql.AppendLine("Where AjusteEDI.IdAdministradoraCartao = @IdAdministradoraCartao")
+        sql.AppendLine("And AjusteEDI.NoEstabelecimento = @NoEstabelecimento")
+        sql.AppendLine("And AjusteEDI.IdArquivoEDI = @IdArquivoEDI")
         sql.AppendLine("")
         sql.AppendLine("Delete From ResumoDeVendaEDI")
         sql.AppendLine("Where ResumoDeVendaEDI.IdAdministradoraCartao = @IdAdministradoraCartao")

@@ -5,7 +5,7 @@ Partial Friend Class BackupsDALSQL
     ''' <summary>
     ''' Searches backups by client name and device name. Either filter is left out when its argument
     ''' is empty or Nothing, so with both empty every backup is returned. Unlike the overload taking
-    ''' ids, this one returns no No_CheckSum column and uses no NoLock hints.
+    ''' ids, this one uses no NoLock hints.
     ''' </summary>
     Friend Shared Function _consultarSQLSelect(Optional ByVal NmCliente As String = "", Optional ByVal NmDispositivo As String = "") As String
 
@@ -28,7 +28,8 @@ Partial Friend Class BackupsDALSQL
         SQL.AppendLine("       Dispositivo.NmDispositivo,")
         SQL.AppendLine("       Dispositivo.DsSerie,")
         SQL.AppendLine("       Cliente.NmApelido,")
-        SQL.AppendLine("       Cliente.NoPortaHospedado")
+        SQL.AppendLine("       Cliente.NoPortaHospedado,")
+        SQL.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
         SQL.AppendLine("FROM   Backups")
         SQL.AppendLine("       INNER JOIN Dispositivo On Dispositivo.IdDispositivo = Backups.IdDispositivo")
         SQL.AppendLine("       INNER JOIN Cliente  On Cliente.IdCliente = Backups.IdCliente")

@@ -36,6 +36,9 @@ Friend Class CidadeDALSQL
         sSQL.AppendLine("       Cidade.Cd_CidadeIBGE,")
         sSQL.AppendLine("       Cidade.Cd_EpInicial,")
         sSQL.AppendLine("       Cidade.Cd_EpFinal,")
+        sSQL.AppendLine("       Cidade.Ic_Sincronizado,")
+        sSQL.AppendLine("       Cidade.No_Atualizacao,")
+        sSQL.AppendLine("       Cidade.No_BDFezAtualizacao,")
         ' BINARY_CHECKSUM(*) is computed over every column of the Cidade row, not only the listed
         ' ones, so a change in any column alters No_CheckSum.
         sSQL.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
@@ -53,7 +56,7 @@ Friend Class CidadeDALSQL
             Else
                 sSQL.AppendLine("         And ")
             End If
-            sSQL.AppendLine("Cidade.Cd_Cidade=@Cd_Cidade")
+            sSQL.AppendLine("Cidade.Cd_Cidade=@CdCidade")
         End If
 
         ' Verificar Nm_Cidade
@@ -66,10 +69,10 @@ Friend Class CidadeDALSQL
             Else
                 sSQL.AppendLine("         And ")
             End If
-            ' Only the column is upper-cased, so the match ignores case only when @Nm_Cidade is
+            ' Only the column is upper-cased, so the match ignores case only when @NmCidade is
             ' already in upper case. Without wildcards in the value, Like matches the whole name
             ' exactly.
-            sSQL.AppendLine("Upper(Cidade.Nm_Cidade) Like @Nm_Cidade")
+            sSQL.AppendLine("Upper(Cidade.Nm_Cidade) Like @NmCidade")
         End If
 
         Return sSQL.ToString

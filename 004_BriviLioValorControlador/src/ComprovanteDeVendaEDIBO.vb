@@ -537,6 +537,7 @@ Public Class ComprovanteDeVendaEDIBO
     Try
 
       Dim dal As IComprovanteDeVendaEDIDAL = FabricaDeDados.FabricarComprovanteDeVendaEDIDAL
+      If IdComprovanteVenda = 0 Then IdComprovanteVenda = _consultarIdentificadorComprovanteDeVendaEDI(dal)
 
       ' Validation comes before dal._incluir, so a validation exception leaves nothing written.
       _validar()

@@ -477,7 +477,7 @@ Public Class ContaPortalClienteDALSqlServer
             .Parameters.Add("@CdClienteNoPosto", SqlDbType.Int, 10, "CdClienteNoPosto")
             ' Size 21 limits what is sent. A longer description is cut to its first 21
             ' characters without an error.
-            .Parameters.Add("@DsContaPortalCliente", SqlDbType.VarChar, 21, "DsContaPortalCliente")
+            .Parameters.Add("@DsContaPortalCliente", SqlDbType.VarChar, 100, "DsContaPortalCliente")
             .Parameters.Add("@IdConexao", SqlDbType.Int, 10, "IdConexao")
             .Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int, 10, "CdPessoaUsuaria")
         End With
@@ -498,7 +498,7 @@ Public Class ContaPortalClienteDALSqlServer
         With comando
             .Parameters.Add("@IdContaPortalCliente", SqlDbType.Int, 10, "IdContaPortalCliente")
             .Parameters.Add("@CdClienteNoPosto", SqlDbType.Int, 10, "CdClienteNoPosto")
-            .Parameters.Add("@DsContaPortalCliente", SqlDbType.VarChar, 21, "DsContaPortalCliente")
+            .Parameters.Add("@DsContaPortalCliente", SqlDbType.VarChar, 100, "DsContaPortalCliente")
             .Parameters.Add("@IdConexao", SqlDbType.Int, 10, "IdConexao")
             .Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int, 10, "CdPessoaUsuaria")
         End With

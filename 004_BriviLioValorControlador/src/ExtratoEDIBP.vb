@@ -246,6 +246,8 @@ Public Class ExtratoEDIBP
                 ' leftover cents and the original list entry depend on, is always the
                 ' lowest-numbered one.
                 For Each oParcela As ExtratoEDIBOParcelaEDIBO In (From Nro In oExtratoEDIBOResumo.LstParcelaEDIBO Order By Nro.NoParcela Select Nro).ToList
+                    ' From the second instalment on, a copy of the summary (and of its receipts) takes its values.
+                    If Not Primeiroloop Then oArquivoEDIBO.LstResumoDeVendaEDI(i).ClonarObjeto(oExtratoEDIBOResumo)
                     ConverteParcelasEmResumodeVenda(oExtratoEDIBOResumo.LstParcelaEDIBO, oArquivoEDIBO, oExtratoEDIBOResumo, oParcela, primeiraParcela)
                     'Atribuindo a quantidade de parcelas
                     oExtratoEDIBOResumo.QtParcela = oExtratoEDIBOResumo.LstParcelaEDIBO.Count

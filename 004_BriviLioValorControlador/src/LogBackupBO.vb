@@ -387,6 +387,7 @@ Public Class LogBackupBO
         Try
             Dim dal As ILogBackupDAL
             dal = FabricaDeDados.FabricarLogBackupDAL()
+            If Me.IdLogBackup = 0 Then Me.IdLogBackup = Me._consultarIdentificadorLogBackup(dal)
             ' In Incluir mode _validar has no rule to apply, so every insert passes
             ' validation.
             Me._validar()
@@ -394,6 +395,7 @@ Public Class LogBackupBO
         Catch ex As Exception
             Throw ex
         End Try
+        Return Me.IdLogBackup
     End Function
 
     ''' <summary>

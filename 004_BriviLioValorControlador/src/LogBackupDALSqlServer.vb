@@ -532,9 +532,7 @@ Public Class LogBackupDALSqlServer
 
             With cmd
                 .Parameters.Add("@HrBackupNuvem", SqlDbType.DateTime)
-                ' The cloud time is always stored as null here. The value passed in reaches
-                ' only the fallback file.
-                .Parameters("@HrBackupNuvem").Value = Convert.DBNull
+                .Parameters("@HrBackupNuvem").Value = If(HrBackupNuvem = Nothing, Convert.DBNull, HrBackupNuvem)
             End With
 
             With cmd
@@ -602,7 +600,7 @@ Public Class LogBackupDALSqlServer
 
                 With cmd
                     .Parameters.Add("@HrBackupNuvem", SqlDbType.DateTime)
-                    .Parameters("@HrBackupNuvem").Value = Convert.DBNull
+                    .Parameters("@HrBackupNuvem").Value = If(pLogBackupBO.HrBackupNuvem = Nothing, Convert.DBNull, pLogBackupBO.HrBackupNuvem)
                 End With
 
                 With cmd

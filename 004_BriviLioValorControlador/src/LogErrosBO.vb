@@ -263,8 +263,8 @@ Public Class LogErrosBO
         Try
 
             Dim dal As ILogErrosDAL = FabricaDeDados.FabricarLogErrosDAL
-            ' Validation requires a non-zero IdLogErros, and nothing here assigns one, so the
-            ' caller must set the code before inserting.
+            ' Validation requires a non-zero IdLogErros: a zero one takes the next from the DAL.
+            If Me.IdLogErros = 0 Then Me.IdLogErros = Me._consultarIdentificadorLogErros(dal)
             Me._validar()
 
             dal._incluir(Me.BDados, Me)
@@ -272,6 +272,7 @@ Public Class LogErrosBO
         Catch ex As Exception
             Throw ex
         End Try
+        Return Me.IdLogErros
     End Function
 
     Friend Function _alterar()

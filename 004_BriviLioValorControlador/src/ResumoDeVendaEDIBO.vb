@@ -728,6 +728,7 @@ Public Class ResumoDeVendaEDIBO
 
 		Try
 			Dim dal As IResumoDeVendaEDIDAL = FabricaDeDados.FabricarResumoDeVendaEDIDAL
+			If IdResumoDeVenda = 0 Then IdResumoDeVenda = _consultarIdentificadorResumoDeVendaEDI(dal)
 
 			' Validation runs before the DAL call, so a validation exception stops the insert
 			' before anything is written.
@@ -742,6 +743,7 @@ Public Class ResumoDeVendaEDIBO
 			Throw excecao
 
 		End Try
+		Return IdResumoDeVenda
 
 	End Function
 

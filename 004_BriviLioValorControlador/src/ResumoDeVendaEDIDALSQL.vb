@@ -242,7 +242,7 @@ Friend Class ResumoDeVendaEDIDALSQL
    ''' <remarks>Consultar para inclusão</remarks>
    Friend Shared Function _consultarSQLInsert() As String
       ' Every column, IdResumoDeVenda included, comes from a parameter, so the statement generates
-      ' no key and all twenty parameters must be bound.
+      ' no key and all twenty-three parameters must be bound.
       Dim SQL As New System.Text.StringBuilder
 
       SQL.AppendLine("INSERT INTO ResumoDeVendaEDI")
@@ -265,7 +265,10 @@ Friend Class ResumoDeVendaEDIDALSQL
       SQL.AppendLine("           ,VlGorjeta")
       SQL.AppendLine("           ,VlLiquido")
       SQL.AppendLine("           ,VlRejeitado")
-      SQL.AppendLine("           ,VlTaxaServico)")
+      SQL.AppendLine("           ,VlTaxaServico")
+      SQL.AppendLine("           ,NoParcela")
+      SQL.AppendLine("           ,QtParcela")
+      SQL.AppendLine("           ,DsIdentificadorUnico)")
       SQL.AppendLine("VALUES")
       SQL.AppendLine("           (@DtCredito")
       SQL.AppendLine("           ,@DtResumoVenda")
@@ -286,7 +289,10 @@ Friend Class ResumoDeVendaEDIDALSQL
       SQL.AppendLine("           ,@VlGorjeta")
       SQL.AppendLine("           ,@VlLiquido")
       SQL.AppendLine("           ,@VlRejeitado")
-      SQL.AppendLine("           ,@VlTaxaServico)")
+      SQL.AppendLine("           ,@VlTaxaServico")
+      SQL.AppendLine("           ,@NoParcela")
+      SQL.AppendLine("           ,@QtParcela")
+      SQL.AppendLine("           ,@DsIdentificadorUnico)")
 
       Return SQL.ToString
    End Function

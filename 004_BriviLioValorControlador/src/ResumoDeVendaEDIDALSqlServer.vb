@@ -286,6 +286,9 @@ NoBanco, NoConta, NoEstabelecimento, NoResumoDeVenda, NoTipoResumoVenda)
                 cmd.Parameters("@VlTaxaServico").Value = Convert.DBNull
             End If
 
+            cmd.Parameters("@NoParcela").Value = .NoParcela
+            cmd.Parameters("@QtParcela").Value = .QtParcela
+            cmd.Parameters("@DsIdentificadorUnico").Value = If(.DsIdentificadorUnico, String.Empty)
         End With
 
         Try
@@ -570,6 +573,9 @@ NoBanco, NoConta, NoEstabelecimento, NoResumoDeVenda, NoTipoResumoVenda)
             .Parameters.Add("@VlLiquido", SqlDbType.Decimal, 15, "VlLiquido")
             .Parameters.Add("@VlRejeitado", SqlDbType.Decimal, 15, "VlRejeitado")
             .Parameters.Add("@VlTaxaServico", SqlDbType.Decimal, 15, "VlTaxaServico")
+            .Parameters.Add("@NoParcela", SqlDbType.Int, 10, "NoParcela")
+            .Parameters.Add("@QtParcela", SqlDbType.Int, 10, "QtParcela")
+            .Parameters.Add("@DsIdentificadorUnico", SqlDbType.VarChar, 50, "DsIdentificadorUnico")
         End With
 
         Return cmd
@@ -586,8 +592,8 @@ NoBanco, NoConta, NoEstabelecimento, NoResumoDeVenda, NoTipoResumoVenda)
         Dim cmd As New SqlCommand(SQL, conexao)
 
         With cmd
-            ' This list must stay identical to the insert list, because _alterar sets the same
-            ' twenty names that _incluir does.
+            ' This list must hold the twenty names _alterar sets, the insert list's less NoParcela,
+            ' QtParcela and DsIdentificadorUnico.
             .Parameters.Add("@DtCredito", SqlDbType.VarChar, 18, "DtCredito")
             .Parameters.Add("@DtResumoVenda", SqlDbType.DateTime, 10, "DtResumoVenda")
             .Parameters.Add("@IdAdministradoraCartao", SqlDbType.Int, 10, "IdAdministradoraCartao")

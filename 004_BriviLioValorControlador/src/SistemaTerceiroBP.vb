@@ -25,7 +25,7 @@ Public Class SistemaTerceiroBP
         End Get
     End Property
 
-    Public Function Consultar(Optional ByVal DsChaveSistemaTerceiro As String = "", Optional ByVal IdSistemaTerceiro As Integer = 0, Optional ByVal NmSistemaTerceiro As String = "") As List(Of SistemaTerceiroBO)
+    Public Function Consultar(Optional ByVal DsChaveSistemaTerceiro As String = "", Optional ByVal IdSistemaTerceiro As Integer = -1, Optional ByVal NmSistemaTerceiro As String = "") As List(Of SistemaTerceiroBO)
         Dim SistemaTerceiroDAL As ISistemaTerceiroDAL = FabricaDeDados.FabricarSistemaTerceiroDAL
         Dim dr As Common.DbDataReader = Nothing
         Dim SistemaTerceiroBOColl As New List(Of SistemaTerceiroBO)()

@@ -247,6 +247,7 @@ Public Class TarefaBO
         Try
             Dim TarefaDAL As ITarefaDAL
             TarefaDAL = FabricaDeDados.FabricarTarefaDAL
+            If Me.IdTarefa = 0 Then Me.IdTarefa = Me._consultarIdentificadorTarefa(TarefaDAL)
 
             '			Efetua a validacao dos dados
             Me._validar()
@@ -257,6 +258,7 @@ Public Class TarefaBO
         Catch ex As Exception
             Throw ex
         End Try
+        Return Me.IdTarefa
     End Function
 
     ''' <summary>

@@ -267,9 +267,8 @@ End Sub
 ''' </summary>
 Friend Function _incluir() As Integer
    Try
-      ' No identifier is fetched here, unlike UsuarioBO. IdUsuarioCliente must already be
-      ' nonzero or validation fails.
       Dim dal As IUsuarioClienteDAL = FabricaDeDados.FabricarUsuarioClienteDAL
+      If Me.IdUsuarioCliente = 0 Then Me.IdUsuarioCliente = _consultarIdentificadorUsuarioCliente(dal)
       
       ''Validação da inclusão do usuario do cliente
       _validar()
@@ -279,6 +278,7 @@ Friend Function _incluir() As Integer
    Catch ex As Exception
       Throw ex
    End Try
+   Return Me.IdUsuarioCliente
 
 End Function
 

@@ -182,7 +182,7 @@ Friend Class UsuarioExternoDALSQL
       sql.AppendLine("INSERT INTO UsuarioExterno (IdUsuarioExterno,DsCPF,DsTelefone)")
       ' The phone goes into the text as a literal with each quote doubled, so this branch needs no
       ' @DsTelefone parameter. If the highest id is 7, the new user gets 8.
-      sql.Append("SELECT (SELECT Max(IsNull(IdUsuarioExterno,0) + 1) FROM   UsuarioExterno), @DsCPF").Append(",'" & DsTelefone.Replace("'", "''")).Append("'")
+      sql.Append("SELECT (SELECT IsNull(Max(IdUsuarioExterno),0) + 1 FROM   UsuarioExterno), @DsCPF").Append(",'" & DsTelefone.Replace("'", "''")).Append("'")
       sql.AppendLine("")
       sql.AppendLine("IF NOT EXISTS(SELECT * ")
       sql.AppendLine("              FROM  Conexao")
@@ -220,7 +220,7 @@ Friend Class UsuarioExternoDALSQL
     ElseIf DsCPF <> String.Empty Then
       sql.AppendLine("IF NOT EXISTS(SELECT * FROM UsuarioExterno WHERE DsCPF = @DsCPF)")
       sql.AppendLine("INSERT INTO UsuarioExterno (IdUsuarioExterno,DsCPF)")
-      sql.Append("SELECT (SELECT Max(IsNull(IdUsuarioExterno,0) + 1) FROM   UsuarioExterno), @DsCPF")
+      sql.Append("SELECT (SELECT IsNull(Max(IdUsuarioExterno),0) + 1 FROM   UsuarioExterno), @DsCPF")
       sql.AppendLine("")
       sql.AppendLine("IF NOT EXISTS(SELECT * ")
       sql.AppendLine("FROM Conexao")
@@ -252,7 +252,7 @@ Friend Class UsuarioExternoDALSQL
       ' With only a phone, the user is matched and looked up by phone instead of CPF.
       sql.AppendLine("IF NOT EXISTS(SELECT * FROM UsuarioExterno WHERE DsTelefone = @DsTelefone)")
       sql.AppendLine("INSERT INTO UsuarioExterno (IdUsuarioExterno,DsTelefone)")
-      sql.Append("SELECT (SELECT Max(IsNull(IdUsuarioExterno,0) + 1) FROM   UsuarioExterno), @DsTelefone")
+      sql.Append("SELECT (SELECT IsNull(Max(IdUsuarioExterno),0) + 1 FROM   UsuarioExterno), @DsTelefone")
       sql.AppendLine("")
       sql.AppendLine("IF NOT EXISTS(SELECT * ")
       sql.AppendLine("FROM Conexao")

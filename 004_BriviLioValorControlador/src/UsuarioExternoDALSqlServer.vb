@@ -15,7 +15,7 @@ Public Class UsuarioExternoDALSqlServer
     Private Function _consultar(ByRef BDados As BancoDeDados, Optional ByVal DsCPF As String = "", Optional ByVal DsTelefone As String = "", Optional ByVal IdUsuarioExterno As Integer = 0) As System.Data.Common.DbDataReader Implements IUsuarioExternoDAL._consultar
         Dim strSQL As String
 
-        strSQL = UsuarioExternoDALSQL._consultarSQLSelect(DsCPF, IdUsuarioExterno, 0)
+        strSQL = UsuarioExternoDALSQL._consultarSQLSelect(DsCPF, DsTelefone, IdUsuarioExterno)
 
         Dim objCommand As New SqlClient.SqlCommand(strSQL, BDados.Conexao)
         With objCommand

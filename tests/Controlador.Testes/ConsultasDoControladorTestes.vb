@@ -5,7 +5,8 @@ Imports Xunit
 ''' <summary>
 ''' Rows stored through each BP's own Incluir come back from its queries, on the controller
 ''' database: a client (Cliente), its device (Dispositivo, with the Conexao that names it by disk
-''' serial) and its database (BD), which the queries join.
+''' serial), its database (BD) and the module (ModuloSistema), which the queries join. Each test
+''' keeps to its own client (IdCliente 1 to 8) and the rows that hang from it.
 ''' </summary>
 <Collection("Controlador")>
 Public Class ConsultasDoControladorTestes
@@ -36,7 +37,7 @@ Public Class ConsultasDoControladorTestes
         BP.Incluir(Backup)
         BP.InserirDadosNaTabelaBackupComBaseNoArquivoLocal(0, 1, 0, 2, "D:\Backup", "E:\Espelho", "", "SQLEXPRESS", "Retaguarda", "HD456", "SERVIDOR")
 
-        Dim Lista = BP.Consultar(0, 0, 0)
+        Dim Lista = BP.Consultar(IdCliente:=1)
         Assert.Equal({"CAIXA01 C:\Backup", "SERVIDOR D:\Backup"}, Lista.Select(Function(b) b.NmDispositivo & " " & b.DsCaminhoBackupLocal).OrderBy(Function(s) s))
         Dim Configuracao = BP.ObterConfiguracaoBackup(IdCliente:=1)
         Assert.Equal(2, Configuracao.Count)
@@ -96,6 +97,107 @@ Public Class ConsultasDoControladorTestes
         Dim Lista = BP.ConsultarConexao(0, 0, 16, 0, "POS01", "HD789", "", "")
         Assert.Equal(IdConexao, Assert.Single(Lista).IdConexao)
         Assert.Equal("POSTO 4", Lista(0).NmFantasiaClienteBD)
+    End Sub
+
+    <Fact>
+    Public Sub TarefasComAnexoVoltamNaConsulta()
+        Dim BP As New TarefaBP(ControladorBancoFixture.Usuario())
+        Dim Anexos As New AnexoTarefaBP(ControladorBancoFixture.Usuario())
+        Dim Arquivo As String = Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("SELECT * FROM Parametro -- script da tarefa"))
+        For Each Titulo As String In {"ATUALIZAR POSTO 5", "REINDEXAR POSTO 5"}
+            Dim Tarefa As TarefaBO = BP.Novo()
+            Tarefa.DsTituloTarefa = Titulo
+            Tarefa.DsTarefa = "Tarefa de suporte"
+            Dim Anexo As AnexoTarefaBO = Anexos.Novo()
+            Anexo.IdTarefa = BP.Incluir(Tarefa)
+            Anexo.NmArquivo = Titulo & ".sql"
+            Anexo.ByArquivo = Arquivo
+            Anexo.HrAnexoTarefa = Date.Now
+            Anexos.Incluir(Anexo)
+        Next
+
+        For Each Tarefa In BP.Consultar(DsTituloTarefa:="%POSTO 5")
+            Assert.Equal(Tarefa.DsTituloTarefa & ".sql " & Arquivo, String.Join("", Anexos.Consultar(IdTarefa:=Tarefa.IdTarefa).Select(Function(a) a.NmArquivo & " " & a.ByArquivo)))
+        Next
+        Assert.Equal(2, BP.Consultar(DsTituloTarefa:="%POSTO 5").Count)
+    End Sub
+
+    <Fact>
+    Public Sub LogsDeBackupEDeErroIncluidosVoltamNaConsulta()
+        Cliente(5)
+        _banco.Executar("INSERT INTO Dispositivo (IdDispositivo, IdCliente, NmDispositivo, DsSerie) VALUES (5, 5, 'SERVIDOR5', 'HD5')")
+        _banco.Executar("INSERT INTO Backups (IdBackup, IdCliente, IdDispositivo, NmBD) VALUES (5, 5, 5, 'BriviLio')")
+        _banco.Executar("INSERT INTO ModuloSistema (IdModuloSistema, NmModuloSistema) VALUES (3, 'VALOR GERENCIAL')")
+        Dim Nuvem As Date = #3/2/2024 10:30:00 PM#
+        Dim LogBackup As New LogBackupBP(ControladorBancoFixture.Usuario())
+        Dim Log As LogBackupBO = LogBackup.Novo()
+        Log.IdBackup = 5 : Log.NoSequenciaBackup = 1 : Log.HrBackupCliente = Nuvem.AddHours(-1) : Log.HrBackupNuvem = Nuvem : Log.DsHashMD5 = "0123456789ABCDEF0123456789ABCDEF"
+        LogBackup.Incluir(Log)
+        LogBackup.AtualizarLogBackupNoBancoBrivilio(0, 5, 2, Nuvem.AddMinutes(5), Nuvem.AddHours(-1), "FEDCBA9876543210FEDCBA9876543210", True)
+        Dim LogErros As New LogErrosBP(ControladorBancoFixture.Usuario())
+        For Each Ds As String In {"Falha ao abrir o caixa", "Falha ao sincronizar"}
+            Dim Erro As LogErrosBO = LogErros.Novo()
+            Erro.IdCliente = 5 : Erro.IdModuloSistema = 3 : Erro.DsErro = Ds : Erro.HrLogErro = Nuvem
+            LogErros.Incluir(Erro)
+        Next
+
+        Assert.Equal({"1 " & Nuvem, "2 " & Nuvem.AddMinutes(5)}, LogBackup.Consultar(IdCliente:=5).Select(Function(l) l.NoSequenciaBackup & " " & l.HrBackupNuvem).OrderBy(Function(l) l))
+        Assert.Equal({"Falha ao abrir o caixa", "Falha ao sincronizar"}, LogErros.Consultar(IdCliente:=5).Select(Function(e) e.DsErro).OrderBy(Function(e) e))
+    End Sub
+
+    <Fact>
+    Public Sub UsuariosDoClienteEExternosESistemasDeTerceirosVoltamNaConsulta()
+        Cliente(6)
+        _banco.Executar("INSERT INTO BD (IdBD, IdCliente, NmBD) VALUES (7, 6, 'BriviLio')")
+        _banco.Executar("INSERT INTO Conexao (IdConexao, IdBD, CdPessoaUsuaria, IdModuloSistema, NoTipoConexao) VALUES (60, 7, 1, 1, 1)")
+        Dim UsuariosCliente As New UsuarioClienteBP(ControladorBancoFixture.Usuario())
+        Dim UsuarioCliente As UsuarioClienteBO = UsuariosCliente.Novo()
+        UsuarioCliente.IdCliente = 6 : UsuarioCliente.NmUsuarioCliente = "GERENTE" : UsuarioCliente.DsEmail = "gerente@posto6.example"
+        Dim IdUsuarioCliente As Integer = UsuariosCliente.Incluir(UsuarioCliente)
+        Assert.Equal("GERENTE", Assert.Single(UsuariosCliente.Consultar(IdUsuarioCliente)).NmUsuarioCliente)
+
+        ' As the loyalty programme (002's ClienteFidelidadeBP) creates them, from the station's connection.
+        Dim Externos As New UsuarioExternoBP(ControladorBancoFixture.Usuario())
+        Externos.CriarUsuarioExterno(60, "12345678901", "62999990001")
+        Externos.CriarUsuarioExterno(60, "98765432100", "62999990002")
+        Assert.Equal({"12345678901", "98765432100"}, Externos.Consultar().Select(Function(u) u.DsCPF).OrderBy(Function(c) c))
+        Assert.Equal("62999990002", Assert.Single(Externos.Consultar(DsCPF:="987%")).DsTelefone)
+        Assert.Equal(2, _banco.Consultar("SELECT COUNT(*) FROM Conexao WHERE IdModuloSistema = 12 AND IdBD = 7"))
+
+        Dim Sistemas As New SistemaTerceiroBP(ControladorBancoFixture.Usuario())
+        For Each Nm As String In {"ERP", "BI"}
+            Dim Sistema As SistemaTerceiroBO = Sistemas.Novo()
+            Sistema.NmSistemaTerceiro = Nm : Sistema.DsChaveSistemaTerceiro = "CHAVE" & Nm
+            Sistemas.Incluir(Sistema)
+        Next
+        Assert.Equal({"BI", "ERP"}, Sistemas.Consultar().Select(Function(t) t.NmSistemaTerceiro).OrderBy(Function(n) n))
+    End Sub
+
+    <Fact>
+    Public Sub ContaDoPortalPorEmailEncontraSuaConexao()
+        Cliente(7)
+        _banco.Executar("INSERT INTO BD (IdBD, IdCliente, NmBD, NmFantasiaCliente) VALUES (8, 7, 'BriviLio', 'POSTO 7')")
+        _banco.Executar("INSERT INTO ModuloSistema (IdModuloSistema, NmModuloSistema) VALUES (1, 'VALOR WINDOWS')")
+        _banco.Executar("INSERT INTO Conexao (IdConexao, IdBD, CdPessoaUsuaria, IdModuloSistema, NoTipoConexao) VALUES (70, 8, 1, 1, 1)")
+        Dim BP As New ContaPortalClienteBP(ControladorBancoFixture.Usuario())
+        Dim Conta As ContaPortalClienteBO = BP.Novo()
+        Conta.DsContaPortalCliente = "financeiro.posto7@exemplo.com.br"
+        Conta.IdConexao = 70 : Conta.CdClienteNoPosto = 15 : Conta.CdPessoaUsuaria = 1
+        BP.Incluir(Conta)
+
+        Dim Conexoes = New ConexaoBP(ControladorBancoFixture.Usuario()).ObterConexaoPeloContaPortalCliente("financeiro.posto7@exemplo.com.br")
+        Assert.Equal("POSTO 7", Assert.Single(Conexoes).NmFantasiaClienteBD)
+    End Sub
+
+    <Fact>
+    Public Sub CidadesEBackupsPeloNomeDoClienteVoltamNaConsulta()
+        Cliente(8)
+        _banco.Executar("INSERT INTO Dispositivo (IdDispositivo, IdCliente, NmDispositivo, DsSerie) VALUES (8, 8, 'SERVIDOR8', 'HD8')")
+        _banco.Executar("INSERT INTO Backups (IdBackup, IdCliente, IdDispositivo, NmBD) VALUES (8, 8, 8, 'BriviLio')")
+        _banco.Executar("INSERT INTO Cidade (Cd_Cidade, Nm_Cidade, Cd_UF, Ic_Sincronizado) VALUES (5208707, 'GOIANIA', 52, 1)")
+
+        Assert.Equal("GOIANIA", Assert.Single(New CidadeBP(ControladorBancoFixture.Usuario()).Consultar(NmCidade:="GOIAN%")).NmCidade)
+        Assert.Equal("SERVIDOR8", Assert.Single(New BackupsBP(ControladorBancoFixture.Usuario()).Consultar(NmApelido:="POSTO 8%")).NmDispositivo)
     End Sub
 
 End Class

@@ -180,30 +180,6 @@ CREATE TABLE AdministradoraTerminal (
     PRIMARY KEY (Cd_AdministradoraTerminal, Cd_PessoaUsuaria)
 );
 
-CREATE TABLE adquirente (
-    ds_dominio_email varchar(255) NULL,
-    ds_raiz_caminho_arquivo_ee varchar(max) NULL,
-    ds_raiz_caminho_historico_arquivo_ee varchar(max) NULL,
-    id_adquirente int NULL,
-    nm_adquirente varchar(25) NULL
-);
-
-CREATE TABLE ajuste_ee (
-    ds_comprovante_ee_original varchar(255) NULL,
-    ds_numero_cartao varchar(20) NULL,
-    ds_numero_documento varchar(20) NULL,
-    ds_terminal varchar(8) NULL,
-    dt_pagamento_original datetime NULL,
-    dt_solicitacao_cancelamento datetime NULL,
-    dt_transacao_original datetime NULL,
-    id_ajuste_ee int NULL,
-    id_resumo_ee int NULL,
-    id_tipo_ajuste_ee int NULL,
-    no_resumo_ee_original int NULL,
-    no_tipo_ajuste_ee int NULL,
-    vl_ajuste_ee decimal(18,4) NULL
-);
-
 CREATE TABLE AjusteEDI (
     Cd_PessoaUsuaria int NULL,
     Id_ResumoEletronicoCartaoEDI int NULL,
@@ -353,13 +329,6 @@ CREATE TABLE ApuracaoPIS (
     PRIMARY KEY (Cd_PessoaUsuaria, No_Ano, No_Mes)
 );
 
-CREATE TABLE arquivo_ee (
-    dt_emissao datetime NULL,
-    id_adquirente int NULL,
-    id_arquivo_ee bigint NULL,
-    no_sequencia_arquivo int NULL
-);
-
 CREATE TABLE ArquivoCNAB240 (
     Cd_Agencia int NULL,
     Cd_ArquivoCNAB240 int NOT NULL,
@@ -477,11 +446,6 @@ CREATE TABLE Banco (
     Nm_Banco varchar(60) NULL,
     No_CheckSumPAF int NULL,
     PRIMARY KEY (Cd_Banco)
-);
-
-CREATE TABLE bandeira (
-    id_bandeira int NULL,
-    nm_bandeira varchar(25) NULL
 );
 
 CREATE TABLE BandeiraCartao (
@@ -1188,19 +1152,6 @@ CREATE TABLE ComboProduto (
     Ic_Ativo bit NULL,
     No_CheckSumPAF int NULL,
     PRIMARY KEY (Cd_ComboProduto, Cd_PessoaUsuaria)
-);
-
-CREATE TABLE comprovante_ee (
-    ds_autorizacao varchar(20) NULL,
-    ds_comprovante varchar(255) NULL,
-    ds_numero_cartao varchar(20) NULL,
-    ds_terminal varchar(8) NULL,
-    dt_comprovante_ee datetime NULL,
-    id_comprovante_ee int NULL,
-    id_motivo_rejeicao int NULL,
-    id_resumo_ee int NULL,
-    id_tipo_captura_ee int NULL,
-    vl_comissao decimal(18,4) NULL
 );
 
 CREATE TABLE ComprovanteDeVendaEDI (
@@ -2363,12 +2314,6 @@ CREATE TABLE ErroAndamentoFechamentoDiario (
     PRIMARY KEY (Cd_PessoaUsuaria, No_Sequencia, No_Erro)
 );
 
-CREATE TABLE estabelecimento (
-    id_estabelecimento int NULL,
-    nm_estabelecimento varchar(150) NULL,
-    no_cnpj_estabelecimento varchar(255) NULL
-);
-
 CREATE TABLE EstadoCivil (
     Cd_EstadoCivil int NOT NULL,
     Ic_Sincronizado bit NULL,
@@ -3054,12 +2999,6 @@ CREATE TABLE IcmsStDoKardex (
     Vl_IcmsSTPorUnidade decimal(15,6) NULL,
     Vl_UnitarioSemIcmsSt decimal(15,6) NULL,
     PRIMARY KEY (Cd_PessoaUsuaria, Cd_Kardex)
-);
-
-CREATE TABLE identificacao_estabelecimento (
-    id_adquirente int NULL,
-    id_estabelecimento int NULL,
-    no_codigo_estabelecimento int NULL
 );
 
 CREATE TABLE IdentificacaoDoCliente (
@@ -4919,11 +4858,6 @@ CREATE TABLE Monitoramento (
     PRIMARY KEY (IdCliente)
 );
 
-CREATE TABLE motivo_rejeicao (
-    ds_motivo_rejeicao varchar(500) NULL,
-    id_motivo_rejeicao int NULL
-);
-
 CREATE TABLE MotivoRejeicaoEDI (
     DsMotivoRejeicao varchar(30) NULL,
     IdMotivoRejeicao int NULL
@@ -5729,25 +5663,6 @@ CREATE TABLE ParametroTerminalTEF (
     No_TipoRecebimentoAceito int NULL,
     Ds_Loja varchar(20) NULL,
     PRIMARY KEY (Cd_PessoaUsuaria)
-);
-
-CREATE TABLE parcela_comprovante_ee (
-    id_comprovante_ee int NULL,
-    id_parcela_comprovante_ee int NULL,
-    no_parcela int NULL,
-    vl_desconto decimal(18,4) NULL,
-    vl_liquido decimal(18,4) NULL,
-    vl_parcela decimal(18,4) NULL
-);
-
-CREATE TABLE parcela_resumo_ee (
-    dt_credito_parcela date NULL,
-    id_parcela_resumo_ee int NULL,
-    id_resumo_ee int NULL,
-    no_parcela int NULL,
-    vl_desconto decimal(18,4) NULL,
-    vl_liquido decimal(18,4) NULL,
-    vl_parcela decimal(18,4) NULL
 );
 
 CREATE TABLE ParcelaComprovanteDeVendaEDI (
@@ -6683,30 +6598,6 @@ CREATE TABLE RestricaoDeVenda (
     PRIMARY KEY (Cd_Cliente, Cd_PessoaUsuaria, Cd_Produto)
 );
 
-CREATE TABLE resumo_ee (
-    dt_captura datetime NULL,
-    dt_credito datetime NULL,
-    dt_resumo_ee datetime NULL,
-    ic_duplicado bit NULL,
-    id_arquivo_ee int NULL,
-    id_bandeira int NULL,
-    id_resumo_ee int NULL,
-    no_agencia bigint NULL,
-    no_banco bigint NULL,
-    no_codigo_estabelecimento int NULL,
-    no_conta bigint NULL,
-    no_resumo_venda int NULL,
-    no_tipo_resumo_venda bigint NULL,
-    qt_comprovante_aceito decimal(18,4) NULL,
-    qt_comprovante_rejeitado decimal(18,4) NULL,
-    vl_bruto decimal(18,4) NULL,
-    vl_desconto decimal(18,4) NULL,
-    vl_gorjeta decimal(18,4) NULL,
-    vl_liquido decimal(18,4) NULL,
-    vl_rejeitado decimal(18,4) NULL,
-    vl_taxa_servico decimal(18,4) NULL
-);
-
 CREATE TABLE ResumoDeVendaEDI (
     DtCredito varchar(18) NULL,
     DtResumoVenda datetime NULL,
@@ -7134,16 +7025,6 @@ CREATE TABLE TermoLMC (
     Qt_Paginas int NULL,
     No_CheckSumPAF int NULL,
     PRIMARY KEY (Ds_Termo)
-);
-
-CREATE TABLE tipo_ajuste_ee (
-    ds_tipo_ajuste_ee varchar(255) NULL,
-    id_tipo_ajuste_ee int NULL
-);
-
-CREATE TABLE tipo_captura_ee (
-    DsTipoCaptura varchar(20) NULL,
-    id_tipo_captura_ee int NULL
 );
 
 CREATE TABLE TipoAjusteEDI (

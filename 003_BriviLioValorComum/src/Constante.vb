@@ -20,6 +20,13 @@ Public Class Constante
     ' Connection strings are kept encrypted with Cripto under SENHA_CRIPTO.
     Public Shared ReadOnly DSCONEXAOBDBYTEONSQLSERVER As String = Configuracao("DSCONEXAOBDBYTEONSQLSERVER")
     Public Shared ReadOnly DSCONEXAOBDBYTEONPOSTGRESQL As String = Configuracao("DSCONEXAOBDBYTEONPOSTGRESQL")
+    ' The card-statement database (controller "ServidorBriviLio38"), kept as DSCONEXAOBDBYTEONSQLSERVER
+    ' is; read on each use, Nothing where the setting is absent.
+    Public Shared ReadOnly Property DSCONEXAOBDEXTRATOELETRONICO As String
+        Get
+            Return ConfigurationManager.AppSettings("DSCONEXAOBDEXTRATOELETRONICO")
+        End Get
+    End Property
     Public Shared ReadOnly DSCONEXAOMDB As String = Configuracao("DSCONEXAOMDB", "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=CAMINHODOBANCODEDADOS")
     Public Shared ReadOnly SENHA_CRIPTO As String = Configuracao("SENHA_CRIPTO")
     Public Shared ReadOnly SENHA_HASH As String = Configuracao("SENHA_HASH")

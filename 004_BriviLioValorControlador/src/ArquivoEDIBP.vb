@@ -808,7 +808,7 @@ Public Class ArquivoEDIBP
                     If IsDBNull(oDataReader("Ds_Terminal")) = False Then .DsTerminal = oDataReader("Ds_Terminal") Else .DsTerminal = String.Empty
                     If IsDBNull(oDataReader("Ds_TipoCaptura")) = False Then .DsTipoCaptura = oDataReader("Ds_TipoCaptura") Else .DsTipoCaptura = String.Empty
                     If IsDBNull(oDataReader("Ds_NumeroCartao")) = False Then .DsNumeroCartao = oDataReader("Ds_NumeroCartao") Else .DsNumeroCartao = String.Empty
-                    If IsDBNull(oDataReader("No_Transacao")) = False Then .NoTransacao = oDataReader("No_Transacao") Else .NoTransacao = Nothing
+                    If IsDBNull(oDataReader("Ds_ComprovanteVenda")) = False Then .NoTransacao = oDataReader("Ds_ComprovanteVenda") Else .NoTransacao = Nothing
                     If IsDBNull(oDataReader("Ds_Autorizacao")) = False Then .DsAutorizacao = oDataReader("Ds_Autorizacao") Else .DsAutorizacao = String.Empty
                     If IsDBNull(oDataReader("Ds_MotivoRejeicao")) = False Then .DsMotivoRejeicao = oDataReader("Ds_MotivoRejeicao") Else .DsMotivoRejeicao = String.Empty
                     If IsDBNull(oDataReader("Dt_ComprovanteVenda")) = False Then .DtComprovanteVenda = oDataReader("Dt_ComprovanteVenda") Else .DtComprovanteVenda = Nothing

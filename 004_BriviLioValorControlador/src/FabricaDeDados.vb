@@ -70,9 +70,13 @@ Public Class FabricaDeDados
     Public Shared ReadOnly Property DsConexaoBDBriviLio(Optional ByVal NmControlador As String = "") As String
         Get
 
-            ' The controller name "ServidorBriviLio38" selects a fixed connection string
-            ' regardless of the configured type.
-            If NmControlador = "ServidorBriviLio38" Then
+            ' The controller name "ServidorBriviLio38" selects the card-statement database, regardless
+            ' of the configured type: the setting DSCONEXAOBDEXTRATOELETRONICO (prefix stripped as in the
+            ' SQL Server branch), else a fixed connection string.
+            If NmControlador = "ServidorBriviLio38" AndAlso Constante.DSCONEXAOBDEXTRATOELETRONICO IsNot Nothing Then
+                _dsConexaoBDBriviLio = Cripto.DesCriptografar(Constante.DSCONEXAOBDEXTRATOELETRONICO, Constante.SENHA_CRIPTO)
+                _dsConexaoBDBriviLio = _dsConexaoBDBriviLio.Substring(_dsConexaoBDBriviLio.IndexOf("=") + 1).Trim()
+            ElseIf NmControlador = "ServidorBriviLio38" Then
                 _dsConexaoBDBriviLio = "Data Source=203.0.113.38,1500;Initial Catalog=ExtratoEletronico;User ID=<usuario>;Password=<senha>;Connect Timeout=60"
             ElseIf _noTipoBD = TipoBD.BDSQLSERVER Then
 

@@ -23,7 +23,7 @@ End Class
 ''' all rest on (company 1, user 1, products 10 and 20, keys below 100) are in Posto.sql, loaded once
 ''' here; a class inserts only its own rows, keyed in a range of its own (Abastecimento 1xx,
 ''' Procedimentos 2xx, Caixa 5xx, LogSitefPos 6xx, ContaAReceber 13xx, AutomacaoFusion 14xx, BackOffice
-''' 19xx, Dispositivos 20xx, TarefaBD 23xx, IntegracaoFirebird 24xx; nozzles, a byte, and codes with a
+''' 19xx, Dispositivos 20xx, TarefaBD 23xx, IntegracaoFirebird 24xx, ExtratoEletronicoCartaoEDI 34xx; nozzles, a byte, and codes with a
 ''' meaning just distinct), sets itself what its job needs otherwise in a shared row (a closing date,
 ''' a flag) and scopes what it reads to its keys.
 ''' </summary>
@@ -53,7 +53,7 @@ Public Class BancoFixture
         Directory.CreateDirectory(Pasta)
         Try
             Directory.CreateDirectory(Constante.CAMIMHO_ARQUIVOS_COMUNS)
-            ErrosDaCarga = CarregarBanco(DsCarga:=" --load tests/Valor.Testes/Posto.sql")
+            ErrosDaCarga = CarregarBanco(DsCarga:=" --load tests/Valor.Testes/Posto.sql --load 002_BriviLioValor/sql/ExtratoEletronico.sql")
             _servidor = IniciarSqlServer(Porta)
             Preparar()
         Catch

@@ -2712,11 +2712,14 @@ CREATE TABLE Feriado (
     PRIMARY KEY (Dt_Feriado)
 );
 
+-- FiltroRelatorio's columns in the order 1603's INSERT INTO FiltroRelatorio SELECT (no column list) fills them.
 CREATE TABLE FiltroRelatorio (
     Cd_FiltroRelatorio int NOT NULL,
+    Nm_FiltroRelatorio varchar(50) NULL,
     Ds_FiltroRelatorio varchar(200) NULL,
     Ic_Sincronizado bit NULL,
-    Nm_FiltroRelatorio varchar(50) NULL,
+    No_Atualizacao int NULL,
+    No_BDFezAtualizacao bigint NULL,
     No_CheckSumPAF int NULL,
     PRIMARY KEY (Cd_FiltroRelatorio)
 );
@@ -6566,25 +6569,26 @@ CREATE TABLE RegraProgramaFidelidadeProduto (
     PRIMARY KEY (Cd_PessoaUsuaria, Cd_RegraProgramaFidelidade, No_Regra)
 );
 
+-- Relatorio's first 16 columns in the order 1603's INSERT INTO Relatorio SELECT (no column list) fills them.
 CREATE TABLE Relatorio (
-    Cd_FiltroRelatorio int NULL,
     Cd_PessoaUsuaria int NOT NULL,
     Cd_Relatorio int NOT NULL,
+    Cd_FiltroRelatorio int NULL,
+    Nm_ArquivoRelatorio varchar(200) NULL,
     Ds_Agrupamento varchar(200) NULL,
     Ds_Aplicacao varchar(200) NULL,
-    Ds_Relatorio varchar(200) NULL,
     Ic_Ativo bit NULL,
     Ic_Sincronizado bit NULL,
-    Nm_ArquivoRelatorio varchar(200) NULL,
-    No_ExecutarAntesChamadaRelatorio int NULL,
-    Ic_AlertarSobreFechamentoDiarioAtrasado bit NULL,
-    Ds_CamposFiltrosDesabilitar varchar(200) NULL,
-    Ic_ExigirSincronizacao bit NULL,
-    Ds_CamposFiltrosObrigatorio varchar(200) NULL,
-    Ds_CampoFiltroNaoAtribuirParametro varchar(200) NULL,
-    Ds_LocalRelatorio varchar(200) NULL,
     No_Atualizacao int NULL,
     No_BDFezAtualizacao bigint NULL,
+    No_ExecutarAntesChamadaRelatorio int NULL,
+    Ic_AlertarSobreFechamentoDiarioAtrasado bit NULL,
+    Ic_ExigirSincronizacao bit NULL,
+    Ds_CamposFiltrosDesabilitar varchar(200) NULL,
+    Ds_CamposFiltrosObrigatorio varchar(200) NULL,
+    Ds_CampoFiltroNaoAtribuirParametro varchar(200) NULL,
+    Ds_Relatorio varchar(200) NULL,
+    Ds_LocalRelatorio varchar(200) NULL,
     No_CheckSumPAF int NULL,
     PRIMARY KEY (Cd_PessoaUsuaria, Cd_Relatorio)
 );

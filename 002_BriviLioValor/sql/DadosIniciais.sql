@@ -124,10 +124,10 @@ INSERT INTO SequenciadorGeral (Nm_Atributo, No_Sequencial, Ic_Sincronizado, No_A
 INSERT INTO SequenciadorGeral (Nm_Atributo, No_Sequencial, Ic_Sincronizado, No_Atualizacao, No_BDFezAtualizacao) VALUES ('No_TransacaoTEF', 1, 0, 0, 0);
 
 -- No_UltimaAtualizacao: the version the database was last brought to; the No_VersaoMinimaPermitida* values
--- are the ones the upgrade scripts up to 1674 set.
+-- are the ones the upgrade scripts up to 1674 set; No_UltimaAtualizacaoRecebida: the last sync update received, none yet.
 INSERT INTO Parametro (No_BD, No_VersaoBD, No_UltimaAtualizacao, No_VersaoMinimaPermitidaPDV, No_VersaoMinimaPermitidaRetFiscal, No_VersaoMinimaPermitidaRetGerencial,
-  No_VersaoMinimaPermitidaSincronizador, No_VersaoMinimaPermitidaPDV5, No_VersaoMinimaPermitidaRetGerencial5, No_VersaoMinimaPermitidaGAB)
-  VALUES (1, 1674, 1674, 1637, 1637, 1663, 1655, 1655, 1655, 1655);
+  No_VersaoMinimaPermitidaSincronizador, No_VersaoMinimaPermitidaPDV5, No_VersaoMinimaPermitidaRetGerencial5, No_VersaoMinimaPermitidaGAB, No_UltimaAtualizacaoRecebida)
+  VALUES (1, 1674, 1674, 1637, 1637, 1663, 1655, 1655, 1655, 1655, 0);
 
 -- Receipt-type groups, as Enumerador.NoGrupoTipoRecebimento numbers them (TipoRecebimento's listing joins them).
 INSERT INTO GrupoTipoRecebimento (Cd_GrupoTipoRecebimento, Ds_GrupoTipoRecebimento, Ic_Sincronizado) VALUES (1, 'CARTA FRETE', 0);
@@ -139,6 +139,18 @@ INSERT INTO GrupoTipoRecebimento (Cd_GrupoTipoRecebimento, Ds_GrupoTipoRecebimen
 INSERT INTO GrupoTipoRecebimento (Cd_GrupoTipoRecebimento, Ds_GrupoTipoRecebimento, Ic_Sincronizado) VALUES (7, 'OUTROS RECEBIMENTOS', 0);
 INSERT INTO GrupoTipoRecebimento (Cd_GrupoTipoRecebimento, Ds_GrupoTipoRecebimento, Ic_Sincronizado) VALUES (8, 'VALE', 0);
 INSERT INTO GrupoTipoRecebimento (Cd_GrupoTipoRecebimento, Ds_GrupoTipoRecebimento, Ic_Sincronizado) VALUES (9, 'DINHEIRO', 0);
+
+-- Bank-entry types the code writes with fixed codes (a bank account's entry lists join TipoLanCCBancaria),
+-- named from what writes them: 8 a bill paid from the bank statement, 49 a debit in the account (an expense
+-- from the statement, a returned cheque, a loan, a withdrawal shortfall), 51 a deposit, 97 a card statement's
+-- credit, 98 a transfer, 99 a credit in the account (a slip paid, a shift's transfer receipt, a withdrawal
+-- surplus, a cheque presented again); the flags give the sign they are written with.
+INSERT INTO TipoLanCCBancaria (Cd_TipoLanCCBancaria, Nm_TipoLanCCBancaria, Fl_PermitirValorNegativo, Fl_PermitirValorPositivo, Ic_Sincronizado) VALUES (8, 'PAGAMENTO CONTA', 1, 0, 0);
+INSERT INTO TipoLanCCBancaria (Cd_TipoLanCCBancaria, Nm_TipoLanCCBancaria, Fl_PermitirValorNegativo, Fl_PermitirValorPositivo, Ic_Sincronizado) VALUES (49, 'DEBITO EM CONTA', 1, 0, 0);
+INSERT INTO TipoLanCCBancaria (Cd_TipoLanCCBancaria, Nm_TipoLanCCBancaria, Fl_PermitirValorNegativo, Fl_PermitirValorPositivo, Ic_Sincronizado) VALUES (51, 'DEPOSITO', 0, 1, 0);
+INSERT INTO TipoLanCCBancaria (Cd_TipoLanCCBancaria, Nm_TipoLanCCBancaria, Fl_PermitirValorNegativo, Fl_PermitirValorPositivo, Ic_Sincronizado) VALUES (97, 'RECEB. CARTAO', 0, 1, 0);
+INSERT INTO TipoLanCCBancaria (Cd_TipoLanCCBancaria, Nm_TipoLanCCBancaria, Fl_PermitirValorNegativo, Fl_PermitirValorPositivo, Ic_Sincronizado) VALUES (98, 'TRANSFERENCIA', 1, 1, 0);
+INSERT INTO TipoLanCCBancaria (Cd_TipoLanCCBancaria, Nm_TipoLanCCBancaria, Fl_PermitirValorNegativo, Fl_PermitirValorPositivo, Ic_Sincronizado) VALUES (99, 'CRED. EM CONTA', 0, 1, 0);
 
 -- The rows the upgrade scripts up to 1674 (ParametroDALSQL.*.vb) insert, as they come out of running them in
 -- order on an empty database: receipt types (192-200 with the Sitef 197 and Beblue cashback 198), authorisation

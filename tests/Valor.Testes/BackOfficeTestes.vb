@@ -87,14 +87,17 @@ Public Class BackOfficeTestes
 
     ''' <summary>
     ''' Item 7: an Itaú slip (portfolio 109) of a receivable comes out as its PDF, with the typed
-    ''' line worked out by the FEBRABAN rules, and as a CNAB 400 remittance file.
+    ''' line worked out by the FEBRABAN rules, and as a CNAB 400 remittance file; paid, its write-off
+    ''' shows in the account's list of entries as a credit (type 99, issue 32).
     ''' </summary>
     <Fact>
     Public Sub GerarBoletoItau()
         For Each Comando As String In {
             "INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, Nm_Logradouro, No_Imovel, Cd_Ep, Cd_UF, Cd_Cidade, Cd_Bairro) VALUES (1920, 'TRANSPORTES ALFA LTDA', '22333444000155', 'AV DO CAMINHAO', 2000, '01002000', 35, 3550308, 1)",
-            "INSERT INTO ContaAReceber (Cd_PessoaUsuaria, Cd_ContaAReceber, Cd_Pessoa, Vl_Debito, Dt_Vencimento) VALUES (1, 4521, 1920, 250, '2025-06-30')",
-            "INSERT INTO ConBan (Cd_PessoaUsuaria, Cd_Banco, Cd_Agencia, Cd_Conta, Dv_Conta) VALUES (1, 341, 1234, 56789, '7')",
+            "INSERT INTO TipoRecebimento (Cd_PessoaUsuaria, Cd_GrupoTipoRecebimento, Cd_TipoRecebimento, Nm_TipoRecebimento, Fl_AceitarValorPositivo, Fl_AceitarDataAtual) VALUES (1, 7, 3, 'BOLETO', 1, 1)",
+            "INSERT INTO TipoContaAReceber (Cd_TipoContaAReceber, Nm_ContaReceber, Ic_GeraDebitoContaBanco) VALUES (191, 'DM DUPLICATA', 0), (192, 'CHEQUE DEVOLVIDO', 1)",
+            "INSERT INTO ContaAReceber (Cd_PessoaUsuaria, Cd_ContaAReceber, Cd_Pessoa, Cd_TipoContaAReceber, Cd_CarCob, Cd_Origem, Cd_Funcionario, Vl_Debito, Vl_Saldo, No_SituacaoPagamento, Dt_Emissao, Dt_Lanc, Dt_Vencimento) VALUES (1, 4521, 1920, 191, 1, 1, 1, 250, 250, 1, '2025-06-01', '2025-06-01', '2025-06-30')",
+            "INSERT INTO ConBan (Cd_PessoaUsuaria, Cd_Banco, Cd_Agencia, Cd_Conta, Dv_Conta, Cd_ConBan) VALUES (1, 341, 1234, 56789, '7', 1901)",
             "INSERT INTO CarteiraBoleto (Cd_PessoaUsuaria, Cd_Banco, Cd_Agencia, Cd_Conta, Cd_CarteiraBoleto, Nm_CarteiraBoleto, Ds_NumeroConvenio, Ds_PrimeiraInstrucaoBoleto, Ds_SegundaInstrucaoBoleto, Ds_LocalPagamento, Ic_GerarMensagemVariavelRemessa, Tx_DeJurosAposVencimento, Tx_DeMultaAposVencimento) VALUES (1, 341, 1234, 56789, 109, 'ITAU 109', '123456', 'JUROS DE', 'MULTA DE', 'PAGAVEL EM QUALQUER BANCO', 0, 3, 2)",
             "INSERT INTO Boleto (Cd_PessoaUsuaria, Cd_ContaAReceber, Cd_Banco, Cd_Agencia, Cd_Conta, Cd_CarteiraBoleto, Dt_GeracaoBoleto, Dt_Vencimento, Ds_NossoNumero, Ds_Documento, No_Situacao, No_AndamentoBoleto, Ic_Aceite) VALUES (1, 4521, 341, 1234, 56789, 109, '2025-06-01', '2025-06-30', '00004521', '0000004521', 1, 1, 0)"}
             Banco.Executar(Comando)
@@ -118,6 +121,24 @@ Public Class BackOfficeTestes
         Assert.Equal("109", Linhas(1).Substring(83, 3))
         Assert.Equal("3006250000000025000341", Linhas(1).Substring(120, 22))
         Assert.StartsWith("9", Linhas.Last())
+
+        ' Issue 32: the slip paid (written off from the bank's return) is a credit in its account, and a
+        ' returned cheque debited in the same account a debit; the account's list shows both. (The slip's
+        ' receivable is of a DM type: saving a receivable of another type that debits nothing drops its entry.)
+        Contexto.ObterEmpresaUsuariaBO(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario(), 1)
+        Contexto.ObterParametroBoletoBO(Enumerador.ModuloSistema.PRINCIPAL, BancoFixture.Usuario(), 1)
+        Assert.Empty(BP.BaixarContaAReceberIncluirRecebimento(1, 4521, 1234, "56789", 250D, 250D, 0, 0, 0, 0, 0))
+        Dim Contas As New ContaAReceberBP(Enumerador.ModuloSistema.CONTAS, BancoFixture.Usuario())
+        Dim Cheque As ContaAReceberBO = Contas.Novo()
+        With Cheque
+            .CdPessoaUsuaria = 1 : .CdPessoa = 1920 : .CdTipoContaAReceber = 192 : .CdCarCob = 1 : .CdOrigem = 1 : .CdFuncionario = 1
+            .CdBancoContrapartida = 341 : .CdAgenciaContrapartida = 1234 : .CdContaContrapartida = 56789
+            .DtEmissao = New Date(2025, 6, 2) : .DtLanc = .DtEmissao : .DtVencimento = .DtEmissao : .VlDebito = 80D : .VlSaldo = 80D
+        End With
+        Contas.Incluir(Cheque)
+        Dim Lancamentos As List(Of LanCcBancariaBO) = New LanCcBancariaBP(Enumerador.ModuloSistema.VALOR_SISTEMAS_GESTAO_CONTABIL, BancoFixture.Usuario()).ConsultarLancamentoBancarioConciliacao(1, 1901, Nothing, Nothing, "", 0, False)
+        Assert.Equal({"CRED. EM CONTA", "DEBITO EM CONTA"}, Lancamentos.Select(Function(L) L.NmTipoLanCcBancaria))
+        Assert.Equal({250D, -80D}, Lancamentos.Select(Function(L) CDec(L.VlLancamento)))
     End Sub
 
 End Class

@@ -104,12 +104,12 @@ Public Class BancoFixture
     End Sub
 
     ''' <summary>
-    ''' Another database with the same schema and first rows, served on its own free port until the
-    ''' fixture ends (the local and server databases of the sync); returns the port.
+    ''' Another database with the same schema and first rows (and DsCarga's scripts), served on its own
+    ''' free port until the fixture ends (the local and server databases of the sync); returns the port.
     ''' </summary>
-    Public Function OutroBanco(ByVal NmArquivo As String) As Integer
+    Public Function OutroBanco(ByVal NmArquivo As String, Optional ByVal DsCarga As String = "") As Integer
         Dim PortaOutro As Integer
-        Dim Erros As String = CarregarBanco(NmArquivo)
+        Dim Erros As String = CarregarBanco(NmArquivo, DsCarga)
         If Erros <> "" Then Throw New Exception(Erros)
         _outrosServidores.Add(IniciarSqlServer(PortaOutro, NmArquivo))
         Return PortaOutro

@@ -146,8 +146,8 @@ Public Class CaixaBPTestes
         Dim BP As New CaixaBP(Modulo(), BancoFixture.Usuario())
         Dim NoRecebimento As Integer = BP.IncluirOuAlterarRecebimentoFeitoNoSitefPos(1, "T1", Caixa.CdCaixa, 531, 524, 5, "DINHEIRO", 8000, Nothing, 0, 0, False, 0, 0, "")
         ' The sale's NFC-e, as the PDV issues it for the paid fuel sale, which it settles.
-        Banco.Executar("INSERT INTO NotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, Cd_Caixa, No_StatusNFe, No_AndamentoVenda, Vl_Total, Vl_TotalLiquido, Ds_XML) " &
-                       "VALUES (1, 104, 531, " & Caixa.CdCaixa & ", 1, 3, 80, 80, '<NFe><ide><nNF>531</nNF></ide><total><ICMSTot><vNF>80.00</vNF></ICMSTot></total></NFe>')")
+        Banco.Executar("INSERT INTO NotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, Cd_Caixa, No_StatusNFe, No_AndamentoVenda, Ic_Cancelada, Vl_Total, Vl_TotalLiquido, Ds_XML) " &
+                       "VALUES (1, 104, 531, " & Caixa.CdCaixa & ", 1, 3, 0, 80, 80, '<NFe><ide><nNF>531</nNF></ide><total><ICMSTot><vNF>80.00</vNF></ICMSTot></total></NFe>')")
         Banco.Executar("INSERT INTO ItemNotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, No_Item, Cd_Produto, Cd_Abastecimento, Qt_Unidade, Vl_UnitVenda) VALUES (1, 104, 531, 1, 10, 531, 14.5454, 5.5)")
         Banco.Executar("INSERT INTO RecebimentoNotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, No_Recebimento) VALUES (1, 104, 531, " & NoRecebimento & ")")
         Call New AbastecimentoBP(Modulo(), BancoFixture.Usuario()).BaixarAbastecimento(1, 531)

@@ -59,12 +59,14 @@ Public Class EstruturaESincronizacaoTestes
     End Function
 
     ''' <summary>
-    ''' 1: with the version row set back to 1600, AtualizarEstruturaDoBanco runs the scripts of 1601 to
-    ''' 1674 (the revision of 002's assembly) and records 1674; the objects the scripts create are there.
+    ''' 1: on a station's database (Posto.sql: its company, whose rows scripts add per EmpresaUsuaria)
+    ''' with the version row set back to 1600, AtualizarEstruturaDoBanco runs the scripts of 1601 to
+    ''' 1674 (the program's version: the test runner has no entry assembly, so 002's, 5.0.0.1674) and
+    ''' records 1674; the objects the scripts create are there.
     ''' </summary>
     <Fact>
     Public Sub AtualizarEstruturaDoBancoDa1600Ate1674()
-        Dim Porta As Integer = NovoBanco("versao1600.db")
+        Dim Porta As Integer = Banco.OutroBanco("versao1600.db", " --load tests/Valor.Testes/Posto.sql")
         BancoFixture.Executar(Porta, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "Versao1600.sql")))
         BancoFixture.Executar(Porta, "UPDATE Parametro SET No_VersaoBD = 1600")
         Configurar("ValorWindowns", Porta)
@@ -78,7 +80,8 @@ Public Class EstruturaESincronizacaoTestes
     ''' <summary>
     ''' 2: CriarTriggerControleSincronizacao puts an insert/update and a delete trigger on the tables
     ''' with a key; a change made by another login is queued in Sincronizacao and logged in
-    ''' LogSincronizacao, and a delete leaves only its 'E' entry in the queue.
+    ''' LogSincronizacao, and a delete leaves only its 'E' entry in the queue; the last update received
+    ''' (ObterNoUltimaAtualizacao) reads 0 (issue 32).
     ''' </summary>
     <Fact>
     Public Sub TriggersDeSincronizacaoRegistramAsAlteracoes()
@@ -86,7 +89,8 @@ Public Class EstruturaESincronizacaoTestes
         BancoFixture.Executar(Porta, "UPDATE Parametro SET Ic_UtilizaSinconizacaoDoBancoDeDados = 1")
         Configurar("ValorWindowns", Porta)
 
-        Call New ParametroBP(Enumerador.ModuloSistema.Sincronizador, BancoFixture.Usuario()).CriarTriggerControleSincronizacao()
+        Dim BP As New ParametroBP(Enumerador.ModuloSistema.Sincronizador, BancoFixture.Usuario())
+        BP.CriarTriggerControleSincronizacao()
         BancoFixture.Executar(Porta, "INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 30, 'DIESEL S10')")
         BancoFixture.Executar(Porta, "UPDATE Produto SET Nm_Produto = 'DIESEL S500' WHERE Cd_Produto = 30")
         BancoFixture.Executar(Porta, "INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 31, 'ARLA 32')")
@@ -95,6 +99,8 @@ Public Class EstruturaESincronizacaoTestes
         Assert.Equal({"TriggerProduto_AI", "TriggerProduto_E"}, Consultar(Porta, "SELECT name FROM sys.all_objects WHERE type = 'TR' AND name LIKE 'TriggerProduto[_]%' ORDER BY name"))
         Assert.Equal({"AI|Produto|1;30", "E|Produto|1;31"}, Consultar(Porta, "SELECT Ds_Evento, Nm_Tabela, Ds_Chave FROM Sincronizacao ORDER BY Id_Sincronizacao"))
         Assert.Equal({"AI|1;30", "AI|1;30", "AI|1;31", "E|1;31"}, Consultar(Porta, "SELECT Ds_Evento, Ds_Chave FROM LogSincronizacao ORDER BY Id_Sincronizacao"))
+        ' A new database has received no update from the server yet.
+        Assert.Equal(0, BP.ObterNoUltimaAtualizacao())
     End Sub
 
     ''' <summary>

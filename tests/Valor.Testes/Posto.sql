@@ -7,8 +7,9 @@ INSERT INTO Bairro (Cd_Bairro, Nm_Bairro, Cd_Cidade) VALUES (1, 'CENTRO', 355030
 INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, No_TipoPessoa, Nm_Logradouro, No_Imovel, Cd_Ep, Cd_UF, Cd_Cidade, Cd_Bairro)
   VALUES (1, 'POSTO DE TESTE LTDA', '11222333000181', 2, 'RUA DAS BOMBAS', 100, '01001000', 35, 3550308, 1);
 INSERT INTO AtividadeEconomica (Cd_AtividadeEconomica, Nm_AtividadeEconomica, Ic_VendeCombustiveis) VALUES ('4731800', 'COMERCIO VAREJISTA DE COMBUSTIVEIS', 1);
-INSERT INTO EmpresaUsuaria (Cd_PessoaUsuaria, Cd_AtividadeEconomica, Tx_MaxPerdaSobra, Tx_Mora, Dt_UltimoFechamento, Dt_UltimoFechamentoFiscal)
-  VALUES (1, '4731800', 0.6, 2, '2024-04-30', '2024-04-30');
+-- Ds_MensagemPDV: the message the PDV prints, which script 1661 makes required.
+INSERT INTO EmpresaUsuaria (Cd_PessoaUsuaria, Cd_AtividadeEconomica, Tx_MaxPerdaSobra, Tx_Mora, Dt_UltimoFechamento, Dt_UltimoFechamentoFiscal, Ds_MensagemPDV)
+  VALUES (1, '4731800', 0.6, 2, '2024-04-30', '2024-04-30', 'OBRIGADO PELA PREFERENCIA');
 -- FlCProdutos_C: the user may look products up (the BPs check it before they read).
 INSERT INTO Usuario (Cd_PessoaUsuaria, Cd_Usuario, Nm_Usuario, Ds_CriptoSenha, FlCProdutos_C) VALUES (1, 1, 'POS', 'SENHA', '1');
 

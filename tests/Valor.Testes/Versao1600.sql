@@ -11,3 +11,7 @@ ALTER TABLE Produto ADD Vl_Preco decimal(13,3) NULL
 DROP TABLE DescontoFidelidadeAdministradoraAbastecimento
 -- 1649 copies ExtratoOFX into a table of the old layout, 1663 adds this column.
 ALTER TABLE ExtratoOFX DROP COLUMN Cd_ConciliacaoOFX
+-- 1603 fills Relatorio and FiltroRelatorio with INSERT ... SELECT naming no columns: the columns after the
+-- ones it fills came later.
+ALTER TABLE Relatorio DROP COLUMN Ds_Relatorio, Ds_LocalRelatorio, No_CheckSumPAF
+ALTER TABLE FiltroRelatorio DROP COLUMN No_CheckSumPAF

@@ -2414,6 +2414,7 @@ CREATE TABLE EstoqueConsolidado (
     Qt_Estoque decimal(18,4) NULL,
     Vl_CustoMedio decimal(18,4) NULL,
     Vl_IcmsRecuperar decimal(18,4) NULL,
+    Ic_Sincronizado bit NULL,
     PRIMARY KEY (Cd_PessoaUsuaria, Cd_Produto, Dt_Referencia)
 );
 
@@ -3000,6 +3001,7 @@ CREATE TABLE HistoricoPessoa (
     No_TipoPessoa int NULL,
     Cd_Logradouro int NULL,
     Cd_TipoLogradouroCob int NULL,
+    Ic_Sincronizado bit NULL,
     No_CheckSumPAF int NULL
 );
 
@@ -3009,6 +3011,7 @@ CREATE TABLE HistoricoProduto (
     Dt_FimAlteracao datetime NULL,
     Dt_InicioAlteracao datetime NULL,
     Nm_Produto varchar(40) NULL,
+    Ic_Sincronizado bit NULL,
     No_CheckSumPAF int NULL
 );
 
@@ -4242,6 +4245,7 @@ CREATE TABLE LogLiberacaoBico (
     No_TipoHardware int NULL,
     No_TipoPagamento int NULL,
     No_TipoVencimento int NULL,
+    Ic_Sincronizado bit NULL,
     No_CheckSumPAF int NULL,
     PRIMARY KEY (Cd_PessoaUsuaria, No_Liberacao)
 );

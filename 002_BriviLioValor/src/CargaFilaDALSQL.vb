@@ -27,6 +27,7 @@ Friend Class CargaFilaDALSQL
         sql.AppendLine("       CargaFila.Qt_PesoDestino,")
         sql.AppendLine("       CargaFila.Qt_PesoOrigem,")
         sql.AppendLine("       CargaFila.Vl_Mercadoria,")
+        sql.AppendLine("       TerminalDescarga.Nm_Terminal,")
         ' BINARY_CHECKSUM(*) here covers every column of both joined rows, so editing the matching
         ' TerminalDescarga row also changes No_CheckSum. _obterNoCheckSumSQLSelect uses the same
         ' FROM and join, so for one key its value stays equal to this one while no column of
@@ -90,6 +91,7 @@ Friend Class CargaFilaDALSQL
         sql.AppendLine("       CargaFila.Qt_PesoDestino,")
         sql.AppendLine("       CargaFila.Qt_PesoOrigem,")
         sql.AppendLine("       CargaFila.Vl_Mercadoria,")
+        sql.AppendLine("       TerminalDescarga.Nm_Terminal,")
         sql.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
         sql.AppendLine("FROM   CargaFila")
         sql.AppendLine("       INNER JOIN TerminalDescarga On TerminalDescarga.Cd_PessoaUsuaria = CargaFila.Cd_PessoaUsuaria ")

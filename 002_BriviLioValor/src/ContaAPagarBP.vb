@@ -621,6 +621,7 @@ Public Class ContaAPagarBP
                     If oDr("Cd_PessoaUsuaria") IsNot DBNull.Value Then .CdPessoaUsuaria = oDr("Cd_PessoaUsuaria") Else .CdPessoaUsuaria = 0
                     If oDr("No_ContasAPagar") IsNot DBNull.Value Then .NoContasAPagar = oDr("No_ContasAPagar") Else .NoContasAPagar = 0
                     If oDr("Nm_Pessoa") IsNot DBNull.Value Then .NmPessoa = oDr("Nm_Pessoa") Else .NmPessoa = String.Empty
+                    .NmFornecedor = .NmPessoa
                     If oDr("Id_DocumentoFornecedor") IsNot DBNull.Value Then .IdDocumentoFornecedor = oDr("Id_DocumentoFornecedor") Else .IdDocumentoFornecedor = String.Empty
                     If oDr("Cd_Banco") IsNot DBNull.Value Then .CdBanco = oDr("Cd_Banco") Else .CdBanco = 0
                     If oDr("Nm_Banco") IsNot DBNull.Value Then .NmBanco = oDr("Nm_Banco") Else .NmBanco = String.Empty
@@ -685,7 +686,7 @@ Public Class ContaAPagarBP
                 With LanCaixaGeralBO
                     .CdPessoaUsuaria = CdPessoaUsuaria
                     .DtLancamento = DtPagamento
-                    .DsHistorico = "PGTO CONTA:" & ContaAPagarBO.NoContasAPagar & "-" & Trim(ContaAPagarBO.NmPessoa)
+                    .DsHistorico = "PGTO CONTA:" & ContaAPagarBO.NoContasAPagar & "-" & Trim(ContaAPagarBO.NmFornecedor)
                     .VlLancamento = ContaAPagarBO.VlSaldoDebito * -1
                     .IcLancamentoFeitoPeloSistema = True
                     NoLancamento = ._incluir()
@@ -1128,7 +1129,7 @@ Public Class ContaAPagarBP
                     .IcConciliado = False
                     .DtLanPrevisto = DtPagamento
                     .VlLancamento = ContaAPagarBO.VlSaldoDebito * -1
-                    .DsHistorico = "PGTO CONTA:" & ContaAPagarBO.NoContasAPagar.ToString & "-" & ContaAPagarBO.NmPessoa
+                    .DsHistorico = "PGTO CONTA:" & ContaAPagarBO.NoContasAPagar.ToString & "-" & ContaAPagarBO.NmFornecedor
                     .IcLancamentoFeitoPeloSistema = True
                     NoLancamento = ._incluir()
                 End With
@@ -1232,7 +1233,7 @@ Public Class ContaAPagarBP
                         .DtLanPrevisto = ExtratoBO.DtTransacao
                         .VlLancamento = ContaPagarBO.VlSaldoDebito * -1
                         .IdLancamento = ExtratoBO.NoDocumento
-                        .DsHistorico = "PGTO CONTA: " & ContaPagarBO.NoContasAPagar.ToString & " - " & ContaPagarBO.NmPessoa
+                        .DsHistorico = "PGTO CONTA: " & ContaPagarBO.NoContasAPagar.ToString & " - " & ContaPagarBO.NmFornecedor
                         .IcLancamentoFeitoPeloSistema = False
                         .IcSincronizado = False
                         .CdConciliacaoOFX = CdConciliacao

@@ -24,6 +24,7 @@ Friend Class EstoqueConsolidadoDALSQL
         Sql.AppendLine("       EstoqueConsolidado.Qt_Estoque,")
         Sql.AppendLine("       EstoqueConsolidado.Vl_CustoMedio,")
         Sql.AppendLine("       EstoqueConsolidado.Vl_IcmsRecuperar,")
+        Sql.AppendLine("       EstoqueConsolidado.Ic_Sincronizado,")
         ' BINARY_CHECKSUM(*) covers every column of the row, including No_ChecksumPAF, so it
         ' changes whenever any stored value changes.
         Sql.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
@@ -81,6 +82,7 @@ Friend Class EstoqueConsolidadoDALSQL
         Sql.AppendLine("       EstoqueConsolidado.Qt_Estoque,")
         Sql.AppendLine("       EstoqueConsolidado.Vl_CustoMedio,")
         Sql.AppendLine("       EstoqueConsolidado.Vl_IcmsRecuperar,")
+        Sql.AppendLine("       EstoqueConsolidado.Ic_Sincronizado,")
         Sql.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
         Sql.AppendLine("FROM   EstoqueConsolidado")
         Dim Where As Boolean

@@ -319,6 +319,7 @@ Private Function _recebivelCartaoAtualizarDeParcelaFechamentoCartaoBandeira(ByRe
             ' negative value counts as success. The exception raised here is not a SqlException,
             ' so it reaches the caller without the ExecuteSqlException wrapping.
             If comando.Parameters("@No_Retorno").Value > 0 Then Throw New Exception(comando.Parameters("@Ds_Erro").Value.ToString)
+            Return True
         Catch ex As SqlException
             Dim msg As String = ParaString.MergeSqlEParametro(comando, ex)
             Throw New ExecuteSqlException(msg, ex)
@@ -350,6 +351,7 @@ Private Function _recebivelCartaoAtualizarDeResumoEletronicoCartaoEDI(ByRef BDad
             comando.ExecuteScalar()
             DsAviso = comando.Parameters("@Ds_Aviso").Value
             If comando.Parameters("@No_Retorno").Value > 0 Then Throw New Exception(comando.Parameters("@Ds_Erro").Value.ToString)
+            Return True
         Catch ex As SqlException
             Dim msg As String = ParaString.MergeSqlEParametro(comando, ex)
             Throw New ExecuteSqlException(msg, ex)
@@ -380,6 +382,7 @@ Private Function _baixaRecebivelCartaoAtualizarDeParcelaFechamentoCartaoBandeira
             comando.ExecuteScalar()
             DsAviso = comando.Parameters("@Ds_Aviso").Value
             If comando.Parameters("@No_Retorno").Value > 0 Then Throw New Exception(comando.Parameters("@Ds_Erro").Value.ToString)
+            Return True
         Catch ex As SqlException
             Dim msg As String = ParaString.MergeSqlEParametro(comando, ex)
             Throw New ExecuteSqlException(msg, ex)
@@ -410,6 +413,7 @@ Private Function _baixaRecebivelCartaoAtualizarDeResumoEletronicoCartaoEDI(ByRef
             comando.ExecuteScalar()
             DsAviso = comando.Parameters("@Ds_Aviso").Value
             If comando.Parameters("@No_Retorno").Value > 0 Then Throw New Exception(comando.Parameters("@Ds_Erro").Value.ToString)
+            Return True
         Catch ex As SqlException
             Dim msg As String = ParaString.MergeSqlEParametro(comando, ex)
             Throw New ExecuteSqlException(msg, ex)
@@ -444,6 +448,7 @@ Private Function _movimentoDiarioRecebivelCartaoAtualizar(ByRef BDados As BancoD
             comando.ExecuteScalar()
             DsAviso = comando.Parameters("@Ds_Aviso").Value
             If comando.Parameters("@No_Retorno").Value > 0 Then Throw New Exception(comando.Parameters("@Ds_Erro").Value.ToString)
+            Return True
         Catch ex As SqlException
             Dim msg As String = ParaString.MergeSqlEParametro(comando, ex)
             Throw New ExecuteSqlException(msg, ex)

@@ -54,6 +54,8 @@ Friend Class HistoricoPessoaDALSQL
         strSQL.AppendLine("       HistoricoPessoa.No_Imovel,")
         strSQL.AppendLine("       HistoricoPessoa.No_ImovelCob,")
         strSQL.AppendLine("       HistoricoPessoa.No_TipoPessoa,")
+        strSQL.AppendLine("       HistoricoPessoa.Ic_Sincronizado,")
+        strSQL.AppendLine("       Bairro.Nm_Bairro, BairroCob.Nm_Bairro As Nm_BairroCob, UF.Ds_SiglaUF, UfCob.Ds_SiglaUF As Ds_SiglaUFCod, Cidade.Nm_Cidade, CidadeCob.Nm_Cidade As Nm_CidadeCob,")
         ' BINARY_CHECKSUM skips columns of noncomparable types such as text, ntext, image and xml,
         ' so edits to such columns leave No_CheckSum unchanged.
         strSQL.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
@@ -109,6 +111,8 @@ Friend Class HistoricoPessoaDALSQL
         strSQL.AppendLine("       HistoricoPessoa.No_Imovel,")
         strSQL.AppendLine("       HistoricoPessoa.No_ImovelCob,")
         strSQL.AppendLine("       HistoricoPessoa.No_TipoPessoa,")
+        strSQL.AppendLine("       HistoricoPessoa.Ic_Sincronizado,")
+        strSQL.AppendLine("       Bairro.Nm_Bairro, BairroCob.Nm_Bairro As Nm_BairroCob, UF.Ds_SiglaUF, UfCob.Ds_SiglaUF As Ds_SiglaUFCod, Cidade.Nm_Cidade, CidadeCob.Nm_Cidade As Nm_CidadeCob,")
         strSQL.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
         strSQL.AppendLine("FROM   HistoricoPessoa")
         strSQL.AppendLine("       LEFT JOIN Pessoa On Pessoa.Cd_Pessoa = HistoricoPessoa.Cd_Pessoa")

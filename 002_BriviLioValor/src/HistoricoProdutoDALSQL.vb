@@ -31,6 +31,7 @@ Friend Class HistoricoProdutoDALSQL
         strSQL.AppendLine("       HistoricoProduto.Dt_FimAlteracao,")
         strSQL.AppendLine("       HistoricoProduto.Dt_InicioAlteracao,")
         strSQL.AppendLine("       HistoricoProduto.Nm_Produto,")
+        strSQL.AppendLine("       HistoricoProduto.Ic_Sincronizado,")
         ' With no joins, BINARY_CHECKSUM(*) covers only HistoricoProduto's own columns,
         ' No_CheckSumPAF among them. Rewriting the PAF stamp therefore also changes this
         ' No_CheckSum.
@@ -62,6 +63,7 @@ Friend Class HistoricoProdutoDALSQL
         strSQL.AppendLine("       HistoricoProduto.Dt_FimAlteracao,")
         strSQL.AppendLine("       HistoricoProduto.Dt_InicioAlteracao,")
         strSQL.AppendLine("       HistoricoProduto.Nm_Produto,")
+        strSQL.AppendLine("       HistoricoProduto.Ic_Sincronizado,")
         strSQL.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
         strSQL.AppendLine("FROM   HistoricoProduto")
 

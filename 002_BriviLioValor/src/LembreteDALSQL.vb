@@ -28,6 +28,7 @@ Friend Class LembreteDALSQL
         cSQL.AppendLine("       Lembrete.No_Documento,")
         cSQL.AppendLine("       Lembrete.No_TipoDocumento,")
         cSQL.AppendLine("       Lembrete.Te_Lembrete,")
+        cSQL.AppendLine("       Usuario.Nm_Usuario,")
         ' With the join, BINARY_CHECKSUM(*) covers the columns of both Lembrete and Usuario,
         ' so a change in the joined user row also changes No_CheckSum.
         cSQL.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
@@ -81,6 +82,7 @@ Friend Class LembreteDALSQL
         cSQL.AppendLine("       Lembrete.No_Documento,")
         cSQL.AppendLine("       Lembrete.No_TipoDocumento,")
         cSQL.AppendLine("       Lembrete.Te_Lembrete,")
+        cSQL.AppendLine("       Usuario.Nm_Usuario,")
         cSQL.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
         cSQL.AppendLine("FROM   Lembrete")
         cSQL.AppendLine("       INNER JOIN Usuario On Usuario.Cd_PessoaUsuaria = Lembrete.Cd_PessoaUsuaria")

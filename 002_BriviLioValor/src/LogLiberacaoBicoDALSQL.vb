@@ -31,6 +31,7 @@ Class LogLiberacaoBicoDALSQL
         sql.AppendLine("       LogLiberacaoBico.No_TipoHardware,")
         sql.AppendLine("       LogLiberacaoBico.No_TipoPagamento,")
         sql.AppendLine("       LogLiberacaoBico.No_TipoVencimento,")
+        sql.AppendLine("       LogLiberacaoBico.Ic_Sincronizado,")
         ' The checksum is computed in the same NoLock read, so it can reflect values that were
         ' never committed.
         sql.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
@@ -78,6 +79,7 @@ Class LogLiberacaoBicoDALSQL
         sql.AppendLine("       LogLiberacaoBico.No_TipoHardware,")
         sql.AppendLine("       LogLiberacaoBico.No_TipoPagamento,")
         sql.AppendLine("       LogLiberacaoBico.No_TipoVencimento,")
+        sql.AppendLine("       LogLiberacaoBico.Ic_Sincronizado,")
         sql.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
         sql.AppendLine("FROM   LogLiberacaoBico With (NoLock)")
         Dim Diretiva As Boolean

@@ -273,6 +273,10 @@ Friend Class MFDLeiturasX_ReducoesZDALSQL
         strSQL.AppendLine("      ,0 As No_HashT19")
         strSQL.AppendLine("      ,0 As No_HashT20")
         strSQL.AppendLine("      ,0 As No_HashTotalizadoresFixos")
+        ' The reading's own columns under their names, and its checksum as _obterNoCheckSumSQLSelect
+        ' gives it, which the reading's BP and BO read.
+        strSQL.AppendLine("      ,MFDLeiturasX_ReducoesZ.*")
+        strSQL.AppendLine("      ,(SELECT BINARY_CHECKSUM(*) FROM MFDLeiturasX_ReducoesZ As Leitura WHERE Leitura.contCOO = MFDLeiturasX_ReducoesZ.contCOO) As No_CheckSum")
         ' The reading table drives this query. A reading that has no matching ECF or Pessoa row
         ' through the joins below never appears in the report.
         strSQL.AppendLine("FROM   MFDLeiturasX_ReducoesZ")

@@ -824,7 +824,8 @@ Public Class MedidorDeTanqueBP
 
             End While
 
-        
+            ' The gauge has answered every message: the answered ones carry the readings.
+            ListaiensMensagem = _mensagemModuloSistemaBP.Consultar(My.Computer.Name, "MedidorDeTanque", 1)
             For Each Mensagem In ListaiensMensagem
 
                 RaiseEvent Andamento("Atendendo Mensagem Sistema ")
@@ -845,8 +846,10 @@ Public Class MedidorDeTanqueBP
                     ' always 00. For example, characters 10-17 "03150930" give "15/03/" & year & "
                     ' 09:30:00", built day first.
                     .DtMedicaoDoTanque = Mid(Resposta, 12, 2) & "/" & Mid(Resposta, 10, 2) & "/" & Format(Year(Now), "0000") & " " & Mid(Resposta, 14, 2) & ":" & Mid(Resposta, 16, 2) & ":00"
-                    ' Characters 27 to 34 are passed to ConvertHexToSingle as the volume.
-                    .QtLitros = BriviLio.Valor.Comum.Conversor.ParaSingle.ConvertHexToSingle(Mid(Resposta, 27, 8))
+                    ' The volume: 8 hex characters from 27 in the gauge's own reply (model 1), 8
+                    ' characters of text from 26 in the reply built from the EZClient (model 2), as
+                    ' ObterEstoqueFisico reads them.
+                    .QtLitros = If(_obter(CdMedidorDeTanque, CdPessoaUsuaria).CdModeloMedidorDeTanque = 2, Mid(Resposta, 26, 8), BriviLio.Valor.Comum.Conversor.ParaSingle.ConvertHexToSingle(Mid(Resposta, 27, 8)))
 
                     ' Character 21 is the receiving flag. Only "0" means not receiving; any other
                     ' character, including none at all, sets True.

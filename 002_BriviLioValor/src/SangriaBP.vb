@@ -1135,7 +1135,7 @@ Public Class SangriaBP
                                    ByVal SangriaBO As SangriaBO,
                                    ByVal SangriaNaoRegistradaBO As SangriaNaoRegistradaBO) As Integer
         Dim IdentificadorUnico As Integer
-        Dim TipoRecebimentoBO As TipoRecebimentoBO = Nothing
+        Dim TipoRecebimentoBO As New TipoRecebimentoBO(BDados)
         Dim NoErros As String = String.Empty
         Dim CdTipoRecebimento As Long
         CdTipoRecebimento = SangriaBO.CdTipoRecebimento
@@ -1158,7 +1158,9 @@ Public Class SangriaBP
             With TipoRecebimentoBO
                 .CdPessoaUsuaria = SangriaBO.CdPessoaUsuaria
                 .CdTipoRecebimento = CdTipoRecebimento
+                BDados.AbrirConexao()
                 ._consultar()
+                BDados.FecharConexao()
                 If .CdModoAutorizacaoRecebimento <> 0 Then
                     If NoErros <> "" Then NoErros += "," & vbCr
                     NoContErro += 1
@@ -1245,7 +1247,7 @@ Public Class SangriaBP
         RecebimentoDebito = New RecebimentoBO(BDados)
         RecebimentoCredito = New RecebimentoBO(BDados)
         'Obter a NotaSaidaBO
-        listNotaSaidaBO = _NotaSaidaBP.Consultar(SangriaBO.CdPessoaUsuaria, 0, 0, "", "", Nothing, Nothing, -1, "", "", False, False, False, -1, "", "0,1,4", 10, SangriaBO.CdCaixa, 0)
+        listNotaSaidaBO = _NotaSaidaBP.Consultar(SangriaBO.CdPessoaUsuaria, 0, 0, "", "", Nothing, Nothing, -1, "", "", False, False, False, -1, "", "(0,1,4)", 10, SangriaBO.CdCaixa, 0)
         If listNotaSaidaBO.Count = 0 Then Throw New Exception("Não existe 'nfce' neste caixa, não é permitido fazer ajuste de recebimento.")
 
         For Each eNotaSaida In listNotaSaidaBO

@@ -545,7 +545,7 @@ Public Class TransacaoTEFBP
     ''' All four arguments are required and zero values are rejected. No permission check is made
     ''' here. It returns Nothing when nothing matches.
     ''' </summary>
-    Public Function ObterTransacaoTEFParaCancelar(ByVal CdPessoaUsuaria As Integer, ByVal NoBinCartao As Integer, ByVal VlTransacao As Long, ByVal IcTransacaoTEFDeCancelamentoIsNULL As Boolean) As TransacaoTEFBO
+    Public Function ObterTransacaoTEFParaCancelar(ByVal CdPessoaUsuaria As Integer, ByVal NoBinCartao As Integer, ByVal VlTransacao As Decimal, ByVal IcTransacaoTEFDeCancelamentoIsNULL As Boolean) As TransacaoTEFBO
 
         If CdPessoaUsuaria = 0 Then Throw New Exception("Erro na consulta ObterTransacaoTEFParaCancelar da TransacaoTEF, não foi informado o código CdPessoaUsuaria para pesquisa")
         If NoBinCartao = 0 Then Throw New Exception("Erro na consulta ObterTransacaoTEFParaCancelar da TransacaoTEF, não foi informado o código NoBinCartao para pesquisa")
@@ -561,7 +561,7 @@ Public Class TransacaoTEFBP
             BDados.AbrirConexao()
             ' Nothing passed to an Integer or Boolean parameter becomes 0 or False in Visual
             ' Basic. The DAL therefore gets NoTransacaoTEF = 0, NoAndamentoTransacaoTEF = 0 and
-            ' IcTop5 = False. The Long VlTransacao widens to Decimal here, so 150 arrives as 150D.
+            ' IcTop5 = False.
             dr = DAO._consultar(BDados, CdPessoaUsuaria, NoBinCartao, Nothing, VlTransacao, Nothing, IcTransacaoTEFDeCancelamentoIsNULL, Nothing)
             ' Only the first row is used. When several transactions match the same user, BIN,
             ' amount and null cancellation link, the one returned first by the DAL is the one

@@ -32,6 +32,8 @@ Public Class BoletoBP
                 _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Cte, "")
             Case Comum.Enumerador.ModuloSistema.ControleCobranca
                 _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.ControleCobranca, "")
+            Case Comum.Enumerador.ModuloSistema.CONTAS
+                _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.CONTAS, "")
         End Select
         _usuarioVO = UsuarioVO
     End Sub

@@ -38,6 +38,8 @@ Public Class CartaFreteBP
                 _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.Valor_Controlador)
             Case 19
                 _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.BriviLio_Balcao)
+            Case Enumerador.ModuloSistema.CONTAS
+                _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.CONTAS)
         End Select
         Me._usuarioVO = UsuarioVO
     End Sub

@@ -34,6 +34,8 @@ Public Class CarteiraBoletoBP
                 _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.RHit, "")
             Case Comum.Enumerador.ModuloSistema.Valor
                 _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Valor, "")
+            Case Comum.Enumerador.ModuloSistema.CONTAS
+                _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.CONTAS, "")
         End Select
         _usuarioVO = UsuarioVO
     End Sub

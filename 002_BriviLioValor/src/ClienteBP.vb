@@ -37,6 +37,8 @@ Partial Public Class ClienteBP
                 _BDados = New BancoDeDados(Enumerador.ModuloSistema.BRP, "")
             Case Enumerador.ModuloSistema.ECD
                 _BDados = New BancoDeDados(Enumerador.ModuloSistema.ECD, "")
+            Case Enumerador.ModuloSistema.CONTAS
+                _BDados = New BancoDeDados(Enumerador.ModuloSistema.CONTAS, "")
         End Select
         _usuarioVO = UsuarioVO
     End Sub

@@ -37,6 +37,8 @@ Public Class ContaAPagarDeDespesaBP
         _BDados = New BancoDeDados(Enumerador.ModuloSistema.Site, "")
       Case Enumerador.ModuloSistema.IntegracaoTotvs
         _BDados = New BancoDeDados(Enumerador.ModuloSistema.IntegracaoTotvs, "")
+      Case Enumerador.ModuloSistema.Financeiro
+        _BDados = New BancoDeDados(Enumerador.ModuloSistema.Financeiro, "")
     End Select
 
     _usuarioVO = UsuarioVO

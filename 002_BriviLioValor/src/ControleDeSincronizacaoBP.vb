@@ -60,6 +60,10 @@ Public Class ControleDeSincronizacaoBP
 			_BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.BancoDeDados, "")
 		Case Comum.Enumerador.ModuloSistema.Administrador
 			_BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Administrador, "")
+		Case Comum.Enumerador.ModuloSistema.Principal
+			_BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Principal, "")
+		Case Comum.Enumerador.ModuloSistema.Servidor
+			_BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Servidor, "")
 		End Select
 		_usuarioVO = UsuarioVO
 	End Sub

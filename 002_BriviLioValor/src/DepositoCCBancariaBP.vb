@@ -49,6 +49,8 @@ Public Class DepositoCCBancariaBP
                 _BDados = New BancoDeDados(BriviLio.Valor.Comum.Enumerador.ModuloSistema.Arquiteto, "")
             Case BriviLio.Valor.Comum.Enumerador.ModuloSistema.Atualizacao
                 _BDados = New BancoDeDados(BriviLio.Valor.Comum.Enumerador.ModuloSistema.Atualizacao, "")
+            Case BriviLio.Valor.Comum.Enumerador.ModuloSistema.VALOR_SISTEMAS_APP
+                _BDados = New BancoDeDados(BriviLio.Valor.Comum.Enumerador.ModuloSistema.VALOR_SISTEMAS_APP, "")
         End Select
         _usuarioVO = UsuarioVO
     End Sub

@@ -32,6 +32,8 @@ Public Class DespesaBP
                 _BDados = New BancoDeDados(Enumerador.ModuloSistema.GestaoWeb, "")
             Case Enumerador.ModuloSistema.GestaoXamarin
                 _BDados = New BancoDeDados(Enumerador.ModuloSistema.GestaoXamarin, "")
+            Case Enumerador.ModuloSistema.Fiscal
+                _BDados = New BancoDeDados(Enumerador.ModuloSistema.Fiscal, "")
         End Select
         _usuarioVO = UsuarioVO
     End Sub

@@ -42,6 +42,8 @@ Public Class ItemNotaSaidaBP
         _BDados = New BancoDeDados(Enumerador.ModuloSistema.moPessoaFisica, "")
       Case Enumerador.ModuloSistema.moPessoaJuridica
         _BDados = New BancoDeDados(Enumerador.ModuloSistema.moPessoaJuridica, "")
+      Case Enumerador.ModuloSistema.CONTAS
+        _BDados = New BancoDeDados(Enumerador.ModuloSistema.CONTAS, "")
     End Select
     _usuarioVO = UsuarioVO
   End Sub

@@ -16,7 +16,7 @@ Public Class KardexBP
 
     Public Sub New(ByRef NoModuloSistema As Enumerador.ModuloSistema, ByRef UsuarioVO As UsuarioVO)
 
-        ' Only the ten modules listed here create a BancoDeDados. Any other value leaves _BDados
+        ' Only the eleven modules listed here create a BancoDeDados. Any other value leaves _BDados
         ' as Nothing, and every later call that touches BDados fails with NullReferenceException.
         Select Case NoModuloSistema
             Case Enumerador.ModuloSistema.Fiscal
@@ -49,6 +49,8 @@ Public Class KardexBP
             Case Enumerador.ModuloSistema.Telemarketing
                 _BDados = New BancoDeDados(Enumerador.ModuloSistema.Telemarketing, "")
 
+            Case Enumerador.ModuloSistema.Comercio
+                _BDados = New BancoDeDados(Enumerador.ModuloSistema.Comercio, "")
         End Select
 
         _usuarioVO = UsuarioVO

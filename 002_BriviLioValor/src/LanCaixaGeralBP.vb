@@ -65,6 +65,10 @@ _BDados = New BancoDeDados(Enumerador.ModuloSistema.Financiamento, "")
             _BDados = New BancoDeDados(Enumerador.ModuloSistema.NFCe, "")
         Case Enumerador.ModuloSistema.FiscalMDFe
             _BDados = New BancoDeDados(Enumerador.ModuloSistema.FiscalMDFe, "")
+        Case Enumerador.ModuloSistema.VALOR_SISTEMAS_APP
+            _BDados = New BancoDeDados(Enumerador.ModuloSistema.VALOR_SISTEMAS_APP, "")
+        Case Enumerador.ModuloSistema.ADM
+            _BDados = New BancoDeDados(Enumerador.ModuloSistema.ADM, "")
     End Select
     _usuarioVO = UsuarioVO
 End Sub

@@ -34,6 +34,8 @@ Public Class LanCcBancariaBP
                 Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.VALOR_SISTEMAS_WEB_MDFe, "")
             Case Comum.Enumerador.ModuloSistema.VALOR_SISTEMAS_WEB_NFe
                 Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.VALOR_SISTEMAS_WEB_NFe, "")
+            Case Comum.Enumerador.ModuloSistema.ADM
+                Me._BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.ADM, "")
         End Select
         Me._usuarioVO = UsuarioVO
     End Sub

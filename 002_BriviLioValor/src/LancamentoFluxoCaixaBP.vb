@@ -40,6 +40,7 @@ Public Class LancamentoFluxoCaixaBP
             Case ModuloSistema.WebFiscal : _BDados = New BancoDeDados(ModuloSistema.WebFiscal, "")
             Case ModuloSistema.ClienteEmail : _BDados = New BancoDeDados(ModuloSistema.ClienteEmail, "")
 
+            Case ModuloSistema.VALOR_SISTEMAS_APP : _BDados = New BancoDeDados(ModuloSistema.VALOR_SISTEMAS_APP, "")
         End Select
         _usuarioVO = UsuarioVO
 

@@ -37,6 +37,8 @@ Partial Public Class NotaSaidaBP
                 _BDados = New BancoDeDados(ModuloSistema.SelfService)
             Case ModuloSistema.TOAccounting
                 _BDados = New BancoDeDados(ModuloSistema.TOAccounting)
+            Case ModuloSistema.CONTAS
+                _BDados = New BancoDeDados(ModuloSistema.CONTAS)
         End Select
 
         _usuarioVO = UsuarioVO

@@ -31,6 +31,8 @@ Public Class PagamentoDeDespesaBP
                 Me._BDados = New BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.FOP, "")
             Case Valor.Comum.Enumerador.ModuloSistema.EnviadorDeMensagem
                 Me._BDados = New BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.EnviadorDeMensagem, "")
+            Case Valor.Comum.Enumerador.ModuloSistema.ADM
+                Me._BDados = New BancoDeDados(Valor.Comum.Enumerador.ModuloSistema.ADM, "")
         End Select
         Me._usuarioVO = UsuarioVO
     End Sub

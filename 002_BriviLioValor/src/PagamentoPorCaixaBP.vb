@@ -21,6 +21,7 @@ Public Class PagamentoPorCaixaBP
             Case Enumerador.ModuloSistema.RecursoHumano : _BDados = New BancoDeDados(Enumerador.ModuloSistema.RecursoHumano, "")
             Case Enumerador.ModuloSistema.Frota : _BDados = New BancoDeDados(Enumerador.ModuloSistema.Frota, "")
             Case Enumerador.ModuloSistema.Cobranca : _BDados = New BancoDeDados(Enumerador.ModuloSistema.Cobranca, "")
+            Case Enumerador.ModuloSistema.ADM : _BDados = New BancoDeDados(Enumerador.ModuloSistema.ADM, "")
         End Select
         _usuarioVO = UsuarioVO
     End Sub

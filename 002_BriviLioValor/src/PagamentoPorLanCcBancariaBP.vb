@@ -51,6 +51,8 @@ Public Class PagamentoPorLanCcBancariaBP
                 _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.SVPDV, "")
             Case Comum.Enumerador.ModuloSistema.MonitorValor
                 _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.MonitorValor, "")
+            Case Comum.Enumerador.ModuloSistema.ADM
+                _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.ADM, "")
         End Select
         ' The user kept here is what _acessoPermitido loads on every public call.
         _usuarioVO = UsuarioVO

@@ -67,6 +67,8 @@ Public Class ParametroBP
 
             Case Is = Comum.Enumerador.ModuloSistema.REDE_SONDA
                 _BDados = New BancoDeDados(Enumerador.ModuloSistema.REDE_SONDA, "")
+            Case Is = Comum.Enumerador.ModuloSistema.Valor
+                _BDados = New BancoDeDados(Enumerador.ModuloSistema.Valor, "")
         End Select
 
         _usuarioVO = UsuarioVO

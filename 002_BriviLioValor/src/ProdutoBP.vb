@@ -43,6 +43,7 @@ Public Class ProdutoBP
 			Case Enumerador.ModuloSistema.Loja : _BDados = New BancoDeDados(Enumerador.ModuloSistema.Loja, "")
 			Case Enumerador.ModuloSistema.ECF : _BDados = New BancoDeDados(Enumerador.ModuloSistema.ECF, "")
 			Case Enumerador.ModuloSistema.Compras : _BDados = New BancoDeDados(Enumerador.ModuloSistema.Compras, "")
+			Case Enumerador.ModuloSistema.Comercio : _BDados = New BancoDeDados(Enumerador.ModuloSistema.Comercio, "")
 		End Select
 		_usuarioVO = UsuarioVO
 	End Sub

@@ -37,6 +37,8 @@ Public Class ProdutoEmInventarioDeEstoqueBP
                 _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.PDV, "")
             Case Comum.Enumerador.ModuloSistema.Financiamento
                 _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.Financiamento, "")
+            Case Comum.Enumerador.ModuloSistema.PontoDeVenda
+                _BDados = New BancoDeDados(Comum.Enumerador.ModuloSistema.PontoDeVenda, "")
         End Select
 
         _usuarioVO = UsuarioVO

@@ -37,6 +37,8 @@ Public Class RecebimentoBP
             _BDados = New BancoDeDados(BriviLio.Valor.Comum.Enumerador.ModuloSistema.Padaria)
          Case BriviLio.Valor.Comum.Enumerador.ModuloSistema.Vendas
             _BDados = New BancoDeDados(BriviLio.Valor.Comum.Enumerador.ModuloSistema.Vendas)
+         Case BriviLio.Valor.Comum.Enumerador.ModuloSistema.Apresentação
+            _BDados = New BancoDeDados(BriviLio.Valor.Comum.Enumerador.ModuloSistema.Apresentação)
       End Select
 
       _usuarioVO = UsuarioVO

@@ -43,6 +43,8 @@ Public Class TipoRecebimentoBP
 				_BDados = New BancoDeDados(Enumerador.ModuloSistema.SincronizadorDBs, "")
 			Case Enumerador.ModuloSistema.BatchSAT
 				_BDados = New BancoDeDados(Enumerador.ModuloSistema.BatchSAT, "")
+			Case Enumerador.ModuloSistema.ValorDesktop
+				_BDados = New BancoDeDados(Enumerador.ModuloSistema.ValorDesktop, "")
 		End Select
 		_usuarioVO = UsuarioVO
 	End Sub

@@ -32,6 +32,8 @@ Public Class ValeBP
                 _BDados = New BancoDeDados(Enumerador.ModuloSistema.ValorMDFe, "")
             Case Enumerador.ModuloSistema.ValorAgendaCliente
                 _BDados = New BancoDeDados(Enumerador.ModuloSistema.ValorAgendaCliente, "")
+            Case Enumerador.ModuloSistema.CONTAS
+                _BDados = New BancoDeDados(Enumerador.ModuloSistema.CONTAS, "")
         End Select
         Me._usuarioVO = UsuarioVO
     End Sub

@@ -108,7 +108,8 @@ public record SqlType(K Kind, int Len = 0, byte Prec = 0, byte Scale = 0)
             if (d.Year == 1 && d.Month == 1 && d.Day == 1 && s.Length <= 16 && s.Contains(':')) d = new DateTime(1900, 1, 1) + d.TimeOfDay;
             return true;
         }
-        return System.DateTime.TryParse(s, CultureInfo.InvariantCulture, DateTimeStyles.AllowWhiteSpaces, out d);
+        // Other text is read day first (dd/MM/yyyy), as SQL Server reads it for the program's Brazilian logins (DATEFORMAT dmy).
+        return System.DateTime.TryParse(s, CultureInfo.GetCultureInfo("pt-BR"), DateTimeStyles.AllowWhiteSpaces, out d);
     }
 
     public static string DateText(DateTime d) => d.ToString(DateFormat, CultureInfo.InvariantCulture);

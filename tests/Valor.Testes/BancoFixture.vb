@@ -23,7 +23,7 @@ End Class
 ''' all rest on (company 1, user 1, products 10 and 20, keys below 100) are in Posto.sql, loaded once
 ''' here; a class inserts only its own rows, keyed in a range of its own (Abastecimento 1xx,
 ''' Procedimentos 2xx, Caixa 5xx, LogSitefPos 6xx, ContaAReceber 13xx, AutomacaoFusion 14xx, BackOffice
-''' 19xx, Dispositivos 20xx, TarefaBD 23xx, IntegracaoFirebird 24xx; nozzles, a byte, and codes with a
+''' 19xx, Dispositivos 20xx, TarefaBD 23xx, IntegracaoFirebird 24xx, BPInterno 27xx; nozzles, a byte, and codes with a
 ''' meaning just distinct), sets itself what its job needs otherwise in a shared row (a closing date,
 ''' a flag) and scopes what it reads to its keys.
 ''' </summary>

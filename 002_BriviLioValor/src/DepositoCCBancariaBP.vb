@@ -1045,6 +1045,7 @@ Public Class DepositoCCBancariaBP
                     oTs.Complete()
 
                 End Using
+                BDados.FecharConexao()
 
             Next
 

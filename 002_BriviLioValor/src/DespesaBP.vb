@@ -2554,6 +2554,7 @@ Public Class DespesaBP
                     TS.Complete()
 
                 End Using
+                Me.BDados.FecharConexao()
 
             Next
 

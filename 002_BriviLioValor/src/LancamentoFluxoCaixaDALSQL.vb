@@ -1615,7 +1615,7 @@ Friend Class LancamentoFluxoCaixaDALSQL
         sql.AppendLine("       LanCCBancaria.Vl_Lancamento As Vl_LancamentoFluxoCaixa")
         sql.AppendLine("FROM   LanCcBancaria")
         sql.AppendLine("       INNER JOIN TipoLancamentoFluxoCaixa ON TipoLancamentoFluxoCaixa.Cd_PessoaUsuaria = LanCCBancaria.Cd_PessoaUsuaria")
-        sql.AppendLine("                  And TipoLancamentoFluxoCaixa.Cd_TipoLancamentoFluxoCaixa = 22")
+        sql.AppendLine("                  And TipoLancamentoFluxoCaixa.Cd_TipoLancamentoFluxoCaixa = 23")
         sql.AppendLine("       LEFT JOIN  RecebimentoPorLanCcBancaria ON RecebimentoPorLanCcBancaria.Cd_PessoaUsuaria = LanCcBancaria.Cd_PessoaUsuaria")
         sql.AppendLine("                  And RecebimentoPorLanCcBancaria.No_LanCcBancaria = LanCcBancaria.No_LanCcBancaria")
         sql.AppendLine("       LEFT JOIN  PagamentoPorLanCcBancaria ON PagamentoPorLanCcBancaria.Cd_PessoaUsuaria = LanCcBancaria.Cd_PessoaUsuaria")

@@ -241,11 +241,10 @@ Public Class ExtratoEDIBP
             primeiraParcela = True
             Primeiroloop = True
             If oExtratoEDIBOResumo.LstParcelaEDIBO.Count > 0 Then
-                primeiraParcela = True
                 ' The parcelas are ordered by NoParcela so the "first" parcela, which the
-                ' leftover cents and the original list entry depend on, is always the
-                ' lowest-numbered one.
+                ' original list entry depends on, is always the lowest-numbered one.
                 For Each oParcela As ExtratoEDIBOParcelaEDIBO In (From Nro In oExtratoEDIBOResumo.LstParcelaEDIBO Order By Nro.NoParcela Select Nro).ToList
+                    primeiraParcela = True
                     ' From the second instalment on, a copy of the summary (and of its receipts) takes its values.
                     If Not Primeiroloop Then oArquivoEDIBO.LstResumoDeVendaEDI(i).ClonarObjeto(oExtratoEDIBOResumo)
                     ConverteParcelasEmResumodeVenda(oExtratoEDIBOResumo.LstParcelaEDIBO, oArquivoEDIBO, oExtratoEDIBOResumo, oParcela, primeiraParcela)
@@ -262,7 +261,7 @@ Public Class ExtratoEDIBP
                         oComprovante.VlDesconto = Math.Truncate(oExtratoEDIBOResumo.VlDesconto * 100 / oExtratoEDIBOResumo.LstComprovanteEDIBO.Count) / 100
                         oComprovante.VlComprovanteVenda = Math.Truncate(oExtratoEDIBOResumo.VlBruto * 100 / oExtratoEDIBOResumo.LstComprovanteEDIBO.Count) / 100
                         oComprovante.VlLiquido = Math.Truncate(oExtratoEDIBOResumo.VlLiquido * 100 / oExtratoEDIBOResumo.LstComprovanteEDIBO.Count) / 100
-                        'Aqui Realizo a distribuiçao dos centavos perdidos nos valores referente a divisão para a primeira parcela
+                        'Aqui Realizo a distribuiçao dos centavos perdidos nos valores referente a divisão para o primeiro comprovante de cada parcela
                         If primeiraParcela Then
                             primeiraParcela = False
                             If oComprovante.VlDesconto * oExtratoEDIBOResumo.LstComprovanteEDIBO.Count <> oExtratoEDIBOResumo.VlDesconto Then
@@ -274,8 +273,8 @@ Public Class ExtratoEDIBP
                             If oComprovante.VlLiquido * oExtratoEDIBOResumo.LstComprovanteEDIBO.Count <> oExtratoEDIBOResumo.VlLiquido Then
                                 oComprovante.VlLiquido += oExtratoEDIBOResumo.VlLiquido - oComprovante.VlLiquido * oExtratoEDIBOResumo.LstComprovanteEDIBO.Count
                             End If
-                            If oExtratoEDIBOResumo.VlRejeitado * oExtratoEDIBOResumo.LstComprovanteEDIBO.Count <> vlRejeitado Then
-                                oExtratoEDIBOResumo.VlRejeitado += vlRejeitado - oExtratoEDIBOResumo.VlRejeitado * oExtratoEDIBOResumo.LstComprovanteEDIBO.Count
+                            If oExtratoEDIBOResumo.VlRejeitado * oExtratoEDIBOResumo.LstParcelaEDIBO.Count <> vlRejeitado Then
+                                oExtratoEDIBOResumo.VlRejeitado += vlRejeitado - oExtratoEDIBOResumo.VlRejeitado * oExtratoEDIBOResumo.LstParcelaEDIBO.Count
                             End If
                         End If
                     Next

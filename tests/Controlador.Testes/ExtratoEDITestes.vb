@@ -82,7 +82,7 @@ Public Class ExtratoEDITestes
         Dim BP As New ExtratoEDIBP(ControladorBancoFixture.Usuario())
         For Each Tipo As Integer In {2, 1}
             Dim Arquivo As New ExtratoEDIBOArquivoEDIBO With {.IdAdministradoraCartao = Adm, .NoEstabelecimento = 1234, .DtEmissao = #3/2/2024#}
-            Dim R As New ExtratoEDIBOResumoEDIBO With {.IdAdministradoraCartao = Adm, .NoEstabelecimento = 1234}
+            Dim R As New ExtratoEDIBOResumoEDIBO With {.IdAdministradoraCartao = Adm, .NoEstabelecimento = 1234, .VlBruto = 300, .VlRejeitado = 10}
             Resumo(R, Tipo)
             Arquivo.AdicionaResumo(R)
             If Tipo = 1 Then
@@ -92,7 +92,7 @@ Public Class ExtratoEDITestes
                 Arquivo.AdicionaAjuste(New ExtratoEDIBOAjusteEDIBO With {.DsNumeroDocumento = "AJ1", .VlAjusteEDI = -10})
             End If
             For No As Integer = 1 To 2
-                Arquivo.AdicionaParcela(New ExtratoEDIBOParcelaEDIBO With {.NoParcela = No, .VlParcela = 150, .VlLiquido = 145.5D, .VlDesconto = 4.5D, .DtCreditoParcela = #4/2/2024#.AddMonths(No - 1)})
+                Arquivo.AdicionaParcela(New ExtratoEDIBOParcelaEDIBO With {.NoParcela = No, .VlParcela = 180 - 20 * No, .VlLiquido = 145.5D, .VlDesconto = 4.5D, .DtCreditoParcela = #4/2/2024#.AddMonths(No - 1)})
             Next
             BP.ProcessarParcelamentos(Arquivo)
             BP.SalvarExtratoEDI(Arquivo)
@@ -100,8 +100,15 @@ Public Class ExtratoEDITestes
         BP.AssociarRecebimentoAVenda()
 
         Dim Comprovantes = New ComprovanteDeVendaEDIBP(ControladorBancoFixture.Usuario()).Consultar(IdAdministradoraCartao:=Adm)
-        Assert.Equal({"1 1/2 3", "1 2/2 3", "2 1/2 3", "2 2/2 3"}, New ResumoDeVendaEDIBP(ControladorBancoFixture.Usuario()).Consultar(IdAdministradoraCartao:=Adm).Select(
+        Dim Resumos = New ResumoDeVendaEDIBP(ControladorBancoFixture.Usuario()).Consultar(IdAdministradoraCartao:=Adm)
+        Assert.Equal({"1 1/2 3", "1 2/2 3", "2 1/2 3", "2 2/2 3"}, Resumos.Select(
             Function(r) r.NoTipoResumoVenda & " " & Parcela(r.IdResumoDeVenda) & " " & Comprovantes.Where(Function(c) c.IdResumoDeVenda = r.IdResumoDeVenda).Count).OrderBy(Function(s) s))
+        ' Issue 35: each instalment's slips add up to it (the cut cents go to its first slip) and the
+        ' 10,00 rejected is split over the two instalments.
+        Dim Vendas = Resumos.Where(Function(r) r.NoTipoResumoVenda = 1).OrderBy(Function(r) Parcela(r.IdResumoDeVenda))
+        Assert.Equal({160D, 140D}, Vendas.Select(Function(r) Comprovantes.Where(Function(c) c.IdResumoDeVenda = r.IdResumoDeVenda).Sum(Function(c) c.VlComprovanteVenda)))
+        Assert.Equal({160D, 140D}, Vendas.Select(Function(r) r.VlBruto))
+        Assert.Equal({5D, 5D}, Vendas.Select(Function(r) r.VlRejeitado))
     End Sub
 
 End Class

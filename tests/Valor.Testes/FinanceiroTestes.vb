@@ -5,7 +5,8 @@ Imports Xunit
 
 ''' <summary>
 ''' Issue 29: the back office's financial jobs on rows of its own (keys 30xx): paying a supplier's
-''' bill from the general cash and bringing the card receivables up to date.
+''' bill from the general cash and bringing the card receivables up to date; issue 35: statement
+''' lines booked as deposits and expenses, and the cash flow of reconciled bank entries.
 ''' </summary>
 <Collection("Banco")>
 Public Class FinanceiroTestes
@@ -56,6 +57,54 @@ Public Class FinanceiroTestes
         Assert.True(BP.AtualizarMovimentoDiarioRecebivelCartao(3040, Avisos(0), Avisos(1), Avisos(2), Avisos(3), Avisos(4)))
 
         Assert.Equal(150D, CDec(Consultar("SELECT Vl_AReceber FROM RecebivelCartao WHERE Cd_PessoaUsuaria = 3040")))
+    End Sub
+
+    ''' <summary>
+    ''' Issue 35: statement lines booked as deposits (account 3060) and as expenses (account 3061),
+    ''' each line as one whole: two good lines are booked; a new line imported with one of them
+    ''' again books the new line and refuses the old one with nothing of it left (no second deposit
+    ''' or expense, bank entry or reconciliation).
+    ''' </summary>
+    <Fact>
+    Public Sub ExtratoOFXLancaCadaLinhaInteiraOuNada()
+        For Cd As Integer = 3061 To 3066
+            Dim Conta As Integer = If(Cd < 3064, 3060, 3061)
+            Banco.Executar("INSERT INTO ExtratoOFX (Cd_PessoaUsuaria, Cd_ExtratoOFX, Cd_Banco, Cd_Agencia, Cd_Conta, Ds_TipoTransacao, Dt_Transacao, Vl_Transacao, No_Documento, Ds_Historico) " &
+                           "VALUES (1, " & Cd & ", 1, 3060, " & Conta & ", 'LINHA', '2024-06-03', " & If(Conta = 3060, "150", "-40") & ", " & Cd & ", 'LINHA " & Cd & "')")
+        Next
+        Contexto.ObterEmpresaUsuariaBO(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario(), BancoFixture.CdPessoaUsuaria)
+        Dim Extratos As New ExtratoOFXBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario())
+        Dim Linhas = Function(Cds As Integer()) Cds.Select(Function(Cd) Extratos.Consultar(CdBanco:=1, CdPessoaUsuaria:=1).First(Function(L) L.CdExtratoOFX = Cd)).ToList()
+        Dim Depositos As New DepositoCCBancariaBP(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario())
+        Dim Despesas As New DespesaBP(Enumerador.ModuloSistema.Gestao, BancoFixture.Usuario())
+
+        Assert.True(Depositos.IncluirDepostioDoExtratoOFX(Linhas({3061, 3062})))
+        Assert.True(Despesas.IncluirDespesaDoExtratoOFX(0, 1, 1, 1, Linhas({3064, 3065})))
+        Dim Conciliacoes As Integer = CInt(Consultar("SELECT COUNT(*) FROM ConciliacaoOFX"))
+        Assert.Throws(Of Exception)(Sub() Depositos.IncluirDepostioDoExtratoOFX(Linhas({3063, 3061})))
+        Assert.Throws(Of Exception)(Sub() Despesas.IncluirDespesaDoExtratoOFX(0, 1, 1, 1, Linhas({3066, 3064})))
+
+        Assert.Equal(3, CInt(Consultar("SELECT COUNT(*) FROM DepositoCCBancaria WHERE Cd_Conta = 3060")))
+        Assert.Equal(6, CInt(Consultar("SELECT COUNT(*) FROM LanCcBancaria WHERE Cd_Agencia = 3060 AND Ic_Conciliado = 1")))
+        Assert.Equal(Conciliacoes + 2, CInt(Consultar("SELECT COUNT(*) FROM ConciliacaoOFX")))
+        Assert.Equal(0, CInt(Consultar("SELECT COUNT(*) FROM ExtratoOFX WHERE Cd_ExtratoOFX BETWEEN 3061 AND 3066 AND IsNull(Cd_ConciliacaoOFX, 0) = 0")))
+    End Sub
+
+    ''' <summary>
+    ''' Issue 35: reconciling plain bank entries, a fee and a transfer received (3070, 3071), writes
+    ''' their cash-flow rows of type 23, "OUTRAS LANCAMENTOS BANCARIOS".
+    ''' </summary>
+    <Fact>
+    Public Sub ConciliarLancamentosBancariosGravaFluxoDeCaixaTipo23()
+        For Each Lancamento As String In {"3070, -8.9, 'TARIFA'", "3071, 500, 'TED RECEBIDA'"}
+            Banco.Executar("INSERT INTO LanCcBancaria (Cd_PessoaUsuaria, No_LanCcBancaria, Vl_Lancamento, Ds_Historico, Cd_Banco, Cd_Agencia, Cd_Conta, Cd_TipoLanCCBancaria, Dt_LanPrevisto, Ic_Conciliado) " &
+                           "VALUES (1, " & Lancamento & ", 1, 3070, 3070, 8, '2024-06-05', 0)")
+        Next
+        Dim BP As New LanCcBancariaBP(Enumerador.ModuloSistema.ADM, BancoFixture.Usuario())
+
+        Assert.True(BP.ConciliarLancamentoBancario(1, New Date(2024, 6, 5), "", "3070,3071"))
+
+        Assert.Equal(491.1D, CDec(Consultar("SELECT SUM(Vl_LancamentoFluxoCaixa) FROM LancamentoFluxoCaixa WHERE Cd_PessoaUsuaria = 1 AND Cd_TipoLancamentoFluxoCaixa = 23 AND No_LanCcBancaria IN (3070, 3071)")))
     End Sub
 
 End Class

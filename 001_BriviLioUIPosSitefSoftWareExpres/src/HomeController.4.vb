@@ -83,10 +83,10 @@ Partial Public Class HomeController
             fic.Append("NOME_PORTADOR =").Append(NOME_PORTADOR)
             fic.AppendLine()
             fic.Append("CAMPO_BIN_CARTAO =").Append(CAMPO_BIN_CARTAO)
-            Dim writer As New StreamWriter(NmDiretorio & "\" & COMP_CUPOM_FISCAL & ".txt", True)
-            writer.WriteLine(fic.ToString())
-            writer.Flush()
-            writer.Dispose()
+            Using writer As New StreamWriter(NmDiretorio & "\" & COMP_CUPOM_FISCAL & ".txt", True)
+                writer.WriteLine(fic.ToString())
+                writer.Flush()
+            End Using
         Catch ex As Exception
             Log.LogErros.Escrever(My.Application.Log, ex, System.Diagnostics.TraceEventType.Error, Contexto.IdClienteBD)
         End Try
@@ -208,10 +208,10 @@ Partial Public Class HomeController
                 StConteudoVendaCreditoBeBlue = JsonConvert.SerializeObject(BeBlueRetorno)
             End If
 
-            Dim writer As StreamWriter = New StreamWriter(NmDiretorio & "\" & CdAcumuloFidelidadeAdministradora.ToString() & ".txt", True)
-            writer.WriteLine(StConteudoVendaCreditoBeBlue)
-            writer.Flush()
-            writer.Dispose()
+            Using writer As StreamWriter = New StreamWriter(NmDiretorio & "\" & CdAcumuloFidelidadeAdministradora.ToString() & ".txt", True)
+                writer.WriteLine(StConteudoVendaCreditoBeBlue)
+                writer.Flush()
+            End Using
 
             If Not BeBlueRetorno Is Nothing Then
 
@@ -225,7 +225,6 @@ Partial Public Class HomeController
                 For Each dra In diar1
                     If My.Computer.FileSystem.FileExists(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\ProcessamentoConcluidoAcumulo\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt") Then
                         My.Computer.FileSystem.DeleteFile(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\ProcessamentoConcluidoAcumulo\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt")
-                        Exit For
                     End If
                     My.Computer.FileSystem.MoveFile(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\BeBlueRetorno\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt", ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\ProcessamentoConcluidoAcumulo\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt")
                     Exit For
@@ -313,6 +312,7 @@ Partial Public Class HomeController
                         My.Computer.FileSystem.DeleteFile(dra.FullName)
                         Exit For
                     End If
+                    Throw
                 End Try
             Next
             RemoverArquivoDeTransacaoComErro = True
@@ -383,6 +383,10 @@ Partial Public Class HomeController
             End If
 
             If Not Usuario Is Nothing Then
+                If Usuario.DsCriptoSenha.ToUpper() <> Hash.GerarMD5(DsSenha.Trim.ToUpper + Constante.SENHA_HASH).ToUpper Then
+                    Return False
+                End If
+
                 UsuarioVO.CdUsuario = Usuario.CdUsuario
                 UsuarioVO.NmUsuario = Usuario.NmUsuario.ToUpper
                 UsuarioVO.DsSenha = Usuario.DsCriptoSenha.ToUpper
@@ -395,12 +399,7 @@ Partial Public Class HomeController
                     UsuarioVO.CdFuncionario = Usuario.CdFuncionario
                 End If
 
-                If Usuario.DsCriptoSenha.ToUpper() <> Hash.GerarMD5(DsSenha.Trim.ToUpper + Constante.SENHA_HASH).ToUpper Then
-                    MsgBox("Senha atual incorreta", MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.SystemModal)
-                    Return False
-                Else
-                    Return True
-                End If
+                Return True
 
             Else
                 Return False

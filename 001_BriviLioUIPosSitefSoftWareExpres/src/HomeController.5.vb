@@ -28,7 +28,7 @@ Partial Public Class HomeController
             Throw New Exception("Venda com resgate  BeBlue existe mais de um registro na tabela 'ProgramaFidelidadeAdministradora' para o BEBLUE")
         Else
             If ProgramaFidelidadeAdministradoraBO(0).DsUrl = "" Then
-                MsgBox("Entre em contato com o suporte, informe que Nao foi configurado URL em 'ProgramaFidelidadeAdministradora' para o beblue")
+                Msg.Append("Entre em contato com o suporte, informe que Nao foi configurado URL em 'ProgramaFidelidadeAdministradora' para o beblue")
                 Return Nothing
             End If
         End If
@@ -151,7 +151,7 @@ Partial Public Class HomeController
             Throw New Exception("Resgate BeBlue existe mais de um registro na tabela 'ProgramaFidelidadeAdministradora' para o BEBLUE")
         Else
             If ProgramaFidelidadeAdministradoraBO(0).DsUrl = "" Then
-                MsgBox("Resgate BeBlue contato com o suporte, informe que Nao foi configurado URL em 'ProgramaFidelidadeAdministradora'")
+                Msg.Append("Resgate BeBlue contato com o suporte, informe que Nao foi configurado URL em 'ProgramaFidelidadeAdministradora'")
                 Return Nothing
             End If
         End If
@@ -244,7 +244,7 @@ Partial Public Class HomeController
             Throw New Exception("No pagamento com CashBack BeBlue existe mais de um registro na tabela 'ProgramaFidelidadeAdministradora' para o BEBLUE")
         Else
             If ProgramaFidelidadeAdministradoraBO(0).DsUrl = "" Then
-                MsgBox("Entre em contato com o suporte, informe que Nao foi configurado URL em 'ProgramaFidelidadeAdministradora' para o Beblue")
+                Msg.Append("Entre em contato com o suporte, informe que Nao foi configurado URL em 'ProgramaFidelidadeAdministradora' para o Beblue")
                 Return Nothing
             End If
         End If

@@ -265,8 +265,8 @@ Partial Public Class HomeController
 
     ''' <summary>
     ''' Reads each saved reply in BeBlueRetorno and finishes the status 2 update for its accrual. A
-    ''' file name that is not an integer plus ".txt" makes Integer.Parse throw into the outer Catch,
-    ''' which ends the pass for all remaining files.
+    ''' file name that is not an integer plus ".txt" makes Integer.Parse throw. The error is logged,
+    ''' the file stays in place and the pass goes on with the next file.
     ''' </summary>
     Public Sub ReprocessarAcumuloQueEstaoNaPastaRetornoBeblue()
         Dim Arquivo As StreamReader
@@ -280,11 +280,16 @@ Partial Public Class HomeController
             For Each file As FileInfo In MyFileInfo
                 Arquivo = New StreamReader(file.FullName)
                 Dados = Arquivo.ReadToEnd
+                Arquivo.Close()
                 Dim ListaDados As String() = Dados.Split(",")
+                Try
                 For I = 0 To ListaDados.Length - 1
                     ' Only the first comma-separated field is read, so saleId must sit there in
                     ' compact form. For {"saleId":"abc" the match is at index 2, plus 9 gives
                     ' index 11, leaving abc" with the quote removed below.
+                    If ListaDados(I).IndexOf("saleId") < 0 Then
+                        Throw New Exception("Retorno BeBlue sem saleId no arquivo : " & file.Name)
+                    End If
                     CashBack = ListaDados(I).Substring((ListaDados(I).IndexOf("saleId") + 9))
                     CdAcumuloFidelidadeAdministradora = Integer.Parse(file.Name.Replace(".txt", ""))
                     ' The reader must be closed before RemoverArquivoDeTransacaoConfirmada moves
@@ -293,6 +298,10 @@ Partial Public Class HomeController
                     Arquivo.Close()
                     Exit For
                 Next
+                Catch ex As Exception
+                    Log.LogErros.Escrever(My.Application.Log, ex, TraceEventType.Error, Contexto.IdClienteBD)
+                    Continue For
+                End Try
                 ' A failure for one file is logged and the file stays in place, so the next pass
                 ' retries it.
                 Try

@@ -88,10 +88,10 @@ Partial Public Class HomeController
                             End If
                         ElseIf (sLinhas(i).IndexOf("TIPO_PARC") > -1) Then
                             .TIPOPARC = sLinhas(i).Substring(sLinhas(i).IndexOf("=") + 1)
-                        ElseIf (sLinhas(i).IndexOf("NSU_SITEF") > -1) Then
-                            .NSUSITEF = sLinhas(i).Substring(sLinhas(i).IndexOf("=") + 1)
                         ElseIf (sLinhas(i).IndexOf("NSU_SITEF_RECARGA") > -1) Then
                             .NSUSITEFRECARGA = sLinhas(i).Substring(sLinhas(i).IndexOf("=") + 1)
+                        ElseIf (sLinhas(i).IndexOf("NSU_SITEF") > -1) Then
+                            .NSUSITEF = sLinhas(i).Substring(sLinhas(i).IndexOf("=") + 1)
                         End If
 
                         ' This is a second, independent chain, so one line can set a field in each
@@ -124,12 +124,12 @@ Partial Public Class HomeController
                         ElseIf (sLinhas(i).IndexOf("VENCIMENTO_CARTAO") > -1) Then
                             .VENCIMENTOCARTAO = sLinhas(i).Substring(sLinhas(i).IndexOf("=") + 1)
                         ElseIf (sLinhas(i).IndexOf("NOME_PORTADOR") > -1) Then
-                            .NOMEPORTADOR = Request.Form(sLinhas(i).Substring(sLinhas(i).IndexOf("=") + 1))
+                            .NOMEPORTADOR = sLinhas(i).Substring(sLinhas(i).IndexOf("=") + 1)
                         ElseIf (sLinhas(i).IndexOf("SUB_NOME_FANTASIA") > -1) Then
-                            .SUBNOMEFANTASIA = Request.Form(sLinhas(i).Substring(sLinhas(i).IndexOf("=") + 1))
+                            .SUBNOMEFANTASIA = sLinhas(i).Substring(sLinhas(i).IndexOf("=") + 1)
                         ElseIf (sLinhas(i).IndexOf("REENVIO") > -1) Then
                             If sLinhas(i).Substring(sLinhas(i).IndexOf("=") + 1) <> String.Empty Then
-                                .REENVIO = Request.Form(sLinhas(i).Substring(sLinhas(i).IndexOf("=") + 1))
+                                .REENVIO = sLinhas(i).Substring(sLinhas(i).IndexOf("=") + 1)
                             End If
                         End If
 
@@ -138,6 +138,7 @@ Partial Public Class HomeController
                 Try
                     ' The file name without ".txt" must be the transaction number, so "1234.txt"
                     ' gives 1234. A non-numeric name throws and goes to the per-file catch.
+                    NoTransacao = 0
                     NoTransacao = Integer.Parse(o.Name.Replace(".txt", ""))
                     Dim TransacaoTEFBO = TransacaoTEFBP.Obter(BriviLio.Valor.Contexto.CdPessoaUsuaria, NoTransacao)
 
@@ -188,12 +189,14 @@ Partial Public Class HomeController
                         LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroDoPOSTEF", ex.Message, ex, Contexto.IdClienteBD)
                     End If
 
+                    leitor.Close()
                     RemoverArquivoDeTransacaoComErro(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF, NoTransacao)
 
                 End Try
 
             Next
         Catch ex As Exception
+            If leitor IsNot Nothing Then leitor.Close()
             If (Not Contexto.CdPessoaUsuaria = 0) AndAlso (Not _ParametroTerminalTEFBO Is Nothing) Then
                 LogErrosEmTxt.Escrever(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF, "POSTEF", ex.Message, ex, Contexto.IdClienteBD)
             Else
@@ -441,13 +444,13 @@ Partial Public Class HomeController
         linha.Append("|CdAutomacaoBomba=").Append(Conexao.CdAutomacaoBomba)
         linha.Append("|CdMedidorDeTanque=").Append(Conexao.CdMedidorDeTanque)
         linha.Append("|NmFantasiaClienteBD=").Append(Conexao.NmFantasiaClienteBD)
-        linha.Append("|ClienteBDNoInterface=").Append(Conexao.ClienteServicoWebNoInterface)
+        linha.Append("|ClienteBDNoInterface=").Append(Conexao.ClienteBDNoInterface)
         linha.Append("|DsConexao" & "=").Append(Conexao.DsConexao)
         linha.Append("|ClienteServicoWebNoInterface" & "=").Append(Conexao.ClienteServicoWebNoInterface)
-        linha.Append("|NmServicoWeb" & "=").Append(Conexao.ClienteServicoWebNoInterface)
+        linha.Append("|NmServicoWeb" & "=").Append(Conexao.NmServicoWeb)
         linha.Append("|DsUrlServicoWeb" & "=").Append(Conexao.DsUrlServicoWeb)
         linha.Append("|ClienteBDNmApelido=").Append(Conexao.ClienteBDNmApelido)
-        linha.Append("|ClienteBDNmApelido" & "=").Append(Conexao.ClienteServicoWebNmApelido)
+        linha.Append("|ClienteServicoWebNmApelido" & "=").Append(Conexao.ClienteServicoWebNmApelido)
         linha.AppendLine()
 
         Dim ConfiguracaoCriptografado = Comum.Seguranca.Cripto.Criptografar(linha.ToString, "CHAVE_CRIPTOGRAFIA")

@@ -68,7 +68,7 @@ Public Class AReceberEnviaDALFirebird
             ' close the reader before reusing the connection for another command.
             Return Comando.ExecuteReader
 
-        Catch ex As SqlException
+        Catch ex As FbException
             ' The rethrown exception carries the SQL text merged with the parameter values, and
             ' the driver error is kept as the inner exception.
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
@@ -252,6 +252,8 @@ Public Class AReceberEnviaDALFirebird
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
             Throw ex
+        Finally
+            Comando.Dispose()
         End Try
 
     End Sub
@@ -420,6 +422,8 @@ Public Class AReceberEnviaDALFirebird
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
             Throw ex
+        Finally
+            Comando.Dispose()
         End Try
 
     End Sub
@@ -443,6 +447,8 @@ Public Class AReceberEnviaDALFirebird
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
             Throw ex
+        Finally
+            Comando.Dispose()
         End Try
 
     End Sub

@@ -4,11 +4,13 @@
 ''' </summary>
 Friend Class AReceberEnviaDALSQLFirebird
     ''' <summary>
-    ''' Each argument adds a filter only when it is not its type's default: 0 for the integers and
-    ''' the byte, Date.MinValue for the date. A 0 or an unset date therefore means "no filter on
-    ''' this column", so a real value of 0 cannot be searched for. With all four at their defaults
-    ''' there is no WHERE and every row is returned. The arguments are ByRef but are never assigned
-    ''' here.
+    ''' CdPessoaUsuaria adds no filter: ARECEBER_ENVIA has no column for it (CODOPERADOR and
+    ''' CODEMPRESA hold the other program's codes), and the database is the one this user's
+    ''' ParametroIntegracao points at. Each other argument adds a filter only when it is not its
+    ''' type's default: 0 for the integer and the byte, Date.MinValue for the date. A 0 or an unset
+    ''' date therefore means "no filter on this column", so a real value of 0 cannot be searched
+    ''' for. With all three at their defaults there is no WHERE and every row is returned. The
+    ''' arguments are ByRef but are never assigned here.
     ''' </summary>
     Friend Shared Function _consultarSQL(ByRef CdPessoaUsuaria As Integer, ByRef DtEmissao As Date, ByRef NoCupomFiscal As Integer, ByRef NoImpressora As Byte) As String
 
@@ -42,18 +44,8 @@ Friend Class AReceberEnviaDALSQLFirebird
         ' Starts False, so the first active filter writes WHERE and every later one writes And.
         ' Filters can be reordered or removed without breaking that sequence. Example: with only
         ' DtEmissao and NoImpressora set, the text becomes "WHERE
-        ' CupomFiscal.Dt_Emissao=@DtEmissao And CupomFiscal.No_Impressora=@NoImpressora".
+        ' DTVENDA=@DtEmissao And CODPDV=@NoImpressora".
         Dim flEncontrouWhere As Boolean
-
-        If CdPessoaUsuaria <> Nothing Then
-            If Not flEncontrouWhere Then
-                strSQL.AppendLine("WHERE    ")
-                flEncontrouWhere = True
-            Else
-                strSQL.AppendLine("         And ")
-            End If
-            strSQL.AppendLine("CupomFiscal.Cd_PessoaUsuaria=@CdPessoaUsuaria")
-        End If
 
         If DtEmissao <> Nothing Then
             If Not flEncontrouWhere Then
@@ -62,7 +54,7 @@ Friend Class AReceberEnviaDALSQLFirebird
             Else
                 strSQL.AppendLine("         And ")
             End If
-            strSQL.AppendLine("CupomFiscal.Dt_Emissao=@DtEmissao")
+            strSQL.AppendLine("DTVENDA=@DtEmissao")
         End If
 
         If NoCupomFiscal <> Nothing Then
@@ -72,7 +64,7 @@ Friend Class AReceberEnviaDALSQLFirebird
             Else
                 strSQL.AppendLine("         And ")
             End If
-            strSQL.AppendLine("CupomFiscal.No_CupomFiscal=@NoCupomFiscal")
+            strSQL.AppendLine("NROCUPOM=@NoCupomFiscal")
         End If
 
         If NoImpressora <> Nothing Then
@@ -82,7 +74,7 @@ Friend Class AReceberEnviaDALSQLFirebird
             Else
                 strSQL.AppendLine("         And ")
             End If
-            strSQL.AppendLine("CupomFiscal.No_Impressora=@NoImpressora")
+            strSQL.AppendLine("CODPDV=@NoImpressora")
         End If
 
         Return strSQL.ToString

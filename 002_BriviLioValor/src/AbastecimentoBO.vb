@@ -615,7 +615,7 @@ Public Class AbastecimentoBO
         Set(ByVal value As Integer)
             If Not _cdCaixaOrigem = value Then
                 _cdCaixaOrigem = value
-                _icFoiAtualizado = False
+                _icFoiAtualizado = True
             End If
         End Set
     End Property

@@ -16,13 +16,15 @@ Friend Class AbastecimentoDALSQL
     Friend Overloads Shared Function _consultarSQLSelectIdentificador() As String
         Dim sql As New StringBuilder
 
+        sql.AppendLine("BEGIN TRAN")
         sql.AppendLine("Select  SequenciadorGeral.No_Sequencial")
-        sql.AppendLine("FROM    SequenciadorGeral")
+        sql.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK)")
         sql.AppendLine("WHERE   Nm_Atributo = 'Cd_Abastecimento'")
 
         sql.AppendLine("UPDATE SequenciadorGeral ")
         sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         sql.AppendLine("WHERE  Nm_Atributo = 'Cd_Abastecimento'")
+        sql.AppendLine("COMMIT TRAN")
 
         Return sql.ToString()
     End Function

@@ -326,7 +326,7 @@ Friend Class AcertoAbastecimentoDALSQL
         Dim SQL As New StringBuilder
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM AcertoAbastecimento")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM AcertoAbastecimento)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'AcertoAbastecimento'")
 
         Return SQL.ToString
@@ -340,7 +340,7 @@ Friend Class AcertoAbastecimentoDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'AcertoAbastecimento') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMAcertoAbastecimento")
+        SQL.AppendLine("FROM   AcertoAbastecimento")
 
         Return SQL.ToString
     End Function

@@ -1443,7 +1443,7 @@ Namespace Global.BriviLio.Valor
             Set(ByVal value As String)
                 If _dsObservacao <> value Then
                     _dsObservacao = value
-                    _icFoiAtualizado = False
+                    _icFoiAtualizado = True
                 End If
             End Set
         End Property

@@ -178,7 +178,7 @@ Public Class AcumuloFidelidadeAdministradoraAbastecimentoBO
                 If Not registros("No_CheckSum") Is DBNull.Value Then
                     Me.NoCheckSum = CType(registros("No_CheckSum"), Integer)
                 Else
-                    Me.NoCheckSum = CType(String.Empty, Integer)
+                    Me.NoCheckSum = Nothing
                 End If
 
             End If
@@ -417,7 +417,7 @@ Public Class AcumuloFidelidadeAdministradoraAbastecimentoBO
                 If Not registros("No_CheckSum") Is DBNull.Value Then
                     Me.NoCheckSum = CType(registros("No_CheckSum"), Integer)
                 Else
-                    Me.NoCheckSum = CType(String.Empty, Integer)
+                    Me.NoCheckSum = Nothing
                 End If
 
             End If
@@ -476,7 +476,7 @@ Public Class AcumuloFidelidadeAdministradoraAbastecimentoBO
                 If Not registros("No_CheckSum") Is DBNull.Value Then
                     Me.NoCheckSum = CType(registros("No_CheckSum"), Integer)
                 Else
-                    Me.NoCheckSum = CType(String.Empty, Integer)
+                    Me.NoCheckSum = Nothing
                 End If
 
             End If

@@ -224,7 +224,7 @@ Public Class AcumuloFidelidadeAdministradoraNotaSaidaBO
                 If Not DALReader("Dt_AcumuloFidelidadeAdministradora") Is DBNull.Value Then Me.DtAcumuloFidelidadeAdministradora = DALReader("Dt_AcumuloFidelidadeAdministradora") Else Me.DtAcumuloFidelidadeAdministradora = Nothing
                 If Not DALReader("Vl_Compra") Is DBNull.Value Then Me.VlCompra = DALReader("Vl_Compra") Else Me.VlCompra = Nothing
                 If Not DALReader("Ds_CPFCliente") Is DBNull.Value Then Me.DsCPFCliente = DALReader("Ds_CPFCliente") Else Me.DsCPFCliente = String.Empty
-                If Not DALReader("No_CheckSum") Is DBNull.Value Then Me.NoCheckSum = DALReader("No_CheckSum") Else Me.NoCheckSum = String.Empty
+                If Not DALReader("No_CheckSum") Is DBNull.Value Then Me.NoCheckSum = DALReader("No_CheckSum") Else Me.NoCheckSum = Nothing
             End If
             ' Assigning Nothing to a Boolean stores False. Each setter above flags a change
             ' whenever the loaded value differs, so this reset makes a freshly loaded object
@@ -425,7 +425,7 @@ Public Class AcumuloFidelidadeAdministradoraNotaSaidaBO
                 If Not DALReader("Cd_PessoaUsuaria") Is DBNull.Value Then Me.CdPessoaUsuaria = DALReader("Cd_PessoaUsuaria") Else Me.CdPessoaUsuaria = Nothing
                 If Not DALReader("Cd_TipoNF") Is DBNull.Value Then Me.CdTipoNF = DALReader("Cd_TipoNF") Else Me.CdTipoNF = Nothing
                 If Not DALReader("No_Nota") Is DBNull.Value Then Me.NoNota = DALReader("No_Nota") Else Me.NoNota = Nothing
-                If Not DALReader("No_CheckSum") Is DBNull.Value Then Me.NoCheckSum = DALReader("No_CheckSum") Else Me.NoCheckSum = String.Empty
+                If Not DALReader("No_CheckSum") Is DBNull.Value Then Me.NoCheckSum = DALReader("No_CheckSum") Else Me.NoCheckSum = Nothing
             End If
             _icFoiAtualizado = Nothing
 
@@ -458,7 +458,7 @@ Public Class AcumuloFidelidadeAdministradoraNotaSaidaBO
                 If Not DALReader("Cd_PessoaUsuaria") Is DBNull.Value Then Me.CdPessoaUsuaria = DALReader("Cd_PessoaUsuaria") Else Me.CdPessoaUsuaria = Nothing
                 If Not DALReader("Cd_TipoNF") Is DBNull.Value Then Me.CdTipoNF = DALReader("Cd_TipoNF") Else Me.CdTipoNF = Nothing
                 If Not DALReader("No_Nota") Is DBNull.Value Then Me.NoNota = DALReader("No_Nota") Else Me.NoNota = Nothing
-                If Not DALReader("No_CheckSum") Is DBNull.Value Then Me.NoCheckSum = DALReader("No_CheckSum") Else Me.NoCheckSum = String.Empty
+                If Not DALReader("No_CheckSum") Is DBNull.Value Then Me.NoCheckSum = DALReader("No_CheckSum") Else Me.NoCheckSum = Nothing
             End If
             _icFoiAtualizado = Nothing
 

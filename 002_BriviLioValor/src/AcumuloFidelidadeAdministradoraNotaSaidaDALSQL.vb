@@ -376,6 +376,7 @@ Friend Class AcumuloFidelidadeAdministradoraNotaSaidaDALSQL
         Dim sql As New StringBuilder
 
         sql.AppendLine("Update AcumuloFidelidadeAdministradoraNotaSaida")
+        sql.AppendLine("SET    No_Nota = @No_Nota")
         sql.AppendLine("WHERE  Cd_AcumuloFidelidadeAdministradora = @Cd_AcumuloFidelidadeAdministradora")
         sql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And Cd_TipoNF = @Cd_TipoNF")

@@ -13,15 +13,19 @@ Friend Class AdiantamentoClienteDALSQL
         ' The SELECT runs before the UPDATE in the same batch, so the caller receives the
         ' value from before the increment. For example, it returns 1253 while the counter
         ' moves from 125 to 126.
+        ' Both statements run in one transaction and the SELECT holds an update lock on the
+        ' counter row, so another session waits until the increment is committed.
+        sql.AppendLine("BEGIN TRANSACTION")
         sql.AppendLine("Select Convert(Integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar, Parametro.No_BD)) As No_Sequencial")
         ' Parametro is joined with no condition, so each Parametro row yields one result row.
         ' Exactly one identifier comes back only when Parametro holds a single row.
-        sql.AppendLine("From SequenciadorGeral, Parametro")
+        sql.AppendLine("From SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro")
         sql.AppendLine("Where Nm_Atributo = 'Cd_AdiantamentoCliente'")
 
         sql.AppendLine("UPDATE SequenciadorGeral")
         sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         sql.AppendLine("WHERE  Nm_Atributo = 'Cd_AdiantamentoCliente'")
+        sql.AppendLine("COMMIT TRANSACTION")
 
         Return sql.ToString()
     End Function

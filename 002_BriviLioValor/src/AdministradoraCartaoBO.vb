@@ -480,6 +480,8 @@ Public Class AdministradoraCartaoBO
     ''' </summary>
     Public Sub Limpar()
         Me._cdAdministradoraCartao = Nothing
+        Me._cdPessoa = Nothing
+        Me._nmFiliacao = String.Empty
         Me._cdAgencia = Nothing
         Me._cdBanco = Nothing
         Me._cdConta = 0
@@ -786,14 +788,14 @@ Public Class AdministradoraCartaoBO
             bErro = True
         End If
 
-        ' CdUF, CdCidade, CdTipoLogradouro, CdBairro and CdEp are strings compared with the number
-        ' 0, so they must hold numeric text. "0" counts as missing.
-        If (Me.CdUF = 0) Then
+        ' CdUF, CdCidade, CdTipoLogradouro, CdBairro and CdEp are strings read as numbers with
+        ' Val, so empty text and "0" count as missing.
+        If (Val(Me.CdUF) = 0) Then
             lista.Add(New ExceptionValidacaoVO("CdUf", "Obrigatório"))
             bErro = True
         End If
 
-        If (Me.CdCidade = 0) Then
+        If (Val(Me.CdCidade) = 0) Then
             lista.Add(New ExceptionValidacaoVO("CdCidade", "Obrigatório"))
             bErro = True
         End If
@@ -803,7 +805,7 @@ Public Class AdministradoraCartaoBO
             bErro = True
         End If
 
-        If (Me.CdTipoLogradouro = 0) Then
+        If (Val(Me.CdTipoLogradouro) = 0) Then
             lista.Add(New ExceptionValidacaoVO("CdTipoLogradouro", "Obrigatório"))
             bErro = True
         End If
@@ -813,12 +815,12 @@ Public Class AdministradoraCartaoBO
             bErro = True
         End If
 
-        If (Me.CdBairro = 0) Then
+        If (Val(Me.CdBairro) = 0) Then
             lista.Add(New ExceptionValidacaoVO("CdBairro", "Obrigatório"))
             bErro = True
         End If
 
-        If (Me.CdEp = 0) Then
+        If (Val(Me.CdEp) = 0) Then
             lista.Add(New ExceptionValidacaoVO("CdEp", "Obrigatório"))
             bErro = True
         End If

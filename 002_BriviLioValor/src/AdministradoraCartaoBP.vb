@@ -86,7 +86,7 @@ Public Class AdministradoraCartaoBP
                     If Not _dr("Nm_Cidade") Is DBNull.Value Then .NmCidade = CStr(_dr("Nm_Cidade")) Else .NmCidade = String.Empty
                     If Not _dr("Nm_UF") Is DBNull.Value Then .NmUF = CStr(_dr("Nm_UF")) Else .NmUF = String.Empty
                     If Not _dr("Ds_SiglaUF") Is DBNull.Value Then .DsSiglaUF = CStr(_dr("Ds_SiglaUF")) Else .DsSiglaUF = String.Empty
-                    If Not _dr("Ds_SiglaUF") Is DBNull.Value Then .DsSiglaUF = CStr(_dr("Ds_SiglaUF")) Else .DsSiglaUF = String.Empty
+                    If Not _dr("No_CheckSum") Is DBNull.Value Then .NoCheckSum = CInt(_dr("No_CheckSum")) Else .NoCheckSum = 0
                     If Not _dr("Cd_AdministradoraCartaoEDI") Is DBNull.Value Then .CdAdministradoraCartaoEDI = CInt(_dr("Cd_AdministradoraCartaoEDI")) Else .CdAdministradoraCartaoEDI = 0
                 End With
                 AdministradoraCartao.Add(OAdministradoraCartaoBO)

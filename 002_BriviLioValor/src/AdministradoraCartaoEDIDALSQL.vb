@@ -1,8 +1,9 @@
 Friend Class AdministradoraCartaoEDIDALSQL
 
     ''' <summary>
-    ''' Returns a two-statement batch. The SELECT reads the counter before the UPDATE advances it,
-    ''' so the value returned is the one not yet handed out. The counter row is 'Cd_Pessoa', so
+    ''' Returns a batch that, in one transaction, reads the counter under an update lock and then
+    ''' advances it, so the value returned is the one not yet handed out and no other session can
+    ''' read the same value before the increment. The counter row is 'Cd_Pessoa', so
     ''' these numbers share that sequence with anything else keyed on the same attribute.
     ''' </summary>
     Friend Shared Function _consultarSQLSelectIdentificador() As String
@@ -13,13 +14,15 @@ Friend Class AdministradoraCartaoEDIDALSQL
         ' integer. For example, counter 57 and No_BD 3 give "573", which becomes 573. Convert
         ' fails once the joined digits pass the integer range. Parametro must hold a single row,
         ' or the cross join yields one candidate per row.
+        bld.AppendLine("BEGIN TRAN")
         bld.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        bld.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        bld.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         bld.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
 
         bld.AppendLine("UPDATE SequenciadorGeral ")
         bld.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         bld.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
+        bld.AppendLine("COMMIT TRAN")
 
         _consultarSQLSelectIdentificador = bld.ToString()
     End Function

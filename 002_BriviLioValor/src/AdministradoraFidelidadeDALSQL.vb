@@ -205,7 +205,7 @@ Friend Class AdministradoraFidelidadeDALSQL
         Dim bld As System.Text.StringBuilder = New System.Text.StringBuilder(vbNullString)
 
         bld.AppendLine("UPDATE CheckSumTabela")
-        bld.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM AdministradoraFidelidade")
+        bld.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM AdministradoraFidelidade)")
         bld.AppendLine("WHERE  Nm_Tabela = 'AdministradoraFidelidade'")
 
 
@@ -220,7 +220,7 @@ Friend Class AdministradoraFidelidadeDALSQL
         bld.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         bld.AppendLine("                             FROM   CheckSumTabela")
         bld.AppendLine("                            WHERE  Nm_Tabela = 'AdministradoraFidelidade') As Qt_DiferencaCheckSum")
-        bld.AppendLine("FROMAdministradoraFidelidade")
+        bld.AppendLine("FROM   AdministradoraFidelidade")
 
 
         _selectValidarCheckSumDeTabelaPAFSQL = bld.ToString()

@@ -246,8 +246,8 @@ Friend Class AdministradoraTerminalDALSQL
         Dim bld As System.Text.StringBuilder = New System.Text.StringBuilder(vbNullString)
 
         bld.AppendLine("Update AdministradoraTerminal")
-        bld.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-        bld.AppendLine("      ,Nm_AdministradoraTerminal")
+        bld.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+        bld.AppendLine("      ,Nm_AdministradoraTerminal)")
         bld.AppendLine("WHERE  Cd_AdministradoraTerminal = @Cd_AdministradoraTerminal")
         bld.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 
@@ -260,7 +260,7 @@ Friend Class AdministradoraTerminalDALSQL
         Dim bld As System.Text.StringBuilder = New System.Text.StringBuilder(vbNullString)
 
         bld.AppendLine("UPDATE CheckSumTabela")
-        bld.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM AdministradoraTerminal")
+        bld.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM AdministradoraTerminal)")
         bld.AppendLine("WHERE  Nm_Tabela = 'AdministradoraTerminal'")
 
 
@@ -275,7 +275,7 @@ Friend Class AdministradoraTerminalDALSQL
         bld.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         bld.AppendLine("                             FROM   CheckSumTabela")
         bld.AppendLine("                             WHERE  Nm_Tabela = 'AdministradoraTerminal') As Qt_DiferencaCheckSum")
-        bld.AppendLine("FROMAdministradoraTerminal")
+        bld.AppendLine("FROM   AdministradoraTerminal")
 
 
         _selectValidarCheckSumDeTabelaPAFSQL = bld.ToString()
@@ -288,8 +288,9 @@ Friend Class AdministradoraTerminalDALSQL
         Dim bld As System.Text.StringBuilder = New System.Text.StringBuilder(vbNullString)
 
 
-        bld.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-        bld.AppendLine("                                                ,Nm_AdministradoraTerminal")
+        bld.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+        bld.AppendLine("                                                ,Nm_AdministradoraTerminal)")
+        bld.AppendLine("FROM   AdministradoraTerminal")
         bld.AppendLine("WHERE  Cd_AdministradoraTerminal = @Cd_AdministradoraTerminal")
         bld.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 

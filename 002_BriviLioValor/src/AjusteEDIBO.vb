@@ -634,7 +634,7 @@ Public Class AjusteEDIBO
             If (noCheckSum <> Me.NoCheckSum) Then
                 ' Each message is tied to a property name so the caller can map the error to a
                 ' field.
-                listErroValidacao.Add(New ExceptionValidacaoVO("CdAjusteEDI", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
+                listErroValidacao.Add(New ExceptionValidacaoVO("IdAjusteEDI", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
                 icErroValidacao = True
             End If
         End If

@@ -577,6 +577,12 @@ Public Class AjusteEDIBP
                         .IdResumoEletronicoCartaoEDI = 0
                     End If
 
+                    If Not dbReader("No_LanCcBancaria") Is System.DBNull.Value Then
+                        .NoLanCcBancaria = dbReader("No_LanCcBancaria")
+                    Else
+                        .NoLanCcBancaria = 0
+                    End If
+
                     If Not dbReader("No_ResumoDeVendaOriginal") Is System.DBNull.Value Then
                         .NoResumoDeVendaOriginal = dbReader("No_ResumoDeVendaOriginal")
                     Else

@@ -321,7 +321,7 @@ Friend Class ApuracaoCofinsDALSQL
         ' The leading literal and the column list must be identical, in the same order, to those
         ' in _selectValidarCheckSumDeRegistroPAFSQL. Any difference makes every validated record
         ' report a nonzero result.
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('" & "na67ca'Ic_Sincronizado")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('" & "na67ca',Ic_Sincronizado")
         sql.AppendLine("      ,Vl_ARecolher")
         sql.AppendLine("      ,Vl_BCCreditoOperacoesPropriasComercializacao")
         sql.AppendLine("      ,Vl_BCCreditoOperacoesPropriasDespesa")
@@ -332,7 +332,7 @@ Friend Class ApuracaoCofinsDALSQL
         sql.AppendLine("      ,Vl_CreditoPeriodoFuturo")
         sql.AppendLine("      ,Vl_DebitoOperacoesProprias")
         sql.AppendLine("      ,Vl_OperacoesMonofasicas")
-        sql.AppendLine("      ,Vl_OperacoesSemIncidencia")
+        sql.AppendLine("      ,Vl_OperacoesSemIncidencia)")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And No_Ano = @No_Ano")
         sql.AppendLine("       And No_Mes = @No_Mes")
@@ -373,7 +373,7 @@ Friend Class ApuracaoCofinsDALSQL
     ''' </summary>
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim sql As New StringBuilder
-        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('" & "na67ca'Ic_Sincronizado")
+        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('" & "na67ca',Ic_Sincronizado")
         sql.AppendLine("      ,Vl_ARecolher")
         sql.AppendLine("      ,Vl_BCCreditoOperacoesPropriasComercializacao")
         sql.AppendLine("      ,Vl_BCCreditoOperacoesPropriasDespesa")
@@ -384,7 +384,8 @@ Friend Class ApuracaoCofinsDALSQL
         sql.AppendLine("      ,Vl_CreditoPeriodoFuturo")
         sql.AppendLine("      ,Vl_DebitoOperacoesProprias")
         sql.AppendLine("      ,Vl_OperacoesMonofasicas")
-        sql.AppendLine("      ,Vl_OperacoesSemIncidencia")
+        sql.AppendLine("      ,Vl_OperacoesSemIncidencia)")
+        sql.AppendLine("FROM   ApuracaoCofins")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And No_Ano = @No_Ano")
         sql.AppendLine("       And No_Mes = @No_Mes")

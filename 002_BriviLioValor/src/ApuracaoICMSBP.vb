@@ -30,16 +30,18 @@ Public Class ApuracaoICMSBP
                 Me._BDados = New BancoDeDados(Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.Escrita, "")
             Case Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.PreDocumento
                 Me._BDados = New BancoDeDados(Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.PreDocumento, "")
-            ' This Case has no body, so FrotaPessoal does not create a BancoDeDados.
+            ' FrotaPessoal also gets its own BancoDeDados.
             Case Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.FrotaPessoal
-            ' In VB an empty Case does not fall through to the next one. FrotaPessoal,
-            ' Autonomo, Sincronizador, Maintenance and PortalOnline therefore assign nothing,
-            ' and BDados stays Nothing for them. A module not listed at all also leaves BDados
-            ' as Nothing.
+                Me._BDados = New BancoDeDados(Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.FrotaPessoal, "")
+            ' A module not listed at all leaves BDados as Nothing.
             Case Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.Autonomo
+                Me._BDados = New BancoDeDados(Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.Autonomo, "")
             Case Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.Sincronizador
+                Me._BDados = New BancoDeDados(Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.Sincronizador, "")
             Case Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.Maintenance
+                Me._BDados = New BancoDeDados(Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.Maintenance, "")
             Case Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.PortalOnline
+                Me._BDados = New BancoDeDados(Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.PortalOnline, "")
             Case Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.PortalBytewise
                 Me._BDados = New BancoDeDados(Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.PortalBytewise, "")
             Case Global.BriviLio.Valor.Comum.Enumerador.ModuloSistema.BotCobranca

@@ -389,7 +389,7 @@ Friend Class ApuracaoICMSDALSQL
         Dim strSQL As New StringBuilder
 
         strSQL.AppendLine("Update ApuracaoICMS")
-        strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         strSQL.AppendLine("      ,No_FolhaInicialRegistroEntrada")
         strSQL.AppendLine("      ,No_FolhaInicialRegistroSaida")
         strSQL.AppendLine("      ,Vl_AjusteCredito2ICMS")
@@ -405,7 +405,7 @@ Friend Class ApuracaoICMSDALSQL
         strSQL.AppendLine("      ,Vl_SaldoICMS")
         strSQL.AppendLine("      ,Vl_SaldoICMSATransportar")
         strSQL.AppendLine("      ,Vl_SaldoICMSMesAnterior")
-        strSQL.AppendLine("      ,Vl_TotalCreditoICMS")
+        strSQL.AppendLine("      ,Vl_TotalCreditoICMS)")
         strSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         strSQL.AppendLine("       And No_Ano = @No_Ano")
         strSQL.AppendLine("       And No_Mes = @No_Mes")
@@ -452,7 +452,7 @@ Friend Class ApuracaoICMSDALSQL
 
         Dim strSQL As New StringBuilder
 
-        strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         strSQL.AppendLine("      ,No_FolhaInicialRegistroEntrada")
         strSQL.AppendLine("      ,No_FolhaInicialRegistroSaida")
         strSQL.AppendLine("      ,Vl_AjusteCredito2ICMS")
@@ -468,7 +468,8 @@ Friend Class ApuracaoICMSDALSQL
         strSQL.AppendLine("      ,Vl_SaldoICMS")
         strSQL.AppendLine("      ,Vl_SaldoICMSATransportar")
         strSQL.AppendLine("      ,Vl_SaldoICMSMesAnterior")
-        strSQL.AppendLine("      ,Vl_TotalCreditoICMS")
+        strSQL.AppendLine("      ,Vl_TotalCreditoICMS)")
+        strSQL.AppendLine("FROM   ApuracaoICMS")
         strSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         strSQL.AppendLine("       And No_Ano = @No_Ano")
         strSQL.AppendLine("       And No_Mes = @No_Mes")

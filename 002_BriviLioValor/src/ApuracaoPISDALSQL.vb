@@ -368,7 +368,7 @@ Friend Class ApuracaoPISDALSQL
         ' validation stops returning 0.
         Dim saida As New StringBuilder
         saida.AppendLine("Update ApuracaoPIS")
-        saida.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        saida.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         saida.AppendLine("      ,Vl_ARecolher")
         saida.AppendLine("      ,Vl_BCCreditoOperacoesPropriasComercializacao")
         saida.AppendLine("      ,Vl_BCCreditoOperacoesPropriasDespesa")
@@ -379,7 +379,7 @@ Friend Class ApuracaoPISDALSQL
         saida.AppendLine("      ,Vl_CreditoPeriodoFuturo")
         saida.AppendLine("      ,Vl_DebitoOperacoesProprias")
         saida.AppendLine("      ,Vl_OperacoesMonofasicas")
-        saida.AppendLine("      ,Vl_OperacoesSemIncidencia")
+        saida.AppendLine("      ,Vl_OperacoesSemIncidencia)")
 
         saida.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         saida.AppendLine("       And No_Ano = @No_Ano")
@@ -423,7 +423,7 @@ Friend Class ApuracaoPISDALSQL
         ' No_CheckSumPAF. A result of 0 does not prove the row is unchanged, since different
         ' values can give the same checksum.
         Dim saida As New StringBuilder
-        saida.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        saida.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         saida.AppendLine("      ,Vl_ARecolher")
         saida.AppendLine("      ,Vl_BCCreditoOperacoesPropriasComercializacao")
         saida.AppendLine("      ,Vl_BCCreditoOperacoesPropriasDespesa")
@@ -434,7 +434,8 @@ Friend Class ApuracaoPISDALSQL
         saida.AppendLine("      ,Vl_CreditoPeriodoFuturo")
         saida.AppendLine("      ,Vl_DebitoOperacoesProprias")
         saida.AppendLine("      ,Vl_OperacoesMonofasicas")
-        saida.AppendLine("      ,Vl_OperacoesSemIncidencia")
+        saida.AppendLine("      ,Vl_OperacoesSemIncidencia)")
+        saida.AppendLine("FROM   ApuracaoPIS")
 
         saida.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         saida.AppendLine("       And No_Ano = @No_Ano")

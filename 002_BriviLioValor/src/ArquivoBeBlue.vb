@@ -168,19 +168,19 @@ Public Class ArquivoBeBlue
             oProgramaFidelidadeAdministradoraBO(0).DsUrl = "https://pdv-api-stage.beblue.com.br"
         End If
 
-        ' An existing row for this note makes the method reuse its sale id instead of posting a
-        ' new sale, so a second call for the same note starts no second sale.
+        ' An existing row for this note with a sale id makes the method reuse that sale id instead
+        ' of posting a new sale, so a second call for the same note starts no second sale.
         Dim Reu As List(Of ResgateFidelidadeAdministradoraBO) = Me._ResgateFidelidadeAdministradoraBP().Consultar(0, Contexto.CdPessoaUsuaria, 0, 0, "", CdTipoNF, NoNota, 0, 0, "", "", #12:00:00 AM#, #12:00:00 AM#)
 
         Dim oBeblueRetorno As BeblueRetorno = Nothing
-        If Reu Is Nothing OrElse Reu.Count = 0 Then
+        If Reu Is Nothing OrElse Reu.Count = 0 OrElse Reu(0).DsIdentificacaoVenda = String.Empty Then
             Dim DsNomeDoTerminal As String = Me.ObterNomeDoPDV()
             Dim oEnviarJson As New EnviarJson
             Dim CdResgateFidelidadeAdministradora As Integer = 0
 
             ' The row is saved at step 1 with an empty sale id before the request, so a failed
-            ' call still leaves a row for the note. On a later call that row takes the Else branch
-            ' below; with an empty sale id, the result is Nothing and DsSaleId is left unchanged.
+            ' call still leaves a row for the note. On a later call a row with an empty sale id
+            ' comes back to this branch and the sale is posted again.
             CdResgateFidelidadeAdministradora = Me._ResgateFidelidadeAdministradoraBP().SalvarResgateBeBlue(Contexto.CdPessoaUsuaria, CdTipoNF, NoNota, DsCPFCliente, VlTotal, 0, "", "", "", oProgramaFidelidadeAdministradoraBO(0).CdProgramaFidelidadeAdministradora, 0, 0, 1, False)
 
             Me.SalvarArquivoDeInicioVendaBeBlue(DsNomeDoTerminal, oBeBlue, Nothing, Nothing, Nothing, CdResgateFidelidadeAdministradora)
@@ -652,6 +652,7 @@ Public Class ArquivoBeBlue
             For Each file As System.IO.FileInfo In fi
                 sstreObj = New System.IO.StreamReader(file.FullName)
                 st = sstreObj.ReadToEnd()
+                sstreObj.Close()
                 Dim StVetor As String() = st.Split(",")
                 Dim li As Integer = StVetor.Length - 1
                 Dim i As Integer = 0
@@ -686,7 +687,7 @@ Public Class ArquivoBeBlue
     End Sub
 
     ''' <summary>
-    ''' Moves &lt;id&gt;.txt from BeBlueRetorno into ProcessamentoConcluido. Errors are logged and
+    ''' Moves &lt;id&gt;.txt from BeBlueRetornoAcumulo into ProcessamentoConcluido. Errors are logged and
     ''' not rethrown.
     ''' </summary>
     Private Sub RemoverArquivoDeTransacaoConfirmada(ByVal CdAcumuloFidelidadeAdministradora As Integer)
@@ -694,7 +695,7 @@ Public Class ArquivoBeBlue
             If Not System.IO.Directory.Exists(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\ProcessamentoConcluido") Then
                 System.IO.Directory.CreateDirectory(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\ProcessamentoConcluido")
             End If
-            Dim di As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\BeBlueRetorno")
+            Dim di As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\BeBlueRetornoAcumulo")
             Dim fi As System.IO.FileInfo() = di.GetFiles()
             For Each file As System.IO.FileInfo In fi
                 If file.Name = CdAcumuloFidelidadeAdministradora.ToString & ".txt" Then
@@ -703,7 +704,7 @@ Public Class ArquivoBeBlue
                     If My.Computer.FileSystem.FileExists(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\ProcessamentoConcluido\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt") Then
                         My.Computer.FileSystem.DeleteFile(file.FullName)
                     Else
-                        My.Computer.FileSystem.MoveFile(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\BeBlueRetorno\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt", Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\ProcessamentoConcluido\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt")
+                        My.Computer.FileSystem.MoveFile(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\BeBlueRetornoAcumulo\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt", Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\ProcessamentoConcluido\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt")
                     End If
                     Exit For
                 End If
@@ -787,9 +788,9 @@ Public Class ArquivoBeBlue
         ' using the response of the last request sent.
         For Each ReuBO As ResgateFidelidadeAdministradoraBO In ReuLO
             If IdTransacao = String.Empty OrElse IdTransacao <> ReuBO.DsIdentificacaoVenda Then
-                Me.SalvarArquivoDeAcumoloBeBlue(DsNomeDoTerminal, oBeBlue, Nothing, Nothing, Nothing, "CancelamentoDoPamento")
+                Me.SalvarArquivoDeAcumoloBeBlue(DsNomeDoTerminal, oBeBlue, Nothing, Nothing, Nothing, ReuBO.CdResgateFidelidadeAdministradora)
                 oBeblueRetorno = oEnviarJson.Enviar(Of BeblueRetorno)(oBeBlue, "DELETE", Comum.BeBlue.DsChaveSistemaNaBeblue, oProgramaFidelidadeAdministradoraBOLO(0).DsUrl & "/sales/" & ReuBO.DsIdentificacaoVenda, Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\BeBlueErro", Contexto.IdClienteBD, "BEBLUE", False)
-                Me.SalvarArquivoDeAcumoloBeBlue(DsNomeDoTerminal, Nothing, Nothing, Nothing, oBeblueRetorno, "CancelamentoDoPamento")
+                Me.SalvarArquivoDeAcumoloBeBlue(DsNomeDoTerminal, Nothing, Nothing, Nothing, oBeblueRetorno, ReuBO.CdResgateFidelidadeAdministradora)
                 IdTransacao = ReuBO.DsIdentificacaoVenda
             End If
             ReuBO.NoAndamento = 4
@@ -814,9 +815,9 @@ Public Class ArquivoBeBlue
         ' not returned.
         oBeblueRetorno = Nothing
         For Each oAcumuloFidelidadeAdministradoraBO As AcumuloFidelidadeAdministradoraBO In oAcumuloFidelidadeAdministradoraBOLO
-            Me.SalvarArquivoDeAcumoloBeBlue(DsNomeDoTerminal, oBeBlue, Nothing, Nothing, Nothing, "CancelamentoDoAcumulo")
+            Me.SalvarArquivoDeAcumoloBeBlue(DsNomeDoTerminal, oBeBlue, Nothing, Nothing, Nothing, oAcumuloFidelidadeAdministradoraBO.CdAcumuloFidelidadeAdministradora)
             oBeblueRetorno = oEnviarJson.Enviar(Of BeblueRetorno)(oBeBlue, "DELETE", Comum.BeBlue.DsChaveSistemaNaBeblue, oProgramaFidelidadeAdministradoraBOLO(0).DsUrl & "/sales/" & oAcumuloFidelidadeAdministradoraBO.DsIdentificacaoVenda, Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\BeBlueErro", Contexto.IdClienteBD, "BEBLUE", False)
-            Me.SalvarArquivoDeAcumoloBeBlue(DsNomeDoTerminal, Nothing, Nothing, Nothing, oBeblueRetorno, "CancelamentoDoAcumulo")
+            Me.SalvarArquivoDeAcumoloBeBlue(DsNomeDoTerminal, Nothing, Nothing, Nothing, oBeblueRetorno, oAcumuloFidelidadeAdministradoraBO.CdAcumuloFidelidadeAdministradora)
 
             oAcumuloFidelidadeAdministradoraBO.NoAndamento = 4
             ' The local sale id is overwritten with the saleId the DELETE returned.
@@ -884,9 +885,9 @@ Public Class ArquivoBeBlue
         Dim oBeblueRetorno As BeblueRetorno = Nothing
 
         For Each ReuBO As ResgateFidelidadeAdministradoraBO In ReuLO
-            Me.SalvarArquivoDeAcumoloBeBlue(DsNomeDoTerminal, oBeBlue, Nothing, Nothing, Nothing, "CancelamentoDoPamento")
+            Me.SalvarArquivoDeAcumoloBeBlue(DsNomeDoTerminal, oBeBlue, Nothing, Nothing, Nothing, ReuBO.CdResgateFidelidadeAdministradora)
             oBeblueRetorno = oEnviarJson.Enviar(Of BeblueRetorno)(oBeBlue, "DELETE", Comum.BeBlue.DsChaveSistemaNaBeblue, oProgramaFidelidadeAdministradoraBOLO(0).DsUrl & "/sales/" & ReuBO.DsIdentificacaoVenda & "/payments/" & ReuBO.DsIdentificacaoRecebimento, Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\BeBlueErro", Contexto.IdClienteBD, "BEBLUE", False)
-            Me.SalvarArquivoDeAcumoloBeBlue(DsNomeDoTerminal, Nothing, Nothing, Nothing, oBeblueRetorno, "CancelamentoDoPamento")
+            Me.SalvarArquivoDeAcumoloBeBlue(DsNomeDoTerminal, Nothing, Nothing, Nothing, oBeblueRetorno, ReuBO.CdResgateFidelidadeAdministradora)
             ReuBO.NoAndamento = 4
             ' The row keeps the saleId from the cancel response in place of the one it had.
             ReuBO.DsIdentificacaoVenda = oBeblueRetorno.saleId
@@ -1029,8 +1030,8 @@ Public Class ArquivoBeBlue
                 End If
                 Dim di As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\BeBlueRetornoInicioVenda")
                 Dim fi As System.IO.FileInfo() = di.GetFiles()
-                ' As in the accumulation log, this body runs at most once and only checks that the
-                ' folder is not empty. An existing done file is deleted and the move is skipped.
+                ' This body runs at most once and only checks that the folder is not empty. An
+                ' existing done file is deleted and the move is skipped.
                 For Each file As System.IO.FileInfo In fi
 
                     If My.Computer.FileSystem.FileExists(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\ProcessamentoConcluidoInicioVenda\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt") Then
@@ -1314,12 +1315,13 @@ Public Class ArquivoBeBlue
                 Dim fi As System.IO.FileInfo() = di.GetFiles()
                 ' This loop body runs at most once and only checks that the folder holds a file;
                 ' it always acts on the file named after this id. If ProcessamentoConcluidoAcumulo
-                ' already has a file of that name, that file is deleted and the loop exits without
-                ' moving, so the new response stays in BeBlueRetornoAcumulo.
+                ' already has a file of that name, that file is deleted and the new response is
+                ' moved in its place.
                 For Each file As System.IO.FileInfo In fi
 
                     If My.Computer.FileSystem.FileExists(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\ProcessamentoConcluidoAcumulo\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt") Then
                         My.Computer.FileSystem.DeleteFile(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\ProcessamentoConcluidoAcumulo\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt")
+                        My.Computer.FileSystem.MoveFile(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\BeBlueRetornoAcumulo\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt", Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\ProcessamentoConcluidoAcumulo\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt")
                         Exit For
                     End If
                     My.Computer.FileSystem.MoveFile(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\BeBlueRetornoAcumulo\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt", Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\PDV\ProcessamentoConcluidoAcumulo\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt")

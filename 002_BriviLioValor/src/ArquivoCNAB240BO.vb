@@ -269,7 +269,7 @@ Public Class ArquivoCNAB240BO
                     If Not dr("No_CheckSum") Is DBNull.Value Then
                         NoCheckSum = dr("No_CheckSum")
                     Else
-                        NoCheckSum = String.Empty
+                        NoCheckSum = 0
                     End If
 
                 End If

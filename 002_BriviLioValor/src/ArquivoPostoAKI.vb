@@ -259,8 +259,8 @@ Public Class ArquivoPostoAKI
             ValidarCodigos = New ValidarCodigo
             With ValidarCodigos
 
-                ' After the loop CdProduto holds the product of the last item, and that is the
-                ' product the Catch below looks up and resends.
+                ' After the loop CdProduto holds the product of the last item. The Catch below
+                ' looks up and resends the product of every item.
                 CdProduto = ItemNotaSaidaBO1.CdProduto
                 .codigoColaborador = Contexto.CdUsuario
                 .nomeColaborador = Contexto.NmFuncionario
@@ -335,14 +335,16 @@ Public Class ArquivoPostoAKI
             ' This matches the service's error text literally. If that text changes, the resend
             ' path no longer runs and the error is rethrown unchanged.
             If Ex.Message.IndexOf("O valor do produto enviado está diferente do valor cadastrado no sistema") <> -1 Then
-                Dim ProdutoBO As ProdutoBO = _ProdutoBP.Obter(Contexto.CdPessoaUsuaria, CdProduto)
-                If Not ProdutoBO Is Nothing Then
-                    ' The product is resent so the service holds the current price. The sale still
-                    ' fails with "Tente novamente", so the operator has to validate the code again
-                    ' against the updated price.
-                    EnviarProduto(ProdutoBO)
-                    Throw New Exception(String.Format("Tente novamente : {0}", Ex.Message))
-                End If
+                For Each ItemNotaSaidaBO1 In ItemNotaSaidaBO
+                    Dim ProdutoBO As ProdutoBO = _ProdutoBP.Obter(Contexto.CdPessoaUsuaria, ItemNotaSaidaBO1.CdProduto)
+                    If Not ProdutoBO Is Nothing Then
+                        ' Each item's product is resent so the service holds the current price. The sale still
+                        ' fails with "Tente novamente", so the operator has to validate the code again
+                        ' against the updated price.
+                        EnviarProduto(ProdutoBO)
+                    End If
+                Next
+                Throw New Exception(String.Format("Tente novamente : {0}", Ex.Message))
             Else
                 Throw Ex
             End If

@@ -186,7 +186,7 @@ Public Class AtividadeEconomicaBO
                     If Not dr("No_CheckSum") Is DBNull.Value Then
                         NoCheckSum = dr("No_CheckSum")
                     Else
-                        NoCheckSum = String.Empty
+                        NoCheckSum = 0
                     End If
 
                 End If
@@ -322,14 +322,14 @@ Public Class AtividadeEconomicaBO
             icEhErroValidacao = True
         End If
 
-        If CdAtividadeEconomica = 0 Then
+        If CdAtividadeEconomica = String.Empty Then
             exsValidacoes.Add(New ExceptionValidacaoVO("CdAtividadeEconomica", "Obrigatório"))
             icEhErroValidacao = True
         End If
 
         ' Every failure found above is reported together in one exception.
         If icEhErroValidacao Then
-            Throw New ErroValidacaoException(String.Format("Erro na validação da Atividade Economica {0}", Me.CdAtividadeEconomica.ToString()), Nothing, exsValidacoes)
+            Throw New ErroValidacaoException(String.Format("Erro na validação da Atividade Economica {0}", Me.CdAtividadeEconomica), Nothing, exsValidacoes)
         End If
 
     End Sub

@@ -288,7 +288,8 @@ Partial Public Class AtualizacaoBP
                     ._incluir()
                 End With
                 ' Any exception thrown by the delete or insert above is not caught in this method
-                ' and goes to the caller. _excluirSincronizacaoLocal is not called on this path.
+                ' and goes to the caller. The pending entry is cleared once both have succeeded.
+                _excluirSincronizacaoLocal(SincronizacaoBO.IdSincronizacao)
                 Return True
             End If
             If (ex.Message.IndexOf("O estado atual da conexão é fechada.") <> -1) OrElse (Not ex.Message.IndexOf("(provider: TCP Provider, error: 0 - Foi forçado o cancelamento de uma conexão existente pelo host remoto.)") = -1) Then

@@ -161,8 +161,9 @@ Partial Public Class AtualizacaoBP
             Next
 
             ' The local queue entry is removed only after every insert has succeeded.
-            _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
             trans.Commit()
+            trans = Nothing
+            _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
             Return True
 
         Catch ex As Exception
@@ -236,8 +237,9 @@ Partial Public Class AtualizacaoBP
                 cupomBP._incluirRemessaIntegracao(con, trans, RemessaDAL, CdRemessa, "CX_VENDAS", "CODCXVENDAS", CX.CodCXVendas, Now.Date)
             Next
 
-            _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
             trans.Commit()
+            trans = Nothing
+            _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
             Return True
 
         Catch ex As Exception
@@ -307,8 +309,9 @@ Partial Public Class AtualizacaoBP
                 cupomBP._incluirRemessaIntegracao(con, trans, RemessaDAL, CdRemessa, "CX_VENDAS", "CODCXVENDAS", CX.CodCXVendas, Now.Date)
             Next
 
-            _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
             trans.Commit()
+            trans = Nothing
+            _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
             Return True
 
         Catch ex As Exception

@@ -98,10 +98,11 @@ Partial Public Class AtualizacaoBP
                 CupomFiscalBP._incluirRemessaIntegracao(ConexaoDadosDestino, TransacaoDadosDestino, RemessaDAL, CodigoIdentificadorRemessa, "REDUCAOZ_PGTOS", "CODPGTOS",
                                                         ReducaoZPgto.CodPgtos, Now.Date)
             Next
-            ' The local item is deleted before the commit, so a failure while deleting still rolls
-            ' back every row already inserted at the destination.
-            _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
+            ' The local item is deleted only after the commit, so a failed commit leaves it
+            ' pending for the next run.
             TransacaoDadosDestino.Commit()
+            TransacaoDadosDestino = Nothing
+            _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
 
             Return True
         Catch ex As Exception
@@ -173,8 +174,9 @@ Partial Public Class AtualizacaoBP
                                                         Venda.NroPedido, CStr(0), Now.Date)
             Next
 
-            _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
             TransacaoDadosDestino.Commit()
+            TransacaoDadosDestino = Nothing
+            _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
 
             Return True
         Catch ex As Exception
@@ -321,13 +323,13 @@ Partial Public Class AtualizacaoBP
                 NotaSaidaBP._incluirRemessaIntegracao(ConexaoDadosDestino, TransacaoDadosDestino, RemessaDAL, CodigoIdentificadorRemessa, "ARECEBER_ENVIA", "CODRCB", ReceberEnviar.CodRCB, Now.Date)
             Next
 
-            _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
             TransacaoDadosDestino.Commit()
+            TransacaoDadosDestino = Nothing
+            _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
 
             Return True
         Catch ex As Exception
-            ' Because Commit is the last step in the Try, any failure above leaves the destination
-            ' without any part of this sale.
+            ' Any failure before the Commit leaves the destination without any part of this sale.
             If TransacaoDadosDestino IsNot Nothing Then
                 TransacaoDadosDestino.Rollback()
             End If

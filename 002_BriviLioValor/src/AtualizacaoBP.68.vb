@@ -64,13 +64,14 @@ Partial Public Class AtualizacaoBP
                 _NotaSaidaBP._incluirRemessaIntegracao(ConexaoLocalFB, transaction, RemessaDAL, CdRemessa, "CX_VENDAS", "CODCXVENDAS", CaixaVendaIntegracaoVO.CodCXVendas, Now.Date)
             Next
 
-            'Exclui tabela
-            _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
+            transaction.Commit()
+            transaction = Nothing
 
-            ' The integration row is deleted before Commit and without the Firebird transaction.
+            'Exclui tabela
+            ' The integration row is deleted after Commit and without the Firebird transaction.
             ' Keep the delete after the loop so that a failure on any record leaves the row in
             ' place to be processed again.
-            transaction.Commit()
+            _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
 
             Return True
 
@@ -138,10 +139,11 @@ Partial Public Class AtualizacaoBP
                 _NotaSaidaBP._incluirRemessaIntegracao(ConexaoLocalFB, transaction, RemessaDAL, CdRemessa, "CX_VENDAS", "CODCXVENDAS", CaixaVendaIntegracaoVO.CodCXVendas, Now.Date)
             Next
 
+            transaction.Commit()
+            transaction = Nothing
+
             'Exclui tabela
             _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
-
-            transaction.Commit()
 
             Return True
 
@@ -213,10 +215,11 @@ Partial Public Class AtualizacaoBP
                 _NotaSaidaBP._incluirRemessaIntegracao(ConexaoLocalFB, transaction, RemessaDAL, CdRemessa, "NF_CANCELAMENTO", "CODNF_CANCELAMENTO", NotaSaidaCanceladaIntegracaoVO.CODNF_CANCELAMENTO, Now.Date)
             Next
 
+            transaction.Commit()
+            transaction = Nothing
+
             'Exclui tabela
             _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
-
-            transaction.Commit()
 
             Return True
 
@@ -288,10 +291,11 @@ Partial Public Class AtualizacaoBP
                 _NotaSaidaBP._incluirRemessaIntegracao(ConexaoLocalFB, transaction, RemessaDAL, CdRemessa, "NFE_INUTILIZADA", "CODINUTILIZACAO", NotaSaidaInutilizadaIntegracaoVO.CODINUTILIZACAO, Now.Date)
             Next
 
+            transaction.Commit()
+            transaction = Nothing
+
             'Exclui tabela
             _excluirIntegracaoLocal(IntegracaoBO.IdIntegracao)
-
-            transaction.Commit()
 
             Return True
 

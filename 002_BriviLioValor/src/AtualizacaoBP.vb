@@ -8,6 +8,7 @@ Partial Public Class AtualizacaoBP
     Private IcCnpjEmpresaUsuariaBancoLocalConfereComBancoServidor As Boolean
 
     Private _idConexaoCarregada As Int32
+    Private _idConexaoCarregadaServidor As Int32
     Private _servidorBDados As BancoDeDados
     Private _localBDados As BancoDeDados
     Private _usuarioVO As UsuarioVO
@@ -44,8 +45,8 @@ Partial Public Class AtualizacaoBP
         Get
 
             ' Rebuilt when Contexto.IdConexao differs from the id recorded at the last build.
-            ' _idConexaoCarregada is shared with ControleDeSincronizacaoServidorBP, so a
-            ' rebuild in either property updates it for both.
+            ' ControleDeSincronizacaoServidorBP records its own id in _idConexaoCarregadaServidor,
+            ' so each property detects a connection change on its own.
             If (_controleDeSincronizacaoLocalBP Is Nothing) Or (Not _idConexaoCarregada = Contexto.IdConexao) Then
                 _controleDeSincronizacaoLocalBP = New ControleDeSincronizacaoBP(ModuloSistema.Principal, usuarioVO)
                 _idConexaoCarregada = Contexto.IdConexao
@@ -58,9 +59,9 @@ Partial Public Class AtualizacaoBP
     Public ReadOnly Property ControleDeSincronizacaoServidorBP() As ControleDeSincronizacaoBP
         Get
 
-            If (_controleDeSincronizacaoServidorBP Is Nothing) Or (Not _idConexaoCarregada = Contexto.IdConexao) Then
+            If (_controleDeSincronizacaoServidorBP Is Nothing) Or (Not _idConexaoCarregadaServidor = Contexto.IdConexao) Then
                 _controleDeSincronizacaoServidorBP = New ControleDeSincronizacaoBP(ModuloSistema.Servidor, usuarioVO)
-                _idConexaoCarregada = Contexto.IdConexao
+                _idConexaoCarregadaServidor = Contexto.IdConexao
             End If
 
             Return _controleDeSincronizacaoServidorBP

@@ -1038,7 +1038,7 @@ Public Class AutomacaoBombaBO
 
     Friend Function _desbloquearBico(Bico As BicoBO) As Comum.ResultadoBooleanVO
         If Bico.IcAtivo = True Then
-            Return ObterHardware().BloquearBico(Bico)
+            Return ObterHardware().LiberarBico(Bico)
         End If
         Dim _resultadoDecimalVO As Comum.ResultadoBooleanVO
         _resultadoDecimalVO = New Comum.ResultadoBooleanVO

@@ -938,7 +938,7 @@ Public Class AutomacaoBombaBP
                         End If
 
                         'Após incrementar o contador ler o novamente proximo abastecimento
-                        ObterAbastecimento(CdPessoaUsuaria, AutomacaoBombaBO)
+                        Return ObterAbastecimento(CdPessoaUsuaria, AutomacaoBombaBO)
 
                     End If
 
@@ -1193,6 +1193,8 @@ Public Class AutomacaoBombaBP
                 Next
             End If
         Catch ex As Exception
+            Throw ex
+        Finally
             BDados.FecharConexao()
         End Try
 
@@ -1211,12 +1213,12 @@ Public Class AutomacaoBombaBP
         Dim strParametroResposta As String = String.Empty
         Dim ChegouResposta As Boolean = False
 
+        If IcAtendendoSolicitacaoSistema = True Then
+            'já esta executando
+            Return True
+        End If
         Try
             BDados.AbrirConexao()
-            If IcAtendendoSolicitacaoSistema = True Then
-                'já esta executando
-                Return True
-            End If
             IcAtendendoSolicitacaoSistema = True '02/07/2013
             '
             Dim colMensagemModuloSistemaBO As List(Of MensagemModuloSistemaBO)
@@ -1227,6 +1229,7 @@ Public Class AutomacaoBombaBP
             End If
             Dim strParametros() As String
             For Each Item As MensagemModuloSistemaBO In colMensagemModuloSistemaBO
+                strResposta = String.Empty
                 strParametros = Split(Item.DsMensagem, ";")
                 RaiseEvent Andamento("Atendendo Mensagem Sistema :" & strParametros(1))
                 strParametroResposta = Item.DsMensagem
@@ -1343,7 +1346,7 @@ Public Class AutomacaoBombaBP
                     'Bloquear o bico
                     If Item.FlBloquearBico Then
                         '23/02/2018 Os planha encerrante modelo 3 ele gerar o bloqueio de acordo com as informação dela
-                        If AutomacaoBombaBO.CdModeloAutomacaoBombas = 3 AndAlso AutomacaoBombaBO.CdModeloAutomacaoBombas = 7 AndAlso AutomacaoBombaBO.CdModeloAutomacaoBombas = 8 Then
+                        If AutomacaoBombaBO.CdModeloAutomacaoBombas = 3 OrElse AutomacaoBombaBO.CdModeloAutomacaoBombas = 7 OrElse AutomacaoBombaBO.CdModeloAutomacaoBombas = 8 Then
                             '23/02/2018 OS planha encerrante ele gera o bloqueio automaticamente junto com o amarzén
                         Else
                             If AutomacaoBombaBO.IcBloquearBicoQuandoFecharCaixa = True Then
@@ -1654,7 +1657,7 @@ Public Class AutomacaoBombaBP
                 RaiseEvent Andamento("Inicio a exclusão de todas as identificações na automação às " & Now)
                 IcRetorno = AutomacaoBombaBO._limparTodosIdentificadoresDeFrentista()
                 If IcRetorno.IcResultado = False Then
-                    RaiseEvent Andamento(ResultadoIntegerVO.DsResultadoErro)
+                    RaiseEvent Andamento(IcRetorno.DsResultadoErro)
                 Else
                     _mapeamentoIdentificacaoRFIDAutomacaoBP()._limparTodasNoPosicaoRegistroNoMapeamento()
                     RaiseEvent Andamento("Finalizou a exclusão de todas as indentificações na automação às " & Now)
@@ -1663,7 +1666,7 @@ Public Class AutomacaoBombaBP
                 RaiseEvent Andamento("Inicio a exclusão de todas as identificações da lista negra na automação às " & Now)
                 IcRetorno = AutomacaoBombaBO._limparListaNegra()
                 If IcRetorno.IcResultado = False Then
-                    RaiseEvent Andamento(ResultadoIntegerVO.DsResultadoErro)
+                    RaiseEvent Andamento(IcRetorno.DsResultadoErro)
                 Else
                     RaiseEvent Andamento("Finalizou a exclusão de todas as indentificações da lista na automação às " & Now)
                 End If
@@ -1736,7 +1739,7 @@ Public Class AutomacaoBombaBP
                                 RaiseEvent Andamento("Inicio a exclusão de todas as identificações da lista negra na automação às " & Now)
                                 IcRetorno = AutomacaoBombaBO._limparListaNegra()
                                 If IcRetorno.IcResultado = False Then
-                                    RaiseEvent Andamento(ResultadoIntegerVO.DsResultadoErro)
+                                    RaiseEvent Andamento(IcRetorno.DsResultadoErro)
                                 Else
                                     IcReexcluiuTodoListaNegra = True
                                     RaiseEvent Andamento("Finalizou a exclusão de todas as indentificações da lista na automação às " & Now)
@@ -1786,8 +1789,9 @@ Public Class AutomacaoBombaBP
                 Next
             End If
         Catch ex As Exception
-            BDados.FecharConexao()
             Throw ex
+        Finally
+            BDados.FecharConexao()
         End Try
     End Sub
     Public Sub IncluirTarefaIdentificacaoRFIDAutomacao(CdPessoaUsuaria As Integer)
@@ -1864,6 +1868,7 @@ Public Class AutomacaoBombaBP
         Dim Parametros() As String = Split(strParametros, ",")
         If Parametros.Count = 1 Then
             RaiseEvent Andamento("Não pode excluir a identficação " + Parametros(0) + " não possui a posição")
+            Return IdPesquisa & ";" & 0 & ";" & "Não pode excluir a identficação " & Parametros(0) & " não possui a posição"
         ElseIf Parametros.Count > 1 Then
             _cartaoRfid().DsIdentificadorCartao = Parametros(0)
             _cartaoRfid().NoPosicaoRegistro = CInt(Parametros(1))
@@ -1896,8 +1901,8 @@ Public Class AutomacaoBombaBP
     Private Function _recadastrarCartoesRfId(ByVal IdPesquisa As String, ByRef AutomacaoBombaBO As AutomacaoBombaBO, ByRef CdPessoaUsuaria As Integer) As String
         Dim ResultadoMensagem As String = String.Empty
         Dim NoResultado As Long
-        NoResultado = RecadastrarCartoesDeFrentista(AutomacaoBombaBO, CdPessoaUsuaria)
         Try
+            NoResultado = RecadastrarCartoesDeFrentista(AutomacaoBombaBO, CdPessoaUsuaria)
             If NoResultado > 0 Then
                 ResultadoMensagem = IdPesquisa & ";" & 1 & ";" & "Cartões Recadastrados"
             Else
@@ -1934,7 +1939,9 @@ Public Class AutomacaoBombaBP
             End If
             Threading.Thread.Sleep(300)
         Next
-        ResultadoMensagem = IdPesquisa & ";" & 1 & ";" & "Bicos bloqueados"
+        If String.IsNullOrEmpty(ResultadoMensagem) Then
+            ResultadoMensagem = IdPesquisa & ";" & 1 & ";" & "Bicos bloqueados"
+        End If
         Return ResultadoMensagem
     End Function
 

@@ -440,7 +440,7 @@ Friend Class AutomacaoBombaDALSQL
 
         Dim sbComando As New System.Text.StringBuilder
 
-        sbComando.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_ModeloAutomacaoBombas")
+        sbComando.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_ModeloAutomacaoBombas")
         sbComando.AppendLine("      ,Ic_BloquearBicoQuandoFecharCaixa")
         sbComando.AppendLine("      ,Ic_GerarAbastecimentoDasDiferencasDeEncerrante")
         sbComando.AppendLine("      ,Ic_GerarErroNasDiferencasNegativasDeEncerrante")
@@ -452,7 +452,8 @@ Friend Class AutomacaoBombaDALSQL
         sbComando.AppendLine("      ,No_ModoEncontrarQuantidade")
         sbComando.AppendLine("      ,No_PortaAutomacao")
         sbComando.AppendLine("      ,Qt_AbastecimentosPerdidos")
-        sbComando.AppendLine("      ,Qt_TempoVerificarAbastecimentosPerdidos")
+        sbComando.AppendLine("      ,Qt_TempoVerificarAbastecimentosPerdidos)")
+        sbComando.AppendLine("FROM   AutomacaoBomba")
         sbComando.AppendLine("WHERE  Cd_AutomacaoBomba = @Cd_AutomacaoBomba")
         sbComando.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 

@@ -459,8 +459,9 @@ Public Class AutomacaoCBC04
 
     ''' <summary>
     ''' The "(&amp;V)" reply, without brackets, is a run of 8-character records. The first two
-    ''' characters of each are a hex logical address. For an address in the band 4-35 or 68-99, the
-    ''' addresses at the same place in the other bands are reported as "B", not the address itself.
+    ''' characters of each are a hex logical address. For an address in the band 4-35, 68-99, 132-163
+    ''' or 196-227, the addresses at the same place in the other three bands are reported as "B", not
+    ''' the address itself.
     ''' </summary>
     Private Sub ConverterStringCorrecaoStatusComandoDeVisualizacaoEmObjeto(ByRef strDaAutomacao As String, ByRef ResultadoAtualizarStatusBico As List(Of AutomacaoBombaBP.ResultadoAtualizarStatusBico))
 
@@ -565,6 +566,9 @@ Public Class AutomacaoCBC04
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
+                ' Grava o status como braking
+                ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
+
                 ' Verifica se é um numero logica da quarta tela (196 ate 227) do NrLogicoBico da bomba
             ElseIf (DsNumeroDoBico >= 196 And DsNumeroDoBico <= 227) Then
 
@@ -577,7 +581,7 @@ Public Class AutomacaoCBC04
                 ' Grava o status B
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 28).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 128).ToString.PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
@@ -587,6 +591,9 @@ Public Class AutomacaoCBC04
                 DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 64).ToString.PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
+
+                ' Grava o status B
+                ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
             End If
 
@@ -614,7 +621,7 @@ Public Class AutomacaoCBC04
 
         ' Ajusta a string, para que ela seja do comprimento especificado.
         If intTamanhoString > TamanhoARetornar Then
-            strString = strString.Substring(1, TamanhoARetornar)
+            strString = strString.Substring(0, TamanhoARetornar)
             strResult = strString
         Else
             strResult = strString
@@ -666,7 +673,7 @@ Public Class AutomacaoCBC04
 
             StrTamanho = Len(StrResultado)
 
-            If (StrTamanho = 4 And StrResultado.Substring(0, 1) = "(" And StrResultado.Substring(3, 1) = ")") Then
+            If (StrTamanho = 4 AndAlso StrResultado.Substring(0, 1) = "(" AndAlso StrResultado.Substring(3, 1) = ")") Then
                 ResultadoBooleanTemp.IcResultado = True
                 Exit For
             Else
@@ -722,7 +729,7 @@ Public Class AutomacaoCBC04
 
             If (DsResultadoComando <> String.Empty) Then
 
-                If (Len(DsResultadoComando) = 5 And DsResultadoComando.Substring(0, 1) = "(" And DsResultadoComando.Substring(4, 1) = ")") Then
+                If (Len(DsResultadoComando) = 5 AndAlso DsResultadoComando.Substring(0, 1) = "(" AndAlso DsResultadoComando.Substring(4, 1) = ")") Then
 
                     If (DsResultadoComando = "(U?t)") Then
 
@@ -798,7 +805,7 @@ Public Class AutomacaoCBC04
         ' ou seja, os últimos bytes podem variar (data/hora)
         ' então, consideramos apenas uma parte da string
         '
-        If Me.DsUltimoStatus.Substring(0, 48) = DsResultadoComando.Substring(0, 48) Then
+        If DsResultadoComando.Length < 48 OrElse Me.DsUltimoStatus.Substring(0, 48) = DsResultadoComando.Substring(0, 48) Then
             Return Nothing
         End If
 
@@ -808,7 +815,7 @@ Public Class AutomacaoCBC04
         For i = 1 To 5
             ' A status reply is used only when it is exactly 51 characters with brackets at both
             ' ends.
-            If (DsResultadoComando.Length = 51 And DsResultadoComando.Substring(0, 1) = "(" And DsResultadoComando.Substring(50, 1) = ")") Then
+            If (DsResultadoComando.Length = 51 AndAlso DsResultadoComando.Substring(0, 1) = "(" AndAlso DsResultadoComando.Substring(50, 1) = ")") Then
                 ConverterStringStatusEmObjeto(DsResultadoComando, ResultadoAtualizarStatusBico)
                 Exit For
             End If
@@ -824,7 +831,7 @@ Public Class AutomacaoCBC04
 
             If (DsResultadoComando2 <> "(0)") Then
 
-                If (DsResultadoComando2.Substring(0, 1) = "(" And DsResultadoComando2.Substring(Len(DsResultadoComando2) - 1, 1) = ")") Then
+                If (Len(DsResultadoComando2) > 0 AndAlso DsResultadoComando2.Substring(0, 1) = "(" AndAlso DsResultadoComando2.Substring(Len(DsResultadoComando2) - 1, 1) = ")") Then
                     ConverterStringCorrecaoStatusComandoDeVisualizacaoEmObjeto(DsResultadoComando2, ResultadoAtualizarStatusBico)
                     Exit For
                 End If
@@ -869,10 +876,11 @@ Public Class AutomacaoCBC04
 
         For i As Integer = 1 To 3
 
-            ' Any five-character bracketed reply counts as an authorization.
-            If (Len(DsResultadoComando) = 5 And DsResultadoComando.Substring(0, 1) = "(" And DsResultadoComando.Substring(4, 1) = ")") Then
+            ' Any five-character bracketed reply other than the error codes counts as an authorization.
+            If (Len(DsResultadoComando) = 5 AndAlso DsResultadoComando.Substring(0, 1) = "(" AndAlso DsResultadoComando.Substring(4, 1) = ")") Then
 
-                oResultadoBoolean.IcResultado = True
+                oResultadoBoolean.IcResultado = Not (DsResultadoComando = "(M?t)" Or DsResultadoComando = "(M?b)" Or DsResultadoComando = "(M?m)" Or DsResultadoComando = "(M?r)")
+                If Not oResultadoBoolean.IcResultado Then oResultadoBoolean.DsResultadoErro = "Erro ao autorizar o abastecimento"
                 Exit For
 
             Else
@@ -961,7 +969,7 @@ Public Class AutomacaoCBC04
 
         ' Blocking makes a single attempt. Any five-character bracketed reply other than the four
         ' error codes counts as success.
-        If (Len(DsResultadoComando) = 5 And DsResultadoComando.Substring(0, 1) = "(" And DsResultadoComando.Substring(4, 1) = ")") Then
+        If (Len(DsResultadoComando) = 5 AndAlso DsResultadoComando.Substring(0, 1) = "(" AndAlso DsResultadoComando.Substring(4, 1) = ")") Then
 
             If (DsResultadoComando = "(M?t)") Then
 
@@ -1029,7 +1037,7 @@ Public Class AutomacaoCBC04
         For i As Integer = 1 To 3
 
             ' Same acceptance rule as BloquearBico, with mode "S".
-            If (Len(DsResultadoComando) = 5 And DsResultadoComando.Substring(0, 1) = "(" And DsResultadoComando.Substring(4, 1) = ")") Then
+            If (Len(DsResultadoComando) = 5 AndAlso DsResultadoComando.Substring(0, 1) = "(" AndAlso DsResultadoComando.Substring(4, 1) = ")") Then
 
                 If (DsResultadoComando = "(M?t)") Then
 
@@ -1294,7 +1302,7 @@ Public Class AutomacaoCBC04
             oResultadoDecimal.DsResultadoErro = "Erro na leitura do encerrante 'Não Houve Resposta'"
             Return oResultadoDecimal
 
-        ElseIf (Not Len(DsResultadoComando) = 16) Or (Not DsResultadoComando.Substring(0, 1) = "(") Or (Not DsResultadoComando.Substring(15, 1) = ")") Then
+        ElseIf (Not Len(DsResultadoComando) = 16) OrElse (Not DsResultadoComando.Substring(0, 1) = "(") OrElse (Not DsResultadoComando.Substring(15, 1) = ")") Then
 
             oResultadoDecimal.NoResultado = -1
             oResultadoDecimal.DsResultadoErro = "Erro na leitura do encerrante"
@@ -1372,7 +1380,7 @@ Public Class AutomacaoCBC04
             oResultadoDecimal.DsResultadoErro = "Erro na leitura do preço 'Não Houve Resposta'"
             Return oResultadoDecimal
 
-        ElseIf (Not Len(DsResultadoComando) = 16) Or (Not DsResultadoComando.Substring(0, 1) = "(") Or (Not DsResultadoComando.Substring(15, 1) = ")") Then
+        ElseIf (Not Len(DsResultadoComando) = 16) OrElse (Not DsResultadoComando.Substring(0, 1) = "(") OrElse (Not DsResultadoComando.Substring(15, 1) = ")") Then
 
             oResultadoDecimal.NoResultado = -1
             oResultadoDecimal.DsResultadoErro = "Erro na leitura do preço"

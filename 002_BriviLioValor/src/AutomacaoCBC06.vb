@@ -1088,6 +1088,7 @@ Public Class AutomacaoCBC06
 
                 Result.DeEnderecoLogicoBico = Hex(NoBico + &H40).ToString.PadLeft(2, "0")
                 Result.DeStatus = "B"
+                ResultadoAtualizarStatusBico.Add(Result)
 
             ElseIf NoBico >= 196 And NoBico <= 227 Then
 
@@ -1095,12 +1096,13 @@ Public Class AutomacaoCBC06
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico - &H1C).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico - &H80).ToString.PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
                 Result.DeEnderecoLogicoBico = Hex(NoBico - &H40).ToString.PadLeft(2, "0")
                 Result.DeStatus = "B"
+                ResultadoAtualizarStatusBico.Add(Result)
 
 
             End If
@@ -1128,10 +1130,13 @@ Public Class AutomacaoCBC06
         StrTotaial = ""
 
         If intTamanhoString > TamanhoARetornar Then
-            strString = strString.Substring(1, TamanhoARetornar)
+            strString = strString.Substring(0, TamanhoARetornar)
             StrTotaial = strString
         Else
             StrTotaial = strString
+            For ContadorI = intTamanhoString + 1 To TamanhoARetornar
+                StrTotaial = StrTotaial & Complemento
+            Next
         End If
 
 
@@ -1255,7 +1260,8 @@ Public Class AutomacaoCBC06
                         End If
 
                         If DsComandoRetorno = "(U?r)" Then
-                            DsEndereco = " 0; Erro de resposta da bomba"
+                            result.IcResultado = False
+                            result.DsResultadoErro = " Erro de resposta da bomba"
                             Exit For
                         End If
 
@@ -1285,7 +1291,8 @@ Public Class AutomacaoCBC06
 
 
                 Else
-                    DsEndereco = " 0; A automação não retornou nenhuma resposta para a mudança do preço " & DePrecoBomba.ToString
+                    result.IcResultado = False
+                    result.DsResultadoErro = " A automação não retornou nenhuma resposta para a mudança do preço " & DePrecoBomba.ToString
                     Exit For
                 End If
 
@@ -1393,9 +1400,9 @@ Public Class AutomacaoCBC06
                 Sleep(100)
             Next
 
-            ' The whole "&S" reply becomes the new baseline only after the "&V" query, so the next
+            ' A valid 51-character "&S" reply becomes the new baseline only after the "&V" query, so the next
             ' poll reports changes against this reply.
-            DsUltimoStatus = strDaAutomacaoStatus
+            If strDaAutomacaoStatus.Length = 51 AndAlso strDaAutomacaoStatus.Substring(0, 1) = "(" AndAlso strDaAutomacaoStatus.Substring(50, 1) = ")" Then DsUltimoStatus = strDaAutomacaoStatus
 
             Return ResultadoAtualizarStatusBico
 
@@ -1497,7 +1504,7 @@ Public Class AutomacaoCBC06
 
         Else
 
-            result.IcResultado = True
+            result.IcResultado = False
             result.DsResultadoErro = "Não foi possivel bloquear o bico a messagem de retorno é :" & DsComandoRetorno.ToString
 
         End If
@@ -1853,6 +1860,8 @@ Public Class AutomacaoCBC06
                     DsComandoRetorno = EnviarComando(DsComandoSaida)
 
                 Loop While DsComandoRetorno = "(AFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFF013A)"
+
+                If DsComandoRetorno = "(0)" Then Return Nothing
 
             End If
 

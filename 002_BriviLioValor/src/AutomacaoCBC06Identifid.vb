@@ -141,6 +141,7 @@ Public Class AutomacaoCBC06Identifid
             .GetStream.Close()
             .Close()
         End With
+        Me.clientSocket = New System.Net.Sockets.TcpClient
         Return True
     End Function
     ''' <summary>
@@ -792,18 +793,20 @@ Public Class AutomacaoCBC06Identifid
 
                 vResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex$(q1Pos + 64).ToString.PadLeft(2, "0"c)
                 vResultadoAtualizarStatusBico.DeStatus = "B"
+                ResultadoAtualizarStatusBico.Add(vResultadoAtualizarStatusBico)
 
             ElseIf q1Pos >= 196 And q1Pos <= 227 Then 'Verifica se o bico pertence a boxe
                 vResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex$(q1Pos - 64 - 64 - 64).ToString.PadLeft(2, "0"c)
                 vResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(vResultadoAtualizarStatusBico)
 
-                vResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex$(q1Pos - 64 + 36).ToString.PadLeft(2, "0"c)
+                vResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex$(q1Pos - 64 - 64).ToString.PadLeft(2, "0"c)
                 vResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(vResultadoAtualizarStatusBico)
 
                 vResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex$(q1Pos - 64).ToString.PadLeft(2, "0"c)
                 vResultadoAtualizarStatusBico.DeStatus = "B"
+                ResultadoAtualizarStatusBico.Add(vResultadoAtualizarStatusBico)
             End If
         Next i
     End Sub
@@ -856,7 +859,7 @@ Public Class AutomacaoCBC06Identifid
             NoTamanhoString = CByte(Len(retorno))
             '012345
             '(?H4C5EE)
-            If NoTamanhoString = 4 And retorno.Substring(0, 1) = "(" And retorno.Substring(3, 1) = ")" Then
+            If NoTamanhoString = 4 AndAlso retorno.Substring(0, 1) = "(" AndAlso retorno.Substring(3, 1) = ")" Then
                 resultado.IcResultado = True
                 Exit For
             End If
@@ -986,7 +989,7 @@ Public Class AutomacaoCBC06Identifid
         strDaAutomacaoCorrecaoStatus = Me.EnviarComando(Comando)
         For Conta = 1 To 5
             If strDaAutomacaoCorrecaoStatus <> "(0)" Then
-                If strDaAutomacaoCorrecaoStatus.Substring(0, 1) = "(" And strDaAutomacaoCorrecaoStatus.Substring(Len(strDaAutomacaoCorrecaoStatus) - 1, 1) = ")" Then
+                If Len(strDaAutomacaoCorrecaoStatus) > 0 AndAlso strDaAutomacaoCorrecaoStatus.Substring(0, 1) = "(" AndAlso strDaAutomacaoCorrecaoStatus.Substring(Len(strDaAutomacaoCorrecaoStatus) - 1, 1) = ")" Then
                     ConverterStringCorrecaoStatusComandoDeVisualizacaoEmObjeto(strDaAutomacaoCorrecaoStatus, listaAutomacao)
                     Exit For
                 End If
@@ -1020,7 +1023,7 @@ Public Class AutomacaoCBC06Identifid
 
         For i As Integer = 1 To 3
             ' Any five-character reply framed by parentheses counts as success here.
-            If Len(strDeRetorno) = 5 And strDeRetorno.Substring(0, 1) = "(" And strDeRetorno.Substring(4, 1) = ")" Then
+            If Len(strDeRetorno) = 5 AndAlso strDeRetorno.Substring(0, 1) = "(" AndAlso strDeRetorno.Substring(4, 1) = ")" Then
                 resultado.IcResultado = True
                 Exit For
             End If
@@ -1083,7 +1086,7 @@ Public Class AutomacaoCBC06Identifid
         Dim resultado As New ResultadoBooleanVO
         strDeRetorno = Me.EnviarComando("(" & Comando & CalcularCheck(Comando, 0, 5) & ")")
 
-        If Len(strDeRetorno) = 5 And strDeRetorno.Substring(0, 1) = "(" And strDeRetorno.Substring(4, 1) = ")" Then
+        If Len(strDeRetorno) = 5 AndAlso strDeRetorno.Substring(0, 1) = "(" AndAlso strDeRetorno.Substring(4, 1) = ")" Then
             If strDeRetorno = "(M?t)" Then
                 resultado.IcResultado = False
                 resultado.DsResultadoErro = " Timeout da bomba"
@@ -1124,7 +1127,7 @@ Public Class AutomacaoCBC06Identifid
 
         Dim resultado As New ResultadoBooleanVO
         For i As Integer = 1 To 3
-            If Len(strDeRetorno) = 5 And strDeRetorno.Substring(0, 1) = "(" And strDeRetorno.Substring(4, 1) = ")" Then
+            If Len(strDeRetorno) = 5 AndAlso strDeRetorno.Substring(0, 1) = "(" AndAlso strDeRetorno.Substring(4, 1) = ")" Then
                 If strDeRetorno = "(M?t)" Then
                     resultado.IcResultado = False
                     resultado.DsResultadoErro = " Timeout da bomba"
@@ -1332,7 +1335,7 @@ Public Class AutomacaoCBC06Identifid
 
         For i As Integer = 1 To 3
             Tamanho = Len(strDeRetorno)
-            If Tamanho = 52 And strDeRetorno.Substring(0, 1) = "(" And strDeRetorno.Substring(51, 1) = ")" Then
+            If Tamanho = 52 AndAlso strDeRetorno.Substring(0, 1) = "(" AndAlso strDeRetorno.Substring(51, 1) = ")" Then
                 ' Characters 3-8 of the 52-character reply hold the position; 0 means the card
                 ' wasn't found there. Characters 15-30 must then be all zeros, showing the slot is
                 ' now empty.
@@ -1432,7 +1435,7 @@ Public Class AutomacaoCBC06Identifid
                 resultado.NoResultado = -1
                 resultado.DsResultadoErro = "o cadastro do cartao de identificaçao nao pode ser incluído, a automaçao nao responde, comando: " & Comando & " -> retorno: " & strDeRetorno
             End If
-            If Tamanho = 52 And strDeRetorno.Substring(0, 1) = "(" And strDeRetorno.Substring(51, 1) = ")" Then
+            If Tamanho = 52 AndAlso strDeRetorno.Substring(0, 1) = "(" AndAlso strDeRetorno.Substring(51, 1) = ")" Then
                 ' The position where the device stored the card is read from characters 3-8. CInt
                 ' throws if they aren't numeric.
                 resultado.NoResultado = CInt(strDeRetorno.Substring(3, 6))
@@ -1609,7 +1612,7 @@ Public Class AutomacaoCBC06Identifid
             Resultado.NoResultado = -1
             Resultado.DsResultadoErro = "Erro na leitura do encerrante 'Não Houve Resposta'"
             Return Resultado
-        ElseIf Not Len(strDeRetorno) = 16 Or Not strDeRetorno.Substring(0, 1) = "(" Or Not strDeRetorno.Substring(15, 1) = ")" Then
+        ElseIf Not Len(strDeRetorno) = 16 OrElse Not strDeRetorno.Substring(0, 1) = "(" OrElse Not strDeRetorno.Substring(15, 1) = ")" Then
             Resultado.NoResultado = -1
             Resultado.DsResultadoErro = "Erro na leitura do encerrante"
             Return Resultado
@@ -1673,7 +1676,7 @@ Public Class AutomacaoCBC06Identifid
             Resultado.NoResultado = -1
             Resultado.DsResultadoErro = "Erro na leitura do preço 'Não Houve Resposta'"
             Return Resultado
-        ElseIf Not Len(strDeRetorno) = 16 Or Not strDeRetorno.Substring(0, 1) = "(" Or Not strDeRetorno.Substring(15, 1) = ")" Then
+        ElseIf Not Len(strDeRetorno) = 16 OrElse Not strDeRetorno.Substring(0, 1) = "(" OrElse Not strDeRetorno.Substring(15, 1) = ")" Then
             Resultado.NoResultado = -1
             Resultado.DsResultadoErro = "Erro na leitura do preço do bico"
             Return Resultado

@@ -177,6 +177,7 @@ Public Class AutomacaoCESNAIdentifid
             .Close()
 
         End With
+        Me.clientSocket = New System.Net.Sockets.TcpClient()
 
 
         Return True
@@ -1055,6 +1056,7 @@ Public Class AutomacaoCESNAIdentifid
                 '132+64=196
                 objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 64).ToString().PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
+                ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
             ElseIf byteValor >= 196 And byteValor <= 227 Then
@@ -1063,14 +1065,15 @@ Public Class AutomacaoCESNAIdentifid
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                '196-28=132
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 28).ToString().PadLeft(2, "0")
+                '196-128=68
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 128).ToString().PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '196-64=132
                 objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 64).ToString().PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
+                ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
             End If
         Next
 
@@ -1242,7 +1245,7 @@ Public Class AutomacaoCESNAIdentifid
 
         For i As Integer = 1 To 3
             NoTamanhoRetorno = Len(strRetorno)
-            If NoTamanhoRetorno = 4 And strRetorno.Substring(0, 1) = "(" And strRetorno.Substring(3, 1) = ")" Then
+            If NoTamanhoRetorno = 4 AndAlso strRetorno.Substring(0, 1) = "(" AndAlso strRetorno.Substring(3, 1) = ")" Then
                 'No Laser original retorna (H+) mas no MED 23
                 'tambem ta retornando (H?) e funciona
                 ResultadoBooleanVO.IcResultado = True
@@ -1325,7 +1328,10 @@ Public Class AutomacaoCESNAIdentifid
                         If PrecoBicoRetorno < 0 Then
                             System.Threading.Thread.Sleep(1000)
                             PrecoBicoRetorno = ConsultarPrecoDoBico(Bico).NoResultado
-                            ResultadoBooleanVO.IcResultado = True
+                            ResultadoBooleanVO.IcResultado = (PrecoBicoRetorno = Preco)
+                            If Not ResultadoBooleanVO.IcResultado Then
+                                ResultadoBooleanVO.DsResultadoErro = " Foi enviado o preço para a bomba " + Preco.ToString + "'Mais o preço não foi alterado para '" + PrecoBicoRetorno.ToString
+                            End If
                             Exit For
 
                         ElseIf PrecoBicoRetorno = Preco Then
@@ -1350,6 +1356,7 @@ Public Class AutomacaoCESNAIdentifid
 
             Else
                 strErro = " 0; A automação não retornou nenhuma resposta para a mudança do preço " & Preco.ToString()
+                ResultadoBooleanVO.DsResultadoErro = strErro
                 Exit For
 
             End If
@@ -1371,7 +1378,7 @@ Public Class AutomacaoCESNAIdentifid
         strRetorno = EnviarComando(DsComando)
 
         'Sinal de ocupado = BBB...
-        If DsUltimoStatus.Substring(0, 48) = strRetorno.Substring(0, 48) Then
+        If strRetorno.Length >= 48 AndAlso DsUltimoStatus.Substring(0, 48) = strRetorno.Substring(0, 48) Then
             Return Nothing
 
         End If
@@ -1382,7 +1389,7 @@ Public Class AutomacaoCESNAIdentifid
         For i As Integer = 1 To 5
 
             ' Only a 51-character reply framed by brackets is turned into changes.
-            If strRetorno.Length = 51 And strRetorno.Substring(0, 1) = "(" And strRetorno.Substring(50, 1) = ")" Then
+            If strRetorno.Length = 51 AndAlso strRetorno.Substring(0, 1) = "(" AndAlso strRetorno.Substring(50, 1) = ")" Then
                 Call ConverterStringStatusEmObjeto(strRetorno, ResultadoAtualizarStatusBico)
                 Exit For
 
@@ -1398,7 +1405,7 @@ Public Class AutomacaoCESNAIdentifid
         strRetorno2 = EnviarComando(DsComando)
 
         For i As Integer = 1 To 5
-            If strRetorno2 <> "(0)" Then
+            If strRetorno2 <> "(0)" AndAlso strRetorno2.Length > 0 Then
                 If (strRetorno2.Substring(0, 1) = "(") And (strRetorno2.Substring(Len(strRetorno2) - 1, 1) = ")") Then
                     ConverterStringCorrecaoStatusComandoDeVisualizacaoEmObjeto(strRetorno2, ResultadoAtualizarStatusBico)
                     Exit For
@@ -1410,8 +1417,10 @@ Public Class AutomacaoCESNAIdentifid
 
         Next
 
-        ' Stored whatever its length, so the next call reports changes against this reply.
-        Me.DsUltimoStatus = strRetorno
+        ' Stored when at least 48 characters long, so the next call reports changes against this reply.
+        If strRetorno.Length >= 48 Then
+            Me.DsUltimoStatus = strRetorno
+        End If
         Return ResultadoAtualizarStatusBico
 
     End Function
@@ -1437,7 +1446,7 @@ Public Class AutomacaoCESNAIdentifid
         Dim ResultadoBooleanVO As New Comum.ResultadoBooleanVO
 
         For i As Integer = 1 To 3
-            If Len(ResultadoAutomacao) = 5 And ResultadoAutomacao.Substring(0, 1) = "(" And ResultadoAutomacao.Substring(4, 1) = ")" Then
+            If Len(ResultadoAutomacao) = 5 AndAlso ResultadoAutomacao.Substring(0, 1) = "(" AndAlso ResultadoAutomacao.Substring(4, 1) = ")" Then
                 ResultadoBooleanVO.IcResultado = True
                 Exit For
 
@@ -1511,7 +1520,7 @@ Public Class AutomacaoCESNAIdentifid
 
         ' "(M?t)", "(M?b)", "(M?m)" and "(M?r)" are the error replies to the "&M" commands.
         ' Any other five-character reply in brackets counts as success.
-        If Len(ResultadoAutomacao) = 5 And ResultadoAutomacao.Substring(0, 1) = "(" And ResultadoAutomacao.Substring(4, 1) = ")" Then
+        If Len(ResultadoAutomacao) = 5 AndAlso ResultadoAutomacao.Substring(0, 1) = "(" AndAlso ResultadoAutomacao.Substring(4, 1) = ")" Then
             If ResultadoAutomacao = "(M?t)" Then
                 ResultadoBooleanVO.IcResultado = False
                 ResultadoBooleanVO.DsResultadoErro = " Timeout da bomba"
@@ -1535,7 +1544,7 @@ Public Class AutomacaoCESNAIdentifid
             End If
 
         Else
-            ResultadoBooleanVO.IcResultado = True
+            ResultadoBooleanVO.IcResultado = False
             ResultadoBooleanVO.DsResultadoErro = "Não foi possivel bloquear o bico a messagem de retorno é :" & ResultadoAutomacao.ToString
 
         End If
@@ -1999,7 +2008,7 @@ Public Class AutomacaoCESNAIdentifid
             noRetornoBO.DsResultadoErro = "Erro na leitura do encerrante 'Não Houve Resposta'"
             Return noRetornoBO
 
-        ElseIf Len(ResultadoAutomacao) <> 16 Or ResultadoAutomacao.Substring(0, 1) <> "(" Or ResultadoAutomacao.Substring(15, 1) <> ")" Then
+        ElseIf Len(ResultadoAutomacao) <> 16 OrElse ResultadoAutomacao.Substring(0, 1) <> "(" OrElse ResultadoAutomacao.Substring(15, 1) <> ")" Then
             noRetornoBO.NoResultado = -1
             noRetornoBO.DsResultadoErro = "Erro na leitura do encerrante"
             Return noRetornoBO
@@ -2092,7 +2101,7 @@ Public Class AutomacaoCESNAIdentifid
             noRetornoBO.DsResultadoErro = "Erro na leitura do preço 'Não Houve Resposta'"
             Return noRetornoBO
 
-        ElseIf Len(ResultadoAutomacao) <> 16 Or ResultadoAutomacao.Substring(0, 1) <> "(" Or ResultadoAutomacao.Substring(15, 1) <> ")" Then
+        ElseIf Len(ResultadoAutomacao) <> 16 OrElse ResultadoAutomacao.Substring(0, 1) <> "(" OrElse ResultadoAutomacao.Substring(15, 1) <> ")" Then
             noRetornoBO.NoResultado = -1
             noRetornoBO.DsResultadoErro = "Erro na leitura do preço do bico"
             Return noRetornoBO

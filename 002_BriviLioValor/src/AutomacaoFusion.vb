@@ -323,9 +323,9 @@ Public Class AutomacaoFusion
         Fusion.PumpClearPreset(Bico.NoBomba)
         Threading.Thread.Sleep(100)
 
-        ' The preset is a money amount. VlAbastecimento.ToString follows the current culture, and
-        ' no dot normalization is applied, unlike SetPrice.
-        Sts = Fusion.PumpPreset(Int(Bico.NoBomba), "MONEY".ToString(), VlAbastecimento.ToString, Int(Bico.NoMangueira), Int(Bico.CdCaixa))
+        ' The preset is a money amount. VlAbastecimento is formatted with the invariant culture, so
+        ' a dot is always the decimal separator, as with SetPrice.
+        Sts = Fusion.PumpPreset(Int(Bico.NoBomba), "MONEY".ToString(), VlAbastecimento.ToString(Globalization.CultureInfo.InvariantCulture), Int(Bico.NoMangueira), Int(Bico.CdCaixa))
 
         If Sts = 1 Then
             RetornoBooleano.IcResultado = True

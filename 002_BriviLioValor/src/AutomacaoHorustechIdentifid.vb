@@ -149,13 +149,16 @@ Public Class AutomacaoHorustechIdentifid
     Private Function DesconectarSocket() As Boolean
 
         With clientSocket
-            ' GetStream throws InvalidOperationException when the client is not connected. This
-            ' client is not replaced here, so only the IOException path in EnviarComandoSocket
-            ' creates a new one.
-            .GetStream().Close()
+            ' GetStream throws InvalidOperationException when the client is not connected. A
+            ' closed TcpClient cannot connect again, so a new one replaces it.
+            If .Connected Then
+                .GetStream().Close()
+            End If
             .Close()
 
         End With
+
+        Me.clientSocket = New TcpClient
 
         Return True
 
@@ -714,7 +717,7 @@ Public Class AutomacaoHorustechIdentifid
 
             icDataValida = False
             If IsNumeric(strDaAutomacao.Substring(43, 2) & strDaAutomacao.Substring(45, 2) & strDaAutomacao.Substring(47, 2)) Then
-                If Long.Parse(strDaAutomacao.Substring(49, 2) & strDaAutomacao.Substring(51, 2) & strDaAutomacao.Substring(53, 2)) > 0 Then
+                If Long.Parse(strDaAutomacao.Substring(43, 2) & strDaAutomacao.Substring(45, 2) & strDaAutomacao.Substring(47, 2)) > 0 Then
                     icDataValida = True
                 End If
             End If
@@ -765,7 +768,7 @@ Public Class AutomacaoHorustechIdentifid
         str = Right(strDaAutomacao, Len(strDaAutomacao) - 8)
         str = Left(str, Len(str) - 2)
         strUltimo = Right(Me.DsUltimoStatus, Len(Me.DsUltimoStatus) - 8)
-        strUltimo = Right(Me.DsUltimoStatus, Len(Me.DsUltimoStatus) - 2)
+        strUltimo = Left(strUltimo, Len(strUltimo) - 2)
 
         For i = 0 To str.Length - 1
 
@@ -857,6 +860,7 @@ Public Class AutomacaoHorustechIdentifid
 
                 obj.DeEnderecoLogicoBico = Hex(codigo + 64).ToString().PadLeft(2, "0")
                 obj.DeStatus = "B"
+                ResultadoAtualizarStatusBico.Add(obj)
 
 
             ElseIf codigo >= 196 And codigo <= 227 Then
@@ -866,12 +870,13 @@ Public Class AutomacaoHorustechIdentifid
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo - 28).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo - 128).ToString().PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
                 obj.DeEnderecoLogicoBico = Hex(codigo - 64).ToString().PadLeft(2, "0")
                 obj.DeStatus = "B"
+                ResultadoAtualizarStatusBico.Add(obj)
 
 
             End If
@@ -937,7 +942,7 @@ Public Class AutomacaoHorustechIdentifid
         ' The ":" placeholder is replaced by the weekday, numbered 1 to 7 from Sunday and padded
         ' to two digits, giving yyMMdd, then the weekday, then the time. The ":" is the culture's
         ' time separator, so the Replace relies on the current culture using ":".
-        DsCommand &= Format(Now, "yyMMdd:hhmmss").Replace(":", Weekday(Now).ToString.PadLeft(2, "0"))
+        DsCommand &= Format(Now, "yyMMdd:HHmmss").Replace(":", Weekday(Now).ToString.PadLeft(2, "0"))
 
         'calcula o check no Comando (coloca na variável o valor Hexadecimal)
         Dim NoPosicaoInicial As Byte = 1
@@ -1162,17 +1167,17 @@ Public Class AutomacaoHorustechIdentifid
         ' polling window) throws ArgumentOutOfRangeException instead of producing the error
         ' result.
         If DsRetorno.Length = 12 And DsRetorno.Substring(0, 2) = ">!" Then
-            If DsRetorno.Substring(0, 10) = "1" Then
+            If DsRetorno.Substring(8, 1) = "1" Then
                 'códigos de status de execução
                 Resultado.IcResultado = False
                 Resultado.DsResultadoErro = "O Bico retornou o códigos de Status de execução"
-            ElseIf DsRetorno.Substring(0, 11) = "1" Then
+            ElseIf DsRetorno.Substring(9, 1) = "1" Then
                 'código do erro
 
                 Resultado.IcResultado = False
                 Resultado.DsResultadoErro = "O Bico retornou código do erro"
             Else
-                BResultado = True
+                Resultado.IcResultado = True
             End If
         Else
             'A automação esta retornando uma string que não fo possível identificar
@@ -1211,11 +1216,11 @@ Public Class AutomacaoHorustechIdentifid
         Dim i As Integer = 1
 
         If DsRetorno.Length = 12 AndAlso DsRetorno.Substring(0, 2) = ">!" Then
-            If DsRetorno.Substring(0, 10) = "1" Then
+            If DsRetorno.Substring(8, 1) = "1" Then
                 'códigos de status de execução
                 Resultado.IcResultado = False
                 Resultado.DsResultadoErro = "O Bico retornou o códigos de Status de execução"
-            ElseIf DsRetorno.Substring(0, 11) = "1" Then
+            ElseIf DsRetorno.Substring(9, 1) = "1" Then
                 'código do erro
 
                 Resultado.IcResultado = False
@@ -1262,17 +1267,17 @@ Public Class AutomacaoHorustechIdentifid
         Dim i As Integer = 1
 
         If DsRetorno.Length = 12 And DsRetorno.Substring(0, 2) = ">!" Then
-            If DsRetorno.Substring(0, 10) = "1" Then
+            If DsRetorno.Substring(8, 1) = "1" Then
                 'códigos de status de execução
                 Resultado.IcResultado = False
                 Resultado.DsResultadoErro = "O Bico retornou o códigos de Status de execução"
-            ElseIf DsRetorno.Substring(0, 11) = "1" Then
+            ElseIf DsRetorno.Substring(9, 1) = "1" Then
                 'código do erro
 
                 Resultado.IcResultado = False
                 Resultado.DsResultadoErro = "O Bico retornou código do erro"
             Else
-                BResultado = True
+                Resultado.IcResultado = True
             End If
         Else
             'A automação esta retornando uma string que não foi possível identificar
@@ -1305,17 +1310,17 @@ Public Class AutomacaoHorustechIdentifid
         Dim i As Integer = 1
 
         If DsRetorno.Length = 12 And DsRetorno.Substring(0, 2) = ">!" Then
-            If DsRetorno.Substring(0, 10) = "1" Then
+            If DsRetorno.Substring(8, 1) = "1" Then
                 'códigos de status de execução
                 Resultado.IcResultado = False
                 Resultado.DsResultadoErro = "O Bico retornou o códigos de Status de execução"
-            ElseIf DsRetorno.Substring(0, 11) = "1" Then
+            ElseIf DsRetorno.Substring(9, 1) = "1" Then
                 'código do erro
 
                 Resultado.IcResultado = False
                 Resultado.DsResultadoErro = "O Bico retornou código do erro"
             Else
-                BResultado = True
+                Resultado.IcResultado = True
             End If
         Else
             'A automação esta retornando uma string que não fo possível identificar
@@ -1355,17 +1360,17 @@ Public Class AutomacaoHorustechIdentifid
         Dim i As Integer = 1
 
         If DsRetorno.Length = 12 And DsRetorno.Substring(0, 2) = ">!" Then
-            If DsRetorno.Substring(0, 10) = "1" Then
+            If DsRetorno.Substring(8, 1) = "1" Then
                 'códigos de status de execução
                 Resultado.IcResultado = False
                 Resultado.DsResultadoErro = "O Bico retornou o códigos de Status de execução"
-            ElseIf DsRetorno.Substring(0, 11) = "1" Then
+            ElseIf DsRetorno.Substring(9, 1) = "1" Then
                 'código do erro
 
                 Resultado.IcResultado = False
                 Resultado.DsResultadoErro = "O Bico retornou código do erro"
             Else
-                BResultado = True
+                Resultado.IcResultado = True
             End If
         Else
             'A automação esta retornando uma string que não fo possível identificar
@@ -1407,17 +1412,17 @@ Public Class AutomacaoHorustechIdentifid
         Dim i As Integer = 1
 
         If DsRetorno.Length = 12 And DsRetorno.Substring(0, 2) = ">!" Then
-            If DsRetorno.Substring(0, 10) = "1" Then
+            If DsRetorno.Substring(8, 1) = "1" Then
                 'códigos de status de execução
                 Resultado.IcResultado = False
                 Resultado.DsResultadoErro = "O Bico retornou o códigos de Status de execução"
-            ElseIf DsRetorno.Substring(0, 11) = "1" Then
+            ElseIf DsRetorno.Substring(9, 1) = "1" Then
                 'código do erro
 
                 Resultado.IcResultado = False
                 Resultado.DsResultadoErro = "O Bico retornou código do erro"
             Else
-                BResultado = True
+                Resultado.IcResultado = True
             End If
         Else
             'A automação esta retornando uma string que não foi possível identificar
@@ -1456,17 +1461,17 @@ Public Class AutomacaoHorustechIdentifid
         Dim i As Integer = 1
 
         If DsRetorno.Length = 12 And DsRetorno.Substring(0, 2) = ">!" Then
-            If DsRetorno.Substring(0, 10) = "1" Then
+            If DsRetorno.Substring(8, 1) = "1" Then
                 'códigos de status de execução
                 Resultado.IcResultado = False
                 Resultado.DsResultadoErro = "O Bico retornou o códigos de Status de execução"
-            ElseIf DsRetorno.Substring(0, 11) = "1" Then
+            ElseIf DsRetorno.Substring(9, 1) = "1" Then
                 'código do erro
 
                 Resultado.IcResultado = False
                 Resultado.DsResultadoErro = "O Bico retornou código do erro"
             Else
-                BResultado = True
+                Resultado.IcResultado = True
             End If
         Else
             'A automação esta retornando uma string que não foi possível identificar
@@ -1584,17 +1589,17 @@ Public Class AutomacaoHorustechIdentifid
         DsComando &= "0E"
         DsComando &= CartaoRFId.NoPosicaoRegistro.ToString().PadLeft(6, "0")
         DsComando &= CartaoRFId.DsIdentificadorCartao
-        DsComando &= CalcularCheck(DsComando, 0, 37)
+        DsComando &= CalcularCheck(DsComando, 1, 29)
 
         DsRetorno = EnviarComando(DsComando)
 
         For i = 1 To 3
             NoTamanhoDaString = Len(DsRetorno)
-            If NoTamanhoDaString = 12 And DsRetorno.Substring(0, 1) = ">!" Then
-                If DsRetorno.Substring(0, 10) = "1" Then
+            If NoTamanhoDaString = 12 AndAlso DsRetorno.Substring(0, 2) = ">!" Then
+                If DsRetorno.Substring(8, 1) = "1" Then
                     'códigos de status de execução
                     BResultado = False
-                ElseIf DsRetorno.Substring(0, 11) = "1" Then
+                ElseIf DsRetorno.Substring(9, 1) = "1" Then
                     'código do erro
                     BResultado = False
                 Else
@@ -1826,7 +1831,7 @@ Public Class AutomacaoHorustechIdentifid
 
         Dim Resultado As New BriviLio.Valor.Comum.ResultadoIntegerVO
 
-        If DsRetorno.Length = 22 OrElse DsRetorno.Length = 62 OrElse DsRetorno.Substring(0, 2) = ">!" Then
+        If (DsRetorno.Length = 22 OrElse DsRetorno.Length = 62) AndAlso DsRetorno.Substring(0, 2) = ">!" Then
 
 
             Resultado.NoResultado = CInt(DsRetorno.Substring(9, 6))
@@ -1936,6 +1941,7 @@ Public Class AutomacaoHorustechIdentifid
                         ' It is read only after the parentheses, the length of 16 and the check
                         ' over positions 1 to 12 have all been verified.
                         vlPreco = CDec(DsRetorno.Substring(9, 4)) / 1000
+                        Resultado.NoResultado = vlPreco
 
                     End If
 
@@ -1979,7 +1985,7 @@ Public Class AutomacaoHorustechIdentifid
                 Me.AutomacaoBombaBO._incrementarContadorNaAutomacao()
                 System.Threading.Thread.Sleep(1000)
 
-                DsRetorno = EnviarComando(DsComando)
+                DsRetorno = EnviarComando(DsComando & CalcularCheck(DsComando, 1, 7))
 
                 If DsRetorno <> ">!006B0800FFFFFFFFFFFFFFFFFFFFFFFFFF333FFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFB2" Then
                     Exit Do

@@ -126,14 +126,15 @@ Public Class AutomacaoHorustechTWC
 
     End Function
     ''' <summary>
-    ''' GetStream throws when the client is not connected. After Close this TcpClient is
-    ''' disposed, and only the IOException path in EnviarComandoSocket replaces it.
+    ''' GetStream throws when the client is not connected. After Close the disposed TcpClient
+    ''' is replaced with a fresh one, so the next ConectarSocket connects again.
     ''' </summary>
     Private Function DesconectarSocket() As Boolean
         With clientSocket
             .GetStream.Close()
             .Close()
         End With
+        clientSocket = New TcpClient
         Return True
     End Function
     ''' <summary>
@@ -621,7 +622,8 @@ Public Class AutomacaoHorustechTWC
                     End If
                 End If
             Else
-                DsErro = " 0; A automação não retornou nenhuma resposta para a mudança do preço " + VlPreco.ToString()
+                retorno.IcResultado = False
+                retorno.DsResultadoErro = " 0; A automação não retornou nenhuma resposta para a mudança do preço " + VlPreco.ToString()
                 Exit For
             End If
             Thread.Sleep(1000)
@@ -645,8 +647,10 @@ Public Class AutomacaoHorustechTWC
         DsRetorno = EnviarComando(DsComando)
 
 
-        ' The reply must have at least 48 characters, or Substring throws before any check is
-        ' made.
+        ' The reply must have at least 48 characters before the comparison below.
+        If DsRetorno.Length < 48 Then
+            Throw New FalhaComunicacaoAutomacaoException("A automação retornou uma resposta de status incompleta: " & DsRetorno)
+        End If
         If DsUltimoStatus.Substring(0, 48) = DsRetorno.Substring(0, 48) Then
             Return Nothing
         Else
@@ -654,7 +658,7 @@ Public Class AutomacaoHorustechTWC
             For NoCont As Integer = 1 To 5
                 ' A valid status reply is exactly 51 characters, with "(" at index 0 and ")"
                 ' at index 50.
-                If DsRetorno.Length = 51 And DsRetorno.Substring(0, 1) = "(" And DsRetorno.Substring(50, 1) = ")" Then
+                If DsRetorno.Length = 51 AndAlso DsRetorno.Substring(0, 1) = "(" AndAlso DsRetorno.Substring(50, 1) = ")" Then
                     ConverterStringStatusEmObjeto(DsRetorno, ResultadoAtualizarStatusBico)
                     Exit For
                 Else
@@ -675,9 +679,11 @@ Public Class AutomacaoHorustechTWC
                     Thread.Sleep(100)
                 End If
             Next
-            ' The snapshot is stored only after both commands, so the next comparison is
-            ' against this full reply, parentheses included.
-            Me.DsUltimoStatus = DsRetorno
+            ' The snapshot is stored only after both commands and only for a well-formed
+            ' reply, so the next comparison is against this full reply, parentheses included.
+            If DsRetorno.Length = 51 AndAlso DsRetorno.Substring(0, 1) = "(" AndAlso DsRetorno.Substring(50, 1) = ")" Then
+                Me.DsUltimoStatus = DsRetorno
+            End If
             Return ResultadoAtualizarStatusBico
         End If
     End Function
@@ -766,7 +772,7 @@ Public Class AutomacaoHorustechTWC
                 BloquearBico.IcResultado = True
             End If
         Else
-            BloquearBico.IcResultado = True
+            BloquearBico.IcResultado = False
             BloquearBico.DsResultadoErro = "Não foi possivel bloquear o bico a messagem de retorno é :" & DsRetorno.ToString
         End If
 
@@ -1321,7 +1327,7 @@ Public Class AutomacaoHorustechTWC
 
         If DsRetorno = String.Empty Then
             Throw New FalhaComunicacaoAutomacaoException("Não houver resposta ao pedido de abastecimento")
-        ElseIf DsRetorno.Substring(12, 36) = "FFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFF00" Then
+        ElseIf DsRetorno.Length >= 48 AndAlso DsRetorno.Substring(12, 36) = "FFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFF00" Then
             Throw New ExceptionAutomacao("Foi pedido o abastecimento especifico a automação retornou a : " + DsRetorno)
         ElseIf DsRetorno = "(AFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFF013A)" Then
             While (DsRetorno = "(AFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFF013A)")

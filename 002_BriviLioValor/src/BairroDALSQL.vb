@@ -292,7 +292,7 @@ Friend Class BairroDALSQL
         Dim StrSQL As New StringBuilder()
 
         StrSQL.AppendLine("UPDATE CheckSumTabela")
-        StrSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM Bairro")
+        StrSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM Bairro)")
         StrSQL.AppendLine("WHERE  Nm_Tabela = 'Bairro'")
 
         Return StrSQL.ToString
@@ -306,7 +306,7 @@ Friend Class BairroDALSQL
         StrSQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         StrSQL.AppendLine("                             FROM   CheckSumTabela")
         StrSQL.AppendLine("                            WHERE  Nm_Tabela = 'Bairro') As Qt_DiferencaCheckSum")
-        StrSQL.AppendLine("FROMBairro")
+        StrSQL.AppendLine("FROM   Bairro")
 
         Return StrSQL.ToString
 

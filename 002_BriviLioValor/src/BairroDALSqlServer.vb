@@ -341,6 +341,7 @@ Public Class BairroDALSqlServer
         
             Dim sql As String = BairroDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
             Dim cmd As New SqlCommand(sql, DirectCast(BDados.Conexao, SqlConnection))
+            cmd.Parameters.Add("@Cd_Bairro", SqlDbType.Int, 10, "Cd_Bairro")
 
             Dim validou As Boolean
 

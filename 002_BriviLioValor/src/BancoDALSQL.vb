@@ -221,8 +221,8 @@ Friend Class BancoDALSQL
         Dim StrSQL As New StringBuilder()
 
         StrSQL.AppendLine("Update Banco")
-        StrSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-        StrSQL.AppendLine("      ,Nm_Banco")
+        StrSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+        StrSQL.AppendLine("      ,Nm_Banco)")
         StrSQL.AppendLine("WHERE  Cd_Banco = @Cd_Banco")
 
         Return StrSQL.ToString
@@ -234,7 +234,7 @@ Friend Class BancoDALSQL
         Dim StrSQL As New StringBuilder()
 
         StrSQL.AppendLine("UPDATE CheckSumTabela")
-        StrSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM Banco")
+        StrSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM Banco)")
         StrSQL.AppendLine("WHERE  Nm_Tabela = 'Banco'")
 
         Return StrSQL.ToString
@@ -248,7 +248,7 @@ Friend Class BancoDALSQL
         StrSQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         StrSQL.AppendLine("                             FROM   CheckSumTabela")
         StrSQL.AppendLine("                            WHERE  Nm_Tabela = 'Banco') As Qt_DiferencaCheckSum")
-        StrSQL.AppendLine("FROMBanco")
+        StrSQL.AppendLine("FROM   Banco")
 
         Return StrSQL.ToString
 
@@ -258,8 +258,9 @@ Friend Class BancoDALSQL
 
         Dim StrSQL As New StringBuilder()
 
-        StrSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-        StrSQL.AppendLine("      ,Nm_Banco")
+        StrSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+        StrSQL.AppendLine("      ,Nm_Banco)")
+        StrSQL.AppendLine("FROM   Banco")
         StrSQL.AppendLine("WHERE  Cd_Banco = @Cd_Banco")
 
         Return StrSQL.ToString

@@ -255,6 +255,10 @@ Friend Class BandeiraCartaoContratoEDIDALSQL
     Friend Shared Function _consultarSQLUpdate() As String
         Dim _sql As New StringBuilder
         _sql.AppendLine("Update BandeiraCartaoContratoEDI")
+        _sql.AppendLine("SET    Cd_AdministradoraCartaoEDI = @Cd_AdministradoraCartaoEDI")
+        _sql.AppendLine("       ,Cd_BandeiraCartao = @Cd_BandeiraCartao")
+        _sql.AppendLine("       ,Cd_BandeiraCartaoEDI = @Cd_BandeiraCartaoEDI")
+        _sql.AppendLine("       ,Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         _sql.AppendLine("WHERE  Cd_AdministradoraCartaoEDI = @Cd_AdministradoraCartaoEDI")
         _sql.AppendLine("       And Cd_BandeiraCartao = @Cd_BandeiraCartao")
         _sql.AppendLine("       And Cd_BandeiraCartaoEDI = @Cd_BandeiraCartaoEDI")

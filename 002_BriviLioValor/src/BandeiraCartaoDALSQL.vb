@@ -356,6 +356,7 @@ Friend Class BandeiraCartaoDALSQL
         lcStrBuilder.AppendLine("Update BandeiraCartao")
         lcStrBuilder.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_AdministradoraCartao")
         lcStrBuilder.AppendLine("      ,Cd_ConPag")
+        lcStrBuilder.AppendLine("      ,Cd_PessoaUsuaria")
         lcStrBuilder.AppendLine("      ,Ic_Sincronizado")
         lcStrBuilder.AppendLine("      ,Nm_BandeiraCartao")
         lcStrBuilder.AppendLine("      ,No_TipoBandeiraCartao")
@@ -373,7 +374,7 @@ Friend Class BandeiraCartaoDALSQL
         Dim lcStrBuilder As New StringBuilder
 
         lcStrBuilder.AppendLine("UPDATE CheckSumTabela")
-        lcStrBuilder.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM BandeiraCartao")
+        lcStrBuilder.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM BandeiraCartao)")
         lcStrBuilder.AppendLine("WHERE  Nm_Tabela = 'BandeiraCartao'")
 
         Return lcStrBuilder.ToString
@@ -385,7 +386,7 @@ Friend Class BandeiraCartaoDALSQL
         lcStrBuilder.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         lcStrBuilder.AppendLine("                             FROM   CheckSumTabela")
         lcStrBuilder.AppendLine("                             WHERE  Nm_Tabela = 'BandeiraCartao') As Qt_DiferencaCheckSum")
-        lcStrBuilder.AppendLine("FROMBandeiraCartao")
+        lcStrBuilder.AppendLine("FROM   BandeiraCartao")
 
         Return lcStrBuilder.ToString
     End Function

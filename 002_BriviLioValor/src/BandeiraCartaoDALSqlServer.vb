@@ -467,6 +467,7 @@ Public Class BandeiraCartaoDALSqlServer : Implements IBandeiraCartaoDAL
         Dim sql As String
         sql = BandeiraCartaoDALSQL._selectValidarCheckSumDeRegistroPAFSQL
         Dim cmd As New SqlCommand(sql, CType(BDados.Conexao, SqlConnection))
+        cmd.Parameters.Add("@Cd_BandeiraCartao", SqlDbType.Int, 10, "Cd_BandeiraCartao")
 
         With BandeiraCartaoBO
             If .CdBandeiraCartao <> 0 Then

@@ -164,7 +164,7 @@ Public Class BandeiraCartaoEDIBO
                 If (_reader("No_CheckSum") IsNot System.DBNull.Value) Then
                     NoCheckSum = CInt(_reader("No_CheckSum"))
                 Else
-                    NoCheckSum = CInt((String.Empty))
+                    NoCheckSum = 0
                 End If
 
             End If

@@ -1589,7 +1589,7 @@ Public Class BicoBO
     Public Function ProdutoBO(Optional IcRefresh As Boolean = False) As ProdutoBO
         Try
             BDados.AbrirConexao()
-            Return _ProdutoBO
+            Return _obterProdutoBO(IcRefresh)
         Catch ex As Exception
             Throw ex
         Finally
@@ -1825,14 +1825,14 @@ Public Class BicoBO
 
     ''' <summary>
     ''' Inside this method, CdPessoaUsuaria, CdBico and NoSequenciaDeEncerrante name the arguments.
-    ''' A zero CdPessoaUsuaria or CdBico throws before the DAL is called.
+    ''' A zero CdPessoaUsuaria, CdBico or NoSequenciaDeEncerrante throws before the DAL is called.
     ''' </summary>
     Public Sub VerificarBicosComQuebraContinuidadeEncerrantes(ByRef BDados As BancoDeDados,
                                                               ByRef CdPessoaUsuaria As Integer,
                                                               ByRef CdBico As Integer,
                                                               ByRef NoSequenciaDeEncerrante As Integer)
 
-        If CdPessoaUsuaria = 0 Or CdBico = 0 Or Me._noSequenciaDeEncerrante = 0 Then
+        If CdPessoaUsuaria = 0 Or CdBico = 0 Or NoSequenciaDeEncerrante = 0 Then
             Throw New Exception(
                 "Erro ao verificar bicos com discontinuidade de encerrante, CdPessoaUsuaria, Cdbico ou NoSequencialDeEncerrante esta com 0")
         End If
@@ -1855,7 +1855,7 @@ Public Class BicoBO
                                                                            ByRef NoSequenciaDeEncerrante As Integer) _
         As Integer
 
-        If CdPessoaUsuaria = 0 Or CdBico = 0 Or Me._noSequenciaDeEncerrante = 0 Then
+        If CdPessoaUsuaria = 0 Or CdBico = 0 Or NoSequenciaDeEncerrante = 0 Then
             Throw New Exception(
                 "Erro ao verificar bicos com discontinuidade de encerrante, CdPessoaUsuaria, Cdbico ou NoSequencialDeEncerrante esta com 0")
         End If

@@ -1324,9 +1324,10 @@ Friend Class BicoDALSQL
         SQL.AppendLine("FROM     #BicosComVenda")
         SQL.AppendLine("ORDER BY #BicosComVenda.Cd_Bico")
         SQL.AppendLine("")
-        ' There is no WHERE here, so this removes the rows of every user, not only
-        ' @CdPessoaUsuaria. Only this user's rows are then reinserted.
+        ' This removes only the rows of @CdPessoaUsuaria. Only this user's rows are then
+        ' reinserted.
         SQL.AppendLine("Delete BicosComQuebraContinuidadeEncerrantes")
+        SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @CdPessoaUsuaria")
         SQL.AppendLine("")
         ' There is no column list, so values fill the table's columns by position: user, nozzle,
         ' sequence, initial, final, sales, No_Atualizacao, No_BDFezAtualizacao. Any change to the
@@ -1575,7 +1576,7 @@ Friend Class BicoDALSQL
         SQL.AppendLine("UNION ALL")
         SQL.AppendLine("")
         SQL.AppendLine("-- Venda por produto")
-        SQL.AppendLine("SELECT   RTrim(Substring(Nm_Produto,1,26)) + Replicate(' ',26 - Len(RTrim(Substring(Nm_Produto,1,24)))) + ")
+        SQL.AppendLine("SELECT   RTrim(Substring(Nm_Produto,1,26)) + Replicate(' ',26 - Len(RTrim(Substring(Nm_Produto,1,26)))) + ")
         SQL.AppendLine("         ' V ' + FORMAT(Convert(Numeric(15,3),Sum(Qt_Venda)),'000000000000000.000') As Ds_Linha,")
         SQL.AppendLine("         2 As No_Relatorio")
         SQL.AppendLine("FROM     #Encerrante")
@@ -1728,8 +1729,8 @@ Friend Class BicoDALSQL
         SQL.AppendLine("FROM     #BicosComVenda")
         SQL.AppendLine("ORDER BY #BicosComVenda.Cd_Bico")
         SQL.AppendLine("")
-        ' The LEFT JOIN yields one row per nozzle and meter sequence in the period, so a nozzle
-        ' that changed sequence appears more than once. #VendaPorBico holds only this user's
+        ' The LEFT JOIN takes the distinct nozzles of #VendaPorBico, so a nozzle that changed
+        ' sequence in the period still appears once. #VendaPorBico holds only this user's
         ' nozzles, so joining on Cd_Bico alone matches the right rows.
         SQL.AppendLine("SELECT   Bico.*,")
         ' Returns 1 when any sequence of the nozzle differs by more than 1 litre.
@@ -1750,7 +1751,7 @@ Friend Class BicoDALSQL
         SQL.AppendLine("                 FROM   #VendaPorBico")
         SQL.AppendLine("                 WHERE  #VendaPorBico.Cd_Bico = Bico.Cd_Bico),0) As Qt_Diferenca")
         SQL.AppendLine("FROM     Bico")
-        SQL.AppendLine("         LEFT JOIN #VendaPorBico ON #VendaPorBico.Cd_Bico = Bico.Cd_Bico")
+        SQL.AppendLine("         LEFT JOIN (SELECT DISTINCT Cd_Bico FROM #VendaPorBico) As VendaPorBico ON VendaPorBico.Cd_Bico = Bico.Cd_Bico")
         SQL.AppendLine("WHERE    Bico.Cd_PessoaUsuaria = @CdPessoaUsuaria")
 
         Return SQL.ToString

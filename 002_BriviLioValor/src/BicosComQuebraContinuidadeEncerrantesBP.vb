@@ -476,7 +476,9 @@ Public Class BicosComQuebraContinuidadeEncerrantesBP
         Catch e As Exception
             Throw e
         Finally
-            dtbResultados.Close()
+            If dtbResultados IsNot Nothing Then
+                dtbResultados.Close()
+            End If
             BDados.FecharConexao()
         End Try
         Return lstBicosComQuebraContinuidadeEncerrantesBO

@@ -968,6 +968,7 @@ Public Class BoletoBO
     Friend Function _gerar(BoletoBO As BoletoBO, ArquivoStream As Stream,
                            QtTotalBoletoAFazer As Integer) As Boolean
         Dim icTudoCertou As Boolean = False
+        If QtBoletoFeito = 0 Then Boletos = New BoletoNet.Boletos
         Select Case BoletoBO.CdBanco
             Case 341
                 _geraBoletoItau(BoletoBO, ArquivoStream, QtTotalBoletoAFazer)
@@ -1507,7 +1508,9 @@ Public Class BoletoBO
         Dim DsMensagemValidacao As String = ""
         ' The CNAB400 remittance receives the agreement number as stored, hyphen included.
         ' Validation runs with the same arguments before generation.
-        arquivoRemessa.ValidarArquivoRemessa(Me.DsNumeroConvenio, banco, cedente, boletos, 1, DsMensagemValidacao)
+        If Not arquivoRemessa.ValidarArquivoRemessa(Me.DsNumeroConvenio, banco, cedente, boletos, 1, DsMensagemValidacao) Then
+            Throw New Exception(DsMensagemValidacao)
+        End If
         arquivoRemessa.GerarArquivoRemessa(Me.DsNumeroConvenio, banco, cedente, boletos, ArquivoStream, 1)
     End Sub
 #End Region

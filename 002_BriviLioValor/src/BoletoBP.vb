@@ -710,6 +710,16 @@ Public Class BoletoBP
                     Else
                         .TxDeMultaAposVencimento = 0.00
                     End If
+                    If (Not dr("Dv_Agencia") Is System.DBNull.Value) Then
+                        .NoDigitoAgencia = CType(dr("Dv_Agencia"), Integer)
+                    Else
+                        .NoDigitoAgencia = 0
+                    End If
+                    If (Not dr("Dv_Conta") Is System.DBNull.Value) Then
+                        .NoDigitoConta = CType(dr("Dv_Conta"), Integer)
+                    Else
+                        .NoDigitoConta = 0
+                    End If
                     If (Not dr("No_CheckSum") Is System.DBNull.Value) Then
                         .NoCheckSum = CType(dr("No_CheckSum"), Integer)
                     Else
@@ -1272,7 +1282,7 @@ Public Class BoletoBP
 
                     .VlPagamentos = Math.Round((VlPago + VlTarifaCobrada) - (VlJuros + VlMulta), 3)
                     .VlSaldo = Math.Round(.VlDebito - .VlPagamentos, 3)
-                    If .VlSaldo = 0 Then
+                    If .VlSaldo <= 0 Then
                         .NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.Liquidado
                     ElseIf .VlSaldo < .VlDebito Then
                         .NoSituacaoPagamento = Comum.Enumerador.SituacaoPagamento.PagoParcialmente

@@ -219,6 +219,7 @@ Public Class BrindeConcedidoBO
         Set(value As Boolean)
             If _icImprimirUmaUnidadePorRelatorio = value Then Exit Property
             _icImprimirUmaUnidadePorRelatorio = value
+            _icFoiAtualizado = True
         End Set
 
     End Property

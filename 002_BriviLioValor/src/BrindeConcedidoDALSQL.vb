@@ -150,6 +150,7 @@ Friend Class BrindeConcedidoDALSQL
         sql.AppendLine("       INNER JOIN Produto On Produto.Cd_PessoaUsuaria = BrindeConcedido.Cd_PessoaUsuaria ")
         sql.AppendLine("       And Produto.Cd_Produto = BrindeConcedido.Cd_Produto")
         sql.AppendLine("       LEFT JOIN NotaSaida On NotaSaida.Cd_PessoaUsuaria = BrindeConcedido.Cd_PessoaUsuaria")
+        sql.AppendLine("                           And NotaSaida.Cd_TipoNF = BrindeConcedido.Cd_TipoNF")
         sql.AppendLine("                           And NotaSaida.No_Nota = BrindeConcedido.No_Nota")
 
         If CdBrindeConcedido <> 0 Then
@@ -287,6 +288,7 @@ Friend Class BrindeConcedidoDALSQL
         sql.AppendLine("       INNER JOIN Produto On Produto.Cd_PessoaUsuaria = BrindeConcedido.Cd_PessoaUsuaria ")
         sql.AppendLine("       And Produto.Cd_Produto = BrindeConcedido.Cd_Produto")
         sql.AppendLine("       LEFT JOIN NotaSaida On NotaSaida.Cd_PessoaUsuaria = BrindeConcedido.Cd_PessoaUsuaria")
+        sql.AppendLine("                           And NotaSaida.Cd_TipoNF = BrindeConcedido.Cd_TipoNF")
         sql.AppendLine("                           And NotaSaida.No_Nota = BrindeConcedido.No_Nota")
 
         If CdBrindeConcedido <> 0 Then

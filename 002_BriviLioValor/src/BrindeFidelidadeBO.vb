@@ -64,7 +64,9 @@ Public Class BrindeFidelidadeBO
             Return _ImBrinde
         End Get
         Set(ByVal value As Byte())
+            If _ImBrinde Is value Then Exit Property
             _ImBrinde = value
+            _icFoiAtualizado = True
         End Set
     End Property
     Public Property NmBrinde As String
@@ -336,7 +338,7 @@ Public Class BrindeFidelidadeBO
 
             ' The stored row is reloaded and compared field by field. If nothing differs, no
             ' update is sent, but the code is still returned.
-            If Not _registroFoiAlterado() Then Exit Function
+            If Not _registroFoiAlterado() Then Return Me.CdBrindeFidelidade
             dal._alterar(BDados, Me)
 
         Catch ex As System.Exception

@@ -841,7 +841,7 @@ Public Class CEPBP
                     .CdEp = CdEp
 
                     For i = 1 To _LogradouroTemp.Count - 1
-                        .NmLogradouro += " " & _LogradouroTemp(i)
+                        .NmLogradouro += If(i = 1, "", " ") & _LogradouroTemp(i)
                     Next
 
                     .CdCidade = _CidadeBO.CdCidade

@@ -215,7 +215,9 @@ Public Class CEPDALSqlServer
             End With
         End If
         Try
-            vleRes = comando.ExecuteScalar
+            Dim vleObj As Object = comando.ExecuteScalar
+            If IsDBNull(vleObj) Then Return True
+            vleRes = vleObj
             If vleRes <> String.Empty Then Return True
             Return False
         Catch ex As Data.SqlClient.SqlException

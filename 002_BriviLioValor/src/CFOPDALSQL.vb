@@ -188,11 +188,11 @@ Friend Class CFOPDALSQL
         Dim SQL As New StringBuilder
 
         SQL.AppendLine("Update CFOP")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_Cfop")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_Cfop")
         SQL.AppendLine("      ,Ic_GeraCreditoIcms")
         SQL.AppendLine("      ,Ic_GeraCreditoPisCofins")
         SQL.AppendLine("      ,Ic_Sincronizado")
-        SQL.AppendLine("      ,No_NaturezaPisCofins")
+        SQL.AppendLine("      ,No_NaturezaPisCofins)")
         SQL.AppendLine("WHERE  Cd_Cfop = @Cd_Cfop")
 
         Return SQL.ToString
@@ -232,11 +232,12 @@ Friend Class CFOPDALSQL
 
         Dim SQL As New StringBuilder
 
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_Cfop")
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_Cfop")
         SQL.AppendLine("      ,Ic_GeraCreditoIcms")
         SQL.AppendLine("      ,Ic_GeraCreditoPisCofins")
         SQL.AppendLine("      ,Ic_Sincronizado")
-        SQL.AppendLine("      ,No_NaturezaPisCofins")
+        SQL.AppendLine("      ,No_NaturezaPisCofins)")
+        SQL.AppendLine("FROM   CFOP")
         SQL.AppendLine("WHERE  Cd_Cfop = @Cd_Cfop")
 
         Return SQL.ToString

@@ -267,7 +267,7 @@ Public Class CTRCBP
 
     ''' <summary>
     ''' This version never opens or closes BDados, so the caller owns the connection. That lets it
-    ''' run on a connection already enlisted in the caller's transaction. It passes 0 as NoDespesa
+    ''' run on a connection already enlisted in the caller's transaction. It passes NoDespesa on
     ''' to the data layer.
     ''' </summary>
     Friend Function _consultar(Optional CdFornecedor As Integer = 0, Optional CdFornecedorNF As Integer = 0, Optional NmFornecedor As String = "", Optional NmFornecedorNF As String = "", Optional CdPessoaUsuaria As Integer = 0, Optional CdTipoCtrc As Integer = 0, Optional DsChaveCte As String = "", Optional DtEmissaoCtrcInicial As Date = Nothing, Optional DtEmissaoCtrcFinal As Date = Nothing, Optional DtEmissaoNFInicial As Date = Nothing, Optional DtEmissaoNFFinal As Date = Nothing, Optional NoCtrc As Integer = 0, Optional NoNf As Integer = 0, Optional NoDespesa As Integer = 0) As List(Of CTRCBO)
@@ -280,7 +280,7 @@ Public Class CTRCBP
                 Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
-            oDr = oDAL._consultar(BDados, CdFornecedor, CdFornecedorNF, NmFornecedor, NmFornecedorNF, CdPessoaUsuaria, CdTipoCtrc, DsChaveCte, DtEmissaoCtrcInicial, DtEmissaoCtrcFinal, DtEmissaoNFInicial, DtEmissaoNFFinal, NoCtrc, NoNf, 0)
+            oDr = oDAL._consultar(BDados, CdFornecedor, CdFornecedorNF, NmFornecedor, NmFornecedorNF, CdPessoaUsuaria, CdTipoCtrc, DsChaveCte, DtEmissaoCtrcInicial, DtEmissaoCtrcFinal, DtEmissaoNFInicial, DtEmissaoNFFinal, NoCtrc, NoNf, NoDespesa)
             While oDr.Read()
                 Dim oCTRCBO As New CTRCBO(BDados)
                 With oCTRCBO
@@ -745,7 +745,7 @@ Public Class CTRCBP
         ' Contexto.CdPessoaUsuaria, not by the CTRC's CdPessoaUsuaria.
         If CtrcBO.NoDespesa > 0 Then
             oDespesa = DirectCast(_DespesaBP(), DespesaBP).Obter(Contexto.CdPessoaUsuaria, CtrcBO.NoDespesa)
-            oItemDespesa = DirectCast(_DespesaBP(), DespesaBP).ObterItemDespesa(Contexto.CdPessoaUsuaria, oDespesa.CdSeqDespesa, 1)
+            If Not oDespesa Is Nothing Then oItemDespesa = DirectCast(_DespesaBP(), DespesaBP).ObterItemDespesa(Contexto.CdPessoaUsuaria, oDespesa.CdSeqDespesa, 1)
         End If
 
         Try
@@ -843,7 +843,8 @@ Public Class CTRCBP
         ' The expense and its item are read before the scope through a separate DespesaBP. These
         ' reads are not part of the transaction below.
         Dim oDespesa As DespesaBO = DirectCast(_DespesaBP(), DespesaBP).Obter(Contexto.CdPessoaUsuaria, CtrcBO.NoDespesa)
-        Dim oItemDespesa As ItemDespesaBO = DirectCast(_DespesaBP(), DespesaBP).ObterItemDespesa(Contexto.CdPessoaUsuaria, oDespesa.CdSeqDespesa, 1)
+        Dim oItemDespesa As ItemDespesaBO = Nothing
+        If Not oDespesa Is Nothing Then oItemDespesa = DirectCast(_DespesaBP(), DespesaBP).ObterItemDespesa(Contexto.CdPessoaUsuaria, oDespesa.CdSeqDespesa, 1)
         Try
             Using ts As New TransactionScope(TransactionScopeOption.RequiresNew)
                 BDados.AbrirConexao()
@@ -856,8 +857,10 @@ Public Class CTRCBP
                 End With
                 ' The item is removed before the expense it belongs to. The CTRC itself is deleted
                 ' last.
-                oItemDespesa._excluir()
-                oDespesa._excluir()
+                If Not oDespesa Is Nothing Then
+                    oItemDespesa._excluir()
+                    oDespesa._excluir()
+                End If
                 CtrcBO._excluir()
                 ts.Complete()
             End Using

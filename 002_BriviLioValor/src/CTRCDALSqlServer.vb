@@ -56,7 +56,7 @@ Function _consultar(ByRef BDados As BancoDeDados,Optional CdFornecedor As Intege
        End With
    End If
    ' A key made only of spaces counts as absent. A key that is bound is sent untrimmed.
-   If DsChaveCte.Trim <> "" Then
+   If DsChaveCte IsNot Nothing AndAlso DsChaveCte.Trim <> "" Then
    	With comando
            .Parameters.Add("@DsChaveCte",SqlDbType.VarChar)
            .Parameters("@DsChaveCte").Value =  DsChaveCte
@@ -624,6 +624,10 @@ End Function
 Function _validarCheckSumDeRegistroPAF(ByRef BDados As BancoDeDados,ByRef  CTRCBO As CTRCBO) As Boolean Implements ICTRCDAL._validarCheckSumDeRegistroPAF
    Dim strSQL As String = CTRCDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
    Dim comando As New SqlClient.SqlCommand(strSQL, BDados.Conexao)
+   comando.Parameters.Add("@Cd_Fornecedor",SqlDbType.Int,10,"Cd_Fornecedor")
+   comando.Parameters.Add("@Cd_PessoaUsuaria",SqlDbType.Int,10,"Cd_PessoaUsuaria")
+   comando.Parameters.Add("@Cd_TipoCtrc",SqlDbType.Int,10,"Cd_TipoCtrc")
+   comando.Parameters.Add("@No_Ctrc",SqlDbType.Int,10,"No_Ctrc")
    Dim retorno As Boolean 
    With CTRCBO
    	If .CdFornecedor <> 0 Then

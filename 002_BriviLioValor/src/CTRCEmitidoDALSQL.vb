@@ -444,7 +444,7 @@ Friend Class CTRCEmitidoDALSQL
         SQL.AppendLine("      ,Vl_Icms")
         SQL.AppendLine("      ,Vl_Isenta")
         SQL.AppendLine("      ,Vl_Nf")
-        SQL.AppendLine("      ,Vl_Outras")
+        SQL.AppendLine("      ,Vl_Outras)")
         SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         SQL.AppendLine("       And Cd_TipoCtrc = @Cd_TipoCtrc")
         SQL.AppendLine("       And No_CTRCEmitido = @No_CTRCEmitido")
@@ -460,7 +460,7 @@ Friend Class CTRCEmitidoDALSQL
         ' The table checksum is the row count of CTRCEmitido, kept in the CheckSumTabela row whose
         ' Nm_Tabela is 'CTRCEmitido'.
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM CTRCEmitido")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM CTRCEmitido)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'CTRCEmitido'")
 
         Return SQL.ToString
@@ -477,7 +477,7 @@ Friend Class CTRCEmitidoDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'CTRCEmitido') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMCTRCEmitido")
+        SQL.AppendLine("FROM   CTRCEmitido")
 
         Return SQL.ToString
 
@@ -506,7 +506,8 @@ Friend Class CTRCEmitidoDALSQL
         SQL.AppendLine("      ,Vl_Icms")
         SQL.AppendLine("      ,Vl_Isenta")
         SQL.AppendLine("      ,Vl_Nf")
-        SQL.AppendLine("      ,Vl_Outras")
+        SQL.AppendLine("      ,Vl_Outras)")
+        SQL.AppendLine("FROM   CTRCEmitido")
         SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         SQL.AppendLine("       And Cd_TipoCtrc = @Cd_TipoCtrc")
         SQL.AppendLine("       And No_CTRCEmitido = @No_CTRCEmitido")

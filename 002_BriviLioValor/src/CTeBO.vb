@@ -1379,6 +1379,19 @@ End Sub
 		Return dal._consultarIdentificador(Me.BDados, CdPessoaUsuaria, CdTipoCTe)
 	End Function
 
+	Private Sub _descartarObjetosDeOutraConexao()
+		If Me._idConexaoCarregada <> Contexto.IdConexao Then
+			Me._PessoaEmitenteBO = Nothing
+			Me._PessoaRemetenteBO = Nothing
+			Me._PessoaExpedidorBO = Nothing
+			Me._PessoaRecebedorBO = Nothing
+			Me._PessoaDestinatarioBO = Nothing
+			Me._CidadeInicioBO = Nothing
+			Me._CidadeFimBO = Nothing
+			Me._idConexaoCarregada = Contexto.IdConexao
+		End If
+	End Sub
+
 	''' <summary>
 	''' The public wrappers open the connection around the lookup and close it even when the lookup
 	''' throws.
@@ -1473,9 +1486,9 @@ End Sub
 	''' failed query clears the cache so the next call starts from scratch.
 	''' </summary>
 	Friend Function _obterPessoaEmitente(Optional ByVal IcRefresh As Boolean = False) As PessoaBO
-		If Me._PessoaEmitenteBO Is Nothing Or Me._idConexaoCarregada <> Contexto.IdConexao Then
+		Me._descartarObjetosDeOutraConexao()
+		If Me._PessoaEmitenteBO Is Nothing Then
 			Me._PessoaEmitenteBO = New PessoaBO(Me.BDados)
-			Me._idConexaoCarregada = Contexto.IdConexao
 		End If
 		If Me.CdPessoaEmitente = Nothing Then
 			Dim CdCampoObrigatorio As String = String.Empty
@@ -1504,9 +1517,9 @@ End Sub
 	''' Same caching and refresh rules as _obterPessoaEmitente.
 	''' </summary>
 	Friend Function _obterPessoaRemetente(Optional ByVal IcRefresh As Boolean = False) As PessoaBO
-		If Me._PessoaRemetenteBO Is Nothing Or Me._idConexaoCarregada <> Contexto.IdConexao Then
+		Me._descartarObjetosDeOutraConexao()
+		If Me._PessoaRemetenteBO Is Nothing Then
 			Me._PessoaRemetenteBO = New PessoaBO(Me.BDados)
-			Me._idConexaoCarregada = Contexto.IdConexao
 		End If
 		If Me.CdPessoaRemetente = Nothing Then
 			Dim CdCampoObrigatorio As String = String.Empty
@@ -1535,9 +1548,9 @@ End Sub
 	''' Same caching and refresh rules as _obterPessoaEmitente.
 	''' </summary>
 	Friend Function _obterPessoaExpedidor(Optional ByVal IcRefresh As Boolean = False) As PessoaBO
-		If Me._PessoaExpedidorBO Is Nothing Or Me._idConexaoCarregada <> Contexto.IdConexao Then
+		Me._descartarObjetosDeOutraConexao()
+		If Me._PessoaExpedidorBO Is Nothing Then
 			Me._PessoaExpedidorBO = New PessoaBO(Me.BDados)
-			Me._idConexaoCarregada = Contexto.IdConexao
 		End If
 		If Me.CdPessoaExpedidor = Nothing Then
 			Dim CdCampoObrigatorio As String = String.Empty
@@ -1566,9 +1579,9 @@ End Sub
 	''' Same caching and refresh rules as _obterPessoaEmitente.
 	''' </summary>
 	Friend Function _obterPessoaRecebedor(Optional ByVal IcRefresh As Boolean = False) As PessoaBO
-		If Me._PessoaRecebedorBO Is Nothing Or Me._idConexaoCarregada <> Contexto.IdConexao Then
+		Me._descartarObjetosDeOutraConexao()
+		If Me._PessoaRecebedorBO Is Nothing Then
 			Me._PessoaRecebedorBO = New PessoaBO(Me.BDados)
-			Me._idConexaoCarregada = Contexto.IdConexao
 		End If
 		If Me.CdPessoaRecebedor = Nothing Then
 			Dim CdCampoObrigatorio As String = String.Empty
@@ -1597,9 +1610,9 @@ End Sub
 	''' Same caching and refresh rules as _obterPessoaEmitente.
 	''' </summary>
 	Friend Function _obterPessoaDestinatario(Optional ByVal IcRefresh As Boolean = False) As PessoaBO
-		If Me._PessoaDestinatarioBO Is Nothing Or Me._idConexaoCarregada <> Contexto.IdConexao Then
+		Me._descartarObjetosDeOutraConexao()
+		If Me._PessoaDestinatarioBO Is Nothing Then
 			Me._PessoaDestinatarioBO = New PessoaBO(Me.BDados)
-			Me._idConexaoCarregada = Contexto.IdConexao
 		End If
 		If Me.CdPessoaDestinatario = Nothing Then
 			Dim CdCampoObrigatorio As String = String.Empty
@@ -1628,9 +1641,9 @@ End Sub
 	''' Same caching rules as the person lookups, keyed on CdCidade.
 	''' </summary>
 	Friend Function _obterCidadeInicio(Optional ByVal IcRefresh As Boolean = False) As CidadeBO
-		If Me._CidadeInicioBO Is Nothing Or Me._idConexaoCarregada <> Contexto.IdConexao Then
+		Me._descartarObjetosDeOutraConexao()
+		If Me._CidadeInicioBO Is Nothing Then
 			Me._CidadeInicioBO = New CidadeBO(Me.BDados)
-			Me._idConexaoCarregada = Contexto.IdConexao
 		End If
 		' This also throws when CdPessoaUsuaria is 0, even if the city code is set.
 		If Me.CdCidadeInicio = Nothing Or Me.CdPessoaUsuaria = Nothing Then
@@ -1660,9 +1673,9 @@ End Sub
 	''' Same caching rules as _obterCidadeInicio, but only CdCidadeFim is required.
 	''' </summary>
 	Friend Function _obterCidadeFim(Optional ByVal IcRefresh As Boolean = False) As CidadeBO
-		If Me._CidadeFimBO Is Nothing Or Me._idConexaoCarregada <> Contexto.IdConexao Then
+		Me._descartarObjetosDeOutraConexao()
+		If Me._CidadeFimBO Is Nothing Then
 			Me._CidadeFimBO = New CidadeBO(Me.BDados)
-			Me._idConexaoCarregada = Contexto.IdConexao
 		End If
 		If Me.CdCidadeFim = Nothing Then
 			Dim CdCampoObrigatorio As String = String.Empty
@@ -2190,7 +2203,7 @@ End Sub
       .TipoMedida = Me.NoTipoMedida
       .PesoCarga = Me.QtPesoCarga
       .UnidadeMedida = Me.NoUnidadeMedida
-      .TipoMedida2 = Me.NoTipoMedida
+      .TipoMedida2 = Me.NoTipoMedida1
       .QuantidadeCarga = Me.QtCarga
       .DataPrevisaoEntrega = Me.DtPrevistaEntrega
       If Me.DsClienteRetira <> String.Empty Then
@@ -2222,14 +2235,14 @@ End Sub
       End If
       .UFEmitente = Pessoa._cidadeBO.DsSiglaUF
       If Pessoa.CdTelefone <> Nothing Then
-        ' CdTelefone must have at least 13 characters, or Substring throws. From the first 13
-        ' characters, "(", ")", "." and "-" are removed. Fewer than 9 remaining characters means
-        ' no phone is sent. Spaces count in that length test and are removed only from the value
-        ' sent. Example: "(11)3456-7890" gives "1134567890", 10 characters, which is sent.
-        If Pessoa.CdTelefone.Substring(0, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Trim.Length < 9 Then
+        ' At most the first 13 characters of CdTelefone are used. From them, "(", ")", "." and "-"
+        ' are removed. Fewer than 9 remaining characters means no phone is sent. Spaces count in
+        ' that length test and are removed only from the value sent. Example: "(11)3456-7890" gives
+        ' "1134567890", 10 characters, which is sent.
+        If Left(Pessoa.CdTelefone, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Trim.Length < 9 Then
           .FoneEmitente = Nothing
         Else
-          .FoneEmitente = Pessoa.CdTelefone.Substring(0, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Replace(" ", "")
+          .FoneEmitente = Left(Pessoa.CdTelefone, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Replace(" ", "")
         End If
       End If
       End If
@@ -2249,17 +2262,17 @@ End Sub
       .CodigoMunicipioRemetente = PessoaRemetente._cidadeBO.CdCidadeIBGE
       .DescricaoMunicioRemetente = PessoaRemetente._cidadeBO.NmCidade
       .DescricaoMunicioRemetente = PessoaRemetente.NmCidade
-      .LogradouroNumeroRecebedor = PessoaRemetente.NoImovel
+      .LogradouroNumeroRemetente = PessoaRemetente.NoImovel
       If PessoaRemetente.CdEp IsNot Nothing Then
         .CEPRemetente = ValidarCampo.RetirarMarcadores(PessoaRemetente.CdEp)
       End If
       .UFRemetente = PessoaRemetente._cidadeBO.DsSiglaUF
       If PessoaRemetente.CdTelefone <> Nothing Then
         ' Same 13-character phone rule as for the issuer.
-        If PessoaRemetente.CdTelefone.Substring(0, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Trim.Length < 9 Then
+        If Left(PessoaRemetente.CdTelefone, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Trim.Length < 9 Then
           .FoneRemetente = Nothing
         Else
-          .FoneRemetente = PessoaRemetente.CdTelefone.Substring(0, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Replace(" ", "")
+          .FoneRemetente = Left(PessoaRemetente.CdTelefone, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Replace(" ", "")
         End If
       End If
       End If
@@ -2284,10 +2297,10 @@ End Sub
       .UFExpedidor = PessoaExpedidor.DsSiglaUF
       If PessoaExpedidor.CdTelefone <> Nothing Then
         ' Same 13-character phone rule as for the issuer.
-        If PessoaExpedidor.CdTelefone.Substring(0, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Trim.Length < 9 Then
+        If Left(PessoaExpedidor.CdTelefone, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Trim.Length < 9 Then
           .FoneExpedidor = Nothing
         Else
-          .FoneExpedidor = PessoaExpedidor.CdTelefone.Substring(0, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Replace(" ", "")
+          .FoneExpedidor = Left(PessoaExpedidor.CdTelefone, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Replace(" ", "")
         End If
       End If
       End If
@@ -2312,10 +2325,10 @@ End Sub
       .UFRecebedor = PessoaRecebedor.DsSiglaUF
       If PessoaRecebedor.CdTelefone <> Nothing Then
         ' Same 13-character phone rule as for the issuer.
-        If PessoaRecebedor.CdTelefone.Substring(0, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Trim.Length < 9 Then
+        If Left(PessoaRecebedor.CdTelefone, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Trim.Length < 9 Then
           .FoneRecebedor = Nothing
         Else
-          .FoneRecebedor = PessoaRecebedor.CdTelefone.Substring(0, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Replace(" ", "")
+          .FoneRecebedor = Left(PessoaRecebedor.CdTelefone, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Replace(" ", "")
         End If
       End If
       End If
@@ -2339,10 +2352,10 @@ End Sub
       .UFDestinatario = PessoaDestinatario.DsSiglaUF
       If PessoaDestinatario.CdTelefone <> Nothing Then
         ' Same 13-character phone rule as for the issuer.
-        If PessoaDestinatario.CdTelefone.Substring(0, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Trim.Length < 9 Then
+        If Left(PessoaDestinatario.CdTelefone, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Trim.Length < 9 Then
           .FoneDestinatario = Nothing
         Else
-          .FoneDestinatario = PessoaDestinatario.CdTelefone.Substring(0, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Replace(" ", "")
+          .FoneDestinatario = Left(PessoaDestinatario.CdTelefone, 13).Replace("(", "").Replace(")", "").Replace(".", "").Replace("-", "").Replace(" ", "")
         End If
       End If
     End If
@@ -2520,7 +2533,7 @@ End Sub
                 proc.SalvarBancoHospedadoBriviLio()
                 proc.SalvarBancoLocal(Me.BDados.Conexao, Me.CdPessoaUsuaria, Me.NoCTe)
 
-                _atualizarAndamentoCTe(Contexto.CdPessoaUsuaria, CdTipoCTe, Me.CdPessoaEmitente, Me.NoCTe, " ", objRetorno.protCTe(0).infProt.chCTe, objRetorno.protCTe(0).infProt.nProt, 1)
+                _atualizarAndamentoCTe(Contexto.CdPessoaUsuaria, CdTipoCTe, Me.CdPessoaEmitente, Me.NoCTe, " ", objProtCTe.infProt.chCTe, objProtCTe.infProt.nProt, 1)
                 Me._consultar()
                 For Each Str As String In files
                   System.IO.File.Delete(Str)
@@ -2534,7 +2547,7 @@ End Sub
               Else
                 ' The situation query returned a protocol other than 100. Its message and status
                 ' are written with status 4, and the send counts as failed.
-                _atualizarAndamentoCTe(Contexto.CdPessoaUsuaria, CdTipoCTe, Me.CdPessoaEmitente, Me.NoCTe, objRetorno.protCTe(0).infProt.xMotivo & " - Status " & objRetorno.protCTe(0).infProt.cStat, objRetorno.protCTe(0).infProt.chCTe, , 4)
+                _atualizarAndamentoCTe(Contexto.CdPessoaUsuaria, CdTipoCTe, Me.CdPessoaEmitente, Me.NoCTe, objProtCTe.infProt.xMotivo & " - Status " & objProtCTe.infProt.cStat, objRetorno.protCTe(0).infProt.chCTe, , 4)
                 Return False
               End If
             Else
@@ -2590,6 +2603,7 @@ End Sub
                   If Convert.ToBase64String(xmlCTeConsulta.Signature.SignedInfo.Reference.DigestValue) = Convert.ToBase64String(objRetorno.protCTe(0).infProt.digVal) Then
                     Exit For
                   End If
+                  xmlCTeConsulta = Nothing
                 Next
                 If IsNothing(xmlCTeConsulta) Then Throw New Exception("NFe não encontrada para o digestvalue do retono da SEFAZ.")
 
@@ -2599,7 +2613,7 @@ End Sub
                 ' The processed document is stored with versao fixed to "3.00".
                 proc.versao = "3.00"
                 proc.SalvarBancoHospedadoBriviLio()
-                proc.SalvarBancoLocal(Me.BDados.Conexao, Me.CdPessoaUsuaria, Me.NocCT)
+                proc.SalvarBancoLocal(Me.BDados.Conexao, Me.CdPessoaUsuaria, Me.NoCTe)
 
                 _atualizarAndamentoCTe(Contexto.CdPessoaUsuaria, CdTipoCTe, Me.CdPessoaEmitente, Me.NoCTe, " ", objRetorno.protCTe(0).infProt.chCTe, objRetorno.protCTe(0).infProt.nProt, 1)
                 Me._consultar()
@@ -2638,7 +2652,7 @@ End Sub
                 proc.protCTe = objRetorno.protCTe(0)
                 proc.versao = "3.00"
                 proc.SalvarBancoHospedadoBriviLio()
-                proc.SalvarBancoLocal(Me.BDados.Conexao, Me.CdPessoaUsuaria, Me.NocCT)
+                proc.SalvarBancoLocal(Me.BDados.Conexao, Me.CdPessoaUsuaria, Me.NoCTe)
 
                 ' Status 1 here carries the key taken from xMotivo, not the one in the protocol.
                 _atualizarAndamentoCTe(Contexto.CdPessoaUsuaria, CdTipoCTe, Me.CdPessoaEmitente, Me.NoCTe, " ", chCTe, objRetorno.protCTe(0).infProt.nProt, 1)
@@ -2854,6 +2868,7 @@ End Sub
     If IcEnviarEmailDoFormulario = True Then
       Try
         GerarEMail.EMail.EnviarEMailPeloGenerico(Constante.SERVIDORSMTP, Constante.PORTA, Constante.SSL, Constante.USUARIO, Constante.SENHA, Constante.EMAILREMETENTE, email, assunto, Anexo, sb.ToString)
+        _enviarEmail = True
       Catch ErroEnviarEmail As Exception
         LogErros.Escrever(My.Application.Log, ErroEnviarEmail, TraceEventType.Error, Contexto.IdClienteBD)
         Throw ErroEnviarEmail
@@ -2861,6 +2876,7 @@ End Sub
     Else
       Try
         GerarEMail.EMail.EnviarEMailPeloGenerico(Constante.SERVIDORSMTP, Constante.PORTA, Constante.SSL, Constante.USUARIO, Constante.SENHA, Constante.EMAILREMETENTE, email, assunto, Anexo, sb.ToString)
+        _enviarEmail = True
       Catch ErroEnviarEmail As Exception
         LogErros.Escrever(My.Application.Log, ErroEnviarEmail, TraceEventType.Error, Contexto.IdClienteBD)
       End Try
@@ -2955,6 +2971,7 @@ End Sub
           End If
 
         Catch ex As Exception
+          Throw ex
         End Try
 
       End If
@@ -2992,6 +3009,7 @@ End Sub
     Dim arquivoLeitura As New StreamReader(DsCaminhoDoArquivo)
     Dim linha As String = String.Empty
     Dim IcVersaoDireferente As Boolean = False
+    Try
     Do
       linha = arquivoLeitura.ReadLine()
       If linha.Substring(0, 2) = "N2" Then
@@ -3003,6 +3021,9 @@ End Sub
         Exit Do
       End If
     Loop
+    Finally
+      arquivoLeitura.Close()
+    End Try
     Return IcVersaoDireferente
   End Function
 #End Region

@@ -1030,7 +1030,7 @@ Public Class CTeBP
            Using __trn As New TransactionScope(TransactionScopeOption.RequiresNew)
 
                Me.BDados.AbrirConexao()
-               Me._excluirServicoCTe(CdPessoaEmitente, CdPessoaUsuaria, NoCTe, CdTipoCTe)
+               Me._excluirServicoCTe(CdPessoaEmitente, CdPessoaUsuaria, CdTipoCTe, NoCTe)
                __trn.Complete()
 
            End Using

@@ -10,9 +10,9 @@ Friend Class CTeDALSQL
     Friend Shared Function _consultarSQLSelectIdentificador() As String
         Dim _SQL As New System.Text.StringBuilder
         ' Local temporary tables are stored in tempdb under a name padded with a generated suffix,
-        ' so the lookup uses LIKE rather than equality. The drop lets the batch run again on a
-        ' connection that already holds #NoCTe.
-        _SQL.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#NoCTe%')")
+        ' so the lookup uses OBJECT_ID, which resolves the name for this connection only. The drop
+        ' lets the batch run again on a connection that already holds #NoCTe.
+        _SQL.AppendLine("If OBJECT_ID('tempdb..#NoCTe') Is Not Null")
         _SQL.AppendLine("DROP TABLE #NoCTe")
         _SQL.AppendLine("")
         _SQL.AppendLine("SELECT IsNull(MAX(No_CTe),0) + 1 As ProximoNo_CTe")
@@ -908,11 +908,10 @@ Friend Class CTeDALSQL
         ' Cancelled, voided and not-yet-sent documents are never offered for billing.
         _SQL.AppendLine("       And CTe.No_StatusCTe IN (1,4)")
 
-        ' Both dates are written into the SQL text through Date's default string conversion, not
-        ' as parameters. Their form therefore follows the current thread culture, and the server
-        ' parses them under its own date settings.
+        ' Both dates are written into the SQL text as yyyyMMdd literals, not as parameters. That
+        ' form does not depend on the thread culture or the server's date settings.
         If DtEmisssaoInicial <> Nothing AndAlso DtEmisssaoFinal <> Nothing Then
-            _SQL.Append("       And CONVERT(Date, CTe.Hr_Emissao) Between '").Append(DtEmisssaoInicial).Append("' And '").Append(DtEmisssaoFinal).AppendLine("'")
+            _SQL.Append("       And CONVERT(Date, CTe.Hr_Emissao) Between '").Append(DtEmisssaoInicial.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)).Append("' And '").Append(DtEmisssaoFinal.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)).AppendLine("'")
         End If
 
         ' Zero or a negative number means "any number". The value is appended as an integer

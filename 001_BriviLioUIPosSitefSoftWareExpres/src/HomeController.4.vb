@@ -157,10 +157,10 @@ Partial Public Class HomeController
             fic.Append("NOME_PORTADOR =").Append(NOME_PORTADOR)
             fic.AppendLine()
             fic.Append("CAMPO_BIN_CARTAO =").Append(CAMPO_BIN_CARTAO)
-            Dim writer As New StreamWriter(NmDiretorio & "\" & COMP_CUPOM_FISCAL & ".txt", True)
-            writer.WriteLine(fic.ToString())
-            writer.Flush()
-            writer.Dispose()
+            Using writer As New StreamWriter(NmDiretorio & "\" & COMP_CUPOM_FISCAL & ".txt", True)
+                writer.WriteLine(fic.ToString())
+                writer.Flush()
+            End Using
         Catch ex As Exception
             Log.LogErros.Escrever(My.Application.Log, ex, System.Diagnostics.TraceEventType.Error, Contexto.IdClienteBD)
         End Try

@@ -20,10 +20,9 @@ Partial Public Class HomeController
         ElseIf ListaProgramaFidelidadeAdministradoraBO.Count > 1 Then
             Throw New Exception("Resgate BeBlue existe mais de um registro na tabela 'ProgramaFidelidadeAdministradora' para o BEBLUE")
         End If
-        ' An empty URL shows a message and returns Nothing instead of throwing, so callers must
+        ' An empty URL returns Nothing instead of throwing, so callers must
         ' handle Nothing.
         If ListaProgramaFidelidadeAdministradoraBO(0).DsUrl = "" Then
-            MsgBox("Resgate BeBlue contato com o suporte, informe que Nao foi configurado URL em 'ProgramaFidelidadeAdministradora'")
             Return Nothing
         End If
         Dim PosSitefVO As PosSitefVO = LogSitefPosBP.ObterTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL)
@@ -121,7 +120,6 @@ Partial Public Class HomeController
             Throw New Exception("Resgate BeBlue existe mais de um registro na tabela 'ProgramaFidelidadeAdministradora' para o BEBLUE")
         End If
         If ListaProgramaFidelidadeAdministradoraBO(0).DsUrl = "" Then
-            MsgBox("Resgate BeBlue contato com o suporte, informe que Nao foi configurado URL em 'ProgramaFidelidadeAdministradora'")
             Return Nothing
         End If
         Dim PosSitefVO As PosSitefVO = LogSitefPosBP.ObterTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL)

@@ -140,7 +140,7 @@ Friend Class CTRCDALSQL
 
         ' A key made only of spaces counts as empty. The column is upper-cased before the Like, so
         ' under a case-sensitive collation the parameter value must also be upper case to match.
-        If DsChaveCte.Trim <> "" Then
+        If DsChaveCte IsNot Nothing AndAlso DsChaveCte.Trim <> "" Then
             If filtro = False Then
                 sql.AppendLine("WHERE    ")
                 filtro = True

@@ -162,6 +162,7 @@ Public Class AutomacaoCBC06
             .Close()
 
         End With
+        clientSocket = New TcpClient
 
         Return True
 

@@ -122,6 +122,16 @@ Public Class BackOfficeTestes
         Assert.Equal("3006250000000025000341", Linhas(1).Substring(120, 22))
         Assert.StartsWith("9", Linhas.Last())
 
+        ' A second batch on the same BP: its remittance holds its own slip only, not the first batch's again.
+        Banco.Executar("INSERT INTO ContaAReceber (Cd_PessoaUsuaria, Cd_ContaAReceber, Cd_Pessoa, Cd_TipoContaAReceber, Cd_CarCob, Cd_Origem, Cd_Funcionario, Vl_Debito, Vl_Saldo, No_SituacaoPagamento, Dt_Emissao, Dt_Lanc, Dt_Vencimento) VALUES (1, 1921, 1920, 191, 1, 1, 1, 120, 120, 1, '2025-06-01', '2025-06-01', '2025-07-10')")
+        Banco.Executar("INSERT INTO Boleto (Cd_PessoaUsuaria, Cd_ContaAReceber, Cd_Banco, Cd_Agencia, Cd_Conta, Cd_CarteiraBoleto, Dt_GeracaoBoleto, Dt_Vencimento, Ds_NossoNumero, Ds_Documento, No_Situacao, No_AndamentoBoleto, Ic_Aceite) VALUES (1, 1921, 341, 1234, 56789, 109, '2025-06-01', '2025-07-10', '00001921', '0000001921', 1, 1, 0)")
+        Dim Remessa2 As String = Path.Combine(Banco.Pasta, "remessa2.rem")
+        Using Arquivo As New FileStream(Remessa2, FileMode.Create)
+            Assert.True(BP.Gerar(BP.Consultar(CdContaAReceber:=1921, CdPessoaUsuaria:=1), Arquivo))
+        End Using
+        Dim Detalhes As String() = File.ReadAllLines(Remessa2).Where(Function(L) L.StartsWith("1")).ToArray()
+        Assert.Equal({"00001921"}, Detalhes.Select(Function(L) L.Substring(62, 8)))
+
         ' Issue 32: the slip paid (written off from the bank's return) is a credit in its account, and a
         ' returned cheque debited in the same account a debit; the account's list shows both. (The slip's
         ' receivable is of a DM type: saving a receivable of another type that debits nothing drops its entry.)
@@ -139,6 +149,22 @@ Public Class BackOfficeTestes
         Dim Lancamentos As List(Of LanCcBancariaBO) = New LanCcBancariaBP(Enumerador.ModuloSistema.VALOR_SISTEMAS_GESTAO_CONTABIL, BancoFixture.Usuario()).ConsultarLancamentoBancarioConciliacao(1, 1901, Nothing, Nothing, "", 0, False)
         Assert.Equal({"CRED. EM CONTA", "DEBITO EM CONTA"}, Lancamentos.Select(Function(L) L.NmTipoLanCcBancaria))
         Assert.Equal({250D, -80D}, Lancamentos.Select(Function(L) CDec(L.VlLancamento)))
+    End Sub
+
+    ''' <summary>
+    ''' Issue 38: an address looked up by a CEP the database does not know yet (CEPBP.ObterEnderecoPeloCEP)
+    ''' is stored with the street name after its type, without the type and without a leading space.
+    ''' </summary>
+    <Fact>
+    Public Sub EnderecoPeloCEPGravaONomeDoLogradouro()
+        Banco.Executar("INSERT INTO TipoLogradouro (Cd_TipoLogradouro, Ds_AbreviadoTipoLogradouro, Nm_TipoLogradouro) VALUES (1930, 'AV', 'AVENIDA')")
+        Dim BP As New CEPBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario())
+
+        BP.ObterEnderecoPeloCEP("01930-000", "SP", "SAO PAULO", "CENTRO", "AVENIDA BRIGADEIRO LUIS ANTONIO")
+
+        Dim Cep As CEPBO = BP.Obter("01930-000")
+        Assert.Equal("BRIGADEIRO LUIS ANTONIO", Cep.NmLogradouro)
+        Assert.Equal(1930, Cep.CdTipoLogradouro)
     End Sub
 
 End Class

@@ -24,7 +24,7 @@ End Class
 ''' here; a class inserts only its own rows, keyed in a range of its own (Abastecimento 1xx,
 ''' Procedimentos 2xx, Caixa 5xx, LogSitefPos 6xx, ContaAReceber 13xx, AutomacaoFusion 14xx, BackOffice
 ''' 19xx, Dispositivos 20xx, TarefaBD 23xx, IntegracaoFirebird 24xx, BPInterno 27xx, CaixaAjustes, MedidorDeTanque,
-''' Financeiro and Listas 30xx, ManifestacaoNFe 31xx, ExtratoEletronicoCartaoEDI 34xx; nozzles, a byte, and codes with a
+''' Financeiro and Listas 30xx, ManifestacaoNFe 31xx, ExtratoEletronicoCartaoEDI 34xx, BicoBP 36xx; nozzles, a byte, and codes with a
 ''' meaning just distinct), sets itself what its job needs otherwise in a shared row (a closing date,
 ''' a flag) and scopes what it reads to its keys.
 ''' </summary>

@@ -54,4 +54,33 @@ Public Class BicoBPTestes
         Assert.Equal("GASOLINA COMUM", Lido.NmProduto)
     End Sub
 
+    ''' <summary>
+    ''' A meter break recorded on company 1's nozzle 36 (its readings before and after the break
+    ''' match yesterday's and today's fuellings) rebuilds company 1's list of nozzles with a
+    ''' continuity break and leaves another company's row (3600) in place; the nozzle, now with two
+    ''' meter sequences in the last days, is listed once among the nozzles with a remainder.
+    ''' </summary>
+    <Fact>
+    Public Sub DescontinuidadeDeEncerranteMantemAsQuebrasDeOutraEmpresa()
+        For Each Comando As String In {
+            "INSERT INTO Bico (Cd_Bico, Cd_PessoaUsuaria, Cd_Produto, De_EnderecoLogicoBico, Ds_Bico, No_Bomba, No_SequenciaDeEncerrante, No_TipoControleResponsabilidade, Ic_Ativo) VALUES (36, 1, 10, '24', '36', 36, 0, 1, 1)",
+            "INSERT INTO Abastecimento (Cd_Abastecimento, Cd_PessoaUsuaria, Cd_Bico, Cd_Produto, Qt_Litros, Vl_Preco, Vl_Total, Tp_OrigemRegistro, No_EncerranteFechamento, No_SequenciaDeEncerrante, Dt_Termino) VALUES (3601, 1, 36, 10, 20, 5, 100, 1, 1000, 0, DATEADD(DAY, -1, GETDATE()))",
+            "INSERT INTO Abastecimento (Cd_Abastecimento, Cd_PessoaUsuaria, Cd_Bico, Cd_Produto, Qt_Litros, Vl_Preco, Vl_Total, Tp_OrigemRegistro, No_EncerranteFechamento, No_SequenciaDeEncerrante, Dt_Termino) VALUES (3602, 1, 36, 10, 10, 5, 50, 1, 60, 0, GETDATE())",
+            "INSERT INTO BicosComQuebraContinuidadeEncerrantes VALUES (3600, 36, 1, 500, 600, 10, 0, 0)"}
+            Banco.Executar(Comando)
+        Next
+        Dim BP As New DescontinuidadeEncerranteBicoBP(Enumerador.ModuloSistema.Abastecimento, BancoFixture.Usuario())
+        Dim Quebra As DescontinuidadeEncerranteBicoBO = BP.Novo()
+        With Quebra
+            .CdPessoaUsuaria = 1 : .CdBico = 36 : .DtDescontinuidadeEncerranteBico = DateTime.Now
+            .NoEncerranteAntesDescontinuidade = 1000D : .NoEncerranteAposDescontinuidade = 50D
+            .DsMotivo = "TROCA DO TOTALIZADOR" : .DsJustificativa = "DEFEITO" : .DsMedidaAdotadaParaCorrecao = "TOTALIZADOR NOVO"
+        End With
+
+        BP.IncluirDescontinuidadeEncerranteBico(Quebra)
+
+        Assert.Single(New BicosComQuebraContinuidadeEncerrantesBP(Enumerador.ModuloSistema.ControleEncerrantes, BancoFixture.Usuario()).VicoComQuebraContinuidadeEncerrantes(3600))
+        Assert.Single(New BicoBP(Enumerador.ModuloSistema.ValorPosSitef, BancoFixture.Usuario()).BicosComRemanescente(1), Function(B) B.CdBico = 36)
+    End Sub
+
 End Class

@@ -47,11 +47,17 @@ Public Class AppFixture
             .Timeout = TimeSpan.FromMinutes(2)}
     End Sub
 
+    Private Shared ReadOnly _portasDadas As New HashSet(Of Integer)
+
+    ''' <summary>A free port, never one already handed out (the system may give a closed one again).</summary>
     Private Shared Function PortaLivre() As Integer
-        Dim Escuta As New TcpListener(IPAddress.Loopback, 0)
-        Escuta.Start()
-        Dim Porta As Integer = CType(Escuta.LocalEndpoint, IPEndPoint).Port
-        Escuta.Stop()
+        Dim Porta As Integer
+        Do
+            Dim Escuta As New TcpListener(IPAddress.Loopback, 0)
+            Escuta.Start()
+            Porta = CType(Escuta.LocalEndpoint, IPEndPoint).Port
+            Escuta.Stop()
+        Loop Until _portasDadas.Add(Porta)
         Return Porta
     End Function
 

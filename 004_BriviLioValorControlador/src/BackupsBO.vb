@@ -322,7 +322,7 @@ Public Class BackupsBO
                 If Not dr("DsSerie") Is DBNull.Value Then DsSerie = CType(dr("DsSerie"), System.String) Else DsSerie = String.Empty
                 If Not dr("NmApelido") Is DBNull.Value Then NmApelido = CType(dr("NmApelido"), System.String) Else NmApelido = String.Empty
                 If Not dr("NoPortaHospedado") Is DBNull.Value Then NoPortaHospedado = CType(dr("NoPortaHospedado"), System.String) Else NoPortaHospedado = String.Empty
-                If Not dr("No_CheckSum") Is DBNull.Value Then NoCheckSum = CType(dr("No_CheckSum"), System.Int32) Else NoCheckSum = CType(String.Empty, System.Int32)
+                If Not dr("No_CheckSum") Is DBNull.Value Then NoCheckSum = CType(dr("No_CheckSum"), System.Int32) Else NoCheckSum = Nothing
             End If
             ' Loading goes through the tracked setters, which set the flag, so it is cleared
             ' afterwards; a freshly loaded object then reports no edits.

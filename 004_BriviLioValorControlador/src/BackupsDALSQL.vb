@@ -205,9 +205,9 @@ Partial Friend Class BackupsDALSQL
         SQL.AppendLine("      ,NoPlanoDeBackup = @NoPlanoDeBackup")
         SQL.AppendLine("       WHERE IdCliente =  @IdCliente And IdDispositivo =@IdDispositivo And NmBD =@NmBD")
 
-        ' The insert test looks only at client and device. A pair that already has a row under
-        ' another NmBD therefore gets neither an update nor an insert.
-        SQL.AppendLine("IF NOT EXISTS (SELECT * FROM Backups WHERE IdCliente =  @IdCliente And IdDispositivo =@IdDispositivo)")
+        ' The insert test uses the same client, device and database name key as the update, so
+        ' another NmBD on the same pair gets its own row.
+        SQL.AppendLine("IF NOT EXISTS (SELECT * FROM Backups WHERE IdCliente =  @IdCliente And IdDispositivo =@IdDispositivo And NmBD =@NmBD)")
         SQL.AppendLine("INSERT INTO Backups")
         SQL.AppendLine("           (IdBackup")
         SQL.AppendLine("           ,DsCaminhoBackupEspelho1")

@@ -129,7 +129,7 @@ Public Class BandeiraEDIBO
             If dr.Read Then
                 If Not dr("IdBandeira") Is DBNull.Value Then IdBandeira = CType(dr("IdBandeira"), System.Int32) Else IdBandeira = Nothing
                 If Not dr("NmBandeira") Is DBNull.Value Then NmBandeira = CType(dr("NmBandeira"), System.String) Else NmBandeira = String.Empty
-                If Not dr("No_CheckSum") Is DBNull.Value Then NoCheckSum = CType(dr("No_CheckSum"), System.Int32) Else NoCheckSum = CType(String.Empty, System.Int32)
+                If Not dr("No_CheckSum") Is DBNull.Value Then NoCheckSum = CType(dr("No_CheckSum"), System.Int32) Else NoCheckSum = 0
             End If
             ' Cleared after loading because the setters above set the flag while filling the
             ' fields.

@@ -156,14 +156,14 @@ Public Class BandeiraEDIBP
 
                 With BandeiraEDIBO
 
-                    If dr("IdBandeira") IsNot DBNull.Value Then
-                        .IdBandeira = dr("IdBandeira")
+                    If dr("id_bandeira") IsNot DBNull.Value Then
+                        .IdBandeira = dr("id_bandeira")
                     Else
                         .IdBandeira = Nothing
                     End If
 
-                    If dr("NmBandeira") IsNot DBNull.Value Then
-                        .NmBandeira = dr("NmBandeira")
+                    If dr("nm_bandeira") IsNot DBNull.Value Then
+                        .NmBandeira = dr("nm_bandeira")
                     Else
                         .NmBandeira = String.Empty
                     End If

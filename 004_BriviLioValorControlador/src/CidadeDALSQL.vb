@@ -5,14 +5,14 @@ Friend Class CidadeDALSQL
 #Region " Métodos Internos "
 
     ''' <summary>
-    ''' Returns one row holding the next IdCidade, which is the current maximum plus one. On an
+    ''' Returns one row holding the next Cd_Cidade, which is the current maximum plus one. On an
     ''' empty table Max gives NULL and IsNull turns it into 0, so the result is 1. With a maximum of
     ''' 41 it returns 42.
     ''' </summary>
     Friend Shared Function _consultarSQLSelectIdentificador() As String
         Dim sSQL As New StringBuilder
 
-        sSQL.AppendLine("Select IsNull(Max(IdCidade),0) + 1 ")
+        sSQL.AppendLine("Select IsNull(Max(Cd_Cidade),0) + 1 ")
         sSQL.AppendLine("From   Cidade")
 
         Return sSQL.ToString
@@ -93,6 +93,9 @@ Friend Class CidadeDALSQL
         sSQL.AppendLine("       Cidade.Cd_CidadeIBGE,")
         sSQL.AppendLine("       Cidade.Cd_EpInicial,")
         sSQL.AppendLine("       Cidade.Cd_EpFinal,")
+        sSQL.AppendLine("       Cidade.Ic_Sincronizado,")
+        sSQL.AppendLine("       Cidade.No_Atualizacao,")
+        sSQL.AppendLine("       Cidade.No_BDFezAtualizacao,")
         sSQL.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
         sSQL.AppendLine("FROM   Cidade With (NoLock)")
 
@@ -104,7 +107,7 @@ Friend Class CidadeDALSQL
             Else
                 sSQL.AppendLine("         And ")
             End If
-            sSQL.AppendLine("Cidade.IdCidade=@IdCidade")
+            sSQL.AppendLine("Cidade.Cd_Cidade=@CdCidade")
         End If
 
         Return sSQL.ToString
@@ -136,7 +139,7 @@ Friend Class CidadeDALSQL
             Else
                 sSQL.AppendLine("         And ")
             End If
-            sSQL.AppendLine("Cidade.IdCidade=@IdCidade")
+            sSQL.AppendLine("Cidade.Cd_Cidade=@CdCidade")
         End If
 
         Return sSQL.ToString

@@ -127,10 +127,11 @@ Public Class ClienteBO
             Return _noInterface
         End Get
         Set(ByVal value As Int32)
-            ' Unlike the other setters, this one never sets _icFoiAtualizado. Changing only the
-            ' interface leaves FoiAtualizado returning False.
+            ' Like the other setters, this one sets _icFoiAtualizado when the value changes, so
+            ' changing only the interface makes FoiAtualizado return True.
             If _noInterface <> value Then
                 _noInterface = value
+                _icFoiAtualizado = True
             End If
         End Set
     End Property
@@ -304,9 +305,9 @@ Public Class ClienteBO
                 If dr("DsInterface") IsNot DBNull.Value Then
                     DsInterface = dr.Item("DsInterface")
                 Else
-                    ' With implicit conversion, a null DsInterface becomes the string "0" rather
-                    ' than String.Empty.
-                    DsInterface = 0
+                    ' A null DsInterface is loaded as String.Empty, like the other text
+                    ' columns.
+                    DsInterface = String.Empty
                 End If
                 If dr("No_CheckSum") IsNot DBNull.Value Then
                     NoCheckSum = dr.Item("No_CheckSum")
@@ -369,6 +370,7 @@ Public Class ClienteBO
             End If
             _validar()
             dal._incluir(BDados, Me)
+            Return IdCliente
         Catch ex As Exception
             Throw ex
         End Try

@@ -1429,6 +1429,7 @@ Public Class ConexaoBP
                     IdConexao = ._incluir()
                 End With
 
+                td.Complete()
                 'final da transação
             End Using
 

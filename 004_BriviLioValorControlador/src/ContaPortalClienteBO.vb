@@ -228,7 +228,7 @@ Public Class ContaPortalClienteBO
                 If rd("No_CheckSum") IsNot DBNull.Value Then
                     Me.NoCheckSum = CType(rd("No_CheckSum"), Int32)
                 Else
-                    Me.NoCheckSum = CType(String.Empty, Int32)
+                    Me.NoCheckSum = Nothing
                 End If
 
             End If

@@ -123,10 +123,10 @@ Public Class Contexto
 				If _UsuarioBO.DsHashSenha.ToUpper <> UsuarioVO.DsSenha.ToUpper Then Throw New LoginException("Usuário ou Senha Inválida")
 				HrDaUltimaConsulta = DateTime.Now
 				IdUsuario = _UsuarioBO.IdUsuario
-				NmUsuario = _UsuarioBO.NmUsuario
+				NmUsuario = UsuarioVO.NmUsuario
 				Return _UsuarioBO
 			Else
-				If _UsuarioBO.IdUsuario <> IdUsuario Then
+				If _UsuarioBO.IdUsuario <> IdUsuario OrElse NmUsuario <> UsuarioVO.NmUsuario OrElse _UsuarioBO.DsHashSenha.ToUpper <> UsuarioVO.DsSenha.ToUpper Then
 					Dim p_UsuarioBO As New UsuarioBO(BDados)
 					If IsNumeric(UsuarioVO.NmUsuario) Then
 						_UsuarioBO = p_UsuarioBO._obter(CInt(UsuarioVO.NmUsuario), "")
@@ -137,7 +137,7 @@ Public Class Contexto
 					If _UsuarioBO.DsHashSenha.ToUpper <> UsuarioVO.DsSenha.ToUpper Then Throw New LoginException("Usuário ou Senha Inválida")
 					HrDaUltimaConsulta = DateTime.Now
 					IdUsuario = _UsuarioBO.IdUsuario
-					NmUsuario = _UsuarioBO.NmUsuario
+					NmUsuario = UsuarioVO.NmUsuario
 					Return _UsuarioBO
 				Else
 					Return _UsuarioBO

@@ -241,7 +241,7 @@ Public Class DispositivoBO
                 If dr("No_CheckSum") IsNot DBNull.Value Then
                     Me.NoCheckSum = CType(dr("No_CheckSum"), Int32)
                 Else
-                    Me.NoCheckSum = CType(String.Empty, Int32)
+                    Me.NoCheckSum = Nothing
                 End If
 
             End If

@@ -150,8 +150,8 @@ Public Class ExtratoEDIDALSqlServer
         Sql.AppendLine("       And IdAdministradoraCartao =@IdAdministradoraCartao")
         Sql.AppendLine(vbCrLf)
 
-        ' This delete runs in the same batch after the update and is not limited to the file being
-        ' updated. It removes every ArquivoEDI row, for any administrator, that has no
+        ' This delete runs in the same batch after the update and is limited to the file being
+        ' updated. It removes this administrator's ArquivoEDI row for the file when it has no
         ' ResumoDeVendaEDI row with the same file, administrator and establishment. So this method
         ' must only be called once the file's summaries are written, or the file row just inserted
         ' is deleted with it.
@@ -162,6 +162,8 @@ Public Class ExtratoEDIDALSqlServer
         Sql.AppendLine(vbTab & vbTab & vbTab & vbTab & vbTab & "where arquivoedi.IdArquivoEDI = ResumoDeVendaEDI.IdArquivoEDI ")
         Sql.AppendLine(vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & "and arquivoedi.IdAdministradoraCartao = ResumoDeVendaEDI.IdAdministradoraCartao ")
         Sql.AppendLine(vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & "and arquivoedi.NoEstabelecimento = ResumoDeVendaEDI.NoEstabelecimento)  ")
+        Sql.AppendLine("        and arquivoedi.IdArquivoEDI = @IdArquivoEDI ")
+        Sql.AppendLine("        and arquivoedi.IdAdministradoraCartao = @IdAdministradoraCartao ")
 
         Return Sql.ToString()
 

@@ -336,9 +336,10 @@ Friend Class ExtratoTEFDALSQL
         sqlComando.AppendLine("     ExtratoTEF.IcDuplicado")
         sqlComando.AppendLine("From ExtratoTEF")
         ' The provider parameter picks the ParametroTEF row, and statement rows are tied to it
-        ' only by a matching DsLoja.
+        ' by a matching DsLoja and the same provider.
         sqlComando.AppendLine("     INNER Join ParametroTEF ON ParametroTEF.IdTefHouse = @IdTefHouse")
         sqlComando.AppendLine("                                And ParametroTEF.DsLoja = ExtratoTEF.DsLoja")
+        sqlComando.AppendLine("                                And ExtratoTEF.IdTefHouse = ParametroTEF.IdTefHouse")
         ' Cliente links the store parameter to the tax ID given in @DsCNPJ.
         sqlComando.AppendLine("     INNER Join Cliente ON Cliente.IdCliente = ParametroTEF.IdCliente")
         sqlComando.AppendLine("WHERE Cliente.CdCnpjOucCpf = @DsCNPJ")

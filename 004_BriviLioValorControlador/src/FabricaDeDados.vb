@@ -80,15 +80,14 @@ Public Class FabricaDeDados
                 _dsConexaoBDBriviLio = "Data Source=203.0.113.38,1500;Initial Catalog=ExtratoEletronico;User ID=<usuario>;Password=<senha>;Connect Timeout=60"
             ElseIf _noTipoBD = TipoBD.BDSQLSERVER Then
 
-                ' This branch decrypts again on every call. Only the PostgreSQL branch reuses a
-                ' non-empty stored value.
+                ' This branch decrypts again on every call, as does the PostgreSQL branch.
                 _dsConexaoBDBriviLio = Cripto.DesCriptografar(Constante.DSCONEXAOBDBYTEONSQLSERVER, Constante.SENHA_CRIPTO)
                 ' The stored text carries a prefix up to the first "=", and everything after it is
                 ' the connection string. Example: "Conexao= Data Source=srv;Initial Catalog=db"
                 ' becomes "Data Source=srv;Initial Catalog=db". With no "=", IndexOf gives -1, the
                 ' start index becomes 0, and the whole text is kept.
                 _dsConexaoBDBriviLio = _dsConexaoBDBriviLio.Substring(_dsConexaoBDBriviLio.IndexOf("=") + 1).Trim()
-            ElseIf _dsConexaoBDBriviLio = String.Empty AndAlso _noTipoBD = TipoBD.BDPOSTGRESQL Then
+            ElseIf _noTipoBD = TipoBD.BDPOSTGRESQL Then
                 _dsConexaoBDBriviLio = Cripto.DesCriptografar(Constante.DSCONEXAOBDBYTEONPOSTGRESQL, Constante.SENHA_CRIPTO)
                 ' Same prefix stripping as the SQL Server branch.
                 _dsConexaoBDBriviLio = _dsConexaoBDBriviLio.Substring(_dsConexaoBDBriviLio.IndexOf("=") + 1).Trim()

@@ -1030,16 +1030,16 @@ Public Class GrupoUsuarioBP
 
         Select Case dsMetodo
             Case "Consultar"
-                acessoLiberado = True
+                acessoLiberado = GrupoUsuarioBO.IcUsuarioConsultar
 
             Case "Incluir"
-                acessoLiberado = True
+                acessoLiberado = GrupoUsuarioBO.IcUsuarioIncluir
 
             Case "Alterar"
-                acessoLiberado = True
+                acessoLiberado = GrupoUsuarioBO.IcUsuarioAlterar
 
             Case "Excluir"
-                acessoLiberado = True
+                acessoLiberado = GrupoUsuarioBO.IcUsuarioExcluir
 
             Case "Imprimir"
                 acessoLiberado = True

@@ -557,7 +557,7 @@ Public Class LogBackupBP
 
 			oLogBackupDAL._atualizarLogBackupNoBancoBrivilio(BDados, IdLogBackup, IdBackup, NoSequenciaBackup, HrBackupNuvem, HrBackupCliente, DsHashMD5, IcFoiConferidoBackupNuvem)
 		Catch ex As Exception
-
+			Throw ex
 		Finally
 			BDados.FecharConexao()
 		End Try

@@ -65,7 +65,7 @@ Public Class LogBackupDALSqlServer
         Dim Caminho As String = Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS
         Dim Arquivo As String = "LogBackup.Config"
 
-        If System.IO.File.Exists(Caminho & Arquivo) Then
+        If System.IO.File.Exists(Caminho & "\" & Arquivo) Then
             Dim LinhasDoArquivo As String
             Dim Linhas As String()
 
@@ -171,9 +171,8 @@ Public Class LogBackupDALSqlServer
 
     Private Sub _apagaArquivoLogBackup()
         Dim CaminimhoCompletoDoArquivoDeLogBackup As String
-        ' Windows file names ignore case, so this is the same file the other methods write as
-        ' LogBackup.Config.
-        CaminimhoCompletoDoArquivoDeLogBackup = Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\LogBackup.config"
+        ' The same file the other methods write, LogBackup.Config.
+        CaminimhoCompletoDoArquivoDeLogBackup = Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS & "\LogBackup.Config"
 
         If My.Computer.FileSystem.FileExists(CaminimhoCompletoDoArquivoDeLogBackup) Then
             My.Computer.FileSystem.DeleteFile(CaminimhoCompletoDoArquivoDeLogBackup)
@@ -564,6 +563,7 @@ Public Class LogBackupDALSqlServer
     Sub _atualizarLogBackupNoBancoBrivilio(ByRef BDados As BancoDeDados, ListLogBackupBO As List(Of LogBackupBO)) Implements ILogBackupDAL._atualizarLogBackupNoBancoBrivilio
         ' Errors are swallowed so a failed resend never stops the caller. The file remains for
         ' the next run.
+        Dim pInseridos As Integer = 0
         Try
             For Each pLogBackupBO In ListLogBackupBO
                 ' The pause runs before each entry, so 10 pending entries add 3 seconds.
@@ -614,13 +614,20 @@ Public Class LogBackupDALSqlServer
                 End With
 
                 cmd.ExecuteNonQuery()
+                pInseridos += 1
             Next
             ' The file is deleted only after every entry is inserted. If one insert fails the
-            ' file stays, so entries already inserted in this pass are sent again on the next
-            ' run.
+            ' file is rewritten with only the entries not yet inserted in this pass.
             _apagaArquivoLogBackup()
         Catch ex As Exception
-            'não faz nada
+            If pInseridos > 0 Then
+                _apagaArquivoLogBackup()
+                For ContPendente As Integer = pInseridos To ListLogBackupBO.Count - 1
+                    With ListLogBackupBO(ContPendente)
+                        _gerarArquivoDeLogBackup(.IdLogBackup, .IdBackup, .NoSequenciaBackup, .HrBackupNuvem, .HrBackupCliente, .DsHashMD5, .IcFoiConferidoBackupNuvem)
+                    End With
+                Next
+            End If
         End Try
     End Sub
 

@@ -223,7 +223,7 @@ Public Class LogErrosBO
                 If drLogErrosa.Item("No_CheckSum") IsNot DBNull.Value Then
                     Me.NoCheckSum = CInt(drLogErrosa.Item("No_CheckSum"))
                 Else
-                    Me.NoCheckSum = CInt(String.Empty)
+                    Me.NoCheckSum = 0
                 End If
             End If
 

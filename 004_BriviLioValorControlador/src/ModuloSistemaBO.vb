@@ -129,7 +129,7 @@ Public Class ModuloSistemaBO
                 If drModuloSistemaa.Item("No_CheckSum") IsNot DBNull.Value Then
                     Me.NoCheckSum = CInt(drModuloSistemaa.Item("No_CheckSum"))
                 Else
-                    Me.NoCheckSum = CInt(String.Empty)
+                    Me.NoCheckSum = 0
                 End If
             End If
 

@@ -112,7 +112,7 @@ Public Class MotivoRejeicaoEDIBO
 
         Try
 
-            dataReader = DAL._consultar(BDados, "", 0)
+            dataReader = DAL._consultar(BDados, "", Me.IdMotivoRejeicao)
 
             ' Only the first row is read. With no row, every field keeps the value it had before
             ' the call. NULL columns load as an empty string or 0.
@@ -173,6 +173,7 @@ Public Class MotivoRejeicaoEDIBO
 
             Call DAL._incluir(BDados, Me)
 
+            Return Me.IdMotivoRejeicao
         Catch ex As Exception
             Throw ex
         End Try

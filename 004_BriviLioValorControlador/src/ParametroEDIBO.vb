@@ -169,7 +169,7 @@ Public Class ParametroEDIBO
 
         Try
 
-            dataReader = DAL._consultar(BDados, 0, 0, 0)
+            dataReader = DAL._consultar(BDados, Me.IdAdministradoraCartao, 0, Me.NoEstabelecimento)
 
             ' Only the first row is read. NoLeiauteImportacaoEDI and the name fields are not
             ' loaded here. NULL columns become "" or 0.

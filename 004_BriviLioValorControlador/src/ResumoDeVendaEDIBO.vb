@@ -220,6 +220,7 @@ Public Class ResumoDeVendaEDIBO
 		Set(value As Boolean)
 			If _IcVendaGeradaPeloRecebimento <> value Then
 				_IcVendaGeradaPeloRecebimento = value
+				_icFoiAtualizado = True
 			End If
 		End Set
 	End Property
@@ -399,6 +400,7 @@ Public Class ResumoDeVendaEDIBO
 		Set(ByVal value As Decimal)
 			If _TxGarantia <> value Then
 				_TxGarantia = value
+				_icFoiAtualizado = True
 			End If
 		End Set
 	End Property

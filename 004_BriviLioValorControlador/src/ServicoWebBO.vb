@@ -258,7 +258,7 @@ Public Class ServicoWebBO
                 If Not resultadoDR("No_CheckSum") Is DBNull.Value Then
                     NoCheckSum = CInt(resultadoDR("No_CheckSum"))
                 Else
-                    NoCheckSum = CInt(String.Empty)
+                    NoCheckSum = 0
                 End If
     
             End If

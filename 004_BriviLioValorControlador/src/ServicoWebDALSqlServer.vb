@@ -21,9 +21,9 @@ Public Class ServicoWebDALSqlServer
         Dim cmd As SqlCommand
         Dim dr As SqlDataReader
 
-        ' The SQL text is built from IdServicoWeb, so the parameter below has to be added
-        ' under the same zero test or the text and the parameters will not match.
-        SQL = ServicoWebDALSQL._consultarSQLSelect(IdServicoWeb, 0)
+        ' The SQL text is built from IdServicoWeb and IdCliente, so the parameters below have
+        ' to be added under the same zero tests or the text and the parameters will not match.
+        SQL = ServicoWebDALSQL._consultarSQLSelect(IdServicoWeb, IdCliente)
         cmd = New SqlCommand(SQL, BDados.Conexao)
 
         ' A parameter is added only for a nonzero value, and only then can the SQL text refer

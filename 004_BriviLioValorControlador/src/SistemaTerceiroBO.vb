@@ -231,7 +231,7 @@ Public Class SistemaTerceiroBO
                 If Not resultadoDR("No_CheckSum") Is DBNull.Value Then
                     NoCheckSum = CInt(resultadoDR("No_CheckSum"))
                 Else
-                    NoCheckSum = CInt(String.Empty)
+                    NoCheckSum = 0
                 End If
     
             End If

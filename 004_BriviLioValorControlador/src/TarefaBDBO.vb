@@ -308,7 +308,7 @@ Public Class TarefaBDBO
                 If Not Rst("No_CheckSum") Is DBNull.Value Then
                     Me.NoCheckSum = Rst("No_CheckSum")
                 Else
-                    Me.NoCheckSum = String.Empty
+                    Me.NoCheckSum = Nothing
                 End If
 
             End If

@@ -6,12 +6,14 @@ Imports System.Text
 Friend Class TarefaBDDALSQL
     Friend Shared Function _colocarClienteParaEmitirNFCeOffLineSQL(ByVal QtMinutoOffLine As Int32) As String
         Dim slSQL As New StringBuilder
-        ' Drops every pending switch task of either kind (1 offline, 2 online). After the insert,
-        ' each BD row is left with only the one pending switch task this batch queues.
+        ' Drops every pending switch task of either kind (1 offline, 2 online) on databases of
+        ' clients with the interface bound to @NoInterface. After the insert, each BD row of that
+        ' interface is left with only the one pending switch task this batch queues.
         slSQL.AppendLine("DELETE")
         slSQL.AppendLine("FROM   TarefaBD")
         slSQL.AppendLine("WHERE  NoTipoTarefa In (1,2)")
         slSQL.AppendLine("       And (IcConcluido = 0)")
+        slSQL.AppendLine("       And IdBD In (SELECT BD.IdBD FROM BD INNER JOIN Cliente ON Cliente.IdCliente = BD.IdCliente WHERE Cliente.NoInterface = @NoInterface)")
         slSQL.AppendLine("")
         ' Purges switch tasks concluded more than 30 days ago. A row with a NULL DtConclusao gives
         ' a NULL DATEDIFF and is not matched by this statement.
@@ -57,6 +59,7 @@ Friend Class TarefaBDDALSQL
         slSQL.AppendLine("FROM   TarefaBD")
         slSQL.AppendLine("WHERE  NoTipoTarefa In (1,2)")
         slSQL.AppendLine("       And (IcConcluido = 0)")
+        slSQL.AppendLine("       And IdBD In (SELECT BD.IdBD FROM BD INNER JOIN Cliente ON Cliente.IdCliente = BD.IdCliente WHERE Cliente.NoInterface = @NoInterface)")
         slSQL.AppendLine("")
         slSQL.AppendLine("DELETE")
         slSQL.AppendLine("FROM   TarefaBD")
@@ -86,6 +89,7 @@ Friend Class TarefaBDDALSQL
         slSQL.AppendLine("SET    IcConcluido = 1")
         slSQL.AppendLine("      ,DtConclusao = GetDate()")
         slSQL.AppendLine("WHERE  IdBD = @IdBD")
+        slSQL.AppendLine("       And (IcConcluido = 0)")
         Return slSQL.ToString
     End Function
     ''' <summary>

@@ -196,7 +196,7 @@ Public Class TarefaBO
                 If Not Rst("No_CheckSum") Is DBNull.Value Then
                     Me.NoCheckSum = Rst("No_CheckSum")
                 Else
-                    Me.NoCheckSum = String.Empty
+                    Me.NoCheckSum = 0
                 End If
             End If
 

@@ -212,6 +212,7 @@ Public Class TipoAjusteEDIBO
             Me._validar()
             
             _TipoAjusteEDIDAL._incluir(Me.BDados, Me)
+            Return Me.IdTipoAjusteEDI
 		Catch ex As Exception
             Throw ex
 		End Try

@@ -184,6 +184,7 @@ Public Class TipoCapturaEDIBO
             Me._validar()
             
             _TipoCapturaEDIDAL._incluir(Me.BDados, Me)
+            Return Me.IdTipoCaptura
 		Catch ex As Exception
             Throw ex
 		End Try

@@ -216,7 +216,7 @@ Public Class TipoCapturaEDIBO
             
             Dim _TipoCapturaEDIDAL As ITipoCapturaEDIDAL = FabricaDeDados.FabricarTipoCapturaEDIDAL()
             
-             _TipoCapturaEDIDAL._excluir(Me.BDados)
+             _TipoCapturaEDIDAL._excluir(Me.BDados, Me.IdTipoCaptura)
             
         Catch ex As Exception
             Throw ex

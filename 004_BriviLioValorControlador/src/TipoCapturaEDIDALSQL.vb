@@ -168,6 +168,7 @@ Friend Class TipoCapturaEDIDALSQL
       SQL.AppendLine("Update TipoCapturaEDI")
       SQL.AppendLine("SET    DsTipoCaptura = @DsTipoCaptura")
       SQL.AppendLine("      ,IdTipoCaptura = @IdTipoCaptura")
+      SQL.AppendLine("WHERE  IdTipoCaptura = @IdTipoCaptura")
 
      Return SQL.ToString
   End Function
@@ -183,6 +184,7 @@ Friend Class TipoCapturaEDIDALSQL
 
       SQL.AppendLine("DELETE ")
       SQL.AppendLine("FROM   TipoCapturaEDI")
+      SQL.AppendLine("WHERE  IdTipoCaptura = @IdTipoCaptura")
 
      Return SQL.ToString
   End Function

@@ -128,13 +128,13 @@ Public Class TipoCapturaEDIDALSqlServer
     End Sub
 
     ''' <summary>
-    ''' No key is bound. The statement from _consultarSQLDelete runs exactly as returned, so
-    ''' whatever rows it matches are deleted.
+    ''' Deletes the row of IdTipoCaptura, bound to the statement from _consultarSQLDelete.
     ''' </summary>
-    Sub _excluir(ByRef BDados As BancoDeDados) Implements ITipoCapturaEDIDAL._excluir
+    Sub _excluir(ByRef BDados As BancoDeDados, ByVal IdTipoCaptura As Integer) Implements ITipoCapturaEDIDAL._excluir
 
         Dim cmdDelete As System.Data.Common.DbCommand
         cmdDelete = _consultarComandoExcluir(BDados.Conexao)
+        cmdDelete.Parameters.Add(New SqlParameter("@IdTipoCaptura", SqlDbType.Int) With {.Value = IdTipoCaptura})
 
         Try
             cmdDelete.ExecuteNonQuery()
@@ -238,7 +238,7 @@ Public Class TipoCapturaEDIDALSqlServer
 
         Dim strDelete As String = TipoCapturaEDIDALSQL._consultarSQLDelete()
 
-        ' Returned with no parameters. The delete text must therefore be complete in itself.
+        ' Returned with no parameters; _excluir binds @IdTipoCaptura.
         Dim cmdDelete As New SqlCommand(strDelete, conexao)
         Return cmdDelete
 

@@ -44,7 +44,7 @@ Try
       If drUsuario("No_CheckSum") IsNot DBNull.Value Then
          Me.NoCheckSum = drUsuario("No_CheckSum")
       Else
-         Me.NoCheckSum = string.Empty
+         Me.NoCheckSum = Nothing
       End If            
    End If
    ' Cleared after loading because the setters above set it while copying the row.

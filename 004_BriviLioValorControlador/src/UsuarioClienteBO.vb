@@ -223,7 +223,7 @@ Friend Sub _consultar()
          If drUsuarioCliente("No_CheckSum") IsNot DBNull.Value Then
             Me.NoCheckSum = drUsuarioCliente("No_CheckSum")
          Else
-            Me.NoCheckSum = string.Empty
+            Me.NoCheckSum = Nothing
          End If            
       End If
       ' Reset after the load because every setter above may have raised it.

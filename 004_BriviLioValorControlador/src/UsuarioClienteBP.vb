@@ -222,8 +222,13 @@ Public Class UsuarioClienteBP
             If Not _acessoPermitido("Incluir") Then
                 Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
-            UsuarioCliente.DefinirBDados(BDados)
-            Return UsuarioCliente._incluir
+            BDados.FecharConexao()
+            Using escopo As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
+                BDados.AbrirConexao()
+                UsuarioCliente.DefinirBDados(BDados)
+                Incluir = UsuarioCliente._incluir
+                escopo.Complete()
+            End Using
         Catch ex As Exception
             Throw ex
         Finally

@@ -32,7 +32,7 @@ Friend Class UsuarioClienteDALSQL
       ' Next identifier: an empty table gives 1, and a highest IdUsuarioCliente of 41 gives 42.
       ' _consultarSQLInsert writes it through @IdUsuarioCliente.
       SQL.AppendLine("Select  IsNull(Max(IdUsuarioCliente),0) + 1")
-      SQL.AppendLine("FROM    UsuarioCliente With (NoLock)")
+      SQL.AppendLine("FROM    UsuarioCliente With (UpdLock, HoldLock)")
 
      Return SQL.ToString
   End Function

@@ -550,8 +550,8 @@ Public Class UsuarioBP
     ''' <param name="Usuario">Objeto do tipo  <see cref="UsuarioBO" >  UsuarioBO  </see></param>
     ''' <returns> Retorna o código da classe de negocio incluída</returns>
     Public Function Incluir(ByRef Usuario As UsuarioBO) As Int32
-        ' Inclusion runs on the plain connection with no TransactionScope. Whatever _incluir
-        ' writes is committed as it goes, not as one unit.
+        ' Inclusion runs in a TransactionScope, so the locked next IdUsuario stays locked until
+        ' the insert commits.
         Try
             'Abre a conexão com o BD
             Me.BDados.AbrirConexao()
@@ -560,9 +560,14 @@ Public Class UsuarioBP
                 Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
 
-            Usuario.DefinirBDados(Me.BDados)
-            ' Returns the value produced by _incluir, as documented above.
-            Return Usuario._incluir()
+            Me.BDados.FecharConexao()
+            Using escopo As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
+                Me.BDados.AbrirConexao()
+                Usuario.DefinirBDados(Me.BDados)
+                ' Returns the value produced by _incluir, as documented above.
+                Incluir = Usuario._incluir()
+                escopo.Complete()
+            End Using
 
         Catch ex As Exception
             Throw ex
@@ -574,7 +579,7 @@ Public Class UsuarioBP
 
 
     Public Sub Alterar(ByRef Usuario As UsuarioBO)
-        ' Like Incluir, this runs without a TransactionScope, so _alterar is not wrapped in a
+        ' Unlike Incluir, this runs without a TransactionScope, so _alterar is not wrapped in a
         ' transaction here.
         Try
             'Abre a conexão com o BD

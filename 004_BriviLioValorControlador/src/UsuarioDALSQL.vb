@@ -32,7 +32,7 @@ Friend Class UsuarioDALSQL
       ' Next identifier: an empty table gives 1, and a highest IdUsuario of 9 gives 10.
       ' _consultarSQLInsert writes it through @IdUsuario.
       SQL.AppendLine("Select  IsNull(Max(IdUsuario),0) + 1")
-      SQL.AppendLine("FROM    Usuario With (NoLock)")
+      SQL.AppendLine("FROM    Usuario With (UpdLock, HoldLock)")
 
      Return SQL.ToString
   End Function

@@ -385,7 +385,7 @@ Public Class UsuarioExternoBO
             ' in _salvar reaches _alterar without it, because that path covers states other than
             ' Incluir and Alterar.
             If Dal._obterNoCheckSum(BDados, IdUsuarioExterno) <> NoCheckSum Then
-                erros.Add(New ExceptionValidacaoVO("IdUsuarioCliente", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
+                erros.Add(New ExceptionValidacaoVO("IdUsuarioExterno", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
                 icErro = True
             End If
         End If

@@ -17,8 +17,8 @@ Public Class CartaDeCorrecao
 
             Dim xml As New XML.TProcEvento
             xml = xml.LerArqvuivo(Constante.CAMIMHO_ARQUIVOS_COMUNS + "\XmlCteDeContigencia\" + ChaveAcesso + "CCe-ret.xml")
-            ' Serie is always passed as 2 here, whatever the document's own series is.
-            Return GetCCe(xml.eventoCTe, xml.retEventoCTe, NmPessoa, NoCTe, 2, DtEmisao)
+            ' Serie is read from the access key (three digits after the model).
+            Return GetCCe(xml.eventoCTe, xml.retEventoCTe, NmPessoa, NoCTe, CInt(ChaveAcesso.Substring(22, 3)), DtEmisao)
         Else
             'não está no disco então vai buscar no banco
             Dim Sql As String
@@ -39,7 +39,7 @@ Public Class CartaDeCorrecao
                 If Not IsNothing(dsXml) Then
                     Dim XmlCce As XML.TProcEvento = Deserializar(New XML.TProcEvento, dsXml)
 
-                    Return GetCCe(XmlCce.eventoCTe, XmlCce.retEventoCTe, NmPessoa, NoCTe, 2, DtEmisao)
+                    Return GetCCe(XmlCce.eventoCTe, XmlCce.retEventoCTe, NmPessoa, NoCTe, CInt(ChaveAcesso.Substring(22, 3)), DtEmisao)
                 Else
 
                     ' This is thrown inside the Try, so it passes through the Catch below and is

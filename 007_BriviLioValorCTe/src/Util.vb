@@ -137,9 +137,9 @@ Public Class Util
 
                 If Texto.Trim <> String.Empty Then
 
+                    Texto = Texto.Replace("&", "&amp;")
                     Texto = Texto.Replace("<", "&lt;")
                     Texto = Texto.Replace(">", "&gt;")
-                    Texto = Texto.Replace("&", "&amp;")
                     Texto = Texto.Replace(Chr(34), "&quot;")
                     Texto = Texto.Replace("'", "&#39;")
                     Texto = Texto.Replace("-", Chr(32))
@@ -214,6 +214,10 @@ Public Class Util
 
             CPF = CPF.Substring(CPF.Length - 11, 11)
 
+        End If
+
+        If CPF.Length < 11 OrElse CPF = New String(CPF(0), 11) Then
+            Return False
         End If
 
         Digito_Temp = CPF.Substring(0, 9)

@@ -226,7 +226,7 @@ Public Class WS
                 Select Case Ambiente
                     Case TipoAmbiente.Producao
                         If Not Contingencia Then
-                            System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls11
+                            System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls11 Or Net.SecurityProtocolType.Tls12
                             Select Case Servico
                                 Case TipoServico.Recepcao
                                     Return "https://cte.fazenda.mg.gov.br/cte/services/CteRecepcao"
@@ -267,7 +267,7 @@ Public Class WS
                     Case Else
 
                         If Not Contingencia Then
-                            System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls11
+                            System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls11 Or Net.SecurityProtocolType.Tls12
                             Select Case Servico
                                 Case TipoServico.Recepcao
                                     Return "https://hcte.fazenda.mg.gov.br/cte/services/CteRecepcao"

@@ -87,7 +87,7 @@ Namespace XML
 
                 ' A batch with zero CTe skips the web-service call and ends in the exception
                 ' below.
-                If Me.CTe.Length > 0 Then
+                If Me.CTe IsNot Nothing AndAlso Me.CTe.Length > 0 Then
 
                     Dim cabec As New wsCteRecepcao.cteCabecMsg
                     Dim soapRetorno As wsCteRecepcao.CteRecepcaoSoap12Client = WS.Recepcao(Me.UF, cabec, Me.Ambiente, Me.CertificadoSerialNumber, Me.CertificadoFileNme, Me.CertificadoPassword, Contingencia)

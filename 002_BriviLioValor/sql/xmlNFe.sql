@@ -4,7 +4,7 @@
 --   Nfe        TNfeProc.SalvarBancoHospedadoBriviLio, TConsReciCTe/cteProc (write); PDF DANFe, DANFENFCe, TNfeProc.Ler... (read)
 --   EventoNfe  TEnvEvento.SalvarCCeBanco (NoTipo 1), TRetEnvEvento.SalvarCCeBanco (2), TProcEvento.SalvarNoBanco (tpEvento),
 --              007's CteEnviar (1 and 2) (write); PDF CartaDeCorrecao of 007 and 008 (read NoTipo 2)
--- DsChave is the access key (44 digits; 007 keys the CT-e by its Id with "NFe" taken out, 47 characters).
+-- DsChave is the access key (44 digits; 007 keys the CT-e by its Id with "CTe" taken out).
 
 CREATE DATABASE xmlNFe
 GO

@@ -140,8 +140,8 @@ Public Class cteProc
     ''' </summary>
     Public Sub Salvar(path As String)
 
-        If Not IO.Directory.Exists(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlDeManifestacaoNFe") Then
-            IO.Directory.CreateDirectory(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlDeManifestacaoNFe")
+        If Not IO.Directory.Exists(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlCteDeContigencia") Then
+            IO.Directory.CreateDirectory(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlCteDeContigencia")
         End If
 
         IO.File.WriteAllText(path, Me.GetXML.OuterXml)
@@ -186,8 +186,8 @@ Public Class cteProc
                 sql.AppendLine("       ,@DsCnpjOuCPFDestinatario")
                 sql.AppendLine("       ,@DsXML)")
                 Dim cmdInsert As New SqlClient.SqlCommand(sql.ToString, con)
-                cmdInsert.Parameters.Add(New SqlClient.SqlParameter("@DsChave", Me.CTe.infCte.Id.Replace("NFe", "")))
-                cmdInsert.Parameters.Add(New SqlClient.SqlParameter("@DsCnpjEmitente", Me.CTe.infCte.emit))
+                cmdInsert.Parameters.Add(New SqlClient.SqlParameter("@DsChave", Me.CTe.infCte.Id.Replace("CTe", "")))
+                cmdInsert.Parameters.Add(New SqlClient.SqlParameter("@DsCnpjEmitente", Me.CTe.infCte.emit.CNPJ))
                 cmdInsert.Parameters.Add(New SqlClient.SqlParameter("@DsCnpjOuCPFDestinatario", Me.CTe.infCte.dest.Item))
                 ' Stored as UTF-8 bytes; Ler decodes them with UTF-8.
                 cmdInsert.Parameters.Add(New SqlClient.SqlParameter("@DsXML", Text.Encoding.UTF8.GetBytes(Me.GetXML.OuterXml)))

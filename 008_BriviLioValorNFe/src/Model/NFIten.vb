@@ -287,7 +287,7 @@ Namespace Model
 		''' be set on its own.
 		''' </summary>
 		Property ICMSmotDesICMS As Short?
-		Property ICMSvICMSDeson As Short?
+		Property ICMSvICMSDeson As Decimal?
 		''' <summary>
 		''' Carregar valor do respectivo campo 
 		''' </summary>
@@ -400,12 +400,12 @@ Namespace Model
 		''' <remarks></remarks>
 		Property COFINSvAliqProd As Decimal?
 		''' <summary>
-		''' cMunFG and cListServ are Short?, so values above 32767 cannot be held.
+		''' cListServ is Short?, so values above 32767 cannot be held.
 		''' </summary>
 		Property ISSQNvBC As Decimal?
 		Property ISSQNvAliq As Decimal?
 		Property ISSQNvISSQN As Decimal?
-		Property ISSQNcMunFG As Short?
+		Property ISSQNcMunFG As Integer?
 		Property ISSQNcListServ As Short?
 		Property ISSQNcSitTrib As String
 		''' <summary>

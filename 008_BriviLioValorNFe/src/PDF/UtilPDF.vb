@@ -197,8 +197,8 @@ Public Class UtilPDF
     Public Function Logotipo() As PdfPCell
         Dim tabela As PdfPCell
 
-        If File.Exists("C:\Programacao\VB 11\BriviLio.Valor\BriviLio.Valor.UI.Fiscal\bin\Debug\Logo.jpg") Then
-            Dim img As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance("C:\Programacao\VB 11\BriviLio.Valor\BriviLio.Valor.UI.Fiscal\bin\Debug\Logo.jpg")
+        If File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Logo.jpg")) Then
+            Dim img As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Logo.jpg"))
 
             ' Scales to 30 %, so a 1000 pt wide image is drawn 300 pt wide.
             img.ScalePercent(30.0F)

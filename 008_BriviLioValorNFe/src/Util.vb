@@ -169,9 +169,9 @@ Public Class Util
         If Not Texto.Trim = String.Empty Then
             Texto = Texto.Replace("&lt;", "<")
             Texto = Texto.Replace("&gt;", ">")
-            Texto = Texto.Replace("&amp;", "&")
             Texto = Texto.Replace("&quot;", Chr(34))
             Texto = Texto.Replace("&#39;", Chr(39))
+            Texto = Texto.Replace("&amp;", "&")
 
             Return Texto.Trim
         Else

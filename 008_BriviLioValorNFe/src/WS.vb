@@ -517,7 +517,7 @@ Public Class WS
                                 If NFCe Then
                                     Return "https://nfce-homologacao.svrs.rs.gov.br/ws/NfeConsulta/NfeConsulta4.asmx"
                                 Else
-                                    Return "https://nfe-homologacao.sefazrs.rs.gov.br/ws/NfeConsulta/NfeConsulta4.asmx"
+                                    Return "https://nfe-homologacao.svrs.rs.gov.br/ws/NfeConsulta/NfeConsulta4.asmx"
                                 End If
                             Case TipoServico.Status
                                 If NFCe Then

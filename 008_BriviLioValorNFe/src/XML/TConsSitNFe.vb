@@ -57,10 +57,10 @@ Namespace XML
 
                 Return CType(retObj, TRetConsSitNFe)
             Catch ex As Exception
-                ' The match is on the full message text. Any change in wording, endpoint address
-                ' or language makes the original exception rethrow instead of the connection
-                ' message.
-                If ex.Message.IndexOf("Não havia um ponto de extremidade em escuta em https://hnfe.fazenda.mg.gov.br/nfe2/services/RecepcaoEvento capaz de aceitar a mensagem. Em geral, isso é causado por um endereço ou ação de SOAP incorreta. Consulte InnerException, se presente, para obter mais detalhes.") <> -1 Then
+                ' The match is on the part of the message text that does not name the endpoint.
+                ' Any change in wording or language makes the original exception rethrow instead
+                ' of the connection message.
+                If ex.Message.IndexOf("Não havia um ponto de extremidade em escuta em") <> -1 Then
                     Throw New Exception("Erro de conexão com a internet 'Este computador esta sem acesso a Internet'")
                 Else
                     Throw ex

@@ -76,7 +76,7 @@ Namespace XML
                             ElseIf DirectCast(retObj, TRetDownloadNFe).retNFe(0).Item.GetType.Equals(GetType(TRetDownloadNFeRetNFeProcNFeGrupoZip)) Then
                                 Dim objZip As TRetDownloadNFeRetNFeProcNFeGrupoZip
                                 objZip = DirectCast(retObj, TRetDownloadNFe).retNFe(0).Item
-                                Return objZip.protNFeZip
+                                Return objZip.NFeZip
                             Else
                                 Return DirectCast(retObj, TRetDownloadNFe).retNFe(0).Item
                             End If

@@ -43,9 +43,10 @@ Namespace XML
             ' 55, series 1 and range 10..20 give 43 characters, ending in "55" + "001" +
             ' "000000010" + "000000020". CNPJ and model are not padded, so their lengths decide
             ' the total.
+            Dim AnoAtual As String = Date.Now.ToString("yy")
             Me.infInut.Id = "ID" +
                             CInt(IdUF).ToString +
-                            Date.Now.ToString("yy") +
+                            AnoAtual +
                             CNPJ +
                             Modelo +
                             Serie.ToString.PadLeft(3, "0"c) +
@@ -54,8 +55,8 @@ Namespace XML
             Me.infInut.tpAmb = CStr(IIf(Ambiente = TipoAmbiente.Producao, "1", "2"))
             Me.infInut.xServ = TInutNFeInfInutXServ.INUTILIZAR
             Me.infInut.cUF = CStr(IdUF)
-            ' This reads the clock again, separately from the year placed in the Id above.
-            Me.infInut.ano = Date.Now.ToString("yy")
+            ' Uses the same year that was placed in the Id above.
+            Me.infInut.ano = AnoAtual
             Me.infInut.CNPJ = CNPJ
             ' Any other model string leaves mod at its default value, while the Id still carries
             ' the text that was passed.

@@ -81,7 +81,7 @@ Namespace XML
                 Det(i).prod.vUnCom = CDec(Item(i).vUnCom.ToString("#0.0000000000;(#0.0000000000)"))
 
                 ' The product value is rounded to cents, so 19.987 becomes 19.99. The running
-                ' total below uses the unrounded Item(i).vProd.
+                ' total below uses this rounded value.
                 Det(i).prod.vProd = CDec(Item(i).vProd.ToString("#0.00;(#0.00)"))
 
                 ' The taxable unit, quantity, code and unit price mirror the commercial ones, so a
@@ -147,8 +147,9 @@ Namespace XML
                 End If
 
                 ' Totals are accumulated from the raw item values, not from the rounded strings
-                ' written to the line. They are rounded only once, after the loop.
-                SomaItens += Item(i).vProd
+                ' written to the line, and are rounded only once, after the loop. The product
+                ' total is the exception and adds the rounded line value.
+                SomaItens += CDec(Det(i).prod.vProd)
                 SomaFrete += Item(i).vFrete
                 ' The ICMS total counts every item with a value, whatever its tax case.
                 If Item(i).ICMSvICMS IsNot Nothing Then
@@ -272,7 +273,7 @@ Namespace XML
                         If Not Item(i).ICMSvBC Is Nothing Then SomavBC += CDec(Item(i).ICMSvBC)
                         Icms.pICMS = Item(i).ICMSpICMS.Value.ToString("#0.00;(#0.00)")
                         Icms.vICMS = Item(i).ICMSvICMS.Value.ToString("#0.00;(#0.00)")
-                        Icms.vICMSDeson = Item(i).ICMSpRedBC.Value.ToString("#0.00;(#0.00)")
+                        If Item(i).ICMSvICMSDeson IsNot Nothing Then Icms.vICMSDeson = Item(i).ICMSvICMSDeson.Value.ToString("#0.00;(#0.00)")
                         Dim Lic As New TNFeInfNFeDetImpostoICMS()
                         Lic.Item = Icms
                         IcmsItem(0) = Lic
@@ -402,6 +403,7 @@ Namespace XML
                         ' retained and destination amounts written as "0.00".
                         If IcNaoGerarGrupoPartilhaICMSUFDestino AndAlso Modelo = "55" Then
                             Dim Icms As New TNFeInfNFeDetImpostoICMSICMSST
+                            Icms.orig = CType(Item(i).ICMSorig, Torig)
                             Icms.CST = TNFeInfNFeDetImpostoICMSICMSSTCST.Item60
                             Icms.vBCSTRet = "0.00"
                             Icms.pST = "0.00"
@@ -455,7 +457,6 @@ Namespace XML
                         Icms.vBC = Item(i).ICMSvBC.Value.ToString("#0.00;(#0.00)")
                         If Item(i).ICMSvBC IsNot Nothing Then SomavBC += CDec(Item(i).ICMSvBC)
                         Icms.pRedBC = "0.00"
-                        Icms.vBC = "0.00"
                         Icms.pICMS = Item(i).ICMSpICMS.Value.ToString("#0.00;(#0.00)")
                         Icms.vICMS = Item(i).ICMSvICMS.Value.ToString("#0.00;(#0.00)")
                         Icms.modBCST = TNFeInfNFeDetImpostoICMSICMS70ModBCST.Item4
@@ -885,8 +886,8 @@ Namespace XML
                     End If
                     Det(i).imposto.PIS.Item = Pis99
                 End If
-                ' COFINS follows the PIS layout, with one difference. For CST 1, 2 or 3 with
-                ' missing values, no group item is set and no exception is raised.
+                ' COFINS follows the PIS layout. For CST 1, 2 or 3 with missing values, it
+                ' throws.
                 Det(i).imposto.COFINS = New TNFeInfNFeDetImpostoCOFINS()
                 If Item(i).COFINSCST = "1" OrElse Item(i).COFINSCST = "2" Then
                     If (Not Item(i).COFINSpCOFINS Is Nothing) And (Not Item(i).COFINSvBC Is Nothing) And (Not Item(i).COFINSvCOFINS Is Nothing) Then
@@ -900,6 +901,8 @@ Namespace XML
                         Cofins.vBC = Item(i).COFINSvBC.Value.ToString("#0.00;(#0.00)")
                         Cofins.vCOFINS = Item(i).COFINSvCOFINS.Value.ToString("#0.00;(#0.00)")
                         Det(i).imposto.COFINS.Item = Cofins
+                    Else
+                        Throw New Exception("COFINS inválido (sem preenchimento de valores)")
                     End If
                 ElseIf Item(i).COFINSCST = "3" Then
                     If Item(i).COFINSqBCProd IsNot Nothing And Item(i).COFINSvAliqProd IsNot Nothing And Item(i).COFINSvCOFINS IsNot Nothing Then
@@ -909,6 +912,8 @@ Namespace XML
                         Pis3.vAliqProd = Item(i).COFINSvAliqProd.Value.ToString("#0.00;(#0.00)")
                         Pis3.vCOFINS = Item(i).COFINSvCOFINS.Value.ToString("#0.00;(#0.00)")
                         Det(i).imposto.COFINS.Item = Pis3
+                    Else
+                        Throw New Exception("COFINS inválido (sem preenchimento de valores)")
                     End If
 
                 ElseIf (Item(i).COFINSCST = "4") OrElse (Item(i).COFINSCST = "5") OrElse (Item(i).COFINSCST = "6") OrElse (Item(i).COFINSCST = "7") OrElse (Item(i).COFINSCST = "8") OrElse (Item(i).COFINSCST = "9") Then
@@ -1022,9 +1027,9 @@ Namespace XML
                 End If
             Next i
 
-            ' Each total is rounded once here, while each line was rounded on its own, so a total
-            ' can differ from the sum of the lines. For example, two lines of 0.005 each show 0.01
-            ' apiece, but their total is 0.01.
+            ' Each total but vProd is rounded once here, while each line was rounded on its own, so
+            ' such a total can differ from the sum of the lines. For example, two lines of 0.005
+            ' each show 0.01 apiece, but their total is 0.01.
             Totais.ICMSTot.vBC = SomavBC.ToString("#0.00;(#0.00)")
             Totais.ICMSTot.vICMS = SomavICMS.ToString("#0.00;(#0.00)")
             ' Desonerated ICMS, FCP, FCP ST, retained FCP ST, II, returned IPI and the approximate

@@ -106,7 +106,7 @@ Partial Public Class TNFe
 
             If Not NF.NFRef Is Nothing Then
                 If NF.NFRef.Length > 0 Then
-                    ReDim Me.infNFe.ide.NFref(NF.NFRef.Length)
+                    ReDim Me.infNFe.ide.NFref(NF.NFRef.Length - 1)
 
                     For i = 0 To NF.NFRef.Length - 1
                         If NF.NFRef(i) IsNot Nothing Then

@@ -496,11 +496,10 @@ Friend Class ArquivoEDIDALSQL
         sql.AppendLine("       And IdArquivoEDI =@IdArquivoEDI")
         sql.AppendLine("       And IdAdministradoraCartao =@IdAdministradoraCartao")
         sql.AppendLine(vbCrLf)
-        ' This second statement is not limited to the file being updated. It deletes every
-        ' ArquivoEDI row, for any administrator and establishment, that has no ResumoDeVendaEDI
-        ' row with the same file id, administrator and establishment. It runs after the update in
-        ' the same batch, so a header whose summaries are not stored yet at that moment is removed
-        ' as well.
+        ' This second statement is limited to the file being updated. It deletes this
+        ' administrator's ArquivoEDI row for the file when it has no ResumoDeVendaEDI row with the
+        ' same file id, administrator and establishment. It runs after the update in the same
+        ' batch, so the header is removed if its summaries are not stored yet at that moment.
         sql.AppendLine(" delete arquivoedi ")
         sql.AppendLine(" from arquivoedi ")
         sql.AppendLine(" where  not exists (select 1 ")
@@ -508,6 +507,8 @@ Friend Class ArquivoEDIDALSQL
         sql.AppendLine("					where arquivoedi.IdArquivoEDI = ResumoDeVendaEDI.IdArquivoEDI ")
         sql.AppendLine("							and arquivoedi.IdAdministradoraCartao = ResumoDeVendaEDI.IdAdministradoraCartao ")
         sql.AppendLine("							and arquivoedi.NoEstabelecimento = ResumoDeVendaEDI.NoEstabelecimento)  ")
+        sql.AppendLine("        and arquivoedi.IdArquivoEDI = @IdArquivoEDI ")
+        sql.AppendLine("        and arquivoedi.IdAdministradoraCartao = @IdAdministradoraCartao ")
 
         Return sql.ToString()
 

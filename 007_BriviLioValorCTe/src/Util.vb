@@ -167,9 +167,9 @@ Public Class Util
 
                 Texto = Texto.Replace("&lt;", "<")
                 Texto = Texto.Replace("&gt;", ">")
-                Texto = Texto.Replace("&amp;", "&")
                 Texto = Texto.Replace("&quot;", Chr(34))
                 Texto = Texto.Replace("&#39;", "'")
+                Texto = Texto.Replace("&amp;", "&")
 
                 Return Texto.Trim
             Else

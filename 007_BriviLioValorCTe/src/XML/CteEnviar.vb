@@ -417,13 +417,14 @@ Namespace XML
             ' and last number each padded to 9. For example, UF code 31 in 2024, series 1 and
             ' range 10 to 20 give "ID3124" & CNPJ & "57001000000010000000020", 43 characters. A
             ' series above 999 or numbers above nine digits are not cut, so the Id gets longer.
-            Me.infInut.Id = "ID" + CInt(IdUF).ToString + DateTime.Now.ToString("yy") + CNPJ + "57" + Serie.ToString().PadLeft(3, "0") + CTInicial.ToString().PadLeft(9, "0") + CTFinal.ToString().PadLeft(9, "0")
+            Dim AnoAtual As String = DateTime.Now.ToString("yy")
+            Me.infInut.Id = "ID" + CInt(IdUF).ToString + AnoAtual + CNPJ + "57" + Serie.ToString().PadLeft(3, "0") + CTInicial.ToString().PadLeft(9, "0") + CTFinal.ToString().PadLeft(9, "0")
             Me.infInut.tpAmb = IIf(Ambiente = TipoAmbiente.Producao, TAmb.Item1, TAmb.Item2)
             Me.infInut.xServ = "INUTILIZAR"
             Me.infInut.cUF = CType(IdUF, Integer)
             ' The year comes from the local clock when the object is built, as two digits, not
-            ' from the documents in the range.
-            Me.infInut.ano = DateTime.Now.ToString("yy")
+            ' from the documents in the range; it is the same year placed in the Id above.
+            Me.infInut.ano = AnoAtual
             Me.infInut.CNPJ = CNPJ
             Me.infInut.mod = TModCT_Carga_OS.Item57
             Me.infInut.serie = Serie.ToString()

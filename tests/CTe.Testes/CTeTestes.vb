@@ -135,7 +135,8 @@ Public Class CTeTestes
     End Sub
 
     ''' <summary>
-    ''' The correction letter (DaCCe) is printed from the sent event and SEFAZ's answer.
+    ''' The correction letter (DaCCe) is printed from the sent event and SEFAZ's answer; by the key, as
+    ''' CorrecaoCteBO prints it, from the answer kept in XmlCteDeContigencia with the key's series (3).
     ''' </summary>
     <Fact>
     Public Sub CartaDeCorrecaoEmPdf()
@@ -148,11 +149,20 @@ Public Class CTeTestes
         Dim pdf As Byte() = New PDF.CartaDeCorrecao().GetCCe(envio, retorno, "Distribuidora Destino SA", 123, 1, New Date(2024, 5, 10))
 
         Assert.Equal(1, New iTextSharp.text.pdf.PdfReader(pdf).NumberOfPages)
+
+        Dim chave As String = "31240511222333000181570030000001231123456786"
+        retorno.infEvento.chCTe = chave
+        Directory.CreateDirectory(Path.Combine(Constante.CAMIMHO_ARQUIVOS_COMUNS, "XmlCteDeContigencia"))
+        Call New TProcEvento With {.versao = "3.00", .eventoCTe = envio, .retEventoCTe = retorno}.Salvar(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlCteDeContigencia\" & chave & "CCe-ret.xml")
+        Dim carta As Byte() = New PDF.CartaDeCorrecao().GetDacte(chave, "11222333000181", "Distribuidora Destino SA", 123, New Date(2024, 5, 10))
+        Assert.Contains(" SERIE 3 DE ", Text.Encoding.ASCII.GetString(New iTextSharp.text.pdf.PdfReader(carta).GetPageContent(1)))
     End Sub
 
     ''' <summary>
     ''' The DACTE as CTeBO._imprimirDanfe gets it: the authorized cteProc is kept in CTe.Ds_XML by
     ''' SalvarBancoLocal (here on the SQL Server stand-in) and printed by its key to Dacte\&lt;key&gt;-Cte.pdf.
+    ''' Saving makes the missing contingency folder, and the hosted copy (SalvarBancoHospedadoBriviLio,
+    ''' xmlNFe on the same stand-in) is found by the bare key.
     ''' </summary>
     <Fact>
     Public Sub DacteDoCTeGravadoNoBanco()
@@ -160,7 +170,7 @@ Public Class CTeTestes
         Dim chave As String = xmlCT.infCte.Id.Replace("CTe", "")
         Dim proc As New cteProc With {.versao = "3.00", .CTe = xmlCT, .protCTe = New TProtCTe With {.versao = "3.00", .infProt = New TProtCTeInfProt With {
             .tpAmb = TAmb.Item2, .chCTe = chave, .dhRecbto = "2024-05-10T14:30:10-03:00", .nProt = "131240000000123", .cStat = "100", .xMotivo = "Autorizado o uso do CT-e"}}}
-        Directory.CreateDirectory(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlCteDeContigencia")
+        If Directory.Exists(Path.Combine(Constante.CAMIMHO_ARQUIVOS_COMUNS, "XmlCteDeContigencia")) Then Directory.Delete(Path.Combine(Constante.CAMIMHO_ARQUIVOS_COMUNS, "XmlCteDeContigencia"), True)
 
         Dim porta As Integer
         Using servidor As Process = IniciarSqlServer(porta)
@@ -171,8 +181,12 @@ Public Class CTeTestes
                     cmd.Parameters.AddWithValue("@Ds_ChaveCTe", chave)
                     cmd.ExecuteNonQuery()
                     proc.SalvarBancoLocal(cnn, 1, 123)
-                    ' Only the database copy is left to print from.
+                    Assert.True(File.Exists(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlCteDeContigencia\" & chave & ".xml"))
+                    proc.SalvarBancoHospedadoBriviLio()
+                    ' Only the database copies are left to print from.
                     File.Delete(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlCteDeContigencia\" & chave & ".xml")
+                    cteProc.Salvar(chave, Path.Combine(Pasta, "hospedado.xml"))
+                    Assert.Contains(chave, File.ReadAllText(Path.Combine(Pasta, "hospedado.xml")))
 
                     Call New PDF.DACTE().GetDACTe(cnn, chave)
                 End Using
@@ -190,7 +204,9 @@ Public Class CTeTestes
     End Sub
 
     ''' <summary>
-    ''' Starts stubs/SqlServerStandIn on a free loopback port with the schema loaded, in this test's folder.
+    ''' Starts stubs/SqlServerStandIn on a free loopback port with the schema and the xmlNFe database
+    ''' loaded, in this test's folder, and points the setting DsConexaoXmlNFe at it (set in the test's
+    ''' settings as Mono's ConfigurationManager keeps them once read, as NFe.Testes' BancoXmlNFe does).
     ''' </summary>
     Private Function IniciarSqlServer(ByRef Porta As Integer) As Process
         Dim raiz As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
@@ -201,13 +217,18 @@ Public Class CTeTestes
         livre.Start()
         Porta = CType(livre.LocalEndpoint, IPEndPoint).Port
         livre.Stop()
-        Dim argumentos As String = String.Format("stubs/SqlServerStandIn/bin/Debug/net10.0/SqlServerStandIn.dll --port {0} --fresh --db ""{1}"" --load 002_BriviLioValor/sql/BriviLio.sql", Porta, Path.Combine(Pasta, "banco.db"))
+        Dim argumentos As String = String.Format("stubs/SqlServerStandIn/bin/Debug/net10.0/SqlServerStandIn.dll --port {0} --fresh --db ""{1}"" --load 002_BriviLioValor/sql/BriviLio.sql --load 002_BriviLioValor/sql/xmlNFe.sql", Porta, Path.Combine(Pasta, "banco.db"))
         Dim servidor As Process = Process.Start(New ProcessStartInfo("dotnet", argumentos) With {.WorkingDirectory = raiz.FullName, .UseShellExecute = False, .RedirectStandardOutput = True})
         Do
             Dim linha As String = servidor.StandardOutput.ReadLine()
             If linha Is Nothing Then Throw New Exception("O SQL Server de teste não iniciou")
-            If linha.Contains("listening") Then Return servidor
+            If linha.Contains("listening") Then Exit Do
         Loop
+        System.Configuration.ConfigurationManager.AppSettings("DsConexaoXmlNFe").ToString()
+        Dim sistema As Object = GetType(System.Configuration.ConfigurationManager).GetField("configSystem", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        Dim lido As System.Configuration.Configuration = sistema.GetType().GetField("cfg", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(sistema)
+        lido.AppSettings.Settings("DsConexaoXmlNFe").Value = "Data Source=127.0.0.1," & Porta & ";Initial Catalog=xmlNFe;User ID=sa;Password=x;Pooling=false"
+        Return servidor
     End Function
 
 End Class

@@ -6,7 +6,7 @@ Imports Xunit
 ''' Rows stored through each BP's own Incluir come back from its queries, on the controller
 ''' database: a client (Cliente), its device (Dispositivo, with the Conexao that names it by disk
 ''' serial), its database (BD) and the module (ModuloSistema), which the queries join. Each test
-''' keeps to its own client (IdCliente 1 to 8) and the rows that hang from it.
+''' keeps to its own client (IdCliente 1 to 8, and 8000 to 8999) and the rows that hang from it.
 ''' </summary>
 <Collection("Controlador")>
 Public Class ConsultasDoControladorTestes
@@ -42,6 +42,10 @@ Public Class ConsultasDoControladorTestes
         Dim Configuracao = BP.ObterConfiguracaoBackup(IdCliente:=1)
         Assert.Equal(2, Configuracao.Count)
         Assert.All(Configuracao, Sub(c) Assert.Equal("POSTO 1", c.NmApelido))
+
+        ' Another database of the same client and device gets a row of its own.
+        BP.InserirDadosNaTabelaBackupComBaseNoArquivoLocal(0, 1, 0, 2, "D:\Backup", "E:\Espelho", "", "SQLEXPRESS", "Fidelidade", "HD456", "SERVIDOR")
+        Assert.Equal({"Fidelidade", "Retaguarda"}, BP.Consultar(IdCliente:=1, IdDispositivo:=2).Select(Function(b) b.NmBD).OrderBy(Function(n) n))
     End Sub
 
     <Fact>
@@ -97,6 +101,10 @@ Public Class ConsultasDoControladorTestes
         Dim Lista = BP.ConsultarConexao(0, 0, 16, 0, "POS01", "HD789", "", "")
         Assert.Equal(IdConexao, Assert.Single(Lista).IdConexao)
         Assert.Equal("POSTO 4", Lista(0).NmFantasiaClienteBD)
+
+        ' Right after those good sign-ins, the same user with another password is refused.
+        Dim SenhaErrada As New UsuarioVO With {.NmUsuario = ControladorBancoFixture.NmUsuario, .DsSenha = "FEDCBA9876543210FEDCBA9876543210"}
+        Assert.Throws(Of LoginException)(Sub() Call New ConexaoBP(SenhaErrada).Novo())
     End Sub
 
     <Fact>
@@ -143,6 +151,14 @@ Public Class ConsultasDoControladorTestes
 
         Assert.Equal({"1 " & Nuvem, "2 " & Nuvem.AddMinutes(5)}, LogBackup.Consultar(IdCliente:=5).Select(Function(l) l.NoSequenciaBackup & " " & l.HrBackupNuvem).OrderBy(Function(l) l))
         Assert.Equal({"Falha ao abrir o caixa", "Falha ao sincronizar"}, LogErros.Consultar(IdCliente:=5).Select(Function(e) e.DsErro).OrderBy(Function(e) e))
+
+        ' An entry that an earlier failed insert left in the common folder is sent with the next one.
+        IO.Directory.CreateDirectory(Constante.CAMIMHO_ARQUIVOS_COMUNS)
+        IO.File.WriteAllText(IO.Path.Combine(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogBackup.Config"), "IdLogBackup=0,IdBackup=5,NoSequenciaBackup=3,HrBackupCliente=" & Date.Now.ToString() &
+                             ",HrBackupNuvem=" & Nuvem.ToString() & ",DsHashMD5=0123456789ABCDEF0123456789ABCDEF,IcFoiConferidoBackupNuvem=False" & vbCrLf)
+        LogBackup.AtualizarLogBackupNoBancoBrivilio(0, 5, 4, Nuvem.AddMinutes(10), Date.Now, "FEDCBA9876543210FEDCBA9876543210", True)
+        Assert.Equal({1, 2, 3, 4}, LogBackup.Consultar(IdCliente:=5).Select(Function(l) l.NoSequenciaBackup).OrderBy(Function(n) n))
+        Assert.False(IO.File.Exists(IO.Path.Combine(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogBackup.Config")))
     End Sub
 
     <Fact>
@@ -197,7 +213,24 @@ Public Class ConsultasDoControladorTestes
         _banco.Executar("INSERT INTO Cidade (Cd_Cidade, Nm_Cidade, Cd_UF, Ic_Sincronizado) VALUES (5208707, 'GOIANIA', 52, 1)")
 
         Assert.Equal("GOIANIA", Assert.Single(New CidadeBP(ControladorBancoFixture.Usuario()).Consultar(NmCidade:="GOIAN%")).NmCidade)
+        Assert.Equal("GOIANIA", New CidadeBP(ControladorBancoFixture.Usuario()).Obter(5208707).NmCidade)
         Assert.Equal("SERVIDOR8", Assert.Single(New BackupsBP(ControladorBancoFixture.Usuario()).Consultar(NmApelido:="POSTO 8%")).NmDispositivo)
+    End Sub
+
+    <Fact>
+    Public Sub ServicosWebDoClienteVoltamSoOsDele()
+        Cliente(8001)
+        Cliente(8002)
+        Dim BP As New ServicoWebBP(ControladorBancoFixture.Usuario())
+        For Each IdCliente As Integer In {8001, 8002}
+            Dim Servico As ServicoWebBO = BP.Novo()
+            Servico.IdCliente = IdCliente
+            Servico.NmServicoWeb = "SINCRONIZACAO " & IdCliente
+            Servico.DsUrlServicoWeb = "http://posto" & IdCliente & ".example/servico"
+            BP.Incluir(Servico)
+        Next
+
+        Assert.Equal("SINCRONIZACAO 8002", Assert.Single(BP.Consultar(IdCliente:=8002)).NmServicoWeb)
     End Sub
 
 End Class

@@ -28,11 +28,22 @@ Public Class ExtratoEDITestes
         Return _banco.Consultar("SELECT CAST(NoParcela AS varchar(3)) + '/' + CAST(QtParcela AS varchar(3)) FROM ResumoDeVendaEDI WHERE IdResumoDeVenda = " & IdResumoDeVenda)
     End Function
 
+    ''' <summary>
+    ''' Another administrator's import under way: its file header is written, its summaries not yet.
+    ''' </summary>
+    Private Shared Function ArquivoSemResumos(ByVal IdAdministradoraCartao As Integer) As Integer
+        Dim BP As New ArquivoEDIBP(ControladorBancoFixture.Usuario())
+        Dim Arquivo As ArquivoEDIBO = BP.Novo()
+        Arquivo.IdAdministradoraCartao = IdAdministradoraCartao : Arquivo.NoEstabelecimento = 4321 : Arquivo.NoAquivoEDI = 1 : Arquivo.DtEmissao = #3/2/2024#
+        Return BP.Incluir(Arquivo)
+    End Function
+
     <Fact>
     Public Sub ArquivoEDIComParcelasEGuardadoListadoAssociadoEExcluido()
         Const Adm As Integer = 30
         Dim BP As New ArquivoEDIBP(ControladorBancoFixture.Usuario())
         Dim Ids As New List(Of Integer)
+        Dim IdOutroArquivo As Integer = ArquivoSemResumos(7030)
         For Each Tipo As Integer In {2, 1}
             Dim Arquivo As ArquivoEDIBO = BP.Novo()
             Arquivo.IdAdministradoraCartao = Adm : Arquivo.NoEstabelecimento = 1234 : Arquivo.NoAquivoEDI = Tipo : Arquivo.DtEmissao = #3/2/2024#
@@ -57,8 +68,11 @@ Public Class ExtratoEDITestes
                 Ajustes.Add(A)
             End If
             Ids.Add(BP.SalvarRegistrosEDI(Arquivo, R, Vendas, Parcelas, Ajustes))
+            BP.AtualizarArquivoEDI(Arquivo, HrFinalImportacao:=Date.Now)
         Next
         BP.AssociarRecebimentoAVenda()
+        ' Closing a file leaves the other administrator's header alone.
+        Assert.Equal(IdOutroArquivo, Assert.Single(BP.Consultar(IdAdministradoraCartao:=7030)).IdArquivoEDI)
 
         Dim Resumos = New ResumoDeVendaEDIBP(ControladorBancoFixture.Usuario()).Consultar(IdAdministradoraCartao:=Adm)
         Dim Comprovantes = New ComprovanteDeVendaEDIBP(ControladorBancoFixture.Usuario()).Consultar(IdAdministradoraCartao:=Adm)
@@ -80,6 +94,7 @@ Public Class ExtratoEDITestes
     Public Sub ExtratoEDIComParcelasEGuardadoComCadaParcelaEAssociado()
         Const Adm As Integer = 31
         Dim BP As New ExtratoEDIBP(ControladorBancoFixture.Usuario())
+        Dim IdOutroArquivo As Integer = ArquivoSemResumos(7031)
         For Each Tipo As Integer In {2, 1}
             Dim Arquivo As New ExtratoEDIBOArquivoEDIBO With {.IdAdministradoraCartao = Adm, .NoEstabelecimento = 1234, .DtEmissao = #3/2/2024#}
             Dim R As New ExtratoEDIBOResumoEDIBO With {.IdAdministradoraCartao = Adm, .NoEstabelecimento = 1234, .VlBruto = 300, .VlRejeitado = 10}
@@ -98,6 +113,8 @@ Public Class ExtratoEDITestes
             BP.SalvarExtratoEDI(Arquivo)
         Next
         BP.AssociarRecebimentoAVenda()
+        ' Saving a file leaves the other administrator's header alone.
+        Assert.Equal(IdOutroArquivo, Assert.Single(New ArquivoEDIBP(ControladorBancoFixture.Usuario()).Consultar(IdAdministradoraCartao:=7031)).IdArquivoEDI)
 
         Dim Comprovantes = New ComprovanteDeVendaEDIBP(ControladorBancoFixture.Usuario()).Consultar(IdAdministradoraCartao:=Adm)
         Dim Resumos = New ResumoDeVendaEDIBP(ControladorBancoFixture.Usuario()).Consultar(IdAdministradoraCartao:=Adm)

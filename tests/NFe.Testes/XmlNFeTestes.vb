@@ -1,6 +1,7 @@
 Imports System.Configuration
 Imports System.IO
 Imports System.Net
+Imports System.Xml
 Imports BriviLio.Valor.Comum
 Imports BriviLio.ValorNFe
 Imports BriviLio.ValorNFe.Model
@@ -106,6 +107,35 @@ Public Class XmlNFeTestes
         Call New PDF.CartaDeCorrecao().GetDANFe(Chave, "11222333000181", "TRANSPORTADORA CLIENTE SA", 320, "ONDE SE LE PLACA ABC1234 LEIA-SE ABC1235")
 
         Assert.Contains("131240000099999", Texto(Chave & "-CCe.pdf"))
+    End Sub
+
+    ''' <summary>
+    ''' Three items of 0.335 (ICMS 60, 20 with a base reduction and 70 with its base): each line keeps
+    ''' its own base and no desonerated ICMS, and the totals are the sums of the lines (3 × 0.34).
+    ''' </summary>
+    <Fact>
+    Public Sub TotaisDaNFeSaoASomaDasLinhas()
+        Using Cert As New CertificadoDeTeste()
+            Dim NF As NFCapa = DANFeTestes.NovaNFe()
+            NF.NumeroNF = 322
+            With NF.NFIten(0) : .qCom = 1D : .vUnCom = 0.335D : .vProd = 0.335D : End With
+            NF.NFIten.Add(New NFIten With {.OrdemItem = 2, .cProd = "3", .cEAN = "SEM GTIN", .xProd = "ADITIVO", .NCM = "38111900", .CFOP = "5102", .uCom = "UN",
+                .qCom = 1D, .vUnCom = 0.335D, .vProd = 0.335D, .indTot = TNFeInfNFeDetProdIndTot.Item1, .ICMSCodigo = 20, .ICMSCST = 20, .ICMSorig = 0,
+                .ICMSpRedBC = 33.33D, .ICMSvBC = 0.22D, .ICMSpICMS = 18D, .ICMSvICMS = 0.04D, .PISCST = 4, .COFINSCST = 4, .IPIcEnq = 999, .IPICST = "53", .DsModeloNF = "55"})
+            NF.NFIten.Add(New NFIten With {.OrdemItem = 3, .cProd = "4", .cEAN = "SEM GTIN", .xProd = "LUBRIFICANTE", .NCM = "27101932", .CFOP = "5403", .uCom = "UN",
+                .qCom = 1D, .vUnCom = 0.335D, .vProd = 0.335D, .indTot = TNFeInfNFeDetProdIndTot.Item1, .ICMSCodigo = 70, .ICMSCST = 70, .ICMSorig = 0,
+                .ICMSvBC = 0.3D, .ICMSpICMS = 18D, .ICMSvICMS = 0.05D, .ICMSvBCST = 0.4D, .ICMSpICMSST = 18D, .ICMSvICMSST = 0.02D,
+                .PISCST = 4, .COFINSCST = 4, .IPIcEnq = 999, .IPICST = "53", .DsModeloNF = "55"})
+            NF.Pagamento(0).vPag = 1.02D
+
+            Dim Documento As XmlDocument = New TNFe(NF, Cert.SerialNumber, 1, True).GetXML()
+
+            Assert.Equal({"0.34", "0.34", "0.34"}, Documento.GetElementsByTagName("prod").Cast(Of XmlElement).Select(Function(P) P("vProd").InnerText))
+            Assert.Equal("1.02", Documento.GetElementsByTagName("ICMSTot")(0)("vProd").InnerText)
+            Assert.Null(Documento.GetElementsByTagName("ICMS20")(0)("vICMSDeson"))
+            Assert.Equal("0.30", Documento.GetElementsByTagName("ICMS70")(0)("vBC").InnerText)
+            Assert.Equal("0.52", Documento.GetElementsByTagName("ICMSTot")(0)("vBC").InnerText)
+        End Using
     End Sub
 
 End Class

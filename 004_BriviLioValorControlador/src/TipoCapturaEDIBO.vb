@@ -184,6 +184,7 @@ Public Class TipoCapturaEDIBO
             Me._validar()
             
             _TipoCapturaEDIDAL._incluir(Me.BDados, Me)
+            Return Me.IdTipoCaptura
 		Catch ex As Exception
             Throw ex
 		End Try
@@ -215,7 +216,7 @@ Public Class TipoCapturaEDIBO
             
             Dim _TipoCapturaEDIDAL As ITipoCapturaEDIDAL = FabricaDeDados.FabricarTipoCapturaEDIDAL()
             
-             _TipoCapturaEDIDAL._excluir(Me.BDados)
+             _TipoCapturaEDIDAL._excluir(Me.BDados, Me.IdTipoCaptura)
             
         Catch ex As Exception
             Throw ex

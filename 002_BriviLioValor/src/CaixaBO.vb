@@ -1070,8 +1070,8 @@ Public Class CaixaBO
                 If Not resultadoLeitura("Ds_Caixa") Is DBNull.Value Then Me.DsCaixa = CStr(resultadoLeitura("Ds_Caixa")) Else Me.DsCaixa = String.Empty
                 If Not resultadoLeitura("Vl_TotalEntrega") Is DBNull.Value Then Me.VlTotalEntrega = CDec(resultadoLeitura("Vl_TotalEntrega")) Else Me.VlTotalEntrega = 0
                 If Not resultadoLeitura("Vl_AjusteSangria") Is DBNull.Value Then Me.VlAjusteSangria = CDec(resultadoLeitura("Vl_AjusteSangria")) Else Me.VlAjusteSangria = 0
-                ' VlAjusteSangria and CdFolhaDePagamento are loaded here but not by
-                ' _consultarCaixa, which leaves them with their previous values.
+                ' VlAjusteSangria is loaded here but not by _consultarCaixa, which leaves it
+                ' with its previous value.
                 If Not resultadoLeitura("Cd_FolhaDePagamento") Is DBNull.Value Then Me.CdFolhaDePagamento = CInt(resultadoLeitura("Cd_FolhaDePagamento")) Else Me.CdFolhaDePagamento = 0
 
                 ' The checksum is kept so that _validar can detect, on a later alteration, a
@@ -1616,7 +1616,7 @@ Public Class CaixaBO
                         If DateDiff(DateInterval.Day, DtAbertura, Now) > Contexto.EmpresaUsuariaBO.QtDiasPermitidoAbrirCaixaAntigo Then
                             listaErros.Add(New ExceptionValidacaoVO("DtAbertura", "Não é permitido abrir caixa com data inferior a " & Contexto.EmpresaUsuariaBO.QtDiasPermitidoAbrirCaixaAntigo.ToString() & " dias"))
                             existeErro = True
-                        ElseIf Date.Parse(CStr(DtAbertura)).ToString("dd/MM/yyyy") > Date.Parse(CStr(Now)).ToString("dd/MM/yyyy") Then
+                        ElseIf DtAbertura.Date > Now.Date Then
                             listaErros.Add(New ExceptionValidacaoVO("DtAbertura", "Não é permitido abrir caixa com data maior que a data atual"))
                             existeErro = True
                         End If
@@ -1652,7 +1652,7 @@ Public Class CaixaBO
                     End If
                     ' Any open cashier on the same date blocks the insert, whatever its
                     ' sequential.
-                    If CDbl(sequenciais(1)) > 0 Then
+                    If sequenciais.Length > 1 AndAlso CDbl(sequenciais(1)) > 0 Then
                         Throw New Exception("Já existe caixa aberto para a data informada")
                     End If
                 End If
@@ -1677,7 +1677,7 @@ Public Class CaixaBO
         If CdSituacao = 4 Then
             Dim CaixaDALCheque As ICaixaDAL = FabricaDeDados.FabricarCaixaDAL
             Dim qtChequeTroco As Integer = CaixaDALCheque._quantidadeChequeTrocoNaoUtilizado(BDados, CdPessoaUsuaria, CdCaixa)
-            If qtChequeTroco = 1 Then
+            If qtChequeTroco >= 1 Then
                 listaErros.Add(New ExceptionValidacaoVO("CdCaixa", "Existem " & CStr(qtChequeTroco) & " cheque(s) troco que foram supridos no caixa e não foram utilizados para troco, é necessário registrar a devolução dos cheques antes de continuar"))
                 existeErro = True
             End If
@@ -1774,7 +1774,7 @@ Public Class CaixaBO
             If CdFuncionarioControladorEstoquePv = 0 Then
                 listaErros.Add(New ExceptionValidacaoVO("CdCaixa", "É obrigatório informar o código do funcionáriqo que controla o estoque do Ponto de Venda"))
                 existeErro = True
-            ElseIf NmFuncionarioEstoquePvAnterior = "" And CdCaixa = 0 Then
+            ElseIf NmFuncionarioControladorEstoquePv = "" And CdCaixa = 0 Then
                 listaErros.Add(New ExceptionValidacaoVO("CdCaixa", "Funcionário que controla estoque do Ponto de Venda é inválido"))
                 existeErro = True
             End If
@@ -1981,6 +1981,7 @@ Public Class CaixaBO
                 If Not resultadoLeitura("Ic_UniaoDeCaixa") Is DBNull.Value Then Me.IcUniaoDeCaixa = CBool(resultadoLeitura("Ic_UniaoDeCaixa")) Else Me.IcUniaoDeCaixa = False
                 If Not resultadoLeitura("Ds_Caixa") Is DBNull.Value Then Me.DsCaixa = CStr(resultadoLeitura("Ds_Caixa")) Else Me.DsCaixa = String.Empty
                 If Not resultadoLeitura("Vl_TotalEntrega") Is DBNull.Value Then Me.VlTotalEntrega = CDec(resultadoLeitura("Vl_TotalEntrega")) Else Me.VlTotalEntrega = 0
+                If Not resultadoLeitura("Cd_FolhaDePagamento") Is DBNull.Value Then Me.CdFolhaDePagamento = CInt(resultadoLeitura("Cd_FolhaDePagamento")) Else Me.CdFolhaDePagamento = 0
 
                 ' Same checksum load as in _consultar, so a record read here can also pass the
                 ' concurrency check in _validar.

@@ -32,7 +32,7 @@ Partial Public Class CaixaBP
                     ' Nothing gives the default value of the property's type, not a null from the
                     ' database.
                     If (drCaixaDesconto("Dt_Emissao") IsNot DBNull.Value) Then .DtEmissao = CType(drCaixaDesconto("Dt_Emissao"), Date) Else .DtEmissao = Nothing
-                    If (drCaixaDesconto("Nm_Pessoa") IsNot DBNull.Value) Then .NmPessoa = CType(drCaixaDesconto("Nm_Pessoa"), String) Else .NmPessoa = CInt(0)
+                    If (drCaixaDesconto("Nm_Pessoa") IsNot DBNull.Value) Then .NmPessoa = CType(drCaixaDesconto("Nm_Pessoa"), String) Else .NmPessoa = ""
                     ' The literal 0.0 is converted to the property's type, so a missing amount
                     ' reads as zero and cannot be told apart from a real zero.
                     If (drCaixaDesconto("Vl_TotalLiquido") IsNot DBNull.Value) Then .VlTotalLiquido = CType(drCaixaDesconto("Vl_TotalLiquido"), Decimal) Else .VlTotalLiquido = 0.0
@@ -233,6 +233,7 @@ Partial Public Class CaixaBP
         Catch excecao As Exception
             Throw excecao
         Finally
+            Me.BDados.FecharConexao()
             ' The reader is closed if it was created, whether the loop finished or threw.
             If drOutrosCreditos IsNot Nothing Then drOutrosCreditos.Close()
         End Try
@@ -256,7 +257,7 @@ Partial Public Class CaixaBP
                 Dim caixaContaRecebida As New CaixaContaRecebidaVO
                 With caixaContaRecebida
                     If (drContasRecebidas("No_Sangria") IsNot DBNull.Value) Then .NoSangria = CType(drContasRecebidas("No_Sangria"), Integer) Else .NoSangria = 0
-                    If (drContasRecebidas("Nm_TipoRecebimento") IsNot DBNull.Value) Then .NmTipoRecebimento = CType(drContasRecebidas("Nm_TipoRecebimento"), String) Else .NmTipoRecebimento = CInt(0)
+                    If (drContasRecebidas("Nm_TipoRecebimento") IsNot DBNull.Value) Then .NmTipoRecebimento = CType(drContasRecebidas("Nm_TipoRecebimento"), String) Else .NmTipoRecebimento = ""
                     If (drContasRecebidas("No_Recebimento") IsNot DBNull.Value) Then .NoRecebimento = CType(drContasRecebidas("No_Recebimento"), Integer) Else .NoRecebimento = 0
                     If (drContasRecebidas("Nm_IdDocumentoRec") IsNot DBNull.Value) Then .NmIdDocumentoRec = CType(drContasRecebidas("Nm_IdDocumentoRec"), String) Else .NmIdDocumentoRec = ""
                     ' The date column is converted to String here. A missing date becomes ""
@@ -298,7 +299,7 @@ Partial Public Class CaixaBP
                 Dim caixaContaRecebidaSintetico As New CaixaRecebimentoSinteticoN1VO
                 With caixaContaRecebidaSintetico
                     If (drRecebimentoSinteticoCaixa("No_TipoPagamento") IsNot DBNull.Value) Then .NoTipoPagamento = CType(drRecebimentoSinteticoCaixa("No_TipoPagamento"), Integer) Else .NoTipoPagamento = 0
-                    If (drRecebimentoSinteticoCaixa("Nm_GrupoRecebimento") IsNot DBNull.Value) Then .NmGrupoRecebimento = CType(drRecebimentoSinteticoCaixa("Nm_GrupoRecebimento"), String) Else .NmGrupoRecebimento = CInt(0)
+                    If (drRecebimentoSinteticoCaixa("Nm_GrupoRecebimento") IsNot DBNull.Value) Then .NmGrupoRecebimento = CType(drRecebimentoSinteticoCaixa("Nm_GrupoRecebimento"), String) Else .NmGrupoRecebimento = ""
                     ' The count of entries is read as Integer. A DBNull count reads as 0.
                     If (drRecebimentoSinteticoCaixa("Qt_Lancamentos") IsNot DBNull.Value) Then .QtLancamentos = CType(drRecebimentoSinteticoCaixa("Qt_Lancamentos"), Integer) Else .QtLancamentos = 0
                     If (drRecebimentoSinteticoCaixa("Vl_RecebimentoNaoTEF") IsNot DBNull.Value) Then .VlRecebimentoNaoTEF = CType(drRecebimentoSinteticoCaixa("Vl_RecebimentoNaoTEF"), Decimal) Else .VlRecebimentoNaoTEF = 0.0
@@ -339,8 +340,8 @@ Partial Public Class CaixaBP
                 With caixaContaRecebidaSintetico
                     If (drRecebimentoSinteticoCaixa("No_TipoPagamento") IsNot DBNull.Value) Then .NoTipoPagamento = CType(drRecebimentoSinteticoCaixa("No_TipoPagamento"), Integer) Else .NoTipoPagamento = 0
                     If (drRecebimentoSinteticoCaixa("Cd_TipoRecebimento") IsNot DBNull.Value) Then .CdTipoRecebimento = CType(drRecebimentoSinteticoCaixa("Cd_TipoRecebimento"), Integer) Else .CdTipoRecebimento = 0
-                    If (drRecebimentoSinteticoCaixa("Nm_GrupoRecebimento") IsNot DBNull.Value) Then .NmGrupoRecebimento = CType(drRecebimentoSinteticoCaixa("Nm_GrupoRecebimento"), String) Else .NmGrupoRecebimento = CInt(0)
-                    If (drRecebimentoSinteticoCaixa("Nm_TipoRecebimento") IsNot DBNull.Value) Then .NmTipoRecebimento = CType(drRecebimentoSinteticoCaixa("Nm_TipoRecebimento"), String) Else .NmTipoRecebimento = CInt(0)
+                    If (drRecebimentoSinteticoCaixa("Nm_GrupoRecebimento") IsNot DBNull.Value) Then .NmGrupoRecebimento = CType(drRecebimentoSinteticoCaixa("Nm_GrupoRecebimento"), String) Else .NmGrupoRecebimento = ""
+                    If (drRecebimentoSinteticoCaixa("Nm_TipoRecebimento") IsNot DBNull.Value) Then .NmTipoRecebimento = CType(drRecebimentoSinteticoCaixa("Nm_TipoRecebimento"), String) Else .NmTipoRecebimento = ""
                     ' Qt_Lancamentos is converted to Decimal at this level, so a non-integer count
                     ' coming from the query is kept rather than truncated.
                     If (drRecebimentoSinteticoCaixa("Qt_Lancamentos") IsNot DBNull.Value) Then .QtLancamentos = CType(drRecebimentoSinteticoCaixa("Qt_Lancamentos"), Decimal) Else .QtLancamentos = 0.0

@@ -111,6 +111,8 @@ Partial Public Class CaixaBP
 
         Catch ex As Exception
             Throw ex
+        Finally
+            Me.BDados.FecharConexao()
         End Try
     End Function
 
@@ -120,6 +122,8 @@ Partial Public Class CaixaBP
             Return _obterValorRecebimento(CdPessoaUsuaria, CdCaixa, NoModoCalculoDinheiroNoCaixaVendasRecebimentos, CdTipoRecebimento)
         Catch ex As Exception
             Throw ex
+        Finally
+            Me.BDados.FecharConexao()
         End Try
     End Function
 
@@ -183,6 +187,7 @@ Partial Public Class CaixaBP
         ' The adjustment is tied to the first note in list order whose CdTipoVenda is between 21
         ' and 58. Both bounds are exclusive.
         Dim NotaSaida As NotaSaidaBO = Notas.Find(Function(Nota As NotaSaidaBO) Nota.CdTipoVenda > 20 And Nota.CdTipoVenda < 59)
+        If NotaSaida Is Nothing Then Throw New Exception("Não existe 'nfce' com tipo de venda válido neste caixa, não é permitido fazer ajuste de recebimento")
         Try
             ' Both receipts commit together or not at all. Complete is reached only after the
             ' second _incluir succeeds. RequiresNew keeps this transaction separate from any
@@ -304,6 +309,7 @@ Partial Public Class CaixaBP
         Dim Notas As List(Of NotaSaidaBO) = _NotaSaidaBP().Consultar(CdPessoaUsuaria, 0, 0, "", "", Nothing, Nothing, -1, "", "", False, False, False, -1, "", "(0,1,4)", 10, CdCaixa, 0)
         If Notas.Count = 0 Then Throw New Exception("Não existe 'nfce' neste caixa, não é permitido fazer ajuste de recebimento")
         Dim NotaSaida As NotaSaidaBO = Notas.Find(Function(Nota As NotaSaidaBO) Nota.CdTipoVenda > 20 And Nota.CdTipoVenda < 59)
+        If NotaSaida Is Nothing Then Throw New Exception("Não existe 'nfce' com tipo de venda válido neste caixa, não é permitido fazer ajuste de recebimento")
         Try
 
             ' Moves VlAjuste from one payment type to another. With VlAjuste 50.00, the added type

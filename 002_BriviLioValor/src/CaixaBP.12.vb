@@ -41,6 +41,8 @@ Partial Public Class CaixaBP
             End Using
         Catch ex As Exception
             Throw ex
+        Finally
+            BDados.FecharConexao()
         End Try
     End Sub
 

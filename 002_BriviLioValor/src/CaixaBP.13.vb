@@ -83,9 +83,8 @@ Partial Public Class CaixaBP
         Dim oLanCaixaGeralBO As New LanCaixaGeralBO(BDados)
         Dim VlDinheiro As Decimal = oDAL._valorRecebimentosEmDinheiroNaoSangrado(BDados, CdPessoaUsuaria, CdCaixa, NoModoCalculoDinheiroNoCaixaVendasRecebimentos)
 
-        ' A zero amount matches neither branch, so the existing cash entry is left untouched. Only
-        ' a negative amount removes it.
-        If (VlDinheiro < 0) Then
+        ' A zero or negative amount removes the existing cash entry.
+        If (VlDinheiro <= 0) Then
 
             Me._excluirDinheiroCaixaGeral(CdPessoaUsuaria, CdCaixa)
 
@@ -116,7 +115,7 @@ Partial Public Class CaixaBP
         Dim oLanCaixaGeralBO As New LanCaixaGeralBO(BDados)
         Dim VlSuprimento As Decimal = oDAL._valorSuprimentoEmDinheiroNaoLancadoCaixaGeral(BDados, CdCaixa)
 
-        ' Unlike cash, zero also removes the supply entry. The ElseIf below is therefore always
+        ' As for cash, zero also removes the supply entry. The ElseIf below is therefore always
         ' true once reached.
         If (VlSuprimento <= 0) Then
 

@@ -42,12 +42,12 @@ Partial Public Class CaixaBP
                     Texto.AppendLine("***********   RELATORIO CAIXA   ***********")
                     ' The date in the banner is the moment the report is generated, not the
                     ' opening or closing time of the register.
-                    Texto.AppendLine("***********" & Format(Now, "dd/MM/yyyy hh:mm") & "  ***********")
+                    Texto.AppendLine("***********" & Format(Now, "dd/MM/yyyy HH:mm") & "  ***********")
                     Texto.AppendLine("-------------------------------------------")
                 Else
                     Texto.AppendLine("-------------------------------------------")
                     Texto.AppendLine("*******   RELATORIO PARCIAL CAIXA   *******")
-                    Texto.AppendLine("*******       " & Format(Now, "dd/MM/yyyy hh:mm") & "      *******")
+                    Texto.AppendLine("*******       " & Format(Now, "dd/MM/yyyy HH:mm") & "      *******")
                     Texto.AppendLine("-------------------------------------------")
                 End If
                 Texto.Append("RESPONSAVEL : ").Append(CaixaBO.NmFuncionario)
@@ -229,7 +229,7 @@ Partial Public Class CaixaBP
                     End If
 
                     If Not dr("Vl_TotalRecebimento") Is DBNull.Value Then
-                        Vl_TotalRecebimento += dr("Vl_TotalRecebimento")
+                        Vl_TotalRecebimento = dr("Vl_TotalRecebimento")
                     Else
                         Vl_TotalRecebimento = 0
                     End If
@@ -541,10 +541,10 @@ Partial Public Class CaixaBP
                             Vl_TotalPorBico = 0
                         End If
 
-                        ' In this layout the fuel total is the running sum of the Vl_Total column,
-                        ' not of the per-nozzle column printed on each line.
+                        ' In this layout the fuel total is the Vl_Total column, the till's grand
+                        ' total repeated on every row, not a sum of the per-nozzle column.
                         If Not dr("Vl_Total") Is DBNull.Value Then
-                            Vl_Total += dr("Vl_Total")
+                            Vl_Total = dr("Vl_Total")
                         Else
                             Vl_Total = 0
                         End If
@@ -660,7 +660,7 @@ Partial Public Class CaixaBP
                         ' one SOMA. Rows must arrive ordered by group. A group that shows up again
                         ' after another group gets a second header and a second SOMA.
                         Nm_GrupoProdutoImpresso = Nm_GrupoProduto.PadRight(19, " "c).Substring(0, 19)
-                        Texto.Append(Comum.Texto.FixaTamanhoVariavel(Mid(Trim(ValidarCampo.RemoveAcentos(Nm_GrupoProduto.PadRight(19, " "c).Substring(0, 19))), 1, 36), 49, " ", System.Drawing.ContentAlignment.MiddleCenter))
+                        Texto.Append(Comum.Texto.FixaTamanhoVariavel(Mid(Trim(ValidarCampo.RemoveAcentos(Nm_GrupoProduto.PadRight(19, " "c).Substring(0, 19))), 1, 36), 43, " ", System.Drawing.ContentAlignment.MiddleCenter))
                         Texto.AppendLine("")
                     End If
                     ' Order matters here. This equality test runs before the change test below, so
@@ -680,7 +680,7 @@ Partial Public Class CaixaBP
                         Texto.AppendLine("-------------------------------------------")
                         Vl_TotalGrupo = 0
                         Vl_TotalGrupo += Vl_Total
-                        Texto.Append(Comum.Texto.FixaTamanhoVariavel(Mid(Trim(ValidarCampo.RemoveAcentos(Nm_GrupoProduto.PadRight(19, " "c).Substring(0, 19))), 1, 36), 49, " ", System.Drawing.ContentAlignment.MiddleCenter))
+                        Texto.Append(Comum.Texto.FixaTamanhoVariavel(Mid(Trim(ValidarCampo.RemoveAcentos(Nm_GrupoProduto.PadRight(19, " "c).Substring(0, 19))), 1, 36), 43, " ", System.Drawing.ContentAlignment.MiddleCenter))
                         Texto.AppendLine("")
                         Nm_GrupoProdutoImpresso = Nm_GrupoProduto.PadRight(19, " "c).Substring(0, 19)
                     End If
@@ -794,12 +794,12 @@ Partial Public Class CaixaBP
                 If IcFechamentoDeCaixa Then
                     Texto.AppendLine("------------------------------------------------")
                     Texto.AppendLine("*************   RELATORIO CAIXA   **************")
-                    Texto.AppendLine("*************   " & Format(Now, "dd/MM/yyyy hh:mm") & "  **************")
+                    Texto.AppendLine("*************   " & Format(Now, "dd/MM/yyyy HH:mm") & "  **************")
                     Texto.AppendLine("------------------------------------------------")
                 Else
                     Texto.AppendLine("------------------------------------------------")
                     Texto.AppendLine("*********   RELATORIO PARCIAL CAIXA   **********")
-                    Texto.AppendLine("*********      " & Format(Now, "dd/MM/yyyy hh:mm") & "       **********")
+                    Texto.AppendLine("*********      " & Format(Now, "dd/MM/yyyy HH:mm") & "       **********")
                     Texto.AppendLine("------------------------------------------------")
                 End If
                 Texto.Append("RESPONSAVEL : ").Append(CaixaBO.NmFuncionario)
@@ -950,7 +950,7 @@ Partial Public Class CaixaBP
                     End If
 
                     If Not dr("Vl_TotalRecebimento") Is DBNull.Value Then
-                        Vl_TotalRecebimento += dr("Vl_TotalRecebimento")
+                        Vl_TotalRecebimento = dr("Vl_TotalRecebimento")
                     Else
                         Vl_TotalRecebimento = 0
                     End If

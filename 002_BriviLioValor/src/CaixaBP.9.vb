@@ -228,6 +228,7 @@ Partial Public Class CaixaBP
             If dr IsNot Nothing Then
                 dr.Close()
             End If
+            Me.BDados.FecharConexao()
         End Try
         Return oListaItensVendidos
     End Function
@@ -267,6 +268,7 @@ Partial Public Class CaixaBP
             If dr IsNot Nothing Then
                 dr.Close()
             End If
+            Me.BDados.FecharConexao()
         End Try
         Return oListaItensVendidos
     End Function

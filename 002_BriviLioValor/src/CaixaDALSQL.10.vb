@@ -932,6 +932,8 @@ Partial Friend Class CaixaDALSQL
             strSQL.AppendLine("                                                                     And TEF.No_Recebimento = Recebimento.No_Recebimento")
             strSQL.AppendLine("                                                 WHERE    Recebimento.Cd_PessoaUsuaria = @CdPessoaUsuaria")
             strSQL.AppendLine("                                                          And Recebimento.Cd_Caixa = @CdCaixa")
+            strSQL.AppendLine("                                                          And TEF.Ds_Status = '0'")
+            strSQL.AppendLine("                                                          And TEF.Ds_TipoOperacao = 'CRT'")
             strSQL.AppendLine("                                                 UNION")
             strSQL.AppendLine("                                                 SELECT   Recebimento.No_Recebimento")
             strSQL.AppendLine("                                                 FROM     Recebimento")
@@ -940,7 +942,9 @@ Partial Friend Class CaixaDALSQL
             strSQL.AppendLine("                                                          INNER JOIN TECBAN On TECBAN.Cd_PessoaUsuaria = Recebimento.Cd_PessoaUsuaria")
             strSQL.AppendLine("                                                                     And TECBAN.No_Recebimento = Recebimento.No_Recebimento")
             strSQL.AppendLine("                                                 WHERE    Recebimento.Cd_PessoaUsuaria = @CdPessoaUsuaria")
-            strSQL.AppendLine("                                                          And Recebimento.Cd_Caixa = @CdCaixa))")
+            strSQL.AppendLine("                                                          And Recebimento.Cd_Caixa = @CdCaixa")
+            strSQL.AppendLine("                                                          And TecBan.Ds_Status = '0'")
+            strSQL.AppendLine("                                                          And TecBan.Ds_TipoOperacao = 'CRT'))")
             strSQL.AppendLine("")
         End If
 

@@ -134,7 +134,7 @@ Partial Class CaixaDALSQL
     ''' <summary>
     ''' Undoes a receipt's link to its fuelings on cancellation. Fuelings already settled
     ''' (Ic_Baixado = 1) keep their receipt, which is switched to cash. Unsettled ones release the
-    ''' receipt and it is deleted.
+    ''' receipt and it is deleted, unless a settled fueling still keeps it.
     ''' </summary>
     Friend Shared Function _atualizarAbastecimentoERecebimentoDoCancelamentoSQL(CdPessoaUsuaria As Integer, NoRecebimento As Integer) As String
 
@@ -176,8 +176,9 @@ Partial Class CaixaDALSQL
         SQL.AppendLine("       And No_Recebimento = @NoRecebimento")
         SQL.AppendLine("")
         ' The test uses the fueling captured at the start, not No_Recebimento, so the delete
-        ' depends on that one row still being unsettled.
+        ' depends on that one row still being unsettled, and on no settled fueling keeping the receipt.
         SQL.AppendLine("If Exists (Select * From Abastecimento Where Cd_PessoaUsuaria = @CdPessoaUsuaria And Cd_Abastecimento = @Cd_Abastecimento And Ic_Baixado = 0)")
+        SQL.AppendLine("   And Not Exists (Select * From Abastecimento Where Cd_PessoaUsuaria = @CdPessoaUsuaria And No_Recebimento = @NoRecebimento And Ic_Baixado = 1)")
         SQL.AppendLine("Delete From Recebimento")
         SQL.AppendLine("Where  Cd_PessoaUsuaria = @CdPessoaUsuaria")
         SQL.AppendLine("       And No_Recebimento = @NoRecebimento")
@@ -196,10 +197,10 @@ Partial Class CaixaDALSQL
         SQL.AppendLine("Select  GrupoTipoRecebimento.Ds_GrupoTipoRecebimento,")
         SQL.AppendLine("        Convert(Decimal(10,2),Sum(Recebimento.Vl_Recebimento)) As Vl_Recebimento,")
         ' A till whose receipts sum to zero makes this division fail the query.
-        SQL.AppendLine("        Convert(Decimal(10,2), (Sum(Recebimento.Vl_Recebimento)/(Select Sum(Vl_Recebimento) From Recebimento As Vl_RecebimentoTotal Where Vl_RecebimentoTotal.Cd_Caixa = Recebimento.Cd_Caixa)) * 100)  As No_Percentual,")
+        SQL.AppendLine("        Convert(Decimal(10,2), (Sum(Recebimento.Vl_Recebimento)/(Select Sum(Vl_Recebimento) From Recebimento As Vl_RecebimentoTotal Where Vl_RecebimentoTotal.Cd_PessoaUsuaria = @CdPessoaUsuaria And Vl_RecebimentoTotal.Cd_Caixa = Recebimento.Cd_Caixa)) * 100)  As No_Percentual,")
         ' The till total is repeated on each row so the report can print it without a second
         ' query.
-        SQL.AppendLine("        (Select Sum(Vl_Recebimento) From Recebimento As Vl_RecebimentoTotal Where Vl_RecebimentoTotal.Cd_Caixa = Recebimento.Cd_Caixa) As Vl_TotalRecebimento")
+        SQL.AppendLine("        (Select Sum(Vl_Recebimento) From Recebimento As Vl_RecebimentoTotal Where Vl_RecebimentoTotal.Cd_PessoaUsuaria = @CdPessoaUsuaria And Vl_RecebimentoTotal.Cd_Caixa = Recebimento.Cd_Caixa) As Vl_TotalRecebimento")
         SQL.AppendLine("From    Recebimento")
         SQL.AppendLine("        INNER JOIN TipoRecebimento ON TipoRecebimento.Cd_PessoaUsuaria = Recebimento.Cd_PessoaUsuaria")
         SQL.AppendLine("                                  AND TipoRecebimento.Cd_TipoRecebimento = Recebimento.Cd_TipoRecebimento")
@@ -274,11 +275,11 @@ Partial Class CaixaDALSQL
         SQL.AppendLine("       End As Ds_Descricao,")
         ' The denominator is every NotaSaida of the till, with none of the type, status or
         ' delivery filters below.
-        SQL.AppendLine("       Convert(Decimal(10,2), (Sum(NotaSaida.Vl_Total)/(Select Sum(Vl_Total) From NotaSaida As NotaSaidaTotal Where NotaSaidaTotal.Cd_Caixa = NotaSaida.Cd_Caixa)) * 100)  As No_Percentual,")
+        SQL.AppendLine("       Convert(Decimal(10,2), (Sum(NotaSaida.Vl_Total)/(Select Sum(Vl_Total) From NotaSaida As NotaSaidaTotal Where NotaSaidaTotal.Cd_PessoaUsuaria = NotaSaida.Cd_PessoaUsuaria And NotaSaidaTotal.Cd_Caixa = NotaSaida.Cd_Caixa)) * 100)  As No_Percentual,")
         SQL.AppendLine("       (Select Sum(Vl_Entrega) From  NotaSaida As NotaSaidaTotal ")
         SQL.AppendLine("        Where  NotaSaidaTotal.Cd_PessoaUsuaria = NotaSaida.Cd_PessoaUsuaria")
         SQL.AppendLine("               And NotaSaidaTotal.Cd_Caixa =  NotaSaida.Cd_Caixa")
-        SQL.AppendLine("               And NotaSaidaTotal.Ic_FazerEntrega =  NotaSaida.Ic_FazerEntrega) As Vl_Entrega")
+        SQL.AppendLine("               And IsNULL(NotaSaidaTotal.Ic_FazerEntrega,0) =  Max(IsNULL(NotaSaida.Ic_FazerEntrega,0))) As Vl_Entrega")
         SQL.AppendLine("From   NotaSaida")
         SQL.AppendLine("Where  NotaSaida.Cd_PessoaUsuaria =@CdPessoaUsuaria")
         SQL.AppendLine("       And NotaSaida.Cd_Caixa = @CdCaixa")
@@ -289,7 +290,7 @@ Partial Class CaixaDALSQL
         Else
             SQL.AppendLine("      And IsNULL(Ic_FazerEntrega,0) = 1")
         End If
-        SQL.AppendLine("Group By NotaSaida.Ic_FazerEntrega,")
+        SQL.AppendLine("Group By IsNULL(NotaSaida.Ic_FazerEntrega,0),")
         SQL.AppendLine("         NotaSaida.Cd_PessoaUsuaria,")
         SQL.AppendLine("         NotaSaida.Cd_Caixa")
         Return SQL.ToString

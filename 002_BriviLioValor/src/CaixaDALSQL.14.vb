@@ -12,6 +12,7 @@ Partial Friend Class CaixaDALSQL
 
         sql.AppendLine("")
         sql.AppendLine("DECLARE @No_NovoRecebimento As Integer        ")
+        sql.AppendLine("DECLARE @No_Sequencial As Integer, @No_BD As Varchar(30)")
         sql.AppendLine("")
 
         sql.AppendLine("SELECT ItemNotaSaida.Cd_PessoaUsuaria,")
@@ -52,11 +53,13 @@ Partial Friend Class CaixaDALSQL
 
 
         sql.AppendLine("")
-        ' The new receipt number is the sequence value followed by the digits of Parametro.No_BD,
+        ' Each new receipt number is a sequence value, one per row counting up from the current
+        ' one, followed by the digits of Parametro.No_BD,
         ' read as an integer: sequence 1234 and No_BD 7 give 12347. The combined digits must fit
         ' an integer. Parametro and the 'No_Recebimento' row of SequenciadorGeral must yield
         ' exactly one row. More than one makes the SET fail, and none leaves the number NULL.
-        sql.AppendLine("set @No_NovoRecebimento = (Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial FROM    SequenciadorGeral, Parametro WHERE  Nm_Atributo = 'No_Recebimento')")
+        sql.AppendLine("set @No_Sequencial = (Select SequenciadorGeral.No_Sequencial FROM    SequenciadorGeral, Parametro WHERE  Nm_Atributo = 'No_Recebimento')")
+        sql.AppendLine("set @No_BD = (Select Convert(Varchar,Parametro.No_BD) FROM    SequenciadorGeral, Parametro WHERE  Nm_Atributo = 'No_Recebimento')")
         sql.AppendLine("")
 
         ' Each captured receipt gets a type 5 entry in the same till with the value negated. Type
@@ -64,7 +67,7 @@ Partial Friend Class CaixaDALSQL
         ' -50.00 entry, with equal amortization.
         sql.AppendLine("INSERT INTO Recebimento(Cd_PessoaUsuaria,No_Recebimento,Tp_DocDebito,Cd_TipoRecebimento,Dt_Recebimento,Vl_Recebimento,Vl_Amortizacao,Dt_Lancamento,Cd_Caixa)")
         sql.AppendLine("SELECT Cd_PessoaUsuaria,")
-        sql.AppendLine("        @No_NovoRecebimento As No_Recebimento,")
+        sql.AppendLine("        Convert(integer, Convert(Varchar, @No_Sequencial + ROW_NUMBER() OVER (ORDER BY Cd_PessoaUsuaria, No_Recebimento, Cd_TipoNF, No_Nota) - 1) + @No_BD) As No_Recebimento,")
         sql.AppendLine("        20 As Tp_DocDebito,")
         sql.AppendLine("        5 As Cd_TipoRecebimento,")
         sql.AppendLine("		GetDate() As Dt_Recebimento,")
@@ -77,7 +80,7 @@ Partial Friend Class CaixaDALSQL
         sql.AppendLine("")
         ' The sequence is advanced after its value was read above, so the next script that reads
         ' it gets a new number.
-        sql.AppendLine("UPDATE SequenciadorGeral SET    No_Sequencial = No_Sequencial + 1 WHERE  Nm_Atributo = 'No_Recebimento'")
+        sql.AppendLine("UPDATE SequenciadorGeral SET    No_Sequencial = No_Sequencial + (SELECT COUNT(*) FROM #RecebimentoNaoVinculado) WHERE  Nm_Atributo = 'No_Recebimento'")
         sql.AppendLine("")
 
         ' The negated entry is linked to the same invoice as the original receipt, so the two
@@ -86,7 +89,7 @@ Partial Friend Class CaixaDALSQL
         sql.AppendLine("SELECT Cd_PessoaUsuaria,")
         sql.AppendLine("       Cd_TipoNF,")
         sql.AppendLine("       No_Nota,")
-        sql.AppendLine("       @No_NovoRecebimento As No_Recebimento")
+        sql.AppendLine("       Convert(integer, Convert(Varchar, @No_Sequencial + ROW_NUMBER() OVER (ORDER BY Cd_PessoaUsuaria, No_Recebimento, Cd_TipoNF, No_Nota) - 1) + @No_BD) As No_Recebimento")
         sql.AppendLine("FROM   #RecebimentoNaoVinculado")
 
         sql.AppendLine("")
@@ -160,7 +163,22 @@ Partial Friend Class CaixaDALSQL
         sql.AppendLine("")
         sql.AppendLine("-- 2) Guarda em tabela temporário os abastecimentos que estão sem vinculo e deverão ser vinculados a 1 nota fiscal")
         sql.AppendLine("SELECT   Recebimento.Cd_PessoaUsuaria,")
-        sql.AppendLine("         104 As Cd_TipoNF,")
+        sql.AppendLine("        (SELECT   TOP 1")
+        sql.AppendLine("                   NotaSaida.Cd_TipoNF")
+        sql.AppendLine("          FROM     NotaSaida")
+        sql.AppendLine("          WHERE    NotaSaida.Cd_PessoaUsuaria = Recebimento.Cd_PessoaUsuaria")
+        sql.AppendLine("                   And NotaSaida.Cd_TipoNF In (104,105)")
+        sql.AppendLine("                   And NotaSaida.Cd_TipoVenda >= 21")
+        sql.AppendLine("                   And NotaSaida.Cd_Caixa = Recebimento.Cd_Caixa")
+        sql.AppendLine("                   And Exists(SELECT * ")
+        sql.AppendLine("                              FROM   RecebimentoNotaSaida As A")
+        sql.AppendLine("                                     INNER JOIN Recebimento As B ON B.Cd_PessoaUsuaria = A.Cd_PessoaUsuaria")
+        sql.AppendLine("                                             And B.No_Recebimento = A.No_Recebimento")
+        sql.AppendLine("                              WHERE  A.Cd_PessoaUsuaria = NotaSaida.Cd_PessoaUsuaria")
+        sql.AppendLine("                                     And A.Cd_TipoNF = NotaSaida.Cd_TipoNF")
+        sql.AppendLine("                                     And A.No_Nota = NotaSaida.No_Nota")
+        sql.AppendLine("                                     And B.Cd_TipoRecebimento = 5)")
+        sql.AppendLine("          ORDER BY NotaSaida.No_Nota Desc, NotaSaida.Cd_TipoNF Desc) As Cd_TipoNF,")
         ' This picks the highest-numbered invoice of type 104 or 105 in the same till, with sale
         ' type 21 or above, that already has a type 5 (cash) receipt, so there is a cash receipt
         ' to lower. If no invoice qualifies, No_Nota is NULL, the step 3 lookup finds no cash
@@ -180,7 +198,7 @@ Partial Friend Class CaixaDALSQL
         sql.AppendLine("                                     And A.Cd_TipoNF = NotaSaida.Cd_TipoNF")
         sql.AppendLine("                                     And A.No_Nota = NotaSaida.No_Nota")
         sql.AppendLine("                                     And B.Cd_TipoRecebimento = 5)")
-        sql.AppendLine("          ORDER BY NotaSaida.No_Nota Desc) As No_Nota,")
+        sql.AppendLine("          ORDER BY NotaSaida.No_Nota Desc, NotaSaida.Cd_TipoNF Desc) As No_Nota,")
         sql.AppendLine("         Recebimento.No_Recebimento,")
         sql.AppendLine("         Recebimento.Vl_Recebimento")
         sql.AppendLine("INTO     #RecebimentoAVincular")
@@ -243,6 +261,7 @@ Partial Friend Class CaixaDALSQL
         sql.AppendLine("         No_Nota,")
         sql.AppendLine("         No_Recebimento")
         sql.AppendLine("FROM     #RecebimentoAVincular")
+        sql.AppendLine("WHERE    No_Nota IS NOT NULL")
         sql.AppendLine("")
         sql.AppendLine("--5) Altera o recibmento em dinheiro")
         sql.AppendLine("")

@@ -72,8 +72,23 @@ Partial Class CaixaDALSQL
         sql.AppendLine("")
         sql.AppendLine("-- 2) Guarda em tabela temporário os abastecimentos que estão sem vinculo e deverão ser vinculados a 1 nota fiscal")
         sql.AppendLine("SELECT   Recebimento.Cd_PessoaUsuaria,")
-        ' Cd_TipoNF is written as a fixed 104, not taken from the chosen invoice.
-        sql.AppendLine("         104 As Cd_TipoNF,")
+        ' Cd_TipoNF is taken from the chosen invoice, by the same search as No_Nota below.
+        sql.AppendLine("         (SELECT   TOP 1")
+        sql.AppendLine("                   NotaSaida.Cd_TipoNF")
+        sql.AppendLine("          FROM     NotaSaida")
+        sql.AppendLine("          WHERE    NotaSaida.Cd_PessoaUsuaria = Recebimento.Cd_PessoaUsuaria")
+        sql.AppendLine("                   And NotaSaida.Cd_TipoNF In (104,105)")
+        sql.AppendLine("                   And NotaSaida.Cd_TipoVenda >= 21")
+        sql.AppendLine("                   And NotaSaida.Cd_Caixa = Recebimento.Cd_Caixa")
+        sql.AppendLine("                   And Exists(SELECT * ")
+        sql.AppendLine("                              FROM   RecebimentoNotaSaida As A")
+        sql.AppendLine("                                     INNER JOIN Recebimento As B ON B.Cd_PessoaUsuaria = A.Cd_PessoaUsuaria")
+        sql.AppendLine("                                             And B.No_Recebimento = A.No_Recebimento")
+        sql.AppendLine("                              WHERE  A.Cd_PessoaUsuaria = NotaSaida.Cd_PessoaUsuaria")
+        sql.AppendLine("                                     And A.Cd_TipoNF = NotaSaida.Cd_TipoNF")
+        sql.AppendLine("                                     And A.No_Nota = NotaSaida.No_Nota")
+        sql.AppendLine("                                     And B.Cd_TipoRecebimento = 5)")
+        sql.AppendLine("          ORDER BY NotaSaida.No_Nota Desc) As Cd_TipoNF,")
         ' Every unlinked receipt goes to one invoice, the highest No_Nota among this register's
         ' sales of type 104/105 that already carry a cash (type 5) receipt. This subquery and the
         ' one in the filter below must stay identical, so the invoice tested is the invoice

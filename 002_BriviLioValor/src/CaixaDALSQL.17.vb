@@ -190,7 +190,7 @@ Partial Class CaixaDALSQL
         sql.AppendLine("")
         ' Each half is grouped on its own, so a product sold on both coupons and notes comes back
         ' as separate rows, not one summed row.
-        sql.AppendLine("UNION")
+        sql.AppendLine("UNION ALL")
         sql.AppendLine("")
         sql.AppendLine("Select   GrupoProduto.Nm_GrupoProduto As NmGrupoProduto,")
         sql.AppendLine("         Produto.Nm_Produto As NmProduto, ")
@@ -262,7 +262,7 @@ Partial Class CaixaDALSQL
         sql.AppendLine("         ItemCupomFiscal.Vl_UnitVenda, ")
         sql.AppendLine("         ItemCupomFiscal.Vl_UnitTabela")
         sql.AppendLine("")
-        sql.AppendLine("UNION")
+        sql.AppendLine("UNION ALL")
         sql.AppendLine("")
         sql.AppendLine("Select   GrupoProduto.Nm_GrupoProduto As NmGrupoProduto,")
         sql.AppendLine("         Produto.Nm_Produto As NmProduto, ")
@@ -404,7 +404,7 @@ Partial Class CaixaDALSQL
         sql.AppendLine("          ItemCupomFiscal.Vl_UnitVenda,")
         sql.AppendLine("          ItemCupomFiscal.Vl_UnitTabela,")
         sql.AppendLine("          CupomFiscal.Cd_Caixa")
-        sql.AppendLine("UNION")
+        sql.AppendLine("UNION ALL")
         sql.AppendLine("SELECT Abastecimento.Cd_Bico,")
         sql.AppendLine("       Produto.Nm_Produto,")
         sql.AppendLine("       SUM(ItemNotaSaida.Qt_Unidade) AS SomaDeQt_Unidade,")

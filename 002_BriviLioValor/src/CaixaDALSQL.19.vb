@@ -344,11 +344,11 @@ Partial Friend Class CaixaDALSQL
         SQL.AppendLine("         NULL As Cd_Sangria,")
         SQL.AppendLine("         NULL As No_Identificacao,")
         SQL.AppendLine("		 --Fim Informações Sangria")
-        ' This uses the same surplus/shortfall formula as the summary, e.g. 300.00 + 5.00 - 2.00 =
-        ' 303.00.
-        SQL.AppendLine("		 IsNull(SUM(Recebimento.Vl_Recebimento),0) + Caixa.Vl_SobraSangria - Caixa.Vl_FaltaSangria As Vl_RecebimentoNaoTEF,")
+        ' The summary's surplus/shortfall is added only on the lowest type 5 receipt, so the rows
+        ' add up to the summary, e.g. 300.00 + 5.00 - 2.00 = 303.00.
+        SQL.AppendLine("		 IsNull(SUM(Recebimento.Vl_Recebimento),0) + Case When Recebimento.No_Recebimento = (Select Min(R.No_Recebimento) From Recebimento R Where R.Cd_PessoaUsuaria = @CdPessoaUsuaria And R.Cd_Caixa = @CdCaixa And R.Cd_TipoRecebimento = 5) Then Caixa.Vl_SobraSangria - Caixa.Vl_FaltaSangria Else 0 End As Vl_RecebimentoNaoTEF,")
         SQL.AppendLine("		 0 As Vl_RecebimentoTEF,")
-        SQL.AppendLine("		 IsNull(SUM(Recebimento.Vl_Recebimento),0) + Caixa.Vl_SobraSangria - Caixa.Vl_FaltaSangria As Vl_TotalRecebimento")
+        SQL.AppendLine("		 IsNull(SUM(Recebimento.Vl_Recebimento),0) + Case When Recebimento.No_Recebimento = (Select Min(R.No_Recebimento) From Recebimento R Where R.Cd_PessoaUsuaria = @CdPessoaUsuaria And R.Cd_Caixa = @CdCaixa And R.Cd_TipoRecebimento = 5) Then Caixa.Vl_SobraSangria - Caixa.Vl_FaltaSangria Else 0 End As Vl_TotalRecebimento")
         SQL.AppendLine("FROM     Caixa")
         SQL.AppendLine("         INNER JOIN Recebimento ON Recebimento.Cd_PessoaUsuaria = Caixa.Cd_PessoaUsuaria")
         SQL.AppendLine("		            And Recebimento.Cd_Caixa = Caixa.Cd_Caixa")

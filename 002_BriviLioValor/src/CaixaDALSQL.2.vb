@@ -267,7 +267,7 @@ Partial Friend Class CaixaDALSQL
         Dim _stbComando As New System.Text.StringBuilder
 
         _stbComando.AppendLine("UPDATE CheckSumTabela")
-        _stbComando.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM AdministradoraCartao")
+        _stbComando.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM Caixa)")
         _stbComando.AppendLine("WHERE  Nm_Tabela = 'Caixa'")
 
         Return _stbComando.ToString
@@ -278,7 +278,7 @@ Partial Friend Class CaixaDALSQL
 
         _stbComando.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         _stbComando.AppendLine("                             FROM   CheckSumTabela")
-        _stbComando.AppendLine("                             WHERE  Nm_Tabela = 'AdministradoraCartao') As Qt_DiferencaCheckSum")
+        _stbComando.AppendLine("                             WHERE  Nm_Tabela = 'Caixa') As Qt_DiferencaCheckSum")
         _stbComando.AppendLine("FROM Caixa")
 
         Return _stbComando.ToString

@@ -249,6 +249,7 @@ Partial Friend Class CaixaDALSQL
         _SQL.AppendLine("               WHERE  NotaSaida.Cd_PessoaUsuaria = Caixa.Cd_PessoaUsuaria")
         _SQL.AppendLine("                      And NotaSaida.Cd_Caixa = Caixa.Cd_Caixa")
         _SQL.AppendLine("                      And NotaSaida.Cd_Operacao  = 10")
+        _SQL.AppendLine("                      And NotaSaida.Ic_Cancelada = 0")
         _SQL.AppendLine("                      And NotaSaida.No_StatusNFe IN(0,1,4)),0) As Vl_TotProdutosVend2,")
         _SQL.AppendLine("       Caixa.Vl_TotProdutosVend,")
 
@@ -362,6 +363,7 @@ Partial Friend Class CaixaDALSQL
         _SQL.AppendLine("       Or Convert(money,Vl_OutrosCreditos2)          <> Convert(Money,Vl_OutrosCreditos)")
         _SQL.AppendLine("")
         _SQL.AppendLine("If Exists(Select * from Tempdb..SysObjects Where Substring(name,1,17) = '#ConferenciaCaixa' And Xtype='U')")
+        _SQL.AppendLine("DROP TABLE #ConferenciaCaixa")
         _SQL.AppendLine("")
         Return _SQL.ToString
     End Function

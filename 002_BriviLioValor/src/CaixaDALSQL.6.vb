@@ -226,7 +226,7 @@ Partial Friend Class CaixaDALSQL
         ' This runs before the DELETE so that the TEF anti-join below no longer sees these
         ' transactions and their receipts can be removed.
         Ret.AppendLine("SET      No_Recebimento = NULL")
-        Ret.AppendLine("WHERE    Cd_PessoaUsuaria = 1")
+        Ret.AppendLine("WHERE    Cd_PessoaUsuaria = @CdPessoaUsuaria")
         Ret.AppendLine("         And No_AndamentoTransacaoTEF IN (0,1,2,22) -- Revisar esses andamentos")
         Ret.AppendLine(vbTab & "       And No_Recebimento IS NOT NULL")
         Ret.AppendLine("")
@@ -375,17 +375,18 @@ Partial Friend Class CaixaDALSQL
         Ret.AppendLine("       And Produto.Ic_Ativo = 1")
         Ret.AppendLine("       And Produto.No_Tipo = 1")
         Ret.AppendLine("")
-        ' The subquery is keyed by the same @CdFuncionario, @NoSequencial and @DtAbertura as the
-        ' outer WHERE, plus the product, so each EstoquePV row receives the Qt_Fechamento of that
-        ' same row, or 0 when it is NULL or no row matches.
+        ' The subquery takes, for the same @CdFuncionario and product, the latest EstoquePV row
+        ' opened before @DtAbertura/@NoSequencial, so each EstoquePV row receives the Qt_Fechamento
+        ' of the previous register, or 0 when it is NULL or no row matches.
         Ret.AppendLine("Update EstoquePV")
-        Ret.AppendLine("SET    Qt_Abertura = IsNull((SELECT EstoquePVAnterior.Qt_Fechamento")
+        Ret.AppendLine("SET    Qt_Abertura = IsNull((SELECT TOP 1 EstoquePVAnterior.Qt_Fechamento")
         Ret.AppendLine("                             FROM   EstoquePV As EstoquePVAnterior")
         Ret.AppendLine("                             WHERE  EstoquePVAnterior.Cd_PessoaUsuaria = EstoquePV.Cd_PessoaUsuaria")
         Ret.AppendLine("                                    And EstoquePVAnterior.Cd_Funcionario = @CdFuncionario")
-        Ret.AppendLine("                                    And EstoquePVAnterior.No_Sequencial = @NoSequencial")
-        Ret.AppendLine("                                    And EstoquePVAnterior.Dt_Abertura = @DtAbertura")
-        Ret.AppendLine("                                    And EstoquePVAnterior.Cd_Produto = EstoquePV.Cd_Produto),0)")
+        Ret.AppendLine("                                    And (EstoquePVAnterior.Dt_Abertura < @DtAbertura")
+        Ret.AppendLine("                                         Or (EstoquePVAnterior.Dt_Abertura = @DtAbertura And EstoquePVAnterior.No_Sequencial < @NoSequencial))")
+        Ret.AppendLine("                                    And EstoquePVAnterior.Cd_Produto = EstoquePV.Cd_Produto")
+        Ret.AppendLine("                             ORDER BY EstoquePVAnterior.Dt_Abertura DESC, EstoquePVAnterior.No_Sequencial DESC),0)")
         Ret.AppendLine("WHERE  EstoquePV.Cd_PessoaUsuaria = @CdPessoaUsuaria")
         Ret.AppendLine("       And EstoquePV.Cd_Funcionario = @CdFuncionario")
         Ret.AppendLine("       And EstoquePV.No_Sequencial = @NoSequencial")

@@ -117,6 +117,7 @@ Partial Class CaixaDALSQL
             .AppendLine("               WHERE  NotaSaida.Cd_PessoaUsuaria = Caixa.Cd_PessoaUsuaria")
             .AppendLine("                      And NotaSaida.Cd_Caixa = Caixa.Cd_Caixa")
             .AppendLine("                      And NotaSaida.Cd_TipoNF In (104,105)")
+            .AppendLine("                      And NotaSaida.Ic_Cancelada = 0")
             .AppendLine("                      And NotaSaida.No_StatusNFe IN(0,1,4)),0) As Vl_TotProdutosVend2,")
             .AppendLine("       Caixa.Vl_TotProdutosVend,")
 

@@ -132,7 +132,7 @@ Partial Class CaixaDALSQL
         lcSQL.AppendLine("            CupomFiscal.Cd_Caixa,")
         lcSQL.AppendLine("            Produto.Cd_Produto As Cd_Produto,")
         lcSQL.AppendLine("            NULL As Cd_ConBan,")
-        lcSQL.AppendLine("            2 As Cd_ProcessoContaGerencial --VENDA DE SERVIÇOS")
+        lcSQL.AppendLine("            3 As Cd_ProcessoContaGerencial --VENDA DE SERVIÇOS")
         lcSQL.AppendLine("FROM        ItemCupomFiscal")
         lcSQL.AppendLine("            INNER JOIN ParametroContaGerencial ON ParametroContaGerencial.Cd_PessoaUsuaria = ItemCupomFiscal.Cd_PessoaUsuaria")
         lcSQL.AppendLine("            INNER JOIN CupomFiscal On ItemCupomFiscal.Cd_PessoaUsuaria = CupomFiscal.Cd_PessoaUsuaria")

@@ -63,7 +63,7 @@ Partial Public Class CaixaDALSqlServer
             .Parameters.Add("@VlDocumento", SqlDbType.Decimal)
             .Parameters("@VlDocumento").Value = VlDocumento
 
-            .Parameters.Add("@NoSerie", SqlDbType.Int)
+            .Parameters.Add("@NoSerie", SqlDbType.VarChar)
             .Parameters("@NoSerie").Value = NoSerie
 
             Try

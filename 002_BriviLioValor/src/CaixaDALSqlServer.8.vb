@@ -152,7 +152,7 @@ Partial Public Class CaixaDALSqlServer
                 Dim myReader As SqlDataReader
                 myReader = .ExecuteReader()
                 Return myReader
-            Catch ex As ExecuteSqlException
+            Catch ex As SqlException
                 Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(myCommand, ex), ex)
             Catch ex As Exception
                 Throw ex
@@ -191,7 +191,7 @@ Partial Public Class CaixaDALSqlServer
             .Parameters("@VlFaltaSangria").Value = VlFaltaSangria
             Try
                 .ExecuteNonQuery()
-            Catch ex As ExecuteSqlException
+            Catch ex As SqlException
                 Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(myCommand, ex), ex)
             Catch ex As Exception
                 Throw ex
@@ -221,7 +221,7 @@ Partial Public Class CaixaDALSqlServer
                 Dim myReader As SqlDataReader
                 myReader = .ExecuteReader()
                 Return myReader
-            Catch ex As ExecuteSqlException
+            Catch ex As SqlException
                 Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(myCommand, ex), ex)
             Catch ex As Exception
                 Throw ex
@@ -247,7 +247,7 @@ Partial Public Class CaixaDALSqlServer
             End If
             Try
                 .ExecuteNonQuery()
-            Catch ex As ExecuteSqlException
+            Catch ex As SqlException
                 Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(myCommand, ex), ex)
             Catch ex As Exception
                 Throw ex
@@ -277,7 +277,7 @@ Partial Public Class CaixaDALSqlServer
             End If
             Try
                 .ExecuteNonQuery()
-            Catch ex As ExecuteSqlException
+            Catch ex As SqlException
                 Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(myCommand, ex), ex)
             Catch ex As Exception
                 Throw ex
@@ -303,7 +303,7 @@ Partial Public Class CaixaDALSqlServer
             End If
             Try
                 Return .ExecuteScalar
-            Catch ex As ExecuteSqlException
+            Catch ex As SqlException
                 Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(myCommand, ex), ex)
             Catch ex As Exception
                 Throw ex
@@ -329,7 +329,7 @@ Partial Public Class CaixaDALSqlServer
             End If
             Try
                 .ExecuteNonQuery()
-            Catch ex As ExecuteSqlException
+            Catch ex As SqlException
                 Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(myCommand, ex), ex)
             Catch ex As Exception
                 Throw ex
@@ -356,7 +356,7 @@ Partial Public Class CaixaDALSqlServer
             End If
             Try
                 Return .ExecuteScalar
-            Catch ex As ExecuteSqlException
+            Catch ex As SqlException
                 Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(myCommand, ex), ex)
             Catch ex As Exception
                 Throw ex
@@ -381,7 +381,7 @@ Partial Public Class CaixaDALSqlServer
             End If
             Try
                 Return .ExecuteScalar
-            Catch ex As ExecuteSqlException
+            Catch ex As SqlException
                 Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(myCommand, ex), ex)
             Catch ex As Exception
                 Throw ex
@@ -407,7 +407,7 @@ Partial Public Class CaixaDALSqlServer
             End If
             Try
                 .ExecuteNonQuery()
-            Catch ex As ExecuteSqlException
+            Catch ex As SqlException
                 Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(myCommand, ex), ex)
             Catch ex As Exception
                 Throw ex
@@ -429,7 +429,7 @@ Partial Public Class CaixaDALSqlServer
             End If
             Try
                 .ExecuteNonQuery()
-            Catch ex As ExecuteSqlException
+            Catch ex As SqlException
                 Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(myCommand, ex), ex)
             Catch ex As Exception
                 Throw ex
@@ -457,7 +457,7 @@ Partial Public Class CaixaDALSqlServer
             End If
             Try
                 Return .ExecuteScalar
-            Catch ex As ExecuteSqlException
+            Catch ex As SqlException
                 Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(myCommand, ex), ex)
             Catch ex As Exception
                 Throw ex

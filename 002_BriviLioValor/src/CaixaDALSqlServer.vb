@@ -530,7 +530,7 @@ Partial Public Class CaixaDALSqlServer
             If Not IsDBNull(.IcUniaoDeCaixa) Then
                 DbCmd.Parameters("@Ic_UniaoDeCaixa").Value = .IcUniaoDeCaixa
             Else
-                DbCmd.Parameters("Ic_UniaoDeCaixa").Value = DBNull.Value
+                DbCmd.Parameters("@Ic_UniaoDeCaixa").Value = DBNull.Value
             End If
 
             If Not IsDBNull(.VlTotalEntrega) Then

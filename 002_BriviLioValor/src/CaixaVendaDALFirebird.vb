@@ -26,7 +26,7 @@ Public Class CaixaVendaDALFirebird
         Try
             Dim resultado As FbDataReader = comando.ExecuteReader()
             Return resultado
-        Catch exc As SqlClient.SqlException
+        Catch exc As FbException
             ' Wraps the error with the SQL text and its parameter values, so the log shows exactly
             ' what was sent.
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, exc), exc)
@@ -75,7 +75,7 @@ Public Class CaixaVendaDALFirebird
             If .NroPedido <> String.Empty Then
                 comando.Parameters.Item("@NROPEDIDO").Value = .NroPedido
                 If .NroPedido.Length < 14 Then
-                    MsgBox("Erro")
+                    System.Diagnostics.Debug.WriteLine("NroPedido com menos de 14 caracteres: " & .NroPedido)
                 End If
             Else
                 comando.Parameters.Item("@NROPEDIDO").Value = Convert.DBNull
@@ -145,6 +145,8 @@ Public Class CaixaVendaDALFirebird
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, exc), exc)
         Catch ex As Exception
             Throw ex
+        Finally
+            comando.Dispose()
         End Try
     End Sub
     ''' <summary>
@@ -249,6 +251,8 @@ Public Class CaixaVendaDALFirebird
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, exc), exc)
         Catch ex As Exception
             Throw ex
+        Finally
+            comando.Dispose()
         End Try
     End Sub
     ''' <summary>
@@ -266,6 +270,8 @@ Public Class CaixaVendaDALFirebird
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, exc), exc)
         Catch ex As Exception
             Throw ex
+        Finally
+            comando.Dispose()
         End Try
     End Sub
 
@@ -277,22 +283,22 @@ Public Class CaixaVendaDALFirebird
         Dim Comando As FbCommand
         Dim sSql As String = CaixaVendaDALSQLFirebird._consultarSQLInsert()
         Comando = New FbCommand(sSql, Conexao)
-        Comando.Parameters.Add("@CODCXVENDAS", SqlDbType.Int, 10, "CODCXVENDAS")
-        Comando.Parameters.Add("@NROPDV", SqlDbType.Int, 10, "NROPDV")
-        Comando.Parameters.Add("@DATA", SqlDbType.DateTime, 15, "DATA")
-        Comando.Parameters.Add("@CODOPERADORA", SqlDbType.Int, 10, "CODOPERADORA")
+        Comando.Parameters.Add("@CODCXVENDAS", FbDbType.Integer, 10, "CODCXVENDAS")
+        Comando.Parameters.Add("@NROPDV", FbDbType.Integer, 10, "NROPDV")
+        Comando.Parameters.Add("@DATA", FbDbType.TimeStamp, 15, "DATA")
+        Comando.Parameters.Add("@CODOPERADORA", FbDbType.Integer, 10, "CODOPERADORA")
         ' Sizes cap the text sent: 20 characters for the order number, 30 for the operation, 1 for
         ' the debit/credit flag and 14 for the key.
-        Comando.Parameters.Add("@NROPEDIDO", SqlDbType.NVarChar, 20, "NROPEDIDO")
-        Comando.Parameters.Add("@OPERACAO", SqlDbType.NVarChar, 30, "OPERACAO")
-        Comando.Parameters.Add("@DEBITO_CREDITO", SqlDbType.NVarChar, 1, "DEBITO_CREDITO")
-        Comando.Parameters.Add("@VALOR", SqlDbType.Decimal, 15, "VALOR")
-        Comando.Parameters.Add("@TROCO", SqlDbType.Decimal, 15, "TROCO")
-        Comando.Parameters.Add("@COO", SqlDbType.Int, 10, "COO")
-        Comando.Parameters.Add("@GNF", SqlDbType.Int, 10, "GNF")
-        Comando.Parameters.Add("@IDEMPRESA", SqlDbType.Int, 10, "IDEMPRESA")
-        Comando.Parameters.Add("@GT", SqlDbType.Decimal, 15, "GT")
-        Comando.Parameters.Add("@CHAVE", SqlDbType.NVarChar, 14, "CHAVE")
+        Comando.Parameters.Add("@NROPEDIDO", FbDbType.VarChar, 20, "NROPEDIDO")
+        Comando.Parameters.Add("@OPERACAO", FbDbType.VarChar, 30, "OPERACAO")
+        Comando.Parameters.Add("@DEBITO_CREDITO", FbDbType.VarChar, 1, "DEBITO_CREDITO")
+        Comando.Parameters.Add("@VALOR", FbDbType.Decimal, 15, "VALOR")
+        Comando.Parameters.Add("@TROCO", FbDbType.Decimal, 15, "TROCO")
+        Comando.Parameters.Add("@COO", FbDbType.Integer, 10, "COO")
+        Comando.Parameters.Add("@GNF", FbDbType.Integer, 10, "GNF")
+        Comando.Parameters.Add("@IDEMPRESA", FbDbType.Integer, 10, "IDEMPRESA")
+        Comando.Parameters.Add("@GT", FbDbType.Decimal, 15, "GT")
+        Comando.Parameters.Add("@CHAVE", FbDbType.VarChar, 14, "CHAVE")
         Return Comando
     End Function
 
@@ -303,20 +309,20 @@ Public Class CaixaVendaDALFirebird
         Dim Comando As FbCommand
         Dim sSql As String = CaixaVendaDALSQLFirebird._consultarSQLUpdate()
         Comando = New FbCommand(sSql, Conexao)
-        Comando.Parameters.Add("@CODCXVENDAS", SqlDbType.Int, 10, "CODCXVENDAS")
-        Comando.Parameters.Add("@NROPDV", SqlDbType.Int, 10, "NROPDV")
-        Comando.Parameters.Add("@DATA", SqlDbType.DateTime, 15, "DATA")
-        Comando.Parameters.Add("@CODOPERADORA", SqlDbType.Int, 10, "CODOPERADORA")
-        Comando.Parameters.Add("@NROPEDIDO", SqlDbType.NVarChar, 20, "NROPEDIDO")
-        Comando.Parameters.Add("@OPERACAO", SqlDbType.NVarChar, 30, "OPERACAO")
-        Comando.Parameters.Add("@DEBITO_CREDITO", SqlDbType.NVarChar, 1, "DEBITO_CREDITO")
-        Comando.Parameters.Add("@VALOR", SqlDbType.Decimal, 15, "VALOR")
-        Comando.Parameters.Add("@TROCO", SqlDbType.Decimal, 15, "TROCO")
-        Comando.Parameters.Add("@COO", SqlDbType.Int, 10, "COO")
-        Comando.Parameters.Add("@GNF", SqlDbType.Int, 10, "GNF")
-        Comando.Parameters.Add("@IDEMPRESA", SqlDbType.Int, 10, "IDEMPRESA")
-        Comando.Parameters.Add("@GT", SqlDbType.Decimal, 15, "GT")
-        Comando.Parameters.Add("@CHAVE", SqlDbType.NVarChar, 14, "CHAVE")
+        Comando.Parameters.Add("@CODCXVENDAS", FbDbType.Integer, 10, "CODCXVENDAS")
+        Comando.Parameters.Add("@NROPDV", FbDbType.Integer, 10, "NROPDV")
+        Comando.Parameters.Add("@DATA", FbDbType.TimeStamp, 15, "DATA")
+        Comando.Parameters.Add("@CODOPERADORA", FbDbType.Integer, 10, "CODOPERADORA")
+        Comando.Parameters.Add("@NROPEDIDO", FbDbType.VarChar, 20, "NROPEDIDO")
+        Comando.Parameters.Add("@OPERACAO", FbDbType.VarChar, 30, "OPERACAO")
+        Comando.Parameters.Add("@DEBITO_CREDITO", FbDbType.VarChar, 1, "DEBITO_CREDITO")
+        Comando.Parameters.Add("@VALOR", FbDbType.Decimal, 15, "VALOR")
+        Comando.Parameters.Add("@TROCO", FbDbType.Decimal, 15, "TROCO")
+        Comando.Parameters.Add("@COO", FbDbType.Integer, 10, "COO")
+        Comando.Parameters.Add("@GNF", FbDbType.Integer, 10, "GNF")
+        Comando.Parameters.Add("@IDEMPRESA", FbDbType.Integer, 10, "IDEMPRESA")
+        Comando.Parameters.Add("@GT", FbDbType.Decimal, 15, "GT")
+        Comando.Parameters.Add("@CHAVE", FbDbType.VarChar, 14, "CHAVE")
         Return Comando
     End Function
 

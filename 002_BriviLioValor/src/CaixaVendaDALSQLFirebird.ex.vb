@@ -33,7 +33,7 @@ Friend Class CaixaVendaDALSQLFirebird
             Else
                 minhaStringSQL.AppendLine("         And ")
             End If
-            minhaStringSQL.AppendLine("Cx.Cd_PessoaUsuaria=@CdPessoaUsuaria")
+            minhaStringSQL.AppendLine("CODCXVENDAS=@CodCxVendas")
         End If
         Return minhaStringSQL.ToString()
     End Function
@@ -103,9 +103,7 @@ Friend Class CaixaVendaDALSQLFirebird
     Friend Shared Function _consultarSQLDelete() As String
         Dim minhaStringSQL As New System.Text.StringBuilder
         minhaStringSQL.AppendLine("DELETE FROM  CX_VENDAS")
-        minhaStringSQL.AppendLine("WHERE  CODVENDAS = @CODVENDAS")
-        minhaStringSQL.AppendLine("       AND NROPEDIDO = @NROPEDIDO")
-        minhaStringSQL.AppendLine("       AND  NROITEM = @NROITEM")
+        minhaStringSQL.AppendLine("WHERE  CODCXVENDAS = @CODCXVENDAS")
         Return minhaStringSQL.ToString()
     End Function
 

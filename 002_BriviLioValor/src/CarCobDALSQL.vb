@@ -233,8 +233,8 @@ Friend Class CarCobDALSQL
         Dim Sql As New Text.StringBuilder
 
         Sql.AppendLine("Update CarCob")
-        Sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-        Sql.AppendLine("      ,Nm_CarCob")
+        Sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+        Sql.AppendLine("      ,Nm_CarCob)")
         Sql.AppendLine("WHERE  Cd_CarCob = @Cd_CarCob")
         Sql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 
@@ -279,8 +279,9 @@ Friend Class CarCobDALSQL
 
         Dim Sql As New Text.StringBuilder
 
-        Sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-        Sql.AppendLine("      ,Nm_CarCob")
+        Sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+        Sql.AppendLine("      ,Nm_CarCob)")
+        Sql.AppendLine("FROM   CarCob")
         Sql.AppendLine("WHERE  Cd_CarCob = @Cd_CarCob")
         Sql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 

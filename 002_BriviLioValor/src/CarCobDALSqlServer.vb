@@ -293,6 +293,9 @@ Public Class CarCobDALSqlServer
 		Dim SqlCmd As New SqlCommand( Sql, BDados.Conexao )
 		Dim retorno As Boolean
 
+		SqlCmd.Parameters.Add("@Cd_CarCob", SqlDbType.Int, 10, "Cd_CarCob")
+		SqlCmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
+
 		With CarCobBO
 			If .CdCarCob <> 0	Then SqlCmd.Parameters("@Cd_CarCob").Value = .CdCarCob Else SqlCmd.Parameters("@Cd_CarCob").Value = System.Convert.DBNull
 			If .CdPessoaUsuaria <> 0	Then SqlCmd.Parameters("@Cd_PessoaUsuaria").Value = .CdPessoaUsuaria Else SqlCmd.Parameters("@Cd_PessoaUsuaria").Value = System.Convert.DBNull

@@ -352,7 +352,7 @@ Friend Class CargaFilaDALSQL
     Friend Shared Function _selectUpDateCheckSumDeTabelaPAFSQL() As String
         Dim sql As New System.Text.StringBuilder
         sql.AppendLine("UPDATE CheckSumTabela")
-        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM CargaFila")
+        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM CargaFila)")
         sql.AppendLine("WHERE  Nm_Tabela = 'CargaFila'")
         Return sql.ToString
     End Function
@@ -367,7 +367,7 @@ Friend Class CargaFilaDALSQL
         sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         sql.AppendLine("                             FROM   CheckSumTabela")
         sql.AppendLine("                            WHERE  Nm_Tabela = 'CargaFila') As Qt_DiferencaCheckSum")
-        sql.AppendLine("FROMCargaFila")
+        sql.AppendLine("FROM   CargaFila")
         Return sql.ToString
     End Function
 

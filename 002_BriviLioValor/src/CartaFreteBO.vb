@@ -553,7 +553,7 @@ Public Class CartaFreteBO
         Set(ByVal value As Integer)
             If _cdCaixaOrigem = value Then Exit Property
             _cdCaixaOrigem = value
-            _icFoiAtualizado = False
+            _icFoiAtualizado = True
         End Set
     End Property
 
@@ -669,10 +669,13 @@ Public Class CartaFreteBO
     Dim _icFoiAtualizado As Boolean = False
     Private _BDados As BancoDeDados
     ''' <summary>
-    ''' The connection id at the last cache rebuild. Both cached lookups compare against this one
-    ''' value.
+    ''' The connection id at the last client cache rebuild.
     ''' </summary>
     Private _idConexaoCarregada As Integer
+    ''' <summary>
+    ''' The connection id at the last type cache rebuild.
+    ''' </summary>
+    Private _idConexaoCarregadaTipo As Integer
 
     ''' <summary>
     ''' True when some data property changed since the last load.
@@ -1172,7 +1175,7 @@ Public Class CartaFreteBO
     Dim _ClienteBO As ClienteBO
     Friend Function _obterCliente(Optional IcRefresh As Boolean = False) As ClienteBO
         ' The cache is rebuilt when none exists or the connection id differs from the one recorded
-        ' at the last rebuild. _idConexaoCarregada is shared with the type cache.
+        ' at the last rebuild. The type cache keeps its own id in _idConexaoCarregadaTipo.
         If _ClienteBO Is Nothing Or Not _idConexaoCarregada = Contexto.IdConexao Then
             _ClienteBO = New ClienteBO(BDados)
             _idConexaoCarregada = Contexto.IdConexao
@@ -1208,9 +1211,9 @@ Public Class CartaFreteBO
     Dim _TipoCartaFreteBO As TipoCartaFreteBO
     Friend Function _obterTipoCartaFrete(Optional IcRefresh As Boolean = False) As TipoCartaFreteBO
         ' Same caching rules as _obterCliente, keyed by CdTipoCartaFrete.
-        If _TipoCartaFreteBO Is Nothing Or Not _idConexaoCarregada = Contexto.IdConexao Then
+        If _TipoCartaFreteBO Is Nothing Or Not _idConexaoCarregadaTipo = Contexto.IdConexao Then
             _TipoCartaFreteBO = New TipoCartaFreteBO(BDados)
-            _idConexaoCarregada = Contexto.IdConexao
+            _idConexaoCarregadaTipo = Contexto.IdConexao
         End If
         If CdTipoCartaFrete = Nothing Then
             Dim _Valor As String = String.Empty
@@ -1462,11 +1465,11 @@ Public Class CartaFreteBO
     ''' tolerance is derived from it, and the unit cost before the discount multiplies by it.
     ''' </summary>
     Private Sub _calcular()
-        _recalcularValorLiquido()
         _calcularPesoCalculo()
         _calcularPesoQuebra()
         _calcularCustoMercadoria()
         _calcularDescontoQuebra()
+        _recalcularValorLiquido()
     End Sub
 
     Private Sub _recalcularValorLiquido()

@@ -338,7 +338,7 @@ Friend Class CartaFreteDALSQL
     Friend Shared Function _consultarCartaFreteSQL( _
                                                              Optional ByVal CdPessoaUsuaria As Integer = 0, _
                                                              Optional ByVal CdSequencialCartaFrete As Integer = 0, _
-                                                             Optional ByVal CdTipoCartaFrete As Integer = -1, _
+                                                             Optional ByVal CdTipoCartaFrete As Integer = 0, _
                                                              Optional ByVal DsCartaFrete As Integer = 0, _
                                                              Optional ByVal CdCliente As Integer = 0 _
                                                             ) As String
@@ -709,7 +709,7 @@ Friend Class CartaFreteDALSQL
         ' identical, in the same order, to the one in _selectValidarCheckSumDeRegistroPAFSQL; any
         ' difference makes validation return nonzero for untouched rows. Cd_PessoaUsuaria,
         ' Cd_SequencialCartaFrete and Cd_CaixaOrigem are not part of it.
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Caixa")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Caixa")
         sql.AppendLine("      ,Cd_Cliente")
         sql.AppendLine("      ,Cd_ContaAReceber")
         sql.AppendLine("      ,Cd_TipoCartaFrete")
@@ -743,7 +743,7 @@ Friend Class CartaFreteDALSQL
         sql.AppendLine("      ,Vl_RetencaoINSS")
         sql.AppendLine("      ,Vl_Seguro")
         sql.AppendLine("      ,Vl_SestSenat")
-        sql.AppendLine("      ,Vl_ValePedagio")
+        sql.AppendLine("      ,Vl_ValePedagio)")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And Cd_SequencialCartaFrete = @Cd_SequencialCartaFrete")
 
@@ -790,7 +790,7 @@ Friend Class CartaFreteDALSQL
         ' Zero means No_ChecksumPAF still matches the listed fields. Nonzero means one of them
         ' changed since the checksum was last written. If No_ChecksumPAF was never set, the result
         ' is NULL rather than a number.
-        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Caixa")
+        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Caixa")
         sql.AppendLine("      ,Cd_Cliente")
         sql.AppendLine("      ,Cd_ContaAReceber")
         sql.AppendLine("      ,Cd_TipoCartaFrete")
@@ -824,7 +824,8 @@ Friend Class CartaFreteDALSQL
         sql.AppendLine("      ,Vl_RetencaoINSS")
         sql.AppendLine("      ,Vl_Seguro")
         sql.AppendLine("      ,Vl_SestSenat")
-        sql.AppendLine("      ,Vl_ValePedagio")
+        sql.AppendLine("      ,Vl_ValePedagio)")
+        sql.AppendLine("FROM   CartaFrete")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And Cd_SequencialCartaFrete = @Cd_SequencialCartaFrete")
 
@@ -923,7 +924,7 @@ Friend Class CartaFreteDALSQL
         ' Both dates must be set for the range to apply; with only one set, no date filter is
         ' added.
         If (DtInicial <> CDate(Nothing) And DtFinal <> CDate(Nothing)) Then
-            Sql.Append("         And CF.Dt_Inclusao Between '").Append(DtInicial).Append("' And '").Append(DtFinal).AppendLine("'")
+            Sql.Append("         And CF.Dt_Inclusao Between '").Append(DtInicial.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)).Append("' And '").Append(DtFinal.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)).AppendLine("'")
         End If
         ' A number of zero or less means the letter-number filter is not applied.
         If (NoCartaFrete > 0) Then

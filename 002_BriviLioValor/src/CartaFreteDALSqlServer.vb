@@ -863,6 +863,8 @@ Public Class CartaFreteDALSqlServer
         Dim sql As String = CartaFreteDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
         Dim comando As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand(sql, DirectCast(BDados.Conexao, Data.SqlClient.SqlConnection))
         Dim retorno As Boolean
+        comando.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
+        comando.Parameters.Add("@Cd_SequencialCartaFrete", SqlDbType.Int, 10, "Cd_SequencialCartaFrete")
         With CartaFreteBO
             If (.CdPessoaUsuaria <> 0) Then
                 comando.Parameters("@Cd_PessoaUsuaria").Value = .CdPessoaUsuaria
@@ -941,7 +943,7 @@ Public Class CartaFreteDALSqlServer
             End With
         End If
 
-        If DsCartaFrete <> 0 Then
+        If DsCartaFrete <> String.Empty Then
             With comando
                 .Parameters.Add("@DsCartaFrete", SqlDbType.VarChar)
                 .Parameters("@DsCartaFrete").Value = DsCartaFrete

@@ -28,7 +28,7 @@ Public Class CartaoDALFirebird
         Try
             Dim leitor As FirebirdSql.Data.FirebirdClient.FbDataReader = comando.ExecuteReader
             Return leitor
-        Catch ex As System.Data.SqlClient.SqlException
+        Catch ex As FirebirdSql.Data.FirebirdClient.FbException
             ' Wraps the failure in ExecuteSqlException, with a message built from the command and
             ' the error. The original exception stays as the inner exception.
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
@@ -43,7 +43,7 @@ Public Class CartaoDALFirebird
     Private Sub _incluir(ByRef Conexao As FirebirdSql.Data.FirebirdClient.FbConnection, ByRef FbTransacao As FirebirdSql.Data.FirebirdClient.FbTransaction, ByRef CartaoIntegracaoVO As CartaoIntegracaoVO) Implements BriviLio.Valor.ICartao._incluir
         ' Builds a fresh command whose parameter list must match the names assigned below. A
         ' parameter declared there but never assigned here would be sent without a value.
-        Dim Insert = _consultarComandoIncluir(Conexao)
+        Using Insert As FirebirdSql.Data.FirebirdClient.FbCommand = _consultarComandoIncluir(Conexao)
         With CartaoIntegracaoVO
             ' Numeric and date fields compare to Nothing, which means 0 for numbers and
             ' DateTime.MinValue for dates. A key of 0, for example, is stored as NULL, not as 0.
@@ -217,6 +217,7 @@ Public Class CartaoDALFirebird
         Catch ex As Exception
             Throw ex
         End Try
+        End Using
     End Sub
     ''' <summary>
     ''' Updates a card sale using the same field-to-NULL mapping as the insert. Every parameter is
@@ -225,7 +226,7 @@ Public Class CartaoDALFirebird
     Private Sub _alterar(ByRef Conexao As FirebirdSql.Data.FirebirdClient.FbConnection, ByRef FbTransacao As FirebirdSql.Data.FirebirdClient.FbTransaction, ByRef CartaoIntegracaoVO As CartaoIntegracaoVO) Implements BriviLio.Valor.ICartao._alterar
         ' The update command has the same parameter list as the insert. A column added to one
         ' builder needs the same change in the other and in both assignment blocks.
-        Dim Update = _consultarComandoAtualizar(Conexao)
+        Using Update As FirebirdSql.Data.FirebirdClient.FbCommand = _consultarComandoAtualizar(Conexao)
 
         With CartaoIntegracaoVO
             ' CodVendCartao is also mapped here, so an object whose code is 0 sends NULL for it.
@@ -387,6 +388,7 @@ Public Class CartaoDALFirebird
         Catch ex As Exception
             Throw ex
         End Try
+        End Using
     End Sub
     ''' <summary>
     ''' Deletes by card sale code within the caller's transaction.
@@ -395,7 +397,7 @@ Public Class CartaoDALFirebird
 
         ' The builder declares @CodVendCartao with no value, so the value must be set before
         ' executing.
-        Dim Delete = _consultarComandoExcluir(Conexao, CodVendCartao)
+        Using Delete As FirebirdSql.Data.FirebirdClient.FbCommand = _consultarComandoExcluir(Conexao, CodVendCartao)
         With Delete
             ' Unlike the read, a code of 0 is bound as 0 here, not skipped or turned into NULL.
             .Parameters("@CodVendCartao").Value = CodVendCartao
@@ -408,6 +410,7 @@ Public Class CartaoDALFirebird
         Catch ex As Exception
             Throw ex
         End Try
+        End Using
     End Sub
     ''' <summary>
     ''' Declares the insert parameters with name, type, size and source column. The names must match
@@ -417,13 +420,12 @@ Public Class CartaoDALFirebird
         Dim sql = CartaoDALSQLFirebird._consultarSQLInsert()
         Dim insert As FirebirdSql.Data.FirebirdClient.FbCommand = New FirebirdSql.Data.FirebirdClient.FbCommand(sql, Conexao)
         With insert
-            ' These locals convert SqlDbType members to FbDbType, so each parameter gets the
-            ' FbDbType whose value equals that SqlDbType member.
-            Dim TipoInt32 As FirebirdSql.Data.FirebirdClient.FbDbType = SqlDbType.Int
-            Dim TipoVarChar As FirebirdSql.Data.FirebirdClient.FbDbType = SqlDbType.NVarChar
-            Dim TipoDate As FirebirdSql.Data.FirebirdClient.FbDbType = SqlDbType.Date
-            Dim TipoDecimal As FirebirdSql.Data.FirebirdClient.FbDbType = SqlDbType.Decimal
-            Dim TipoDateTime As FirebirdSql.Data.FirebirdClient.FbDbType = SqlDbType.DateTime
+            ' These locals hold the FbDbType used for each kind of parameter.
+            Dim TipoInt32 As FirebirdSql.Data.FirebirdClient.FbDbType = FirebirdSql.Data.FirebirdClient.FbDbType.Integer
+            Dim TipoVarChar As FirebirdSql.Data.FirebirdClient.FbDbType = FirebirdSql.Data.FirebirdClient.FbDbType.VarChar
+            Dim TipoDate As FirebirdSql.Data.FirebirdClient.FbDbType = FirebirdSql.Data.FirebirdClient.FbDbType.Date
+            Dim TipoDecimal As FirebirdSql.Data.FirebirdClient.FbDbType = FirebirdSql.Data.FirebirdClient.FbDbType.Decimal
+            Dim TipoDateTime As FirebirdSql.Data.FirebirdClient.FbDbType = FirebirdSql.Data.FirebirdClient.FbDbType.TimeStamp
             .Parameters.Add("@CODVENDCARTAO", TipoInt32, 10, "CODVENDCARTAO")
             ' Sizes bound string lengths, for example coupon 8, order and key 14, observation 450,
             ' card number and operator name 50, NSU 10, host NSU and authorization 30.
@@ -467,11 +469,11 @@ Public Class CartaoDALFirebird
         Dim sql = CartaoDALSQLFirebird._consultarSQLUpdate()
         Dim Update As FirebirdSql.Data.FirebirdClient.FbCommand = New FirebirdSql.Data.FirebirdClient.FbCommand(sql, Conexao)
         With Update
-            Dim TipoInt32 As FirebirdSql.Data.FirebirdClient.FbDbType = SqlDbType.Int
-            Dim TipoVarChar As FirebirdSql.Data.FirebirdClient.FbDbType = SqlDbType.NVarChar
-            Dim TipoDate As FirebirdSql.Data.FirebirdClient.FbDbType = SqlDbType.Date
-            Dim TipoDecimal As FirebirdSql.Data.FirebirdClient.FbDbType = SqlDbType.Decimal
-            Dim TipoDateTime As FirebirdSql.Data.FirebirdClient.FbDbType = SqlDbType.DateTime
+            Dim TipoInt32 As FirebirdSql.Data.FirebirdClient.FbDbType = FirebirdSql.Data.FirebirdClient.FbDbType.Integer
+            Dim TipoVarChar As FirebirdSql.Data.FirebirdClient.FbDbType = FirebirdSql.Data.FirebirdClient.FbDbType.VarChar
+            Dim TipoDate As FirebirdSql.Data.FirebirdClient.FbDbType = FirebirdSql.Data.FirebirdClient.FbDbType.Date
+            Dim TipoDecimal As FirebirdSql.Data.FirebirdClient.FbDbType = FirebirdSql.Data.FirebirdClient.FbDbType.Decimal
+            Dim TipoDateTime As FirebirdSql.Data.FirebirdClient.FbDbType = FirebirdSql.Data.FirebirdClient.FbDbType.TimeStamp
             .Parameters.Add("@CODVENDCARTAO", TipoInt32, 10, "CODVENDCARTAO")
             .Parameters.Add("@NROCUPOM", TipoVarChar, 8, "NROCUPOM")
             .Parameters.Add("@VALOR", TipoDecimal, 15, "VALOR")
@@ -510,7 +512,7 @@ Public Class CartaoDALFirebird
     Private Function _consultarComandoExcluir(ByRef Conexao As FirebirdSql.Data.FirebirdClient.FbConnection, ByRef CodVendCartao As Integer) As FirebirdSql.Data.FirebirdClient.FbCommand
         Dim sql = CartaoDALSQLFirebird._consultarSQLDelete()
         Dim delete As FirebirdSql.Data.FirebirdClient.FbCommand = New FirebirdSql.Data.FirebirdClient.FbCommand(sql, Conexao)
-        Dim TipoInt32 As FirebirdSql.Data.FirebirdClient.FbDbType = SqlDbType.Int
+        Dim TipoInt32 As FirebirdSql.Data.FirebirdClient.FbDbType = FirebirdSql.Data.FirebirdClient.FbDbType.Integer
         ' The parameter name must match the placeholder in _consultarSQLDelete and the lookup in
         ' _excluir.
         delete.Parameters.Add("@CodVendCartao", TipoInt32, 10, "CodVendCartao")

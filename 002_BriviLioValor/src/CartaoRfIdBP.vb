@@ -808,10 +808,11 @@ Public Class CartaoRfIdBP
             End Using
 
         Catch ex As Exception
-            ' Only an exception whose message is exactly this text ends the call quietly, and
-            ' any other one is rethrown. The test compares message text, so it depends on that
-            ' exact wording.
+            ' An exception whose message is exactly this text means nothing was committed, so
+            ' it is rethrown like any other one. The test compares message text, so it depends
+            ' on that exact wording.
             If ex.Message = "A transação foi anulada." Then
+                Throw ex
             Else
                 Throw ex
             End If

@@ -758,6 +758,9 @@ Public Class CarteiraBoletoBO
         .NoMaximoNossoNumero  = Me.NoMaximoNossoNumero
         .NoProximoNossoNumero  = Me.NoProximoNossoNumero
         .NoTipoArquivoRemessaERetorno  = Me.NoTipoArquivoRemessaERetorno
+        .DvAgencia  = Me.DvAgencia
+        .DvConta  = Me.DvConta
+        .NmCorrentista  = Me.NmCorrentista
         .IcGerarMensagemVariavelRemessa  = Me.IcGerarMensagemVariavelRemessa
         .TxDeJurosAposVencimento  = Me.TxDeJurosAposVencimento
         .TxDeMultaAposVencimento  = Me.TxDeMultaAposVencimento

@@ -290,8 +290,8 @@ Public Class CentroDeResultadoBO
     ''' </summary>
     Private Sub _validar()
 
-        Dim dalKardex As IKardexDAL
-        dalKardex = FabricaDeDados.FabricarKardexDAL
+        Dim dal As ICentroDeResultadoDAL
+        dal = FabricaDeDados.FabricarCentroDeResultadoDAL
 
         Dim erros As New List(Of ExceptionValidacaoVO)
 
@@ -306,7 +306,7 @@ Public Class CentroDeResultadoBO
         ' In Alterar mode, the checksum stored for the two-part key must equal NoCheckSum, or
         ' the edit is rejected as out of date.
         If Me.NoEdicaoObjeto = BriviLio.Valor.Comum.Enumerador.TipoEdicao.Alterar Then
-            If dalKardex._obterNoCheckSum(Me.BDados, Me.CdCentroDeResultado, Me.CdPessoaUsuaria) <> Me.NoCheckSum Then
+            If dal._obterNoCheckSum(Me.BDados, Me.CdCentroDeResultado, Me.CdPessoaUsuaria) <> Me.NoCheckSum Then
                 erros.Add(New ExceptionValidacaoVO(NameOf(KardexBO.CdKardex), "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
                 temErro = True
             End If

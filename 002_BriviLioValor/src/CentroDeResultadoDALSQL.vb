@@ -233,7 +233,7 @@ Friend Class CentroDeResultadoDALSQL
         Dim myBuffer As New System.Text.StringBuilder
 
         myBuffer.AppendLine("Update CentroDeResultado")
-        myBuffer.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Nm_CentroDeResultado")
+        myBuffer.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca', Nm_CentroDeResultado)")
         myBuffer.AppendLine("WHERE  Cd_CentroDeResultado = @Cd_CentroDeResultado")
         myBuffer.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 
@@ -246,7 +246,7 @@ Friend Class CentroDeResultadoDALSQL
         Dim myBuffer As New System.Text.StringBuilder
 
         myBuffer.AppendLine("UPDATE CheckSumTabela")
-        myBuffer.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM CentroDeResultado")
+        myBuffer.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM CentroDeResultado)")
         myBuffer.AppendLine("WHERE  Nm_Tabela = 'CentroDeResultado'")
 
         Return myBuffer.ToString
@@ -260,7 +260,7 @@ Friend Class CentroDeResultadoDALSQL
         myBuffer.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         myBuffer.AppendLine("                             FROM   CheckSumTabela")
         myBuffer.AppendLine("                            WHERE  Nm_Tabela = 'CentroDeResultado') As Qt_DiferencaCheckSum")
-        myBuffer.AppendLine("FROMCentroDeResultado")
+        myBuffer.AppendLine("FROM   CentroDeResultado")
 
         Return myBuffer.ToString
 
@@ -270,7 +270,8 @@ Friend Class CentroDeResultadoDALSQL
 
         Dim myBuffer As New System.Text.StringBuilder
 
-        myBuffer.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Nm_CentroDeResultado")
+        myBuffer.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca', Nm_CentroDeResultado)")
+        myBuffer.AppendLine("FROM   CentroDeResultado")
         myBuffer.AppendLine("WHERE  Cd_CentroDeResultado = @Cd_CentroDeResultado")
         myBuffer.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 

@@ -248,7 +248,7 @@ Friend Class CheckSumTabelaDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("Update CheckSumTabela")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'No_CheckSum")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca', No_CheckSum)")
         SQL.AppendLine("WHERE  Nm_Tabela = @Nm_Tabela")
 
         Return SQL.ToString
@@ -261,7 +261,7 @@ Friend Class CheckSumTabelaDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM CheckSumTabela")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM CheckSumTabela)")
         ' This row is found by the literal name 'CheckSumTabela', so the stored Nm_Tabela must
         ' match it.
         SQL.AppendLine("WHERE  Nm_Tabela = 'CheckSumTabela'")
@@ -278,7 +278,7 @@ Friend Class CheckSumTabelaDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'CheckSumTabela') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMCheckSumTabela")
+        SQL.AppendLine("FROM   CheckSumTabela")
 
         Return SQL.ToString
 
@@ -289,7 +289,8 @@ Friend Class CheckSumTabelaDALSQL
 
         Dim SQL As New System.Text.StringBuilder
 
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'No_CheckSum")
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca', No_CheckSum)")
+        SQL.AppendLine("FROM   CheckSumTabela")
         SQL.AppendLine("WHERE  Nm_Tabela = @Nm_Tabela")
 
         Return SQL.ToString

@@ -166,7 +166,7 @@ Public Class ChequeEmDepositoCCBancariaBO
                 If Not dr("No_CheckSum") Is DBNull.Value Then
                     Me.NoCheckSum = dr("No_CheckSum")
                 Else
-                    Me.NoCheckSum = String.Empty
+                    Me.NoCheckSum = 0
                 End If
 
             End If

@@ -422,7 +422,7 @@ Friend Class ChequeEmDepositoCCBancariaDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("Update ChequeEmDepositoCCBancaria")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca', Ic_Sincronizado)")
         SQL.AppendLine("WHERE  Cd_DepositoCCBancaria = @Cd_DepositoCCBancaria")
         SQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         SQL.AppendLine("       And No_Recebimento = @No_Recebimento")
@@ -437,7 +437,7 @@ Friend Class ChequeEmDepositoCCBancariaDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ChequeEmDepositoCCBancaria")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ChequeEmDepositoCCBancaria)")
         ' The CheckSumTabela row is found by the literal table name, so it must match
         ' 'ChequeEmDepositoCCBancaria'.
         SQL.AppendLine("WHERE  Nm_Tabela = 'ChequeEmDepositoCCBancaria'")
@@ -456,7 +456,7 @@ Friend Class ChequeEmDepositoCCBancariaDALSQL
         ' The same literal name must match the CheckSumTabela row, or the subquery finds no
         ' stored value.
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'ChequeEmDepositoCCBancaria') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMChequeEmDepositoCCBancaria")
+        SQL.AppendLine("FROM   ChequeEmDepositoCCBancaria")
 
         Return SQL.ToString
 
@@ -467,7 +467,8 @@ Friend Class ChequeEmDepositoCCBancariaDALSQL
 
         Dim SQL As New System.Text.StringBuilder
 
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca', Ic_Sincronizado)")
+        SQL.AppendLine("FROM   ChequeEmDepositoCCBancaria")
         SQL.AppendLine("WHERE  Cd_DepositoCCBancaria = @Cd_DepositoCCBancaria")
         SQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         SQL.AppendLine("       And No_Recebimento = @No_Recebimento")

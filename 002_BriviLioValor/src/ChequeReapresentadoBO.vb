@@ -534,12 +534,12 @@ Public Class ChequeReapresentadoBO
         End If
 
         If NoLanCcBancariaDebito = 0 Then
-            listaExcecoes.Add(New ExceptionValidacaoVO("CdConta", "Obrigatório"))
+            listaExcecoes.Add(New ExceptionValidacaoVO("NoLanCcBancariaDebito", "Obrigatório"))
             temErro = True
         End If
 
         If NoLanCcBancariaDeposito = 0 Then
-            listaExcecoes.Add(New ExceptionValidacaoVO("CdConta", "Obrigatório"))
+            listaExcecoes.Add(New ExceptionValidacaoVO("NoLanCcBancariaDeposito", "Obrigatório"))
             temErro = True
         End If
 

@@ -7,8 +7,9 @@ Friend Class ChequeReapresentadoDALSQL
 
         ' The identifier is the sequence number followed by the database number as digits. For
         ' example, sequence 42 and No_BD 3 give "423", which becomes 423.
+        sql.AppendLine("BEGIN TRANSACTION")
         sql.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        sql.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        sql.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         sql.AppendLine("WHERE  Nm_Atributo = 'Cd_Devolucao'")
 
         ' The read comes before the increment in the same batch, so the caller gets the value held
@@ -16,6 +17,7 @@ Friend Class ChequeReapresentadoDALSQL
         sql.AppendLine("UPDATE SequenciadorGeral ")
         sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         sql.AppendLine("WHERE  Nm_Atributo = 'Cd_Devolucao'")
+        sql.AppendLine("COMMIT TRANSACTION")
 
         Return sql.ToString
 

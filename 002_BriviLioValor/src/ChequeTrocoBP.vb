@@ -1064,6 +1064,7 @@ Public Class ChequeTrocoBP
 
                     _excluirChequeTrocoLancamentoBancarioERecebimento(BDados, .CdPessoaUsuaria, .NoLanCcBancaria)
                 End With
+                ChequeTrocoBO = ChequeTrocoBOAux
                 Trans.Complete()
             End Using
         Catch ex As Exception
@@ -1114,6 +1115,7 @@ Public Class ChequeTrocoBP
                             I += 1
                             Msg += Format(I, "00") + ") Pemitido devolução somente se o cheque estiver em suprimento"
                         End If
+                        If Msg <> "" Then Throw New Exception(Msg)
 
                         .CdFuncionario = CdFuncionarioFechandoCaixa
                         .NoRecebimentoTroco = 0
@@ -1251,6 +1253,7 @@ Public Class ChequeTrocoBP
                                         I += 1
                                         Msg += Format(I, "00") + ") Pemitido devolução somente se o cheque estiver em suprimento"
                                     End If
+                                    If Msg <> "" Then Throw New Exception(Msg)
 
                                     .NoEstado = 4
                                     ._alterarChequeTroco(4, "REGISTRO COMO ENTREGUE, NA CONFERENCIA DO CAIXA")
@@ -1284,6 +1287,7 @@ Public Class ChequeTrocoBP
                                         ._alterar()
                                     End If
                                 End With
+                                ret = True
                             Else
                                 Throw New Exception("É necessário um troco para estorno, não encontrado troco com valor superior ao cheque troco")
                             End If
@@ -1846,6 +1850,7 @@ Public Class ChequeTrocoBP
                     I += 1
                     Msg += Format(I, "00") + ") Não existe registro do cheque troco:" & ChequeTrocoBOAux.IdLancamento
                 End If
+                If Msg <> "" Then Throw New Exception(Msg)
 
                 ._consultar()
                 .NoEstado = 4

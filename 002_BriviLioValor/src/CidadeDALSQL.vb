@@ -266,7 +266,7 @@ Class CidadeDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM Cidade")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM Cidade)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'Cidade'")
 
         Return SQL.ToString()

@@ -438,13 +438,13 @@ Partial Public Class ClienteBP
                   .CdUfCob = mUF(0).CdUF
                End If
                Dim mCidade As New List(Of CidadeBO)
-               mCidade = _CidadeBP()._consultar(0, mUF(0).CdUF, mCliente(27).Trim, "")
+               If mUF.Count > 0 Then mCidade = _CidadeBP()._consultar(0, mUF(0).CdUF, mCliente(27).Trim, "")
                If mCidade.Count > 0 Then
                   .CdCidade = mCidade(0).CdCidade
                   .CdCidadeCob = mCidade(0).CdCidade
                End If
                Dim mBairro As New List(Of BairroBO)
-               mBairro = _BairroBP()._consultar(0, "%" & ValidarCampo.RemoveAcentos(mCliente(26).Trim) & "%", mCidade(0).CdCidade, "") 'BUSCAR o BAIRRO QUE MAIS COMBINA COM O ENDEREÇO (POSSIVELMENTE EXISTE PROBLEMAS JA QUE EXISTE LIXO NO BD)
+               If mCidade.Count > 0 Then mBairro = _BairroBP()._consultar(0, "%" & ValidarCampo.RemoveAcentos(mCliente(26).Trim) & "%", mCidade(0).CdCidade, "") 'BUSCAR o BAIRRO QUE MAIS COMBINA COM O ENDEREÇO (POSSIVELMENTE EXISTE PROBLEMAS JA QUE EXISTE LIXO NO BD)
                If mBairro.Count > 0 Then
                   .CdBairro = mBairro(0).CdBairro
                   .CdBairroCob = mBairro(0).CdBairro

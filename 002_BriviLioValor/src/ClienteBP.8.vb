@@ -43,7 +43,7 @@ Partial Public Class ClienteBP
 
                     Else
 
-                        .NmPessoa = 0
+                        .NmPessoa = String.Empty
 
                     End If
 
@@ -145,7 +145,7 @@ Partial Public Class ClienteBP
 
                     Else
 
-                        .NmPessoa = 0
+                        .NmPessoa = String.Empty
 
                     End If
 

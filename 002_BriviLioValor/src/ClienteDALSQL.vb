@@ -5,7 +5,7 @@ Imports BriviLio.Valor.Comum.ClienteC
 Friend Class ClienteDALSQL
 
     ''' <summary>
-    ''' Returns two statements in one batch: the SELECT reads the next person code, then the UPDATE
+    ''' Returns one batch in a transaction: the SELECT reads the next person code, then the UPDATE
     ''' advances the counter. The SELECT runs first, so the returned value is the pre-increment one.
     ''' Swapping the two statements would skip a number on every call.
     ''' </summary>
@@ -15,16 +15,18 @@ Friend Class ClienteDALSQL
         ' reads them as an integer. For example, No_Sequencial 123 and No_BD 7 give '123' + '7' =
         ' '1237', which becomes 1237. If the joined digits exceed 2,147,483,647 the conversion to
         ' integer fails, e.g. counter 214748365 with No_BD 0.
+        sqlString.AppendLine("BEGIN TRAN")
         sqlString.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
         ' This is a cross join with no join condition, so the SELECT returns one row for each
         ' Parametro row.
-        sqlString.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        sqlString.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         sqlString.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
         ' Only the 'Cd_Pessoa' counter row is advanced. Other attribute rows in SequenciadorGeral
         ' are left as they are.
         sqlString.AppendLine("UPDATE SequenciadorGeral ")
         sqlString.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         sqlString.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
+        sqlString.AppendLine("COMMIT TRAN")
 
         Return sqlString.ToString
     End Function
@@ -1315,14 +1317,14 @@ Friend Class ClienteDALSQL
         ' Cd_PessoaUsuaria, and a NULL Fl_eCheque counts as not a cheque.
         sqlString.AppendLine("	   IsNull((SELECT Sum(Recebimento.Vl_Recebimento)")
         sqlString.AppendLine("               FROM   Recebimento")
-        sqlString.AppendLine("                      INNER JOIN TipoRecebimento ON Recebimento.Cd_TipoRecebimento = TipoRecebimento.Cd_TipoRecebimento")
+        sqlString.AppendLine("                      INNER JOIN TipoRecebimento ON Recebimento.Cd_TipoRecebimento = TipoRecebimento.Cd_TipoRecebimento And TipoRecebimento.Cd_PessoaUsuaria = Recebimento.Cd_PessoaUsuaria")
         sqlString.AppendLine("               WHERE  Recebimento.Cd_PessoaUsuaria = Cliente.Cd_PessoaUsuaria")
         sqlString.AppendLine("                      And Recebimento.Cd_CgcCpf0 = Pessoa.Cd_CgcCpf")
         sqlString.AppendLine("                      And IsNull(TipoRecebimento.Fl_eCheque,0) <> 0")
         sqlString.AppendLine("					  And Recebimento.Dt_Recebimento >= Convert(Date,Getdate())),0) As Vl_AcmuloChequeEmitente,")
         sqlString.AppendLine("	   IsNull((SELECT Sum(Recebimento.Vl_Recebimento)")
         sqlString.AppendLine("               FROM   Recebimento")
-        sqlString.AppendLine("                      INNER JOIN TipoRecebimento ON Recebimento.Cd_TipoRecebimento = TipoRecebimento.Cd_TipoRecebimento")
+        sqlString.AppendLine("                      INNER JOIN TipoRecebimento ON Recebimento.Cd_TipoRecebimento = TipoRecebimento.Cd_TipoRecebimento And TipoRecebimento.Cd_PessoaUsuaria = Recebimento.Cd_PessoaUsuaria")
         sqlString.AppendLine("               WHERE  Recebimento.Cd_PessoaUsuaria = Cliente.Cd_PessoaUsuaria")
         sqlString.AppendLine("                      And Recebimento.Cd_CgcCpf1 = Pessoa.Cd_CgcCpf")
         sqlString.AppendLine("                      And IsNull(TipoRecebimento.Fl_eCheque,0) <> 0")

@@ -577,10 +577,10 @@ Public Class ClienteFidelidadeBO
             ' While synchronizing, the person row is not touched and _validar returns at once,
             ' so only the customer row is inserted.
             If Not Me.IcSincronizando Then
-                ' CdPessoa is text compared as a number. A value of "0" means no person exists
-                ' yet, so a new person row is inserted. Otherwise the person is updated if it
+                ' CdPessoa is text compared as a number. An empty value or "0" means no person
+                ' exists yet, so a new person row is inserted. Otherwise the person is updated if it
                 ' exists and inserted if it does not.
-                If Me.CdPessoa = 0 Then
+                If String.IsNullOrEmpty(Me.CdPessoa) OrElse Me.CdPessoa = 0 Then
                     ClienteFidelidadeDAL._incluirPessoa(BDados, Me)
                 Else
                     If ClienteFidelidadeDAL._existePessoa(BDados, Me.CdPessoa) Then
@@ -780,21 +780,21 @@ Public Class ClienteFidelidadeBO
             erroValidacao = True
         End If
 
-        ' Code fields are strings compared as numbers, so "0" counts as not filled. The same
-        ' rule applies to the checks below.
-        If CdUF = 0 Then
+        ' Code fields are strings compared as numbers, so an empty value or "0" counts as not
+        ' filled. The same rule applies to the checks below.
+        If String.IsNullOrEmpty(CdUF) OrElse CdUF = 0 Then
             listaExceptionValidacaoVO.Add(New ExceptionValidacaoVO("CdUf",
                                                                    "Obrigatório"))
             erroValidacao = True
         End If
 
-        If CdCidade = 0 Then
+        If String.IsNullOrEmpty(CdCidade) OrElse CdCidade = 0 Then
             listaExceptionValidacaoVO.Add(New ExceptionValidacaoVO("CdCidade",
                                                                    "Obrigatório"))
             erroValidacao = True
         End If
 
-        If CdTipoLogradouro = 0 Then
+        If String.IsNullOrEmpty(CdTipoLogradouro) OrElse CdTipoLogradouro = 0 Then
             listaExceptionValidacaoVO.Add(New ExceptionValidacaoVO("CdTipoLogradouro",
                                                                    "Obrigatório"))
             erroValidacao = True
@@ -807,19 +807,19 @@ Public Class ClienteFidelidadeBO
             erroValidacao = True
         End If
 
-        If NoImovel = 0 Then
+        If String.IsNullOrEmpty(NoImovel) OrElse NoImovel = 0 Then
             listaExceptionValidacaoVO.Add(New ExceptionValidacaoVO("NoImovel",
                                                                    "Obrigatório"))
             erroValidacao = True
         End If
 
-        If CdBairro = 0 Then
+        If String.IsNullOrEmpty(CdBairro) OrElse CdBairro = 0 Then
             listaExceptionValidacaoVO.Add(New ExceptionValidacaoVO("CdBairro",
                                                                    "Obrigatório"))
             erroValidacao = True
         End If
 
-        If CdEp = 0 Then
+        If String.IsNullOrEmpty(CdEp) OrElse CdEp = 0 Then
             listaExceptionValidacaoVO.Add(New ExceptionValidacaoVO("CdEp",
                                                                    "Obrigatório"))
             erroValidacao = True

@@ -883,11 +883,18 @@ Public Class ClienteFidelidadeBP
             If Not _acessoPermitido("Incluir") Then
                 Throw New ErroGenericoException("Usuário não tem permissão para Incluir")
             End If
-
+            BDados.FecharConexao()
+            Dim novoClienteFidelidade As Integer
+            Using escopo As New TransactionScope(TransactionScopeOption.RequiresNew)
+            BDados.AbrirConexao()
             ClienteFidelidade.DefinirBDados(BDados)
-            Dim novoClienteFidelidade As Integer = ClienteFidelidade._incluir()
+            novoClienteFidelidade = ClienteFidelidade._incluir()
+            _salvarCliente(ClienteFidelidade)
+            escopo.Complete()
+            End Using
 
-
+            ' The external user is kept in the controller's database, which this transaction does
+            ' not reach, so it is created once the local rows are committed.
             If Comum.ValidarCampo.RetirarMarcadores(ClienteFidelidade.CdTelefone).Length >= 11 Then
 
 
@@ -899,7 +906,6 @@ Public Class ClienteFidelidadeBP
                 _criarUsuarioExterno(Contexto.IdConexao, ClienteFidelidade.CdCgcCpf, "")
 
             End If
-            _salvarCliente(ClienteFidelidade)
 
             Return novoClienteFidelidade
         Catch ex As Exception
@@ -925,11 +931,16 @@ Public Class ClienteFidelidadeBP
             If Not _acessoPermitido("Alterar") Then
                 Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
             End If
-
+            BDados.FecharConexao()
+            Using escopo As New TransactionScope(TransactionScopeOption.RequiresNew)
+            BDados.AbrirConexao()
             ClienteFidelidade.DefinirBDados(BDados)
             ClienteFidelidade._alterar()
+            _salvarCliente(ClienteFidelidade)
+            escopo.Complete()
+            End Using
 
-
+            ' As in Incluir, the external user is created once the local rows are committed.
             If Comum.ValidarCampo.RetirarMarcadores(ClienteFidelidade.CdTelefone).Length >= 11 Then
 
                 Dim DsTelefone As String = Comum.ValidarCampo.RetirarMarcadores(ClienteFidelidade.CdTelefone).Substring(0, 11)
@@ -941,8 +952,6 @@ Public Class ClienteFidelidadeBP
                 _criarUsuarioExterno(Contexto.IdConexao, ClienteFidelidade.CdCgcCpf, "")
 
             End If
-            _salvarCliente(ClienteFidelidade)
-
 
         Catch ex As Exception
 

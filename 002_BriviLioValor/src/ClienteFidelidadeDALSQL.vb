@@ -76,7 +76,7 @@ Friend Class ClienteFidelidadeDALSQL
         sqlComando.AppendLine("       INNER JOIN Pessoa On Pessoa.Cd_Pessoa = ClienteFidelidade.Cd_ClienteFidelidade")
         sqlComando.AppendLine("        LEFT JOIN  Cidade On Cidade.Cd_Cidade = Pessoa.Cd_Cidade")
         sqlComando.AppendLine("       LEFT JOIN  UF On UF.Cd_UF = Pessoa.Cd_UF")
-        sqlComando.AppendLine("       LEFT JOIN  Bairro On Bairro.Cd_Bairro = Pessoa.Cd_Cidade ")
+        sqlComando.AppendLine("       LEFT JOIN  Bairro On Bairro.Cd_Bairro = Pessoa.Cd_Bairro ")
         sqlComando.AppendLine("       LEFT JOIN  TipoLogradouro On TipoLogradouro.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouro")
         ' The INNER JOIN drops customers whose group has no GrupoCliente row.
         sqlComando.AppendLine("       INNER JOIN GrupoCliente On GrupoCliente.Cd_GrupoCliente = ClienteFidelidade.Cd_GrupoCliente")
@@ -187,7 +187,7 @@ Friend Class ClienteFidelidadeDALSQL
         sqlComando.AppendLine("       INNER JOIN Pessoa On Pessoa.Cd_Pessoa = ClienteFidelidade.Cd_ClienteFidelidade")
         sqlComando.AppendLine("        LEFT JOIN  Cidade On Cidade.Cd_Cidade = Pessoa.Cd_Cidade")
         sqlComando.AppendLine("       LEFT JOIN  UF On UF.Cd_UF = Pessoa.Cd_UF")
-        sqlComando.AppendLine("       LEFT JOIN  Bairro On Bairro.Cd_Bairro = Pessoa.Cd_Cidade ")
+        sqlComando.AppendLine("       LEFT JOIN  Bairro On Bairro.Cd_Bairro = Pessoa.Cd_Bairro ")
         sqlComando.AppendLine("       LEFT JOIN  TipoLogradouro On TipoLogradouro.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouro")
         sqlComando.AppendLine("       INNER JOIN GrupoCliente On GrupoCliente.Cd_GrupoCliente = ClienteFidelidade.Cd_GrupoCliente")
 
@@ -268,7 +268,7 @@ Friend Class ClienteFidelidadeDALSQL
         sqlComando.AppendLine("       INNER JOIN Pessoa On Pessoa.Cd_Pessoa = ClienteFidelidade.Cd_ClienteFidelidade")
         sqlComando.AppendLine("        LEFT JOIN  Cidade On Cidade.Cd_Cidade = Pessoa.Cd_Cidade")
         sqlComando.AppendLine("       LEFT JOIN  UF On UF.Cd_UF = Pessoa.Cd_UF")
-        sqlComando.AppendLine("       LEFT JOIN  Bairro On Bairro.Cd_Bairro = Pessoa.Cd_Cidade ")
+        sqlComando.AppendLine("       LEFT JOIN  Bairro On Bairro.Cd_Bairro = Pessoa.Cd_Bairro ")
         sqlComando.AppendLine("       LEFT JOIN  TipoLogradouro On TipoLogradouro.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouro")
         sqlComando.AppendLine("       INNER JOIN GrupoCliente On GrupoCliente.Cd_GrupoCliente = ClienteFidelidade.Cd_GrupoCliente")
 
@@ -391,7 +391,7 @@ Friend Class ClienteFidelidadeDALSQL
         sqlComando.AppendLine("       INNER JOIN Pessoa On Pessoa.Cd_Pessoa = ClienteFidelidade.Cd_ClienteFidelidade")
         sqlComando.AppendLine("       LEFT JOIN  Cidade On Cidade.Cd_Cidade = Pessoa.Cd_Cidade")
         sqlComando.AppendLine("       LEFT JOIN  UF On UF.Cd_UF = Pessoa.Cd_UF")
-        sqlComando.AppendLine("       LEFT JOIN  Bairro On Bairro.Cd_Bairro = Pessoa.Cd_Cidade ")
+        sqlComando.AppendLine("       LEFT JOIN  Bairro On Bairro.Cd_Bairro = Pessoa.Cd_Bairro ")
         sqlComando.AppendLine("       LEFT JOIN  TipoLogradouro On TipoLogradouro.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouro")
         sqlComando.AppendLine("       INNER JOIN GrupoCliente On GrupoCliente.Cd_GrupoCliente = ClienteFidelidade.Cd_GrupoCliente")
 

@@ -496,7 +496,7 @@ Public Class CodRegSaidaBO
             ErroValidacao = True
         End If
 
-        If CdCfop = 0 Then
+        If CdCfop = String.Empty Then
             ListErrors.Add(New ExceptionValidacaoVO("CdCfop", "Obrigatório"))
             ErroValidacao = True
         End If
@@ -514,7 +514,7 @@ Public Class CodRegSaidaBO
 
         ' One ErroValidacaoException carries the whole list of field errors.
         If ErroValidacao Then
-            Throw New ErroValidacaoException(String.Format("Erro na validação da CodRegSaida {0}", CdCfop.ToString), Nothing, ListErrors)
+            Throw New ErroValidacaoException(String.Format("Erro na validação da CodRegSaida {0}", CdCfop), Nothing, ListErrors)
         End If
 
     End Sub

@@ -415,7 +415,7 @@ Friend Class CodRegSaidaDALSQL
         Dim sql As New System.Text.StringBuilder
 
         sql.AppendLine("UPDATE CheckSumTabela")
-        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM CodRegSaida")
+        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM CodRegSaida)")
         sql.AppendLine("WHERE  Nm_Tabela = 'CodRegSaida'")
 
         Return sql.ToString
@@ -433,7 +433,7 @@ Friend Class CodRegSaidaDALSQL
         sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         sql.AppendLine("                             FROM   CheckSumTabela")
         sql.AppendLine("                            WHERE  Nm_Tabela = 'CodRegSaida') As Qt_DiferencaCheckSum")
-        sql.AppendLine("FROMCodRegSaida")
+        sql.AppendLine("FROM   CodRegSaida")
 
         Return sql.ToString
 

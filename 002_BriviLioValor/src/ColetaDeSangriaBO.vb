@@ -331,6 +331,7 @@ Public Class ColetaDeSangriaBO
         Catch ex As Exception
             Throw ex
         End Try
+        Return NoColetaDeSangria
     End Function
 
     Friend Sub _excluir()

@@ -824,6 +824,8 @@ Public Class ColetaDeSangriaBP
                     ._excluir()
                 End With
 
+                _conBanBP._AtualizaSaldoConBan(ColetaDeSangriaBO.CdPessoaUsuaria, LanCcBancariaBO.CdBanco, LanCcBancariaBO.CdAgencia, LanCcBancariaBO.CdConta, _fechamentoDiarioBP._obterDataDoUltimoFechamentoGerencial(ColetaDeSangriaBO.CdPessoaUsuaria))
+
                 ts.Complete()
 
             End Using

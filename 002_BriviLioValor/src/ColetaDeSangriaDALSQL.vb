@@ -15,11 +15,12 @@ Friend Class ColetaDeSangriaDALSQL
         ' The number is the current sequence as text followed by Parametro.No_BD as text, read
         ' back as an integer. For example, sequence 15 and No_BD 3 give "153", which becomes 153.
         ' The conversion fails once the joined digits exceed the integer maximum of 2147483647.
+        sql.AppendLine("BEGIN TRANSACTION")
         sql.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
 
         ' The comma join pairs each matching sequencer row with every Parametro row. A single
         ' number therefore comes back only while Parametro holds one row.
-        sql.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        sql.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
 
         sql.AppendLine("WHERE  Nm_Atributo = 'No_ColetaDeSangria'")
 
@@ -30,6 +31,8 @@ Friend Class ColetaDeSangriaDALSQL
         sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
 
         sql.AppendLine("WHERE  Nm_Atributo = 'No_ColetaDeSangria'")
+
+        sql.AppendLine("COMMIT TRANSACTION")
 
         Return sql.ToString()
 
@@ -329,9 +332,9 @@ Friend Class ColetaDeSangriaDALSQL
         Dim sql As New StringBuilder
 
         sql.AppendLine("Update ColetaDeSangria")
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_Observacao")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_Observacao")
         sql.AppendLine("      ,Dt_ColetaSangria")
-        sql.AppendLine("      ,Ic_Sincronizado")
+        sql.AppendLine("      ,Ic_Sincronizado)")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And No_ColetaDeSangria = @No_ColetaDeSangria")
 
@@ -348,7 +351,7 @@ Friend Class ColetaDeSangriaDALSQL
         Dim sql As New StringBuilder
 
         sql.AppendLine("UPDATE CheckSumTabela")
-        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ColetaDeSangria")
+        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ColetaDeSangria)")
         sql.AppendLine("WHERE  Nm_Tabela = 'ColetaDeSangria'")
 
         Return sql.ToString
@@ -366,7 +369,7 @@ Friend Class ColetaDeSangriaDALSQL
         sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         sql.AppendLine("                             FROM   CheckSumTabela")
         sql.AppendLine("                            WHERE  Nm_Tabela = 'ColetaDeSangria') As Qt_DiferencaCheckSum")
-        sql.AppendLine("FROMColetaDeSangria")
+        sql.AppendLine("FROM   ColetaDeSangria")
 
         Return sql.ToString
 
@@ -380,9 +383,10 @@ Friend Class ColetaDeSangriaDALSQL
 
         Dim sql As New StringBuilder
 
-        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_Observacao")
+        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_Observacao")
         sql.AppendLine("      ,Dt_ColetaSangria")
-        sql.AppendLine("      ,Ic_Sincronizado")
+        sql.AppendLine("      ,Ic_Sincronizado)")
+        sql.AppendLine("FROM   ColetaDeSangria")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And No_ColetaDeSangria = @No_ColetaDeSangria")
 

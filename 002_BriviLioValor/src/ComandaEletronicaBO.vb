@@ -24,6 +24,10 @@ Public Class ComandaEletronicaBO
     ''' _consultar clears it only when no row is found.
     ''' </summary>
     Private _icFoiAtualizado As Boolean = False
+    ''' <summary>
+    ''' True while _validar runs for an insert, so only inserts are checked for an existing number.
+    ''' </summary>
+    Private _icIncluindo As Boolean = False
 #End Region
 
 #Region " Construtores "
@@ -170,7 +174,7 @@ Public Class ComandaEletronicaBO
                 If dr("No_CheckSum") IsNot DBNull.Value Then
                     Me.NoCheckSum = CInt(dr("No_CheckSum"))
                 Else
-                    Me.NoCheckSum = CInt(String.Empty)
+                    Me.NoCheckSum = 0
                 End If
             Else
                 ' When no row matches, the fields keep their values and only the changed flag
@@ -220,6 +224,7 @@ Public Class ComandaEletronicaBO
                 Me.NoComandaEletronica = _consultarIdentificadorComandaEletronica(dal)
             End If
 
+            Me._icIncluindo = True
             _validar()
             dal._incluir(Me.BDados, Me)
 
@@ -235,6 +240,7 @@ Public Class ComandaEletronicaBO
     ''' </summary>
     Friend Function _alterar()
         Try
+            Me._icIncluindo = False
             _validar()
             Dim dal As IComandaEletronicaDAL = FabricaDeDados.FabricarComandaEletronicaDAL()
             If Me._registroFoiAlterado() Then
@@ -329,10 +335,11 @@ Public Class ComandaEletronicaBO
             ListaExceptionValidacaoVO.Add(New ExceptionValidacaoVO("NoComandaEletronica", "Obrigatório"))
             _teveErro = True
         Else
-            ' _consultar reloads this object from any matching row and overwrites the
-            ' in-memory values. It clears the changed flag only when no row is found.
-            Me._consultar()
-            If Me._icFoiAtualizado Then
+            ' A copy is reloaded from any matching row, so the in-memory values stay. The
+            ' copy's changed flag is cleared only when no row is found.
+            Dim objeto As ComandaEletronicaBO = Me._clonarObjeto()
+            objeto._consultar()
+            If Me._icIncluindo AndAlso objeto._icFoiAtualizado Then
                 ListaExceptionValidacaoVO.Add(New ExceptionValidacaoVO("NoComandaEletronica", "Já existe cadastrada comanda com esse número"))
                 _teveErro = True
             End If

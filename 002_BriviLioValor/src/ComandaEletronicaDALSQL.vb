@@ -13,13 +13,15 @@ Friend Class ComandaEletronicaDALSQL
         ' Appends No_BD, padded to two digits, to the counter. For example, counter 125 and No_BD
         ' 3 give "125" + "0" + "3" = 12503. The padding holds only for No_BD from 0 to 99; with
         ' three digits the Replicate count is negative and SQL Server returns NULL.
+        SQL.AppendLine("BEGIN TRANSACTION")
         SQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) +  Replicate('0',2 - Len(Convert(Varchar,Parametro.No_BD))) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
         ' This is a cross join, so it yields one number only while Parametro holds a single row.
-        SQL.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        SQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         SQL.AppendLine("WHERE  Nm_Atributo = 'No_ComandaEletronica'")
         SQL.AppendLine("UPDATE SequenciadorGeral ")
         SQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         SQL.AppendLine("WHERE  Nm_Atributo = 'No_ComandaEletronica'")
+        SQL.AppendLine("COMMIT TRANSACTION")
         Return SQL.ToString
     End Function
 

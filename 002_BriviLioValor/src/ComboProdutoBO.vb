@@ -236,7 +236,7 @@ Public Class ComboProdutoBO
                 If dr("No_CheckSum") IsNot DBNull.Value Then
                     Me.NoCheckSum = CInt(dr("No_CheckSum"))
                 Else
-                    Me.NoCheckSum = CInt(String.Empty)
+                    Me.NoCheckSum = 0
                 End If
             End If
             ' Cleared whether or not a row was found, so after a load FoiAtualizado reports

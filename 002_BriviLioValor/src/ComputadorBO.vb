@@ -135,7 +135,7 @@ Public Class ComputadorBO
         Set(ByVal Valor As String)
             If _dsPortaOuIP <> Valor Then
                 _dsPortaOuIP = Valor
-                _icFoiAtualizado = False
+                _icFoiAtualizado = True
             End If
         End Set
     End Property

@@ -779,7 +779,7 @@ Public Class ComputadorBP
 			If _acessoPermitido("Consultar") = False Then
 				Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 			End If
-			Rst = IComputadorDAL._obter(_BDados, CdPessoaUsuaria, NmComputador, DsSerie)
+			Rst = IComputadorDAL._obter(_BDados, CdPessoaUsuaria, DsSerie, NmComputador)
 			If Rst.Read Then
 				Dim objeto As ComputadorBO = New ComputadorBO(_BDados)
 				With objeto

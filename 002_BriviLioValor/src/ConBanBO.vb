@@ -415,6 +415,7 @@ Public Class ConBanBO
         _nmGerente = String.Empty
         _vlLimiteChequeEsp = 0
         _nmBanco = String.Empty
+        _dsConta = String.Empty
         _dsConvenioNoBanco = String.Empty
         _icUtilizaChequeTroco = False
         _dsContaCorrentista = String.Empty

@@ -454,7 +454,7 @@ Friend Class ConBanDALSQL
         ' so changing them alone does not alter the stamp. BINARY_CHECKSUM depends on argument
         ' order, so this list must match the one in _selectValidarCheckSumDeRegistroPAFSQL column
         ' for column.
-        oSql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_ClienteBanco")
+        oSql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_ClienteBanco")
         oSql.AppendLine("      ,Cd_ContaCMC7")
         oSql.AppendLine("      ,Cd_Telefone")
         oSql.AppendLine("      ,Dv_Agencia")
@@ -463,7 +463,7 @@ Friend Class ConBanDALSQL
         oSql.AppendLine("      ,Nm_Correntista")
         oSql.AppendLine("      ,Nm_Gerente")
         oSql.AppendLine("      ,Vl_LimiteChequeEsp")
-        oSql.AppendLine("      ,Ic_UtilizaChequeTroco")
+        oSql.AppendLine("      ,Ic_UtilizaChequeTroco)")
         oSql.AppendLine("WHERE  Cd_Agencia = @Cd_Agencia")
         oSql.AppendLine("       And Cd_Banco = @Cd_Banco")
         oSql.AppendLine("       And Cd_Conta = @Cd_Conta")
@@ -483,7 +483,7 @@ Friend Class ConBanDALSQL
         ' detects added or removed rows, and it must be restamped after every insert and delete or
         ' validation reports a difference.
         oSql.AppendLine("UPDATE CheckSumTabela")
-        oSql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ConBan")
+        oSql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ConBan)")
         oSql.AppendLine("WHERE  Nm_Tabela = 'ConBan'")
 
         Return oSql.ToString
@@ -501,7 +501,7 @@ Friend Class ConBanDALSQL
         oSql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         oSql.AppendLine("                             FROM   CheckSumTabela")
         oSql.AppendLine("                            WHERE  Nm_Tabela = 'ConBan') As Qt_DiferencaCheckSum")
-        oSql.AppendLine("FROMConBan")
+        oSql.AppendLine("FROM   ConBan")
 
         Return oSql.ToString
 
@@ -517,7 +517,7 @@ Friend Class ConBanDALSQL
         ' same order as _selectUpDateCheckSumDeRegistroPAFSQL. Zero means they match. Adding,
         ' removing or reordering a column here without the same change there makes every record
         ' differ.
-        oSql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_ClienteBanco")
+        oSql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_ClienteBanco")
         oSql.AppendLine("      ,Cd_ContaCMC7")
         oSql.AppendLine("      ,Cd_Telefone")
         oSql.AppendLine("      ,Dv_Agencia")
@@ -526,7 +526,8 @@ Friend Class ConBanDALSQL
         oSql.AppendLine("      ,Nm_Correntista")
         oSql.AppendLine("      ,Nm_Gerente")
         oSql.AppendLine("      ,Vl_LimiteChequeEsp")
-        oSql.AppendLine("      ,Ic_UtilizaChequeTroco")
+        oSql.AppendLine("      ,Ic_UtilizaChequeTroco)")
+        oSql.AppendLine("FROM   ConBan")
         oSql.AppendLine("WHERE  Cd_Agencia = @Cd_Agencia")
         oSql.AppendLine("       And Cd_Banco = @Cd_Banco")
         oSql.AppendLine("       And Cd_Conta = @Cd_Conta")

@@ -16,10 +16,11 @@ Friend Class ConPagDALSQL
         ' The sequence and the database number are joined as text, not added. Sequence 57 and
         ' No_BD 3 give '573', which becomes 573. Once the joined digits exceed 2147483647, the
         ' conversion to integer raises an error.
+        lstrSQL.AppendLine("BEGIN TRANSACTION")
         lstrSQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
         ' There is no join condition, so one number comes back for each Parametro row. Parametro
         ' is expected to hold a single row.
-        lstrSQL.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        lstrSQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         lstrSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_ConPag'")
 
         ' The SELECT runs before the UPDATE in the same batch, so the value returned is the
@@ -27,6 +28,7 @@ Friend Class ConPagDALSQL
         lstrSQL.AppendLine("UPDATE SequenciadorGeral ")
         lstrSQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         lstrSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_ConPag'")
+        lstrSQL.AppendLine("COMMIT TRANSACTION")
 
         Return lstrSQL.ToString
     End Function
@@ -604,7 +606,7 @@ Friend Class ConPagDALSQL
         Dim lstrSQL As New System.Text.StringBuilder
 
         lstrSQL.AppendLine("Update ConPag")
-        lstrSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        lstrSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         ' BINARY_CHECKSUM depends on the order of its arguments. This list must stay in the same
         ' order as in _selectValidarCheckSumDeRegistroPAFSQL, or stored and recomputed values will
         ' differ.
@@ -629,7 +631,7 @@ Friend Class ConPagDALSQL
         lstrSQL.AppendLine("      ,Qt_Pagamento2")
         lstrSQL.AppendLine("      ,Qt_Pagamento3")
         lstrSQL.AppendLine("      ,Qt_Pagamento4")
-        lstrSQL.AppendLine("      ,Qt_Pagamento5")
+        lstrSQL.AppendLine("      ,Qt_Pagamento5)")
         ' Limited to one record, so other rows keep their stored checksums.
         lstrSQL.AppendLine("WHERE  Cd_ConPag = @Cd_ConPag")
         lstrSQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
@@ -678,7 +680,7 @@ Friend Class ConPagDALSQL
         Dim lstrSQL As New System.Text.StringBuilder
 
 
-        lstrSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        lstrSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         lstrSQL.AppendLine("      ,No_TipoFaturamento")
         lstrSQL.AppendLine("      ,Qt_A1")
         lstrSQL.AppendLine("      ,Qt_A2")
@@ -700,7 +702,8 @@ Friend Class ConPagDALSQL
         lstrSQL.AppendLine("      ,Qt_Pagamento2")
         lstrSQL.AppendLine("      ,Qt_Pagamento3")
         lstrSQL.AppendLine("      ,Qt_Pagamento4")
-        lstrSQL.AppendLine("      ,Qt_Pagamento5")
+        lstrSQL.AppendLine("      ,Qt_Pagamento5)")
+        lstrSQL.AppendLine("FROM   ConPag")
         lstrSQL.AppendLine("WHERE  Cd_ConPag = @Cd_ConPag")
         lstrSQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 

@@ -15,8 +15,9 @@ Friend Class ConciliacaoOFXDALSQL
         ' The new code is the sequence digits followed by the No_BD digits. For example,
         ' No_Sequencial 57 and No_BD 3 give 573. A concatenation above 2147483647 makes the
         ' conversion to Integer fail.
+        sql.AppendLine("BEGIN TRANSACTION")
         sql.AppendLine("SELECT Convert(Integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar, Parametro.No_BD)) As No_Sequencial")
-        sql.AppendLine("FROM SequenciadorGeral, Parametro")
+        sql.AppendLine("FROM SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro")
         sql.AppendLine("WHERE Nm_Atributo = 'Cd_ConciliacaoOFX'")
         sql.AppendLine("")
         ' The increment runs after the read in the same batch, so the value returned is the one
@@ -25,6 +26,7 @@ Friend Class ConciliacaoOFXDALSQL
         sql.AppendLine("UPDATE SequenciadorGeral")
         sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         sql.AppendLine("WHERE  Nm_Atributo = 'Cd_ConciliacaoOFX'")
+        sql.AppendLine("COMMIT TRANSACTION")
 
         Return sql.ToString
 

@@ -295,6 +295,12 @@ Public Class ConferenciaDeColetaDeSangriaBP
                         .NoLanCcBancaria = 0
                     End If
 
+                    If _dr.Item("Dt_ColetaSangria") IsNot DBNull.Value Then
+                        .DtColetaSangria = CType(_dr.Item("Dt_ColetaSangria"), Date)
+                    Else
+                        .DtColetaSangria = Date.MinValue
+                    End If
+
                     If _dr.Item("No_CheckSum") IsNot DBNull.Value Then
                         .NoCheckSum = CType(_dr.Item("No_CheckSum"), Integer)
                     Else
@@ -375,6 +381,12 @@ Public Class ConferenciaDeColetaDeSangriaBP
                         .NoLanCcBancaria = CType(_dr.Item("No_LanCcBancaria"), Integer)
                     Else
                         .NoLanCcBancaria = 0
+                    End If
+
+                    If _dr.Item("Dt_ColetaSangria") IsNot DBNull.Value Then
+                        .DtColetaSangria = CType(_dr.Item("Dt_ColetaSangria"), Date)
+                    Else
+                        .DtColetaSangria = Date.MinValue
                     End If
 
                     If _dr.Item("No_CheckSum") IsNot DBNull.Value Then

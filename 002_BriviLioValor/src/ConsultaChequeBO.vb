@@ -1010,7 +1010,7 @@ Private Sub _validar()
 
 		' CdConta in the message may already hold the value taken from the CMC7.
 		If _temErro Then
-			Throw New ErroValidacaoException(String.Format("Erro na validação da ConsultaCheque {0}", Me.CdConta.ToString()), Nothing, _listaErroValidacao)
+			Throw New ErroValidacaoException(String.Format("Erro na validação da ConsultaCheque {0}", Me.CdConta), Nothing, _listaErroValidacao)
 		End If
 	End Sub
 

@@ -1198,7 +1198,7 @@ Public Class ConsultaChequeBP
                 .VlCheque = ConsultarChequeBO.VlCheque
                 .DtConsulta = ConsultarChequeBO.DtConsulta
                 .HrConsulta = ConsultarChequeBO.HrConsulta
-                .DtVencimento = ConsultarChequeBO.DtConsulta
+                .DtVencimento = ConsultarChequeBO.DtVencimento
                 .NoDigitoDocumento = ConsultarChequeBO.NoDigitoDocumento
                 .TpConsulta0 = ConsultarChequeBO.TpConsulta0
                 .TpConsulta1 = ConsultarChequeBO.TpConsulta1
@@ -1221,14 +1221,14 @@ Public Class ConsultaChequeBP
                 ' The issuer check runs only when there is no third-party document. When both
                 ' documents are filled in, only the third-party check runs and NmResConsulta0
                 ' is left unset.
+                icChequeliberado = False
                 If .CdCgcCpf1 = String.Empty AndAlso .CdCgcCpf0 <> String.Empty Then .NmResConsulta0 = _liberadoRecebimentoChequeEmitente(.CdCgcCpf0, .DtConsulta, .VlCheque)
                 ' The third-party check runs whenever CdCgcCpf1 is filled in, whether or not
                 ' CdCgcCpf0 is.
                 If .CdCgcCpf1 <> String.Empty Then .NmResConsulta1 = _liberadoRecebimentoChequeTerceiro(.CdCgcCpf1, .DtConsulta, .VlCheque)
                 ' icChequeliberado is written as a side effect by the check functions above,
                 ' so this line must stay after them. If neither document is filled in, no
-                ' check runs and the flag keeps the value from the last check on this
-                ' instance, or False if none ran.
+                ' check runs and the flag stays False.
                 .FlReceberCheque = icChequeliberado
                 ._salvar()
             End With
@@ -1362,7 +1362,7 @@ Public Class ConsultaChequeBP
         ' 1200.01 is refused. If the accumulated total is above the limit, the room is
         ' negative and every cheque is refused.
         If VlCheque > vlLimiteCliente - vlAcumuloRecebimento Then  ' Cliente autorizado mas acumulos maior do que o limite de crédito
-            mensagem = "LIMITE DE CRÉDITO =  1234,00 , ACUMULO: " & Format(vlLimiteCliente, "###,###,###.#00")
+            mensagem = "LIMITE DE CRÉDITO =  " & Format(vlLimiteCliente, "###,###,###.#00") & " , ACUMULO: " & Format(vlAcumuloRecebimento, "###,###,###.#00")
             icChequeliberado = False
             Return mensagem
         Else
@@ -1442,7 +1442,7 @@ Public Class ConsultaChequeBP
         ' the wrong role.
         vlAcumuloRecebimento = _recebimentoBP._obterAcumulosRecebimentoEmCheque(String.Empty, CdCgcCpf, DtDeposito)
         If VlCheque > vlLimiteCliente - vlAcumuloRecebimento Then  ' Cliente autorizado mas acumulos maior do que o limite de crédito
-            mensagem = "LIMITE DE CRÉDITO =  1234,00  ACUMULO: " & Format(vlLimiteCliente, "###,###,###.#00")
+            mensagem = "LIMITE DE CRÉDITO =  " & Format(vlLimiteCliente, "###,###,###.#00") & "  ACUMULO: " & Format(vlAcumuloRecebimento, "###,###,###.#00")
             icChequeliberado = False
             Return mensagem
         Else

@@ -520,7 +520,7 @@ Friend Class ConsultaChequeDALSQL
         Dim SQL As New StringBuilder
 
         SQL.AppendLine("Update ConsultaCheque")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_CgcCpf0")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_CgcCpf0")
         SQL.AppendLine("      ,Cd_CgcCpf1")
         SQL.AppendLine("      ,Cd_Cmc7")
         SQL.AppendLine("      ,Cd_Tipo0")
@@ -545,7 +545,7 @@ Friend Class ConsultaChequeDALSQL
         SQL.AppendLine("      ,Tp_Consulta0")
         SQL.AppendLine("      ,Tp_Consulta1")
         SQL.AppendLine("      ,Tp_Operacao")
-        SQL.AppendLine("      ,Vl_Cheque")
+        SQL.AppendLine("      ,Vl_Cheque)")
         ' The four key columns are left out of the checksum and only locate the row, so
         ' changing a key does not by itself alter the stored value.
         SQL.AppendLine("WHERE  Cd_Agencia = @Cd_Agencia")
@@ -594,7 +594,7 @@ Friend Class ConsultaChequeDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim SQL As New StringBuilder
 
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_CgcCpf0")
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_CgcCpf0")
         SQL.AppendLine("      ,Cd_CgcCpf1")
         SQL.AppendLine("      ,Cd_Cmc7")
         SQL.AppendLine("      ,Cd_Tipo0")
@@ -619,7 +619,8 @@ Friend Class ConsultaChequeDALSQL
         SQL.AppendLine("      ,Tp_Consulta0")
         SQL.AppendLine("      ,Tp_Consulta1")
         SQL.AppendLine("      ,Tp_Operacao")
-        SQL.AppendLine("      ,Vl_Cheque")
+        SQL.AppendLine("      ,Vl_Cheque) As Qt_DiferencaCheckSum")
+        SQL.AppendLine("FROM   ConsultaCheque")
         SQL.AppendLine("WHERE  Cd_Agencia = @Cd_Agencia")
         SQL.AppendLine("       And Cd_Banco = @Cd_Banco")
         SQL.AppendLine("       And Cd_Conta = @Cd_Conta")

@@ -6,10 +6,11 @@ Friend Class ConsumoComandaEletronicaDALSQL
 		' counter 57 and No_BD 3 give '57' + '0' + '3', which is 5703. If No_BD has more than two
 		' digits, Replicate gets a negative count and returns NULL, so the whole value is NULL. A
 		' long enough concatenation overflows the integer conversion.
+		oSelect.AppendLine("BEGIN TRAN")
 		oSelect.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) +  Replicate('0',2 - Len(Convert(Varchar,Parametro.No_BD))) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
 		' This is a cross join with no condition on Parametro, so each Parametro row yields one
 		' result row.
-		oSelect.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+		oSelect.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
 		oSelect.AppendLine("WHERE  Nm_Atributo = 'No_ConsumoComandaEletronica'")
 
 		' The SELECT runs before the UPDATE in the same batch. The caller therefore receives the
@@ -18,6 +19,7 @@ Friend Class ConsumoComandaEletronicaDALSQL
 		oSelect.AppendLine("UPDATE SequenciadorGeral ")
 		oSelect.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
 		oSelect.AppendLine("WHERE  Nm_Atributo = 'No_ConsumoComandaEletronica'")
+		oSelect.AppendLine("COMMIT TRAN")
 
 		Return oSelect.ToString
 	End Function

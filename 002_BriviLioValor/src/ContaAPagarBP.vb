@@ -1082,8 +1082,8 @@ Public Class ContaAPagarBP
                 Dim PagamentoBO As New PagamentoBO(BDados)
                 With PagamentoBO
                     .CdPessoaUsuaria = CdPessoaUsuaria
-                    .NoPagamentoDe = 2
-                    .NoPagamentoPor = 3
+                    .NoPagamentoDe = 1
+                    .NoPagamentoPor = 1
                     .DtPagamento = DtPagamento
                     .VlPagamento = ContaAPagarBO.VlSaldoDebito * -1
                     .VlMoraOuMulta = 0
@@ -1418,7 +1418,9 @@ Public Class ContaAPagarBP
                     .VlMoraOuMulta = 0
                     .VlPrincipal = .VlPagamento
                     If LanCcBancariaBO.CdPagamento > 0 Then
-                        NoPagamento = ._alterar()
+                        .CdPagamento = LanCcBancariaBO.CdPagamento
+                        ._alterar()
+                        NoPagamento = .CdPagamento
                     Else
                         NoPagamento = ._incluir()
                     End If
@@ -1435,6 +1437,7 @@ Public Class ContaAPagarBP
                 Dim LanCCPessoaBO As New LanCCPessoaBO(BDados)
                 Dim NoLancamentoCcpessoa As Integer = 0
                 With LanCCPessoaBO
+                    .CdPessoaUsuaria = LanCcBancariaBO.CdPessoaUsuaria
                     .CdPessoa = LanCcBancariaBO.CdPessoa
                     .DtLancamento = LanCcBancariaBO.DtLanPrevisto
                     .DsHistorico = "PAGAMENTO CONTA:" & LanCcBancariaBO.NoContasAPagar
@@ -1442,7 +1445,9 @@ Public Class ContaAPagarBP
                     .TpLancamento = 9
                     .FlDigitado = False
                     If LanCcBancariaBO.NoLancamentoCcPessoa > 0 Then
-                        NoLancamentoCcpessoa = ._alterar()
+                        .NoLancamentoCcPessoa = LanCcBancariaBO.NoLancamentoCcPessoa
+                        ._alterar()
+                        NoLancamentoCcpessoa = .NoLancamentoCcPessoa
                     Else
                         NoLancamentoCcpessoa = ._incluir()
                     End If
@@ -1643,7 +1648,7 @@ Public Class ContaAPagarBP
                         ._alterar()
                         NoPagamento = .CdPagamento
                     Else
-                        .NoPagamentoPor = 2
+                        .NoPagamentoPor = 3
                         NoPagamento = ._incluir()
                     End If
                 End With

@@ -556,7 +556,7 @@ Friend Class ContaAPagarDALSQL
         Dim sbSQL As New System.Text.StringBuilder
 
         sbSQL.AppendLine("Update ContaAPagar")
-        sbSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_BancoContaAPagar")
+        sbSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_BancoContaAPagar")
         sbSQL.AppendLine("      ,Cd_Pessoa")
         sbSQL.AppendLine("      ,Cd_FPag")
         sbSQL.AppendLine("      ,Cd_TipoContaAPagar")
@@ -575,7 +575,7 @@ Friend Class ContaAPagarDALSQL
         sbSQL.AppendLine("      ,Vl_MoraDiaria")
         sbSQL.AppendLine("      ,Vl_MoraMulta")
         sbSQL.AppendLine("      ,Vl_Pagamentos")
-        sbSQL.AppendLine("      ,Vl_SaldoDebito")
+        sbSQL.AppendLine("      ,Vl_SaldoDebito)")
         sbSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sbSQL.AppendLine("       And No_ContasAPagar = @No_ContasAPagar")
 
@@ -625,7 +625,7 @@ Friend Class ContaAPagarDALSQL
 
         Dim sbSQL As New System.Text.StringBuilder
 
-        sbSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_BancoContaAPagar")
+        sbSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_BancoContaAPagar")
         sbSQL.AppendLine("      ,Cd_Pessoa")
         sbSQL.AppendLine("      ,Cd_FPag")
         sbSQL.AppendLine("      ,Cd_TipoContaAPagar")
@@ -644,7 +644,8 @@ Friend Class ContaAPagarDALSQL
         sbSQL.AppendLine("      ,Vl_MoraDiaria")
         sbSQL.AppendLine("      ,Vl_MoraMulta")
         sbSQL.AppendLine("      ,Vl_Pagamentos")
-        sbSQL.AppendLine("      ,Vl_SaldoDebito")
+        sbSQL.AppendLine("      ,Vl_SaldoDebito)")
+        sbSQL.AppendLine("FROM   ContaAPagar")
         sbSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sbSQL.AppendLine("       And No_ContasAPagar = @No_ContasAPagar")
 
@@ -716,7 +717,7 @@ Friend Class ContaAPagarDALSQL
         sbSQL.AppendLine("                                           WHERE  ContaAPagarDeNotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
         sbSQL.AppendLine("                                                  And ContaAPagarDeNotaEntrada.Cd_TipoNF = @CdTipoNF")
         sbSQL.AppendLine("                                                  And ContaAPagarDeNotaEntrada.Cd_Fornecedor = @CdFornecedor")
-        sbSQL.AppendLine("                                                  And ContaAPagarDeNotaEntrada.No_Nota = @NoNota")
+        sbSQL.AppendLine("                                                  And ContaAPagarDeNotaEntrada.No_Nota = @NoNota)")
         sbSQL.AppendLine("")
 
         Return sbSQL.ToString

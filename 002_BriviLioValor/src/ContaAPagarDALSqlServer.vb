@@ -49,8 +49,8 @@ Public Class ContaAPagarDALSqlServer
 		' the parameters added here, name for name.
 		If CdFornecedor <> 0 Then
 			With command
-				.Parameters.Add("@CdFornecedor ", SqlDbType.Int)
-				.Parameters("@CdFornecedor ").Value = CdFornecedor
+				.Parameters.Add("@CdFornecedor", SqlDbType.Int)
+				.Parameters("@CdFornecedor").Value = CdFornecedor
 			End With
 		End If
 

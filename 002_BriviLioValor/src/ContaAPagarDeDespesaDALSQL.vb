@@ -370,7 +370,7 @@ Friend Class ContaAPagarDeDespesaDALSQL
         ' must be run again after inserts or deletes, or the table validation will report a
         ' difference.
         lcSQL.AppendLine("UPDATE CheckSumTabela")
-        lcSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ContaAPagarDeDespesa")
+        lcSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ContaAPagarDeDespesa)")
         lcSQL.AppendLine("WHERE  Nm_Tabela = 'ContaAPagarDeDespesa'")
         Return lcSQL.ToString()
 

@@ -1359,9 +1359,10 @@ Public Class ContaAReceberBO
 
                         DAL._alterar(BDados, Me)
                     ElseIf Me.NoLanCcBancaria <> 0 And fcPro.IcGeraDebitoContaBanco = False AndAlso Not fcPro.NmContaReceber.Substring(0, 2) = "DM" Then
-                        DAL._alterar(BDados, Me)
-
                         _excluirDebitoContaBanco()
+                        Me.NoLanCcBancaria = 0
+
+                        DAL._alterar(BDados, Me)
                     ElseIf Me.NoLanCcBancaria <> 0 AndAlso fcPro.NmContaReceber.Substring(0, 2) = "CH" Then
                         _alterarDebitoContaBanco()
 
@@ -1543,6 +1544,7 @@ Public Class ContaAReceberBO
         ' sides, which is harmless here.
         If _pessoaBO Is Nothing Or Not _idConexaoCarregada = Contexto.IdConexao Then
             Me._pessoaBO = New PessoaBO(BDados)
+            If Not _idConexaoCarregada = Contexto.IdConexao Then _CarCobBO = Nothing
             _idConexaoCarregada = Contexto.IdConexao
         End If
 
@@ -1577,6 +1579,7 @@ Public Class ContaAReceberBO
     Friend Function ObterCarCob(Optional ByVal IcRefresh As Boolean = False) As CarCobBO
         If _CarCobBO Is Nothing Or Not _idConexaoCarregada = Contexto.IdConexao Then
             Me._CarCobBO = New CarCobBO(BDados)
+            If Not _idConexaoCarregada = Contexto.IdConexao Then _pessoaBO = Nothing
             _idConexaoCarregada = Contexto.IdConexao
         End If
 

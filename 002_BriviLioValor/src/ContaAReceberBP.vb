@@ -2023,7 +2023,7 @@ Public Class ContaAReceberBP
                     Next
                     _NotaSaidaBP().IncluirNfeDeContaAReceber(Contexto.CdPessoaUsuaria, ContaAReceberNovoBO, itensNfce, "FATURA: " & cdContaAReceber.ToString, itensNfceFatura)
                 Catch ex As ErroValidacaoException
-                    Return False
+                    Return cdContaAReceber
                 Catch ex As Exception
                     Throw New ErroGenericoException("Erro ao incluir a Nota fiscal do conta a receber. Cliente " & CStr(ContaBO.CdPessoa) & " - " & ContaBO.NmPessoa)
                 End Try
@@ -2059,7 +2059,7 @@ Public Class ContaAReceberBP
                     Me._BoletoBP().Incluir(BoletoBO)
 
                 Catch ex As ErroValidacaoException
-                    Return False
+                    Return cdContaAReceber
                 Catch ex As Exception
                     Throw New ErroGenericoException("Erro ao incluir o boleto de conta a receber. Cliente " & CStr(ContaBO.CdPessoa) & " - " & ContaBO.NmPessoa)
                 End Try

@@ -624,7 +624,7 @@ Friend Class ContaAReceberDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim SQL As New StringBuilder
         SQL.AppendLine("Update ContaAReceber")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Agencia")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Agencia")
         SQL.AppendLine("      ,Cd_AgenciaContrapartida")
         SQL.AppendLine("      ,Cd_Banco")
         SQL.AppendLine("      ,Cd_BancoContrapartida")
@@ -666,7 +666,7 @@ Friend Class ContaAReceberDALSQL
         SQL.AppendLine("      ,Vl_Debito")
         SQL.AppendLine("      ,Vl_DesPag")
         SQL.AppendLine("      ,Vl_Pagamentos")
-        SQL.AppendLine("      ,Vl_Saldo")
+        SQL.AppendLine("      ,Vl_Saldo)")
 
         SQL.AppendLine("WHERE  Cd_ContaAReceber = @Cd_ContaAReceber")
         SQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
@@ -710,7 +710,7 @@ Friend Class ContaAReceberDALSQL
     ''' </summary>
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim SQL As New StringBuilder
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Agencia")
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Agencia")
         SQL.AppendLine("      ,Cd_AgenciaContrapartida")
         SQL.AppendLine("      ,Cd_Banco")
         SQL.AppendLine("      ,Cd_BancoContrapartida")
@@ -752,7 +752,8 @@ Friend Class ContaAReceberDALSQL
         SQL.AppendLine("      ,Vl_Debito")
         SQL.AppendLine("      ,Vl_DesPag")
         SQL.AppendLine("      ,Vl_Pagamentos")
-        SQL.AppendLine("      ,Vl_Saldo")
+        SQL.AppendLine("      ,Vl_Saldo)")
+        SQL.AppendLine("FROM   ContaAReceber")
         SQL.AppendLine("WHERE  Cd_ContaAReceber = @Cd_ContaAReceber")
         SQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         Return SQL.ToString

@@ -123,6 +123,7 @@ Public Class ContaAReceberDeReceitaBO
         Set(ByVal value As Decimal)
             If Not _vlSaldo = value Then
                 _vlSaldo = value
+                _icFoiAtualizado = True
             End If
         End Set
     End Property
@@ -396,6 +397,10 @@ Public Class ContaAReceberDeReceitaBO
         _idLancamento = String.Empty
         _vlLancamento = 0
         _noCheckSum = 0
+        _cdCliente = 0
+        _cdTipoContaAReceber = 0
+        _nmIdDocumento = String.Empty
+        _dtLancamento = Nothing
     End Sub
     ''' <summary>
     ''' True once any flagged setter has changed a value since construction or the last _consultar.

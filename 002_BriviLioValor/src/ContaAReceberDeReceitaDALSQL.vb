@@ -361,7 +361,7 @@ Friend Class ContaAReceberDeReceitaDALSQL
         Dim vSQL As New System.Text.StringBuilder
 
         vSQL.AppendLine("UPDATE CheckSumTabela")
-        vSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ContaAReceberDeReceita")
+        vSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ContaAReceberDeReceita)")
         vSQL.AppendLine("WHERE  Nm_Tabela = 'ContaAReceberDeReceita'")
 
         Return vSQL.ToString
@@ -375,7 +375,7 @@ Friend Class ContaAReceberDeReceitaDALSQL
         vSQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         vSQL.AppendLine("                             FROM   CheckSumTabela")
         vSQL.AppendLine("                            WHERE  Nm_Tabela = 'ContaAReceberDeReceita') As Qt_DiferencaCheckSum")
-        vSQL.AppendLine("FROMContaAReceberDeReceita")
+        vSQL.AppendLine("FROM   ContaAReceberDeReceita")
 
         Return vSQL.ToString
 

@@ -10,12 +10,14 @@ Friend Class ContaDREDALSQL
         ' counter 57 and No_BD 3 give "573", which becomes 573. A result above the integer range
         ' makes the Convert fail. With no join condition, each Parametro row yields one result
         ' row.
+        str.AppendLine("BEGIN TRAN")
         str.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        str.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        str.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         str.AppendLine("WHERE  Nm_Atributo = 'Cd_ContaDRE'")
         str.AppendLine("UPDATE SequenciadorGeral ")
         str.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         str.AppendLine("WHERE  Nm_Atributo = 'Cd_ContaDRE'")
+        str.AppendLine("COMMIT TRAN")
         Return str.ToString()
     End Function
     ''' <summary>
@@ -256,7 +258,7 @@ Friend Class ContaDREDALSQL
     Friend Shared Function _selectUpDateCheckSumDeTabelaPAFSQL() As String
         Dim str As New System.Text.StringBuilder()
         str.AppendLine("UPDATE CheckSumTabela")
-        str.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ContaDRE")
+        str.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ContaDRE)")
         str.AppendLine("WHERE  Nm_Tabela = 'ContaDRE'")
         Return str.ToString()
     End Function
@@ -270,7 +272,7 @@ Friend Class ContaDREDALSQL
         str.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         str.AppendLine("                             FROM   CheckSumTabela")
         str.AppendLine("                            WHERE  Nm_Tabela = 'ContaDRE') As Qt_DiferencaCheckSum")
-        str.AppendLine("FROMContaDRE")
+        str.AppendLine("FROM   ContaDRE")
         Return str.ToString()
     End Function
 

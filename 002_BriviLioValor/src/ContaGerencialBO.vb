@@ -698,7 +698,7 @@ Public Class ContaGerencialBO
         ' check.
         If Me.NmConta <> String.Empty Then
             Dim CodigosLista() As String = Me.NmConta.Split(".")
-            If CodigosLista.Length > 4 And Me.NoEdicaoObjeto = Enumerador.TipoEdicao.Incluir Then
+            If CodigosLista.Length > 5 And Me.NoEdicaoObjeto = Enumerador.TipoEdicao.Incluir Then
                 ListaDeErros.Add(New ExceptionValidacaoVO("NmConta", "Quantidade Maxima de Nivel é 5"))
                 Base_RaiseException = True
             End If

@@ -406,6 +406,7 @@ Public Class ContaGerencialBP
             Me.BDados.AbrirConexao()
 
             contaGerencialDAL._atualizaSaldoContaGerencialComStoreProcedure(Me.BDados, CdPessoaUsuaria)
+            Return True
 
         Catch ex As Exception
             Throw ex

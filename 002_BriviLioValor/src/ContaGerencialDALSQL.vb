@@ -11,15 +11,17 @@ Friend Class ContaGerencialDALSQL
         ' read back as an integer. A sequencer of 57 and a No_BD of 3 give '573', which becomes
         ' 573. The combined digits must stay within int range (at most 2147483647), or the Convert
         ' fails.
+        loStrSQL.AppendLine("BEGIN TRANSACTION")
         loStrSQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
         ' Parametro is joined with no condition, so one code comes back for each Parametro row.
-        loStrSQL.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        loStrSQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         loStrSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_ContaGerencial'")
         ' The SELECT comes before the UPDATE in the same batch, so the caller reads the value from
         ' before the increment and the next call reads the following one.
         loStrSQL.AppendLine("UPDATE SequenciadorGeral ")
         loStrSQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         loStrSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_ContaGerencial'")
+        loStrSQL.AppendLine("COMMIT TRANSACTION")
 
         Return loStrSQL.ToString
 
@@ -666,7 +668,7 @@ Friend Class ContaGerencialDALSQL
             lsbConsultaSQL.AppendLine("         0 As Cd_ContaGerencial,")
             lsbConsultaSQL.AppendLine("         5 As Cd_Nivel1,")
             lsbConsultaSQL.AppendLine("         1 As Cd_Nivel2,")
-            lsbConsultaSQL.AppendLine("         NULL As Cd_Nivel3,")
+            lsbConsultaSQL.AppendLine("         TipoLancamentoFluxoCaixa.Cd_TipoLancamentoFluxoCaixa As Cd_Nivel3,")
             lsbConsultaSQL.AppendLine("         TipoLancamentoFluxoCaixa.Ds_TipoLancamentoFluxoCaixa As Nm_ContaGerencial,")
             lsbConsultaSQL.AppendLine("         IsNull((SELECT  Sum(A.Vl_LancamentoFluxoCaixa)")
             lsbConsultaSQL.AppendLine("                 FROM    LancamentoFluxoCaixa As A")
@@ -746,6 +748,7 @@ Friend Class ContaGerencialDALSQL
             lsbConsultaSQL.AppendLine("         And 5 = @CdNivel1")
             lsbConsultaSQL.AppendLine("		 And 1 = @CdNivel2")
             lsbConsultaSQL.AppendLine("		 And Cd_TipoLancamentoFluxoCaixa =  @CdNivel3")
+            lsbConsultaSQL.AppendLine("		 And LancamentoFluxoCaixa.Cd_ContaGerencial IS NULL")
             lsbConsultaSQL.AppendLine("		 And LancamentoFluxoCaixa.Dt_LancamentoFluxoCaixa Between @DtInIcial And @DtInFinal")
             lsbConsultaSQL.AppendLine("		 And LancamentoFluxoCaixa.Cd_TipoLancamentoFluxoCaixa NOT IN(11,13)")
             lsbConsultaSQL.AppendLine("ORDER BY Nm_ContaGerencial")
@@ -765,7 +768,7 @@ Friend Class ContaGerencialDALSQL
 
     ''' <summary>
     ''' Flat list of single cash-flow entries in the period. The first part lists entries tied to an
-    ''' account, labelled with the account path. The second part lists entries by type, labelled
+    ''' account, labelled with the account path. The second part lists entries without an account by type, labelled
     ''' '5.1.' plus the type: type 7 named X gives '5.1.7 - X'. The two filters are written into
     ''' both WHERE clauses, because each part of a UNION ALL is filtered on its own.
     ''' </summary>
@@ -839,6 +842,7 @@ Friend Class ContaGerencialDALSQL
         lsbConsultaSQL.AppendLine("WHERE LancamentoFluxoCaixa.Cd_TipoLancamentoFluxoCaixa NOT IN(11,13)")
         lsbConsultaSQL.AppendLine("      And LancamentoFluxoCaixa.Cd_PessoaUsuaria = @CdPessoaUsuaria")
         lsbConsultaSQL.AppendLine("      And LancamentoFluxoCaixa.Dt_LancamentoFluxoCaixa Between @DtInIcial And @DtInFinal")
+        lsbConsultaSQL.AppendLine("      And LancamentoFluxoCaixa.Cd_ContaGerencial IS NULL")
         If VlValor <> 0 Then
             lsbConsultaSQL.AppendLine("      And Abs(LancamentoFluxoCaixa.Vl_LancamentoFluxoCaixa) = @VlValor")
         End If
@@ -1201,28 +1205,28 @@ Friend Class ContaGerencialDALSQL
         lsbConsultaSQL.AppendLine("                 And ContaDRE.Cd_ContaDRE = ContaGerencial.Cd_ContaDRE")
         lsbConsultaSQL.AppendLine("       LEFT JOIN ContaGerencial As Nivel1 ON Nivel1.Cd_PessoaUsuaria = ContaGerencial.Cd_PessoaUsuaria")
         lsbConsultaSQL.AppendLine("                  And Nivel1.Cd_Nivel1 = ContaGerencial.Cd_Nivel1")
-        lsbConsultaSQL.AppendLine("                  And Nivel1.Cd_Nivel2 IS NULL")
-        lsbConsultaSQL.AppendLine("                  And Nivel1.Cd_Nivel3 IS NULL")
-        lsbConsultaSQL.AppendLine("                  And Nivel1.Cd_Nivel4 IS NULL")
-        lsbConsultaSQL.AppendLine("                  And Nivel1.Cd_Nivel5 IS NULL")
+        lsbConsultaSQL.AppendLine("                  And (Nivel1.Cd_Nivel2 IS NULL Or Nivel1.Cd_Nivel2 = 0)")
+        lsbConsultaSQL.AppendLine("                  And (Nivel1.Cd_Nivel3 IS NULL Or Nivel1.Cd_Nivel3 = 0)")
+        lsbConsultaSQL.AppendLine("                  And (Nivel1.Cd_Nivel4 IS NULL Or Nivel1.Cd_Nivel4 = 0)")
+        lsbConsultaSQL.AppendLine("                  And (Nivel1.Cd_Nivel5 IS NULL Or Nivel1.Cd_Nivel5 = 0)")
         lsbConsultaSQL.AppendLine("       LEFT JOIN ContaGerencial As Nivel2 ON Nivel2.Cd_PessoaUsuaria = ContaGerencial.Cd_PessoaUsuaria")
         lsbConsultaSQL.AppendLine("                  And Nivel2.Cd_Nivel1 = ContaGerencial.Cd_Nivel1")
         lsbConsultaSQL.AppendLine("                  And Nivel2.Cd_Nivel2 = ContaGerencial.Cd_Nivel2")
-        lsbConsultaSQL.AppendLine("                  And Nivel2.Cd_Nivel3 IS NULL")
-        lsbConsultaSQL.AppendLine("                  And Nivel2.Cd_Nivel4 IS NULL")
-        lsbConsultaSQL.AppendLine("                  And Nivel2.Cd_Nivel5 IS NULL")
+        lsbConsultaSQL.AppendLine("                  And (Nivel2.Cd_Nivel3 IS NULL Or Nivel2.Cd_Nivel3 =0)")
+        lsbConsultaSQL.AppendLine("                  And (Nivel2.Cd_Nivel4 IS NULL Or Nivel2.Cd_Nivel4 =0)")
+        lsbConsultaSQL.AppendLine("                  And (Nivel2.Cd_Nivel5 IS NULL Or Nivel2.Cd_Nivel5 =0)")
         lsbConsultaSQL.AppendLine("       LEFT JOIN ContaGerencial As Nivel3 ON Nivel3.Cd_PessoaUsuaria = ContaGerencial.Cd_PessoaUsuaria")
         lsbConsultaSQL.AppendLine("                  And Nivel3.Cd_Nivel1 = ContaGerencial.Cd_Nivel1")
         lsbConsultaSQL.AppendLine("                  And Nivel3.Cd_Nivel2 = ContaGerencial.Cd_Nivel2")
         lsbConsultaSQL.AppendLine("                  And Nivel3.Cd_Nivel3 = ContaGerencial.Cd_Nivel3")
-        lsbConsultaSQL.AppendLine("                  And Nivel3.Cd_Nivel4 IS NULL")
-        lsbConsultaSQL.AppendLine("                  And Nivel3.Cd_Nivel5 IS NULL")
+        lsbConsultaSQL.AppendLine("                  And (Nivel3.Cd_Nivel4 IS NULL Or Nivel3.Cd_Nivel4 =0)")
+        lsbConsultaSQL.AppendLine("                  And (Nivel3.Cd_Nivel5 IS NULL Or Nivel3.Cd_Nivel5 =0)")
         lsbConsultaSQL.AppendLine("       LEFT JOIN ContaGerencial As Nivel4 ON Nivel4.Cd_PessoaUsuaria = ContaGerencial.Cd_PessoaUsuaria")
         lsbConsultaSQL.AppendLine("                  And Nivel4.Cd_Nivel1 = ContaGerencial.Cd_Nivel1")
         lsbConsultaSQL.AppendLine("                  And Nivel4.Cd_Nivel2 = ContaGerencial.Cd_Nivel2")
         lsbConsultaSQL.AppendLine("                  And Nivel4.Cd_Nivel3 = ContaGerencial.Cd_Nivel3")
         lsbConsultaSQL.AppendLine("                  And Nivel4.Cd_Nivel4 = ContaGerencial.Cd_Nivel4")
-        lsbConsultaSQL.AppendLine("                  And Nivel4.Cd_Nivel5 IS NULL")
+        lsbConsultaSQL.AppendLine("                  And (Nivel4.Cd_Nivel5 IS NULL Or Nivel4.Cd_Nivel5 =0)")
         lsbConsultaSQL.AppendLine("      LEFT JOIN ContaGerencial As Nivel5 ON Nivel5.Cd_PessoaUsuaria = ContaGerencial.Cd_PessoaUsuaria")
         lsbConsultaSQL.AppendLine("                  And Nivel5.Cd_Nivel1 = ContaGerencial.Cd_Nivel1")
         lsbConsultaSQL.AppendLine("                  And Nivel5.Cd_Nivel2 = ContaGerencial.Cd_Nivel2")

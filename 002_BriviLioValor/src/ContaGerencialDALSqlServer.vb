@@ -748,6 +748,7 @@ Public Class ContaGerencialDALSqlServer
             If CMD.Parameters("@No_Retorno").Value > 0 Then
                 Throw New System.Exception(CMD.Parameters("@Ds_Erro").Value.ToString)
             End If
+            Return True
         Catch ex As SqlException
             Throw (New ExecuteSqlException(MergeSqlEParametro(CMD, ex), ex))
         Catch exGeneric As Exception

@@ -237,11 +237,11 @@ Friend Class ContaPosicaoLiquidezDALSQL
   Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
     Dim instrucaoSQL As New System.Text.StringBuilder
     instrucaoSQL.AppendLine("Update ContaPosicaoLiquidez")
-    instrucaoSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Nivel1")
+    instrucaoSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Nivel1")
     instrucaoSQL.AppendLine("      ,Cd_Nivel2")
     instrucaoSQL.AppendLine("      ,Cd_Nivel3")
     instrucaoSQL.AppendLine("      ,Ic_Sincronizado")
-    instrucaoSQL.AppendLine("      ,Nm_ContaPosicaoLiquidez")
+    instrucaoSQL.AppendLine("      ,Nm_ContaPosicaoLiquidez)")
     instrucaoSQL.AppendLine("WHERE  Cd_ContaPosicaoLiquidez = @Cd_ContaPosicaoLiquidez")
     instrucaoSQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
     Return instrucaoSQL.ToString
@@ -251,7 +251,7 @@ Friend Class ContaPosicaoLiquidezDALSQL
   Friend Shared Function _selectUpDateCheckSumDeTabelaPAFSQL() As String
     Dim instrucaoSQL As New System.Text.StringBuilder
     instrucaoSQL.AppendLine("UPDATE CheckSumTabela")
-    instrucaoSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ContaPosicaoLiquidez")
+    instrucaoSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ContaPosicaoLiquidez)")
     instrucaoSQL.AppendLine("WHERE  Nm_Tabela = 'ContaPosicaoLiquidez'")
     Return instrucaoSQL.ToString
 
@@ -262,18 +262,19 @@ Friend Class ContaPosicaoLiquidezDALSQL
     instrucaoSQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
     instrucaoSQL.AppendLine("                             FROM   CheckSumTabela")
     instrucaoSQL.AppendLine("                            WHERE  Nm_Tabela = 'ContaPosicaoLiquidez') As Qt_DiferencaCheckSum")
-    instrucaoSQL.AppendLine("FROMContaPosicaoLiquidez")
+    instrucaoSQL.AppendLine("FROM   ContaPosicaoLiquidez")
     Return instrucaoSQL.ToString
 
   End Function
 
   Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
     Dim instrucaoSQL As New System.Text.StringBuilder
-    instrucaoSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Nivel1")
+    instrucaoSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Nivel1")
     instrucaoSQL.AppendLine("      ,Cd_Nivel2")
     instrucaoSQL.AppendLine("      ,Cd_Nivel3")
     instrucaoSQL.AppendLine("      ,Ic_Sincronizado")
-    instrucaoSQL.AppendLine("      ,Nm_ContaPosicaoLiquidez")
+    instrucaoSQL.AppendLine("      ,Nm_ContaPosicaoLiquidez)")
+    instrucaoSQL.AppendLine("FROM   ContaPosicaoLiquidez")
     instrucaoSQL.AppendLine("WHERE  Cd_ContaPosicaoLiquidez = @Cd_ContaPosicaoLiquidez")
     instrucaoSQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
     Return instrucaoSQL.ToString

@@ -966,6 +966,8 @@ Partial Friend Class CaixaDALSQL
             s.AppendLine("                                                                     And TEF.No_Recebimento = Recebimento.No_Recebimento")
             s.AppendLine("                                                 WHERE    Recebimento.Cd_PessoaUsuaria = @CdPessoaUsuaria")
             s.AppendLine("                                                          And Recebimento.Cd_Caixa = @CdCaixa")
+            s.AppendLine("                                                          And TEF.Ds_Status = '0'")
+            s.AppendLine("                                                          And TEF.Ds_TipoOperacao = 'CRT'")
             s.AppendLine("                                                 UNION")
             s.AppendLine("                                                 SELECT   Recebimento.No_Recebimento")
             s.AppendLine("                                                 FROM     Recebimento")
@@ -974,7 +976,9 @@ Partial Friend Class CaixaDALSQL
             s.AppendLine("                                                          INNER JOIN TECBAN On TECBAN.Cd_PessoaUsuaria = Recebimento.Cd_PessoaUsuaria")
             s.AppendLine("                                                                     And TECBAN.No_Recebimento = Recebimento.No_Recebimento")
             s.AppendLine("                                                 WHERE    Recebimento.Cd_PessoaUsuaria = @CdPessoaUsuaria")
-            s.AppendLine("                                                          And Recebimento.Cd_Caixa = @CdCaixa))")
+            s.AppendLine("                                                          And Recebimento.Cd_Caixa = @CdCaixa")
+            s.AppendLine("                                                          And TecBan.Ds_Status = '0'")
+            s.AppendLine("                                                          And TecBan.Ds_TipoOperacao = 'CRT'))")
             s.AppendLine("")
 
         End If

@@ -167,4 +167,35 @@ Public Class BackOfficeTestes
         Assert.Equal(1930, Cep.CdTipoLogradouro)
     End Sub
 
+    ''' <summary>
+    ''' A stored computer is found by its company, name and series (ComputadorBP.ObterComputador).
+    ''' </summary>
+    <Fact>
+    Public Sub ObterComputadorPeloNomeESerie()
+        Banco.Executar("INSERT INTO Computador (Cd_PessoaUsuaria, Nm_Computador, Ds_Serie) VALUES (1, 'CAIXA19', 'HD1900')")
+
+        Dim Computador As ComputadorBO = New ComputadorBP(Enumerador.ModuloSistema.cPontoDeVenda, BancoFixture.Usuario()).ObterComputador(1, "CAIXA19", "HD1900")
+
+        Assert.Equal("CAIXA19", Computador?.NmComputador)
+    End Sub
+
+    ''' <summary>
+    ''' A result centre loaded, renamed and saved in edit mode keeps its new name (its own
+    ''' checksum, not the Kardex's, tells whether it is out of date).
+    ''' </summary>
+    <Fact>
+    Public Sub AlterarCentroDeResultadoCarregado()
+        Dim BP As New CentroDeResultadoBP(Enumerador.ModuloSistema.PDV, BancoFixture.Usuario())
+        Dim Centro As CentroDeResultadoBO = BP.Novo()
+        Centro.CdCentroDeResultado = 1900 : Centro.CdPessoaUsuaria = 1 : Centro.NmCentroDeResultado = "PISTA"
+        BP.Incluir(Centro)
+
+        Dim Carregado As CentroDeResultadoBO = BP.Obter(1900, 1)
+        Carregado.NmCentroDeResultado = "CONVENIENCIA"
+        Carregado.NoEdicaoObjeto = Enumerador.TipoEdicao.Alterar
+        BP.Alterar(Carregado)
+
+        Assert.Equal("CONVENIENCIA", BP.Obter(1900, 1).NmCentroDeResultado)
+    End Sub
+
 End Class

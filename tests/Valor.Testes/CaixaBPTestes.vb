@@ -78,7 +78,8 @@ Public Class CaixaBPTestes
 
     ''' <summary>
     ''' A fuel sale paid in cash and one paid by card at the POS land in the shift as receipts of
-    ''' their types, and the shift's totals add them up.
+    ''' their types, and the shift's totals add them up: the till report sums the two payment groups
+    ''' once, and the type-2 cash summary (company flag NoTipoRelatorioAnaliticoDoCaixa) lists the cash.
     ''' </summary>
     <Fact>
     Public Sub RecebimentosEmDinheiroECartaoSomamNoCaixa()
@@ -102,6 +103,16 @@ Public Class CaixaBPTestes
         Assert.Equal(165D, CDec(Total.VlRecebimentos))
         ' LogSitefPosBPTestes saves its logs into a table without station 1's logs.
         Banco.Executar("DELETE FROM LogSitefPos WHERE No_LogSitefPos = 590")
+        ' The till report, 43 columns (printer model 5).
+        Assert.Contains("SOMA :                   " & 165D.ToString("0.00") & Environment.NewLine, BP.GerarRelatorioDoCaixa(5, BP.Obter(522, 1, Date.Today, 1), False))
+        ' The flag as Contexto holds it, for this summary only.
+        Contexto.EmpresaUsuariaBO.NoTipoRelatorioAnaliticoDoCaixa = 2
+        Try
+            Dim Resumo As List(Of ResumoDeCaixaTipoVO) = BP.GerarDadosParaResumoDeCaixa(1, CdCaixa, 0, 0, 0, 0, 165D, 165D, False, False)
+            Assert.Contains(Resumo, Function(Linha) Linha.NmGrupo = "C01-RECEBIMENTOS" AndAlso Linha.NmItem = "DINHEIRO" AndAlso Linha.Valor3 = 55D)
+        Finally
+            Contexto.ObterEmpresaUsuariaBO(Modulo(), BancoFixture.Usuario(), BancoFixture.CdPessoaUsuaria)
+        End Try
     End Sub
 
     ''' <summary>

@@ -39,6 +39,26 @@ Public Class FinanceiroTestes
         BP.LancarPagamentoPorCaixa(1, 1, New Date(2024, 5, 20), BP.Obter(1, 3030))
 
         Assert.Equal("PGTO CONTA:3030-DISTRIBUIDORA 3030 LTDA", Consultar("SELECT Ds_Historico FROM LanCaixaGeral WHERE Cd_PessoaUsuaria = 1 AND Ds_Historico LIKE 'PGTO CONTA:3030-%'"))
+        Assert.Contains(BP.Consultar(CdFornecedor:=3030), Function(Conta) Conta.NoContasAPagar = 3030)
+    End Sub
+
+    ''' <summary>
+    ''' A bill of 210.00 paid through bank account 3031: the bill's payments list it as paid by the
+    ''' bank account, with the bank entry's history.
+    ''' </summary>
+    <Fact>
+    Public Sub PagamentoPorBancoListaOLancamentoBancario()
+        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, No_TipoPessoa) VALUES (3031, 'DISTRIBUIDORA 3031 LTDA', 2)")
+        Banco.Executar("INSERT INTO TipoContaAPagar (Cd_TipoContaAPagar, Ds_ContaAPagar) VALUES (3031, 'LUBRIFICANTE')")
+        Banco.Executar("INSERT INTO ContaAPagar (Cd_PessoaUsuaria, No_ContasAPagar, Cd_Pessoa, Cd_TipoContaAPagar, Cd_FPag, Dt_Lancamento, Dt_Vencimento, No_Situacao, Vl_Debito, Vl_Pagamentos, Vl_SaldoDebito) " &
+                       "VALUES (1, 3031, 3031, 3031, 1, '2024-05-02', '2024-05-20', 1, 210, 0, -210)")
+        Contexto.ObterEmpresaUsuariaBO(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario(), BancoFixture.CdPessoaUsuaria)
+        Dim BP As New ContaAPagarBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario())
+
+        BP.LancarPagamentoPorBanco(1, 1, New Date(2024, 5, 20), "3031", 8, "BANCO:1 - AGENCIA:3031 - CONTA:3031", BP.Obter(1, 3031))
+
+        Dim Pagamento As PagamentoBO = New PagamentoBP(Enumerador.ModuloSistema.FIN, BancoFixture.Usuario()).ConsultarPagamentoDeContasAPagar(1, 0, 3031).Single()
+        Assert.Equal("PGTO CONTA:3031-DISTRIBUIDORA 3031 LTDA", Pagamento.DsHistorico)
     End Sub
 
     ''' <summary>

@@ -501,6 +501,7 @@ Public Class Contexto
             If _UsuarioBO Is Nothing Then
                 Throw New LoginException("Usuário ou Senha Inválida")
             ElseIf Not _UsuarioBO.DsCriptoSenha.ToUpper = UsuarioVO.DsSenha.ToUpper Then
+                _UsuarioBO = Nothing
                 Throw New LoginException("Usuário ou Senha Inválida")
             Else
                 HrDaUltimaConsulta = DateTime.Now
@@ -531,6 +532,7 @@ Public Class Contexto
             If _UsuarioBO Is Nothing Then
                 Throw New LoginException("Usuário ou Senha Inválida")
             ElseIf Not _UsuarioBO.DsCriptoSenha.ToUpper = UsuarioVO.DsSenha.ToUpper Then
+                _UsuarioBO = Nothing
                 Throw New LoginException("Usuário ou Senha Inválida")
             Else
                 HrDaUltimaConsulta = DateTime.Now
@@ -560,6 +562,7 @@ Public Class Contexto
             If _UsuarioBO Is Nothing Then
                 Throw New LoginException("Usuário ou Senha Inválida")
             ElseIf Not _UsuarioBO.DsCriptoSenha.ToUpper = UsuarioVO.DsSenha.ToUpper Then
+                _UsuarioBO = Nothing
                 Throw New LoginException("Usuário ou Senha Inválida")
             Else
                 HrDaUltimaConsulta = DateTime.Now

@@ -432,6 +432,7 @@ Public Function Novo() As ContratoAdministradoraCartaoBO
             If Not _acessoPermitido("Excluir") Then Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             BDados.FecharConexao()
             Using Transacao As New System.Transactions.TransactionScope(TransactionScopeOption.RequiresNew)
+                BDados.AbrirConexao()
                     For Each BO as ContratoAdministradoraCartaoBO in ContratoAdministradoraCartaoBO
                         BO.DefinirBDados(BDados)
                         BO._excluir()

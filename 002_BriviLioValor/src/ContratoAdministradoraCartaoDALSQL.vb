@@ -236,7 +236,7 @@ Friend Class ContratoAdministradoraCartaoDALSQL
   Friend Shared Function _selectUpDateCheckSumDeTabelaPAFSQL() As String
     Dim instrucaoSQL As New System.Text.StringBuilder
     instrucaoSQL.AppendLine("UPDATE CheckSumTabela")
-    instrucaoSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ContratoAdministradoraCartao")
+    instrucaoSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ContratoAdministradoraCartao)")
     instrucaoSQL.AppendLine("WHERE  Nm_Tabela = 'ContratoAdministradoraCartao'")
     Return instrucaoSQL.ToString
 
@@ -247,7 +247,7 @@ Friend Class ContratoAdministradoraCartaoDALSQL
     instrucaoSQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
     instrucaoSQL.AppendLine("                             FROM   CheckSumTabela")
     instrucaoSQL.AppendLine("                            WHERE  Nm_Tabela = 'ContratoAdministradoraCartao') As Qt_DiferencaCheckSum")
-    instrucaoSQL.AppendLine("FROMContratoAdministradoraCartao")
+    instrucaoSQL.AppendLine("FROM   ContratoAdministradoraCartao")
     Return instrucaoSQL.ToString
 
   End Function

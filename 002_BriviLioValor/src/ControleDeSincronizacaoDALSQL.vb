@@ -289,7 +289,7 @@ Friend Class ControleDeSincronizacaoDALSQL
     Friend Shared Function _selectUpDateCheckSumDeTabelaPAFSQL() As String
         Dim _sql As New StringBuilder
         _sql.AppendLine("UPDATE CheckSumTabela")
-        _sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ControleDeSincronizacao")
+        _sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ControleDeSincronizacao)")
         _sql.AppendLine("WHERE  Nm_Tabela = 'ControleDeSincronizacao'")
         Return _sql.ToString
     End Function

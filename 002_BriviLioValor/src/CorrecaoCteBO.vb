@@ -33,6 +33,7 @@ Public Class CorrecaoCteBO
      ''' </summary>
      Dim _icFoiAtualizado As Boolean = Nothing
      Private _idConexaoCarregada As Integer
+     Private _idConexaoCarregadaCondicao As Integer
 
      Friend Sub New(ByRef BDados As BancoDeDados)
           _BDados = BDados
@@ -664,8 +665,8 @@ Public Class CorrecaoCteBO
      End Function
 
      ''' <summary>
-     ''' The cache is rebuilt when Contexto.IdConexao changes. _idConexaoCarregada is shared with
-     ''' the CondicaoDeUsoCorrecaoCte cache.
+     ''' The cache is rebuilt when Contexto.IdConexao changes. _idConexaoCarregada belongs to this
+     ''' cache only.
      ''' </summary>
      Friend Function _obterCTeBO(Optional ByVal IcRefresh As Boolean = False) As CTeBO
           If Me._CTeBO Is Nothing Or Me._idConexaoCarregada <> Contexto.IdConexao Then
@@ -781,10 +782,10 @@ Public Class CorrecaoCteBO
      Friend Function _obterCondicaoDeUsoCorrecaoCteBO(Optional ByVal IcRefresh As Boolean = False) As CondicaoDeUsoCorrecaoCteBO
 
 
-          ' Rebuilt when Contexto.IdConexao changes, using the same marker as the CTeBO cache.
-          If Me._condicaoDeUsoCorrecaoCteBO Is Nothing Or Me._idConexaoCarregada <> Contexto.IdConexao Then
+          ' Rebuilt when Contexto.IdConexao changes, using its own marker apart from the CTeBO cache.
+          If Me._condicaoDeUsoCorrecaoCteBO Is Nothing Or Me._idConexaoCarregadaCondicao <> Contexto.IdConexao Then
 			  Me._condicaoDeUsoCorrecaoCteBO = New CondicaoDeUsoCorrecaoCteBO(Me.BDados)
-			Me._idConexaoCarregada = Contexto.IdConexao
+			Me._idConexaoCarregadaCondicao = Contexto.IdConexao
 
           End If
 

@@ -550,6 +550,7 @@ Public Class CorrecaoCTeBP
 
       CorrecaoCTeBO = _obter(CdCorrecaoCTe, CdPessoaUsuaria)
 
+      If CorrecaoCTeBO Is Nothing Then Return False
       With CorrecaoCTeBO
         If Not ._enviarCartaCorrecaoCTeParaSefaz(NoCTe) Then Return False
       End With
@@ -579,6 +580,7 @@ Public Class CorrecaoCTeBP
 
       CorrecaoCTeBO = _obter(CdCorrecaoCTe, CdPessoaUsuaria)
 
+      If CorrecaoCTeBO Is Nothing Then Return False
       With CorrecaoCTeBO
         If Not ._imprimirCartaCarrecaoCTe() Then Return False
       End With
@@ -606,8 +608,9 @@ Public Class CorrecaoCTeBP
 
       CorrecaoCTeBO = _obter(CdCorrecaoCTe, CdPessoaUsuaria)
 
+      If CorrecaoCTeBO Is Nothing Then Return False
       With CorrecaoCTeBO
-        If Not ._enviarEmailCTe(True) Then Return False
+        If Not ._enviarEmailCTe(IcEnviarEmailDoFormulario) Then Return False
       End With
 
 

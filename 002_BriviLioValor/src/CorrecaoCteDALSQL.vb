@@ -9,26 +9,30 @@ Friend Class CorrecaoCteDALSQL
         ' The sequence value and Parametro.No_BD are joined as text and then converted to an
         ' integer. For example, 57 and 3 become "573" and then 573. If the joined text exceeds the
         ' Integer range, SQL Server raises a conversion error.
+        SQL.AppendLine("BEGIN TRANSACTION")
         SQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        SQL.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        SQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         ' Nm_Atributo is unqualified. It must stay unambiguous across SequenciadorGeral and
         ' Parametro. The comma join returns one row per Parametro row.
         SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_CorrecaoCte'")
-        ' The SELECT runs before the UPDATE in the same batch. The identifier returned is
-        ' therefore the value before the increment, and the next call gets the following number.
+        ' The SELECT runs before the UPDATE in the same transaction, and its lock keeps another
+        ' session from reading the same value. The identifier returned is therefore the value
+        ' before the increment, and the next call gets the following number.
         SQL.AppendLine("UPDATE SequenciadorGeral ")
         SQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_CorrecaoCte'")
+        SQL.AppendLine("COMMIT TRANSACTION")
         Return SQL.ToString
     End Function
 
     Friend Shared Function ObterNoSequencialCartaCorrecaoCTeSQL(ByVal CdPessoaUsuaria As Integer, ByVal NoCTe As Integer) As String
         Dim SQL As New System.Text.StringBuilder
         ' IsNull makes the first correction of a CT-e number 1. Later ones continue from the
-        ' highest stored value, so existing 1, 2 and 3 yield 4. The filter uses only No_CTe.
+        ' highest stored value, so existing 1, 2 and 3 yield 4. The filter uses the user and No_CTe.
         SQL.AppendLine("Select IsNull(Max(No_SequencialCorrecao),0) + 1 As No_SequencialCorrecao")
         SQL.AppendLine("From   CorrecaoCTe")
-        SQL.AppendLine("Where  No_CTe = @NoCTe")
+        SQL.AppendLine("Where  Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        SQL.AppendLine("       And No_CTe = @NoCTe")
         Return SQL.ToString
     End Function
 

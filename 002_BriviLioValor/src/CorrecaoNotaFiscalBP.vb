@@ -766,6 +766,9 @@ Public Class CorrecaoNotaFiscalBP
 		Try
 			BDados.AbrirConexao()
 			CorrecaoNotaFiscalBO = _obter(CdPessoaUsuaria, CdCorrecaoNotaFiscal, NoNotaSaida, NoNotaEntrada)
+			If CorrecaoNotaFiscalBO Is Nothing Then
+				Return False
+			End If
 			With CorrecaoNotaFiscalBO
 				If DsTipoNotaFiscal = "NotaDeSaida" Then
 					If Not ._enviarCartaCorrecaoNotaSaidaParaSefaz(NoNotaSaida) Then
@@ -800,6 +803,9 @@ Public Class CorrecaoNotaFiscalBP
 		Try
 			BDados.AbrirConexao()
 			CorrecaoNotaFiscalBO = _obter(CdPessoaUsuaria, CdCorrecaoNotaFiscal, NoNotaSaida, NoNotaEntrada)
+			If CorrecaoNotaFiscalBO Is Nothing Then
+				Return False
+			End If
 			With CorrecaoNotaFiscalBO
 				If DsTipoNotaFiscal = "NotaDeSaida" Then
 					If Not ._imprimirCartaCarrecaoNotaSaidaDanfe(NoNotaSaida) Then
@@ -812,6 +818,7 @@ Public Class CorrecaoNotaFiscalBP
 				End If
 			End With
 		Catch ex As Exception
+			Throw ex
 		Finally
 			BDados.FecharConexao()
 		End Try
@@ -835,11 +842,11 @@ Public Class CorrecaoNotaFiscalBP
 			CorrecaoNotaFiscalBO = _obter(CdPessoaUsuaria, CdCorrecaoNotaFiscal, NoNotaSaida, NoNotaEntrada)
 			With CorrecaoNotaFiscalBO
 				If DsTipoNotaFiscal = "NotaDeSaida" Then
-					If Not ._enviarEmailNotaSaida(True) Then
+					If Not ._enviarEmailNotaSaida(IcEnviarEmailDoFormulario) Then
 						Return False
 					End If
 				ElseIf DsTipoNotaFiscal = "NotaDeEntrada" Then
-					If Not ._enviarEmailNotaEntrada(True) Then
+					If Not ._enviarEmailNotaEntrada(IcEnviarEmailDoFormulario) Then
 						Return False
 					End If
 				End If
@@ -880,7 +887,7 @@ Public Class CorrecaoNotaFiscalBP
 	''' <returns>CorrecaoNotaFiscalBO, caso não encontre o objeto, trará o objeto como nulo</returns>
 	''' <remarks></remarks>
 	Private Function _obter(ByVal CdPessoaUsuaria As Integer, ByVal CdCorrecaoNotaFiscal As Integer, Optional ByVal NoNotaSaida As Int32 = Nothing, Optional ByVal NoNotaEntrada As Int32 = Nothing) As CorrecaoNotaFiscalBO
-		If CdCorrecaoNotaFiscal = 0 And CdPessoaUsuaria = 0 And (NoNotaSaida Or NoNotaEntrada) Then
+		If CdCorrecaoNotaFiscal = 0 And CdPessoaUsuaria = 0 And NoNotaSaida = 0 And NoNotaEntrada = 0 Then
 			Throw New Exception("Erro na consulta da CorrecaoNotaFiscal, não foi informado o código para pesquisa")
 		End If
 		Dim cmdADO As ICorrecaoNotaFiscalDAL = FabricaDeDados.FabricarCorrecaoNotaFiscalDAL

@@ -14,13 +14,15 @@ Friend Class CorrecaoNotaFiscalDALSQL
 		' integer. For example, counter 57 and No_BD 3 give "573", which becomes 573. The
 		' conversion fails once the joined digits pass 2147483647. Parametro is cross-joined, so
 		' each of its rows produces one result row.
+		strSQL.AppendLine("BEGIN TRANSACTION")
 		strSQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-		strSQL.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+		strSQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
 		strSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
 		' Advances the counter that was just read. The caller sees only the SELECT result.
 		strSQL.AppendLine("UPDATE SequenciadorGeral ")
 		strSQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
 		strSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
+		strSQL.AppendLine("COMMIT TRANSACTION")
 		Return strSQL.ToString
 	End Function
 
@@ -30,6 +32,7 @@ Friend Class CorrecaoNotaFiscalDALSQL
 		strSQL.AppendLine("Select IsNull(Max(No_SequencialNotaSaida),0) + 1 As No_SequencialNotaSaida")
 		strSQL.AppendLine("From   CorrecaoNotaFiscal")
 		strSQL.AppendLine("Where  No_NotaSaida = @NoNotaSaida")
+		strSQL.AppendLine("       And Cd_PessoaUsuaria = @CdPessoaUsuaria")
 
 		Return strSQL.ToString
 

@@ -363,13 +363,13 @@ Friend Class CreditoCofinsDALSQL
 	Dim strSQL As New Text.StringBuilder
 
 		strSQL.AppendLine("Update CreditoCofins")
-		strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+		strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
 		strSQL.AppendLine("      ,Vl_Credito")
 		strSQL.AppendLine("      ,Vl_CreditoDisponivelParaUtilizacao")
 		strSQL.AppendLine("      ,Vl_CreditoExtemporaneo")
 		strSQL.AppendLine("      ,Vl_CreditoPeriodoFuturo")
 		strSQL.AppendLine("      ,Vl_CreditoUtilizadoEmPeriodosAnteriores")
-		strSQL.AppendLine("      ,Vl_CreditoUtilizadoNessePeriodo")
+		strSQL.AppendLine("      ,Vl_CreditoUtilizadoNessePeriodo)")
 		strSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 		strSQL.AppendLine("       And No_AnoApuracao = @No_AnoApuracao")
 		strSQL.AppendLine("       And No_AnoCredito = @No_AnoCredito")
@@ -416,13 +416,14 @@ Friend Class CreditoCofinsDALSQL
 	Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
 	Dim strSQL As New Text.StringBuilder
 
-		strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+		strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
 		strSQL.AppendLine("      ,Vl_Credito")
 		strSQL.AppendLine("      ,Vl_CreditoDisponivelParaUtilizacao")
 		strSQL.AppendLine("      ,Vl_CreditoExtemporaneo")
 		strSQL.AppendLine("      ,Vl_CreditoPeriodoFuturo")
 		strSQL.AppendLine("      ,Vl_CreditoUtilizadoEmPeriodosAnteriores")
-		strSQL.AppendLine("      ,Vl_CreditoUtilizadoNessePeriodo")
+		strSQL.AppendLine("      ,Vl_CreditoUtilizadoNessePeriodo)")
+		strSQL.AppendLine("FROM   CreditoCofins")
 		strSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 		strSQL.AppendLine("       And No_AnoApuracao = @No_AnoApuracao")
 		strSQL.AppendLine("       And No_AnoCredito = @No_AnoCredito")

@@ -678,6 +678,12 @@ Public Class CreditoCofinsDALSqlServer
         Dim SQL = CreditoCofinsDALSQL._selectValidarCheckSumDeRegistroPAFSQL
 
         Dim Comando As New SqlCommand(SQL, BDados.Conexao)
+
+        Comando.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
+        Comando.Parameters.Add("@No_AnoApuracao", SqlDbType.Int, 10, "No_AnoApuracao")
+        Comando.Parameters.Add("@No_AnoCredito", SqlDbType.Int, 10, "No_AnoCredito")
+        Comando.Parameters.Add("@No_MesApuracao", SqlDbType.Int, 10, "No_MesApuracao")
+        Comando.Parameters.Add("@No_MesCredito", SqlDbType.Int, 10, "No_MesCredito")
         Dim Retorno As Boolean
 
         With CreditoCofinsBO

@@ -604,13 +604,13 @@ Friend Class CreditoPISDALSQL
         Dim strSQL As New StringBuilder
 
         strSQL.AppendLine("Update CreditoPIS")
-        strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         strSQL.AppendLine("      ,Vl_Credito")
         strSQL.AppendLine("      ,Vl_CreditoDisponivelParaUtilizacao")
         strSQL.AppendLine("      ,Vl_CreditoExtemporaneo")
         strSQL.AppendLine("      ,Vl_CreditoPeriodoFuturo")
         strSQL.AppendLine("      ,Vl_CreditoUtilizadoEmPeriodosAnteriores")
-        strSQL.AppendLine("      ,Vl_CreditoUtilizadoNessePeriodo")
+        strSQL.AppendLine("      ,Vl_CreditoUtilizadoNessePeriodo)")
         strSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         strSQL.AppendLine("       And No_AnoApuracao = @No_AnoApuracao")
         strSQL.AppendLine("       And No_AnoCredito = @No_AnoCredito")
@@ -631,7 +631,7 @@ Friend Class CreditoPISDALSQL
         Dim strSQL As New StringBuilder
 
         strSQL.AppendLine("UPDATE CheckSumTabela")
-        strSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM CreditoPIS")
+        strSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM CreditoPIS)")
         strSQL.AppendLine("WHERE  Nm_Tabela = 'CreditoPIS'")
 
         Return strSQL.ToString
@@ -654,7 +654,7 @@ Friend Class CreditoPISDALSQL
         strSQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         strSQL.AppendLine("                             FROM   CheckSumTabela")
         strSQL.AppendLine("                            WHERE  Nm_Tabela = 'CreditoPIS') As Qt_DiferencaCheckSum")
-        strSQL.AppendLine("FROMCreditoPIS")
+        strSQL.AppendLine("FROM   CreditoPIS")
 
         Return strSQL.ToString
 
@@ -670,13 +670,14 @@ Friend Class CreditoPISDALSQL
 
         Dim strSQL As New StringBuilder
 
-        strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         strSQL.AppendLine("      ,Vl_Credito")
         strSQL.AppendLine("      ,Vl_CreditoDisponivelParaUtilizacao")
         strSQL.AppendLine("      ,Vl_CreditoExtemporaneo")
         strSQL.AppendLine("      ,Vl_CreditoPeriodoFuturo")
         strSQL.AppendLine("      ,Vl_CreditoUtilizadoEmPeriodosAnteriores")
-        strSQL.AppendLine("      ,Vl_CreditoUtilizadoNessePeriodo")
+        strSQL.AppendLine("      ,Vl_CreditoUtilizadoNessePeriodo)")
+        strSQL.AppendLine("FROM   CreditoPIS")
         strSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         strSQL.AppendLine("       And No_AnoApuracao = @No_AnoApuracao")
         strSQL.AppendLine("       And No_AnoCredito = @No_AnoCredito")

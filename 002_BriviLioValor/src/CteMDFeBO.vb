@@ -228,8 +228,8 @@ Public Class CteMDFeBO
 
 
     ''' <summary>
-    ''' Fields are written directly, so the change flag keeps its current state. HrEmissao, VlFrete,
-    ''' VlTotalCarga, DsChaveCTe and the edit mode are left as they were.
+    ''' Fields are written directly, so the change flag keeps its current state. The edit mode is
+    ''' left as it was.
     ''' </summary>
     Public Sub Limpar()
 
@@ -244,6 +244,14 @@ Public Class CteMDFeBO
         _noCTe = Nothing
 
         _noMDFe = Nothing
+
+        _hrEmissao = Nothing
+
+        _vlFrete = Nothing
+
+        _vlTotalCarga = Nothing
+
+        _dsChaveCTe = Nothing
 
         _noCheckSum = Nothing
 

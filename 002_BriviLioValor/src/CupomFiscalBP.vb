@@ -725,6 +725,9 @@ Public Class CupomFiscalBP
 		Dim IcGravou As Boolean = False
 		Try
 			BDados.AbrirConexao()
+			If Not _acessoPermitido("Consultar") Then
+				Throw New ErroGenericoException("Usuário não tem permissão para consultar")
+			End If
 
 			' Runs before the file name is chosen. An unsupported NoTipoCooperado still executes
 			' the whole query and raises every progress event before it throws.
@@ -1446,6 +1449,9 @@ Public Class CupomFiscalBP
         Dim dal As ICupomFiscalDAL = FabricaDeDados.FabricarCupomFiscalDAL()
         Try
             BDados.AbrirConexao()
+            If Not _acessoPermitido("Alterar") Then
+                Throw New ErroGenericoException("Usuário não tem permissão para Alterar")
+            End If
             dal._desvincularCupomFiscal(BDados, NoNota)
         Catch ex As Exception
             Throw ex

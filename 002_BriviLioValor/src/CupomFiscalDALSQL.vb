@@ -503,7 +503,7 @@ Friend Class CupomFiscalDALSQL
         SQL.AppendLine("       		 When ItemCupomFiscal.Tx_Icms = ECF.Al_T20 Then 'T20'")
         SQL.AppendLine("       	     Else NULL")
         SQL.AppendLine("       	End As ALIQUOTA")
-        SQL.AppendLine("       ,ItemCupomFiscal.Tx_Icms As ALIQUOTA")
+        SQL.AppendLine("       ,ItemCupomFiscal.Tx_Icms As ICMS")
         SQL.AppendLine("       ,CupomFiscal.Dt_Conclusao As DTVENDA")
         SQL.AppendLine("       ,CupomFiscal.Cd_Caixa")
         SQL.AppendLine("       ,PessoaIntegracaoFuncionario.Cd_Operador As OPERADOR")

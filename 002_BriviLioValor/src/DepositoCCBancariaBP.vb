@@ -1262,6 +1262,7 @@ Public Class DepositoCCBancariaBP
                 intNoLanCcBancaria = DepositoBO.NoLanCcBancaria
             End If
 
+            BDados.FecharConexao()
             Using oTs As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
 
                 BDados.AbrirConexao()

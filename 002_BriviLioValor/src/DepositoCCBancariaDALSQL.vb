@@ -415,14 +415,14 @@ Friend Class DepositoCCBancariaDALSQL
         Dim SqlBuilder As New System.Text.StringBuilder
 
         SqlBuilder.AppendLine("Update DepositoCCBancaria")
-        SqlBuilder.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Agencia")
+        SqlBuilder.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Agencia")
         SqlBuilder.AppendLine("      ,Cd_Banco")
         SqlBuilder.AppendLine("      ,Cd_Conta")
         SqlBuilder.AppendLine("      ,Ic_Sincronizado")
         SqlBuilder.AppendLine("      ,No_LancamentoCaixaGeral")
         SqlBuilder.AppendLine("      ,No_LanCcBancaria")
         SqlBuilder.AppendLine("      ,Vl_DepositoEmCheque")
-        SqlBuilder.AppendLine("      ,Vl_DepositoEmDinheiro")
+        SqlBuilder.AppendLine("      ,Vl_DepositoEmDinheiro)")
         SqlBuilder.AppendLine("WHERE  Cd_DepositoCCBancaria = @Cd_DepositoCCBancaria")
         SqlBuilder.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 
@@ -464,14 +464,15 @@ Friend Class DepositoCCBancariaDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim SqlBuilder As New System.Text.StringBuilder
 
-        SqlBuilder.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Agencia")
+        SqlBuilder.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Agencia")
         SqlBuilder.AppendLine("      ,Cd_Banco")
         SqlBuilder.AppendLine("      ,Cd_Conta")
         SqlBuilder.AppendLine("      ,Ic_Sincronizado")
         SqlBuilder.AppendLine("      ,No_LancamentoCaixaGeral")
         SqlBuilder.AppendLine("      ,No_LanCcBancaria")
         SqlBuilder.AppendLine("      ,Vl_DepositoEmCheque")
-        SqlBuilder.AppendLine("      ,Vl_DepositoEmDinheiro")
+        SqlBuilder.AppendLine("      ,Vl_DepositoEmDinheiro)")
+        SqlBuilder.AppendLine("FROM   DepositoCCBancaria")
         SqlBuilder.AppendLine("WHERE  Cd_DepositoCCBancaria = @Cd_DepositoCCBancaria")
         SqlBuilder.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 

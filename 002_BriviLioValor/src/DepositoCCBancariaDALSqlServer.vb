@@ -541,6 +541,8 @@ Public Class DepositoCCBancariaDALSqlServer
     ' Left at its default of False, so only a result of 0 turns it True.
     Dim _Resultado As Boolean
     ' insere os parametros
+    _consultarCmd.Parameters.Add("@Cd_DepositoCCBancaria", SqlDbType.Int, 10, "Cd_DepositoCCBancaria")
+    _consultarCmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
     With DepositoCCBancariaBO
       If .CdDepositoCCBancaria <> Nothing Then
         _consultarCmd.Parameters("@Cd_DepositoCCBancaria").Value = .CdDepositoCCBancaria

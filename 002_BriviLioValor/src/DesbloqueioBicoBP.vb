@@ -27,6 +27,7 @@ Public Class DesbloqueioBicoBP
         ' Each listed module gets a BancoDeDados bound to that module.
         Select Case NoModuloSistema
             Case Enumerador.ModuloSistema.BoletoOnline
+                _BDados = New BancoDeDados(Enumerador.ModuloSistema.BoletoOnline, "")
             Case Enumerador.ModuloSistema.CaixaReposicao
                 _BDados = New BancoDeDados(Enumerador.ModuloSistema.CaixaReposicao, "")
             Case Enumerador.ModuloSistema.Estoque
@@ -697,6 +698,8 @@ Public Class DesbloqueioBicoBP
             End Using
         Catch ex As Exception
             Throw ex
+        Finally
+            BDados.FecharConexao()
         End Try
 
         ' With several items this is the code of the last one only. With an empty list nothing is

@@ -319,10 +319,10 @@ Friend Class DescargaDALSQL
         Dim sql As New System.Text.StringBuilder
 
         sql.AppendLine("Update Descarga")
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_ProdutoDescarga")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_ProdutoDescarga")
         sql.AppendLine("      ,Cd_SisTubulacao")
         sql.AppendLine("      ,Ic_Sincronizado")
-        sql.AppendLine("      ,Qt_UnidadeDescarga")
+        sql.AppendLine("      ,Qt_UnidadeDescarga)")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And No_Entrada = @No_Entrada")
         sql.AppendLine("       And No_Tanque = @No_Tanque")
@@ -362,10 +362,11 @@ Friend Class DescargaDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim sql As New System.Text.StringBuilder
 
-        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_ProdutoDescarga")
+        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_ProdutoDescarga")
         sql.AppendLine("      ,Cd_SisTubulacao")
         sql.AppendLine("      ,Ic_Sincronizado")
-        sql.AppendLine("      ,Qt_UnidadeDescarga")
+        sql.AppendLine("      ,Qt_UnidadeDescarga)")
+        sql.AppendLine("FROM   Descarga")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And No_Entrada = @No_Entrada")
         sql.AppendLine("       And No_Tanque = @No_Tanque")

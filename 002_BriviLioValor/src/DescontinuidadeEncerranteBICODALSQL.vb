@@ -14,14 +14,16 @@ Class DescontinuidadeEncerranteBicoDALSQL
         ' The sequence value and Parametro.No_BD are joined as digit strings before the
         ' conversion, not added. For example, No_Sequencial 42 and No_BD 3 give "423", which is
         ' 423. The conversion to integer fails once the joined digits exceed 2147483647.
+        SQL.AppendLine("BEGIN TRANSACTION")
         SQL.AppendLine("Select  Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        SQL.AppendLine("FROM    SequenciadorGeral, Parametro")
+        SQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro")
         SQL.AppendLine("WHERE   Nm_Atributo = 'Cd_DescontinuidadeEncerranteBico'")
         ' The SELECT comes before the UPDATE, so the caller receives the value from before the
         ' increment. The next call then gets the value that is one higher.
         SQL.AppendLine("UPDATE SequenciadorGeral ")
         SQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_DescontinuidadeEncerranteBico'")
+        SQL.AppendLine("COMMIT TRANSACTION")
         Return SQL.ToString
     End Function
 

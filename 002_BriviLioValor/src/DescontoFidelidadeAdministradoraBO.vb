@@ -388,7 +388,7 @@ Public Class DescontoFidelidadeAdministradoraBO
                 If Not dr("No_CheckSum") Is DBNull.Value Then
                     NoCheckSum = CType(dr("No_CheckSum"), Integer)
                 Else
-                    NoCheckSum = CType(String.Empty, Integer)
+                    NoCheckSum = Nothing
                 End If
 
             End If
@@ -706,7 +706,7 @@ Public Class DescontoFidelidadeAdministradoraBO
                     If Not dr("No_CheckSum") Is DBNull.Value Then
                         .NoCheckSum = CType(dr("No_CheckSum"), Integer)
                     Else
-                        .NoCheckSum = CType(String.Empty, Integer)
+                        .NoCheckSum = Nothing
                     End If
                 End With
 
@@ -780,7 +780,7 @@ Public Class DescontoFidelidadeAdministradoraBO
                     If Not dr("No_CheckSum") Is DBNull.Value Then
                         .NoCheckSum = CType(dr("No_CheckSum"), Integer)
                     Else
-                        .NoCheckSum = CType(String.Empty, Integer)
+                        .NoCheckSum = Nothing
                     End If
                 End With
 
@@ -882,7 +882,7 @@ Public Class DescontoFidelidadeAdministradoraBO
                     If Not dr("No_CheckSum") Is DBNull.Value Then
                         .NoCheckSum = CType(dr("No_CheckSum"), Integer)
                     Else
-                        .NoCheckSum = CType(String.Empty, Integer)
+                        .NoCheckSum = Nothing
                     End If
                 End With
 
@@ -953,7 +953,7 @@ Public Class DescontoFidelidadeAdministradoraBO
                     If Not dr("No_CheckSum") Is DBNull.Value Then
                         .NoCheckSum = CType(dr("No_CheckSum"), Integer)
                     Else
-                        .NoCheckSum = CType(String.Empty, Integer)
+                        .NoCheckSum = Nothing
                     End If
                 End With
 

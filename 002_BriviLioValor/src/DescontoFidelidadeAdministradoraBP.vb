@@ -1327,9 +1327,10 @@ Public Class DescontoFidelidadeAdministradoraBP
     ''' <remarks></remarks>
     Public Sub SalvarCancelamentoPostoAki(ByVal CdPessoaUsuaria As Integer, ByVal CdDescontoFidelidadeAdministradora As Integer, ByVal NoAndamentoAcumuloFidelidadeAdministadora As Integer)
         ' Marks a discount as cancelled with the status passed, then converts its receipt into
-        ' cash. No permission check is made, and no TransactionScope wraps the two steps here.
+        ' cash. No permission check is made, and one TransactionScope wraps the two steps here.
         Dim oDescontoFidelidadeAdministradoraBO As DescontoFidelidadeAdministradoraBO
         Try
+            Using oTsTransacao As New TransactionScope(TransactionScopeOption.RequiresNew)
             BDados.AbrirConexao()
 
             ' The record is reloaded first, so only the status changes and every other stored
@@ -1349,6 +1350,8 @@ Public Class DescontoFidelidadeAdministradoraBP
             ' Para pode lançar o dinheiro no caixa
             Me._recebimentoBP()._transformarRecebimentoDaTransacaoParaDinheiro(CdPessoaUsuaria, CdDescontoFidelidadeAdministradora)
 
+            oTsTransacao.Complete()
+            End Using
         Catch ex As Exception
             Throw ex
         Finally

@@ -887,7 +887,6 @@ Public Class DespesaBO
 
                 End With
 
-                _icFoiAtualizado = True
             End If
         Catch ex As Exception
             Throw ex
@@ -1118,15 +1117,15 @@ Public Class DespesaBO
                 End If
 
                 If Not drLeitor("Cd_PessoaUsuaria") Is DBNull.Value Then
-                    CdPessoaUsuaria = drLeitor("Cd_PessoaUsuaria")
+                    Me.CdPessoaUsuaria = drLeitor("Cd_PessoaUsuaria")
                 Else
-                    CdPessoaUsuaria = 0
+                    Me.CdPessoaUsuaria = 0
                 End If
 
                 If Not drLeitor("Cd_SeqDespesa") Is DBNull.Value Then
-                    CdSeqDespesa = drLeitor("Cd_SeqDespesa")
+                    Me.CdSeqDespesa = drLeitor("Cd_SeqDespesa")
                 Else
-                    CdSeqDespesa = 0
+                    Me.CdSeqDespesa = 0
                 End If
 
                 If Not drLeitor("Ds_Despesa") Is DBNull.Value Then

@@ -1678,7 +1678,7 @@ Public Class DespesaBP
         Try
             Me.BDados.AbrirConexao()
 
-            ConBanBO = Me._obterConBan(CdPessoaUsuaria, CdBanco, CdAgencia, CdConta)
+            ConBanBO = Me._obterConBan(CdPessoaUsuaria, CdAgencia, CdBanco, CdConta)
 
 
         Catch ex As Exception

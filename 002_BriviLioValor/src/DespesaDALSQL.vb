@@ -468,7 +468,7 @@ Friend Class DespesaDALSQL
     Dim sql As New System.Text.StringBuilder
 
     sql.AppendLine("Update Despesa")
-    sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Despesa")
+    sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Despesa")
     sql.AppendLine("      ,Cd_Fornecedor")
     sql.AppendLine("      ,Cd_SeqDespesa")
     sql.AppendLine("      ,Ds_Despesa")
@@ -477,7 +477,7 @@ Friend Class DespesaDALSQL
     sql.AppendLine("      ,Ic_LancamentoFeitoPeloSistema")
     sql.AppendLine("      ,Ic_Sincronizado")
     sql.AppendLine("      ,No_Nota")
-    sql.AppendLine("      ,Vl_Total")
+    sql.AppendLine("      ,Vl_Total)")
     sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
     sql.AppendLine("       And No_Despesa = @No_Despesa")
 
@@ -522,7 +522,7 @@ Friend Class DespesaDALSQL
   Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
     Dim sql As New System.Text.StringBuilder
 
-    sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Despesa")
+    sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Despesa")
     sql.AppendLine("      ,Cd_Fornecedor")
     sql.AppendLine("      ,Cd_SeqDespesa")
     sql.AppendLine("      ,Ds_Despesa")
@@ -531,7 +531,8 @@ Friend Class DespesaDALSQL
     sql.AppendLine("      ,Ic_LancamentoFeitoPeloSistema")
     sql.AppendLine("      ,Ic_Sincronizado")
     sql.AppendLine("      ,No_Nota")
-    sql.AppendLine("      ,Vl_Total")
+    sql.AppendLine("      ,Vl_Total)")
+    sql.AppendLine("FROM   Despesa")
     sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
     sql.AppendLine("       And No_Despesa = @No_Despesa")
 

@@ -101,7 +101,7 @@ Public Class DivergenciaCaixaBO
         Set(value As Int32)
             If _cdCaixaOrigem <> value Then
                 _cdCaixaOrigem = value
-                _icFoiAtualizado = False
+                _icFoiAtualizado = True
             End If
         End Set
     End Property

@@ -369,7 +369,7 @@ Public Class EAN13BO
         If IcTemErro Then
             ' The message names the barcode, which may be empty when that rule is among the
             ' failures.
-            Throw New ErroValidacaoException(String.Format("Erro na validação da {0}", Me.CdCodBarras.ToString()), Nothing, listaErros)
+            Throw New ErroValidacaoException(String.Format("Erro na validação da {0}", Me.CdCodBarras), Nothing, listaErros)
         End If
     End Sub
 

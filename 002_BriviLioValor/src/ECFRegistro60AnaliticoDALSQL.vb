@@ -357,11 +357,11 @@ Friend Class ECFRegistro60AnaliticoDALSQL
       Dim cSQL As New StringBuilder
 
       cSQL.AppendLine("Update ECFRegistro60Analitico")
-      cSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_Transferiu")
+      cSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_Transferiu")
       cSQL.AppendLine("      ,Ic_Sincronizado")
       cSQL.AppendLine("      ,Vl_Cancelamentos")
       cSQL.AppendLine("      ,Vl_Descontos")
-      cSQL.AppendLine("      ,Vl_PorAliquota")
+      cSQL.AppendLine("      ,Vl_PorAliquota)")
       cSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
       cSQL.AppendLine("       And Ds_TipoRegistro = @Ds_TipoRegistro")
       cSQL.AppendLine("       And Dt_Movimento = @Dt_Movimento")
@@ -405,11 +405,12 @@ Friend Class ECFRegistro60AnaliticoDALSQL
 #Region "Query"
       Dim cSQL As New StringBuilder
 
-      cSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_Transferiu")
+      cSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_Transferiu")
       cSQL.AppendLine("      ,Ic_Sincronizado")
       cSQL.AppendLine("      ,Vl_Cancelamentos")
       cSQL.AppendLine("      ,Vl_Descontos")
-      cSQL.AppendLine("      ,Vl_PorAliquota")
+      cSQL.AppendLine("      ,Vl_PorAliquota)")
+      cSQL.AppendLine("FROM   ECFRegistro60Analitico")
       cSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
       cSQL.AppendLine("       And Ds_TipoRegistro = @Ds_TipoRegistro")
       cSQL.AppendLine("       And Dt_Movimento = @Dt_Movimento")

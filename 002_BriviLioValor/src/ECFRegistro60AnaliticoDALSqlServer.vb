@@ -565,6 +565,10 @@ Public Class ECFRegistro60AnaliticoDALSqlServer
         Dim SQLSelect As String = ECFRegistro60AnaliticoDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
 
         Dim Cmd As New SQLClient.SqlCommand(SQLSelect, BDados.Conexao)
+        Cmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
+        Cmd.Parameters.Add("@Ds_TipoRegistro", SqlDbType.VarChar, 4, "Ds_TipoRegistro")
+        Cmd.Parameters.Add("@Dt_Movimento", SqlDbType.DateTime, 10, "Dt_Movimento")
+        Cmd.Parameters.Add("@No_Impressora", SqlDbType.Int, 10, "No_Impressora")
         ' The result starts as False, its Boolean default, and only a scalar of 0 sets it to True.
         Dim retorno As Boolean
         With ECFRegistro60AnaliticoBO

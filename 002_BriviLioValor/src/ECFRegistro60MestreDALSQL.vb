@@ -327,7 +327,7 @@ Friend Class ECFRegistro60MestreDALSQL
       Dim cSQL As New StringBuilder
 
       cSQL.AppendLine("Update ECFRegistro60Mestre")
-      cSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_ModeloECF")
+      cSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_ModeloECF")
       cSQL.AppendLine("      ,Ds_Transferiu")
       cSQL.AppendLine("      ,Ic_Sincronizado")
       cSQL.AppendLine("      ,No_CupomFiscalFinal")
@@ -335,7 +335,7 @@ Friend Class ECFRegistro60MestreDALSQL
       cSQL.AppendLine("      ,No_ReinicioDaOperacao")
       cSQL.AppendLine("      ,Qt_ContReducoes")
       cSQL.AppendLine("      ,Vl_GTotalFinal")
-      cSQL.AppendLine("      ,Vl_GTotalInicial")
+      cSQL.AppendLine("      ,Vl_GTotalInicial)")
       cSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
       cSQL.AppendLine("       And Dt_Movimento = @Dt_Movimento")
       cSQL.AppendLine("       And No_Impressora = @No_Impressora")
@@ -378,7 +378,7 @@ Friend Class ECFRegistro60MestreDALSQL
 #Region "Query"
       Dim cSQL As New StringBuilder
 
-      cSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_ModeloECF")
+      cSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_ModeloECF")
       cSQL.AppendLine("      ,Ds_Transferiu")
       cSQL.AppendLine("      ,Ic_Sincronizado")
       cSQL.AppendLine("      ,No_CupomFiscalFinal")
@@ -386,7 +386,8 @@ Friend Class ECFRegistro60MestreDALSQL
       cSQL.AppendLine("      ,No_ReinicioDaOperacao")
       cSQL.AppendLine("      ,Qt_ContReducoes")
       cSQL.AppendLine("      ,Vl_GTotalFinal")
-      cSQL.AppendLine("      ,Vl_GTotalInicial")
+      cSQL.AppendLine("      ,Vl_GTotalInicial)")
+      cSQL.AppendLine("FROM   ECFRegistro60Mestre")
       cSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
       cSQL.AppendLine("       And Dt_Movimento = @Dt_Movimento")
       cSQL.AppendLine("       And No_Impressora = @No_Impressora")

@@ -434,7 +434,7 @@ Public Class EmpenhoBO
             lstException.Add(New ExceptionValidacaoVO("CdCliente", "Obrigatório"))
             ocorreuErro = True
         End If
-        If IdEmpenho = 0 Then
+        If String.IsNullOrEmpty(IdEmpenho) Then
             lstException.Add(New ExceptionValidacaoVO("IdEmpenho", "Obrigatório"))
             ocorreuErro = True
         End If
@@ -442,7 +442,7 @@ Public Class EmpenhoBO
         ' Every failed rule has been collected by now, so the caller gets one exception that lists
         ' all invalid fields together.
         If ocorreuErro Then
-            Throw New ErroValidacaoException(String.Format("Erro na validação da Empenho {0}", Me.IdEmpenho.ToString()), Nothing, lstException)
+            Throw New ErroValidacaoException(String.Format("Erro na validação da Empenho {0}", Me.IdEmpenho), Nothing, lstException)
         End If
     End Sub
 

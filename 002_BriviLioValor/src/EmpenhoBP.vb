@@ -484,7 +484,7 @@ Public Class EmpenhoBP
         End Try
     End Sub
 
-    Public Function ObterItemEmpenho(ByVal CdPessoaUsuaria As Integer, ByVal IdEmpenho As Integer, ByVal NoItem As Integer, ByVal CdCliente As Integer) As ItemEmpenhoBO
+    Public Function ObterItemEmpenho(ByVal CdPessoaUsuaria As Integer, ByVal IdEmpenho As String, ByVal NoItem As Integer, ByVal CdCliente As Integer) As ItemEmpenhoBO
 
         Dim ValorVO As ItemEmpenhoBO
         Try
@@ -543,7 +543,7 @@ Public Class EmpenhoBP
 
     End Function
 
-    Friend Sub _salvarItemEmpenho(ByVal CdPessoaUsuaria As Integer, ByVal IdEmpenho As Integer, ByVal CdCliente As Integer)
+    Friend Sub _salvarItemEmpenho(ByVal CdPessoaUsuaria As Integer, ByVal IdEmpenho As String, ByVal CdCliente As Integer)
 
         Dim ListaVODadosBanco As List(Of ItemEmpenhoBO) = Me._consultarItemEmpenho(CdPessoaUsuaria, IdEmpenho, CdCliente)
         For Each Uma As ItemEmpenhoBO In ListaVODadosBanco
@@ -592,6 +592,7 @@ Public Class EmpenhoBP
     Friend Sub _excluirItemEmpenho(ByVal CdPessoaUsuaria As Integer, ByVal IdEmpenho As String, ByVal CdCliente As Integer)
 
         Dim ListaVODadosBanco As List(Of ItemEmpenhoBO) = Me._consultarItemEmpenho(CdPessoaUsuaria, IdEmpenho, CdCliente)
+        Me.BDados.AbrirConexao()
         For Each Uma As ItemEmpenhoBO In ListaVODadosBanco
             With Uma
                 .DefinirBDados(Me.BDados)
@@ -605,7 +606,7 @@ Public Class EmpenhoBP
     Friend Function _obterItemEmpenho(ByRef CdCliente As Integer,
                                         ByRef CdPessoaUsuaria As Integer,
                                         ByRef IdEmpenho As String,
-                                        ByRef NoItem As Byte) As ItemEmpenhoBO
+                                        ByRef NoItem As Integer) As ItemEmpenhoBO
 
 
         If CdCliente = 0 And CdPessoaUsuaria = 0 And IdEmpenho = String.Empty And NoItem = 0 Then Throw New Exception("Erro na consulta da ItemEmpenho, não foi informado o código para pesquisa")

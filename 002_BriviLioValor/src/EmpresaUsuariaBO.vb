@@ -194,10 +194,11 @@ Public Class EmpresaUsuariaBO
     Private _icFoiAtualizado As Boolean = False
 
     ''' <summary>
-    ''' Holds the Contexto.IdConexao value recorded at the last rebuild of either cached object.
-    ''' One value serves both _PessoaBO and _AtividadeEconomicaBO.
+    ''' Hold the Contexto.IdConexao value recorded at the last rebuild of each cached object:
+    ''' the first for _PessoaBO, the second for _AtividadeEconomicaBO.
     ''' </summary>
     Private _idConexaoCarregada As Integer
+    Private _idConexaoCarregadaAtividadeEconomica As Integer
     ''' <summary>
     ''' Person data read with the settings row. It is not part of the clone or the comparison.
     ''' </summary>
@@ -2694,6 +2695,11 @@ Public Class EmpresaUsuariaBO
 
 
                 If (EmpresaUsuariaRS.Item("No_ModoCalcularAcumuloVeiculo") IsNot DBNull.Value) Then NoModoCalcularAcumuloVeiculo = EmpresaUsuariaRS.Item("No_ModoCalcularAcumuloVeiculo") Else NoModoCalcularAcumuloVeiculo = 0
+                If (EmpresaUsuariaRS.Item("Ic_AutoConciliarLancamentoCaixaGeralNaInclusao") IsNot DBNull.Value) Then IcAutoConciliarLancamentoCaixaGeralNaInclusao = EmpresaUsuariaRS.Item("Ic_AutoConciliarLancamentoCaixaGeralNaInclusao") Else IcAutoConciliarLancamentoCaixaGeralNaInclusao = False
+                If (EmpresaUsuariaRS.Item("Ic_ConcederBrindeSomente1VezParaVeiculoNoDia") IsNot DBNull.Value) Then IcConcederBrindeSomente1VezParaVeiculoNoDia = EmpresaUsuariaRS.Item("Ic_ConcederBrindeSomente1VezParaVeiculoNoDia") Else IcConcederBrindeSomente1VezParaVeiculoNoDia = 0
+                If (EmpresaUsuariaRS.Item("Ic_IncluirSTNoRegistro54DoSintegra") IsNot DBNull.Value) Then IcIncluirSTNoRegistro54DoSintegra = EmpresaUsuariaRS.Item("Ic_IncluirSTNoRegistro54DoSintegra") Else IcIncluirSTNoRegistro54DoSintegra = False
+                If (EmpresaUsuariaRS.Item("No_RegraEmissaoVendaCaixa") IsNot DBNull.Value) Then NoRegraEmissaoVendaCaixa = EmpresaUsuariaRS.Item("No_RegraEmissaoVendaCaixa") Else NoRegraEmissaoVendaCaixa = 0
+                If (EmpresaUsuariaRS.Item("Qt_DiasPermitidoAbrirCaixaAntigo") IsNot DBNull.Value) Then QtDiasPermitidoAbrirCaixaAntigo = EmpresaUsuariaRS.Item("Qt_DiasPermitidoAbrirCaixaAntigo") Else QtDiasPermitidoAbrirCaixaAntigo = 0
 
                 ' NoCheckSum is the value _validar later compares with the stored one in
                 ' Alterar mode. Its setter does not touch FoiAtualizado.
@@ -2846,8 +2852,8 @@ Public Class EmpresaUsuariaBO
 
         ' The clone starts as a copy of the values held in memory and is then reloaded from
         ' the database. The comparison below is therefore between this object and the row as
-        ' it is stored now; FoiAtualizado plays no part in it. A property that _consultar does
-        ' not read keeps its copied value in the clone, so it always compares equal.
+        ' it is stored now; FoiAtualizado plays no part in it. Every compared property is
+        ' read by _consultar, so the reload replaces each copied value.
         EmpresaUsuariaBO = _clonarObjeto()
         ' The reload reads the same row because CdPessoaUsuaria was copied into the clone;
         ' without it _consultar would throw on a zero key. If the row no longer exists, Read
@@ -3357,12 +3363,12 @@ Public Class EmpresaUsuariaBO
 
     ''' <summary>
     ''' Same open and close pattern as ExisteControleResponsabilidadePorTrocaTurno. The query
-    ''' uses this object's CdPessoaUsuaria.
+    ''' uses the CdPessoaUsuaria passed in.
     ''' </summary>
     Public Function ExisteControleResponsabilidadePorDesbloqueioDeBico(ByVal CdPessoaUsuaria As Integer) As Boolean
         Try
             BDados.AbrirConexao()
-            Return _existeControleResponsabilidadePorDesbloqueioDeBico()
+            Return FabricaDeDados.FabricarEmpresaUsuariaDAL()._existeControleResponsabilidadePorDesbloqueioDeBico(BDados, CdPessoaUsuaria)
         Catch ex As Exception
             Throw ex
         Finally
@@ -3374,9 +3380,8 @@ Public Class EmpresaUsuariaBO
     Friend Function _obterPessoa(Optional ByVal IcRefresh As Boolean = False) As PessoaBO
 
         ' The cached PessoaBO is rebuilt when none exists or when Contexto.IdConexao differs
-        ' from the id recorded at the last rebuild. That recorded id is shared with
-        ' _obterAtividadeEconomica. Whichever of the two runs first after the id changes
-        ' records the new value.
+        ' from the id recorded at the last rebuild. _obterAtividadeEconomica keeps its own
+        ' recorded id.
         If _PessoaBO Is Nothing Or _idConexaoCarregada <> Contexto.IdConexao Then
             _PessoaBO = New PessoaBO(BDados)
             _idConexaoCarregada = Contexto.IdConexao
@@ -3417,10 +3422,10 @@ Public Class EmpresaUsuariaBO
 
     Friend Function _obterAtividadeEconomica(Optional ByVal IcRefresh As Boolean = False) As AtividadeEconomicaBO
 
-        ' Same cache rule as _obterPessoa, and this writes the same recorded connection id.
-        If _AtividadeEconomicaBO Is Nothing Or _idConexaoCarregada <> Contexto.IdConexao Then
+        ' Same cache rule as _obterPessoa, with its own recorded connection id.
+        If _AtividadeEconomicaBO Is Nothing Or _idConexaoCarregadaAtividadeEconomica <> Contexto.IdConexao Then
             _AtividadeEconomicaBO = New AtividadeEconomicaBO(BDados)
-            _idConexaoCarregada = Contexto.IdConexao
+            _idConexaoCarregadaAtividadeEconomica = Contexto.IdConexao
         End If
 
         ' Comparing with String.Empty is also True when CdAtividadeEconomica is Nothing, so
@@ -3537,12 +3542,11 @@ Public Class EmpresaUsuariaBO
         If Not monitoramentoVO Is Nothing Then
             If monitoramentoVO.QtMinutosUltimaSincronizacao > QtMaximoMinutosPermitido Then
 
-                ' Hours are rounded to the nearest whole number (Math.Round, half to even),
-                ' and the minutes are what remains after those hours. For example, 130 minutes
-                ' gives 130 / 60 ≈ 2.17, which rounds to 2; 130 − 120 = 10, shown as "02:10".
-                ' 150 minutes gives 2.5, which rounds to 2, with 30 minutes left, shown as
-                ' "02:30".
-                Dim HorasSemSincronizar As Long = CLng(Math.Round((monitoramentoVO.QtMinutosUltimaSincronizacao / 60), 0))
+                ' Hours are the whole hours elapsed (Math.Floor), and the minutes are what
+                ' remains after those hours. For example, 130 minutes gives 130 / 60 ≈ 2.17,
+                ' which gives 2; 130 − 120 = 10, shown as "02:10". 170 minutes gives 2.83,
+                ' which gives 2, with 50 minutes left, shown as "02:50".
+                Dim HorasSemSincronizar As Long = CLng(Math.Floor(monitoramentoVO.QtMinutosUltimaSincronizacao / 60))
                 Dim MinutosSemSincronizar As Long = CLng(monitoramentoVO.QtMinutosUltimaSincronizacao - (HorasSemSincronizar * 60))
 
                 ' The "00" format pads to at least two digits, so 5 hours shows as "05".
@@ -3650,29 +3654,31 @@ Public Class EmpresaUsuariaBO
             DtTransferencia = Now()
         End If
 
-        With _produtoTransferenciaBO()
+        Dim TransferenciaBO As ProdutoTransferenciaBO = _produtoTransferenciaBO()
+
+        With TransferenciaBO
             .CdPessoaUsuaria = CdPessoaUsuaria
             .CdProdutoEntrada = ProdutoBO.CdProduto
             .IcTransferenciaAutomatica = True
             ._consultar()
         End With
 
-        If _produtoTransferenciaBO().CdProdutoBaixa <> 0 Then
+        If TransferenciaBO.CdProdutoBaixa <> 0 Then
 
             With _itemTransfEmbalagemBO()
                 .CdPessoaUsuaria = CdPessoaUsuaria
-                .CdProdutoBaixa = _produtoTransferenciaBO().CdProdutoBaixa
+                .CdProdutoBaixa = TransferenciaBO.CdProdutoBaixa
                 ' The units taken are the shortfall divided by the factor, rounded half to
                 ' even, plus one. Example: QtEstoque 2, QtUnidadeVenda 5, factor 12 gives (2 −
                 ' 5) / 12 = −0.25. Times −1 that is 0.25, which rounds to 0, plus 1 gives 1.
                 ' With stock 0 and a sale of 30, the quotient is 2.5, which rounds to 2 (not
                 ' 3), giving 3.
-                .QtUnidadeBaixa = Math.Round(((ProdutoBO.QtEstoque - QtUnidadeVenda) / _produtoTransferenciaBO().QtFatorMultiplicacao) * -1, 0) + 1
+                .QtUnidadeBaixa = Math.Round(((ProdutoBO.QtEstoque - QtUnidadeVenda) / TransferenciaBO.QtFatorMultiplicacao) * -1, 0) + 1
                 .CdProdutoEntrada = ProdutoBO.CdProduto
                 ' The entry quantity is the number of units taken times the same factor.
                 ' Continuing the examples above, 1 × 12 = 12 and 3 × 12 = 36, which covers the
                 ' shortfall of 30.
-                .QtUnidadeEntrada = .QtUnidadeBaixa * _produtoTransferenciaBO().QtFatorMultiplicacao
+                .QtUnidadeEntrada = .QtUnidadeBaixa * TransferenciaBO.QtFatorMultiplicacao
                 ._incluir()
             End With
 

@@ -289,8 +289,9 @@ Partial Public Class EmpresaUsuariaBP
                 End If
             End With
         Catch Exception As Exception
-            ' Any exception is swallowed and turned into a False result, so callers only see a
-            ' flag and whatever DsMensagem holds.
+            ' Any exception is turned into a False result, and its message is placed in
+            ' DsMensagem for the caller.
+            DsMensagem = Exception.Message
             lbRetorno = False
         Finally
             Me.BDados.FecharConexao()

@@ -166,7 +166,7 @@ Partial Public Class EmpresaUsuariaBP
             ' first 5.
             Result &= PessoaBO.NoImovel.ToString.PadLeft(5, "0"c).Substring(0, 5)
             If PessoaBO.DsComplemento IsNot Nothing Then
-                Result &= ValidarCampo.RemoveAcentos(PessoaBO.DsComplemento).PadRight(22, " "c)
+                Result &= ValidarCampo.RemoveAcentos(PessoaBO.DsComplemento).PadRight(22, " "c).Substring(0, 22)
             Else
                 Result &= " ".PadRight(22, " "c)
             End If

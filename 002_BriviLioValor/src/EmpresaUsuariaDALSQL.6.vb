@@ -19,7 +19,7 @@ Partial Friend Class EmpresaUsuariaDALSQL
         sqlSb.AppendLine("                  Round((ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + (Vl_BaseCalculoIcms * Tx_Icms / 100)) / (ItemNotaEntrada.Vl_BaseCalculoIcmsStAnterior + ItemNotaEntrada.Vl_BaseCalculoIcmsSt) * 100,1) ")
         sqlSb.AppendLine("            Else 0")
         sqlSb.AppendLine("       End As Tx_AliquotaIcmsST,")
-        sqlSb.AppendLine("       ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + Round(Vl_BaseCalculoIcms * Tx_Icms / 100,1) As Vl_IcmsST,")
+        sqlSb.AppendLine("       ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + Round(Vl_BaseCalculoIcms * Tx_Icms / 100,2) As Vl_IcmsST,")
         ' Qt_UnidadeItem has no guard here. A zero quantity on any matching item raises a
         ' divide-by-zero error, and the whole statement fails. As an example, 30 over 4 units
         ' gives 7.5.
@@ -207,14 +207,14 @@ Partial Friend Class EmpresaUsuariaDALSQL
         sqlSb.AppendLine("INSERT INTO IcmsStDoKardex (Cd_PessoaUsuaria, Cd_Kardex, Vl_BaseCalculoIcmsST, Tx_AliquotaIcmsST, Vl_IcmsST, Vl_IcmsSTPorUnidade)")
         sqlSb.AppendLine("SELECT Kardex.Cd_PessoaUsuaria,")
         sqlSb.AppendLine("       Kardex.Cd_Kardex, ")
-        sqlSb.AppendLine("       Round(ItemCupomFiscal.Qt_Unidade + ItemCupomFiscal.Vl_UnitVenda,2) As Vl_BaseCalculoIcmsST,")
+        sqlSb.AppendLine("       Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda,2) As Vl_BaseCalculoIcmsST,")
         sqlSb.AppendLine("       ClassificacaoFiscalProduto.Tx_IcmsStAnterior As Tx_AliquotaIcmsST,")
         ' A base of 50.00 at 17 percent gives 8.50, and over 3 units that is 2.833333. The
         ' per-unit value divides the already rounded 8.50.
-        sqlSb.AppendLine("       Round(Round(ItemCupomFiscal.Qt_Unidade + ItemCupomFiscal.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2) As Vl_IcmsST,")
+        sqlSb.AppendLine("       Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2) As Vl_IcmsST,")
         ' A zero Qt_Unidade on any matching item raises a divide-by-zero error and fails the
         ' statement.
-        sqlSb.AppendLine("       Round(Round(Round(ItemCupomFiscal.Qt_Unidade + ItemCupomFiscal.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2) / ItemCupomFiscal.Qt_Unidade, 6) As Vl_IcmsSTPorUnidade")
+        sqlSb.AppendLine("       Round(Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2) / ItemCupomFiscal.Qt_Unidade, 6) As Vl_IcmsSTPorUnidade")
         sqlSb.AppendLine("FROM   CupomFiscal")
         sqlSb.AppendLine("       INNER JOIN ItemCupomFiscal On ItemCupomFiscal.Cd_PessoaUsuaria = CupomFiscal.Cd_PessoaUsuaria")
         sqlSb.AppendLine("                  And ItemCupomFiscal.No_Impressora = CupomFiscal.No_Impressora")
@@ -245,10 +245,10 @@ Partial Friend Class EmpresaUsuariaDALSQL
         sqlSb.AppendLine("")
         sqlSb.AppendLine("----1.2) Atualizar a tabela 'IcmsStDoKardex', com base na tabela 'Kardex'")
         sqlSb.AppendLine("UPDATE IcmsStDoKardex")
-        sqlSb.AppendLine("SET    Vl_BaseCalculoIcmsST = Round(ItemCupomFiscal.Qt_Unidade + ItemCupomFiscal.Vl_UnitVenda,2),")
+        sqlSb.AppendLine("SET    Vl_BaseCalculoIcmsST = Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda,2),")
         sqlSb.AppendLine("       Tx_AliquotaIcmsST = ClassificacaoFiscalProduto.Tx_IcmsStAnterior, ")
-        sqlSb.AppendLine("       Vl_IcmsST = Round(Round(ItemCupomFiscal.Qt_Unidade + ItemCupomFiscal.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2),")
-        sqlSb.AppendLine("       Vl_IcmsSTPorUnidade = Round(Round(Round(ItemCupomFiscal.Qt_Unidade + ItemCupomFiscal.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2) / ItemCupomFiscal.Qt_Unidade, 6)")
+        sqlSb.AppendLine("       Vl_IcmsST = Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2),")
+        sqlSb.AppendLine("       Vl_IcmsSTPorUnidade = Round(Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2) / ItemCupomFiscal.Qt_Unidade, 6)")
         sqlSb.AppendLine("FROM   CupomFiscal")
         sqlSb.AppendLine("       INNER JOIN ItemCupomFiscal On ItemCupomFiscal.Cd_PessoaUsuaria = CupomFiscal.Cd_PessoaUsuaria")
         sqlSb.AppendLine("                  And ItemCupomFiscal.No_Impressora = CupomFiscal.No_Impressora")
@@ -269,10 +269,10 @@ Partial Friend Class EmpresaUsuariaDALSQL
         sqlSb.AppendLine("       And ItemCupomFiscal.No_SitTributaria IN ('010','110','210','310','410','510','610','710',")
         sqlSb.AppendLine("                                                '030','130','230','330','430','530','630','730',")
         sqlSb.AppendLine("                                                '060','160','260','360','460','560','660','760')")
-        sqlSb.AppendLine("       And (Abs(IcmsStDoKardex.Vl_BaseCalculoIcmsST - Round(Round(ItemCupomFiscal.Qt_Unidade + ItemCupomFiscal.Vl_UnitVenda, 2), 2)) > 0.0001")
+        sqlSb.AppendLine("       And (Abs(IcmsStDoKardex.Vl_BaseCalculoIcmsST - Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda, 2), 2)) > 0.0001")
         sqlSb.AppendLine("            Or Abs(IcmsStDoKardex.Tx_AliquotaIcmsST - ClassificacaoFiscalProduto.Tx_IcmsStAnterior) > 0.0001")
-        sqlSb.AppendLine("            Or Abs(Round(IcmsStDoKardex.Vl_IcmsST, 2) - Round(Round(ItemCupomFiscal.Qt_Unidade + ItemCupomFiscal.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2)) > 0.0001")
-        sqlSb.AppendLine("            Or Abs(IcmsStDoKardex.Vl_IcmsSTPorUnidade - Round(Round(Round(ItemCupomFiscal.Qt_Unidade + ItemCupomFiscal.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2) / ItemCupomFiscal.Qt_Unidade,6)) > 0.001)")
+        sqlSb.AppendLine("            Or Abs(Round(IcmsStDoKardex.Vl_IcmsST, 2) - Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2)) > 0.0001")
+        sqlSb.AppendLine("            Or Abs(IcmsStDoKardex.Vl_IcmsSTPorUnidade - Round(Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2) / ItemCupomFiscal.Qt_Unidade,6)) > 0.001)")
         sqlSb.AppendLine("")
         sqlSb.AppendLine("----1.3) Exclui os registros que não são ST, mas exite registro na tabela 'IcmsStDoKardex'")
         sqlSb.AppendLine("DELETE IcmsStDoKardex")

@@ -11,12 +11,12 @@ Partial Friend Class EmpresaUsuariaDALSQL
         stb.AppendLine("INSERT INTO IcmsStDoKardex (Cd_PessoaUsuaria, Cd_Kardex, Vl_BaseCalculoIcmsST, Tx_AliquotaIcmsST, Vl_IcmsST, Vl_IcmsSTPorUnidade)")
         stb.AppendLine("SELECT Kardex.Cd_PessoaUsuaria,")
         stb.AppendLine("       Kardex.Cd_Kardex, ")
-        stb.AppendLine("       Round(ItemNotaSaida.Qt_Unidade + ItemNotaSaida.Vl_UnitVenda,2) As Vl_BaseCalculoIcmsST,")
+        stb.AppendLine("       Round(ItemNotaSaida.Qt_Unidade * ItemNotaSaida.Vl_UnitVenda,2) As Vl_BaseCalculoIcmsST,")
         stb.AppendLine("       ClassificacaoFiscalProduto.Tx_IcmsStAnterior As Tx_AliquotaIcmsST,")
-        stb.AppendLine("       Round(Round(ItemNotaSaida.Qt_Unidade + ItemNotaSaida.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2) As Vl_IcmsST,")
-        ' Qt_Unidade is the divisor here, so an item with zero quantity raises a
-        ' divide-by-zero error for this statement.
-        stb.AppendLine("       Round(Round(Round(ItemNotaSaida.Qt_Unidade + ItemNotaSaida.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2) / ItemNotaSaida.Qt_Unidade, 6) As Vl_IcmsSTPorUnidade")
+        stb.AppendLine("       Round(Round(ItemNotaSaida.Qt_Unidade * ItemNotaSaida.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2) As Vl_IcmsST,")
+        ' Qt_Unidade is the divisor here; for an item with zero quantity NullIf makes the
+        ' per-unit value null.
+        stb.AppendLine("       Round(Round(Round(ItemNotaSaida.Qt_Unidade * ItemNotaSaida.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2) / NullIf(ItemNotaSaida.Qt_Unidade, 0), 6) As Vl_IcmsSTPorUnidade")
         stb.AppendLine("FROM   NotaSaida")
         stb.AppendLine("       INNER JOIN ItemNotaSaida On ItemNotaSaida.Cd_PessoaUsuaria = NotaSaida.Cd_PessoaUsuaria")
         stb.AppendLine("                  And ItemNotaSaida.Cd_TipoNF = NotaSaida.Cd_TipoNF")
@@ -49,10 +49,10 @@ Partial Friend Class EmpresaUsuariaDALSQL
         stb.AppendLine("")
         stb.AppendLine("----1.2) Atualizar a tabela 'IcmsStDoKardex', com base na tabela 'Kardex'")
         stb.AppendLine("UPDATE IcmsStDoKardex")
-        stb.AppendLine("SET    Vl_BaseCalculoIcmsST = Round(ItemNotaSaida.Qt_Unidade + ItemNotaSaida.Vl_UnitVenda,2),")
+        stb.AppendLine("SET    Vl_BaseCalculoIcmsST = Round(ItemNotaSaida.Qt_Unidade * ItemNotaSaida.Vl_UnitVenda,2),")
         stb.AppendLine("       Tx_AliquotaIcmsST = ClassificacaoFiscalProduto.Tx_IcmsStAnterior, ")
-        stb.AppendLine("       Vl_IcmsST = Round(Round(ItemNotaSaida.Qt_Unidade + ItemNotaSaida.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2),")
-        stb.AppendLine("       Vl_IcmsSTPorUnidade = Round(Round(Round(ItemNotaSaida.Qt_Unidade + ItemNotaSaida.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2) / ItemNotaSaida.Qt_Unidade, 6)")
+        stb.AppendLine("       Vl_IcmsST = Round(Round(ItemNotaSaida.Qt_Unidade * ItemNotaSaida.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2),")
+        stb.AppendLine("       Vl_IcmsSTPorUnidade = Round(Round(Round(ItemNotaSaida.Qt_Unidade * ItemNotaSaida.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2) / NullIf(ItemNotaSaida.Qt_Unidade, 0), 6)")
         stb.AppendLine("FROM   NotaSaida")
         stb.AppendLine("       INNER JOIN ItemNotaSaida On ItemNotaSaida.Cd_PessoaUsuaria = NotaSaida.Cd_PessoaUsuaria")
         stb.AppendLine("                  And ItemNotaSaida.Cd_TipoNF = NotaSaida.Cd_TipoNF")
@@ -74,10 +74,10 @@ Partial Friend Class EmpresaUsuariaDALSQL
         ' Only rows that differ beyond the tolerance are rewritten, so rows that already match
         ' are left untouched. Per-unit values are kept to 6 decimals and use the wider 0.001
         ' tolerance.
-        stb.AppendLine("       And (Abs(IcmsStDoKardex.Vl_BaseCalculoIcmsST - Round(Round(ItemNotaSaida.Qt_Unidade + ItemNotaSaida.Vl_UnitVenda, 2), 2)) > 0.0001")
+        stb.AppendLine("       And (Abs(IcmsStDoKardex.Vl_BaseCalculoIcmsST - Round(Round(ItemNotaSaida.Qt_Unidade * ItemNotaSaida.Vl_UnitVenda, 2), 2)) > 0.0001")
         stb.AppendLine("            Or Abs(IcmsStDoKardex.Tx_AliquotaIcmsST - ClassificacaoFiscalProduto.Tx_IcmsStAnterior) > 0.0001")
-        stb.AppendLine("            Or Abs(Round(IcmsStDoKardex.Vl_IcmsST, 2) - Round(Round(ItemNotaSaida.Qt_Unidade + ItemNotaSaida.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2)) > 0.0001")
-        stb.AppendLine("            Or Abs(IcmsStDoKardex.Vl_IcmsSTPorUnidade - Round(Round(Round(ItemNotaSaida.Qt_Unidade + ItemNotaSaida.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2) / ItemNotaSaida.Qt_Unidade,6)) > 0.001)")
+        stb.AppendLine("            Or Abs(Round(IcmsStDoKardex.Vl_IcmsST, 2) - Round(Round(ItemNotaSaida.Qt_Unidade * ItemNotaSaida.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2)) > 0.0001")
+        stb.AppendLine("            Or Abs(IcmsStDoKardex.Vl_IcmsSTPorUnidade - Round(Round(Round(ItemNotaSaida.Qt_Unidade * ItemNotaSaida.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2) / NullIf(ItemNotaSaida.Qt_Unidade, 0),6)) > 0.001)")
         stb.AppendLine("")
         stb.AppendLine("----1.3) Exclui os registros que não são ST, mas exite registro na tabela 'IcmsStDoKardex'")
         stb.AppendLine("DELETE IcmsStDoKardex")

@@ -1170,12 +1170,12 @@ Partial Friend Class EmpresaUsuariaDALSQL
         _SQL.AppendLine("	DesTipoDocumento Varchar(30) NULL,")
         _SQL.AppendLine("    DesDespesa Varchar(60)) ")
         _SQL.AppendLine("	")
-        ' Cash rows are numbered by conciliation date text and then by entry number.
+        ' Cash rows are numbered by conciliation date and then by entry number.
         _SQL.AppendLine("INSERT INTO #IntegracaoFenlezoFinal")
         _SQL.AppendLine("Select   'CAIXA' As Ds_CaixaOuBanco,")
         ' Line numbers are computed separately for each INSERT, so CAIXA and BANCO each start at
         ' 1. The final SELECT keeps them apart by ordering on Ds_CaixaOuBanco first.
-        _SQL.AppendLine("ROW_NUMBER() OVER(ORDER BY DataConciliacao, No_LancamentoCaixaGeral) As No_Linha,")
+        _SQL.AppendLine("ROW_NUMBER() OVER(ORDER BY Convert(Datetime,DataConciliacao,103), No_LancamentoCaixaGeral) As No_Linha,")
         ' The star expands in the declared column order of #IntegracaoFenlezo.
         ' #IntegracaoFenlezoFinal must therefore repeat that order after its two leading columns,
         ' or values shift into the wrong columns.
@@ -1196,7 +1196,7 @@ Partial Friend Class EmpresaUsuariaDALSQL
         _SQL.AppendLine("SELECT   'BANCO' As Ds_CaixaOuBanco,")
         ' Within the same account and day, larger amounts come first. No_LanCcBancaria is the last
         ' tie-break, so rows with equal amounts keep a stable order.
-        _SQL.AppendLine("         ROW_NUMBER() OVER(ORDER BY CodigoBanco,CodigoAgencia,CodigoConta,DataConciliacao,ValorLancamento Desc,")
+        _SQL.AppendLine("         ROW_NUMBER() OVER(ORDER BY CodigoBanco,CodigoAgencia,CodigoConta,Convert(Datetime,DataConciliacao,103),ValorLancamento Desc,")
         _SQL.AppendLine("		 No_LanCcBancaria) As No_Linha,")
         _SQL.AppendLine("         #IntegracaoFenlezo.*")
         _SQL.AppendLine("FROM     #IntegracaoFenlezo")

@@ -32,13 +32,13 @@ Partial Class EmpresaUsuariaDALSQL
 	Friend Shared Function _bloqueiaAutomaticamenteCreditoClienteEmAtrasoSQL() As String
 		Dim sql As New StringBuilder
 		With sql
-			' Local temp tables are stored in tempdb under a padded name, so the check uses LIKE
-			' with a trailing %. Dropping first lets the batch run again on the same connection
-			' without SELECT INTO failing.
-			.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#BloqueioDoCreditoDosCliente%')")
+			' object_id resolves only this connection's local temp table, so a table of the same
+			' name held by another session is not seen. Dropping first lets the batch run again on
+			' the same connection without SELECT INTO failing.
+			.AppendLine("If object_id('tempdb..#BloqueioDoCreditoDosCliente') is not null")
 			.AppendLine("DROP TABLE #BloqueioDoCreditoDosCliente")
 			.AppendLine("")
-			.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#CancelarCreditoDeCliente%')")
+			.AppendLine("If object_id('tempdb..#CancelarCreditoDeCliente') is not null")
 			.AppendLine("DROP TABLE #CancelarCreditoDeCliente")
 			.AppendLine("")
 			.AppendLine("--'Bloqueio do crédito dos cliente")
@@ -113,10 +113,10 @@ Partial Class EmpresaUsuariaDALSQL
 			.AppendLine("WHERE  Cliente.Cd_Cliente = #CancelarCreditoDeCliente.Cd_Pessoa")
 			.AppendLine("       And Cliente.No_SituacaoCredito < 4")
 			.AppendLine("")
-			.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#BloqueioDoCreditoDosCliente%')")
+			.AppendLine("If object_id('tempdb..#BloqueioDoCreditoDosCliente') is not null")
 			.AppendLine("DROP TABLE #BloqueioDoCreditoDosCliente")
 			.AppendLine("")
-			.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#CancelarCreditoDeCliente%')")
+			.AppendLine("If object_id('tempdb..#CancelarCreditoDeCliente') is not null")
 			.AppendLine("DROP TABLE #CancelarCreditoDeCliente")
 			.AppendLine("")
 		End With
@@ -178,7 +178,7 @@ Partial Class EmpresaUsuariaDALSQL
 			.AppendLine("FROM     #Venda")
 			.AppendLine("         INNER JOIN Produto ON Produto.Cd_PessoaUsuaria = #Venda.Cd_PessoaUsuaria")
 			.AppendLine("                    And Produto.Cd_Produto = #Venda.Cd_Produto")
-			.AppendLine("WHERE    Round(#Venda.Qt_Unidade / #Venda.Qt_DiasVenda,1) <> Round(Produto.Qt_Venda,1)")
+			.AppendLine("WHERE    Round(#Venda.Qt_Unidade / NULLIF(#Venda.Qt_DiasVenda,0),1) <> Round(Produto.Qt_Venda,1)")
 			' A product first sold today has 0 days. It is skipped to avoid dividing by zero and
 			' keeps its previous Qt_Venda.
 			.AppendLine("         And #Venda.Qt_DiasVenda > 0")
@@ -190,6 +190,7 @@ Partial Class EmpresaUsuariaDALSQL
 			.AppendLine("       LEFT JOIN #Venda ON #Venda.Cd_PessoaUsuaria = Produto.Cd_PessoaUsuaria")
 			.AppendLine("                 And #Venda.Cd_Produto = Produto.Cd_Produto")
 			.AppendLine("WHERE  #Venda.Cd_Produto IS NULL")
+			.AppendLine("       And Produto.Cd_PessoaUsuaria = @CdPessoaUsuaria")
 			.AppendLine("       And Round(Qt_Venda,1) <> 0")
 			.AppendLine("")
 			.AppendLine("if object_id('tempdb..#Venda') is not null")

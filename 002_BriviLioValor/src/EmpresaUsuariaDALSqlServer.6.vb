@@ -167,7 +167,7 @@ Partial Public Class EmpresaUsuariaDALSqlServer
 
 		comando.Parameters.Add("@Ic_ExigidoPAFECF", System.Data.SqlDbType.Bit, 6, "Ic_ExigidoPAFECF")
 
-		comando.Parameters.Add("@No_RegraEmissaoVendaCaixa", System.Data.SqlDbType.Bit, 6, "No_RegraEmissaoVendaCaixa")
+		comando.Parameters.Add("@No_RegraEmissaoVendaCaixa", System.Data.SqlDbType.Int, 10, "No_RegraEmissaoVendaCaixa")
 
 		comando.Parameters.Add("@Ic_ExigirDigitacaoContasAPagarNotaEntrada", System.Data.SqlDbType.Bit, 6, "Ic_ExigirDigitacaoContasAPagarNotaEntrada")
 

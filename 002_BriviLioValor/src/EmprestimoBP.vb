@@ -753,6 +753,8 @@ Public Class EmprestimoBP
                 Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
 
+            'FechaConexao pois e TransationScope
+            Me.BDados.FecharConexao()
             ' RequiresNew always starts its own transaction, even inside a caller's scope, so this
             ' save commits or rolls back independently of any outer transaction.
             Using scope As System.Transactions.TransactionScope = New System.Transactions.TransactionScope(System.Transactions.TransactionScopeOption.RequiresNew)
@@ -1415,6 +1417,9 @@ Public Class EmprestimoBP
         ' The loan is looked up for Contexto.CdPessoaUsuaria, on Obter's own connection, before
         ' the permission check. Obter returns Nothing when no loan matches.
         EmprestimoBO = Me.Obter(CdEmprestimo, Contexto.CdPessoaUsuaria)
+        If EmprestimoBO Is Nothing Then
+            Throw New ErroGenericoException("Empréstimo não encontrado para exclusão")
+        End If
         Try
             Me.BDados.AbrirConexao()
             If Me._acessoPermitido("Excluir") = False Then

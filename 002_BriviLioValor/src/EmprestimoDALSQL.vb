@@ -423,7 +423,7 @@ Class EmprestimoDALSQL
         ' BINARY_CHECKSUM depends on argument order. The literal and the column list must stay
         ' identical, in the same order, to the validation query, or every record will fail the
         ' check.
-        SQl.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Agencia")
+        SQl.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Agencia")
         SQl.AppendLine("      ,Cd_Banco")
         SQl.AppendLine("      ,Cd_Conta")
         SQl.AppendLine("      ,Cd_ContaAReceber")
@@ -437,7 +437,7 @@ Class EmprestimoDALSQL
         SQl.AppendLine("      ,No_LanCcBancaria")
         SQl.AppendLine("      ,No_Operacao")
         SQl.AppendLine("      ,No_OrigemRecurso")
-        SQl.AppendLine("      ,Vl_Emprestimo")
+        SQl.AppendLine("      ,Vl_Emprestimo)")
         SQl.AppendLine("WHERE  Cd_Emprestimo = @Cd_Emprestimo")
         SQl.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 
@@ -486,7 +486,7 @@ Class EmprestimoDALSQL
 
         ' The literal and the column order here must match the update query exactly, since any
         ' difference changes the computed value.
-        SQl.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Agencia")
+        SQl.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Agencia")
         SQl.AppendLine("      ,Cd_Banco")
         SQl.AppendLine("      ,Cd_Conta")
         SQl.AppendLine("      ,Cd_ContaAReceber")
@@ -500,7 +500,8 @@ Class EmprestimoDALSQL
         SQl.AppendLine("      ,No_LanCcBancaria")
         SQl.AppendLine("      ,No_Operacao")
         SQl.AppendLine("      ,No_OrigemRecurso")
-        SQl.AppendLine("      ,Vl_Emprestimo")
+        SQl.AppendLine("      ,Vl_Emprestimo)")
+        SQl.AppendLine("FROM   Emprestimo")
         SQl.AppendLine("WHERE  Cd_Emprestimo = @Cd_Emprestimo")
         SQl.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 

@@ -554,6 +554,7 @@ Public Class EntregadorBO
     Public Sub Limpar()
         _cdEntregador = 0
         _cdPessoaUsuaria = 0
+        _cdPessoa = 0
         _icSincronizado = Nothing
         _nmEntregador = String.Empty
         _cdCgcCpf = String.Empty
@@ -1019,29 +1020,29 @@ Public Class EntregadorBO
 			    Return False
 		    ElseIf .IcSincronizado <> IcSincronizado then
 			    Return False
-                        ElseIf .CdCgcCpf = CdCgcCpf then
+                        ElseIf .CdCgcCpf <> CdCgcCpf then
 			        Return False
-                        ElseIf .CdCidade = CdCidade then
+                        ElseIf .CdCidade <> CdCidade then
 			        Return False
-                        ElseIf .CdEp = CdEp then
+                        ElseIf .CdEp <> CdEp then
 			        Return False
-                        ElseIf .CdIEstRg = CdIEstRg then
+                        ElseIf .CdIEstRg <> CdIEstRg then
 			        Return False
-                        ElseIf .CdTelefone = CdTelefone then
+                        ElseIf .CdTelefone <> CdTelefone then
 			        Return False
-                        ElseIf .CdTipoLogradouro = CdTipoLogradouro then
+                        ElseIf .CdTipoLogradouro <> CdTipoLogradouro then
 			        Return False
-                        ElseIf .CdUF = CdUF then
+                        ElseIf .CdUF <> CdUF then
 			        Return False
-                        ElseIf .DsComplemento = DsComplemento then
+                        ElseIf .DsComplemento <> DsComplemento then
 			        Return False
-                        ElseIf .DtFundNasc = DtFundNasc then
+                        ElseIf .DtFundNasc <> DtFundNasc then
 			        Return False
-                        ElseIf .NmLogradouro = NmLogradouro then
+                        ElseIf .NmLogradouro <> NmLogradouro then
 			        Return False
-                        ElseIf .NmEntregador = NmEntregador then
+                        ElseIf .NmEntregador <> NmEntregador then
 			        Return False
-                        ElseIf .NoImovel = NoImovel then
+                        ElseIf .NoImovel <> NoImovel then
 			        Return False
             Else
                 Return True

@@ -1855,7 +1855,7 @@ Public Class EntregadorBP
                 Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
-            drEntregador = DAL.ObterEntregadorPeloCdCgcCpf(Me.BDados, CdCgcCpf)
+            drEntregador = DAL._consultar(Me.BDados, 0, CdPessoaUsuaria, CdCgcCpf, "")
             '
             ' Verificando resultado da consulta
             '

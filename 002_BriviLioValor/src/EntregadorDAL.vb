@@ -145,10 +145,10 @@ Partial Public Class EntregadorDAL
                 .Append(" AND ENTREGADOR.CD_PESSOAUSUARIA " & gObterOperadorComparacao(CdPessoaUsuaria) & gFormatarInteiro(CdPessoaUsuaria))
             End If
             If CdCgcCpf <> String.Empty Then
-                .Append(" AND PESSOA.CD_CGCCPF '" & gObterOperadorComparacao(CdCgcCpf) & gFormatarTexto(CdCgcCpf) & "'")
+                .Append(" AND PESSOA.CD_CGCCPF " & gObterOperadorComparacao(CdCgcCpf) & " '" & gFormatarTexto(CdCgcCpf) & "'")
             End If
             If NmEntregador <> String.Empty Then
-                .Append(" AND PESSOA.NM_PESSOA '" & gObterOperadorComparacao(NmEntregador) & gFormatarTexto(NmEntregador) & "'")
+                .Append(" AND PESSOA.NM_PESSOA " & gObterOperadorComparacao(NmEntregador) & " '" & gFormatarTexto(NmEntregador) & "'")
             End If
 
 

@@ -8,16 +8,18 @@ Friend Class EntregadorDALSQL
         ' from before the increment. The result is the counter digits followed by the
         ' Parametro.No_BD digits, read back as an integer. For example, No_Sequencial 57 and No_BD
         ' 3 give 573. If the joined digits go past the integer range, the Convert raises an error.
+        sql.AppendLine("BEGIN TRAN")
         sql.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
         ' The comma join has no join condition, so every Parametro row pairs with the counter row.
         ' One value comes back only while Parametro holds a single row.
-        sql.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        sql.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         sql.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
         ' Only the row for Cd_Pessoa is raised by one. The caller has to run this whole text as
         ' one batch to get both the value and the increment.
         sql.AppendLine("UPDATE SequenciadorGeral ")
         sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         sql.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
+        sql.AppendLine("COMMIT TRAN")
 
         Return sql.ToString()
     End Function
@@ -88,7 +90,7 @@ Friend Class EntregadorDALSQL
         sql.AppendLine("       LEFT JOIN Bairro On Bairro.Cd_Bairro = Pessoa.Cd_Bairro")
         sql.AppendLine("       LEFT JOIN Bairro As BairroCob  On BairroCob.Cd_Bairro = Pessoa.Cd_BairroCob")
         sql.AppendLine("       LEFT JOIN TipoLogradouro On TipoLogradouro.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouro")
-        sql.AppendLine("       LEFT JOIN TipoLogradouro As TipoLogradouroCob On TipoLogradouroCob.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouro")
+        sql.AppendLine("       LEFT JOIN TipoLogradouro As TipoLogradouroCob On TipoLogradouroCob.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouroCob")
 
         ' Condicao puts WHERE before the first filter that is present and And before each later
         ' one. A zero or empty argument drops its filter. With all defaults, the query returns
@@ -199,7 +201,7 @@ Friend Class EntregadorDALSQL
         sql.AppendLine("       LEFT JOIN Bairro On Bairro.Cd_Bairro = Pessoa.Cd_Bairro")
         sql.AppendLine("       LEFT JOIN Bairro As BairroCob  On BairroCob.Cd_Bairro = Pessoa.Cd_BairroCob")
         sql.AppendLine("       LEFT JOIN TipoLogradouro On TipoLogradouro.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouro")
-        sql.AppendLine("       LEFT JOIN TipoLogradouro As TipoLogradouroCob On TipoLogradouroCob.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouro")
+        sql.AppendLine("       LEFT JOIN TipoLogradouro As TipoLogradouroCob On TipoLogradouroCob.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouroCob")
 
         ' When both codes are zero, no WHERE is written and every courier comes back.
         Dim Condicao As Boolean
@@ -282,7 +284,7 @@ Friend Class EntregadorDALSQL
         sql.AppendLine("       LEFT JOIN Bairro On Bairro.Cd_Bairro = Pessoa.Cd_Bairro")
         sql.AppendLine("       LEFT JOIN Bairro As BairroCob  On BairroCob.Cd_Bairro = Pessoa.Cd_BairroCob")
         sql.AppendLine("       LEFT JOIN TipoLogradouro On TipoLogradouro.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouro")
-        sql.AppendLine("       LEFT JOIN TipoLogradouro As TipoLogradouroCob On TipoLogradouroCob.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouro")
+        sql.AppendLine("       LEFT JOIN TipoLogradouro As TipoLogradouroCob On TipoLogradouroCob.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouroCob")
 
         ' With both codes zero, this returns one checksum per courier instead of a single value.
         Dim Condicao As Boolean
@@ -420,7 +422,7 @@ Friend Class EntregadorDALSQL
         sql.AppendLine("       LEFT JOIN Bairro On Bairro.Cd_Bairro = Pessoa.Cd_Bairro")
         sql.AppendLine("       LEFT JOIN Bairro As BairroCob  On BairroCob.Cd_Bairro = Pessoa.Cd_BairroCob")
         sql.AppendLine("       LEFT JOIN TipoLogradouro On TipoLogradouro.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouro")
-        sql.AppendLine("       LEFT JOIN TipoLogradouro As TipoLogradouroCob On TipoLogradouroCob.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouro")
+        sql.AppendLine("       LEFT JOIN TipoLogradouro As TipoLogradouroCob On TipoLogradouroCob.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouroCob")
 
         Dim Condicao As Boolean
         If CdCgcCpf <> String.Empty Then

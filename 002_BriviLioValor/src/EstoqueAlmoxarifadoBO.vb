@@ -327,7 +327,7 @@ Friend Sub _consultar()
 			If drConsulta("No_CheckSum") isnot DBNull.Value then
 				NoCheckSum=CInt(drConsulta("No_CheckSum"))
 			Else
-				NoCheckSum=CInt(String.Empty)
+				NoCheckSum=0
 			End If
 		End If
 		' The flag is cleared after loading because assigning the loaded values through the

@@ -307,6 +307,7 @@ Public Class EstoqueBO
 		_icSincronizado = Nothing
 		_qtEntradas = Nothing
 		_qtEstoqueInicial = Nothing
+		_qtEstoqueFinal = Nothing
 		_qtSaidas = Nothing
 		_vlCustoMedioEntrada = Nothing
 		_vlCustoMedioFinal = Nothing

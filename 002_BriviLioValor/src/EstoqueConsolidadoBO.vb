@@ -221,7 +221,7 @@ Public Class EstoqueConsolidadoBO
                 If Not DbDataReader("Vl_IcmsRecuperar") Is DBNull.Value Then Me.VlIcmsRecuperar = (DbDataReader("Vl_IcmsRecuperar")) Else Me.VlIcmsRecuperar = Nothing
 
 
-                If Not DbDataReader("No_CheckSum") Is DBNull.Value Then Me.NoCheckSum = (DbDataReader("No_CheckSum")) Else Me.NoCheckSum = String.Empty
+                If Not DbDataReader("No_CheckSum") Is DBNull.Value Then Me.NoCheckSum = (DbDataReader("No_CheckSum")) Else Me.NoCheckSum = Nothing
 
             End If
 

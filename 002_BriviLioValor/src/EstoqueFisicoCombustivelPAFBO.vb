@@ -192,7 +192,7 @@ Public Class EstoqueFisicoCombustivelPAFBO
                 If Not DbDataReader("Qt_Estoque") Is DBNull.Value Then Me.QtEstoque = (DbDataReader("Qt_Estoque")) Else Me.QtEstoque = Nothing
 
 
-                If Not DbDataReader("No_CheckSum") Is DBNull.Value Then Me.NoCheckSum = (DbDataReader("No_CheckSum")) Else Me.NoCheckSum = String.Empty
+                If Not DbDataReader("No_CheckSum") Is DBNull.Value Then Me.NoCheckSum = (DbDataReader("No_CheckSum")) Else Me.NoCheckSum = Nothing
 
             End If
 

@@ -185,7 +185,7 @@ Public Class EstoqueFisicoCombustivelPAFBP
                     If dr("No_CheckSum") IsNot DBNull.Value Then
                         .NoCheckSum = CInt(dr("No_CheckSum"))
                     Else
-                        .NoCheckSum = CInt(String.Empty)
+                        .NoCheckSum = Nothing
                     End If
 
                 End With
@@ -278,7 +278,7 @@ Public Class EstoqueFisicoCombustivelPAFBP
                     If dr("No_CheckSum") IsNot DBNull.Value Then
                         .NoCheckSum = CInt(dr("No_CheckSum"))
                     Else
-                        .NoCheckSum = CInt(String.Empty)
+                        .NoCheckSum = Nothing
                     End If
 
                 End With
@@ -365,7 +365,7 @@ Public Class EstoqueFisicoCombustivelPAFBP
                     If dr("No_CheckSum") IsNot DBNull.Value Then
                         .NoCheckSum = CInt(dr("No_CheckSum"))
                     Else
-                        .NoCheckSum = CInt(String.Empty)
+                        .NoCheckSum = Nothing
                     End If
 
                 End With
@@ -452,7 +452,7 @@ Public Class EstoqueFisicoCombustivelPAFBP
                     If dr("No_CheckSum") IsNot DBNull.Value Then
                         .NoCheckSum = CInt(dr("No_CheckSum"))
                     Else
-                        .NoCheckSum = CInt(String.Empty)
+                        .NoCheckSum = Nothing
                     End If
 
                 End With

@@ -347,8 +347,8 @@ Friend Class EstoqueFisicoCombustivelPAFDALSQL
         Dim sSQL As New StringBuilder
 
         sSQL.AppendLine("Update EstoqueFisicoCombustivelPAF")
-        sSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_ImpressaoConcluida")
-        sSQL.AppendLine("      ,Qt_Estoque")
+        sSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_ImpressaoConcluida")
+        sSQL.AppendLine("      ,Qt_Estoque)")
         sSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sSQL.AppendLine("       And Dt_Referencia = @Dt_Referencia")
         sSQL.AppendLine("       And No_Tanque = @No_Tanque")
@@ -392,8 +392,9 @@ Friend Class EstoqueFisicoCombustivelPAFDALSQL
 
         Dim sSQL As New StringBuilder
 
-        sSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_ImpressaoConcluida")
-        sSQL.AppendLine("      ,Qt_Estoque")
+        sSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_ImpressaoConcluida")
+        sSQL.AppendLine("      ,Qt_Estoque)")
+        sSQL.AppendLine("FROM   EstoqueFisicoCombustivelPAF")
         sSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sSQL.AppendLine("       And Dt_Referencia = @Dt_Referencia")
         sSQL.AppendLine("       And No_Tanque = @No_Tanque")

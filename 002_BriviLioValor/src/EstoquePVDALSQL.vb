@@ -460,7 +460,7 @@ Friend Class EstoquePVDALSQL
         ' leaves out the five key columns. A change to this list needs the same change in
         ' _selectValidarCheckSumDeRegistroPAFSQL.
         QueryString.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'" +
-                               "Ic_Sincronizado")
+                               ",Ic_Sincronizado")
         QueryString.AppendLine("      ,Qt_Abertura")
         QueryString.AppendLine("      ,Qt_Devolucao")
         QueryString.AppendLine("      ,Qt_Entrada")
@@ -469,7 +469,7 @@ Friend Class EstoquePVDALSQL
         QueryString.AppendLine("      ,Qt_VendaCF")
         QueryString.AppendLine("      ,Qt_VendaCFCaixaControlado")
         QueryString.AppendLine("      ,Qt_VendaNF")
-        QueryString.AppendLine("      ,Vl_Preco")
+        QueryString.AppendLine("      ,Vl_Preco)")
         QueryString.AppendLine("WHERE  Cd_Funcionario = @Cd_Funcionario")
         QueryString.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         QueryString.AppendLine("       And Cd_Produto = @Cd_Produto")
@@ -529,7 +529,7 @@ Friend Class EstoquePVDALSQL
         ' by _selectUpDateCheckSumDeRegistroPAFSQL. A row whose values still match yields 0, and a
         ' change on one side only makes every row show a non-zero difference.
         QueryString.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'" +
-                               "Ic_Sincronizado")
+                               ",Ic_Sincronizado")
         QueryString.AppendLine("      ,Qt_Abertura")
         QueryString.AppendLine("      ,Qt_Devolucao")
         QueryString.AppendLine("      ,Qt_Entrada")
@@ -538,7 +538,8 @@ Friend Class EstoquePVDALSQL
         QueryString.AppendLine("      ,Qt_VendaCF")
         QueryString.AppendLine("      ,Qt_VendaCFCaixaControlado")
         QueryString.AppendLine("      ,Qt_VendaNF")
-        QueryString.AppendLine("      ,Vl_Preco")
+        QueryString.AppendLine("      ,Vl_Preco)")
+        QueryString.AppendLine("FROM   EstoquePV")
         QueryString.AppendLine("WHERE  Cd_Funcionario = @Cd_Funcionario")
         QueryString.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         QueryString.AppendLine("       And Cd_Produto = @Cd_Produto")

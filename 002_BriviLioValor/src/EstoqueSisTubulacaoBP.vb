@@ -641,7 +641,7 @@ Public Class EstoqueSisTubulacaoBP
                 Next
                 ListaMensagemModuloSistemaBO = MensagemModuloSistemaBP._consultar("", "MedidorDeTanque", 1)
                 NoTentativas += 1
-            Loop While QtRegistrosRecebidos < QtRegistrosTotais OrElse NoTentativas = 180
+            Loop While QtRegistrosRecebidos < QtRegistrosTotais AndAlso NoTentativas < 180
             ' Clears the gauge messages once the loop ends, so the next call starts with an empty
             ' queue. An exception before this line skips it.
             MensagemModuloSistemaBP._excluirMensagemModuloSistema("MedidorDeTanque")

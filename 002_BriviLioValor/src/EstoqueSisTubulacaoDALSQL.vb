@@ -338,7 +338,7 @@ Friend Class EstoqueSisTubulacaoDALSQL
     Dim sql As New StringBuilder
 
     sql.AppendLine("Update EstoqueSisTubulacao")
-    sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Produto")
+    sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca', Cd_Produto")
     sql.AppendLine("      ,Fl_CalcFecDiario")
     sql.AppendLine("      ,Ic_Sincronizado")
     sql.AppendLine("      ,Qt_Entradas")
@@ -346,7 +346,7 @@ Friend Class EstoqueSisTubulacaoDALSQL
     sql.AppendLine("      ,Qt_EstoqueAnt")
     sql.AppendLine("      ,Qt_Perdas")
     sql.AppendLine("      ,Qt_Saidas")
-    sql.AppendLine("      ,Qt_Sobras")
+    sql.AppendLine("      ,Qt_Sobras)")
     sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
     sql.AppendLine("       And Cd_SisTubulacao = @Cd_SisTubulacao")
     sql.AppendLine("       And Dt_Estoque = @Dt_Estoque")
@@ -384,7 +384,7 @@ Friend Class EstoqueSisTubulacaoDALSQL
   Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
     Dim sql As New StringBuilder
 
-    sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Produto")
+    sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca', Cd_Produto")
     sql.AppendLine("      ,Fl_CalcFecDiario")
     sql.AppendLine("      ,Ic_Sincronizado")
     sql.AppendLine("      ,Qt_Entradas")
@@ -392,7 +392,8 @@ Friend Class EstoqueSisTubulacaoDALSQL
     sql.AppendLine("      ,Qt_EstoqueAnt")
     sql.AppendLine("      ,Qt_Perdas")
     sql.AppendLine("      ,Qt_Saidas")
-    sql.AppendLine("      ,Qt_Sobras")
+    sql.AppendLine("      ,Qt_Sobras)")
+    sql.AppendLine("FROM   EstoqueSisTubulacao")
     sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
     sql.AppendLine("       And Cd_SisTubulacao = @Cd_SisTubulacao")
     sql.AppendLine("       And Dt_Estoque = @Dt_Estoque")

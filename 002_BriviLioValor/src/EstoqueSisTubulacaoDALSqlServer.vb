@@ -18,7 +18,7 @@ Public Class EstoqueSisTubulacaoDALSqlServer
 	''' </summary>
 	Function _consultar(ByRef BDados As BancoDeDados, Optional ByVal CdPessoaUsuaria As Integer = 0, Optional ByVal CdSisTubulacao As Byte = 0, Optional ByVal DtEstoque As Date = Nothing, Optional ByVal FlCalcFecDiario As Integer = -1) As Common.DbDataReader Implements IEstoqueSisTubulacaoDAL._consultar
 
-		Dim ComandoSQL As String = EstoqueSisTubulacaoDALSQL._consultarSQLSelect(CdPessoaUsuaria, CdSisTubulacao, DtEstoque, FlCalcFecDiario <> 0)
+		Dim ComandoSQL As String = EstoqueSisTubulacaoDALSQL._consultarSQLSelect(CdPessoaUsuaria, CdSisTubulacao, DtEstoque, FlCalcFecDiario = -1)
 		Dim Comando = New SqlCommand(ComandoSQL, BDados.Conexao)
 		If CdPessoaUsuaria <> 0 Then
 			With Comando

@@ -6,8 +6,9 @@ Friend Class EventoFolhaDePagamentoDALSQL
         ' The number joins the counter text and Parametro.No_BD, then converts the result to
         ' integer. For example, counter 57 and No_BD 3 give '57' + '3' = '573', which becomes 573.
         ' If the joined digits exceed 2147483647, the Convert fails.
+        _sql.AppendLine("BEGIN TRAN")
         _sql.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        _sql.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        _sql.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         _sql.AppendLine("WHERE  Nm_Atributo = 'Cd_EventoFolhaDePagamento'")
         ' The increment runs after the read in the same batch, so the caller gets the value from
         ' before the increment. If the two statements were swapped, the caller would get the next
@@ -16,6 +17,7 @@ Friend Class EventoFolhaDePagamentoDALSQL
         _sql.AppendLine("UPDATE SequenciadorGeral ")
         _sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         _sql.AppendLine("WHERE  Nm_Atributo = 'Cd_EventoFolhaDePagamento'")
+        _sql.AppendLine("COMMIT TRAN")
 
         Return _sql.ToString
 

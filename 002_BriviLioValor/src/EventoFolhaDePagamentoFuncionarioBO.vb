@@ -537,9 +537,9 @@ Public Class EventoFolhaDePagamentoFuncionarioBO
 			Throw New Exception(" 'No EventoFolhaDePagamentoFuncionario' quando foi pesquisar eventoFolhaDePagamentoBO não foi informado o código " & nmChaves)
 		End If
 		If Not IcRefresh Then
-			' Reuse the cached event only when its code still matches this entry, unless IcRefresh
+			' Reuse the cached event only when its user and event codes match this entry, unless IcRefresh
 			' forces a reload.
-			If _cdPessoaUsuaria = CdPessoaUsuaria AndAlso _cdEventoFolhaDePagamento = _EventoFolhaDePagamentoBO.CdEventoFolhaDePagamento Then
+			If _EventoFolhaDePagamentoBO.CdPessoaUsuaria = _cdPessoaUsuaria AndAlso _cdEventoFolhaDePagamento = _EventoFolhaDePagamentoBO.CdEventoFolhaDePagamento Then
 				Return _EventoFolhaDePagamentoBO
 			End If
 		End If

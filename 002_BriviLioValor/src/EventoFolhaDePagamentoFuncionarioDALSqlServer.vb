@@ -29,7 +29,7 @@ Public Class EventoFolhaDePagamentoFuncionarioDALSqlServer
                             Optional ByVal NoItemDespesa As Integer = Nothing,
                             Optional ByVal NoRecebimento As Integer = Nothing) As Common.DbDataReader Implements IEventoFolhaDePagamentoFuncionarioDAL._consultar
         'obter sql para o select
-        Dim sql = EventoFolhaDePagamentoFuncionarioDALSQL._consultarSQLSelect(CdContaAReceber, CdContaGerencial, CdEventoFolhaDePagamento, CdFolhaDePagamento, CdFuncionario, CdPessoaUsuaria, NoRecebimento, 0, 0)
+        Dim sql = EventoFolhaDePagamentoFuncionarioDALSQL._consultarSQLSelect(CdContaAReceber, CdContaGerencial, CdEventoFolhaDePagamento, CdFolhaDePagamento, CdFuncionario, CdPessoaUsuaria, CdSeqDespesa, NoItemDespesa, NoRecebimento)
         'obter um comando para processar a sql
         Dim comando = New SqlClient.SqlCommand(sql, CType(BDados.Conexao, SqlClient.SqlConnection))
         'adicionar parâmetros

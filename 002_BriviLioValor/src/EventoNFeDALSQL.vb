@@ -353,7 +353,7 @@ Friend Class EventoNFeDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim sb As New Text.StringBuilder
         sb.AppendLine("Update EventoNFe")
-        sb.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_ChaveNfe")
+        sb.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_ChaveNfe")
         sb.AppendLine("      ,Ds_CnpjOuCpf")
         sb.AppendLine("      ,Ds_Evento")
         sb.AppendLine("      ,Ds_Protocolo")
@@ -362,7 +362,7 @@ Friend Class EventoNFeDALSQL
         sb.AppendLine("      ,Ic_Sincronizado")
         sb.AppendLine("      ,No_SequenciaEvento")
         sb.AppendLine("      ,No_TipoEvento")
-        sb.AppendLine("      ,No_VersaoLeiaute")
+        sb.AppendLine("      ,No_VersaoLeiaute)")
         sb.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sb.AppendLine("       And No_Nsu = @No_Nsu")
         Return sb.ToString
@@ -400,7 +400,7 @@ Friend Class EventoNFeDALSQL
     ''' </summary>
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim sb As New Text.StringBuilder
-        sb.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_ChaveNfe")
+        sb.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_ChaveNfe")
         sb.AppendLine("      ,Ds_CnpjOuCpf")
         sb.AppendLine("      ,Ds_Evento")
         sb.AppendLine("      ,Ds_Protocolo")
@@ -409,7 +409,8 @@ Friend Class EventoNFeDALSQL
         sb.AppendLine("      ,Ic_Sincronizado")
         sb.AppendLine("      ,No_SequenciaEvento")
         sb.AppendLine("      ,No_TipoEvento")
-        sb.AppendLine("      ,No_VersaoLeiaute")
+        sb.AppendLine("      ,No_VersaoLeiaute)")
+        sb.AppendLine("FROM   EventoNFe")
         sb.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sb.AppendLine("       And No_Nsu = @No_Nsu")
         Return sb.ToString

@@ -171,13 +171,13 @@ Friend Class ExtratoEletronicoCartaoEDIDALSQL
 
         End If
         ' These filters start with "And", so they depend on one of the branches above having
-        ' written the WHERE clause. A value of 0 leaves the filter out. Any other value adds
-        ' it, and that includes the -1 default of IdBandeira.
+        ' written the WHERE clause. A value of 0 leaves the administrator filter out. For
+        ' IdBandeira the -1 default leaves it out and 0 is a real brand, as the binder expects.
         If IdAdministradoraCartao <> 0 Then
             vSelect.AppendLine("     And ExtratoEletronicoCartaoEDI.Id_AdministradoraCartao = @IdAdministradoraCartao")
 
         End If
-        If IdBandeira <> 0 Then
+        If IdBandeira <> -1 Then
             vSelect.AppendLine("     And ExtratoEletronicoCartaoEDI.Id_Bandeira = @IdBandeira")
 
         End If

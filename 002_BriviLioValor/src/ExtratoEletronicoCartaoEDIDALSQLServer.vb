@@ -81,9 +81,8 @@ End If
 If CdPessoaUsuaria <> Nothing Then
 With DBComando
 	.Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int)
-	' Only the test uses the argument; the value bound is
-	' Contexto.CdPessoaUsuaria, not CdPessoaUsuaria.
-	.Parameters("@CdPessoaUsuaria").Value = Contexto.CdPessoaUsuaria
+	' The argument is both tested and bound.
+	.Parameters("@CdPessoaUsuaria").Value = CdPessoaUsuaria
 End With
 End If
 

@@ -14,15 +14,18 @@ Class ExtratoOFXDALSQL
         ' The new code is the sequence number followed by the database number, joined as text and
         ' then read as an integer. For example, 123 and 4 give "1234", which becomes 1234. The
         ' joined digits must stay within the Integer range or the conversion fails.
+        vSQL.AppendLine("BEGIN TRANSACTION")
         vSQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
         ' Parametro is cross joined, so the select returns one row for each Parametro row.
-        vSQL.AppendLine("FROM    SequenciadorGeral, Parametro")
+        ' UPDLOCK, HOLDLOCK keeps a second session from reading the counter until this one commits.
+        vSQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro")
         vSQL.AppendLine("WHERE   Nm_Atributo = 'Cd_ExtratoOFX'")
         ' The select runs before the update in the same batch, so the code returned is built from
         ' the value before it is incremented. Reversing the two statements would skip a number.
         vSQL.AppendLine("UPDATE SequenciadorGeral ")
         vSQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         vSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_ExtratoOFX'")
+        vSQL.AppendLine("COMMIT TRANSACTION")
         Return vSQL.ToString
     End Function
 

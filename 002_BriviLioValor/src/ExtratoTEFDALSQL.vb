@@ -683,11 +683,11 @@ Class ExtratoTEFDALSQL
       SQL.AppendLine("FROM   #TransacaoComErro")
       SQL.AppendLine("       INNER JOIN TransacaoTEF ON TransacaoTEF.Cd_PessoaUsuaria = #TransacaoComErro.Cd_PessoaUsuaria")
       SQL.AppendLine("                  And TransacaoTEF.No_TransacaoTEF = #TransacaoComErro.No_TransacaoTEF")
-      ' This join repeats none of the filters from step 2. It can match other statement rows with
-      ' the same document number, including ones flagged Ic_Duplicado. When several rows match,
-      ' SQL Server applies values from only one of them.
+      ' This join takes only the statement row stored in step 2, so the filters applied there
+      ' also hold for the values copied here.
       SQL.AppendLine("       INNER JOIN ExtratoTEF ON ExtratoTEF.Cd_PessoaUsuaria = TransacaoTEF.Cd_PessoaUsuaria")
       SQL.AppendLine("                  And ExtratoTEF.No_DocumentoFiscal = TransacaoTEF.No_TransacaoTEF")
+      SQL.AppendLine("                  And ExtratoTEF.Cd_ExtratoTef = #TransacaoComErro.Cd_ExtratoTef")
       SQL.AppendLine("       LEFT JOIN  #RecebimentoInsert ON #RecebimentoInsert.Cd_PessoaUsuaria = #TransacaoComErro.Cd_PessoaUsuaria")
       SQL.AppendLine("                  And #RecebimentoInsert.No_TransacaoTEF = #TransacaoComErro.No_TransacaoTEF")
       SQL.AppendLine("")

@@ -1090,12 +1090,13 @@ Public Class ExtratoTefBP
 				End Try
 			Next
 
-			ListExtratoTEFBO.OrderBy(Function(e) e.DtTransacao)
+			ListExtratoTEFBO = ListExtratoTEFBO.OrderBy(Function(e) e.DtTransacao).ToList()
 
 			' Reconciliation starts from the DtTransacao of the list's first element and runs for
-			' the current Contexto.CdPessoaUsuaria. With an empty list, Item(0) throws
-			' ArgumentOutOfRangeException after nothing was inserted.
-			_ExtratoTefDal._ajustarTransacaoTEFAPartirDoExtratoTEF(Me.BDados, Contexto.CdPessoaUsuaria, ListExtratoTEFBO.Item(0).DtTransacao)
+			' the current Contexto.CdPessoaUsuaria. With an empty list, reconciliation is skipped.
+			If ListExtratoTEFBO.Count > 0 Then
+				_ExtratoTefDal._ajustarTransacaoTEFAPartirDoExtratoTEF(Me.BDados, Contexto.CdPessoaUsuaria, ListExtratoTEFBO.Item(0).DtTransacao)
+			End If
 
 		Catch ex As Exception
 			Throw ex

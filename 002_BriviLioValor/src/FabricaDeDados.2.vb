@@ -480,7 +480,7 @@ Partial Public Class FabricaDeDados
                   ' value, so whichever connection is built last sets it.
                   Contexto.DsInstanciaBancoDeDados = DsConexaoBDValorWindowns("").Split(";"c)(0)
                Case TipoBD.PostgreSQL
-                  _conexaoValorWindowns = New Npgsql.NpgsqlConnection("Server=203.0.113.10;Port=5432;User Id=postgres;Password=<SENHA_POSTGRES>;Database=ValorBriviLioDesenvolvimento;")
+                  _conexaoValorWindowns = New Npgsql.NpgsqlConnection(DsConexaoBDValorWindowns(DsConexao))
                   Contexto.DsInstanciaBancoDeDados = DsConexaoBDValorWindowns("").Split(";"c)(0)
             End Select
          End If

@@ -279,8 +279,14 @@ Partial Public Class FabricaDeDados
   ''' </summary>
   Public Shared Sub LimpararStringDeConexao()
     ' The cached connections for SatServico, SatDispositivoMovel, ValorPosSitef,
-    ' ValorGerencial5, ValorPDV5 and ValorGAB5 are not reset in this method. They keep using the
-    ' connection built from the earlier string until the process restarts.
+    ' ValorGerencial5, ValorPDV5 and ValorGAB5 are reset in this method as well. They are
+    ' rebuilt from the current string on the next access.
+    _conexaoSatServico = Nothing
+    _conexaoSatDispositivoMovel = Nothing
+    _conexaoValorPosSitef = Nothing
+    _conexaoValorGerencial5 = Nothing
+    _conexaoValorPDV5 = Nothing
+    _conexaoValorGAB5 = Nothing
     _conexaoValorWindowns = Nothing
     _dsConexaoBDValorWindowns = Nothing
     _conexaoValorFrotaWindows = Nothing

@@ -219,7 +219,7 @@ Friend Class FabricanteBombaDALSQL
         Dim sql As New Text.StringBuilder
 
         sql.AppendLine("UPDATE CheckSumTabela")
-        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM FabricanteBomba")
+        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM FabricanteBomba)")
         sql.AppendLine("WHERE  Nm_Tabela = 'FabricanteBomba'")
 
         Return sql.ToString
@@ -233,7 +233,7 @@ Friend Class FabricanteBombaDALSQL
         sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         sql.AppendLine("                             FROM   CheckSumTabela")
         sql.AppendLine("                            WHERE  Nm_Tabela = 'FabricanteBomba') As Qt_DiferencaCheckSum")
-        sql.AppendLine("FROMFabricanteBomba")
+        sql.AppendLine("FROM   FabricanteBomba")
 
         Return sql.ToString
 

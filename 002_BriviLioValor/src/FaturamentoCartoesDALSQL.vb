@@ -278,7 +278,7 @@ Friend Class FaturamentoCartoesDALSQL
         Dim sql As New Text.StringBuilder
 
         sql.AppendLine("UPDATE CheckSumTabela")
-        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM FaturamentoCartoes")
+        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM FaturamentoCartoes)")
         sql.AppendLine("WHERE  Nm_Tabela = 'FaturamentoCartoes'")
 
         Return sql.ToString
@@ -292,7 +292,7 @@ Friend Class FaturamentoCartoesDALSQL
         sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         sql.AppendLine("                             FROM   CheckSumTabela")
         sql.AppendLine("                            WHERE  Nm_Tabela = 'FaturamentoCartoes') As Qt_DiferencaCheckSum")
-        sql.AppendLine("FROMFaturamentoCartoes")
+        sql.AppendLine("FROM   FaturamentoCartoes")
 
         Return sql.ToString
 
@@ -302,8 +302,9 @@ Friend Class FaturamentoCartoesDALSQL
 
         Dim sql As New Text.StringBuilder
 
-        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-        sql.AppendLine("      ,No_Despesa")
+        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+        sql.AppendLine("      ,No_Despesa)")
+        sql.AppendLine("FROM   FaturamentoCartoes")
         sql.AppendLine("WHERE  Cd_ContaAReceber = @Cd_ContaAReceber")
         sql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 

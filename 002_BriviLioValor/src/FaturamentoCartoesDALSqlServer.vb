@@ -428,6 +428,8 @@ Implements IFaturamentoCartoesDAL
 
         Dim strSQL As String = FaturamentoCartoesDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
         Dim comando As SqlCommand = New SqlCommand(strSQL, BDados.Conexao)
+        comando.Parameters.Add("@Cd_ContaAReceber", SqlDbType.Int, 10, "Cd_ContaAReceber")
+        comando.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
 
         With FaturamentoCartoesBO
             If .CdContaAReceber <> 0 Then

@@ -449,8 +449,8 @@ Public Class FecDiarioDALSqlServer
 
         If CdPessoaUsuaria <> Nothing Then
             With cmd
-                .Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int)
-                .Parameters("@CdPessoaUsuaria").Value = CdPessoaUsuaria
+                .Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int)
+                .Parameters("@Cd_PessoaUsuaria").Value = CdPessoaUsuaria
             End With
         End If
 
@@ -466,6 +466,8 @@ Public Class FecDiarioDALSqlServer
                 .Parameters.Add("@Cd_Produto", SqlDbType.Int)
                 .Parameters("@Cd_Produto").Value = CdProduto
             End With
+        Else
+            cmd.Parameters.Add("@Cd_Produto", SqlDbType.Int).Value = Convert.DBNull
         End If
 
         ' The flag is bound only when True. With False, @Ic_AtualizarKardex is simply absent, so

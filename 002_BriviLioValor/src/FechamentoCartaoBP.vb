@@ -526,6 +526,8 @@ Public Class FechamentoCartaoBP
             End Using
         Catch ex As Exception
             Throw ex
+        Finally
+            BDados.FecharConexao()
         End Try
     End Sub
 
@@ -1029,12 +1031,12 @@ Public Class FechamentoCartaoBP
         If lstFechamentoCartaoBO.Count > 0 Then
             For Each fechamentoCartaoBO As FechamentoCartaoBO In lstFechamentoCartaoBO
                 If fechamentoCartaoBO.DtCreditoBanco <= dtUltimoFechamentoGerencial Then
-                    Throw New Exception("Existe credito de lançamento de cartão para ser processado de : " & Format(fechamentoCartaoBO.DtFechamentoCartao, "dd/MM/yyyy") & ", o último fechamento gerencial foi:" & Format(dtUltimoFechamentoGerencial, "dd/MM/yyyy") & ", é necessário excluir o fechamento gerencial.")
+                    Throw New Exception("Existe credito de lançamento de cartão para ser processado de : " & Format(fechamentoCartaoBO.DtCreditoBanco, "dd/MM/yyyy") & ", o último fechamento gerencial foi:" & Format(dtUltimoFechamentoGerencial, "dd/MM/yyyy") & ", é necessário excluir o fechamento gerencial.")
                 End If
                 lstFechamentoCartaoSemLancamentoNoBancoBO = _fechamentoCartaoSemLancamentoNoBanco(CdPessoaUsuaria, fechamentoCartaoBO.DtCreditoBanco)
                 Dim lancamentoCreditoCcBancariaBO As New LanCcBancariaBO(BDados)
                 For Each itemFechamentoCartaoBO As FechamentoCartaoBO In lstFechamentoCartaoSemLancamentoNoBancoBO
-                    If itemFechamentoCartaoBO.CdConta Is Nothing Then
+                    If itemFechamentoCartaoBO.CdConta Is Nothing OrElse itemFechamentoCartaoBO.CdConta = 0 Then
                         Throw New Exception("Não foi configurado a conta de crédito para " & itemFechamentoCartaoBO.DsHistorico)
                     End If
                     With lancamentoCreditoCcBancariaBO
@@ -1126,9 +1128,9 @@ Public Class FechamentoCartaoBP
                             .CdCentroDeResultado = 1
                             ._incluir()
                         End With
+                        _associarParcelaFechamentoCartaoBandeiraAoItemDespesa(itemFechamentoCartaoBO.CdPessoaUsuaria, itemFechamentoCartaoBO.CdFechamentoCartao, itemFechamentoCartaoBO.CdBandeiraCartao, itemFechamentoCartaoBO.NoParcela, idbo1.CdSeqDespesa, idbo1.NoItemDespesa)
+                        NoItemDespesaEstatico = NoItemDespesaEstatico + 1
                     End If
-                    _associarParcelaFechamentoCartaoBandeiraAoItemDespesa(itemFechamentoCartaoBO.CdPessoaUsuaria, itemFechamentoCartaoBO.CdFechamentoCartao, itemFechamentoCartaoBO.CdBandeiraCartao, itemFechamentoCartaoBO.NoParcela, idbo1.CdSeqDespesa, idbo1.NoItemDespesa)
-                    NoItemDespesaEstatico = NoItemDespesaEstatico + 1
                 Next
                 dbo1._consultar()
                 dbo1._calcularValores()

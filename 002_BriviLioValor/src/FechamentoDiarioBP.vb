@@ -314,8 +314,7 @@ Public Class FechamentoDiarioBP
     ''' <returns>Objeto FechamentoDiarioBO</returns>
     Friend Function _obter(ByRef CdPessoaUsuaria As Integer) As FechamentoDiarioBO
         ' Unlike Obter, this version neither opens nor closes the connection, so the caller
-        ' must have BDados open. It also does not copy Cd_CgcCpf, so CdCgcCpf keeps the value
-        ' the new object starts with.
+        ' must have BDados open. It copies the same columns as Obter.
         If (CdPessoaUsuaria = Nothing) Then
             Throw New Exception("Erro na consulta da FechamentoDiario, não foi informado o código para pesquisa")
         End If
@@ -372,6 +371,12 @@ Public Class FechamentoDiarioBP
                         .DtUltimaEdicao = DadosDoBanco("Dt_UltimaEdicao")
                     Else
                         .DtUltimaEdicao = Nothing
+                    End If
+
+                    If (DadosDoBanco("Cd_CgcCpf") IsNot DBNull.Value) Then
+                        .CdCgcCpf = DadosDoBanco("Cd_CgcCpf")
+                    Else
+                        .CdCgcCpf = String.Empty
                     End If
 
                     If (DadosDoBanco("No_CheckSum") IsNot DBNull.Value) Then

@@ -237,9 +237,9 @@ Friend Class FiltroRelatorioDALSQL
         Dim _strSQLUpdate As New Text.StringBuilder
 
         _strSQLUpdate.AppendLine("Update FiltroRelatorio")
-        _strSQLUpdate.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_FiltroRelatorio")
+        _strSQLUpdate.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_FiltroRelatorio")
         _strSQLUpdate.AppendLine("      ,Ic_Sincronizado")
-        _strSQLUpdate.AppendLine("      ,Nm_FiltroRelatorio")
+        _strSQLUpdate.AppendLine("      ,Nm_FiltroRelatorio)")
         _strSQLUpdate.AppendLine("WHERE  Cd_FiltroRelatorio = @Cd_FiltroRelatorio")
 
         Return _strSQLUpdate.ToString()
@@ -277,9 +277,10 @@ Friend Class FiltroRelatorioDALSQL
 
         Dim _strSQLSelect As New Text.StringBuilder
 
-        _strSQLSelect.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca'Ds_FiltroRelatorio")
+        _strSQLSelect.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca',Ds_FiltroRelatorio")
         _strSQLSelect.AppendLine("      ,Ic_Sincronizado")
-        _strSQLSelect.AppendLine("      ,Nm_FiltroRelatorio")
+        _strSQLSelect.AppendLine("      ,Nm_FiltroRelatorio)")
+        _strSQLSelect.AppendLine("FROM   FiltroRelatorio")
         _strSQLSelect.AppendLine("WHERE  Cd_FiltroRelatorio = @Cd_FiltroRelatorio")
 
         Return _strSQLSelect.ToString()

@@ -887,7 +887,7 @@ Public Class FolhaDePagamentoBO
 
             Dim dal As IFolhaDePagamentoDAL = FabricaDeDados.FabricarFolhaDePagamentoDAL()
 
-            Dim dalDesp As IDespesaDAL
+            Dim dalDesp As IDescargaDAL
             dalDesp = FabricaDeDados.FabricarDescargaDAL()
 
             Dim validacao As String

@@ -541,7 +541,7 @@ Public Class FolhaDePagamentoBP
                 Throw New Exception(DsValidadalterarEModificarEventoFolhaDePagamentoFuncionario.ToString)
             End If
 
-            DsValidadalterarEModificarEventoFolhaDePagamentoFuncionario = _validarFechamentoDiario(Me.BDados, CdPessoaUsuaria, Now.Date)
+            DsValidadalterarEModificarEventoFolhaDePagamentoFuncionario = _validarFechamentoDiario(Me.BDados, CdPessoaUsuaria, BriviLio.Valor.Comum.PrimeiroUltimoDiaDoMes.ObterPrimeiroDiaDoMes.UltimoDataDoMes(NoAnoReferencia, NoMesReferencia))
             If DsValidadalterarEModificarEventoFolhaDePagamentoFuncionario <> String.Empty Then
                 Throw New Exception(DsValidadalterarEModificarEventoFolhaDePagamentoFuncionario.ToString)
             End If
@@ -597,7 +597,7 @@ Public Class FolhaDePagamentoBP
             If DsValidarExclusaoEventoFolhaDePagamentoFuncionario <> String.Empty Then
                 Throw New Exception(DsValidarExclusaoEventoFolhaDePagamentoFuncionario.ToString)
             End If
-            DsValidarExclusaoEventoFolhaDePagamentoFuncionario = _validarFechamentoDiario(Me.BDados, CdPessoaUsuaria, Now.Date)
+            DsValidarExclusaoEventoFolhaDePagamentoFuncionario = _validarFechamentoDiario(Me.BDados, CdPessoaUsuaria, BriviLio.Valor.Comum.PrimeiroUltimoDiaDoMes.ObterPrimeiroDiaDoMes.UltimoDataDoMes(NoAnoReferencia, NoMesReferencia))
             If DsValidarExclusaoEventoFolhaDePagamentoFuncionario <> String.Empty Then
                 Throw New Exception(DsValidarExclusaoEventoFolhaDePagamentoFuncionario.ToString)
             End If

@@ -570,12 +570,13 @@ Friend Class FolhaDePagamentoFuncionarioDALSQL
 
     Dim consultaSQL As New StringBuilder
 
-    consultaSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+    consultaSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
     consultaSQL.AppendLine("      ,No_ContasAPagar")
     consultaSQL.AppendLine("      ,Vl_ContaRecebida")
     consultaSQL.AppendLine("      ,Vl_Descontos")
     consultaSQL.AppendLine("      ,Vl_Salario")
-    consultaSQL.AppendLine("      ,Vl_Saldo")
+    consultaSQL.AppendLine("      ,Vl_Saldo)")
+    consultaSQL.AppendLine("FROM   FolhaDePagamentoFuncionario")
     consultaSQL.AppendLine("WHERE  Cd_FolhaDePagamento = @Cd_FolhaDePagamento")
     consultaSQL.AppendLine("       And Cd_Funcionario = @Cd_Funcionario")
     consultaSQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")

@@ -496,15 +496,15 @@ Public Class FolhaDePagamentoFuncionarioDALSqlServer
         Dim result As Boolean
         With FolhaDePagamentoFuncionarioBO
             If Not .CdFolhaDePagamento = Nothing Then
-                ComandoSQL.Parameters.Item("@Cd_FolhaDePagamento").Value = .CdFolhaDePagamento
+                ComandoSQL.Parameters.Add("@Cd_FolhaDePagamento", SqlDbType.Int).Value = .CdFolhaDePagamento
             End If
 
             If Not .CdFuncionario = Nothing Then
-                ComandoSQL.Parameters.Item("@Cd_Funcionario").Value = .CdFuncionario
+                ComandoSQL.Parameters.Add("@Cd_Funcionario", SqlDbType.Int).Value = .CdFuncionario
             End If
 
             If Not .CdPessoaUsuaria = Nothing Then
-                ComandoSQL.Parameters.Item("@Cd_PessoaUsuaria").Value = .CdPessoaUsuaria
+                ComandoSQL.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int).Value = .CdPessoaUsuaria
             End If
 
         End With

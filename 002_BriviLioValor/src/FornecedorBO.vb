@@ -1071,20 +1071,20 @@ Public Class FornecedorBO
             If .DsEMail <> Me.DsEMail Then Return False
             If .IcSincronizado <> Me.IcSincronizado Then Return False
             If .NmObservacao <> Me.NmObservacao Then Return False
-            If .CdBairro = Me.CdBairro Then Return False
-            If .CdCidade = Me.CdCidade Then Return False
-            If .CdEp = Me.CdEp Then Return False
-            If .CdIEstRg = Me.CdIEstRg Then Return False
-            If .CdTelefone = Me.CdTelefone Then Return False
-            If .CdTipoLogradouro = Me.CdTipoLogradouro Then Return False
-            If .CdUF = Me.CdUF Then Return False
-            If .DsComplemento = Me.DsComplemento Then Return False
-            If .DtFundNasc = Me.DtFundNasc Then Return False
-            If .NmFantasia = Me.NmFantasia Then Return False
-            If .NmFiliacao = Me.NmFiliacao Then Return False
-            If .NmLogradouro = Me.NmLogradouro Then Return False
-            If .NoImovel = Me.NoImovel Then Return False
-            If .DsPontoDeReferencia = Me.DsPontoDeReferencia Then Return False
+            If .CdBairro <> Me.CdBairro Then Return False
+            If .CdCidade <> Me.CdCidade Then Return False
+            If .CdEp <> Me.CdEp Then Return False
+            If .CdIEstRg <> Me.CdIEstRg Then Return False
+            If .CdTelefone <> Me.CdTelefone Then Return False
+            If .CdTipoLogradouro <> Me.CdTipoLogradouro Then Return False
+            If .CdUF <> Me.CdUF Then Return False
+            If .DsComplemento <> Me.DsComplemento Then Return False
+            If .DtFundNasc <> Me.DtFundNasc Then Return False
+            If .NmFantasia <> Me.NmFantasia Then Return False
+            If .NmFiliacao <> Me.NmFiliacao Then Return False
+            If .NmLogradouro <> Me.NmLogradouro Then Return False
+            If .NoImovel <> Me.NoImovel Then Return False
+            If .DsPontoDeReferencia <> Me.DsPontoDeReferencia Then Return False
 
         End With
 

@@ -1655,6 +1655,11 @@ Public Class FornecedorBP
                     Else
                         .NmLogradouroCob = String.Empty
                     End If
+                    If Not Reader("Ds_PontoDeReferencia") Is DBNull.Value Then
+                        .DsPontoDeReferencia = CType(Reader("Ds_PontoDeReferencia"), String)
+                    Else
+                        .DsPontoDeReferencia = String.Empty
+                    End If
                     If Not Reader("No_CheckSum") Is DBNull.Value Then
                         .NoCheckSum = CType(Reader("No_CheckSum"), Integer)
                     Else
@@ -1913,6 +1918,11 @@ Public Class FornecedorBP
                         .NmLogradouroCob = CType(Reader("Nm_LogradouroCob"), String)
                     Else
                         .NmLogradouroCob = String.Empty
+                    End If
+                    If Not Reader("Ds_PontoDeReferencia") Is DBNull.Value Then
+                        .DsPontoDeReferencia = CType(Reader("Ds_PontoDeReferencia"), String)
+                    Else
+                        .DsPontoDeReferencia = String.Empty
                     End If
                     If Not Reader("No_CheckSum") Is DBNull.Value Then
                         .NoCheckSum = CType(Reader("No_CheckSum"), Integer)

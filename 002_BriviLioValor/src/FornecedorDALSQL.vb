@@ -5,9 +5,9 @@ Friend Class FornecedorDALSQL
 #Region "Identificador Unico"
   
     ''' <summary>
-    ''' Returns one batch of two statements. The SELECT reads the current Cd_Pessoa counter before
-    ''' the UPDATE raises it by one, so the caller receives the value from before the increment.
-    ''' Swapping the two statements would hand out the next number instead.
+    ''' Returns one batch of two statements in one transaction. The SELECT reads and locks the
+    ''' current Cd_Pessoa counter before the UPDATE raises it by one, so the caller receives the
+    ''' value from before the increment. Swapping the two statements would hand out the next number.
     ''' </summary>
     Friend Shared Function _consultarSQLSelectIdentificador() As String
 
@@ -16,13 +16,15 @@ Friend Class FornecedorDALSQL
         ' The counter digits and Parametro.No_BD are joined as text and then converted back to a
         ' number. For example, counter 42 and No_BD 3 give '42' + '3' = '423', which becomes 423.
         ' The joined digits must fit in an integer, or the conversion raises an error.
+        _sql.AppendLine("BEGIN TRANSACTION")
         _sql.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        _sql.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        _sql.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         _sql.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
 
         _sql.AppendLine("UPDATE SequenciadorGeral ")
         _sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         _sql.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
+        _sql.AppendLine("COMMIT TRANSACTION")
 
         Return _sql.ToString
 

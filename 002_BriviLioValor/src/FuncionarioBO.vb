@@ -1067,6 +1067,7 @@ Public Class FuncionarioBO
         _cdCidadeNaturalidade = 0
         _cdFuncao = 0
         _cdFuncionario = 0
+        _cdPessoa = 0
         _cdHorarioTrabalho = 0
         _cdPessoaUsuaria = 0
         _cdTipoEstadoCivil = 0
@@ -1813,8 +1814,8 @@ Public Class FuncionarioBO
     End Function
 
     ''' <summary>
-    ''' Compares this object with one loaded from the database. The first block returns False as
-    ''' soon as one of the bank, document, job or personal fields differs. Fields not listed here
+    ''' Compares this object with one loaded from the database. It returns False as soon as one of
+    ''' the bank, document, job, personal or address fields differs. Fields not listed here
     ''' never affect the result.
     ''' </summary>
     Friend Function _objetoEIgual(FuncionarioBO As FuncionarioBO) As Boolean
@@ -1858,19 +1859,19 @@ Public Class FuncionarioBO
             If .CdBairro <> CdBairro Then Return False
             If .NoCor <> NoCor Then Return False
 
-            If .CdCgcCpf = CdCgcCpf Then Return False
-            If .CdCidade = CdCidade Then Return False
-            If .CdEp = CdEp Then Return False
-            If .CdIEstRg = CdIEstRg Then Return False
-            If .CdTelefone = CdTelefone Then Return False
-            If .CdTipoLogradouro = CdTipoLogradouro Then Return False
-            If .CdUF = CdUF Then Return False
-            If .DsComplemento = DsComplemento Then Return False
-            If .DtFundNasc = DtFundNasc Then Return False
-            If .NmLogradouro = NmLogradouro Then Return False
-            If .NmPessoa = NmPessoa Then Return False
-            If .NoImovel = NoImovel Then Return False
-            If .DsPontoDeReferencia = DsPontoDeReferencia Then Return False
+            If .CdCgcCpf <> CdCgcCpf Then Return False
+            If .CdCidade <> CdCidade Then Return False
+            If .CdEp <> CdEp Then Return False
+            If .CdIEstRg <> CdIEstRg Then Return False
+            If .CdTelefone <> CdTelefone Then Return False
+            If .CdTipoLogradouro <> CdTipoLogradouro Then Return False
+            If .CdUF <> CdUF Then Return False
+            If .DsComplemento <> DsComplemento Then Return False
+            If .DtFundNasc <> DtFundNasc Then Return False
+            If .NmLogradouro <> NmLogradouro Then Return False
+            If .NmPessoa <> NmPessoa Then Return False
+            If .NoImovel <> NoImovel Then Return False
+            If .DsPontoDeReferencia <> DsPontoDeReferencia Then Return False
 
             Return True
 
@@ -2010,7 +2011,7 @@ Public Class FuncionarioBO
             vTemErro = True
         End If
 
-        If CdUFNaturalidade = 0 Then
+        If Val(CdUFNaturalidade) = 0 Then
             vListaDeErros.Add(New ExceptionValidacaoVO("CdUfNaturalidade", "Obrigatório"))
             vTemErro = True
         End If
@@ -2025,17 +2026,17 @@ Public Class FuncionarioBO
             vTemErro = True
         End If
 
-        If CdUF = 0 Then
+        If Val(CdUF) = 0 Then
             vListaDeErros.Add(New ExceptionValidacaoVO("CdUf", "Obrigatório"))
             vTemErro = True
         End If
 
-        If CdCidade = 0 Then
+        If Val(CdCidade) = 0 Then
             vListaDeErros.Add(New ExceptionValidacaoVO("CdCidade", "Obrigatório"))
             vTemErro = True
         End If
 
-        If CdTipoLogradouro = 0 Then
+        If Val(CdTipoLogradouro) = 0 Then
             vListaDeErros.Add(New ExceptionValidacaoVO("CdTipoLogradouro", "Obrigatório"))
             vTemErro = True
         End If
@@ -2046,12 +2047,12 @@ Public Class FuncionarioBO
             vTemErro = True
         End If
 
-        If CdBairro = 0 Then
+        If Val(CdBairro) = 0 Then
             vListaDeErros.Add(New ExceptionValidacaoVO("CdBairro", "Obrigatório"))
             vTemErro = True
         End If
 
-        If CdEp = 0 Then
+        If Val(CdEp) = 0 Then
             vListaDeErros.Add(New ExceptionValidacaoVO("CdEp", "Obrigatório"))
             vTemErro = True
         End If

@@ -314,6 +314,7 @@ Public Class DesbloqueioBicoBO
       'Verificando se a chave esta zerada, caso sim, deve ser consultado o identificador.
       If CdDesbloqueioBico = 0 Then
         CdDesbloqueioBico = _consultarIdentificadorDesbloqueioBico(DesbloqueioBicoDAL)
+        CodigoGerado = CdDesbloqueioBico
       End If
 
 

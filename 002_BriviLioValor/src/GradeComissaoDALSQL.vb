@@ -374,9 +374,9 @@ Friend Class GradeComissaoDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("Update GradeComissao")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'" &
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'," &
                        "Ic_Sincronizado")
-        SQL.AppendLine("      ,Tx_Comissao")
+        SQL.AppendLine("      ,Tx_Comissao)")
         SQL.AppendLine("WHERE  Cd_Funcao = @Cd_Funcao")
         SQL.AppendLine("       And Cd_GrupoCliente = @Cd_GrupoCliente")
         SQL.AppendLine("       And Cd_GrupoProduto = @Cd_GrupoProduto")
@@ -418,9 +418,10 @@ Friend Class GradeComissaoDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim SQL As New System.Text.StringBuilder
 
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'" &
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'," &
                        "Ic_Sincronizado")
-        SQL.AppendLine("      ,Tx_Comissao")
+        SQL.AppendLine("      ,Tx_Comissao)")
+        SQL.AppendLine("FROM   GradeComissao")
         SQL.AppendLine("WHERE  Cd_Funcao = @Cd_Funcao")
         SQL.AppendLine("       And Cd_GrupoCliente = @Cd_GrupoCliente")
         SQL.AppendLine("       And Cd_GrupoProduto = @Cd_GrupoProduto")

@@ -177,9 +177,9 @@ Friend Class GrauInstrucaoDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("Update GrauInstrucao")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'" &
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'," &
                        "Ic_Sincronizado")
-        SQL.AppendLine("      ,Nm_GrauInstrucao")
+        SQL.AppendLine("      ,Nm_GrauInstrucao)")
         SQL.AppendLine("WHERE  Cd_GrauInstrucao = @Cd_GrauInstrucao")
         Return SQL.ToString
     End Function
@@ -216,9 +216,10 @@ Friend Class GrauInstrucaoDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim SQL As New System.Text.StringBuilder
 
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'" &
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'," &
                        "Ic_Sincronizado")
-        SQL.AppendLine("      ,Nm_GrauInstrucao")
+        SQL.AppendLine("      ,Nm_GrauInstrucao)")
+        SQL.AppendLine("FROM   GrauInstrucao")
         SQL.AppendLine("WHERE  Cd_GrauInstrucao = @Cd_GrauInstrucao")
         Return SQL.ToString
     End Function

@@ -224,6 +224,7 @@ Public Class GrupoClienteBO
 
       _validar()
       _dal._incluir(Me.BDados, Me)
+      Return Me.CdGrupoCliente
     Catch ex As Exception
       Throw ex
     End Try

@@ -168,7 +168,7 @@ Friend Class GrupoContaAReceberDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM GrupoContaAReceber")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM GrupoContaAReceber)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'GrupoContaAReceber'")
 
         Return SQL.ToString()
@@ -181,7 +181,7 @@ Friend Class GrupoContaAReceberDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'GrupoContaAReceber') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMGrupoContaAReceber")
+        SQL.AppendLine("FROM   GrupoContaAReceber")
 
         Return SQL.ToString()
 

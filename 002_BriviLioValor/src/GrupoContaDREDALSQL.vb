@@ -6,10 +6,11 @@ Friend Class GrupoContaDREDALSQL
         ' The new code joins the sequence and No_BD as text before converting it back to an
         ' integer. For example, sequence 15 and No_BD 3 give "153", which becomes 153. If the
         ' joined digits go past 2147483647, the conversion fails.
+        SQL.AppendLine("BEGIN TRANSACTION")
         SQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
         ' The comma join returns one row per Parametro row. Nm_Atributo is not qualified, so it
         ' must resolve to a single column across both tables.
-        SQL.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        SQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_GrupoContaDRE'")
 
         ' The select runs before the increment in the same batch, so the caller gets the value
@@ -17,6 +18,7 @@ Friend Class GrupoContaDREDALSQL
         SQL.AppendLine("UPDATE SequenciadorGeral ")
         SQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_GrupoContaDRE'")
+        SQL.AppendLine("COMMIT TRANSACTION")
 
         Return SQL.ToString()
     End Function
@@ -257,7 +259,7 @@ Friend Class GrupoContaDREDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM GrupoContaDRE")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM GrupoContaDRE)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'GrupoContaDRE'")
 
         Return SQL.ToString()
@@ -270,7 +272,7 @@ Friend Class GrupoContaDREDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'GrupoContaDRE') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMGrupoContaDRE")
+        SQL.AppendLine("FROM   GrupoContaDRE")
 
         Return SQL.ToString()
 

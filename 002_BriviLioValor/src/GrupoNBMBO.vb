@@ -162,7 +162,7 @@ Partial Public Class GrupoNBMBO
                 If Not dr("No_CheckSum") Is System.DBNull.Value Then
                     NoCheckSum = CType(dr("No_CheckSum"), Integer)
                 Else
-                    NoCheckSum = CType(String.Empty, Integer)
+                    NoCheckSum = Nothing
                 End If
             End If
 

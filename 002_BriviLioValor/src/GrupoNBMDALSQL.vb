@@ -165,7 +165,7 @@ Friend Class GrupoNBMDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM GrupoNBM")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM GrupoNBM)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'GrupoNBM'")
 
         Return SQL.ToString()
@@ -178,7 +178,7 @@ Friend Class GrupoNBMDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'GrupoNBM') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMGrupoNBM")
+        SQL.AppendLine("FROM   GrupoNBM")
 
         Return SQL.ToString()
 

@@ -250,7 +250,7 @@ Partial Public Class GrupoProdutoBO
                 If Not dr("No_CheckSum") Is System.DBNull.Value Then
                     NoCheckSum = CType(dr("No_CheckSum"), Integer)
                 Else
-                    NoCheckSum = CType(String.Empty, Integer)
+                    NoCheckSum = Nothing
                 End If
             End If
 

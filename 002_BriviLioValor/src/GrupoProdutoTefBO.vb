@@ -150,7 +150,7 @@ Partial Public Class GrupoProdutoTefBO
                 If Not dr("No_CheckSum") Is System.DBNull.Value Then
                     NoCheckSum = CType(dr("No_CheckSum"), Integer)
                 Else
-                    NoCheckSum = CType(String.Empty, Integer)
+                    NoCheckSum = 0
                 End If
             End If
 

@@ -194,11 +194,11 @@ Friend Class GrupoTributacaoPISDALSQL
         Dim sSQL As New StringBuilder()
 
         sSQL.AppendLine("Update GrupoTributacaoPIS")
-        sSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        sSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         sSQL.AppendLine("      ,Nm_GrupoTributacaoPIS")
         sSQL.AppendLine("      ,No_CstEntrada")
         sSQL.AppendLine("      ,No_CstSaida")
-        sSQL.AppendLine("      ,No_NaturezaReceita")
+        sSQL.AppendLine("      ,No_NaturezaReceita)")
         sSQL.AppendLine("WHERE  Cd_GrupoTributacaoPIS = @Cd_GrupoTributacaoPIS")
 
         Return sSQL.ToString()
@@ -243,11 +243,12 @@ Friend Class GrupoTributacaoPISDALSQL
 
         Dim sSQL As New StringBuilder()
 
-        sSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        sSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         sSQL.AppendLine("      ,Nm_GrupoTributacaoPIS")
         sSQL.AppendLine("      ,No_CstEntrada")
         sSQL.AppendLine("      ,No_CstSaida")
-        sSQL.AppendLine("      ,No_NaturezaReceita")
+        sSQL.AppendLine("      ,No_NaturezaReceita)")
+        sSQL.AppendLine("FROM   GrupoTributacaoPIS")
         sSQL.AppendLine("WHERE  Cd_GrupoTributacaoPIS = @Cd_GrupoTributacaoPIS")
 
         Return sSQL.ToString()

@@ -501,11 +501,6 @@ Public Class HaverBO
 				Validou = True
 			End If
 
-			If Me.CdHaver = 0 Then
-				Erros.Add(New ExceptionValidacaoVO("CdHaver", "Obrigatório CdHaver no Haver"))
-				Validou = True
-			End If
-
 			' Lança o erro se houve falha na validação
 			If Validou = True Then
 				Throw New ErroValidacaoException(String.Format("Erro na validação da Haver {0}", Me.CdHaver.ToString), Nothing, Erros)

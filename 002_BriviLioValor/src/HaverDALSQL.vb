@@ -386,13 +386,13 @@ Friend Class HaverDALSQL
         ' Returns 0 while the listed columns still match the stored value. It returns no row when
         ' the key pair matches nothing, and it is nonzero after any change made without
         ' recomputing.
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca', Ds_Haver")
+        SQL.AppendLine("SELECT Convert(int, Sign(Convert(bigint, No_ChecksumPAF) - BINARY_CHECKSUM('na67ca', Ds_Haver")
         SQL.AppendLine("      ,Dt_Haver")
         SQL.AppendLine("      ,Ic_HaverLiquidado")
         SQL.AppendLine("      ,Ic_Sincronizado")
         SQL.AppendLine("      ,No_RecebimentoEmitido")
         SQL.AppendLine("      ,No_RecebimentoRecebido")
-        SQL.AppendLine("      ,Vl_Haver)")
+        SQL.AppendLine("      ,Vl_Haver)))")
         SQL.AppendLine("FROM   Haver")
         SQL.AppendLine("WHERE  Cd_Haver = @Cd_Haver")
         SQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")

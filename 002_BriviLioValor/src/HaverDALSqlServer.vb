@@ -37,7 +37,7 @@ Public Class HaverDALSqlServer
 
         ' The builder and the parameters below must agree on which filters are present. A
         ' parameter named in the SQL but never added makes the query fail.
-        Dim sql As String = HaverDALSQL._consultarSQLSelect(CdHaver, CdPessoaUsuaria, VlHaver, DtInicial, DtFinal, IcHaverLiquidado, 0, 0)
+        Dim sql As String = HaverDALSQL._consultarSQLSelect(CdHaver, CdPessoaUsuaria, VlHaver, DtInicial, DtFinal, IcHaverLiquidado, NoRecebimentoEmitido, NoRecebimentoRecebido)
 
         Dim command As New SqlCommand(sql, DirectCast(BDados.Conexao, SqlConnection))
         With command

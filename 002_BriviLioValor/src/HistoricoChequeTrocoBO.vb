@@ -152,6 +152,7 @@ Public Class HistoricoChequeTrocoBO
 		Set(value As Int32)
 			If _cdAgencia <> value Then
 				_cdAgencia = value
+				_icFoiAtualizado = True
 			End If
 		End Set
 	End Property

@@ -553,6 +553,10 @@ Public Class HistoricoChequeTrocoDALSqlServer
       '** Acerto temporário de conexão 
       Dim comm As SqlClient.SqlCommand = New SqlClient.SqlCommand(sql, BDados.Conexao)
 
+      comm.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
+      comm.Parameters.Add("@No_LanCcBancaria", SqlDbType.Int, 10, "No_LanCcBancaria")
+      comm.Parameters.Add("@No_SequenciaHistoricoChequeTroco", SqlDbType.Int, 10, "No_SequenciaHistoricoChequeTroco")
+
       Dim valido As Boolean
 
       With HistoricoChequeTrocoBO

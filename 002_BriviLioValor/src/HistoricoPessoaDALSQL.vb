@@ -323,7 +323,7 @@ Friend Class HistoricoPessoaDALSQL
     ''' <summary>
     ''' BINARY_CHECKSUM depends on both the values and the order of its arguments. This list must
     ''' match _selectValidarCheckSumDeRegistroPAFSQL exactly in content and order, or every row
-    ''' fails validation. Nm_Logradouro is not in the list, so editing it leaves the stamp valid.
+    ''' fails validation. Nm_Logradouro is in the list, so editing it makes validation report a difference.
     ''' </summary>
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
 
@@ -331,6 +331,7 @@ Friend Class HistoricoPessoaDALSQL
 
         strSQL.AppendLine("Update HistoricoPessoa")
         strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Bairro")
+        strSQL.AppendLine("      ,Nm_Logradouro")
         strSQL.AppendLine("      ,Cd_BairroCob")
         strSQL.AppendLine("      ,Cd_CgcCpf")
         strSQL.AppendLine("      ,Cd_Cidade")
@@ -408,6 +409,7 @@ Friend Class HistoricoPessoaDALSQL
         Dim strSQL As New StringBuilder
 
         strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Bairro")
+        strSQL.AppendLine("      ,Nm_Logradouro")
         strSQL.AppendLine("      ,Cd_BairroCob")
         strSQL.AppendLine("      ,Cd_CgcCpf")
         strSQL.AppendLine("      ,Cd_Cidade")

@@ -349,7 +349,7 @@ Public Class HistoricoProdutoBO
             End If
         End If
                     If possuiErros Then
-            Throw New ErroValidacaoException(String.Format("Erro na validação da Historico Produto {0}"), Nothing, errors)
+            Throw New ErroValidacaoException(String.Format("Erro na validação da Historico Produto {0}", Me.CdProduto), Nothing, errors)
         End If
     End Sub
 #End Region

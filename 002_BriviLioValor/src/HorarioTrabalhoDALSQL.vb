@@ -269,7 +269,7 @@ Friend Class HorarioTrabalhoDALSQL
 		Dim sql As New StringBuilder()
 		If (1 = 1) Then
 			sql.AppendLine("Update HorarioTrabalho")
-			sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Hr_Final_AI")
+			sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Hr_Final_AI")
 			sql.AppendLine("      ,Hr_Final_DI")
 			sql.AppendLine("      ,Hr_Inicial_AI")
 			sql.AppendLine("      ,Hr_Inicial_DI")
@@ -277,7 +277,7 @@ Friend Class HorarioTrabalhoDALSQL
 			sql.AppendLine("      ,Qt_DivisaoDaJornadaDiaria")
 			sql.AppendLine("      ,Qt_MinutosIntervaloDiluido")
 			sql.AppendLine("      ,Qt_MinutosPermanenciaEmpresa")
-			sql.AppendLine("      ,Qt_MinutosTrabalhado")
+			sql.AppendLine("      ,Qt_MinutosTrabalhado)")
 			sql.AppendLine("WHERE  Cd_HorarioTrabalho = @Cd_HorarioTrabalho")
 			sql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 		End If
@@ -322,7 +322,7 @@ Friend Class HorarioTrabalhoDALSQL
 
 		Dim sql As New StringBuilder()
 		If (1 = 1) Then
-			sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Hr_Final_AI")
+			sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Hr_Final_AI")
 			sql.AppendLine("      ,Hr_Final_DI")
 			sql.AppendLine("      ,Hr_Inicial_AI")
 			sql.AppendLine("      ,Hr_Inicial_DI")
@@ -330,7 +330,8 @@ Friend Class HorarioTrabalhoDALSQL
 			sql.AppendLine("      ,Qt_DivisaoDaJornadaDiaria")
 			sql.AppendLine("      ,Qt_MinutosIntervaloDiluido")
 			sql.AppendLine("      ,Qt_MinutosPermanenciaEmpresa")
-			sql.AppendLine("      ,Qt_MinutosTrabalhado")
+			sql.AppendLine("      ,Qt_MinutosTrabalhado)")
+			sql.AppendLine("FROM   HorarioTrabalho")
 			sql.AppendLine("WHERE  Cd_HorarioTrabalho = @Cd_HorarioTrabalho")
 			sql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 		End If

@@ -546,6 +546,7 @@ Public Class TransportadorDALSqlServer
 			pessoaBO.CdIEstRg = .CdIEstRg
 			pessoaBO.CdTelefone = .CdTelefone
 			pessoaBO.NoTipoPessoa = .NoTipoPessoa
+			pessoaBO.IcSincronizado = .IcSincronizado
 
 			' For a Date, Nothing is DateTime.MinValue (01/01/0001), below the SQL Server datetime
 			' minimum of 1753; leaving it uncopied lets the parameter step send NULL instead.
@@ -806,6 +807,7 @@ Public Class TransportadorDALSqlServer
 			pessoaBO.CdIEstRg = .CdIEstRg
 			pessoaBO.CdTelefone = .CdTelefone
 			pessoaBO.NoTipoPessoa = .NoTipoPessoa
+			pessoaBO.IcSincronizado = .IcSincronizado
 
 			If .DtFundNasc <> Nothing Then
 				pessoaBO.DtFundNasc = .DtFundNasc

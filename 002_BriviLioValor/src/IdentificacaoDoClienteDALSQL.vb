@@ -268,8 +268,8 @@ Friend Class IdentificacaoDoClienteDALSQL
 		Dim sql As New StringBuilder()
 		If (0 = 0) Then
 			sql.AppendLine("Update IdentificacaoDoCliente")
-			sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-			sql.AppendLine("      ,Nm_IdentificacaoDoCliente")
+			sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+			sql.AppendLine("      ,Nm_IdentificacaoDoCliente)")
 			sql.AppendLine("WHERE  Cd_Cliente = @Cd_Cliente")
 			sql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 			sql.AppendLine("       And Id_CampoExtraCF = @Id_CampoExtraCF")
@@ -313,8 +313,9 @@ Friend Class IdentificacaoDoClienteDALSQL
 
 		Dim sql As New StringBuilder()
 		If (0 = 0) Then
-			sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-			sql.AppendLine("      ,Nm_IdentificacaoDoCliente")
+			sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+			sql.AppendLine("      ,Nm_IdentificacaoDoCliente)")
+			sql.AppendLine("FROM   IdentificacaoDoCliente")
 			sql.AppendLine("WHERE  Cd_Cliente = @Cd_Cliente")
 			sql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 			sql.AppendLine("       And Id_CampoExtraCF = @Id_CampoExtraCF")

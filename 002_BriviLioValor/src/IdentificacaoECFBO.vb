@@ -295,7 +295,7 @@ Public Class IdentificacaoECFBO
                 If Not resultado("No_CheckSum") Is DBNull.Value Then
                     NoCheckSum = CType(resultado("No_CheckSum"), Integer)
                 Else
-                    NoCheckSum = CType(String.Empty, Integer)
+                    NoCheckSum = 0
                 End If
 
             End If

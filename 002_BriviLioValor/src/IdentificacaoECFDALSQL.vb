@@ -303,11 +303,11 @@ Friend Class IdentificacaoECFDALSQL
         Dim stTextoSQL As New System.Text.StringBuilder
 
         stTextoSQL.AppendLine("Update IdentificacaoECF")
-        stTextoSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_MarcaECF")
+        stTextoSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_MarcaECF")
         stTextoSQL.AppendLine("      ,Ds_ModeloECF")
         stTextoSQL.AppendLine("      ,Ds_TipoECF")
         stTextoSQL.AppendLine("      ,Ds_VersaoSoftwareBasicoECF")
-        stTextoSQL.AppendLine("      ,Ic_Sincronizado")
+        stTextoSQL.AppendLine("      ,Ic_Sincronizado)")
         stTextoSQL.AppendLine("WHERE  Cd_MarcaECF = @Cd_MarcaECF")
         stTextoSQL.AppendLine("       And Cd_Modelo = @Cd_Modelo")
         stTextoSQL.AppendLine("       And Cd_Versao = @Cd_Versao")
@@ -318,7 +318,7 @@ Friend Class IdentificacaoECFDALSQL
         Dim stTextoSQL As New System.Text.StringBuilder
 
         stTextoSQL.AppendLine("UPDATE CheckSumTabela")
-        stTextoSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM IdentificacaoECF")
+        stTextoSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM IdentificacaoECF)")
         stTextoSQL.AppendLine("WHERE  Nm_Tabela = 'IdentificacaoECF'")
 
         Return stTextoSQL.ToString()
@@ -330,7 +330,7 @@ Friend Class IdentificacaoECFDALSQL
         stTextoSQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         stTextoSQL.AppendLine("                             FROM   CheckSumTabela")
         stTextoSQL.AppendLine("                            WHERE  Nm_Tabela = 'IdentificacaoECF') As Qt_DiferencaCheckSum")
-        stTextoSQL.AppendLine("FROMIdentificacaoECF")
+        stTextoSQL.AppendLine("FROM   IdentificacaoECF")
 
         Return stTextoSQL.ToString()
     End Function
@@ -338,11 +338,12 @@ Friend Class IdentificacaoECFDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim stTextoSQL As New System.Text.StringBuilder
 
-        stTextoSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_MarcaECF")
+        stTextoSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_MarcaECF")
         stTextoSQL.AppendLine("      ,Ds_ModeloECF")
         stTextoSQL.AppendLine("      ,Ds_TipoECF")
         stTextoSQL.AppendLine("      ,Ds_VersaoSoftwareBasicoECF")
-        stTextoSQL.AppendLine("      ,Ic_Sincronizado")
+        stTextoSQL.AppendLine("      ,Ic_Sincronizado)")
+        stTextoSQL.AppendLine("FROM   IdentificacaoECF")
         stTextoSQL.AppendLine("WHERE  Cd_MarcaECF = @Cd_MarcaECF")
         stTextoSQL.AppendLine("       And Cd_Modelo = @Cd_Modelo")
         stTextoSQL.AppendLine("       And Cd_Versao = @Cd_Versao")

@@ -481,7 +481,7 @@ Public Class ImportacaoXMLBP
     End Function
 
     Friend Function _notaEntradaItemBO() As ItemNotaEntradaBO
-        If _ItemNotaEntradaBO Is _NotaSaidaBO Then
+        If _ItemNotaEntradaBO Is Nothing Then
             _ItemNotaEntradaBO = New ItemNotaEntradaBO(BDados)
         End If
         Return _ItemNotaEntradaBO
@@ -1620,7 +1620,6 @@ Public Class ImportacaoXMLBP
                                                             ElseIf e6.Name = "IPINT" Then
                                                                 For Each e7 In e6
                                                                     If e7.Name = "CST" Then
-                                                                        ItemNotaSaidaBO.VlIPIItem = e7.InnerText
                                                                     ElseIf e7.Name = "vIPI" Then
                                                                         Dim VlIPI As Decimal = Format(Double.Parse(e7.InnerText.Replace(vbLf, "").Replace(" ", "").Replace(".", ",")), "###,###,##0.00")
                                                                         ItemNotaSaidaBO.VlIPIItem = VlIPI
@@ -1801,6 +1800,7 @@ Public Class ImportacaoXMLBP
             Else
 
                 If (d.OuterXml.IndexOf("nProt")) <> -1 Then
+                    icIdentifcouProtocolo = True
 
                     NotaSaidaBO = _notaSaidaBP._obter(Contexto.CdPessoaUsuaria, CdTipoNF, Integer.Parse(d.OuterXml.Substring(d.OuterXml.IndexOf("Id=") + 32, 9)))
                     If NotaSaidaBO.CdSequencialNota = Nothing Then Throw New Exception("Não foi encontrado registro para a nota : " & NotaSaidaBO.NoNota & " ,para importar o XML")

@@ -295,7 +295,7 @@ Friend Class ImportacaoXMLDALSQL
         Dim stTextoSQL As New System.Text.StringBuilder
 
         stTextoSQL.AppendLine("Update ImportacaoXML")
-        stTextoSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_PessoaRemetente")
+        stTextoSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_PessoaRemetente")
         stTextoSQL.AppendLine("      ,Cd_PessoaTransportador")
         stTextoSQL.AppendLine("      ,Dt_Emissao")
         stTextoSQL.AppendLine("      ,Ic_CorrigirBairroRemetente")
@@ -316,7 +316,7 @@ Friend Class ImportacaoXMLDALSQL
         stTextoSQL.AppendLine("      ,Ic_CorrigirUFTransportador")
         stTextoSQL.AppendLine("      ,Ic_Sincronizado")
         stTextoSQL.AppendLine("      ,No_Nota")
-        stTextoSQL.AppendLine("      ,Vl_Total")
+        stTextoSQL.AppendLine("      ,Vl_Total)")
         stTextoSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         stTextoSQL.AppendLine("       And Ds_ChaveNfe = @Ds_ChaveNfe")
 
@@ -326,7 +326,7 @@ Friend Class ImportacaoXMLDALSQL
         Dim stTextoSQL As New System.Text.StringBuilder
 
         stTextoSQL.AppendLine("UPDATE CheckSumTabela")
-        stTextoSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ImportacaoXML")
+        stTextoSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ImportacaoXML)")
         stTextoSQL.AppendLine("WHERE  Nm_Tabela = 'ImportacaoXML'")
 
         Return stTextoSQL.ToString()
@@ -338,7 +338,7 @@ Friend Class ImportacaoXMLDALSQL
         stTextoSQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         stTextoSQL.AppendLine("                             FROM   CheckSumTabela")
         stTextoSQL.AppendLine("                            WHERE  Nm_Tabela = 'ImportacaoXML') As Qt_DiferencaCheckSum")
-        stTextoSQL.AppendLine("FROMImportacaoXML")
+        stTextoSQL.AppendLine("FROM   ImportacaoXML")
 
         Return stTextoSQL.ToString()
     End Function
@@ -346,7 +346,7 @@ Friend Class ImportacaoXMLDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim stTextoSQL As New System.Text.StringBuilder
 
-        stTextoSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_PessoaRemetente")
+        stTextoSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_PessoaRemetente")
         stTextoSQL.AppendLine("      ,Cd_PessoaTransportador")
         stTextoSQL.AppendLine("      ,Dt_Emissao")
         stTextoSQL.AppendLine("      ,Ic_CorrigirBairroRemetente")
@@ -367,7 +367,8 @@ Friend Class ImportacaoXMLDALSQL
         stTextoSQL.AppendLine("      ,Ic_CorrigirUFTransportador")
         stTextoSQL.AppendLine("      ,Ic_Sincronizado")
         stTextoSQL.AppendLine("      ,No_Nota")
-        stTextoSQL.AppendLine("      ,Vl_Total")
+        stTextoSQL.AppendLine("      ,Vl_Total)")
+        stTextoSQL.AppendLine("FROM   ImportacaoXML")
         stTextoSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         stTextoSQL.AppendLine("       And Ds_ChaveNfe = @Ds_ChaveNfe")
 

@@ -362,7 +362,7 @@ Public Class ImpostoIBPTBO
                 If dr("No_CheckSum") IsNot DBNull.Value Then
                     NoCheckSum = CInt(dr("No_CheckSum"))
                 Else
-                    NoCheckSum = CInt(String.Empty)
+                    NoCheckSum = 0
                 End If
             End If
             ' The setters above set the flag whenever a loaded value differs from the previous

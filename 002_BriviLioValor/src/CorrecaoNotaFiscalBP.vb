@@ -840,6 +840,9 @@ Public Class CorrecaoNotaFiscalBP
 		Try
 			BDados.AbrirConexao()
 			CorrecaoNotaFiscalBO = _obter(CdPessoaUsuaria, CdCorrecaoNotaFiscal, NoNotaSaida, NoNotaEntrada)
+			If CorrecaoNotaFiscalBO Is Nothing Then
+				Return False
+			End If
 			With CorrecaoNotaFiscalBO
 				If DsTipoNotaFiscal = "NotaDeSaida" Then
 					If Not ._enviarEmailNotaSaida(IcEnviarEmailDoFormulario) Then

@@ -44,6 +44,7 @@ Friend Class CorrecaoNotaFiscalDALSQL
 		strSQL.AppendLine("Select IsNull(Max(No_SequencialNotaEntrada),0) + 1 As No_SequencialNotaEntrada")
 		strSQL.AppendLine("From   CorrecaoNotaFiscal")
 		strSQL.AppendLine("Where  No_NotaEntrada = @NoNotaEntrada")
+		strSQL.AppendLine("       And Cd_PessoaUsuaria = @CdPessoaUsuaria")
 
 		Return strSQL.ToString
 

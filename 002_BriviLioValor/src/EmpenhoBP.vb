@@ -546,6 +546,7 @@ Public Class EmpenhoBP
     Friend Sub _salvarItemEmpenho(ByVal CdPessoaUsuaria As Integer, ByVal IdEmpenho As String, ByVal CdCliente As Integer)
 
         Dim ListaVODadosBanco As List(Of ItemEmpenhoBO) = Me._consultarItemEmpenho(CdPessoaUsuaria, IdEmpenho, CdCliente)
+        Me.BDados.AbrirConexao()
         For Each Uma As ItemEmpenhoBO In ListaVODadosBanco
 
             With Uma

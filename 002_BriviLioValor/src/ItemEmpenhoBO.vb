@@ -577,7 +577,7 @@ End Sub
             ErroNaValidacao = True
         End If
 
-        If Me.IdEmpenho = 0 Then
+        If String.IsNullOrEmpty(Me.IdEmpenho) Then
             ListaExcecao.Add(New ExceptionValidacaoVO("IdEmpenho", "Obrigatório"))
             ErroNaValidacao = True
         End If
@@ -593,7 +593,7 @@ End Sub
         End If
 
         If ErroNaValidacao = True Then
-            Throw New ErroValidacaoException(String.Format("Erro na validação da Item Empenho {0}", Me.IdEmpenho.ToString), Nothing, ListaExcecao)
+            Throw New ErroValidacaoException(String.Format("Erro na validação da Item Empenho {0}", Me.IdEmpenho), Nothing, ListaExcecao)
         End If
 
     End Sub

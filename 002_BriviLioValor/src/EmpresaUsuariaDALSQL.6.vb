@@ -20,10 +20,9 @@ Partial Friend Class EmpresaUsuariaDALSQL
         sqlSb.AppendLine("            Else 0")
         sqlSb.AppendLine("       End As Tx_AliquotaIcmsST,")
         sqlSb.AppendLine("       ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + Round(Vl_BaseCalculoIcms * Tx_Icms / 100,2) As Vl_IcmsST,")
-        ' Qt_UnidadeItem has no guard here. A zero quantity on any matching item raises a
-        ' divide-by-zero error, and the whole statement fails. As an example, 30 over 4 units
-        ' gives 7.5.
-        sqlSb.AppendLine("       Round((ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + (Vl_BaseCalculoIcms * Tx_Icms / 100)) / ItemNotaEntrada.Qt_UnidadeItem,6) As Vl_IcmsSTPorUnidade,")
+        ' For an item with zero Qt_UnidadeItem NullIf makes the per-unit value null. As an
+        ' example, 30 over 4 units gives 7.5.
+        sqlSb.AppendLine("       Round((ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + (Vl_BaseCalculoIcms * Tx_Icms / 100)) / NullIf(ItemNotaEntrada.Qt_UnidadeItem, 0),6) As Vl_IcmsSTPorUnidade,")
         sqlSb.AppendLine("       ItemNotaEntrada.Vl_UnitNota As Vl_UnitarioSemIcmsSt")
         sqlSb.AppendLine("From   NotaEntrada")
         sqlSb.AppendLine("       INNER JOIN ItemNotaEntrada ON ItemNotaEntrada.Cd_PessoaUsuaria = NotaEntrada.Cd_PessoaUsuaria")
@@ -54,7 +53,7 @@ Partial Friend Class EmpresaUsuariaDALSQL
         sqlSb.AppendLine("                                Else 0")
         sqlSb.AppendLine("                           End,")
         sqlSb.AppendLine("       Vl_IcmsST = ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + Round(Vl_BaseCalculoIcms * Tx_Icms / 100, 2), ")
-        sqlSb.AppendLine("       Vl_IcmsSTPorUnidade = Round((ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + (Vl_BaseCalculoIcms * Tx_Icms / 100)) / ItemNotaEntrada.Qt_UnidadeItem,6),")
+        sqlSb.AppendLine("       Vl_IcmsSTPorUnidade = Round((ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + (Vl_BaseCalculoIcms * Tx_Icms / 100)) / NullIf(ItemNotaEntrada.Qt_UnidadeItem, 0),6),")
         sqlSb.AppendLine("       Vl_UnitarioSemIcmsSt = ItemNotaEntrada.Vl_UnitNota")
         sqlSb.AppendLine("From   NotaEntrada")
         sqlSb.AppendLine("       INNER JOIN ItemNotaEntrada ON ItemNotaEntrada.Cd_PessoaUsuaria = NotaEntrada.Cd_PessoaUsuaria")
@@ -76,7 +75,7 @@ Partial Friend Class EmpresaUsuariaDALSQL
         sqlSb.AppendLine("                                                            Else 0")
         sqlSb.AppendLine("                                                       End)) > 0.0001")
         sqlSb.AppendLine("            Or Abs(Round(IcmsStDoKardex.Vl_IcmsST,2) - (ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + Round(Vl_BaseCalculoIcms * Tx_Icms / 100,2))) > 0.0001")
-        sqlSb.AppendLine("            Or Abs(IcmsStDoKardex.Vl_IcmsSTPorUnidade - Round((ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + (Vl_BaseCalculoIcms * Tx_Icms / 100)) / ItemNotaEntrada.Qt_UnidadeItem, 6)) > 0.00001")
+        sqlSb.AppendLine("            Or Abs(IcmsStDoKardex.Vl_IcmsSTPorUnidade - Round((ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + (Vl_BaseCalculoIcms * Tx_Icms / 100)) / NullIf(ItemNotaEntrada.Qt_UnidadeItem, 0), 6)) > 0.00001")
         sqlSb.AppendLine("            Or Abs(IsNull(IcmsStDoKardex.Vl_UnitarioSemIcmsSt,0) - ItemNotaEntrada.Vl_UnitNota) > 0.00001)")
         sqlSb.AppendLine("")
         sqlSb.AppendLine("-- 1.3) Exclui os registros que não são ST, mas exite registro na tabela 'IcmsStDoKardex'")
@@ -212,9 +211,8 @@ Partial Friend Class EmpresaUsuariaDALSQL
         ' A base of 50.00 at 17 percent gives 8.50, and over 3 units that is 2.833333. The
         ' per-unit value divides the already rounded 8.50.
         sqlSb.AppendLine("       Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2) As Vl_IcmsST,")
-        ' A zero Qt_Unidade on any matching item raises a divide-by-zero error and fails the
-        ' statement.
-        sqlSb.AppendLine("       Round(Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2) / ItemCupomFiscal.Qt_Unidade, 6) As Vl_IcmsSTPorUnidade")
+        ' For an item with zero Qt_Unidade NullIf makes the per-unit value null.
+        sqlSb.AppendLine("       Round(Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2) / NullIf(ItemCupomFiscal.Qt_Unidade, 0), 6) As Vl_IcmsSTPorUnidade")
         sqlSb.AppendLine("FROM   CupomFiscal")
         sqlSb.AppendLine("       INNER JOIN ItemCupomFiscal On ItemCupomFiscal.Cd_PessoaUsuaria = CupomFiscal.Cd_PessoaUsuaria")
         sqlSb.AppendLine("                  And ItemCupomFiscal.No_Impressora = CupomFiscal.No_Impressora")
@@ -248,7 +246,7 @@ Partial Friend Class EmpresaUsuariaDALSQL
         sqlSb.AppendLine("SET    Vl_BaseCalculoIcmsST = Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda,2),")
         sqlSb.AppendLine("       Tx_AliquotaIcmsST = ClassificacaoFiscalProduto.Tx_IcmsStAnterior, ")
         sqlSb.AppendLine("       Vl_IcmsST = Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2),")
-        sqlSb.AppendLine("       Vl_IcmsSTPorUnidade = Round(Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2) / ItemCupomFiscal.Qt_Unidade, 6)")
+        sqlSb.AppendLine("       Vl_IcmsSTPorUnidade = Round(Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2) / NullIf(ItemCupomFiscal.Qt_Unidade, 0), 6)")
         sqlSb.AppendLine("FROM   CupomFiscal")
         sqlSb.AppendLine("       INNER JOIN ItemCupomFiscal On ItemCupomFiscal.Cd_PessoaUsuaria = CupomFiscal.Cd_PessoaUsuaria")
         sqlSb.AppendLine("                  And ItemCupomFiscal.No_Impressora = CupomFiscal.No_Impressora")
@@ -272,7 +270,7 @@ Partial Friend Class EmpresaUsuariaDALSQL
         sqlSb.AppendLine("       And (Abs(IcmsStDoKardex.Vl_BaseCalculoIcmsST - Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda, 2), 2)) > 0.0001")
         sqlSb.AppendLine("            Or Abs(IcmsStDoKardex.Tx_AliquotaIcmsST - ClassificacaoFiscalProduto.Tx_IcmsStAnterior) > 0.0001")
         sqlSb.AppendLine("            Or Abs(Round(IcmsStDoKardex.Vl_IcmsST, 2) - Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda, 2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100, 2)) > 0.0001")
-        sqlSb.AppendLine("            Or Abs(IcmsStDoKardex.Vl_IcmsSTPorUnidade - Round(Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2) / ItemCupomFiscal.Qt_Unidade,6)) > 0.001)")
+        sqlSb.AppendLine("            Or Abs(IcmsStDoKardex.Vl_IcmsSTPorUnidade - Round(Round(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda,2) * ClassificacaoFiscalProduto.Tx_IcmsStAnterior / 100,2) / NullIf(ItemCupomFiscal.Qt_Unidade, 0),6)) > 0.001)")
         sqlSb.AppendLine("")
         sqlSb.AppendLine("----1.3) Exclui os registros que não são ST, mas exite registro na tabela 'IcmsStDoKardex'")
         sqlSb.AppendLine("DELETE IcmsStDoKardex")

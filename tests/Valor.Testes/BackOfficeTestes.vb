@@ -198,4 +198,54 @@ Public Class BackOfficeTestes
         Assert.Equal("CONVENIENCIA", BP.Obter(1900, 1).NmCentroDeResultado)
     End Sub
 
+    ''' <summary>
+    ''' Issue 44: the daily routine of one company (EmpresaUsuariaBP.RotinaDiaria) zeroes the average
+    ''' sales only of its own products, and saving its run date keeps the company's other settings.
+    ''' </summary>
+    <Fact>
+    Public Sub RotinaDiariaAfetaSoAEmpresaEMantemAsConfiguracoes()
+        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, No_TipoPessoa) VALUES (1901, 'POSTO FILIAL LTDA', '11222333000262', 2)")
+        Banco.Executar("INSERT INTO EmpresaUsuaria (Cd_PessoaUsuaria, Cd_AtividadeEconomica, Ds_MensagemPDV, Qt_DiasPermitidoAbrirCaixaAntigo) VALUES (1901, '4731800', 'OBRIGADO', 3)")
+        Banco.Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto, Qt_Venda) VALUES (1, 1901, 'ARLA 32', 4.5)")
+        Contexto.ObterEmpresaUsuariaBO(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario(), 1)
+        Dim DsMensagem As String = ""
+
+        Assert.True(New EmpresaUsuariaBP(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario()).RotinaDiaria(1901, DsMensagem), DsMensagem)
+
+        Assert.Equal(4.5D, New ProdutoBP(Enumerador.ModuloSistema.Comercio, BancoFixture.Usuario()).Obter(1, 1901).QtVenda)
+        Assert.Equal(3, New EmpresaUsuariaBP(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario()).Obter(1901).QtDiasPermitidoAbrirCaixaAntigo)
+    End Sub
+
+    ''' <summary>
+    ''' Issue 44: a new customer group (GrupoClienteBP.Incluir) returns the code it was given.
+    ''' </summary>
+    <Fact>
+    Public Sub IncluirGrupoClienteRetornaOCodigo()
+        Dim BP As New GrupoClienteBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario())
+        Dim Grupo As GrupoClienteBO = BP.Novo()
+        Grupo.NmGrupoCliente = "FROTAS 19"
+
+        Dim CdGrupoCliente As Integer = BP.Incluir(Grupo)
+
+        Assert.NotEqual(0, CdGrupoCliente)
+        Assert.Equal("FROTAS 19", BP.Obter(CdGrupoCliente).NmGrupoCliente)
+    End Sub
+
+    ''' <summary>
+    ''' Issue 44: a courier is looked up by tax number within the given company only
+    ''' (EntregadorBP.ObteEntregadorPeloCdCgcCpf).
+    ''' </summary>
+    <Fact>
+    Public Sub EntregadorPeloCpfSoDaEmpresa()
+        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, No_TipoPessoa) VALUES (1940, 'MOTOBOY FILIAL', '19401940194', 1)")
+        Banco.Executar("INSERT INTO Entregador (Cd_Entregador, Cd_PessoaUsuaria) VALUES (1940, 1902)")
+        ' The tests' user may look couriers up (read again from its row).
+        Banco.Executar("UPDATE Usuario SET FlMEntregador_C = '1' WHERE Cd_PessoaUsuaria = 1 AND Cd_Usuario = 1")
+        Contexto.UsuarioBO = Nothing
+        Dim BP As New EntregadorBP(Enumerador.ModuloSistema.MatrizEntregadores, BancoFixture.Usuario())
+
+        Assert.Null(BP.ObteEntregadorPeloCdCgcCpf(1, "19401940194"))
+        Assert.Equal(1902, BP.ObteEntregadorPeloCdCgcCpf(1902, "19401940194")?.CdPessoaUsuaria)
+    End Sub
+
 End Class

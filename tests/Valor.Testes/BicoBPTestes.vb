@@ -83,4 +83,24 @@ Public Class BicoBPTestes
         Assert.Single(New BicoBP(Enumerador.ModuloSistema.ValorPosSitef, BancoFixture.Usuario()).BicosComRemanescente(1), Function(B) B.CdBico = 36)
     End Sub
 
+    ''' <summary>
+    ''' Issue 44: an unlock put in by DesbloqueioBicoBP.Incluir with key 0 gets the next key (after
+    ''' company 1's 3610), and Incluir returns that key, the one stored.
+    ''' </summary>
+    <Fact>
+    Public Sub IncluirDesbloqueioDevolveOCodigoGerado()
+        Banco.Executar("INSERT INTO DesbloqueioBico (Cd_PessoaUsuaria, Cd_DesbloqueioBico, Cd_Bico) VALUES (1, 3610, 36)")
+        Dim BP As New DesbloqueioBicoBP(Enumerador.ModuloSistema.Frota, BancoFixture.Usuario())
+        Dim Desbloqueio As DesbloqueioBicoBO = BP.Novo()
+        With Desbloqueio
+            .CdPessoaUsuaria = 1 : .CdBico = 36 : .QtLitros = 20D : .VlTotal = 100D
+            .DsIdentificacaoCartaoCliente = "VEICULO3611" : .DsIdentificacaoCartaoFrentista = "FRENTISTA36"
+        End With
+
+        Dim CdGerado As Integer = BP.Incluir(Desbloqueio)
+
+        Assert.Equal(3611, CdGerado)
+        Assert.Equal(CdGerado, Assert.Single(BP.Consultar(DsIdentificacaoCartaoCliente:="VEICULO3611")).CdDesbloqueioBico)
+    End Sub
+
 End Class

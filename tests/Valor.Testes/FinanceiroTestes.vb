@@ -6,7 +6,9 @@ Imports Xunit
 ''' <summary>
 ''' Issue 29: the back office's financial jobs on rows of its own (keys 30xx): paying a supplier's
 ''' bill from the general cash and bringing the card receivables up to date; issue 35: statement
-''' lines booked as deposits and expenses, and the cash flow of reconciled bank entries.
+''' lines booked as deposits and expenses, and the cash flow of reconciled bank entries; issue 44:
+''' credits and payroll entries found by receipt, card contracts deleted as a list, an expense's bank
+''' account, commitments with a text identifier and their items, a TEF import with nothing new.
 ''' </summary>
 <Collection("Banco")>
 Public Class FinanceiroTestes
@@ -125,6 +127,109 @@ Public Class FinanceiroTestes
         Assert.True(BP.ConciliarLancamentoBancario(1, New Date(2024, 6, 5), "", "3070,3071"))
 
         Assert.Equal(491.1D, CDec(Consultar("SELECT SUM(Vl_LancamentoFluxoCaixa) FROM LancamentoFluxoCaixa WHERE Cd_PessoaUsuaria = 1 AND Cd_TipoLancamentoFluxoCaixa = 23 AND No_LanCcBancaria IN (3070, 3071)")))
+    End Sub
+
+    ''' <summary>
+    ''' Issue 44: two credits of user 1 (3080, 3081), each issued by its own receipt: filtering by
+    ''' one receipt number brings only that receipt's credit.
+    ''' </summary>
+    <Fact>
+    Public Sub ConsultarHaverPorRecebimentoEmitidoTrazSoOSeu()
+        For Each Cd As Integer In {3080, 3081}
+            Banco.Executar("INSERT INTO Haver (Cd_Haver, Cd_PessoaUsuaria, Ds_Haver, Dt_Haver, Ic_HaverLiquidado, No_RecebimentoEmitido, Vl_Haver) VALUES (" & Cd & ", 1, 'HAVER " & Cd & "', '2024-06-10', 0, " & Cd & ", 25)")
+        Next
+        Dim BP As New HaverBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario())
+
+        Assert.Equal(3080, BP.Consultar(CdPessoaUsuaria:=1, NoRecebimentoEmitido:=3080).Single().CdHaver)
+    End Sub
+
+    ''' <summary>
+    ''' Issue 44: employee 3082's payroll event in two payrolls, each paid by its own receipt:
+    ''' filtering by one receipt number brings only that payroll's entry.
+    ''' </summary>
+    <Fact>
+    Public Sub ConsultarEventoDaFolhaPorRecebimentoTrazSoOSeu()
+        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, No_TipoPessoa) VALUES (3082, 'FUNCIONARIO 3082', 1)")
+        Banco.Executar("INSERT INTO EventoFolhaDePagamento (Cd_EventoFolhaDePagamento, Cd_PessoaUsuaria, Nm_EventoFolhaDePagamento, No_TipoEventoFolhaDePagamento) VALUES (3082, 1, 'VALE 3082', 1)")
+        For Each Cd As Integer In {3082, 3083}
+            Banco.Executar("INSERT INTO EventoFolhaDePagamentoFuncionario (Cd_EventoFolhaDePagamento, Cd_FolhaDePagamento, Cd_Funcionario, Cd_PessoaUsuaria, No_Recebimento, Vl_Evento) VALUES (3082, " & Cd & ", 3082, 1, " & Cd & ", 100)")
+        Next
+        Dim BP As New EventoFolhaDePagamentoFuncionarioBP(Enumerador.ModuloSistema.PainelControle, BancoFixture.Usuario())
+
+        Assert.Equal(3083, BP.Consultar(CdPessoaUsuaria:=1, NoRecebimento:=3083).Single().CdFolhaDePagamento)
+    End Sub
+
+    ''' <summary>
+    ''' Issue 44: two card administrators' contracts (3084, 3085) deleted together are gone.
+    ''' </summary>
+    <Fact>
+    Public Sub ExcluirListaDeContratosDeAdministradoraApagaOsContratos()
+        For Each Cd As Integer In {3084, 3085}
+            Banco.Executar("INSERT INTO ContratoAdministradoraCartao (Cd_AdministradoraCartao, Cd_PessoaUsuaria, Cd_Banco, Cd_Agencia, Cd_Conta) VALUES (" & Cd & ", 1, 1, 3084, " & Cd & ")")
+        Next
+        Dim BP As New ContratoAdministradoraCartaoBP(Enumerador.ModuloSistema.Padrao, BancoFixture.Usuario())
+
+        BP.Excluir(New List(Of ContratoAdministradoraCartaoBO) From {BP.Obter(3084, 1), BP.Obter(3085, 1)})
+
+        Assert.Equal(0, CInt(Consultar("SELECT COUNT(*) FROM ContratoAdministradoraCartao WHERE Cd_AdministradoraCartao IN (3084, 3085)")))
+    End Sub
+
+    ''' <summary>
+    ''' Issue 44: bank 3086's account 3086 at agency 3087 is found by bank, agency and account.
+    ''' </summary>
+    <Fact>
+    Public Sub ObterContaBancariaDaDespesaPorBancoEAgencia()
+        Banco.Executar("INSERT INTO Banco (Cd_Banco, Nm_Banco) VALUES (3086, 'BANCO 3086')")
+        Banco.Executar("INSERT INTO ConBan (Cd_PessoaUsuaria, Cd_Banco, Cd_Agencia, Cd_Conta, Nm_Correntista) VALUES (1, 3086, 3087, 3086, 'POSTO 3086')")
+        Dim BP As New DespesaBP(Enumerador.ModuloSistema.Gestao, BancoFixture.Usuario())
+
+        Assert.Equal("POSTO 3086", BP.ObterConBan(1, 3086, 3087, 3086)?.NmCorrentista)
+    End Sub
+
+    ''' <summary>
+    ''' Issue 44: a commitment with a text identifier ("A12") is saved with its item.
+    ''' </summary>
+    <Fact>
+    Public Sub EmpenhoComIdentificadorDeTextoSalvaComSeuItem()
+        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, No_TipoPessoa) VALUES (3080, 'PREFEITURA 3080', 2)")
+        Dim BP As New EmpenhoBP(Enumerador.ModuloSistema.Contas_A_Receber, BancoFixture.Usuario())
+        Dim Empenho As EmpenhoBO = BP.Novo()
+        With Empenho
+            .CdPessoaUsuaria = 1 : .CdCliente = 3080 : .IdEmpenho = "A12"
+            .DtEmissao = New Date(2024, 5, 10) : .NoSituacao = 2 : .VlTotal = 500D
+        End With
+
+        BP.Salvar(Empenho)
+        BP.SalvarItemEmpenho(1, "A12", 1, BancoFixture.CdProduto, 3080, 100D, 5D)
+
+        Assert.Equal("PREFEITURA 3080", Assert.Single(BP.Consultar(3080, 1, IdEmpenho:="A12")).NmPessoa)
+        Assert.Equal(500D, Assert.Single(BP.ConsultarItemEmpenho(1, "A12", 3080)).VlTotal)
+    End Sub
+
+    ''' <summary>
+    ''' Issue 44: all the items of a commitment saved again, then deleted, by the three-argument
+    ''' overloads, which go on after their item query has closed the connection.
+    ''' </summary>
+    <Fact>
+    Public Sub SalvarEExcluirTodosOsItensDoEmpenho()
+        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, No_TipoPessoa) VALUES (3081, 'PREFEITURA 3081', 2)")
+        Banco.Executar("INSERT INTO Empenho (Cd_Cliente, Cd_PessoaUsuaria, Id_Empenho, Dt_Emissao, No_Situacao, Vl_Total) VALUES (3081, 1, 'B7', '2024-05-10', 2, 300)")
+        Banco.Executar("INSERT INTO ItemEmpenho (Cd_Cliente, Cd_PessoaUsuaria, Id_Empenho, No_Item, Cd_Produto, Qt_Unidade, Vl_Unitario) VALUES (3081, 1, 'B7', 1, 10, 20, 5), (3081, 1, 'B7', 2, 10, 40, 5)")
+        Dim BP As New EmpenhoBP(Enumerador.ModuloSistema.Contas_A_Receber, BancoFixture.Usuario())
+
+        BP.SalvarItemEmpenho(1, "B7", 3081)
+        Assert.Equal(2, BP.ConsultarItemEmpenho(1, "B7", 3081).Count)
+        BP.ExcluirItemEmpenho(1, "B7", 3081)
+
+        Assert.Empty(BP.ConsultarItemEmpenho(1, "B7", 3081))
+    End Sub
+
+    ''' <summary>
+    ''' Issue 44: an import of the TEF statement that brings no new record ends without error.
+    ''' </summary>
+    <Fact>
+    Public Sub ExtratoTefSemRegistrosNovosNaoFalha()
+        Call New ExtratoTefBP(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario()).SalvarLocal(New List(Of ExtratoTEFBO))
     End Sub
 
 End Class

@@ -476,6 +476,7 @@ Public Class ImpostoIBPTDALSqlServer
         Dim cmd As New SqlCommand(sql, BDados.Conexao)
         ' result starts False, so only a scalar of 0 returns True.
         Dim result As Boolean
+        cmd.Parameters.Add("@Cd_ImpostoIBPT", SqlDbType.Int, 10, "Cd_ImpostoIBPT")
         With ImpostoIBPTBO
             If .CdNCM <> 0 Then
                 cmd.Parameters("@Cd_ImpostoIBPT").Value = .CdNCM

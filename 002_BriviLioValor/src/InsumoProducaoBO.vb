@@ -317,7 +317,7 @@ Public Class InsumoProducaoBO
                 If dr("No_CheckSum") IsNot DBNull.Value Then
                     NoCheckSum = CInt(dr("No_CheckSum"))
                 Else
-                    NoCheckSum = CInt(String.Empty)
+                    NoCheckSum = 0
                 End If
                 _IcFoiEncontradoRegistro = True
             Else

@@ -6,8 +6,8 @@
 Class InsumoProducaoDALSQL
 
     ''' <summary>
-    ''' Two statements run in one batch. The SELECT reads the counter before the UPDATE raises
-    ''' it, so the number returned is built from the old value. No_BD is left-padded to two
+    ''' Two statements run in one transaction. The SELECT reads and locks the counter before the
+    ''' UPDATE raises it, so the number returned is built from the old value. No_BD is left-padded to two
     ''' digits and appended: counter 57 with No_BD 3 gives '57'+'0'+'3' = 5703, and No_BD 12
     ''' gives 5712.
     ''' </summary>
@@ -17,8 +17,9 @@ Class InsumoProducaoDALSQL
         ' A No_BD above 99 makes the Replicate count negative. SQL Server answers that with
         ' NULL, so the whole No_Sequencial comes back NULL. The joined digits must also fit an
         ' integer, or Convert fails.
+        sql.AppendLine("BEGIN TRANSACTION")
         sql.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) +  Replicate('0',2 - Len(Convert(Varchar,Parametro.No_BD))) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        sql.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        sql.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         sql.AppendLine("WHERE  Nm_Atributo = 'Cd_ProdutoInsumo'")
 
         ' Order matters here. Running this UPDATE before the SELECT would return the next
@@ -26,6 +27,7 @@ Class InsumoProducaoDALSQL
         sql.AppendLine("UPDATE SequenciadorGeral ")
         sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         sql.AppendLine("WHERE  Nm_Atributo = 'Cd_ProdutoInsumo'")
+        sql.AppendLine("COMMIT TRANSACTION")
 
 
         Return sql.ToString

@@ -198,7 +198,7 @@ Public Class IntegracaoDALSqlServer
         Dim SQLSelect As String = IntegracaoDALSQL._existeSQLSelect(IdIntegracao)
 
         Dim comando As SqlCommand = New SqlCommand(SQLSelect, BDados.Conexao)
-        Dim valSqlRetorno As String
+        Dim valSqlRetorno As Object
 
         If (IdIntegracao <> 0) Then
             With comando
@@ -208,9 +208,9 @@ Public Class IntegracaoDALSqlServer
         End If
         Try
             valSqlRetorno = comando.ExecuteScalar
-            ' VB string comparison treats Nothing as equal to an empty string. So a query
-            ' returning no row gives False, as does an empty string value.
-            If (valSqlRetorno <> String.Empty) Then
+            ' ExecuteScalar gives Nothing only when the query returns no row. A NULL or
+            ' empty value still means the row exists.
+            If (valSqlRetorno IsNot Nothing) Then
                 Return True
             End If
 

@@ -306,9 +306,9 @@ Friend Class ItemComboProdutoDALSQL
         Dim objSQL As New Text.StringBuilder()
 
         objSQL.AppendLine("Update ItemComboProduto")
-        objSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        objSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         objSQL.AppendLine("      ,Qt_Unidade")
-        objSQL.AppendLine("      ,Vl_Desconto")
+        objSQL.AppendLine("      ,Vl_Desconto)")
         objSQL.AppendLine("WHERE  Cd_ComboProduto = @Cd_ComboProduto")
         objSQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         objSQL.AppendLine("       And Cd_Produto = @Cd_Produto")
@@ -353,9 +353,10 @@ Friend Class ItemComboProdutoDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim objSQL As New Text.StringBuilder()
 
-        objSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        objSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         objSQL.AppendLine("      ,Qt_Unidade")
-        objSQL.AppendLine("      ,Vl_Desconto")
+        objSQL.AppendLine("      ,Vl_Desconto)")
+        objSQL.AppendLine("FROM   ItemComboProduto")
         objSQL.AppendLine("WHERE  Cd_ComboProduto = @Cd_ComboProduto")
         objSQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         objSQL.AppendLine("       And Cd_Produto = @Cd_Produto")

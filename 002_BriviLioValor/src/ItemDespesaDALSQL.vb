@@ -308,11 +308,11 @@ Friend Class ItemDespesaDALSQL
         Dim _sql As New System.Text.StringBuilder
 
         _sql.AppendLine("Update ItemDespesa")
-        _sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_ContaGerencial")
+        _sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_ContaGerencial")
         _sql.AppendLine("      ,Cd_PessoaUsuaria")
         _sql.AppendLine("      ,Ic_Sincronizado")
         _sql.AppendLine("      ,Nm_HistoricoComplementar")
-        _sql.AppendLine("      ,Vl_Lancamento")
+        _sql.AppendLine("      ,Vl_Lancamento)")
         _sql.AppendLine("WHERE  Cd_SeqDespesa = @Cd_SeqDespesa")
         _sql.AppendLine("       And No_ItemDespesa = @No_ItemDespesa")
 
@@ -323,7 +323,7 @@ Friend Class ItemDespesaDALSQL
         Dim _sql As New System.Text.StringBuilder
 
         _sql.AppendLine("UPDATE CheckSumTabela")
-        _sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ItemDespesa")
+        _sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ItemDespesa)")
         _sql.AppendLine("WHERE  Nm_Tabela = 'ItemDespesa'")
 
         Return _sql.ToString
@@ -335,7 +335,7 @@ Friend Class ItemDespesaDALSQL
         _sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         _sql.AppendLine("                             FROM   CheckSumTabela")
         _sql.AppendLine("                            WHERE  Nm_Tabela = 'ItemDespesa') As Qt_DiferencaCheckSum")
-        _sql.AppendLine("FROMItemDespesa")
+        _sql.AppendLine("FROM   ItemDespesa")
 
         Return _sql.ToString
     End Function
@@ -343,11 +343,12 @@ Friend Class ItemDespesaDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim _sql As New System.Text.StringBuilder
 
-        _sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_ContaGerencial")
+        _sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_ContaGerencial")
         _sql.AppendLine("      ,Cd_PessoaUsuaria")
         _sql.AppendLine("      ,Ic_Sincronizado")
         _sql.AppendLine("      ,Nm_HistoricoComplementar")
-        _sql.AppendLine("      ,Vl_Lancamento")
+        _sql.AppendLine("      ,Vl_Lancamento)")
+        _sql.AppendLine("FROM   ItemDespesa")
         _sql.AppendLine("WHERE  Cd_SeqDespesa = @Cd_SeqDespesa")
         _sql.AppendLine("       And No_ItemDespesa = @No_ItemDespesa")
 

@@ -447,6 +447,8 @@ Public Class ItemDespesaDALSqlServer
 
         Dim sSQL As String = ItemDespesaDALSQL._selectValidarCheckSumDeRegistroPAFSQL
         Dim command As New SqlClient.SqlCommand(sSQL, BDados.Conexao)
+        command.Parameters.Add("@Cd_SeqDespesa", SqlDbType.Int, 10, "Cd_SeqDespesa")
+        command.Parameters.Add("@No_ItemDespesa", SqlDbType.Int, 10, "No_ItemDespesa")
 
         With ItemDespesaBO
             If .CdSeqDespesa <> Nothing Then

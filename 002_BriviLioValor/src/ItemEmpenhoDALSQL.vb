@@ -369,7 +369,7 @@ Friend Class ItemEmpenhoDALSQL
         Dim _sql As New System.Text.StringBuilder
 
         _sql.AppendLine("UPDATE CheckSumTabela")
-        _sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ItemEmpenho")
+        _sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ItemEmpenho)")
         _sql.AppendLine("WHERE  Nm_Tabela = 'ItemEmpenho'")
 
         Return _sql.ToString
@@ -381,7 +381,7 @@ Friend Class ItemEmpenhoDALSQL
         _sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         _sql.AppendLine("                             FROM   CheckSumTabela")
         _sql.AppendLine("                            WHERE  Nm_Tabela = 'ItemEmpenho') As Qt_DiferencaCheckSum")
-        _sql.AppendLine("FROMItemEmpenho")
+        _sql.AppendLine("FROM   ItemEmpenho")
 
         Return _sql.ToString
     End Function

@@ -1368,11 +1368,11 @@ Public Class ItemNotaEntradaBO
             ' AndAlso keeps the operation check from running, and throwing, unless an unlinked
             ' item with a positive quantity is being saved. The movement is posted before
             ' dal._incluir so its CdKardex is written with the row.
+            _validar()
+
             If Me.CdKardex = 0 AndAlso Me.QtUnidadeItem > 0 AndAlso _vericaSeVaiIncluirKardex(CdOperacao) Then
                 _incluirKardex()
             End If
-
-            _validar()
 
             dal._incluir(BDados, Me)
         Catch ex As Exception
@@ -1688,13 +1688,13 @@ Public Class ItemNotaEntradaBO
 
     Private _ProdutoBO As ProdutoBO
     ''' <summary>
-    ''' Returns the cached product without loading it. The value is Nothing until _obterProdutoBO
-    ''' has run. The connection is opened and closed around the return.
+    ''' Returns the related product through _obterProdutoBO, loading it when needed or when
+    ''' IcRefresh is True. The connection is opened and closed around the load.
     ''' </summary>
     Public Function ProdutoBO(Optional ByVal IcRefresh As Boolean = False) As ProdutoBO
         Try
             BDados.AbrirConexao()
-            Return _ProdutoBO
+            Return _obterProdutoBO(IcRefresh)
         Catch ex As Exception
             Throw ex
         Finally

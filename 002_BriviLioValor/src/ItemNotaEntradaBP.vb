@@ -2142,7 +2142,9 @@ Public Class ItemNotaEntradaBP
         Catch ex As Exception
             Throw ex
         Finally
-            odDbDataReader.Close()
+            If Not odDbDataReader Is Nothing Then
+                odDbDataReader.Close()
+            End If
             Me.BDados.FecharConexao()
         End Try
 
@@ -2693,13 +2695,13 @@ Public Class ItemNotaEntradaBP
 
             If NotaEntradaBO._obterPessoa(False).CdUF = Contexto.EmpresaUsuariaBO._obterPessoa(False).CdUF Then '  Se a operacao for na mesma uf
 
-                If cfopMaximoItem < 1000 OrElse cfopMaximoItem >= 2000 Then
+                If cfopMinimoItem < 1000 OrElse cfopMaximoItem >= 2000 Then
                     lgRetorno = False
                 End If
 
             Else ' Se a operacao for interestadual
 
-                If cfopMaximoItem < 2000 OrElse cfopMaximoItem >= 3000 Then
+                If cfopMinimoItem < 2000 OrElse cfopMaximoItem >= 3000 Then
                     lgRetorno = False
                 End If
             End If

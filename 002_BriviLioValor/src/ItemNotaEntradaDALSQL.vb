@@ -655,6 +655,8 @@ Friend Class ItemNotaEntradaDALSQL
         SQL.AppendLine("         And No_Entrada =@NoEntrada")
         SQL.AppendLine("ORDER BY No_Item")
 
+        Return SQL.ToString
+
     End Function
 
     Friend Shared Function AtualizarPrecoFinalNoBancoSql(ByVal CdPessoaUsuaria As Integer _
@@ -663,13 +665,13 @@ Friend Class ItemNotaEntradaDALSQL
         Dim SQL As New System.Text.StringBuilder()
 
         SQL.AppendLine("Update ItemNotaEntrada")
-        SQL.AppendLine(" Vl_UnitFinal = (Vl_TotalItem + Vl_IpiItem + Vl_IcmsStItem - (Qt_UnidadeItem * Vl_RateioDescontoGeral) +")
+        SQL.AppendLine("SET    Vl_UnitFinal = (Vl_TotalItem + Vl_IpiItem + Vl_IcmsStItem - (Qt_UnidadeItem * Vl_RateioDescontoGeral) +")
         SQL.AppendLine("                 (Qt_UnidadeItem * Vl_RateioAcrescimoGeral) - Vl_DescontoItem - (Vl_TotalItem * Tx_DescontoItem / 100) + Vl_Despesas) / Qt_UnidadeItem")
         SQL.AppendLine("FROM ItemNotaEntrada")
         SQL.AppendLine("WHERE ItemNotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
         SQL.AppendLine("               And ItemNotaEntrada.No_Entrada = @NoEntrada")
         SQL.AppendLine("              And Vl_UnitFinal <> (Vl_TotalItem + Vl_IpiItem + Vl_IcmsStItem - (Qt_UnidadeItem * Vl_RateioDescontoGeral) +")
-        SQL.AppendLine("                                   Qt_UnidadeItem * Vl_RateioAcrescimoGeral) - Vl_DescontoItem - (Vl_TotalItem * Tx_DescontoItem / 100) + Vl_Despesas) / Qt_UnidadeItem")
+        SQL.AppendLine("                                   (Qt_UnidadeItem * Vl_RateioAcrescimoGeral) - Vl_DescontoItem - (Vl_TotalItem * Tx_DescontoItem / 100) + Vl_Despesas) / Qt_UnidadeItem")
 
         SQL.AppendLine("Update Kardex")
         SQL.AppendLine("SET    Vl_Unitario = (Case When Cd_Operacao = ").AppendLine(CStr(20)).Append(" Or Cd_Operacao = ").Append(32).Append(" Then 0")
@@ -691,7 +693,9 @@ Friend Class ItemNotaEntradaDALSQL
         SQL.AppendLine("                  And Kardex.Cd_Kardex = ItemNotaEntrada.Cd_Kardex")
         SQL.AppendLine("WHERE ItemNotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
         SQL.AppendLine("                  And ItemNotaEntrada.No_Entrada = @NoEntrada")
-        SQL.AppendLine("And No_ChecksumPAF <> BINARY_CHECKSUM('na67ca',Kardex.Cd_Kardex,Kardex.Dt_Movimento,Kardex.Qt_Unidade,Kardex.Vl_Unitario,Kardex.Cd_Produto)")
+        SQL.AppendLine("And Kardex.No_ChecksumPAF <> BINARY_CHECKSUM('na67ca',Kardex.Cd_Kardex,Kardex.Dt_Movimento,Kardex.Qt_Unidade,Kardex.Vl_Unitario,Kardex.Cd_Produto)")
+
+        Return SQL.ToString
 
     End Function
 
@@ -700,7 +704,7 @@ Friend Class ItemNotaEntradaDALSQL
         Dim SQL As New System.Text.StringBuilder()
 
         SQL.AppendLine("Update ItemNotaEntrada")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Cfop")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Cfop")
         SQL.AppendLine("      ,Cd_CfopItem")
         SQL.AppendLine("      ,Cd_Kardex")
         SQL.AppendLine("      ,Cd_Operacao")
@@ -727,7 +731,7 @@ Friend Class ItemNotaEntradaDALSQL
         SQL.AppendLine("      ,Vl_RateioDescontoGeral")
         SQL.AppendLine("      ,Vl_TotalItem")
         SQL.AppendLine("      ,Vl_UnitFinal")
-        SQL.AppendLine("      ,Vl_UnitNota")
+        SQL.AppendLine("      ,Vl_UnitNota)")
         SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         SQL.AppendLine("       And No_Entrada = @No_Entrada")
         SQL.AppendLine("       And No_Item = @No_Item")
@@ -741,7 +745,7 @@ Friend Class ItemNotaEntradaDALSQL
         Dim SQL As New System.Text.StringBuilder()
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ItemNotaEntrada")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ItemNotaEntrada)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'ItemNotaEntrada'")
 
 
@@ -756,7 +760,7 @@ Friend Class ItemNotaEntradaDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'ItemNotaEntrada') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMItemNotaEntrada")
+        SQL.AppendLine("FROM   ItemNotaEntrada")
 
 
         Return SQL.ToString
@@ -767,7 +771,7 @@ Friend Class ItemNotaEntradaDALSQL
 
         Dim SQL As New System.Text.StringBuilder()
 
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Cfop")
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Cfop")
         SQL.AppendLine("      ,Cd_CfopItem")
         SQL.AppendLine("      ,Cd_Kardex")
         SQL.AppendLine("      ,Cd_Operacao")
@@ -794,7 +798,8 @@ Friend Class ItemNotaEntradaDALSQL
         SQL.AppendLine("      ,Vl_RateioDescontoGeral")
         SQL.AppendLine("      ,Vl_TotalItem")
         SQL.AppendLine("      ,Vl_UnitFinal")
-        SQL.AppendLine("      ,Vl_UnitNota")
+        SQL.AppendLine("      ,Vl_UnitNota)")
+        SQL.AppendLine("FROM   ItemNotaEntrada")
         SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         SQL.AppendLine("       And No_Entrada = @No_Entrada")
         SQL.AppendLine("       And No_Item = @No_Item")

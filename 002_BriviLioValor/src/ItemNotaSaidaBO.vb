@@ -1676,23 +1676,22 @@ Public Class ItemNotaSaidaBO
     End Function
 
     ''' <summary>
-    ''' Deletes the item row first, then its stock movement. The movement is removed only when both
-    ''' CdPessoa and CdKardex are above zero. None of the loaders in this class fill CdPessoa, so it
-    ''' has to be set on this instance for the movement to be removed.
+    ''' Deletes the item row first, then its stock movement. The movement is removed whenever
+    ''' CdKardex is above zero.
     ''' </summary>
     Friend Sub _excluir()
         Try
 
 
             Dim ItemNotaSaidaDAL As IItemNotaSaidaDAL = FabricaDeDados.FabricarItemNotaSaidaDAL()
-            ' Both values are taken before the delete and are used only by the guard below.
+            ' Both values are taken before the delete; the guard below uses the movement code.
             Dim codigoPessoa As Integer = Me.CdPessoa
             Dim codigoKardex As Integer = Me.CdKardex
             With ItemNotaSaidaDAL
                 ._excluir(Me.BDados, Me.CdPessoaUsuaria, Me.CdTipoNF, Me.NoItem, Me.NoNota)
 
             End With
-            If codigoPessoa > 0 AndAlso codigoKardex > 0 Then
+            If codigoKardex > 0 Then
                 ' Passes the current CdKardex. The delete above does not change it, so it is the
                 ' same code that passed the guard.
                 _excluirKardex(Me.CdPessoaUsuaria, Me.CdKardex)
@@ -2045,7 +2044,7 @@ Public Class ItemNotaSaidaBO
             If Me.CdPessoaUsuaria = 0 Then
                 msgRetorno = "CdPessoaUsuaria"
             End If
-            If Me._cdCodBarras = String.Empty Then
+            If Me.cEAN = String.Empty Then
                 If msgRetorno = String.Empty Then
                     msgRetorno = " CdCodBarras"
                 Else
@@ -2126,10 +2125,10 @@ Public Class ItemNotaSaidaBO
         If CdPessoaUsuaria = 0 OrElse CdProduto = 0 Then
 
             Dim msgRetorno As String = String.Empty
-            If Me.CdPessoaUsuaria = 0 Then
+            If CdPessoaUsuaria = 0 Then
                 msgRetorno = "CdPessoaUsuaria"
             End If
-            If Me.CdProduto = 0 Then
+            If CdProduto = 0 Then
                 If msgRetorno = String.Empty Then
                     msgRetorno = " CdProduto"
                 Else

@@ -1078,6 +1078,11 @@ Public Class ItemNotaSaidaBP
           Else
             .VlCofins = String.Empty
           End If
+          If Not oDataReader.Item("Ic_DestacarIcmsST") Is DBNull.Value Then
+            .IcDestacarIcmsST = oDataReader.Item("Ic_DestacarIcmsST")
+          Else
+            .IcDestacarIcmsST = False
+          End If
           If Not oDataReader.Item("No_Tipo") Is DBNull.Value Then
             .NoTipo = oDataReader.Item("No_Tipo")
           Else
@@ -1610,7 +1615,7 @@ Public Class ItemNotaSaidaBP
 
       Using txEscopo As New TransactionScope(TransactionScopeOption.RequiresNew)
 
-        BDados.FecharConexao()
+        BDados.AbrirConexao()
 
         ItemNotaSaidaBO.DefinirBDados(BDados)
         ItemNotaSaidaBO._salvar()

@@ -1177,6 +1177,8 @@ Class ItemNotaSaidaDALSQL
     ComandoSQL.AppendLine("From   ItemNotaSaida")
     ComandoSQL.AppendLine("Where  No_Nota In(Select No_Nota")
     ComandoSQL.AppendLine("                  From   #TempItemNotaSaida)")
+    ComandoSQL.AppendLine("       And ItemNotaSaida.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+    ComandoSQL.AppendLine("       And ItemNotaSaida.Cd_TipoNF = @CdTipoNF")
     ComandoSQL.AppendLine("")
     ' Runs last, after the items and dispensings no longer point to these Kardex rows.
     ComandoSQL.AppendLine("Delete")
@@ -1215,7 +1217,8 @@ Class ItemNotaSaidaDALSQL
     ComandoSQL.AppendLine("UpDate Abastecimento")
     ComandoSQL.AppendLine("Set    Ic_Baixado = 0")
     ComandoSQL.AppendLine("      ,Nm_ComputadorMarcou = NULL")
-    ComandoSQL.AppendLine("Where  Cd_Abastecimento In (Select Cd_Abastecimento")
+    ComandoSQL.AppendLine("Where  Cd_PessoaUsuaria = @CdPessoaUsuaria")
+    ComandoSQL.AppendLine("       And Cd_Abastecimento In (Select Cd_Abastecimento")
     ComandoSQL.AppendLine("                            From   ItemNotaSaida")
     ComandoSQL.AppendLine("                            Where  Cd_PessoaUsuaria = @CdPessoaUsuaria")
     ComandoSQL.AppendLine("                                   And Cd_TipoNF = @CdTipoNF")

@@ -403,11 +403,11 @@ Friend Class ItemReceitaDALSQL
         Dim SQL As New StringBuilder
 
         SQL.AppendLine("Update ItemReceita")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_ContaGerencial")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_ContaGerencial")
         SQL.AppendLine("      ,Cd_PessoaUsuaria")
         SQL.AppendLine("      ,Ic_Sincronizado")
         SQL.AppendLine("      ,Nm_HistoricoComplementar")
-        SQL.AppendLine("      ,Vl_Lancamento")
+        SQL.AppendLine("      ,Vl_Lancamento)")
         SQL.AppendLine("WHERE  Cd_SeqReceita = @Cd_SeqReceita")
         SQL.AppendLine("       And No_ItemReceita = @No_ItemReceita")
 
@@ -456,11 +456,12 @@ Friend Class ItemReceitaDALSQL
 
         Dim SQL As New StringBuilder
 
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_ContaGerencial")
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_ContaGerencial")
         SQL.AppendLine("      ,Cd_PessoaUsuaria")
         SQL.AppendLine("      ,Ic_Sincronizado")
         SQL.AppendLine("      ,Nm_HistoricoComplementar")
-        SQL.AppendLine("      ,Vl_Lancamento")
+        SQL.AppendLine("      ,Vl_Lancamento)")
+        SQL.AppendLine("FROM   ItemReceita")
         SQL.AppendLine("WHERE  Cd_SeqReceita = @Cd_SeqReceita")
         SQL.AppendLine("       And No_ItemReceita = @No_ItemReceita")
 

@@ -374,6 +374,7 @@ Public Class ItemReceitaDALSqlServer
 
         End With
         Try
+            cmm.ExecuteNonQuery()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmm, ex), ex)
         Catch ex As Exception

@@ -26,6 +26,9 @@ Public Class ItemTransfEmbalagemBO
     Private _empresaUsuariaBO As EmpresaUsuariaBO
     Private _produtoBaixaBO As ProdutoBO
     Private _produtoEntradaBO As ProdutoBO
+    Private _idConexaoProdutoBaixa As Int32
+    Private _idConexaoProdutoEntrada As Int32
+    Private _kardexBaixaIncluido As KardexBO
     ''' <summary>
     ''' This constructor is Friend, so instances are created only inside this assembly.
     ''' </summary>
@@ -446,9 +449,9 @@ Public Class ItemTransfEmbalagemBO
         Return _empresaUsuariaBO
     End Function
     Public Function ProdutoBaixaBO() As ProdutoBO
-        If _produtoBaixaBO Is Nothing Or _idConexaoCarregada <> Contexto.IdConexao Then
+        If _produtoBaixaBO Is Nothing Or _idConexaoProdutoBaixa <> Contexto.IdConexao Then
             _produtoBaixaBO = New ProdutoBO(BDados)
-            _idConexaoCarregada = Contexto.IdConexao
+            _idConexaoProdutoBaixa = Contexto.IdConexao
         End If
         ' If either part of the key is 0, the result is Nothing and nothing is queried. Callers
         ' must handle that case.
@@ -470,9 +473,9 @@ Public Class ItemTransfEmbalagemBO
         Return _produtoBaixaBO
     End Function
     Public Function ProdutoEntradaBO() As ProdutoBO
-        If _produtoEntradaBO Is Nothing Or _idConexaoCarregada <> Contexto.IdConexao Then
+        If _produtoEntradaBO Is Nothing Or _idConexaoProdutoEntrada <> Contexto.IdConexao Then
             _produtoEntradaBO = New ProdutoBO(BDados)
-            _idConexaoCarregada = Contexto.IdConexao
+            _idConexaoProdutoEntrada = Contexto.IdConexao
         End If
         If CdPessoaUsuaria = Nothing OrElse CdProdutoEntrada = Nothing Then Return Nothing
         If _produtoEntradaBO.CdPessoaUsuaria = CdPessoaUsuaria And _produtoEntradaBO.CdProduto = CdProdutoEntrada Then
@@ -541,13 +544,14 @@ Public Class ItemTransfEmbalagemBO
         If Not EntradaKardex(BDados, False) Then
             Exit Sub
         End If
-        Incluir(BDados, True)
+        _incluir()
     End Sub
     Private Function BaixarEstoque(ByRef BDados As BancoDeDados, ByRef NmProduto As String, Optional IcBloquearVendaQuandoKardexForNegativo As Boolean = True) As Boolean
         BaixarEstoque = False
         Dim IcKardexIncluido As Boolean = False
         'Cria Kardex para fazer entrada
-        With _KardexEntradaBO()
+        _kardexBaixaIncluido = _KardexEntradaBO()
+        With _kardexBaixaIncluido
             .CdPessoaUsuaria = CdPessoaUsuaria
             .CdKardex = Nothing
             ' The movement is dated with today's date and no time part.
@@ -560,8 +564,8 @@ Public Class ItemTransfEmbalagemBO
             .QtUnidade = QtUnidadeBaixa
             ' The unit value is set only when the product has a positive price. Otherwise the
             ' entry keeps whatever VlUnitario it already had.
-            If _KardexEntradaBO._obterProdutoBO(False).VlPreco > 0 Then
-                .VlUnitario = _KardexEntradaBO._obterProdutoBO(False).VlPreco
+            If ._obterProdutoBO(False).VlPreco > 0 Then
+                .VlUnitario = ._obterProdutoBO(False).VlPreco
             End If
             ' The sync flag is passed to the ledger entry so it is treated the same way as this
             ' item.
@@ -571,7 +575,7 @@ Public Class ItemTransfEmbalagemBO
         With _KardexEntradaBO()
 
         End With
-        CdKardexBaixa = _KardexEntradaBO.CdKardex
+        CdKardexBaixa = _kardexBaixaIncluido.CdKardex
         IcKardexIncluido = True
         BaixarEstoque = IcKardexIncluido
     End Function
@@ -584,7 +588,8 @@ Public Class ItemTransfEmbalagemBO
             ._consultar()
         End With
         'Cria Kardex para fazer entrada
-        With _KardexEntradaBO()
+        Dim kardexEntrada As KardexBO = _KardexEntradaBO()
+        With kardexEntrada
             .CdPessoaUsuaria = CdPessoaUsuaria
             .CdKardex = Nothing
             .DtMovimento = Now.Date
@@ -599,14 +604,14 @@ Public Class ItemTransfEmbalagemBO
             ' example, 10 units at 2.50 is 25.00, and over 5 units that gives 5.00 each. Because
             ' this is Double division, a zero QtUnidadeEntrada gives Infinity or NaN instead of
             ' raising an error.
-            .VlUnitario = (_KardexBaixaBO.QtUnidade * _KardexBaixaBO.VlUnitario) / .QtUnidade
+            .VlUnitario = (_kardexBaixaIncluido.QtUnidade * _kardexBaixaIncluido.VlUnitario) / .QtUnidade
             .IcSincronizando = IcSincronizando
             ._incluir()
         End With
         With _KardexEntradaBO()
 
         End With
-        CdKardexBaixa = _KardexEntradaBO.CdKardex
+        CdKardexEntrada = kardexEntrada.CdKardex
         IcKardexIncluido = True
         EntradaKardex = True
     End Function

@@ -291,13 +291,13 @@ Friend Class ItemTransfEmbalagemDALSQL
         Dim _sql As New Text.StringBuilder
 
         _sql.AppendLine("Update ItemTransfEmbalagem")
-        _sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_KardexBaixa")
+        _sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_KardexBaixa")
         _sql.AppendLine("      ,Cd_KardexEntrada")
         _sql.AppendLine("      ,Cd_ProdutoBaixa")
         _sql.AppendLine("      ,Cd_ProdutoEntrada")
         _sql.AppendLine("      ,Ic_Sincronizado")
         _sql.AppendLine("      ,Qt_UnidadeBaixa")
-        _sql.AppendLine("      ,Qt_UnidadeEntrada")
+        _sql.AppendLine("      ,Qt_UnidadeEntrada)")
         _sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         _sql.AppendLine("       And No_Transferencia = @No_Transferencia")
 
@@ -347,13 +347,14 @@ Friend Class ItemTransfEmbalagemDALSQL
 
         Dim _sql As New Text.StringBuilder
 
-        _sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_KardexBaixa")
+        _sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_KardexBaixa")
         _sql.AppendLine("      ,Cd_KardexEntrada")
         _sql.AppendLine("      ,Cd_ProdutoBaixa")
         _sql.AppendLine("      ,Cd_ProdutoEntrada")
         _sql.AppendLine("      ,Ic_Sincronizado")
         _sql.AppendLine("      ,Qt_UnidadeBaixa")
-        _sql.AppendLine("      ,Qt_UnidadeEntrada")
+        _sql.AppendLine("      ,Qt_UnidadeEntrada)")
+        _sql.AppendLine("FROM   ItemTransfEmbalagem")
         _sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         _sql.AppendLine("       And No_Transferencia = @No_Transferencia")
 

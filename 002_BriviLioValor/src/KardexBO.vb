@@ -48,6 +48,7 @@ Public Class KardexBO
     ''' </summary>
     Dim _icFoiAtualizado As Boolean = Nothing
     Dim _idConexaoCarregada As Int32
+    Dim _idConexaoCarregadaProduto As Int32
 
     'Objetos que compoem a Classe
     Friend _empresaUsuariaBO As EmpresaUsuariaBO
@@ -575,8 +576,8 @@ Public Class KardexBO
 
     Friend Function _obterEmpresaUsuariaBO(Optional IcRefresh As Boolean = False) As EmpresaUsuariaBO
 
-        ' The cached company is rebuilt when the connection id changes. _idConexaoCarregada is
-        ' shared with _obterProdutoBO, so rebuilding either cache records the id for both.
+        ' The cached company is rebuilt when the connection id changes. _obterProdutoBO keeps
+        ' its own id, so each cache records the id it was built under.
         If _empresaUsuariaBO Is Nothing OrElse _idConexaoCarregada <> Contexto.IdConexao Then
             _empresaUsuariaBO = New EmpresaUsuariaBO(BDados)
             _idConexaoCarregada = Contexto.IdConexao
@@ -612,9 +613,9 @@ Public Class KardexBO
     End Function
     Friend Function _obterProdutoBO(Optional IcRefresh As Boolean = False) As ProdutoBO
 
-        If _produtoBO Is Nothing Or _idConexaoCarregada <> Contexto.IdConexao Then
+        If _produtoBO Is Nothing Or _idConexaoCarregadaProduto <> Contexto.IdConexao Then
             _produtoBO = New ProdutoBO(BDados)
-            _idConexaoCarregada = Contexto.IdConexao
+            _idConexaoCarregadaProduto = Contexto.IdConexao
         End If
 
         If Me.CdPessoaUsuaria = 0 OrElse Me.CdProduto = 0 Then
@@ -805,7 +806,8 @@ Public Class KardexBO
     Friend Sub _conferirCalculoEstoque(CdPessoaUsuaria As Int32, DtInicialDeAtualizacao As Date)
         Dim dal As IKardexDAL = FabricaDeDados.FabricarKardexDAL()
 
-        Dim dr As Common.DbDataReader
+        Dim dr As Common.DbDataReader = Nothing
+        Try
         dr = dal._conferirCalculoEstoque(BDados, CdPessoaUsuaria, DtInicialDeAtualizacao)
 
         ' Any row returned is a product whose computed stock does not match. Only the first
@@ -813,12 +815,17 @@ Public Class KardexBO
         If dr.Read Then
             ' The start date in the message is shown one month before DtInicialDeAtualizacao.
             Throw New ExecuteSqlException(("Erro na conferencia do cálculo do estoque do produto:" & dr("Nm_Produto") & ",encontrado diferença de:" & _
-                    Format((dr("QtEstoqueInicial") + dr("QtEntradas")) - (dr("Qt_Saidas") - dr("QtEstoqueFinal")), "###,###,##0.0") _
+                    Format((dr("Qt_EstoqueInicial") + dr("Qt_Entradas")) - (dr("Qt_Saidas") + dr("Qt_EstoqueFinal")), "###,###,##0.0") _
                     & " " & "(Data Inicio conferencia: " & Format(DateAdd("m", -1, DtInicialDeAtualizacao), "dd/MM/yy") & ", " _
-                    & "estoque inicial: " & Format(dr("Qt_EstoqueInicial"), "###,###.###") & ", " & "entradas: " & Format(dr("Qt_Entrada"), "###,###.###") & ", " _
+                    & "estoque inicial: " & Format(dr("Qt_EstoqueInicial"), "###,###.###") & ", " & "entradas: " & Format(dr("Qt_Entradas"), "###,###.###") & ", " _
                     & "saídas: " & Format(dr("Qt_Saidas"), "###,###.###") & ", " & "estoque final: " & Format(dr("Qt_EstoqueFinal"), "###,###.###") & ")"))
 
         End If
+        Finally
+            If Not (dr Is Nothing) Then
+                dr.Close()
+            End If
+        End Try
     End Sub
     Friend Function _vericarSeExisteKardexParaProduto(CdPessoaUsuaria As Int32, CdProduto As Integer) As Integer
         Dim dal As IKardexDAL = FabricaDeDados.FabricarKardexDAL()

@@ -1175,8 +1175,8 @@ Public Class KardexBP
     ''' </summary>
     Public Function VerificarTodosProdutosVendidosEAtualizarEstoque(ByVal CdPessoaUsuaria As Integer, ByVal DtInicialDeAtualizacao As Date) As Boolean
 
-        VerificarItemNotaSaidaSemKardex(Contexto.CdPessoaUsuaria, DtInicialDeAtualizacao)
-        VerificarItemNotaEntradaSemKardex(Contexto.CdPessoaUsuaria, DtInicialDeAtualizacao)
+        VerificarItemNotaSaidaSemKardex(CdPessoaUsuaria, DtInicialDeAtualizacao)
+        VerificarItemNotaEntradaSemKardex(CdPessoaUsuaria, DtInicialDeAtualizacao)
 
         ' A False from the rebuild becomes an exception, so this method either returns True or
         ' throws.
@@ -1423,7 +1423,7 @@ Public Class KardexBP
 
                     Else
 
-                        .NmProduto = 0
+                        .NmProduto = String.Empty
 
                     End If
 
@@ -1530,7 +1530,7 @@ Public Class KardexBP
 
                     Else
 
-                        .NmProduto = 0
+                        .NmProduto = String.Empty
 
                     End If
 
@@ -1813,20 +1813,32 @@ Public Class KardexBP
     Friend Function _conferirCalculoEstoque(ByVal CdPessoaUsuaria As Integer, ByVal DtInicialDeAtualizacao As Date) As String
 
         Dim ioKardexDAL As IKardexDAL = FabricaDeDados.FabricarKardexDAL
-        Dim oDataReaderKardex As DbDataReader
+        Dim oDataReaderKardex As DbDataReader = Nothing
 
         Dim strMsgErro As String = String.Empty
 
-        oDataReaderKardex = ioKardexDAL._conferirCalculoEstoque(BDados, CdPessoaUsuaria, DtInicialDeAtualizacao)
+        Try
 
-        If oDataReaderKardex.Read = True Then
+            oDataReaderKardex = ioKardexDAL._conferirCalculoEstoque(BDados, CdPessoaUsuaria, DtInicialDeAtualizacao)
 
-            ' The start date shown is one calendar month before DtInicialDeAtualizacao. DateAdd
-            ' clamps to the month's end, so 31 March is shown as the last day of February.
-            ' Quantities use "###,###.###", which prints an exact zero as an empty string.
-            strMsgErro = "Erro na conferencia do cálculo do estoque do produto:" & oDataReaderKardex("Nm_Produto") & ",encontrado diferença de:" & Format(oDataReaderKardex("QtEstoqueInicial") + oDataReaderKardex("QtEntradas") - (oDataReaderKardex("Qt_Saidas") - oDataReaderKardex("QtEstoqueFinal")), "###,###,##0.0") & " " & "(Data Inicio conferencia: " & Format(DateAdd("m", -1, DtInicialDeAtualizacao), "dd/MM/yy") & ", " & "estoque inicial: " & Format(oDataReaderKardex("Qt_EstoqueInicial"), "###,###.###") & ", " & "entradas: " & Format(oDataReaderKardex("Qt_Entrada"), "###,###.###") & ", " & "saídas: " & Format(oDataReaderKardex("Qt_Saidas"), "###,###.###") & ", " & "estoque final: " & Format(oDataReaderKardex("Qt_EstoqueFinal"), "###,###.###") & ")"
+            If oDataReaderKardex.Read = True Then
 
-        End If
+                ' The start date shown is one calendar month before DtInicialDeAtualizacao. DateAdd
+                ' clamps to the month's end, so 31 March is shown as the last day of February.
+                ' Quantities use "###,###.###", which prints an exact zero as an empty string.
+                strMsgErro = "Erro na conferencia do cálculo do estoque do produto:" & oDataReaderKardex("Nm_Produto") & ",encontrado diferença de:" & Format(oDataReaderKardex("Qt_EstoqueInicial") + oDataReaderKardex("Qt_Entradas") - (oDataReaderKardex("Qt_Saidas") + oDataReaderKardex("Qt_EstoqueFinal")), "###,###,##0.0") & " " & "(Data Inicio conferencia: " & Format(DateAdd("m", -1, DtInicialDeAtualizacao), "dd/MM/yy") & ", " & "estoque inicial: " & Format(oDataReaderKardex("Qt_EstoqueInicial"), "###,###.###") & ", " & "entradas: " & Format(oDataReaderKardex("Qt_Entradas"), "###,###.###") & ", " & "saídas: " & Format(oDataReaderKardex("Qt_Saidas"), "###,###.###") & ", " & "estoque final: " & Format(oDataReaderKardex("Qt_EstoqueFinal"), "###,###.###") & ")"
+
+            End If
+
+        Finally
+
+            If Not oDataReaderKardex Is Nothing Then
+
+                oDataReaderKardex.Close()
+
+            End If
+
+        End Try
 
         Return strMsgErro
 

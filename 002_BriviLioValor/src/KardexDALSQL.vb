@@ -477,7 +477,7 @@ Friend Class KardexDALSQL
         strSQL.AppendLine("                                  And Kardex.Cd_Kardex = ItemNotaEntrada.Cd_Kardex")
         strSQL.AppendLine("         LEFT JOIN Abastecimento ON Abastecimento.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria")
         strSQL.AppendLine("                                And Abastecimento.Cd_Kardex = Kardex.Cd_Kardex")
-        strSQL.AppendLine("WHERE    Kardex.Cd_PessoaUsuaria = 1")
+        strSQL.AppendLine("WHERE    Kardex.Cd_PessoaUsuaria = @CdPessoaUsuaria")
         strSQL.AppendLine("         And (Kardex.Cd_TipoMovimentoKardex = 10 OR Kardex.Cd_TipoMovimentoKardex = 20)")
         strSQL.AppendLine("         And Convert(Date,Kardex.Dt_Movimento) > @DtInicial")
         strSQL.AppendLine("         And ItemNotaSaida.Cd_Kardex Is Null")
@@ -488,7 +488,8 @@ Friend Class KardexDALSQL
 
         strSQL.AppendLine("")
         strSQL.AppendLine("Delete  Kardex ")
-        strSQL.AppendLine("Where   Cd_Kardex = (Select Cd_Kardex")
+        strSQL.AppendLine("Where   Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        strSQL.AppendLine("        And Cd_Kardex In (Select Cd_Kardex")
         strSQL.AppendLine("                     From   #KardexSemMovidoValido)")
 
         strSQL.AppendLine("")
@@ -540,7 +541,10 @@ Friend Class KardexDALSQL
         strSQL.AppendLine("         END AS Tx_MargemCompra,")
 
         ' Margin on sales. Example: sales 120, cost 100 gives (120 - 100) / 120 * 100 = 16.67.
-        strSQL.AppendLine("         (Round(Sum(Round(Kardex.Qt_Unidade * Kardex.Vl_Unitario,2)),2) - Round(Sum(Round(Kardex.Qt_Unidade * Estoque.Vl_CustoMedioFinal,2)),2)) / Round(Sum(Round(Kardex.Qt_Unidade * Kardex.Vl_Unitario,2)),2) * 100 As Tx_MargemVenda,")
+        strSQL.AppendLine("         CASE Round(Sum(Round(Kardex.Qt_Unidade * Kardex.Vl_Unitario,2)),2)")
+        strSQL.AppendLine("                     WHEN 0 THEN Null")
+        strSQL.AppendLine("                     ELSE (Round(Sum(Round(Kardex.Qt_Unidade * Kardex.Vl_Unitario,2)),2) - Round(Sum(Round(Kardex.Qt_Unidade * Estoque.Vl_CustoMedioFinal,2)),2)) / Round(Sum(Round(Kardex.Qt_Unidade * Kardex.Vl_Unitario,2)),2) * 100")
+        strSQL.AppendLine("         END AS Tx_MargemVenda,")
 
         ' Example: (120 - 100) / 10 units = 2.00 per unit.
         strSQL.AppendLine("       	 Round(Sum(Round(Kardex.Qt_Unidade * Kardex.Vl_Unitario,2)) - Sum(Round(Kardex.Qt_Unidade * Estoque.Vl_CustoMedioFinal,2)),2) / Sum(Kardex.Qt_Unidade) As Vl_MargemContribuicaoUnitaria,")
@@ -578,13 +582,13 @@ Friend Class KardexDALSQL
         strSQL.AppendLine("         Kardex.Cd_Produto")
         strSQL.AppendLine("")
 
-        ' Vl_Soma sums Vl_TotalMargemContribuicao over cache rows with the same group name and
+        ' Vl_Soma sums Vl_TotalMargemContribuicao over cache rows with the same key and group name and
         ' repeats it on each product row. The ORDER BY in the INSERT above does not fix the order
         ' here, which is why this select sorts again.
         strSQL.AppendLine("Select   Nm_GrupoProduto,")
         strSQL.AppendLine("         (Select SUM(Soma.Vl_TotalMargemContribuicao)")
         strSQL.AppendLine("       	  FROM   CacheMargemContribuicao As Soma")
-        strSQL.AppendLine("       	  WHERE  Soma.Nm_GrupoProduto = CacheMargemContribuicao.Nm_GrupoProduto) As Vl_Soma,")
+        strSQL.AppendLine("       	  WHERE  Soma.Id_SerieHD = CacheMargemContribuicao.Id_SerieHD And Soma.Nm_GrupoProduto = CacheMargemContribuicao.Nm_GrupoProduto) As Vl_Soma,")
         strSQL.AppendLine("         Cd_Produto,")
         strSQL.AppendLine("       	 Nm_Produto,")
         strSQL.AppendLine("       	 Qt_Unidade,")
@@ -629,7 +633,7 @@ Friend Class KardexDALSQL
 
         ' Dropped first so the SELECT INTO below does not fail on a table left over from an
         ' earlier run.
-        strSQL.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#ConferenciaEstoque%')")
+        strSQL.AppendLine("IF object_id('tempdb..#ConferenciaEstoque') IS NOT NULL")
         strSQL.AppendLine("DROP TABLE #ConferenciaEstoque")
 
         ' Initial stock is the latest Qt_EstoqueFinal dated before @DtInicialDeAtualizacao. With

@@ -976,6 +976,8 @@ Public Class KardexDALSqlServer : Implements IKardexDAL
                 ' see the procedure's own message rather than an ExecuteSqlException.
                 Throw New Exception(cmd.Parameters("@Ds_Erro").Value.ToString)
             End If
+
+            Return cmd.Parameters("@No_Retorno").Value
         Catch ex1 As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex1), ex1)
         Catch ex As Exception

@@ -10,7 +10,8 @@ Friend Class LacreBombaDALSQL
 #Region "Cd_LacreBombaidentificador"
 
   ''' <summary>
-  ''' Returns two statements in one batch. The SELECT reads the counter before the UPDATE advances
+  ''' Returns two statements in one transaction, the SELECT holding an update lock on the counter
+  ''' row. The SELECT reads the counter before the UPDATE advances
   ''' it, so the caller gets the value from before the increment. If No_Sequencial is 41, the
   ''' result set holds 41 and the stored counter becomes 42. If SequenciadorGeral has no
   ''' 'Cd_LacreBomba' row, the SELECT returns nothing and the UPDATE changes nothing.
@@ -19,12 +20,14 @@ Friend Class LacreBombaDALSQL
 
     Dim SQL As New Text.StringBuilder
 
+    SQL.AppendLine("BEGIN TRANSACTION")
     SQL.AppendLine("Select No_Sequencial")
-    SQL.AppendLine("FROM   SequenciadorGeral")
+    SQL.AppendLine("FROM   SequenciadorGeral WITH (UPDLOCK, HOLDLOCK)")
     SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_LacreBomba'")
     SQL.AppendLine("UPDATE SequenciadorGeral ")
     SQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
     SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_LacreBomba'")
+    SQL.AppendLine("COMMIT TRANSACTION")
 
     Return SQL.ToString
 
@@ -345,9 +348,9 @@ SQL.AppendLine("LacreBomba.Cd_PessoaUsuaria=@CdPessoaUsuaria")
     Dim SQL As New Text.StringBuilder
 
     SQL.AppendLine("Update LacreBomba")
-    SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_LacreBomba")
+    SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_LacreBomba")
     SQL.AppendLine("      ,Dt_AplicacaoLacreBomba")
-    SQL.AppendLine("      ,Ic_Sincronizado")
+    SQL.AppendLine("      ,Ic_Sincronizado)")
     SQL.AppendLine("WHERE  Cd_Bomba = @Cd_Bomba")
     SQL.AppendLine("       And Cd_LacreBomba = @Cd_LacreBomba")
     SQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
@@ -390,9 +393,10 @@ SQL.AppendLine("LacreBomba.Cd_PessoaUsuaria=@CdPessoaUsuaria")
 
     Dim SQL As New Text.StringBuilder
 
-    SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_LacreBomba")
+    SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_LacreBomba")
     SQL.AppendLine("      ,Dt_AplicacaoLacreBomba")
-    SQL.AppendLine("      ,Ic_Sincronizado")
+    SQL.AppendLine("      ,Ic_Sincronizado)")
+    SQL.AppendLine("FROM   LacreBomba")
     SQL.AppendLine("WHERE  Cd_Bomba = @Cd_Bomba")
     SQL.AppendLine("       And Cd_LacreBomba = @Cd_LacreBomba")
     SQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")

@@ -320,12 +320,12 @@ Friend Class LanBancoHorasDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim str As New StringBuilder
         str.AppendLine("Update LanBancoHoras")
-        str.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Fl_Digitado")
+        str.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Fl_Digitado")
         str.AppendLine("      ,Ic_Sincronizado")
         str.AppendLine("      ,Nm_Historico")
         str.AppendLine("      ,Qt_Minutos")
         str.AppendLine("      ,Qt_Saldo")
-        str.AppendLine("      ,Tp_Lancamento")
+        str.AppendLine("      ,Tp_Lancamento)")
         str.AppendLine("WHERE  Cd_Funcionario = @Cd_Funcionario")
         str.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         str.AppendLine("       And Dt_Lancamento = @Dt_Lancamento")
@@ -364,12 +364,13 @@ Friend Class LanBancoHorasDALSQL
 
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim str As New StringBuilder
-        str.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Fl_Digitado")
+        str.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Fl_Digitado")
         str.AppendLine("      ,Ic_Sincronizado")
         str.AppendLine("      ,Nm_Historico")
         str.AppendLine("      ,Qt_Minutos")
         str.AppendLine("      ,Qt_Saldo")
-        str.AppendLine("      ,Tp_Lancamento")
+        str.AppendLine("      ,Tp_Lancamento)")
+        str.AppendLine("FROM   LanBancoHoras")
         str.AppendLine("WHERE  Cd_Funcionario = @Cd_Funcionario")
         str.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         str.AppendLine("       And Dt_Lancamento = @Dt_Lancamento")

@@ -9,16 +9,18 @@ Friend Class LanCCPessoaDALSQL
       ' Joins the sequence digits and the database number as text, then converts the result to
       ' integer. For example, sequence 15 and No_BD 3 give "153", which becomes 153. A combined
       ' value beyond the integer range makes the conversion fail.
+      strBld.AppendLine("BEGIN TRAN")
       strBld.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) +  Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
       ' The two tables are listed with no join condition, so each Parametro row yields one result
       ' row.
-      strBld.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+      strBld.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
       strBld.AppendLine("WHERE  Nm_Atributo = 'No_LancamentoCcPessoa'")
       ' The SELECT runs first, so it returns the number before the increment. The UPDATE then
       ' moves the sequence forward for the next caller.
       strBld.AppendLine("UPDATE SequenciadorGeral ")
       strBld.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
       strBld.AppendLine("WHERE  Nm_Atributo = 'No_LancamentoCcPessoa'")
+      strBld.AppendLine("COMMIT TRAN")
       Return strBld.ToString()
    End Function
 

@@ -1310,6 +1310,8 @@ Public Sub AtualizaSaldoCaixaGeral(ByVal CdPessoaUsuaria As Integer)
 
     Catch ex As Exception
         Throw ex
+    Finally
+        BDados.FecharConexao()
     End Try
 
 End Sub

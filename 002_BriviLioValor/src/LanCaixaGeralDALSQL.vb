@@ -9,12 +9,14 @@ Friend Class LanCaixaGeralDALSQL
         ' The identifier joins the digits of the sequence and of Parametro.No_BD before converting
         ' to integer. For example, sequence 57 and No_BD 3 give 573. The query expects Parametro
         ' to hold a single row; each extra row would return one more result.
+        comando.AppendLine("BEGIN TRANSACTION")
         comando.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        comando.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        comando.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         comando.AppendLine("WHERE  Nm_Atributo = 'No_LancamentoCaixaGeral'")
         comando.AppendLine("UPDATE SequenciadorGeral ")
         comando.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         comando.AppendLine("WHERE  Nm_Atributo = 'No_LancamentoCaixaGeral'")
+        comando.AppendLine("COMMIT TRANSACTION")
         Return comando.ToString
     End Function
 
@@ -374,7 +376,7 @@ Friend Class LanCaixaGeralDALSQL
     Friend Shared Function _selectUpDateCheckSumDeTabelaPAFSQL() As String
         Dim comando = New Text.StringBuilder
         comando.AppendLine("UPDATE CheckSumTabela")
-        comando.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM LanCaixaGeral")
+        comando.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM LanCaixaGeral)")
         comando.AppendLine("WHERE  Nm_Tabela = 'LanCaixaGeral'")
         Return comando.ToString
     End Function

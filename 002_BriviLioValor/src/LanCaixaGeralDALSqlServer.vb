@@ -675,7 +675,7 @@ Public Class LanCaixaGeralDALSqlServer
         If Not DtInicial = Nothing Then
             With cmd
                 .Parameters.Add("@DtFinal", SqlDbType.DateTime)
-                .Parameters("@DtFinal").Value = DtFinal
+                .Parameters("@DtFinal").Value = If(DtFinal = Nothing, Convert.DBNull, CObj(DtFinal))
             End With
         End If
 

@@ -19,12 +19,14 @@ Friend Class LanCcBancariaDALSQL
 
         Dim _SQL As New StringBuilder
 
+        _SQL.AppendLine("BEGIN TRAN")
         _SQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        _SQL.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        _SQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         _SQL.AppendLine("WHERE  Nm_Atributo = 'No_LanCcBancaria'")
         _SQL.AppendLine("UPDATE SequenciadorGeral ")
         _SQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         _SQL.AppendLine("WHERE  Nm_Atributo = 'No_LanCcBancaria'")
+        _SQL.AppendLine("COMMIT TRAN")
 
         Return _SQL.ToString
 
@@ -575,7 +577,7 @@ Friend Class LanCcBancariaDALSQL
 
         ' Drops any #RegistroAExcluir left in the session by an earlier run; otherwise SELECT INTO
         ' would fail because the table already exists.
-        _SQL.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#RegistroAExcluir%') DROP TABLE #RegistroAExcluir")
+        _SQL.AppendLine("If Object_Id('tempdb..#RegistroAExcluir') Is Not Null DROP TABLE #RegistroAExcluir")
         _SQL.AppendLine("")
 
         _SQL.AppendLine("--Obtem as PK para exclusão")
@@ -625,7 +627,7 @@ Friend Class LanCcBancariaDALSQL
         _SQL.AppendLine("                 And Pagamento.Cd_Pagamento = #RegistroAExcluir.Cd_Pagamento")
         _SQL.AppendLine("")
 
-        _SQL.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#RegistroAExcluir%') DROP TABLE #RegistroAExcluir")
+        _SQL.AppendLine("If Object_Id('tempdb..#RegistroAExcluir') Is Not Null DROP TABLE #RegistroAExcluir")
         _SQL.AppendLine("")
 
         Return _SQL.ToString

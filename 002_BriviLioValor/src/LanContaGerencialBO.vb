@@ -843,7 +843,7 @@ End Sub
 	Friend Sub _incluirLancamentoContaGerencialContaAReceber(ByVal CdPessoaUsuaria As Integer, ByVal CdContaAReceber As Integer)
 		Dim dal As ILanContaGerencialDAL = FabricaDeDados.FabricarLanContaGerencialDAL()
 		Dim drConsulta As DbDataReader = Nothing
-		dal._excluirLancamentoContaGerencialContaAReceber(BDados, CdPessoaUsuaria, CdContaAReceber)
+		dal._incluirLancamentoContaGerencialContaAReceber(BDados, CdPessoaUsuaria, CdContaAReceber)
 	End Sub
 #End Region
 

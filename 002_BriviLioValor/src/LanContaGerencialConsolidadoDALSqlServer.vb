@@ -616,6 +616,11 @@ Public Class LanContaGerencialConsolidadoDALSqlServer
 		Dim select_Comando As New SqlCommand(select_SQL, DirectCast(BDados.Conexao, SqlConnection))
 		' Defaults to False, so only a result of 0 sets it to True.
 		Dim Sincronizado As Boolean
+		select_Comando.Parameters.Add("@Cd_CentroDeResultado", SqlDbType.Int, 10, "Cd_CentroDeResultado")
+		select_Comando.Parameters.Add("@Cd_ContaGerencial", SqlDbType.Int, 10, "Cd_ContaGerencial")
+		select_Comando.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
+		select_Comando.Parameters.Add("@No_Ano", SqlDbType.Int, 10, "No_Ano")
+		select_Comando.Parameters.Add("@No_Mes", SqlDbType.Int, 10, "No_Mes")
 		With LanContaGerencialConsolidadoBO
 			If .CdCentroDeResultado <> 0 Then select_Comando.Parameters("@Cd_CentroDeResultado").Value = .CdCentroDeResultado
 			If .CdContaGerencial <> 0 Then select_Comando.Parameters("@Cd_ContaGerencial").Value = .CdContaGerencial

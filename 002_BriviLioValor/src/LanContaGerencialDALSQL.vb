@@ -545,9 +545,9 @@ Friend Class LanContaGerencialDALSQL
 
         Dim sql As New Text.StringBuilder
 
-        ' Local temp table names are stored in tempdb with a padded suffix, which is why the
-        ' lookup uses LIKE with % instead of an exact name.
-        sql.AppendLine("If EXISTS( SELECT * from Tempdb ..SysObjects Where Name Like '#TempLanContaGerencial%')")
+        ' OBJECT_ID resolves only this session's local temp table, so a table of the same
+        ' name held by another session is not seen.
+        sql.AppendLine("If OBJECT_ID('tempdb..#TempLanContaGerencial') IS NOT NULL")
         sql.AppendLine("DROP TABLE #TempLanContaGerencial")
         sql.AppendLine("")
         ' Holds only the columns the rebuild fills. Nm_Historico is varchar(80), which is why
@@ -600,7 +600,7 @@ Friend Class LanContaGerencialDALSQL
         sql.AppendLine("HAVING      Sum(Vl_JurosRec) <> 0")
         sql.AppendLine("")
         sql.AppendLine("-- Acrescimo na fatura")
-        sql.AppendLine("INSERT INTO LanContaGerencial")
+        sql.AppendLine("INSERT INTO #TempLanContaGerencial")
         sql.AppendLine("           (Cd_PessoaUsuaria")
         sql.AppendLine("           ,No_Lancamento")
         sql.AppendLine("           ,Cd_ContaGerencial")
@@ -629,7 +629,7 @@ Friend Class LanContaGerencialDALSQL
         sql.AppendLine("HAVING      Sum(ContaAReceber.Vl_AcrPag) > 0")
         sql.AppendLine("")
         sql.AppendLine("-- Desconto na fatura")
-        sql.AppendLine("INSERT INTO LanContaGerencial")
+        sql.AppendLine("INSERT INTO #TempLanContaGerencial")
         sql.AppendLine("           (Cd_PessoaUsuaria")
         sql.AppendLine("           ,No_Lancamento")
         sql.AppendLine("           ,Cd_ContaGerencial")
@@ -679,7 +679,7 @@ Friend Class LanContaGerencialDALSQL
         ' If the receivable has no Pessoa, Nm_Pessoa is NULL. Under the default concatenation
         ' setting the whole text then becomes NULL, which Nm_Historico accepts.
         sql.AppendLine("           ,Substring('INADIPLENCIA ' + RTrim(TipoContaAReceber.Nm_ContaReceber) + ' CONTA:' + Convert(Varchar,ContaAReceber.Cd_ContaAReceber) + ' - ' + RTrim(Pessoa.Nm_Pessoa),1,80) As Nm_Historico")
-        sql.AppendLine("           ,ContaAReceber.Vl_Debito - Sum(Recebimento.Vl_Amortizacao) As Vl_Lancamento")
+        sql.AppendLine("           ,ContaAReceber.Vl_Debito - IsNull(Sum(Recebimento.Vl_Amortizacao),0) As Vl_Lancamento")
         sql.AppendLine("           ,1 As Fl_IncluidoPorFecDiario")
         sql.AppendLine("           ,4 As No_OrdemLancFecDiario")
         sql.AppendLine("           ,1 As Cd_CentroDeResultado")
@@ -700,7 +700,7 @@ Friend Class LanContaGerencialDALSQL
         sql.AppendLine("            Pessoa.Nm_Pessoa,")
         sql.AppendLine("            ContaAReceber.Vl_Debito,")
         sql.AppendLine("            ContaAReceber.Dt_IncInsoluvel")
-        sql.AppendLine("HAVING      ContaAReceber.Vl_Debito - Sum(Recebimento.Vl_Amortizacao) <> 0")
+        sql.AppendLine("HAVING      ContaAReceber.Vl_Debito - IsNull(Sum(Recebimento.Vl_Amortizacao),0) <> 0")
         sql.AppendLine("")
         ' Counts only receipts dated after Dt_IncInsoluvel that also fall inside the range,
         ' summed per receivable into the same insolvency account. With no HAVING, a zero sum
@@ -719,7 +719,7 @@ Friend Class LanContaGerencialDALSQL
         sql.AppendLine("SELECT      EmpresaUsuaria.Cd_PessoaUsuaria")
         sql.AppendLine("           ,0 As No_Lancamento")
         sql.AppendLine("           ,EmpresaUsuaria.Cd_ContaGerencialInadiplencia As Cd_ContaGerencial")
-        sql.AppendLine("           ,'31/07/2016' As Dt_Lancamento")
+        sql.AppendLine("           ,Convert(Date,Max(Recebimento.Dt_Lancamento)) As Dt_Lancamento")
         sql.AppendLine("           ,Substring('INADIPLENCIA RECUPERADA ' + RTrim(TipoContaAReceber.Nm_ContaReceber) + ' CONTA:' + Convert(Varchar,ContaAReceber.Cd_ContaAReceber) + ' - ' + RTrim(Pessoa.Nm_Pessoa),1,80) As Nm_Historico")
         sql.AppendLine("           ,Sum(Recebimento.Vl_Amortizacao) As Vl_Lancamento")
         sql.AppendLine("           ,1 As Fl_IncluidoPorFecDiario")
@@ -945,7 +945,7 @@ Friend Class LanContaGerencialDALSQL
         ' per employee. The table is dropped first in case an earlier run in this session left
         ' it behind.
         sql.AppendLine("--Diferença de caixa")
-        sql.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#DiferencaCaixa%')")
+        sql.AppendLine("If OBJECT_ID('tempdb..#DiferencaCaixa') IS NOT NULL")
         sql.AppendLine("DROP TABLE #DiferencaCaixa")
         sql.AppendLine("")
         sql.AppendLine("SELECT      Caixa.Cd_PessoaUsuaria,")
@@ -1100,9 +1100,9 @@ Friend Class LanContaGerencialDALSQL
         sql.AppendLine("SET      No_Sequencial = IsNull((SELECT   TOP 1")
         sql.AppendLine("                                          Round(No_Lancamento / 10,0)")
         sql.AppendLine("                                 FROM     LanContaGerencial, Parametro")
-        ' Only rows of Cd_PessoaUsuaria 1 are searched here, whatever @CdPessoaUsuaria is.
-        sql.AppendLine("                                 WHERE    Cd_PessoaUsuaria = 1")
-        sql.AppendLine("                                          And (No_Lancamento % 10) = Parametro.No_BD")
+        ' Rows of every user are searched, because the 'No_Lancamento' counter is shared by all
+        ' users, so the numbers handed out stay above every stored number.
+        sql.AppendLine("                                 WHERE    (No_Lancamento % 10) = Parametro.No_BD")
         sql.AppendLine("                                 ORDER BY No_Lancamento desc),0) + 1")
         sql.AppendLine("WHERE    Nm_Atributo = 'No_Lancamento'")
         sql.AppendLine("")

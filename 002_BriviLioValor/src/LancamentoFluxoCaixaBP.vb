@@ -728,7 +728,8 @@ Public Class LancamentoFluxoCaixaBP
             BDados.AbrirConexao()
             ' Permission is checked inside the called routine, after this method has opened the
             ' connection.
-            _gerarLancamentoFluxoCaixa(CdPessoaUsuaria, DsLanCcBancaria)
+            Dim bp As New LancamentoFluxoCaixaBP(BDados, _usuarioVO)
+            bp._gerarLancamentoFluxoCaixa(CdPessoaUsuaria, DsLanCcBancaria)
         Catch ex As Exception
             Throw ex
         Finally

@@ -293,8 +293,10 @@ Public Class LancamentoPontoProgramaFidelidadeBO
             Return Me._CdClienteFidelidade
         End Get
         Set(ByVal value As Int32)
-            If (Me._CdClienteFidelidade <> value) Then Me._CdClienteFidelidade = value
-            Me._icFoiAtualizado = True
+            If (Me._CdClienteFidelidade <> value) Then
+                Me._CdClienteFidelidade = value
+                Me._icFoiAtualizado = True
+            End If
         End Set
     End Property
 

@@ -510,13 +510,14 @@ Class LancamentoPontoProgramaFidelidadeDALSQL
         Retornar.AppendLine("       LancamentoPontoProgramaFidelidade.Qt_Ponto,")
         Retornar.AppendLine("       LancamentoPontoProgramaFidelidade.Qt_Saldo,")
         Retornar.AppendLine("       LancamentoPontoProgramaFidelidade.Vl_Compra,")
-        ' These two columns come from the Pessoa row matched through Cd_Funcionario, despite their
-        ' aliases.
-        Retornar.AppendLine("       Pessoa.Cd_Pessoa As Cd_ClienteFidelidade,")
-        Retornar.AppendLine("       Pessoa.Nm_Pessoa As Nm_ClienteFidelidade")
+        ' These two columns come from the account's loyalty client, matched through
+        ' ContaFidelidade.Cd_ClienteFidelidade.
+        Retornar.AppendLine("       ContaFidelidade.Cd_ClienteFidelidade,")
+        Retornar.AppendLine("       PessoaClienteFidelidade.Nm_Pessoa As Nm_ClienteFidelidade")
         Retornar.AppendLine("From   LancamentoPontoProgramaFidelidade")
         Retornar.AppendLine("       INNER Join ContaFidelidade ON ContaFidelidade.Cd_ContaFidelidade = LancamentoPontoProgramaFidelidade.Cd_ContaFidelidade")
         Retornar.AppendLine("       INNER Join Pessoa ON Pessoa.Cd_Pessoa = LancamentoPontoProgramaFidelidade.Cd_Funcionario")
+        Retornar.AppendLine("       LEFT JOIN Pessoa As PessoaClienteFidelidade On PessoaClienteFidelidade.Cd_Pessoa = ContaFidelidade.Cd_ClienteFidelidade")
         Retornar.AppendLine("WHERE  LancamentoPontoProgramaFidelidade.Cd_PessoaUsuaria = @CdPessoaUsuaria")
         Retornar.AppendLine("       And LancamentoPontoProgramaFidelidade.Cd_TipoNF  =  @CdTipoNF")
         Retornar.AppendLine("       And LancamentoPontoProgramaFidelidade.No_Nota  = @NoNota")

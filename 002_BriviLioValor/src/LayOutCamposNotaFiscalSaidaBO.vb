@@ -336,7 +336,7 @@ Public Class LayOutCamposNotaFiscalSaidaBO
         End If
 
         If algumErro Then
-            Throw New ErroValidacaoException(String.Format("Erro na validação da LayOutCamposNotaFiscalSaida {0}", Me.NmCampo.ToString), Nothing, _list)
+            Throw New ErroValidacaoException(String.Format("Erro na validação da LayOutCamposNotaFiscalSaida {0}", Me.NmCampo), Nothing, _list)
         End If
 
     End Sub

@@ -226,10 +226,10 @@ Friend Class LayOutCamposNotaFiscalSaidaDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim sql As New StringBuilder
         sql.AppendLine("Update LayOutCamposNotaFiscalSaida")
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         sql.AppendLine("      ,Qt_Caracter")
         sql.AppendLine("      ,Qt_DistanciaEsquerdaEmMilimetro")
-        sql.AppendLine("      ,Qt_DistanciaTopoEmMilimetro")
+        sql.AppendLine("      ,Qt_DistanciaTopoEmMilimetro)")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And Nm_Campo = @Nm_Campo")
 
@@ -266,10 +266,11 @@ Friend Class LayOutCamposNotaFiscalSaidaDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim sql As New StringBuilder
 
-        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         sql.AppendLine("      ,Qt_Caracter")
         sql.AppendLine("      ,Qt_DistanciaEsquerdaEmMilimetro")
-        sql.AppendLine("      ,Qt_DistanciaTopoEmMilimetro")
+        sql.AppendLine("      ,Qt_DistanciaTopoEmMilimetro)")
+        sql.AppendLine("FROM   LayOutCamposNotaFiscalSaida")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And Nm_Campo = @Nm_Campo")
 

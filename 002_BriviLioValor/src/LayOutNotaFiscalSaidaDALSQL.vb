@@ -203,13 +203,13 @@ Friend Class LayOutNotaFiscalSaidaDALSQL
         Dim cSQL As New StringBuilder
 
         cSQL.AppendLine("Update LayOutNotaFiscalSaida")
-        cSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        cSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         cSQL.AppendLine("      ,No_LocalNFCanhoto")
         cSQL.AppendLine("      ,Qt_ComprimentoPapel")
         cSQL.AppendLine("      ,Qt_DistanciaDoTopoLinhaObservacao")
         cSQL.AppendLine("      ,Qt_DistanciaDoTopoPrimeiroItem")
         cSQL.AppendLine("      ,Qt_DistanciaDoTopoUltimoItem")
-        cSQL.AppendLine("      ,Qt_LarguraPapel")
+        cSQL.AppendLine("      ,Qt_LarguraPapel)")
         cSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 
         Return cSQL.ToString
@@ -220,7 +220,7 @@ Friend Class LayOutNotaFiscalSaidaDALSQL
         Dim cSQL As New StringBuilder
 
         cSQL.AppendLine("UPDATE CheckSumTabela")
-        cSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM LayOutNotaFiscalSaida")
+        cSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM LayOutNotaFiscalSaida)")
         cSQL.AppendLine("WHERE  Nm_Tabela = 'LayOutNotaFiscalSaida'")
 
         Return cSQL.ToString
@@ -233,7 +233,7 @@ Friend Class LayOutNotaFiscalSaidaDALSQL
         cSQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         cSQL.AppendLine("                             FROM   CheckSumTabela")
         cSQL.AppendLine("                            WHERE  Nm_Tabela = 'LayOutNotaFiscalSaida') As Qt_DiferencaCheckSum")
-        cSQL.AppendLine("FROMLayOutNotaFiscalSaida")
+        cSQL.AppendLine("FROM   LayOutNotaFiscalSaida")
 
         Return cSQL.ToString
     End Function
@@ -242,13 +242,14 @@ Friend Class LayOutNotaFiscalSaidaDALSQL
 
         Dim cSQL As New StringBuilder
 
-        cSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        cSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         cSQL.AppendLine("      ,No_LocalNFCanhoto")
         cSQL.AppendLine("      ,Qt_ComprimentoPapel")
         cSQL.AppendLine("      ,Qt_DistanciaDoTopoLinhaObservacao")
         cSQL.AppendLine("      ,Qt_DistanciaDoTopoPrimeiroItem")
         cSQL.AppendLine("      ,Qt_DistanciaDoTopoUltimoItem")
-        cSQL.AppendLine("      ,Qt_LarguraPapel")
+        cSQL.AppendLine("      ,Qt_LarguraPapel)")
+        cSQL.AppendLine("FROM   LayOutNotaFiscalSaida")
         cSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 
         Return cSQL.ToString

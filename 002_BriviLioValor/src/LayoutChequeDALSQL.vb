@@ -411,7 +411,7 @@ Friend Class LayoutChequeDALSQL
         ' @Cd_Banco. BINARY_CHECKSUM depends on the order of its arguments, so this argument list
         ' must match the one in _selectUpDateCheckSumDeRegistroPAFSQL item for item. If a column
         ' is added to one list and not the other, every record will show a difference.
-        instrucaoSelect.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        instrucaoSelect.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         instrucaoSelect.AppendLine("      ,Qt_CaracteresExtenso1")
         instrucaoSelect.AppendLine("      ,Qt_CaracteresExtenso2")
         instrucaoSelect.AppendLine("      ,Qt_CaracteresFavorecido")
@@ -432,8 +432,9 @@ Friend Class LayoutChequeDALSQL
         instrucaoSelect.AppendLine("      ,Qt_DistanciaTopoFavorecido")
         instrucaoSelect.AppendLine("      ,Qt_DistanciaTopoIdentificacaoChequeEmitido")
         instrucaoSelect.AppendLine("      ,Qt_DistanciaTopoObservacao")
-        instrucaoSelect.AppendLine("      ,Qt_DistanciaTopoValor")
+        instrucaoSelect.AppendLine("      ,Qt_DistanciaTopoValor)")
 
+        instrucaoSelect.AppendLine("FROM   LayoutCheque")
         instrucaoSelect.AppendLine("WHERE  Cd_Banco = @Cd_Banco")
 
         Return instrucaoSelect.ToString()

@@ -334,7 +334,7 @@ Public Class LembreteBO
                     If Not drConsultar("No_CheckSum") Is DBNull.Value Then 
                         NoCheckSum = CType(drConsultar("No_CheckSum"), Integer)
                     Else
-                        NoCheckSum = CType(String.Empty, Integer)
+                        NoCheckSum = Nothing
 	                End If 
 	        End If 
             ' This runs after all assignments because each setter above may have raised the flag.

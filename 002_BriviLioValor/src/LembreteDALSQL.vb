@@ -267,14 +267,14 @@ Friend Class LembreteDALSQL
         Dim cSQL As New StringBuilder
 
         cSQL.AppendLine("Update Lembrete")
-        cSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_PessoaUsuaria")
+        cSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_PessoaUsuaria")
         cSQL.AppendLine("      ,Cd_Usuario")
         cSQL.AppendLine("      ,Dt_Lembrete")
         cSQL.AppendLine("      ,Ic_Sincronizado")
         cSQL.AppendLine("      ,Nm_Assunto")
         cSQL.AppendLine("      ,No_Documento")
         cSQL.AppendLine("      ,No_TipoDocumento")
-        cSQL.AppendLine("      ,Te_Lembrete")
+        cSQL.AppendLine("      ,Te_Lembrete)")
         cSQL.AppendLine("WHERE  Cd_Lembrete = @Cd_Lembrete")
         cSQL.AppendLine("       And Cd_Pessoa = @Cd_Pessoa")
 
@@ -286,7 +286,7 @@ Friend Class LembreteDALSQL
         Dim cSQL As New StringBuilder
 
         cSQL.AppendLine("UPDATE CheckSumTabela")
-        cSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM Lembrete")
+        cSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM Lembrete)")
         cSQL.AppendLine("WHERE  Nm_Tabela = 'Lembrete'")
 
         Return cSQL.ToString
@@ -299,7 +299,7 @@ Friend Class LembreteDALSQL
         cSQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         cSQL.AppendLine("                             FROM   CheckSumTabela")
         cSQL.AppendLine("                            WHERE  Nm_Tabela = 'Lembrete') As Qt_DiferencaCheckSum")
-        cSQL.AppendLine("FROMLembrete")
+        cSQL.AppendLine("FROM   Lembrete")
 
         Return cSQL.ToString
     End Function
@@ -308,14 +308,15 @@ Friend Class LembreteDALSQL
 
         Dim cSQL As New StringBuilder
 
-        cSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_PessoaUsuaria")
+        cSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_PessoaUsuaria")
         cSQL.AppendLine("      ,Cd_Usuario")
         cSQL.AppendLine("      ,Dt_Lembrete")
         cSQL.AppendLine("      ,Ic_Sincronizado")
         cSQL.AppendLine("      ,Nm_Assunto")
         cSQL.AppendLine("      ,No_Documento")
         cSQL.AppendLine("      ,No_TipoDocumento")
-        cSQL.AppendLine("      ,Te_Lembrete")
+        cSQL.AppendLine("      ,Te_Lembrete)")
+        cSQL.AppendLine("FROM   Lembrete")
         cSQL.AppendLine("WHERE  Cd_Lembrete = @Cd_Lembrete")
         cSQL.AppendLine("       And Cd_Pessoa = @Cd_Pessoa")
 

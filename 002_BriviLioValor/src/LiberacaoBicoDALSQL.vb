@@ -14,15 +14,19 @@ Class LiberacaoBicoDALSQL
         ' The order matters: the SELECT reads the counter before the UPDATE raises it, so the
         ' caller receives the number now taken. With No_Sequencial at 41, the batch returns 41 and
         ' leaves 42 behind. Swapping the two statements would return the next number instead.
+        ' The read and the increment share one transaction, and the SELECT takes an update lock
+        ' held until COMMIT, so a concurrent batch waits instead of reading the same value.
         Dim SQLSelectIdentificador As New StringBuilder
+        SQLSelectIdentificador.AppendLine("BEGIN TRANSACTION")
         SQLSelectIdentificador.AppendLine("Select  SequenciadorGeral.No_Sequencial")
-        SQLSelectIdentificador.AppendLine("FROM    SequenciadorGeral")
+        SQLSelectIdentificador.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK)")
         ' If no counter row has this Nm_Atributo, the SELECT returns no rows and the UPDATE
         ' changes nothing.
         SQLSelectIdentificador.AppendLine("WHERE   Nm_Atributo = 'Cd_LiberacaoBico'")
         SQLSelectIdentificador.AppendLine("UPDATE SequenciadorGeral ")
         SQLSelectIdentificador.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         SQLSelectIdentificador.AppendLine("WHERE  Nm_Atributo = 'Cd_LiberacaoBico'")
+        SQLSelectIdentificador.AppendLine("COMMIT TRANSACTION")
         Return SQLSelectIdentificador.ToString()
     End Function
 

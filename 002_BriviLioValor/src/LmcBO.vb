@@ -4710,7 +4710,7 @@ Private _idConexaoCarregada As Integer
 
     End Property
     ''' <summary>
-    ''' Read by _obterCapacidadeTanque while summing capacity for a closing tank name.
+    ''' The capacity entered on the record itself. The closing-tank check reads each TanqueBO's own.
     ''' </summary>
     Public Property QtCapacidade As Decimal
 
@@ -8302,8 +8302,18 @@ Private _idConexaoCarregada As Integer
         If Me.QtVenda8 < 0 Then str &= "quantidade vendida não pode ser negativa (bico 8), "
         If Me.QtVenda9 < 0 Then str &= "quantidade vendida não pode ser negativa (bico 9), "
         If Me.QtVenda10 < 0 Then str &= "quantidade vendida não pode ser negativa (bico 10), "
+        If Me.QtVenda11 < 0 Then str &= "quantidade vendida não pode ser negativa (bico 11), "
+        If Me.QtVenda12 < 0 Then str &= "quantidade vendida não pode ser negativa (bico 12), "
+        If Me.QtVenda13 < 0 Then str &= "quantidade vendida não pode ser negativa (bico 13), "
+        If Me.QtVenda14 < 0 Then str &= "quantidade vendida não pode ser negativa (bico 14), "
+        If Me.QtVenda15 < 0 Then str &= "quantidade vendida não pode ser negativa (bico 15), "
+        If Me.QtVenda16 < 0 Then str &= "quantidade vendida não pode ser negativa (bico 16), "
+        If Me.QtVenda17 < 0 Then str &= "quantidade vendida não pode ser negativa (bico 17), "
+        If Me.QtVenda18 < 0 Then str &= "quantidade vendida não pode ser negativa (bico 18), "
+        If Me.QtVenda19 < 0 Then str &= "quantidade vendida não pode ser negativa (bico 19), "
+        If Me.QtVenda20 < 0 Then str &= "quantidade vendida não pode ser negativa (bico 20), "
         If Me.QtVendaDia < 0 Then str &= "venda do dia não pode ser negativa, "
-        If Me.QtEstoqueFechamento < 0 Then str &= "estoque de fechamento não pode ser negativo, "
+        If Me.QtTotEstFechamento < 0 Then str &= "estoque de fechamento não pode ser negativo, "
 
         If Me.QtEstFecTanq1 < 0 Then str &= "estoque fechamento do tanque não pode ser negativo, "
         If Me.QtEstFecTanq2 < 0 Then str &= "estoque fechamento do tanque não pode ser negativo, "
@@ -8429,14 +8439,14 @@ Private _idConexaoCarregada As Integer
         For Ndx As Integer = 0 To Tanques.Count - 1
             With Tanque
                 If Tanques(Ndx) = String.Empty Then
-                    Capacidade += Me.QtCapacidade
+                    Capacidade += .QtCapacidade
                 Else
                     .CdPessoaUsuaria = CdPessoaUsuaria
                     .NoTanque = CByte(Tanques(Ndx))
                     ' Each segment queries again through the same TanqueBO instance, overwriting
                     ' what the previous segment loaded.
                     ._consultar()
-                    Capacidade += Me.QtCapacidade
+                    Capacidade += .QtCapacidade
                 End If
             End With
         Next

@@ -1663,7 +1663,7 @@ Friend Class LmcDALSQL
         Dim Sql As New Text.StringBuilder
         ' Must mirror the list in _selectUpDateCheckSumDeRegistroPAFSQL exactly, with the same
         ' literal and the same column order. Otherwise equal data gives a nonzero result.
-        Sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_Observacao1")
+        Sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_Observacao1")
         Sql.AppendLine("      ,Ds_Observacao2")
         Sql.AppendLine("      ,Ds_Observacao3")
         Sql.AppendLine("      ,Ds_Observacao4")
@@ -1848,7 +1848,8 @@ Friend Class LmcDALSQL
         Sql.AppendLine("      ,Qt_VolumeRec5")
         Sql.AppendLine("      ,Qt_VolumeRec6")
         Sql.AppendLine("      ,Vl_VendasAcuMes")
-        Sql.AppendLine("      ,Vl_VendasDia")
+        Sql.AppendLine("      ,Vl_VendasDia) As Qt_DiferencaCheckSum")
+        Sql.AppendLine("FROM   Lmc")
         Sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         Sql.AppendLine("       And Cd_Produto = @Cd_Produto")
         Sql.AppendLine("       And Dt_Lmc = @Dt_Lmc")

@@ -265,19 +265,19 @@ Partial Public Class LmcDALSqlServer
 
         With LmcBO
             If .CdPessoaUsuaria Then
-                cmd.Parameters.Item("@Cd_PessoaUsuaria").Value = .CdPessoaUsuaria
+                cmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int).Value = .CdPessoaUsuaria
             Else
-                cmd.Parameters.Item("@Cd_PessoaUsuaria").Value = Convert.DBNull
+                cmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int).Value = Convert.DBNull
             End If
             If .CdProduto Then
-                cmd.Parameters.Item("@Cd_Produto").Value = .CdProduto
+                cmd.Parameters.Add("@Cd_Produto", SqlDbType.Int).Value = .CdProduto
             Else
-                cmd.Parameters.Item("@Cd_Produto").Value = Convert.DBNull
+                cmd.Parameters.Add("@Cd_Produto", SqlDbType.Int).Value = Convert.DBNull
             End If
             If .DtLmc <> CDate(Nothing) Then
-                cmd.Parameters.Item("@Dt_Lmc").Value = .DtLmc
+                cmd.Parameters.Add("@Dt_Lmc", SqlDbType.DateTime).Value = .DtLmc
             Else
-                cmd.Parameters.Item("@Dt_Lmc").Value = Convert.DBNull
+                cmd.Parameters.Add("@Dt_Lmc", SqlDbType.DateTime).Value = Convert.DBNull
             End If
         End With
 
@@ -314,28 +314,28 @@ Partial Public Class LmcDALSqlServer
             cmd.Parameters.Add("@No_Livro", SqlDbType.Int)
             cmd.Parameters.Item("@No_Livro").Value = NoLivro
         Else
-            cmd.Parameters.Item("@No_Livro").Value = Convert.DBNull
+            cmd.Parameters.Add("@No_Livro", SqlDbType.Int).Value = Convert.DBNull
         End If
 
         If QtPaginas Then
             cmd.Parameters.Add("@Qt_Paginas", SqlDbType.Int)
             cmd.Parameters.Item("@Qt_Paginas").Value = QtPaginas
         Else
-            cmd.Parameters.Item("@Qt_Paginas").Value = Convert.DBNull
+            cmd.Parameters.Add("@Qt_Paginas", SqlDbType.Int).Value = Convert.DBNull
         End If
 
         If NoPaginaInicial Then
             cmd.Parameters.Add("@No_PaginaInicial", SqlDbType.Int)
             cmd.Parameters.Item("@No_PaginaInicial").Value = NoPaginaInicial
         Else
-            cmd.Parameters.Item("@No_PaginaInicial").Value = Convert.DBNull
+            cmd.Parameters.Add("@No_PaginaInicial", SqlDbType.Int).Value = Convert.DBNull
         End If
 
         If NoPaginaFinal Then
             cmd.Parameters.Add("@No_PaginaFinal", SqlDbType.Int)
             cmd.Parameters.Item("@No_PaginaFinal").Value = NoPaginaFinal
         Else
-            cmd.Parameters.Item("@No_PaginaFinal").Value = Convert.DBNull
+            cmd.Parameters.Add("@No_PaginaFinal", SqlDbType.Int).Value = Convert.DBNull
         End If
 
         ' VB compares a string with Nothing as if it were "", so both Nothing and "" go to NULL.
@@ -346,56 +346,56 @@ Partial Public Class LmcDALSqlServer
             ' "GASOLINA".
             cmd.Parameters.Item("@Nm_Combustivel").Value = Mid(CStr(RTrim(NmCombustivel)), 1, 60)
         Else
-            cmd.Parameters.Item("@Nm_Combustivel").Value = Convert.DBNull
+            cmd.Parameters.Add("@Nm_Combustivel", SqlDbType.VarChar).Value = Convert.DBNull
         End If
 
         If NmPessoa <> Nothing Then
             cmd.Parameters.Add("@Nm_Pessoa", SqlDbType.VarChar)
             cmd.Parameters.Item("@Nm_Pessoa").Value = Mid(CStr(RTrim(NmPessoa)), 1, 60)
         Else
-            cmd.Parameters.Item("@Nm_Pessoa").Value = Convert.DBNull
+            cmd.Parameters.Add("@Nm_Pessoa", SqlDbType.VarChar).Value = Convert.DBNull
         End If
 
         If DsEndereco <> Nothing Then
             cmd.Parameters.Add("@Ds_Endereco", SqlDbType.VarChar)
             cmd.Parameters.Item("@Ds_Endereco").Value = Mid(CStr(RTrim(DsEndereco)), 1, 100)
         Else
-            cmd.Parameters.Item("@Ds_Endereco").Value = Convert.DBNull
+            cmd.Parameters.Add("@Ds_Endereco", SqlDbType.VarChar).Value = Convert.DBNull
         End If
 
         If NmCidade <> Nothing Then
             cmd.Parameters.Add("@Nm_Cidade", SqlDbType.VarChar)
             cmd.Parameters.Item("@Nm_Cidade").Value = Mid(CStr(RTrim(NmCidade)), 1, 50)
         Else
-            cmd.Parameters.Item("@Nm_Cidade").Value = Convert.DBNull
+            cmd.Parameters.Add("@Nm_Cidade", SqlDbType.VarChar).Value = Convert.DBNull
         End If
 
         If NmUF <> Nothing Then
             cmd.Parameters.Add("@Nm_UF", SqlDbType.VarChar)
             cmd.Parameters.Item("@Nm_UF").Value = Mid(CStr(RTrim(NmUF)), 1, 25)
         Else
-            cmd.Parameters.Item("@Nm_UF").Value = Convert.DBNull
+            cmd.Parameters.Add("@Nm_UF", SqlDbType.VarChar).Value = Convert.DBNull
         End If
 
         If CdCgcCpf <> Nothing Then
             cmd.Parameters.Add("@Cd_CgcCpf", SqlDbType.VarChar)
             cmd.Parameters.Item("@Cd_CgcCpf").Value = Mid(CStr(RTrim(CdCgcCpf)), 1, 18)
         Else
-            cmd.Parameters.Item("@Cd_CgcCpf").Value = Convert.DBNull
+            cmd.Parameters.Add("@Cd_CgcCpf", SqlDbType.VarChar).Value = Convert.DBNull
         End If
 
         If CdIEstRg <> Nothing Then
             cmd.Parameters.Add("@Cd_IEstRg", SqlDbType.VarChar)
             cmd.Parameters.Item("@Cd_IEstRg").Value = Mid(CStr(RTrim(CdIEstRg)), 1, 25)
         Else
-            cmd.Parameters.Item("@Cd_IEstRg").Value = Convert.DBNull
+            cmd.Parameters.Add("@Cd_IEstRg", SqlDbType.VarChar).Value = Convert.DBNull
         End If
 
         If NmDistribuidora <> Nothing Then
             cmd.Parameters.Add("@Nm_Distribuidora", SqlDbType.VarChar)
             cmd.Parameters.Item("@Nm_Distribuidora").Value = Mid(CStr(RTrim(NmDistribuidora)), 1, 60)
         Else
-            cmd.Parameters.Item("@Nm_Distribuidora").Value = Convert.DBNull
+            cmd.Parameters.Add("@Nm_Distribuidora", SqlDbType.VarChar).Value = Convert.DBNull
         End If
 
         ' A zero tank capacity is written as NULL.
@@ -403,7 +403,7 @@ Partial Public Class LmcDALSqlServer
             cmd.Parameters.Add("@Qt_CapacidadeTanque", SqlDbType.Decimal)
             cmd.Parameters.Item("@Qt_CapacidadeTanque").Value = QtCapacidadeTanque
         Else
-            cmd.Parameters.Item("@Qt_CapacidadeTanque").Value = Convert.DBNull
+            cmd.Parameters.Add("@Qt_CapacidadeTanque", SqlDbType.Decimal).Value = Convert.DBNull
         End If
 
         If DsDataAberturaExtenso <> Nothing Then
@@ -412,14 +412,14 @@ Partial Public Class LmcDALSqlServer
             ' fields.
             cmd.Parameters.Item("@Ds_DataAberturaExtenso").Value = Mid(CStr(DsDataAberturaExtenso), 1, 60)
         Else
-            cmd.Parameters.Item("@Ds_DataAberturaExtenso").Value = Convert.DBNull
+            cmd.Parameters.Add("@Ds_DataAberturaExtenso", SqlDbType.VarChar).Value = Convert.DBNull
         End If
 
         If DsDataFechamentoExtenso <> Nothing Then
             cmd.Parameters.Add("@Ds_DataFechamentoExtenso", SqlDbType.VarChar)
             cmd.Parameters.Item("@Ds_DataFechamentoExtenso").Value = Mid(CStr(DsDataFechamentoExtenso), 1, 60)
         Else
-            cmd.Parameters.Item("@Ds_DataFechamentoExtenso").Value = Convert.DBNull
+            cmd.Parameters.Add("@Ds_DataFechamentoExtenso", SqlDbType.VarChar).Value = Convert.DBNull
         End If
 
         Try

@@ -251,7 +251,7 @@ Class LogLiberacaoBicoDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim sql As New Text.StringBuilder
         sql.AppendLine("Update LogLiberacaoBico")
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Bico,Cd_Caixa,Cd_Funcionario,Cd_Veiculo,Dt_Liberacao,Ic_BaixaAutomatica,No_TipoHardware,No_TipoPagamento,No_TipoVencimento")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Bico,Cd_Caixa,Cd_Funcionario,Cd_Veiculo,Dt_Liberacao,Ic_BaixaAutomatica,No_TipoHardware,No_TipoPagamento,No_TipoVencimento)")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And No_Liberacao = @No_Liberacao")
         Return sql.ToString
@@ -287,7 +287,8 @@ Class LogLiberacaoBicoDALSQL
 
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim sql As New Text.StringBuilder
-        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Bico,Cd_Caixa,Cd_Funcionario,Cd_Veiculo,Dt_Liberacao,Ic_BaixaAutomatica,No_TipoHardware,No_TipoPagamento,No_TipoVencimento")
+        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Bico,Cd_Caixa,Cd_Funcionario,Cd_Veiculo,Dt_Liberacao,Ic_BaixaAutomatica,No_TipoHardware,No_TipoPagamento,No_TipoVencimento)")
+        sql.AppendLine("FROM   LogLiberacaoBico")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And No_Liberacao = @No_Liberacao")
         Return sql.ToString

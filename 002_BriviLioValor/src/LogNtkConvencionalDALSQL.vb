@@ -17,8 +17,11 @@ Friend Class LogNtkConvencionalDALSQL
         Dim sbSQL As New StringBuilder
         ' Unlike the other builders, this batch takes no parameters; the attribute name is
         ' written into the text in both statements and must match in each.
+        ' The read and the increment share one transaction, and the SELECT takes an update lock
+        ' held until COMMIT, so a concurrent batch waits instead of reading the same value.
+        sbSQL.AppendLine("BEGIN TRANSACTION")
         sbSQL.AppendLine("Select  SequenciadorGeral.No_Sequencial")
-        sbSQL.AppendLine("FROM    SequenciadorGeral")
+        sbSQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK)")
         sbSQL.AppendLine("WHERE   Nm_Atributo = 'No_LogNtkConvencional'")
         ' This UPDATE runs in the same batch right after the SELECT, so the value read is the
         ' one from before the increment. For example, if No_Sequencial holds 41, the caller
@@ -26,6 +29,7 @@ Friend Class LogNtkConvencionalDALSQL
         sbSQL.AppendLine("UPDATE SequenciadorGeral ")
         sbSQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         sbSQL.AppendLine("WHERE  Nm_Atributo = 'No_LogNtkConvencional'")
+        sbSQL.AppendLine("COMMIT TRANSACTION")
         Return sbSQL.ToString
     End Function
     ''' <summary>

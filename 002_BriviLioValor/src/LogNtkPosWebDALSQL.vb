@@ -17,11 +17,14 @@ Friend Class LogNtkPosWebDALSQL
         ' text and then read as one integer: a counter of 57 and No_BD of 3 give "573", which
         ' is 573. The conversion fails if the joined digits go past the integer range of
         ' 2147483647.
+        ' The read and the increment run in one transaction, and the counter row stays locked
+        ' from the SELECT until the COMMIT.
+        Sql.AppendLine("BEGIN TRANSACTION")
         Sql.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
         ' This is a cross join with no join condition, so every row of Parametro pairs with
         ' the counter row. With more than one Parametro row, the SELECT returns one number per
         ' row.
-        Sql.AppendLine("FROM    SequenciadorGeral, Parametro")
+        Sql.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro")
         Sql.AppendLine("WHERE  Nm_Atributo = 'No_LogNtkPosWeb'")
         ' This UPDATE runs in the same batch after the SELECT, so one call both reads a number
         ' and advances the counter. Reversing the two statements would return the
@@ -29,6 +32,7 @@ Friend Class LogNtkPosWebDALSQL
         Sql.AppendLine("UPDATE SequenciadorGeral ")
         Sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         Sql.AppendLine("WHERE  Nm_Atributo = 'No_LogNtkPosWeb'")
+        Sql.AppendLine("COMMIT TRANSACTION")
 
 
         Return Sql.ToString

@@ -422,9 +422,9 @@ Public Class LiberacaoBicoDALSqlServer
         Dim cmd = New SqlCommand(strSQL, DirectCast(BDados.Conexao, SqlConnection))
 
         Try
-            ' The value is only read, not reserved. It is unique only if the caller keeps this
-            ' read and the following insert from interleaving with other writers. A DBNull result
-            ' cannot be converted to Integer.
+            ' The batch reads and raises the counter in one transaction, under an update lock,
+            ' so two callers never get the same number. A DBNull result cannot be converted to
+            ' Integer.
             Return CType(cmd.ExecuteScalar(), Integer)
         Catch exSQL As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, exSQL), exSQL)

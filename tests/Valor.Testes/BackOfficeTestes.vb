@@ -248,4 +248,46 @@ Public Class BackOfficeTestes
         Assert.Equal(1902, BP.ObteEntregadorPeloCdCgcCpf(1902, "19401940194")?.CdPessoaUsuaria)
     End Sub
 
+    ''' <summary>
+    ''' An integration entry saved with no edit mode (IntegracaoBP.Salvar) updates the stored row of its
+    ''' id, also when that row has no key text (NULL) or an empty one, instead of adding another.
+    ''' </summary>
+    <Fact>
+    Public Sub SalvarIntegracaoExistenteSemChaveAtualizaALinha()
+        Banco.Executar("INSERT INTO Integracao (Id_Integracao, Ds_Evento, Nm_Tabela, Ds_Chave) VALUES (1950, 'A', 'NotaSaida', NULL), (1951, 'A', 'NotaSaida', '')")
+        Dim BP As New IntegracaoBP(Enumerador.ModuloSistema.ValorFISCAL, BancoFixture.Usuario())
+
+        Try
+            For Each IdIntegracao As Integer In {1950, 1951}
+                Dim Integracao As IntegracaoBO = BP.Novo()
+                Integracao.IdIntegracao = IdIntegracao
+                Integracao.DsEvento = "B"
+                Integracao.NmTabela = "NotaSaida"
+                BP.Salvar(Integracao)
+            Next
+
+            Assert.Equal({"B"}, BP.Consultar(1950).Select(Function(I) I.DsEvento))
+            Assert.Equal({"B"}, BP.Consultar(1951).Select(Function(I) I.DsEvento))
+        Finally
+            ' The queue is the sync's (IntegracaoFirebirdTestes sends it all and expects it empty).
+            Banco.Executar("DELETE FROM Integracao WHERE Id_Integracao IN (1950, 1951)")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A nota fiscal layout field included with no field name (LayOutCamposNotaFiscalSaidaBP.Incluir) is
+    ''' refused with the validation error that lists the name as required.
+    ''' </summary>
+    <Fact>
+    Public Sub IncluirCampoDeLayoutSemNomeRecusaComErroDeValidacao()
+        Dim BP As New LayOutCamposNotaFiscalSaidaBP(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario())
+        Dim Campo As LayOutCamposNotaFiscalSaidaBO = BP.Novo()
+        Campo.CdPessoaUsuaria = 1
+        Campo.QtCaracter = 40
+
+        Dim Erro As ErroValidacaoException = Assert.Throws(Of ErroValidacaoException)(Sub() BP.Incluir(Campo))
+
+        Assert.Equal({"NmCampo"}, Erro.ListaExceptionVO.Select(Function(E) E.NmAtributo))
+    End Sub
+
 End Class

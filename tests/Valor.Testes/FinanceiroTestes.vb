@@ -232,4 +232,45 @@ Public Class FinanceiroTestes
         Call New ExtratoTefBP(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario()).SalvarLocal(New List(Of ExtratoTEFBO))
     End Sub
 
+    ''' <summary>
+    ''' A station of its own (3090) whose daily closing posts invoice surcharges and lost defaults:
+    ''' rebuilding its management ledger for 2024-06-03 to 2024-06-04 posts each day's surcharges
+    ''' (12.50 and 7.50) on the surcharge account and a receivable of 500.00 marked insolvent on the
+    ''' 4th, nothing of it received, as a loss of 500.00 on the default account.
+    ''' </summary>
+    <Fact>
+    Public Sub FechamentoDiarioLancaAcrescimosEInadimplenciaNaContaGerencial()
+        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa) VALUES (3090, 'CLIENTE 3090')")
+        Banco.Executar("INSERT INTO EmpresaUsuaria (Cd_PessoaUsuaria, Cd_AtividadeEconomica, Cd_ContaContAcreFatura, Cd_ContaGerencialInadiplencia, Ic_LancarInadiplenciaPerdidaNoFechamentoDiario) VALUES (3090, '4731800', 3091, 3092, 1)")
+        Banco.Executar("INSERT INTO TipoContaAReceber (Cd_TipoContaAReceber, Nm_ContaReceber) VALUES (30, 'DUPLICATA 30')")
+        Banco.Executar("INSERT INTO ContaAReceber (Cd_PessoaUsuaria, Cd_ContaAReceber, Cd_Pessoa, Cd_TipoContaAReceber, Vl_Debito, Vl_AcrPag, Dt_Lanc, Dt_IncInsoluvel) " &
+                       "VALUES (3090, 3090, 3090, 30, 100, 12.50, '2024-06-03', NULL), (3090, 3091, 3090, 30, 100, 7.50, '2024-06-04', NULL), (3090, 3092, 3090, 30, 500, NULL, '2024-05-10', '2024-06-04')")
+        Dim BP As New LanContaGerencialBP(Enumerador.ModuloSistema.Administracao, BancoFixture.Usuario())
+
+        BP.AtualizarLancamentosEmContaGerencial(3090, "", New Date(2024, 6, 3), New Date(2024, 6, 4))
+
+        Assert.Equal(12.5D, CDec(Consultar("SELECT Vl_Lancamento FROM LanContaGerencial WHERE Cd_PessoaUsuaria = 3090 AND Cd_ContaGerencial = 3091 AND Dt_Lancamento = '2024-06-03'")))
+        Assert.Equal(7.5D, CDec(Consultar("SELECT Vl_Lancamento FROM LanContaGerencial WHERE Cd_PessoaUsuaria = 3090 AND Cd_ContaGerencial = 3091 AND Dt_Lancamento = '2024-06-04'")))
+        Assert.Equal(500D, CDec(Consultar("SELECT Vl_Lancamento FROM LanContaGerencial WHERE Cd_PessoaUsuaria = 3090 AND Cd_ContaGerencial = 3092 AND Dt_Lancamento = '2024-06-04'")))
+    End Sub
+
+    ''' <summary>
+    ''' Points earned on note 3094 by the account of vehicle ABC1234, launched by attendant 3095: the
+    ''' entry found by the note tells the account's loyalty client (3094), not the attendant.
+    ''' </summary>
+    <Fact>
+    Public Sub LancamentoDeFidelidadePorVeiculoTrazOClienteDaConta()
+        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa) VALUES (3094, 'CLIENTE FIEL 3094'), (3095, 'FRENTISTA 3095')")
+        Banco.Executar("INSERT INTO ContaFidelidade (Cd_ContaFidelidade, Cd_ClienteFidelidade, Cd_Veiculo) VALUES (3094, 3094, 'ABC1234')")
+        Banco.Executar("INSERT INTO LancamentoPontoProgramaFidelidade (No_LancamentoPontoProgramaFidelidade, Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, Dt_Emissao, Cd_ContaFidelidade, Cd_Funcionario, Qt_Ponto, Qt_Saldo, Vl_Compra) " &
+                       "VALUES (3094, 1, 1, 3094, '2024-06-05', 3094, 3095, 50, 50, 250)")
+        Dim BP As New LancamentoPontoProgramaFidelidadeBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario())
+
+        Dim Lancamento As LancamentoPontoProgramaFidelidadeBO = BP.LancamentoProgramaFidelidadePorVeiculo(1, 1, 3094, New Date(2024, 6, 5))
+
+        Assert.Equal("ABC1234", Lancamento.CdVeiculo)
+        Assert.Equal(3094, Lancamento.CdClienteFidelidade)
+        Assert.Equal("CLIENTE FIEL 3094", Lancamento.NmClienteFidelidade)
+    End Sub
+
 End Class

@@ -118,4 +118,91 @@ Public Class ProcedimentosTestes
         Assert.Equal(600D, CDec(Assert.Single(Consultar("SELECT Vl_VendasDia FROM Lmc WHERE Cd_PessoaUsuaria = 1 AND Cd_Produto = 222 AND Dt_Lmc = " & Dia(DtLmc)))(0)))
     End Sub
 
+    ''' <summary>
+    ''' KardexBP.ConferirCalculoEstoque checks the stock rows from a date on: a product whose final stock
+    ''' (118) isn't its stock before the date (100) plus the entries (50) less the exits (30) is named with
+    ''' the difference, 2 (company 9, so no other product's stock is checked).
+    ''' </summary>
+    <Fact>
+    Public Sub ConferirCalculoEstoque()
+        Banco.Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (9, 230, 'OLEO')")
+        Banco.Executar("INSERT INTO Estoque (Cd_PessoaUsuaria, Cd_Produto, Cd_TipoKardex, Dt_Movimento, Qt_EstoqueInicial, Qt_Entradas, Qt_Saidas, Qt_EstoqueFinal) VALUES " &
+                       "(9, 230, 1, '2024-04-30', 0, 100, 0, 100), (9, 230, 1, '2024-05-02', 100, 50, 30, 118)")
+
+        Dim DsErro As String = New KardexBP(Enumerador.ModuloSistema.Gerencial, BancoFixture.Usuario()).ConferirCalculoEstoque(9, New Date(2024, 5, 1))
+
+        Assert.Matches("produto:OLEO,encontrado diferença de:2[.,]0 ", DsErro)
+    End Sub
+
+    ''' <summary>
+    ''' ItemTransfEmbalagemBO.Incluir moves stock from one package to another: 10 units of the product
+    ''' priced 2.50 leave through one ledger entry, 5 units of the other come in through another at 5.00
+    ''' (the 25.00 spread over them), and the item is stored with both entries.
+    ''' </summary>
+    <Fact>
+    Public Sub IncluirTransferenciaDeEmbalagem()
+        Banco.Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 231, 'OLEO 1L'), (1, 232, 'OLEO CX 5L')")
+        Banco.Executar("INSERT INTO PrecoProduto (Cd_PessoaUsuaria, Cd_Produto, Vl_Preco) VALUES (1, 231, 2.50)")
+        Dim BP As New ItemTransfEmbalagemBP(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario())
+        Dim Item As ItemTransfEmbalagemBO = BP.Novo()
+        With Item
+            .CdPessoaUsuaria = 1 : .NoTransferencia = 230
+            .CdProdutoBaixa = 231 : .QtUnidadeBaixa = 10
+            .CdProdutoEntrada = 232 : .QtUnidadeEntrada = 5
+        End With
+
+        BP.BDados.AbrirConexao()
+        Try
+            Item.Incluir(BP.BDados)
+        Finally
+            BP.BDados.FecharConexao()
+        End Try
+
+        Dim Kardex = Assert.Single(Consultar("SELECT Cd_KardexBaixa, Cd_KardexEntrada FROM ItemTransfEmbalagem WHERE Cd_PessoaUsuaria = 1 AND No_Transferencia = 230"))
+        Dim Movimento = Function(x As Object) Assert.Single(Consultar("SELECT Cd_Produto, Qt_Unidade, Vl_Unitario FROM Kardex WHERE Cd_PessoaUsuaria = 1 AND Cd_Kardex = " & CInt(x))).Select(Function(y) CDec(y))
+        Assert.Equal({231D, 10D, 2.5D}, Movimento(Kardex(0)))
+        Assert.Equal({232D, 5D, 5D}, Movimento(Kardex(1)))
+    End Sub
+
+    ''' <summary>
+    ''' ItemNotaEntradaBP.ConsultarItemNotaEntradaVlUnitNota lists the items of a purchase entry: the item
+    ''' gets its unit value from its total over its quantity (10.00 for 2 units, 5.00) and comes back with
+    ''' its product's name and its operation's description.
+    ''' </summary>
+    <Fact>
+    Public Sub ConsultarItemNotaEntradaVlUnitNota()
+        Banco.Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 9320, 'OLEO')")
+        Banco.Executar("INSERT INTO ItemNotaEntrada (Cd_PessoaUsuaria, No_Entrada, No_Item, Cd_ProdutoItem, Cd_Operacao, Qt_UnidadeItem, Vl_TotalItem) VALUES (1, 9320, 1, 9320, 10, 2, 10.00)")
+
+        Dim Item As ItemNotaEntradaBO = Assert.Single(New ItemNotaEntradaBP(Enumerador.ModuloSistema.NFE, BancoFixture.Usuario()).ConsultarItemNotaEntradaVlUnitNota(1, 9320))
+
+        Assert.Equal({"OLEO", "COMPRA P/REVENDA"}, {Item.NmProdutoItem, Item.DsOperacao})
+        Assert.Equal(5D, CDec(Assert.Single(Consultar("SELECT Vl_UnitNota FROM ItemNotaEntrada WHERE Cd_PessoaUsuaria = 1 AND No_Entrada = 9320"))(0)))
+    End Sub
+
+    ''' <summary>
+    ''' A sale line saved alone with ItemNotaSaidaBP.Salvar is written with the stock movement of its 2
+    ''' units; loaded back with Consultar and deleted with Excluir, the line and its movement are both gone.
+    ''' </summary>
+    <Fact>
+    Public Sub SalvarEExcluirItemDaNotaComMovimentoDeEstoque()
+        Banco.Executar("INSERT INTO NotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, Dt_Emissao) VALUES (1, 1, 9330, '2024-05-20')")
+        Dim BP As New ItemNotaSaidaBP(Enumerador.ModuloSistema.moFechamento, BancoFixture.Usuario())
+        Dim Item As ItemNotaSaidaBO = BP.Novo()
+        With Item
+            .CdPessoaUsuaria = 1 : .CdTipoNF = 1 : .NoNota = 9330 : .NoItem = 1
+            .CdProduto = 10 : .CdOperacao = 10 : .QtUnidade = 2 : .VlUnitVenda = 5.89D
+        End With
+
+        BP.Salvar(Item)
+
+        Dim CdKardex As Integer = CInt(Assert.Single(Consultar("SELECT Cd_Kardex FROM ItemNotaSaida WHERE Cd_PessoaUsuaria = 1 AND Cd_TipoNF = 1 AND No_Nota = 9330"))(0))
+        Assert.Equal({10D, 2D}, Assert.Single(Consultar("SELECT Cd_Produto, Qt_Unidade FROM Kardex WHERE Cd_PessoaUsuaria = 1 AND Cd_Kardex = " & CdKardex)).Select(Function(x) CDec(x)))
+
+        BP.Excluir(Assert.Single(BP.Consultar(1, 1, 1, 9330)))
+
+        Assert.Empty(Consultar("SELECT * FROM ItemNotaSaida WHERE Cd_PessoaUsuaria = 1 AND Cd_TipoNF = 1 AND No_Nota = 9330"))
+        Assert.Empty(Consultar("SELECT * FROM Kardex WHERE Cd_PessoaUsuaria = 1 AND Cd_Kardex = " & CdKardex))
+    End Sub
+
 End Class

@@ -332,6 +332,8 @@ Public Class LogSincronizacaoBO
                 ._incluir(BDados, Me)
             End With
 
+            Return IdSincronizacao
+
         Catch ex As Exception
             Throw ex
         End Try

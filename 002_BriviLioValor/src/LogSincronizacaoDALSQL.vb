@@ -215,9 +215,9 @@ Friend Class LogSincronizacaoDALSQL
         sql.AppendLine("           ,@Hr_Sincronizacao")
         sql.AppendLine("           ,@Id_Sincronizacao")
         sql.AppendLine("           ,@Nm_Tabela")
-        sql.AppendLine("           ,Nm_UsuarioDB")
-        sql.AppendLine("           ,No_BinaryChecksum")
-        sql.AppendLine("           ,Hr_Sincronizou)")
+        sql.AppendLine("           ,@Nm_UsuarioDB")
+        sql.AppendLine("           ,@No_BinaryChecksum")
+        sql.AppendLine("           ,@Hr_Sincronizou)")
 
         Return sql.ToString
     End Function
@@ -265,10 +265,10 @@ Friend Class LogSincronizacaoDALSQL
         Dim sql As New StringBuilder
 
         sql.AppendLine("Update LogSincronizacao")
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_Chave")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_Chave")
         sql.AppendLine("      ,Ds_Evento")
         sql.AppendLine("      ,Hr_Sincronizacao")
-        sql.AppendLine("      ,Nm_Tabela")
+        sql.AppendLine("      ,Nm_Tabela)")
         sql.AppendLine("WHERE  Id_Sincronizacao = @Id_Sincronizacao")
 
         Return sql.ToString
@@ -278,7 +278,7 @@ Friend Class LogSincronizacaoDALSQL
         Dim sql As New StringBuilder
 
         sql.AppendLine("UPDATE CheckSumTabela")
-        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM LogSincronizacao")
+        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM LogSincronizacao)")
         sql.AppendLine("WHERE  Nm_Tabela = 'LogSincronizacao'")
 
         Return sql.ToString
@@ -291,7 +291,7 @@ Friend Class LogSincronizacaoDALSQL
         sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         sql.AppendLine("                             FROM   CheckSumTabela")
         sql.AppendLine("                            WHERE  Nm_Tabela = 'LogSincronizacao') As Qt_DiferencaCheckSum")
-        sql.AppendLine("FROMLogSincronizacao")
+        sql.AppendLine("FROM   LogSincronizacao")
 
         Return sql.ToString
     End Function
@@ -300,10 +300,11 @@ Friend Class LogSincronizacaoDALSQL
 
         Dim sql As New StringBuilder
 
-        sql.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca'Ds_Chave")
+        sql.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca',Ds_Chave")
         sql.AppendLine("      ,Ds_Evento")
         sql.AppendLine("      ,Hr_Sincronizacao")
-        sql.AppendLine("      ,Nm_Tabela")
+        sql.AppendLine("      ,Nm_Tabela)")
+        sql.AppendLine("FROM   LogSincronizacao")
         sql.AppendLine("WHERE  Id_Sincronizacao = @Id_Sincronizacao")
 
         Return sql.ToString

@@ -549,7 +549,7 @@ Friend Class LogSitefPosDALSQL
         Dim sqlText As New StringBuilder
 
         sqlText.AppendLine("DELETE ")
-        sqlText.AppendLine("FROM   LogSitefPos")
+        sqlText.AppendLine("FROM   TransacaoPosSitef")
         sqlText.AppendLine("WHERE  Cd_PessoaUsuaria = @CdPessoaUsuaria")
         sqlText.AppendLine("       And Ds_Identificacao = @DsIdentificacao")
 

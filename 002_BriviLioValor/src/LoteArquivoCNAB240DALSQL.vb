@@ -16,14 +16,16 @@ Friend Class LoteArquivoCNAB240DALSQL
     ''' </summary>
     Friend Shared Function _consultarSQLSelectIdentificador() As String
         Dim sSQL As New System.Text.StringBuilder
+        sSQL.AppendLine("BEGIN TRANSACTION")
         sSQL.AppendLine("Select SequenciadorGeral.No_Sequencial")
-        sSQL.AppendLine("FROM   SequenciadorGeral")
+        sSQL.AppendLine("FROM   SequenciadorGeral WITH (UPDLOCK, HOLDLOCK)")
         sSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_LoteArquivoCNAB240'")
         ' The trailing space is harmless because AppendLine already ends the line. Both WHERE
         ' clauses must name the same attribute, or one row is read and another is advanced.
         sSQL.AppendLine("UPDATE SequenciadorGeral ")
         sSQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         sSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_LoteArquivoCNAB240'")
+        sSQL.AppendLine("COMMIT TRANSACTION")
         Return sSQL.ToString
     End Function
 

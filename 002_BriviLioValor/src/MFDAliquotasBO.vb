@@ -178,7 +178,7 @@ Private _noCheckSum As Integer
             If (reader("No_CheckSum") IsNot DBNull.Value) Then
                 Me.NoCheckSum = CInt(reader("No_CheckSum"))
             Else
-                Me.NoCheckSum = CInt(String.Empty)
+                Me.NoCheckSum = Nothing
             End If
                             End If
 

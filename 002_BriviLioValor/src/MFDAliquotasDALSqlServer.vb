@@ -206,7 +206,7 @@ Public Class MFDAliquotasDALSqlServer
 		
 		Dim strSQL As String = MFDAliquotasDALSQL._existeSQLSelect(IDCodAliquota)
 		Dim cmd As New SqlCommand(strSQL, BDados.Conexao)
-		Dim retorno As String
+		Dim retorno As Object
        
 		If (Not IDCodAliquota = Nothing) Then
 			With cmd
@@ -216,11 +216,11 @@ Public Class MFDAliquotasDALSqlServer
 		End If 
 		
 		Try
-			' When no row comes back, ExecuteScalar gives Nothing, which VB compares equal to
-			' String.Empty, so the method returns False; any non-empty value returns True.
-			retorno = CStr(cmd.ExecuteScalar())
+			' When no row comes back, ExecuteScalar gives Nothing, so the method returns False;
+			' any other value, DBNull or empty included, returns True.
+			retorno = cmd.ExecuteScalar()
 			
-			If (Not retorno = String.Empty) Then
+			If (Not retorno Is Nothing) Then
 				Return True
 			Else
 				Return False

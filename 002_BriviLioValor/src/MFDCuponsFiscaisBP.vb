@@ -1142,6 +1142,7 @@ Public Class MFDCuponsFiscaisBP
             ' Raised only after all seven imports return. A listener can take "0" as the end of a
             ' successful run.
             RaiseEvent DsAndamentoImpotacao("0")
+            Return True
         Catch ex As Exception
             Throw ex
         Finally
@@ -1158,10 +1159,10 @@ Public Class MFDCuponsFiscaisBP
     ''' </summary>
     Public Function ProcessarImportacaoMFD(ByVal CdTipoImportacaoVendaECF As Integer)
         Try
-            BDados.AbrirConexao()
 
 
             Using tx As New TransactionScope(TransactionScopeOption.RequiresNew)
+                BDados.AbrirConexao()
                 ' Receipts go first. The item step totals receipts by person, printer, receipt
                 ' number and emission date, and the payment step links payments to receipts by
                 ' person, printer and receipt number. Both of those steps therefore run after this
@@ -1705,7 +1706,7 @@ Public Class MFDCuponsFiscaisBP
         Catch ex As Exception
             Throw ex
         End Try
-        Return False
+        Return True
     End Function
 
 

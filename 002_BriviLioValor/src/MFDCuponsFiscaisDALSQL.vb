@@ -460,10 +460,10 @@ Friend Class MFDCuponsFiscaisDALSQL
 
         Dim sql As New StringBuilder
 
-        ' SQL Server stores a local temp table in tempdb under a padded name, so only a LIKE match
-        ' can find it. Dropping first keeps an earlier run on the same connection from making
-        ' SELECT INTO fail.
-        sql.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#TotalCupomFiscal%')")
+        ' SQL Server stores a local temp table in tempdb under a padded name, so OBJECT_ID is used
+        ' to find this connection's own table. Dropping first keeps an earlier run on the same
+        ' connection from making SELECT INTO fail.
+        sql.AppendLine("If OBJECT_ID('tempdb..#TotalCupomFiscal') Is Not Null")
         sql.AppendLine("DROP TABLE #TotalCupomFiscal")
         sql.AppendLine("")
         sql.AppendLine("SELECT   CupomFiscal.Cd_PessoaUsuaria,")

@@ -275,6 +275,57 @@ Public Class BackOfficeTestes
     End Sub
 
     ''' <summary>
+    ''' A sync log entry included with its id (LogSincronizacaoBP.Incluir) is stored with the database
+    ''' user, the row checksum and the sync hour, and its id is returned.
+    ''' </summary>
+    <Fact>
+    Public Sub IncluirLogDeSincronizacaoGravaERetornaOId()
+        Dim BP As New LogSincronizacaoBP(Enumerador.ModuloSistema.Administrativo, BancoFixture.Usuario())
+        Dim Log As LogSincronizacaoBO = BP.Novo()
+        Log.IdSincronizacao = 1970
+        Log.DsChave = "1;30"
+        Log.DsEvento = "A"
+        Log.NmTabela = "Produto"
+        Log.HrSincronizacao = #5/31/2024 10:00:00 AM#
+        Log.NmUsuarioDB = "POSTO"
+        Log.NoBinaryChecksum = 123
+        Log.HrSincronizou = #5/31/2024 10:05:00 AM#
+
+        Try
+            Assert.Equal(1970, BP.Incluir(Log))
+
+            Dim Lido As LogSincronizacaoBO = Assert.Single(BP.Consultar(IdSincronizacao:=1970))
+            Assert.Equal({"POSTO", "123", "10:05"}, {Lido.NmUsuarioDB, Lido.NoBinaryChecksum.ToString, Lido.HrSincronizou.ToString("HH:mm")})
+        Finally
+            Banco.Executar("DELETE FROM LogSincronizacao WHERE Id_Sincronizacao = 1970")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A fiscal memory tax rate saved with no edit mode (MFDAliquotasBP.Salvar) updates the stored row
+    ''' of its id, also when that row's rate is NULL or empty, instead of adding another.
+    ''' </summary>
+    <Fact>
+    Public Sub SalvarAliquotaExistenteSemTaxaAtualizaALinha()
+        Banco.Executar("INSERT INTO MFDAliquotas (IDCodAliquota, Aliquota, Indice, Tipo) VALUES (1960, NULL, 1, 0), (1961, '', 2, 0)")
+        Dim BP As New MFDAliquotasBP(Enumerador.ModuloSistema.WINDOWS, BancoFixture.Usuario())
+
+        Try
+            For Each IDCodAliquota As Integer In {1960, 1961}
+                Dim Aliquota As MFDAliquotasBO = BP.Novo()
+                Aliquota.IDCodAliquota = IDCodAliquota
+                Aliquota.Aliquota = "1800"
+                BP.Salvar(Aliquota)
+            Next
+
+            Assert.Equal({"1800"}, BP.Consultar(1960).Select(Function(A) A.Aliquota))
+            Assert.Equal({"1800"}, BP.Consultar(1961).Select(Function(A) A.Aliquota))
+        Finally
+            Banco.Executar("DELETE FROM MFDAliquotas WHERE IDCodAliquota IN (1960, 1961)")
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' A nota fiscal layout field included with no field name (LayOutCamposNotaFiscalSaidaBP.Incluir) is
     ''' refused with the validation error that lists the name as required.
     ''' </summary>

@@ -185,8 +185,8 @@ Public Class MFDIdentidadeECFDALSqlServer
         Try
             ' With no row, ExecuteScalar gives Nothing. VB compares Nothing as equal to
             ' String.Empty, so a missing record returns False.
-            Dim Retorno As String = cmm.ExecuteScalar()
-            If Retorno <> String.Empty Then
+            Dim Retorno As Object = cmm.ExecuteScalar()
+            If IsDBNull(Retorno) OrElse CStr(Retorno) <> String.Empty Then
                 Return True
             Else
                 Return False

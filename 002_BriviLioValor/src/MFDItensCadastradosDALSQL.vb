@@ -50,8 +50,8 @@ Friend Class MFDItensCadastradosDALSQL
     ''' </summary>
     ''' <param name="Codigo">Chave primaria para persistencia utilizada.</param>
     Friend Shared Function _obterSQLSelect(ByRef Codigo As String) As String
-        ' Builds the same statement as _consultarSQLSelect. Because of Like, one Codigo containing
-        ' wildcards can return several rows.
+        ' Builds the same columns as _consultarSQLSelect, but matches the key Codigo with = as
+        ' the update does, so a Codigo containing % or _ returns only its own row.
         Dim Str As New Text.StringBuilder
         Str.AppendLine("SELECT ")
         Str.AppendLine("       MFDItensCadastrados.Codigo,")
@@ -71,7 +71,7 @@ Friend Class MFDItensCadastradosDALSQL
             Else
                 Str.AppendLine("         And ")
             End If
-            Str.AppendLine("Upper(MFDItensCadastrados.Codigo) Like @Codigo")
+            Str.AppendLine("MFDItensCadastrados.Codigo = @Codigo")
         End If
 
         Return Str.ToString
@@ -82,8 +82,8 @@ Friend Class MFDItensCadastradosDALSQL
     ''' </summary>
     ''' <param name="Codigo">Chave primaria para persistencia utilizada.</param>
     Friend Shared Function _existeSQLSelect(ByRef Codigo As String) As String
-        ' Selects the same columns as _obterSQLSelect without No_CheckSum, with the same Like
-        ' match.
+        ' Selects the same columns as _obterSQLSelect without No_CheckSum, matching Codigo with =
+        ' as the update does.
         Dim Str As New Text.StringBuilder
         Str.AppendLine("SELECT ")
         Str.AppendLine("       MFDItensCadastrados.Codigo,")
@@ -102,7 +102,7 @@ Friend Class MFDItensCadastradosDALSQL
             Else
                 Str.AppendLine("         And ")
             End If
-            Str.AppendLine("Upper(MFDItensCadastrados.Codigo) Like @Codigo")
+            Str.AppendLine("MFDItensCadastrados.Codigo = @Codigo")
         End If
 
         Return Str.ToString
@@ -113,7 +113,8 @@ Friend Class MFDItensCadastradosDALSQL
     ''' </summary>
     ''' <param name="Codigo">Chave primaria para persistencia utilizada.</param>
     Friend Shared Function _obterNoCheckSumSQLSelect(ByRef Codigo As String) As String
-        ' Returns one checksum per matching row, so wildcards or a blank Codigo can give several.
+        ' Codigo is matched with =, as in _obterSQLSelect. A blank Codigo drops the filter and can
+        ' give several checksums.
         Dim Str As New Text.StringBuilder
         Str.AppendLine("SELECT ")
         Str.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
@@ -128,7 +129,7 @@ Friend Class MFDItensCadastradosDALSQL
             Else
                 Str.AppendLine("         And ")
             End If
-            Str.AppendLine("Upper(MFDItensCadastrados.Codigo) Like @Codigo")
+            Str.AppendLine("MFDItensCadastrados.Codigo = @Codigo")
         End If
 
         Return Str.ToString

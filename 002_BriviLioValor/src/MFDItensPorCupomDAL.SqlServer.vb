@@ -518,7 +518,7 @@ Public Class MFDItensPorCupomDALSqlServer
         Dim sql As String = MFDItensPorCupomDALSQL._consultarSQLDelete
         Dim cmd As SqlCommand = New SqlCommand(sql, conexao)
 
-        cmd.Parameters.Add("@CodigoItem", SqlDbType.Int, 10, "CodigoItem")
+        cmd.Parameters.Add("@Ordem", SqlDbType.Int, 10, "Ordem")
         cmd.Parameters.Add("@contCOOCupom", SqlDbType.Int, 10, "contCOOCupom")
 
         Return cmd

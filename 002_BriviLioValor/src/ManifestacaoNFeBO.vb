@@ -1074,9 +1074,9 @@ Public Class ManifestacaoNFeBO
             .NoVersaoLeiaute = XmlNfe.NFe.infNFe.versao
             ' Imported files get a negative NSU so their rows cannot share a number with NSUs from
             ' the national service. Examples: smallest stored NSU 5 gives -5, and -3 gives -4.
-            ' Zero stays zero, since its text has no leading "-" and 0 * -1 is 0.
+            ' Zero gives -1.
             .NoNsu = _obterMenorNsuParaSavalNoBanco()
-            If .NoNsu.ToString.Substring(0, 1) = "-" Then
+            If .NoNsu <= 0 Then
                 .NoNsu -= 1
             Else
                 .NoNsu *= (-1)
@@ -1177,9 +1177,9 @@ Public Class ManifestacaoNFeBO
 
             Dim RetornoDistDFe As retDistDFeInt, DistDFe As distDFeInt
             Do
-                ' The UF code is fixed at 31 here, while _dFeSefaz uses the company's UF.
-                DistDFe = New distDFeInt(TipoAmbiente.Producao, EmitenteNota.CdCgcCpf.Replace(".", "").Replace("/", "").Replace("-", ""), 31, NSU, True)
-                RetornoDistDFe = DistDFe.Consultar(31, Contexto.CertificadoBO.DsCertificado)
+                ' The UF code is the company's UF, as in _dFeSefaz.
+                DistDFe = New distDFeInt(TipoAmbiente.Producao, EmitenteNota.CdCgcCpf.Replace(".", "").Replace("/", "").Replace("-", ""), UF.CdUfIBGE, NSU, True)
+                RetornoDistDFe = DistDFe.Consultar(UF.CdUfIBGE, Contexto.CertificadoBO.DsCertificado)
 
                 If RetornoDistDFe.cStat = "138" Then 'Documento(s) localizado(s)
                     For I As Integer = 0 To RetornoDistDFe.loteDistDFeInt.docZip.Count - 1 'lotesDistribuição
@@ -1277,11 +1277,11 @@ Public Class ManifestacaoNFeBO
 
         Catch ex As Exception
             ' These three rejections mark the row as downloaded and record the reason, then return
-            ' False. The row is found by the current NoNsu. Any other error propagates.
+            ' False. The row is found by the NSU being queried. Any other error propagates.
             If ex.Message = "Rejeicao: Solicitacao fora de prazo, a NF-e nao esta mais disponivel para download" Then
                 With Me
                     .CdPessoaUsuaria = Contexto.CdPessoaUsuaria
-                    .NoNsu = Me.NoNsu
+                    .NoNsu = NSU
                     ._consultar()
                     .DsMotivoRejeicao = ex.Message
                     .IcFoiBaixadoXml = True
@@ -1291,7 +1291,7 @@ Public Class ManifestacaoNFeBO
             ElseIf ex.Message = "Rejeicao: NF-e Cancelada, arquivo indisponivel para download" Then
                 With Me
                     .CdPessoaUsuaria = Contexto.CdPessoaUsuaria
-                    .NoNsu = Me.NoNsu
+                    .NoNsu = NSU
                     ._consultar()
                     .DsMotivoRejeicao = ex.Message
                     .IcFoiBaixadoXml = True
@@ -1301,7 +1301,7 @@ Public Class ManifestacaoNFeBO
             ElseIf ex.Message = "Rejeicao: NF-e indisponivel para download devido a ausencia de Manifestacao do Destinatario" Then
                 With Me
                     .CdPessoaUsuaria = Contexto.CdPessoaUsuaria
-                    .NoNsu = Me.NoNsu
+                    .NoNsu = NSU
                     ._consultar()
                     .DsMotivoRejeicao = ex.Message
                     .IcFoiBaixadoXml = True

@@ -1,7 +1,7 @@
 -- The station every test class of Valor.Testes works in, loaded by BancoFixture after the schema and its
 -- first rows: the company (Pessoa and EmpresaUsuaria 1, its CNAE and address), the tests' user and the
 -- products several classes sell. Each class puts in only its own rows, keyed in its own range (BancoFixture).
-INSERT INTO UF (Cd_UF, Ds_SiglaUF) VALUES (35, 'SP');
+INSERT INTO UF (Cd_UF, Cd_UfIBGE, Ds_SiglaUF) VALUES (35, 35, 'SP');
 INSERT INTO Cidade (Cd_Cidade, Nm_Cidade, Cd_UF) VALUES (3550308, 'SAO PAULO', 35);
 INSERT INTO Bairro (Cd_Bairro, Nm_Bairro, Cd_Cidade) VALUES (1, 'CENTRO', 3550308);
 INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, Cd_CgcCpf, No_TipoPessoa, Nm_Logradouro, No_Imovel, Cd_Ep, Cd_UF, Cd_Cidade, Cd_Bairro)

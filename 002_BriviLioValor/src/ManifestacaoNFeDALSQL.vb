@@ -556,14 +556,14 @@ Friend Class ManifestacaoNFeDALSQL
         Dim sSQL As New StringBuilder
 
         sSQL.AppendLine("Update ManifestacaoNfe")
-        sSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_CNPJEmitente")
+        sSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_CNPJEmitente")
         sSQL.AppendLine("      ,Dt_Emissao")
         sSQL.AppendLine("      ,Ic_LancadoEmNotaEntrada")
         sSQL.AppendLine("      ,Ic_Sincronizado")
         sSQL.AppendLine("      ,Nm_EmitenteNfe")
         sSQL.AppendLine("      ,No_SituacaoManifestacao")
         sSQL.AppendLine("      ,No_SituacaoNfe")
-        sSQL.AppendLine("      ,Vl_Nfe")
+        sSQL.AppendLine("      ,Vl_Nfe)")
         sSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sSQL.AppendLine("       And Ds_ChaveNfe = @Ds_ChaveNfe")
 
@@ -604,14 +604,15 @@ Friend Class ManifestacaoNFeDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim sSQL As New StringBuilder
 
-        sSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_CNPJEmitente")
+        sSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_CNPJEmitente")
         sSQL.AppendLine("      ,Dt_Emissao")
         sSQL.AppendLine("      ,Ic_LancadoEmNotaEntrada")
         sSQL.AppendLine("      ,Ic_Sincronizado")
         sSQL.AppendLine("      ,Nm_EmitenteNfe")
         sSQL.AppendLine("      ,No_SituacaoManifestacao")
         sSQL.AppendLine("      ,No_SituacaoNfe")
-        sSQL.AppendLine("      ,Vl_Nfe")
+        sSQL.AppendLine("      ,Vl_Nfe)")
+        sSQL.AppendLine("FROM   ManifestacaoNfe")
         sSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sSQL.AppendLine("       And Ds_ChaveNfe = @Ds_ChaveNfe")
 

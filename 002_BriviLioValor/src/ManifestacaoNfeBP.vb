@@ -820,10 +820,12 @@ Public Class ManifestacaoNFeBP
                             If .DsJustificativa.Length = 0 Then
                                 Return False
                             End If
-                            If .DsJustificativa.Length < 15 Then
+                            Do While .DsJustificativa.Length < 15
                                 MsgBox("A justificativa tem que ter no minimo 15 caracteres", vbInformation, "Aviso")
-                                ManifestarSefaz(ManifestacaoNsuList, NoTipoEvento)
-                            End If
+                                .DsJustificativa = InputBox("Digite a justificativa com no minimo de 15 caracteres para Nsu : " & .NoNsu, "Digite a Justificativa", dsJustificativa)
+                                dsJustificativa = .DsJustificativa
+                                If .DsJustificativa.Length = 0 Then Return False
+                            Loop
                             bSucesso = ._manifestarSefaz(TEventoInfEventoDetEventoDescEvento.Operação_Não_Realizada)
                     End Select
                 End With
@@ -870,10 +872,12 @@ Public Class ManifestacaoNFeBP
                         If .DsJustificativa.Length = 0 Then
                             Return False
                         End If
-                        If .DsJustificativa.Length < 15 Then
+                        Do While .DsJustificativa.Length < 15
                             MsgBox("A justificativa tem que ter no minimo 15 caracteres", vbInformation, "Aviso")
-                            ManifestarSefaz(DsChave, NoTipoEvento)
-                        End If
+                            .DsJustificativa = InputBox("Digite a justificativa com no minimo de 15 caracteres para Nsu : " & .NoNsu, "Digite a Justificativa", dsJustificativa)
+                            dsJustificativa = .DsJustificativa
+                            If .DsJustificativa.Length = 0 Then Return False
+                        Loop
                         bSucesso = ._manifestarSefaz(TEventoInfEventoDetEventoDescEvento.Operação_Não_Realizada)
                 End Select
             End With
@@ -892,7 +896,7 @@ Public Class ManifestacaoNFeBP
     Public Function DFeSefaz(ByVal NoNsu As Integer) As Boolean
         Try
             Me.BDados.AbrirConexao()
-            Me._baixarNfeDoSefaz()
+            Return Me._baixarNfeDoSefaz()
         Catch ex As Exception
             Throw ex
         Finally

@@ -2654,7 +2654,7 @@ Public Class MapaResumoECFBO
         ' refused, and the caller has to search again before retrying.
         If Me.NoEdicaoObjeto = Enumerador.TipoEdicao.Alterar Then
 
-            If dao._obterNoCheckSum(Me.BDados, Me.CdPessoaUsuaria, Me.DtMovimento, Me.NoImpressora, Me.QtContOperacoes) <> Me.NoCheckSum Then
+            If dao._obterNoCheckSum(Me.BDados, Me.CdPessoaUsuaria, Me.DtMovimento, Me.NoImpressora, Me.QtContReducoes) <> Me.NoCheckSum Then
 
                 listaException.Add(New ExceptionValidacaoVO("NoImpressora", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
 

@@ -126,9 +126,11 @@ Friend Class MapaResumoECFDALSQL
         sql.AppendLine("       Case Tp_T08 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T08,")
         sql.AppendLine("       Case Tp_T09 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T09,")
         sql.AppendLine("       Case Tp_T10 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T10,")
-        sql.AppendLine("        Case Tp_T11 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T12,")
+        sql.AppendLine("       Case Tp_T11 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T11,")
+        sql.AppendLine("       Case Tp_T12 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T12,")
         sql.AppendLine("       Case Tp_T13 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T13,")
-        sql.AppendLine("       Case Tp_T14 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T15,")
+        sql.AppendLine("       Case Tp_T14 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T14,")
+        sql.AppendLine("       Case Tp_T15 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T15,")
         sql.AppendLine("       Case Tp_T16 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T16,")
         sql.AppendLine("       Case Tp_T17 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T17,")
         sql.AppendLine("       Case Tp_T18 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T18,")
@@ -291,9 +293,11 @@ Friend Class MapaResumoECFDALSQL
         sql.AppendLine("       Case Tp_T08 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T08,")
         sql.AppendLine("       Case Tp_T09 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T09,")
         sql.AppendLine("       Case Tp_T10 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T10,")
-        sql.AppendLine("        Case Tp_T11 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T12,")
+        sql.AppendLine("       Case Tp_T11 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T11,")
+        sql.AppendLine("       Case Tp_T12 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T12,")
         sql.AppendLine("       Case Tp_T13 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T13,")
-        sql.AppendLine("       Case Tp_T14 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T15,")
+        sql.AppendLine("       Case Tp_T14 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T14,")
+        sql.AppendLine("       Case Tp_T15 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T15,")
         sql.AppendLine("       Case Tp_T16 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T16,")
         sql.AppendLine("       Case Tp_T17 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T17,")
         sql.AppendLine("       Case Tp_T18 When 0 Then 'TOTALIZADOR ECF ICMS' When 1 Then 'TOTALIZADOR ECF ISS' Else '' End As Ds_T18,")
@@ -857,12 +861,12 @@ Friend Class MapaResumoECFDALSQL
         ' synchronized, or storing the checksum itself, therefore does not invalidate the value
         ' just written.
         sql.AppendLine("                             ,Al_T15,Tp_T16,Vl_T16,Al_T16,Tp_T17,Vl_T17,Al_T17,Tp_T18,Vl_T18,Al_T18,Tp_T19,Vl_T19,Al_T19,Tp_T20,Vl_T20,Al_T20,Vl_Acrescimos,No_ContadorReinicioDeOperacao,Dt_EmissaoReducaoZ,No_OrdemUsuario)")
-        ' Only three key columns are matched here; Qt_ContReducoes is not. Every row sharing the
-        ' user, date and printer is recomputed, across all reduction counts. Each row is hashed
-        ' from its own columns, so the others get their own correct values rather than a copy.
+        ' All four key columns are matched here, so only the one record is recomputed. The row is
+        ' hashed from its own columns.
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And Dt_Movimento = @Dt_Movimento")
         sql.AppendLine("       And No_Impressora = @No_Impressora")
+        sql.AppendLine("       And Qt_ContReducoes = @Qt_ContReducoes")
 
         Return sql.ToString
 
@@ -910,7 +914,7 @@ Friend Class MapaResumoECFDALSQL
     ''' </summary>
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         ' The same recomputation restricted to one user, date and printer. Qt_ContReducoes is not
-        ' in the WHERE, matching the refresh query. Several rows can come back when more than one
+        ' in the WHERE. Several rows can come back when more than one
         ' reduction count shares those three keys, and each must be 0 for all of them to be
         ' intact.
         Dim sql As New System.Text.StringBuilder

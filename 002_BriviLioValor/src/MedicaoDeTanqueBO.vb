@@ -395,7 +395,9 @@ Public Class MedicaoDeTanqueBO
     ' In Alterar mode, a stored checksum that differs from the NoCheckSum this object holds
     ' rejects the edit as made to an outdated copy.
     If Me.NoEdicaoObjeto = TipoEdicao.Alterar Then
-      If dalMedidaTanque._obterNoCheckSum(Me.BDados, Nothing, Nothing) <> Me.NoCheckSum Then
+      Dim objBanco As MedicaoDeTanqueBO = Me._clonarObjeto()
+      objBanco._consultar()
+      If objBanco.NoCheckSum <> Me.NoCheckSum Then
         listaRegraDeNegocioVO.Add(New ExceptionValidacaoVO("CdMedidaDeTanque", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
         icTemErro = True
       End If

@@ -327,11 +327,11 @@ Friend Class MedicaoDeTanqueDALSQL
 	Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
 		Dim strSql As New StringBuilder
 		strSql.AppendLine("Update MedicaoDeTanque")
-		strSql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Dt_MedicaoDoTanque")
+		strSql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Dt_MedicaoDoTanque")
 		strSql.AppendLine("      ,Ic_RecebendoProduto")
 		strSql.AppendLine("      ,Ic_Sincronizado")
 		strSql.AppendLine("      ,No_Tanque")
-		strSql.AppendLine("      ,Qt_Litros")
+		strSql.AppendLine("      ,Qt_Litros)")
 		strSql.AppendLine("WHERE  Cd_MedicaoDeTanque = @Cd_MedicaoDeTanque")
 		strSql.AppendLine("       And Cd_MedidorDeTanque = @Cd_MedidorDeTanque")
 		strSql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
@@ -371,11 +371,12 @@ Friend Class MedicaoDeTanqueDALSQL
 	''' </summary>
 	Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
 		Dim strSql As New StringBuilder
-		strSql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Dt_MedicaoDoTanque")
+		strSql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Dt_MedicaoDoTanque")
 		strSql.AppendLine("      ,Ic_RecebendoProduto")
 		strSql.AppendLine("      ,Ic_Sincronizado")
 		strSql.AppendLine("      ,No_Tanque")
-		strSql.AppendLine("      ,Qt_Litros")
+		strSql.AppendLine("      ,Qt_Litros)")
+		strSql.AppendLine("FROM   MedicaoDeTanque")
 		strSql.AppendLine("WHERE  Cd_MedicaoDeTanque = @Cd_MedicaoDeTanque")
 		strSql.AppendLine("       And Cd_MedidorDeTanque = @Cd_MedidorDeTanque")
 		strSql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")

@@ -123,15 +123,13 @@ Friend Class MedidaTanqueDALSQL
 
 		Dim blnWhere As Boolean
 
-		If QtCentimetros <> 0 Then
-			If Not blnWhere Then
-				strSql.AppendLine("WHERE    ")
-				blnWhere = True
-			Else
-				strSql.AppendLine("         And ")
-			End If
-			strSql.AppendLine("MedidaTanque.Qt_Centimetros=@QtCentimetros")
+		If Not blnWhere Then
+			strSql.AppendLine("WHERE    ")
+			blnWhere = True
+		Else
+			strSql.AppendLine("         And ")
 		End If
+		strSql.AppendLine("MedidaTanque.Qt_Centimetros=@QtCentimetros")
 		If TpMedidaTanque <> 0 Then
 			If Not blnWhere Then
 				strSql.AppendLine("WHERE    ")

@@ -38,7 +38,7 @@ Public Class MedidaTanqueDALSqlServer
             ' @QtCentimetros and @TpMedidaTanque under exactly these conditions. If it names a
             ' parameter that was not added, execution fails.
             If QtCentimetros <> 0 Then
-                .Parameters.Add("@QtCentimetros", SqlDbType.Int)
+                .Parameters.Add("@QtCentimetros", SqlDbType.Decimal)
                 .Parameters("@QtCentimetros").Value = QtCentimetros
             End If
 
@@ -87,7 +87,7 @@ Public Class MedidaTanqueDALSqlServer
             ' Same rule as in _consultar: _obterSQLSelect must reference each parameter only when
             ' its value is nonzero.
             If QtCentimetros <> 0 Then
-                .Parameters.Add("@QtCentimetros", SqlDbType.Int)
+                .Parameters.Add("@QtCentimetros", SqlDbType.Decimal)
                 .Parameters("@QtCentimetros").Value = QtCentimetros
             End If
 
@@ -268,12 +268,11 @@ Public Class MedidaTanqueDALSqlServer
         Cmd = New SqlCommand(Sql, BDados.Conexao)
 
         With Cmd
-            ' Comparing a Decimal or a Byte with Nothing is the same as comparing it with 0, so
-            ' this matches the zero test in _consultar.
-            If QtCentimetros <> Nothing Then
-                .Parameters.Add("@QtCentimetros", SqlDbType.Int)
-                .Parameters("@QtCentimetros").Value = QtCentimetros
-            End If
+            ' _existeSQLSelect always filters on the depth, 0 cm included, so @QtCentimetros is
+            ' always added. Comparing a Byte with Nothing is the same as comparing it with 0, so
+            ' the type matches the zero test in _consultar.
+            .Parameters.Add("@QtCentimetros", SqlDbType.Decimal)
+            .Parameters("@QtCentimetros").Value = QtCentimetros
 
             If TpMedidaTanque <> Nothing Then
                 .Parameters.Add("@TpMedidaTanque", SqlDbType.Int)
@@ -346,7 +345,7 @@ Public Class MedidaTanqueDALSqlServer
 
         With Cmd
             If QtCentimetros <> Nothing Then
-                .Parameters.Add("@QtCentimetros", SqlDbType.Int)
+                .Parameters.Add("@QtCentimetros", SqlDbType.Decimal)
                 .Parameters("@QtCentimetros").Value = QtCentimetros
             End If
 

@@ -519,11 +519,11 @@ Public Class MedidorDeTanqueBO
                         Dim bytesFrom(clientSocket.ReceiveBufferSize) As Byte
 
                         serverStream.ReadTimeout = TIMEOUTSOCKET
-                        serverStream.Read(bytesFrom, 0, CInt(clientSocket.ReceiveBufferSize))
+                        Dim bytesLidos As Integer = serverStream.Read(bytesFrom, 0, CInt(clientSocket.ReceiveBufferSize))
 
                         Threading.Thread.Sleep(700)
 
-                        rComando = System.Text.Encoding.ASCII.GetString(bytesFrom)
+                        rComando = System.Text.Encoding.ASCII.GetString(bytesFrom, 0, bytesLidos)
 
                     End If
 

@@ -604,7 +604,9 @@ Public Class MedidorDeTanqueBP
                 Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
 
+            BDados.FecharConexao()
             Using TS As New TransactionScope(TransactionScopeOption.RequiresNew)
+                BDados.AbrirConexao()
 
                 For Each _MedidorDeTanqueBO As MedidorDeTanqueBO In MedidorDeTanqueBO
                     _MedidorDeTanqueBO.DefinirBDados(BDados)
@@ -777,12 +779,14 @@ Public Class MedidorDeTanqueBP
             ' again. The flag is cleared before the recursive call so that the guard at the top
             ' does not stop it, and that call then serves the remaining messages.
             _mensagemModuloSistemaBP._excluirMensagem(MedidorDeTanqueBO.NmComputador, "MEDIDORDETANQUE", DsMensagemRetornaAutomacao)
+            If IcConectado Then IcConectado = Logon(MedidorDeTanqueBO, IcConectado)
             IcAtendendoSolicitacaoSistema = False
             AtenderMesangeModuloSistema(MedidorDeTanqueBO, CdPessoaUsuaria, NmComputador)
             RaiseEvent Andamento("Mensagem Sistema Concluido")
         Catch exc As Exception
             Throw exc
         Finally
+            If IcConectado Then IcConectado = Logon(MedidorDeTanqueBO, IcConectado)
             BDados.FecharConexao()
             IcAtendendoSolicitacaoSistema = False
         End Try
@@ -895,11 +899,11 @@ Public Class MedidorDeTanqueBP
         If MedidorDeTanqueBO.NoIP <> String.Empty AndAlso Not IcConectado Then
             If Me.GoodResult(BriviLio.Valor.Comum.EZInterface.ClientLogonEx(iReportType, psFS, MedidorDeTanqueBO.NoIP, 5123, 5124, 10000, 0, 0, 0)) Then
                 BriviLio.Valor.Comum.EZInterface.SetClientType(16)
+                If Me.GoodResult(BriviLio.Valor.Comum.EZInterface.SetDateTime(DtConcentrador)) Then
+                    RaiseEvent Andamento("Data e Hora do concentrador atualizada com sucesso")
+                End If
+                IcConectado = True
             End If
-            If Me.GoodResult(BriviLio.Valor.Comum.EZInterface.SetDateTime(DtConcentrador)) Then
-                RaiseEvent Andamento("Data e Hora do concentrador atualizada com sucesso")
-            End If
-            IcConectado = True
         ElseIf IcConectado Then
             RaiseEvent Andamento("Desconectando no concentrador : " & MedidorDeTanqueBO.NoIP)
             Me.GoodResult(BriviLio.Valor.Comum.EZInterface.ClientLogoff())

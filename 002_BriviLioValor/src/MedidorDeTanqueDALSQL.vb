@@ -289,11 +289,11 @@ Friend Class MedidorDeTanqueDALSQL
 
         SQLCommand.AppendLine("Update MedidorDeTanque")
         SQLCommand.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'" _
-                                        & "Cd_ModeloMedidorDeTanque" & vbNewLine _
+                                        & ",Cd_ModeloMedidorDeTanque" & vbNewLine _
                                         & "      ,Ic_Sincronizado" & vbNewLine _
                                         & "      ,Nm_Computador" & vbNewLine _
                                         & "      ,No_IP" & vbNewLine _
-                                        & "      ,No_PortaAutomacao"
+                                        & "      ,No_PortaAutomacao)"
                                  )
         SQLCommand.AppendLine("WHERE  Cd_MedidorDeTanque = @Cd_MedidorDeTanque")
         SQLCommand.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
@@ -340,12 +340,13 @@ Friend Class MedidorDeTanqueDALSQL
         Dim SQLCommand As New System.Text.StringBuilder
 
         SQLCommand.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'" _
-                                        & "Cd_ModeloMedidorDeTanque" & vbNewLine _
+                                        & ",Cd_ModeloMedidorDeTanque" & vbNewLine _
                                         & "      ,Ic_Sincronizado" & vbNewLine _
                                         & "      ,Nm_Computador" & vbNewLine _
                                         & "      ,No_IP" & vbNewLine _
-                                        & "      ,No_PortaAutomacao"
+                                        & "      ,No_PortaAutomacao)"
                                  )
+        SQLCommand.AppendLine("FROM   MedidorDeTanque")
         SQLCommand.AppendLine("WHERE  Cd_MedidorDeTanque = @Cd_MedidorDeTanque")
         SQLCommand.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 

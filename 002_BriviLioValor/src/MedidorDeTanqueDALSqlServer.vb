@@ -205,6 +205,11 @@ Public Class MedidorDeTanqueDALSqlServer
             Else
                 _cmdUpdate.Parameters("@No_PortaAutomacao").Value = Convert.DBNull
             End If
+            If Not IsDBNull(.NoPortaMedidor) Then
+                _cmdUpdate.Parameters("@No_PortaMedidor").Value = .NoPortaMedidor
+            Else
+                _cmdUpdate.Parameters("@No_PortaMedidor").Value = Convert.DBNull
+            End If
         End With
 
         Try

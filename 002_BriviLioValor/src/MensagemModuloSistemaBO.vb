@@ -190,7 +190,7 @@ _icSincronizado = Nothing
                 If (reader("No_CheckSum") IsNot DBNull.Value) Then
                     Me.NoCheckSum = CInt(reader("No_CheckSum"))
                 Else
-                    Me.NoCheckSum = CInt(String.Empty)
+                    Me.NoCheckSum = Nothing
                 End If
             End If
 

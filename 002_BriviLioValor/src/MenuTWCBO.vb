@@ -182,7 +182,7 @@ Private _noCheckSum As Integer
                 If (reader("No_CheckSum") IsNot DBNull.Value) Then
                     NoCheckSum = CInt(reader("No_CheckSum"))
                 Else
-                    NoCheckSum = CInt(String.Empty)
+                    NoCheckSum = 0
                 End If
             End If
 

@@ -225,10 +225,10 @@ Friend Class ModeloBombaDALSQL
         Dim xsql As New Text.StringBuilder
 
         xsql.AppendLine("Update ModeloBomba")
-        xsql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_FabricanteBomba")
+        xsql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_FabricanteBomba")
         xsql.AppendLine("      ,Ds_ModeloBomba")
         xsql.AppendLine("      ,Ic_Sincronizado")
-        xsql.AppendLine("      ,No_TipoBomba")
+        xsql.AppendLine("      ,No_TipoBomba)")
         xsql.AppendLine("WHERE  Cd_ModeloBomba = @Cd_ModeloBomba")
 
         Return xsql.ToString
@@ -243,7 +243,7 @@ Friend Class ModeloBombaDALSQL
         Dim xsql As New Text.StringBuilder
 
         xsql.AppendLine("UPDATE CheckSumTabela")
-        xsql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ModeloBomba")
+        xsql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ModeloBomba)")
         xsql.AppendLine("WHERE  Nm_Tabela = 'ModeloBomba'")
 
         Return xsql.ToString
@@ -261,7 +261,7 @@ Friend Class ModeloBombaDALSQL
         xsql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         xsql.AppendLine("                             FROM   CheckSumTabela")
         xsql.AppendLine("                            WHERE  Nm_Tabela = 'ModeloBomba') As Qt_DiferencaCheckSum")
-        xsql.AppendLine("FROMModeloBomba")
+        xsql.AppendLine("FROM   ModeloBomba")
 
         Return xsql.ToString
     End Function
@@ -274,10 +274,11 @@ Friend Class ModeloBombaDALSQL
 
         Dim xsql As New Text.StringBuilder
 
-        xsql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_FabricanteBomba")
+        xsql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_FabricanteBomba")
         xsql.AppendLine("      ,Ds_ModeloBomba")
         xsql.AppendLine("      ,Ic_Sincronizado")
-        xsql.AppendLine("      ,No_TipoBomba")
+        xsql.AppendLine("      ,No_TipoBomba)")
+        xsql.AppendLine("FROM   ModeloBomba")
         xsql.AppendLine("WHERE  Cd_ModeloBomba = @Cd_ModeloBomba")
 
         Return xsql.ToString

@@ -204,8 +204,8 @@ Friend Class ModeloECFDALSQL
         Dim xsql As New Text.StringBuilder
 
         xsql.AppendLine("Update ModeloECF")
-        xsql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_ModeloECF")
-        xsql.AppendLine("      ,Ic_Sincronizado")
+        xsql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_ModeloECF")
+        xsql.AppendLine("      ,Ic_Sincronizado)")
         xsql.AppendLine("WHERE  Cd_ModeloECF = @Cd_ModeloECF")
 
         Return xsql.ToString
@@ -220,7 +220,7 @@ Friend Class ModeloECFDALSQL
         Dim xsql As New Text.StringBuilder
 
         xsql.AppendLine("UPDATE CheckSumTabela")
-        xsql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ModeloECF")
+        xsql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ModeloECF)")
         xsql.AppendLine("WHERE  Nm_Tabela = 'ModeloECF'")
 
         Return xsql.ToString
@@ -237,7 +237,7 @@ Friend Class ModeloECFDALSQL
         xsql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         xsql.AppendLine("                             FROM   CheckSumTabela")
         xsql.AppendLine("                            WHERE  Nm_Tabela = 'ModeloECF') As Qt_DiferencaCheckSum")
-        xsql.AppendLine("FROMModeloECF")
+        xsql.AppendLine("FROM   ModeloECF")
 
         Return xsql.ToString
     End Function
@@ -249,8 +249,9 @@ Friend Class ModeloECFDALSQL
 
         Dim xsql As New Text.StringBuilder
 
-        xsql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_ModeloECF")
-        xsql.AppendLine("      ,Ic_Sincronizado")
+        xsql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_ModeloECF")
+        xsql.AppendLine("      ,Ic_Sincronizado)")
+        xsql.AppendLine("FROM   ModeloECF")
         xsql.AppendLine("WHERE  Cd_ModeloECF = @Cd_ModeloECF")
 
         Return xsql.ToString

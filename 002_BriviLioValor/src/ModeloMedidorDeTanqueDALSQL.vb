@@ -203,8 +203,8 @@ Friend Class ModeloMedidorDeTanqueDALSQL
         Dim xsql As New Text.StringBuilder
 
         xsql.AppendLine("Update ModeloMedidorDeTanque")
-        xsql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_ModeloMedidorDeTanque")
-        xsql.AppendLine("      ,Ic_Sincronizado")
+        xsql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_ModeloMedidorDeTanque")
+        xsql.AppendLine("      ,Ic_Sincronizado)")
         xsql.AppendLine("WHERE  Cd_ModeloMedidorDeTanque = @Cd_ModeloMedidorDeTanque")
 
         Return xsql.ToString
@@ -219,7 +219,7 @@ Friend Class ModeloMedidorDeTanqueDALSQL
         Dim xsql As New Text.StringBuilder
 
         xsql.AppendLine("UPDATE CheckSumTabela")
-        xsql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ModeloMedidorDeTanque")
+        xsql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ModeloMedidorDeTanque)")
         xsql.AppendLine("WHERE  Nm_Tabela = 'ModeloMedidorDeTanque'")
 
         Return xsql.ToString
@@ -236,7 +236,7 @@ Friend Class ModeloMedidorDeTanqueDALSQL
         xsql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         xsql.AppendLine("                             FROM   CheckSumTabela")
         xsql.AppendLine("                            WHERE  Nm_Tabela = 'ModeloMedidorDeTanque') As Qt_DiferencaCheckSum")
-        xsql.AppendLine("FROMModeloMedidorDeTanque")
+        xsql.AppendLine("FROM   ModeloMedidorDeTanque")
 
         Return xsql.ToString
     End Function
@@ -249,8 +249,9 @@ Friend Class ModeloMedidorDeTanqueDALSQL
 
         Dim xsql As New Text.StringBuilder
 
-        xsql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_ModeloMedidorDeTanque")
-        xsql.AppendLine("      ,Ic_Sincronizado")
+        xsql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_ModeloMedidorDeTanque")
+        xsql.AppendLine("      ,Ic_Sincronizado)")
+        xsql.AppendLine("FROM   ModeloMedidorDeTanque")
         xsql.AppendLine("WHERE  Cd_ModeloMedidorDeTanque = @Cd_ModeloMedidorDeTanque")
 
         Return xsql.ToString

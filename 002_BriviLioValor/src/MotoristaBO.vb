@@ -805,37 +805,41 @@ Public Class MotoristaBO
                 Return False
             ElseIf (.IcSincronizado <> IcSincronizado) Then
                 Return False
-            ElseIf (.NmPessoa = NmPessoa) Then
+            ElseIf (.NmPessoa <> NmPessoa) Then
                 Return False
-            ElseIf (.CdBairro = CdBairro) Then
+            ElseIf (.CdCgcCpf <> CdCgcCpf) Then
                 Return False
-            ElseIf (.CdCidade = Me.CdCidade) Then
+            ElseIf (.NoTipoPessoa <> NoTipoPessoa) Then
                 Return False
-            ElseIf (.CdEp = CdEp) Then
+            ElseIf (.CdBairro <> CdBairro) Then
                 Return False
-            ElseIf (.CdIEstRg = CdIEstRg) Then
+            ElseIf (.CdCidade <> Me.CdCidade) Then
                 Return False
-            ElseIf (.CdTelefone = CdTelefone) Then
+            ElseIf (.CdEp <> CdEp) Then
                 Return False
-            ElseIf (.CdTipoLogradouro = Me.CdTipoLogradouro) Then
+            ElseIf (.CdIEstRg <> CdIEstRg) Then
                 Return False
-            ElseIf (.CdUF = Me.CdUF) Then
+            ElseIf (.CdTelefone <> CdTelefone) Then
                 Return False
-            ElseIf (.DsComplemento = Me.DsComplemento) Then
+            ElseIf (.CdTipoLogradouro <> Me.CdTipoLogradouro) Then
                 Return False
-
-            ElseIf (.DtFundNasc = DtFundNasc) Then
+            ElseIf (.CdUF <> Me.CdUF) Then
                 Return False
-            ElseIf (.NmFiliacao = NmFiliacao) Then
-
-                Return False
-            ElseIf (.NmLogradouro = NmLogradouro) Then
-
+            ElseIf (.DsComplemento <> Me.DsComplemento) Then
                 Return False
 
-            ElseIf (.NoImovel = NoImovel) Then
+            ElseIf (.DtFundNasc <> DtFundNasc) Then
                 Return False
-            ElseIf (.DsPontoDeReferencia = DsPontoDeReferencia) Then
+            ElseIf (.NmFiliacao <> NmFiliacao) Then
+
+                Return False
+            ElseIf (.NmLogradouro <> NmLogradouro) Then
+
+                Return False
+
+            ElseIf (.NoImovel <> NoImovel) Then
+                Return False
+            ElseIf (.DsPontoDeReferencia <> DsPontoDeReferencia) Then
                 Return False
             Else
                 Return True

@@ -13,10 +13,11 @@ Friend Class MotoristaDALSQL
         ' converted back to integer. For example, counter 57 and No_BD 3 give "573", which becomes
         ' 573. If the joined digits exceed the integer range, the conversion raises an error
         ' instead of returning a value.
+        SQL.AppendLine("BEGIN TRANSACTION")
         SQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
         ' Listing both tables with no join condition pairs every matching SequenciadorGeral row
         ' with every Parametro row, so each Parametro row yields one value.
-        SQL.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        SQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
 
         ' The counter moves by 1 even if the caller never uses the value read, so codes are not
@@ -24,6 +25,7 @@ Friend Class MotoristaDALSQL
         SQL.AppendLine("UPDATE SequenciadorGeral ")
         SQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
+        SQL.AppendLine("COMMIT TRANSACTION")
 
         Return SQL.ToString()
 

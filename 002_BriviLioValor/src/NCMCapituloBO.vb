@@ -190,6 +190,7 @@ Friend Function _incluir() As Integer
 
 		NCMCapituloDAL._incluir(Me.BDados,Me)
 
+		Return Me.CdNCMCapitulo
 	Catch ex As Exception
 		Throw ex
 	End Try

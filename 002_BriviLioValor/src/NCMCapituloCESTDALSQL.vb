@@ -290,7 +290,8 @@ Friend Class NCMCapituloCESTDALSQL
         Dim sql As New StringBuilder
 
 
-        sql.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        sql.AppendLine("SELECT IsNULL(No_ChecksumPAF,0) - BINARY_CHECKSUM('na67ca',Ic_Sincronizado)")
+        sql.AppendLine("FROM   NCMCapituloCEST")
         sql.AppendLine("WHERE  Cd_CEST = @Cd_CEST")
         sql.AppendLine("       And Cd_NCMCapitulo = @Cd_NCMCapitulo")
 

@@ -328,11 +328,11 @@ Public Class NCMCapituloCESTDALSqlServer
         With NCMCapituloCESTBO
 
             If (Not .CdCEST = String.Empty) Then
-                comando.Parameters("@Cd_CEST").Value = .CdCEST
+                comando.Parameters.Add("@Cd_CEST", SqlDbType.VarChar, 7, "Cd_CEST").Value = .CdCEST
             End If
 
             If (Not .CdNCMCapitulo = -1) Then
-                comando.Parameters("@Cd_NCMCapitulo").Value = .CdNCMCapitulo
+                comando.Parameters.Add("@Cd_NCMCapitulo", SqlDbType.Int, 10, "Cd_NCMCapitulo").Value = .CdNCMCapitulo
             End If
 
         End With

@@ -237,7 +237,8 @@ Friend Class NCMCapituloDALSQL
         Dim sql As New StringBuilder
 
 
-        sql.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        sql.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca',Ic_Sincronizado)")
+        sql.AppendLine("FROM   NCMCapitulo")
         sql.AppendLine("WHERE  Cd_NCMCapitulo = @Cd_NCMCapitulo")
 
         Return sql.ToString

@@ -173,9 +173,9 @@ Public Class NCMItemCESTBO
     ''' <remarks></remarks>
     Friend Sub _consultar()
 
-        ' Refuses to query only when every key is at -1 and the CEST is empty, with Nothing
+        ' Refuses to query only when every key is at 0 or below and the CEST is empty, with Nothing
         ' counting as empty. A single informed key is enough for the query to run.
-        If Me.CdCEST = String.Empty AndAlso Me.CdNCMCapitulo = -1 AndAlso Me.CdNCMItem = -1 AndAlso Me.CdNCMPosicao = -1 AndAlso Me.CdNCMSubPosicao = -1 Then
+        If Me.CdCEST = String.Empty AndAlso Me.CdNCMCapitulo <= 0 AndAlso Me.CdNCMItem <= 0 AndAlso Me.CdNCMPosicao <= 0 AndAlso Me.CdNCMSubPosicao <= 0 Then
             Throw New Exception("Erro na consulta da NCMItemCEST, não foi informado o código para pesquisa")
         End If
 

@@ -389,7 +389,7 @@ Friend Class NCMItemCESTDALSQL
         Dim sql As New StringBuilder
 
         sql.AppendLine("Update NCMItemCEST")
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado)")
         sql.AppendLine("WHERE  Cd_CEST = @Cd_CEST")
         sql.AppendLine("       And Cd_NCMCapitulo = @Cd_NCMCapitulo")
         sql.AppendLine("       And Cd_NCMItem = @Cd_NCMItem")
@@ -445,7 +445,8 @@ Friend Class NCMItemCESTDALSQL
         Dim sql As New StringBuilder
 
 
-        sql.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        sql.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - ABS(BINARY_CHECKSUM('na67ca',Ic_Sincronizado))")
+        sql.AppendLine("FROM   NCMItemCEST")
         sql.AppendLine("WHERE  Cd_CEST = @Cd_CEST")
         sql.AppendLine("       And Cd_NCMCapitulo = @Cd_NCMCapitulo")
         sql.AppendLine("       And Cd_NCMItem = @Cd_NCMItem")

@@ -414,11 +414,11 @@ Public Class NCMItemCESTDALSqlServer
         cmm.Parameters.Add("@Cd_NCMSubPosicao", SqlDbType.Int, 10, "Cd_NCMSubPosicao")
 
         With NCMItemCESTBO
-            If .CdCEST <> String.Empty Then cmm.Parameters("@Cd_CEST").Value = .CdCEST
-            If .CdNCMCapitulo <> -1 Then cmm.Parameters("@Cd_NCMCapitulo").Value = .CdNCMCapitulo
-            If .CdNCMItem <> -1 Then cmm.Parameters("@Cd_NCMItem").Value = .CdNCMItem
-            If .CdNCMPosicao <> -1 Then cmm.Parameters("@Cd_NCMPosicao").Value = .CdNCMPosicao
-            If .CdNCMSubPosicao <> -1 Then cmm.Parameters("@Cd_NCMSubPosicao").Value = .CdNCMSubPosicao
+            If .CdCEST <> String.Empty Then cmm.Parameters("@Cd_CEST").Value = .CdCEST Else cmm.Parameters("@Cd_CEST").Value = DBNull.Value
+            If .CdNCMCapitulo <> -1 Then cmm.Parameters("@Cd_NCMCapitulo").Value = .CdNCMCapitulo Else cmm.Parameters("@Cd_NCMCapitulo").Value = DBNull.Value
+            If .CdNCMItem <> -1 Then cmm.Parameters("@Cd_NCMItem").Value = .CdNCMItem Else cmm.Parameters("@Cd_NCMItem").Value = DBNull.Value
+            If .CdNCMPosicao <> -1 Then cmm.Parameters("@Cd_NCMPosicao").Value = .CdNCMPosicao Else cmm.Parameters("@Cd_NCMPosicao").Value = DBNull.Value
+            If .CdNCMSubPosicao <> -1 Then cmm.Parameters("@Cd_NCMSubPosicao").Value = .CdNCMSubPosicao Else cmm.Parameters("@Cd_NCMSubPosicao").Value = DBNull.Value
         End With
 
         Try

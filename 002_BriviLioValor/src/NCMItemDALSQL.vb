@@ -379,7 +379,7 @@ Friend Class NCMItemDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("Update NCMItem")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado)")
         SQL.AppendLine("WHERE  Cd_NCMCapitulo = @Cd_NCMCapitulo")
         SQL.AppendLine("       And Cd_NCMItem = @Cd_NCMItem")
         SQL.AppendLine("       And Cd_NCMPosicao = @Cd_NCMPosicao")
@@ -394,7 +394,7 @@ Friend Class NCMItemDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM NCMItem")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM NCMItem)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'NCMItem'")
 
         Return SQL.ToString
@@ -412,7 +412,7 @@ Friend Class NCMItemDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'NCMItem') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMNCMItem")
+        SQL.AppendLine("FROM   NCMItem")
 
         Return SQL.ToString
 
@@ -422,7 +422,8 @@ Friend Class NCMItemDALSQL
 
         Dim SQL As New System.Text.StringBuilder
 
-        SQL.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        SQL.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca',Ic_Sincronizado)")
+        SQL.AppendLine("FROM   NCMItem")
         SQL.AppendLine("WHERE  Cd_NCMCapitulo = @Cd_NCMCapitulo")
         SQL.AppendLine("       And Cd_NCMItem = @Cd_NCMItem")
         SQL.AppendLine("       And Cd_NCMPosicao = @Cd_NCMPosicao")

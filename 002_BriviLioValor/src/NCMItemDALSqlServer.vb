@@ -496,6 +496,11 @@ Public Class NCMItemDALSqlServer
         Sql = NCMItemDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
         Dim Comando As SqlCommand = New SqlCommand(Sql, BDados.Conexao)
 
+        Comando.Parameters.Add("@Cd_NCMCapitulo", SqlDbType.Int, 10, "Cd_NCMCapitulo")
+        Comando.Parameters.Add("@Cd_NCMItem", SqlDbType.Int, 10, "Cd_NCMItem")
+        Comando.Parameters.Add("@Cd_NCMPosicao", SqlDbType.Int, 10, "Cd_NCMPosicao")
+        Comando.Parameters.Add("@Cd_NCMSubPosicao", SqlDbType.Int, 10, "Cd_NCMSubPosicao")
+
         With NCMItemBO
             If Not (.CdNCMCapitulo = -1) Then
                 Comando.Parameters("@Cd_NCMCapitulo").Value = .CdNCMCapitulo

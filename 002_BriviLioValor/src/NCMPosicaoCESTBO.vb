@@ -144,8 +144,9 @@ Public Class NCMPosicaoCESTBO
     Friend Sub _consultar()
 
         ' Refuses to query only when the CEST is empty or Nothing and both chapter and
-        ' position are -1. Any one informed key lets the query run.
-        If Me.CdCEST = String.Empty AndAlso Me.CdNCMCapitulo = -1 AndAlso Me.CdNCMPosicao = -1 Then
+        ' position are not informed (0, as left by New or Limpar, or -1). Any one informed
+        ' key lets the query run.
+        If Me.CdCEST = String.Empty AndAlso Me.CdNCMCapitulo <= 0 AndAlso Me.CdNCMPosicao <= 0 Then
             Throw New Exception("Erro na consulta da NCMPosicaoCEST, não foi informado o código para pesquisa")
         End If
 

@@ -340,7 +340,7 @@ Friend Class NCMPosicaoCESTDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM NCMPosicaoCEST")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM NCMPosicaoCEST)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'NCMPosicaoCEST'")
 
         Return SQL.ToString
@@ -358,7 +358,7 @@ Friend Class NCMPosicaoCESTDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'NCMPosicaoCEST') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMNCMPosicaoCEST")
+        SQL.AppendLine("FROM   NCMPosicaoCEST")
 
         Return SQL.ToString
 

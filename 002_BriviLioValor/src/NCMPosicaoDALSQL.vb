@@ -283,7 +283,7 @@ Friend Class NCMPosicaoDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM NCMPosicao")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM NCMPosicao)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'NCMPosicao'")
 
         Return SQL.ToString
@@ -301,7 +301,7 @@ Friend Class NCMPosicaoDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'NCMPosicao') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMNCMPosicao")
+        SQL.AppendLine("FROM   NCMPosicao")
 
         Return SQL.ToString
 

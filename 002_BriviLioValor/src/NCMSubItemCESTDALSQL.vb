@@ -421,7 +421,7 @@ Friend Class NCMSubItemCESTDALSQL
                 Dim _SQL As New System.Text.StringBuilder
 
                 _SQL.AppendLine("Update NCMSubItemCEST")
-                _SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'" & "Ic_Sincronizado")
+                _SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'," & "Ic_Sincronizado)")
                 ' The six key columns together select the single row whose No_CheckSumPAF is
                 ' set; every key parameter must be bound.
                 _SQL.AppendLine("WHERE  Cd_CEST = @Cd_CEST")
@@ -487,7 +487,8 @@ Friend Class NCMSubItemCESTDALSQL
             Case Else
                 Dim _SQL As New System.Text.StringBuilder
 
-                _SQL.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca'" & "Ic_Sincronizado")
+                _SQL.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - ABS(BINARY_CHECKSUM('na67ca'," & "Ic_Sincronizado))")
+                _SQL.AppendLine("FROM   NCMSubItemCEST")
                 _SQL.AppendLine("WHERE  Cd_CEST = @Cd_CEST")
                 _SQL.AppendLine("       And Cd_NCMCapitulo = @Cd_NCMCapitulo")
                 _SQL.AppendLine("       And Cd_NCMItem = @Cd_NCMItem")

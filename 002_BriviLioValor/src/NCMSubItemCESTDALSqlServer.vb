@@ -545,22 +545,22 @@ Public Class NCMSubItemCESTDALSqlServer
         Dim retorno As Boolean
         With NCMSubItemCESTBO
             If (.CdCEST <> String.Empty) Then
-                sqlCommand.Parameters("@Cd_CEST").Value = .CdCEST
+                sqlCommand.Parameters.Add("@Cd_CEST", System.Data.SqlDbType.VarChar, 7, "Cd_CEST").Value = .CdCEST
             End If
             If (.CdNCMCapitulo <> -1) Then
-                sqlCommand.Parameters("@Cd_NCMCapitulo").Value = .CdNCMCapitulo
+                sqlCommand.Parameters.Add("@Cd_NCMCapitulo", System.Data.SqlDbType.Int, 10, "Cd_NCMCapitulo").Value = .CdNCMCapitulo
             End If
             If (.CdNCMItem <> -1) Then
-                sqlCommand.Parameters("@Cd_NCMItem").Value = .CdNCMItem
+                sqlCommand.Parameters.Add("@Cd_NCMItem", System.Data.SqlDbType.Int, 10, "Cd_NCMItem").Value = .CdNCMItem
             End If
             If (.CdNCMPosicao <> -1) Then
-                sqlCommand.Parameters("@Cd_NCMPosicao").Value = .CdNCMPosicao
+                sqlCommand.Parameters.Add("@Cd_NCMPosicao", System.Data.SqlDbType.Int, 10, "Cd_NCMPosicao").Value = .CdNCMPosicao
             End If
             If (.CdNCMSubItem <> -1) Then
-                sqlCommand.Parameters("@Cd_NCMSubItem").Value = .CdNCMSubItem
+                sqlCommand.Parameters.Add("@Cd_NCMSubItem", System.Data.SqlDbType.Int, 10, "Cd_NCMSubItem").Value = .CdNCMSubItem
             End If
             If (.CdNCMSubPosicao <> -1) Then
-                sqlCommand.Parameters("@Cd_NCMSubPosicao").Value = .CdNCMSubPosicao
+                sqlCommand.Parameters.Add("@Cd_NCMSubPosicao", System.Data.SqlDbType.Int, 10, "Cd_NCMSubPosicao").Value = .CdNCMSubPosicao
             End If
         End With
 

@@ -432,9 +432,9 @@ Class NCMSubItemDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim SQL As New StringBuilder
         SQL.AppendLine("Update NCMSubItem")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_NCM")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_NCM")
         SQL.AppendLine("      ,Ic_Sincronizado")
-        SQL.AppendLine("      ,Nm_NCMSubItem")
+        SQL.AppendLine("      ,Nm_NCMSubItem)")
         ' All five key parts are compared, so only the checksum of the row with that key is
         ' rewritten.
         SQL.AppendLine("WHERE  Cd_NCMCapitulo = @Cd_NCMCapitulo")
@@ -454,7 +454,7 @@ Class NCMSubItemDALSQL
         ' means changing this literal. The value written is the row count of NCMSubItem.
         Dim SQL As New StringBuilder
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM NCMSubItem")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM NCMSubItem)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'NCMSubItem'")
         Return SQL.ToString
     End Function
@@ -471,7 +471,7 @@ Class NCMSubItemDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'NCMSubItem') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMNCMSubItem")
+        SQL.AppendLine("FROM   NCMSubItem")
         Return SQL.ToString
     End Function
 
@@ -482,9 +482,10 @@ Class NCMSubItemDALSQL
     ''' <remarks>Usado para montar de forma generica a cláusula de seleção a diferença do checksum da tabela</remarks>
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim SQL As New StringBuilder
-        SQL.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca'Ds_NCM")
+        SQL.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca',Ds_NCM")
         SQL.AppendLine("      ,Ic_Sincronizado")
-        SQL.AppendLine("      ,Nm_NCMSubItem")
+        SQL.AppendLine("      ,Nm_NCMSubItem)")
+        SQL.AppendLine("FROM   NCMSubItem")
         SQL.AppendLine("WHERE  Cd_NCMCapitulo = @Cd_NCMCapitulo")
         SQL.AppendLine("       And Cd_NCMItem = @Cd_NCMItem")
         SQL.AppendLine("       And Cd_NCMPosicao = @Cd_NCMPosicao")

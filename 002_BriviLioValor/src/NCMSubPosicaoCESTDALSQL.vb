@@ -354,7 +354,7 @@ Class NCMSubPosicaoCESTDALSQL
         ' The CheckSumTabela row is picked by the literal 'NCMSubPosicaoCEST'. The value written
         ' is the row count of the table.
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM NCMSubPosicaoCEST")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM NCMSubPosicaoCEST)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'NCMSubPosicaoCEST'")
         Return SQL.ToString
     End Function
@@ -371,7 +371,7 @@ Class NCMSubPosicaoCESTDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'NCMSubPosicaoCEST') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMNCMSubPosicaoCEST")
+        SQL.AppendLine("FROM   NCMSubPosicaoCEST")
         Return SQL.ToString
     End Function
 

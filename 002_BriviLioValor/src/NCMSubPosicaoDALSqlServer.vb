@@ -465,12 +465,15 @@ Public Class NCMSubPosicaoDALSqlServer
 
         With NCMSubPosicaoBO
             If Not .CdNCMCapitulo = -1 Then
+                cmd.Parameters.Add("@Cd_NCMCapitulo", SqlDbType.Int, 10, "Cd_NCMCapitulo")
                 cmd.Parameters("@Cd_NCMCapitulo").Value = .CdNCMCapitulo
             End If
             If Not .CdNCMPosicao = -1 Then
+                cmd.Parameters.Add("@Cd_NCMPosicao", SqlDbType.Int, 10, "Cd_NCMPosicao")
                 cmd.Parameters("@Cd_NCMPosicao").Value = .CdNCMPosicao
             End If
             If Not .CdNCMSubPosicao = -1 Then
+                cmd.Parameters.Add("@Cd_NCMSubPosicao", SqlDbType.Int, 10, "Cd_NCMSubPosicao")
                 cmd.Parameters("@Cd_NCMSubPosicao").Value = .CdNCMSubPosicao
             End If
         End With

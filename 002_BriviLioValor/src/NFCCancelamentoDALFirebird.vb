@@ -147,6 +147,8 @@ Public Class NFCCancelamentoDALFirebird
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
             Throw ex
+        Finally
+            Comando.Dispose()
         End Try
     End Sub
 
@@ -240,6 +242,8 @@ Public Class NFCCancelamentoDALFirebird
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
             Throw ex
+        Finally
+            Comando.Dispose()
         End Try
     End Sub
 
@@ -261,6 +265,8 @@ Public Class NFCCancelamentoDALFirebird
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
             Throw ex
+        Finally
+            Comando.Dispose()
         End Try
     End Sub
 #End Region

@@ -42,14 +42,13 @@ Friend Class NFCCancelamentoDALSQLFirebird
 
     Friend Shared Function _consultarSQLInsert() As String
         Dim minhaStringSQL As New System.Text.StringBuilder
-        minhaStringSQL.AppendLine("Inset Into NFC")
+        minhaStringSQL.AppendLine("Insert Into NF_CANCELAMENTO")
         minhaStringSQL.AppendLine("       (CODNF_CANCELAMENTO,")
         minhaStringSQL.AppendLine("        IDEMPRESA,")
         minhaStringSQL.AppendLine("        CODOPERADOR,")
         minhaStringSQL.AppendLine("        NRONF,")
         minhaStringSQL.AppendLine("        NROPEDIDO,")
         minhaStringSQL.AppendLine("        DTCANCELAMENTO,")
-        minhaStringSQL.AppendLine("        MODELO,")
         minhaStringSQL.AppendLine("        MODELO,")
         minhaStringSQL.AppendLine("        SERIE,")
         minhaStringSQL.AppendLine("        CHAVENFE,")
@@ -65,7 +64,6 @@ Friend Class NFCCancelamentoDALSQLFirebird
         minhaStringSQL.AppendLine("        @NRONF,")
         minhaStringSQL.AppendLine("        @NROPEDIDO,")
         minhaStringSQL.AppendLine("        @DTCANCELAMENTO,")
-        minhaStringSQL.AppendLine("        @MODELO,")
         minhaStringSQL.AppendLine("        @MODELO,")
         minhaStringSQL.AppendLine("        @SERIE,")
         minhaStringSQL.AppendLine("        @CHAVENFE,")
@@ -89,7 +87,6 @@ Friend Class NFCCancelamentoDALSQLFirebird
         minhaStringSQL.AppendLine("        NRONF =@NRONF,")
         minhaStringSQL.AppendLine("        NROPEDIDO =@NROPEDIDO,")
         minhaStringSQL.AppendLine("        DTCANCELAMENTO =@DTCANCELAMENTO,")
-        minhaStringSQL.AppendLine("        MODELO =@MODELO,")
         minhaStringSQL.AppendLine("        MODELO =@MODELO,")
         minhaStringSQL.AppendLine("        SERIE =@SERIE,")
         minhaStringSQL.AppendLine("        CHAVENFE =@CHAVENFE,")

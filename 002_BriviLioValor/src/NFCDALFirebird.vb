@@ -37,7 +37,7 @@ Public Class NFCDALFirebird
             ' reads are not wrapped here.
             Dim dataReader As FbDataReader = FBComando.ExecuteReader()
             Return dataReader
-        Catch sqlE As SqlException
+        Catch sqlE As FbException
             ' The exception message is merged with the command's parameter values, and the
             ' original is kept as the inner exception.
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(FBComando, sqlE), sqlE)

@@ -77,7 +77,7 @@ Public Class NFCEInutilizadaDALFirebird
     ''' </summary>
     Private Function _consultar(ByRef Conexao As FirebirdSql.Data.FirebirdClient.FbConnection, ByRef CODInutilizacao As Integer) As FirebirdSql.Data.FirebirdClient.FbDataReader _
         Implements Valor.INFCEInutilizada._consultar
-        Dim strSQL As String = RemessaDALSQLFirebird._consultarSQL(CODInutilizacao)
+        Dim strSQL As String = NFCEInutilizadaDALSQLFirebird._consultarSQL(CODInutilizacao)
         Dim Command As New FbCommand(strSQL, Conexao)
         With Command
             ' For an Integer, "<> Nothing" means "<> 0". A zero code therefore binds no

@@ -6,17 +6,18 @@ Friend Class NaturezaProdutoDALSQL
 #Region "TrataSequenciador"
 
   ''' <summary>
-  ''' Returns two statements in one batch: a read of the next Cd_Natureza and an increment of its
-  ''' counter. The caller must execute the whole batch so the counter advances.
+  ''' Returns, in one batch and one transaction, a read of the next Cd_Natureza and an increment
+  ''' of its counter. The caller must execute the whole batch so the counter advances.
   ''' </summary>
   Friend Shared Function _consultarSQLSelectIdentificador() As String
     Dim sSQL As New StringBuilder
     ' The result is the sequence number and Parametro.No_BD joined as text, then converted to
     ' integer. For example, No_Sequencial 15 and No_BD 3 give '15' + '3' = '153', so the code is
     ' 153. The conversion fails once the joined digits exceed 2147483647.
+    sSQL.AppendLine("BEGIN TRAN")
     sSQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
     ' Parametro has no join condition, so the statement returns one row for each row in Parametro.
-    sSQL.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+    sSQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
     sSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_Natureza'")
     ' The SELECT runs before this UPDATE in the same batch, so the caller receives the number from
     ' before the increment. The next call then reads the incremented value. Keep the SELECT first,
@@ -24,6 +25,7 @@ Friend Class NaturezaProdutoDALSQL
     sSQL.AppendLine("UPDATE SequenciadorGeral ")
     sSQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
     sSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_Natureza'")
+    sSQL.AppendLine("COMMIT TRAN")
     Return sSQL.ToString
   End Function
 
@@ -547,6 +549,16 @@ Friend Class NaturezaProdutoDALSQL
     'CTe
     sSQL.AppendLine("      ,Cd_CFOPComodatoEstadual =@Cd_CFOPComodatoEstadual")
     sSQL.AppendLine("      ,Cd_CFOPComodatoInterestadual =@Cd_CFOPComodatoInterestadual")
+    sSQL.AppendLine("      ,Cd_CFOPOutrasSaidasNaoEspecificadasEstadual =@Cd_CFOPOutrasSaidasNaoEspecificadasEstadual")
+    sSQL.AppendLine("      ,Cd_CFOPOutrasSaidasNaoEspecificadasInterestadual =@Cd_CFOPOutrasSaidasNaoEspecificadasInterestadual")
+    sSQL.AppendLine("      ,Cd_CFOPRestituicaoDeIcmsStAspectoQuantitativoEstadual =@Cd_CFOPRestituicaoDeIcmsStAspectoQuantitativoEstadual")
+    sSQL.AppendLine("      ,Cd_CFOPRestituicaoDeIcmsStAspectoQuantitativoInterestadual =@Cd_CFOPRestituicaoDeIcmsStAspectoQuantitativoInterestadual")
+    sSQL.AppendLine("      ,Cd_CFOPComplementoDeIcmsStAspectoQuantitativoEstadual =@Cd_CFOPComplementoDeIcmsStAspectoQuantitativoEstadual")
+    sSQL.AppendLine("      ,Cd_CFOPComplementoDeIcmsStAspectoQuantitativoInterestadual =@Cd_CFOPComplementoDeIcmsStAspectoQuantitativoInterestadual")
+    sSQL.AppendLine("      ,Cd_CFOPRetornoDeMercadoriaEstadual =@Cd_CFOPRetornoDeMercadoriaEstadual")
+    sSQL.AppendLine("      ,Cd_CFOPRetornoDeMercadoriaInterestadual =@Cd_CFOPRetornoDeMercadoriaInterestadual")
+    sSQL.AppendLine("      ,Cd_CFOPSubstituicaoEmGarantiaEstadual =@Cd_CFOPSubstituicaoEmGarantiaEstadual")
+    sSQL.AppendLine("      ,Cd_CFOPSubstituicaoEmGarantiaInterestadual =@Cd_CFOPSubstituicaoEmGarantiaInterestadual")
     ' Matches by key, so at most the rows with that Cd_Natureza are changed. When the key does not
     ' exist, no row is affected and no error is raised.
     sSQL.AppendLine("WHERE  Cd_Natureza = @Cd_Natureza")
@@ -580,7 +592,7 @@ Friend Class NaturezaProdutoDALSQL
   Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
     Dim sSQL As New StringBuilder
     sSQL.AppendLine("Update NaturezaProduto")
-    sSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_CFOPBaixaEstoqueDecorrenteDePerdaRouboOuDeterioracao")
+    sSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_CFOPBaixaEstoqueDecorrenteDePerdaRouboOuDeterioracao")
     sSQL.AppendLine("      ,Cd_CFOPCompraConsumoEstadual")
     sSQL.AppendLine("      ,Cd_CFOPCompraConsumoInterestadual")
     sSQL.AppendLine("      ,Cd_CFOPCompraEstadual")
@@ -627,7 +639,7 @@ Friend Class NaturezaProdutoDALSQL
     sSQL.AppendLine("      ,No_SitTributaria")
     'CTe
     sSQL.AppendLine("      ,Cd_CFOPComodatoEstadual")
-    sSQL.AppendLine("      ,Cd_CFOPComodatoInterestadual")
+    sSQL.AppendLine("      ,Cd_CFOPComodatoInterestadual)")
     ' The WHERE limits the new checksum to the one row being saved. The other rows keep their
     ' stored values.
     sSQL.AppendLine("WHERE  Cd_Natureza = @Cd_Natureza")
@@ -673,7 +685,7 @@ Friend Class NaturezaProdutoDALSQL
 
   Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
     Dim sSQL As New StringBuilder
-    sSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_CFOPBaixaEstoqueDecorrenteDePerdaRouboOuDeterioracao")
+    sSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_CFOPBaixaEstoqueDecorrenteDePerdaRouboOuDeterioracao")
     sSQL.AppendLine("      ,Cd_CFOPCompraConsumoEstadual")
     sSQL.AppendLine("      ,Cd_CFOPCompraConsumoInterestadual")
     sSQL.AppendLine("      ,Cd_CFOPCompraEstadual")
@@ -720,7 +732,8 @@ Friend Class NaturezaProdutoDALSQL
     sSQL.AppendLine("      ,No_SitTributaria")
     'CTe
     sSQL.AppendLine("      ,Cd_CFOPComodatoEstadual")
-    sSQL.AppendLine("      ,Cd_CFOPComodatoInterestadual")
+    sSQL.AppendLine("      ,Cd_CFOPComodatoInterestadual)")
+    sSQL.AppendLine("FROM   NaturezaProduto")
     sSQL.AppendLine("WHERE  Cd_Natureza = @Cd_Natureza")
     Return sSQL.ToString
   End Function

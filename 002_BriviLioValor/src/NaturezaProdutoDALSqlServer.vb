@@ -241,6 +241,16 @@ Public Class NaturezaProdutoDALSqlServer
             If Not .NoSitTributaria Is Nothing Then Cmd.Parameters("@No_SitTributaria").Value = .NoSitTributaria Else Cmd.Parameters("@No_SitTributaria").Value = Convert.DBNull
             If Not .CdCFOPComodatoEstadual Is Nothing Then Cmd.Parameters("@Cd_CFOPComodatoEstadual").Value = .CdCFOPComodatoEstadual Else Cmd.Parameters("@Cd_CFOPComodatoEstadual").Value = Convert.DBNull
             If Not .CdCFOPComodatoInterestadual Is Nothing Then Cmd.Parameters("@Cd_CFOPComodatoInterestadual").Value = .CdCFOPComodatoInterestadual Else Cmd.Parameters("@Cd_CFOPComodatoInterestadual").Value = Convert.DBNull
+            If Not .CdCFOPOutrasSaidasNaoEspecificadasEstadual Is Nothing Then Cmd.Parameters("@Cd_CFOPOutrasSaidasNaoEspecificadasEstadual").Value = .CdCFOPOutrasSaidasNaoEspecificadasEstadual Else Cmd.Parameters("@Cd_CFOPOutrasSaidasNaoEspecificadasEstadual").Value = Convert.DBNull
+            If Not .CdCFOPOutrasSaidasNaoEspecificadasInterestadual Is Nothing Then Cmd.Parameters("@Cd_CFOPOutrasSaidasNaoEspecificadasInterestadual").Value = .CdCFOPOutrasSaidasNaoEspecificadasInterestadual Else Cmd.Parameters("@Cd_CFOPOutrasSaidasNaoEspecificadasInterestadual").Value = Convert.DBNull
+            If Not .CdCFOPRestituicaoDeIcmsStAspectoQuantitativoEstadual Is Nothing Then Cmd.Parameters("@Cd_CFOPRestituicaoDeIcmsStAspectoQuantitativoEstadual").Value = .CdCFOPRestituicaoDeIcmsStAspectoQuantitativoEstadual Else Cmd.Parameters("@Cd_CFOPRestituicaoDeIcmsStAspectoQuantitativoEstadual").Value = Convert.DBNull
+            If Not .CdCFOPRestituicaoDeIcmsStAspectoQuantitativoInterestadual Is Nothing Then Cmd.Parameters("@Cd_CFOPRestituicaoDeIcmsStAspectoQuantitativoInterestadual").Value = .CdCFOPRestituicaoDeIcmsStAspectoQuantitativoInterestadual Else Cmd.Parameters("@Cd_CFOPRestituicaoDeIcmsStAspectoQuantitativoInterestadual").Value = Convert.DBNull
+            If Not .CdCFOPComplementoDeIcmsStAspectoQuantitativoEstadual Is Nothing Then Cmd.Parameters("@Cd_CFOPComplementoDeIcmsStAspectoQuantitativoEstadual").Value = .CdCFOPComplementoDeIcmsStAspectoQuantitativoEstadual Else Cmd.Parameters("@Cd_CFOPComplementoDeIcmsStAspectoQuantitativoEstadual").Value = Convert.DBNull
+            If Not .CdCFOPComplementoDeIcmsStAspectoQuantitativoInterestadual Is Nothing Then Cmd.Parameters("@Cd_CFOPComplementoDeIcmsStAspectoQuantitativoInterestadual").Value = .CdCFOPComplementoDeIcmsStAspectoQuantitativoInterestadual Else Cmd.Parameters("@Cd_CFOPComplementoDeIcmsStAspectoQuantitativoInterestadual").Value = Convert.DBNull
+            If Not .CdCFOPRetornoDeMercadoriaEstadual Is Nothing Then Cmd.Parameters("@Cd_CFOPRetornoDeMercadoriaEstadual").Value = .CdCFOPRetornoDeMercadoriaEstadual Else Cmd.Parameters("@Cd_CFOPRetornoDeMercadoriaEstadual").Value = Convert.DBNull
+            If Not .CdCFOPRetornoDeMercadoriaInterestadual Is Nothing Then Cmd.Parameters("@Cd_CFOPRetornoDeMercadoriaInterestadual").Value = .CdCFOPRetornoDeMercadoriaInterestadual Else Cmd.Parameters("@Cd_CFOPRetornoDeMercadoriaInterestadual").Value = Convert.DBNull
+            If Not .CdCFOPSubstituicaoEmGarantiaEstadual Is Nothing Then Cmd.Parameters("@Cd_CFOPSubstituicaoEmGarantiaEstadual").Value = .CdCFOPSubstituicaoEmGarantiaEstadual Else Cmd.Parameters("@Cd_CFOPSubstituicaoEmGarantiaEstadual").Value = Convert.DBNull
+            If Not .CdCFOPSubstituicaoEmGarantiaInterestadual Is Nothing Then Cmd.Parameters("@Cd_CFOPSubstituicaoEmGarantiaInterestadual").Value = .CdCFOPSubstituicaoEmGarantiaInterestadual Else Cmd.Parameters("@Cd_CFOPSubstituicaoEmGarantiaInterestadual").Value = Convert.DBNull
         End With
 
         Try
@@ -609,7 +619,7 @@ Public Class NaturezaProdutoDALSqlServer
             .Parameters.Add("@Cd_CFOPCompraDeBemParaAtivoImobilizadoInterestadual", SqlDbType.Int, 10, "Cd_CFOPCompraDeBemParaAtivoImobilizadoInterestadual")
             .Parameters.Add("@Cd_CFOPCompraEstadual", SqlDbType.VarChar, 4, "Cd_CFOPCompraEstadual")
             .Parameters.Add("@Cd_CFOPCompraInterestadual", SqlDbType.VarChar, 4, "Cd_CFOPCompraInterestadual")
-            .Parameters.Add("@Cd_CFOPCompRemessaConsertoInterestadual", SqlDbType.VarChar, 2, "Cd_CFOPCompRemessaConsertoInterestadual")
+            .Parameters.Add("@Cd_CFOPCompRemessaConsertoInterestadual", SqlDbType.VarChar, 4, "Cd_CFOPCompRemessaConsertoInterestadual")
             .Parameters.Add("@Cd_CFOPDevolucaoConsignacaoEstadual", SqlDbType.Int, 10, "Cd_CFOPDevolucaoConsignacaoEstadual")
             .Parameters.Add("@Cd_CFOPDevolucaoConsignacaoIntestadual", SqlDbType.Int, 10, "Cd_CFOPDevolucaoConsignacaoIntestadual")
             .Parameters.Add("@Cd_CFOPDevolucaoEstadual", SqlDbType.VarChar, 4, "Cd_CFOPDevolucaoEstadual")
@@ -640,15 +650,15 @@ Public Class NaturezaProdutoDALSqlServer
             .Parameters.Add("@Cd_CFOPVendaInterestadual", SqlDbType.VarChar, 4, "Cd_CFOPVendaInterestadual")
             .Parameters.Add("@Cd_CompCFOPCompraEstadual", SqlDbType.VarChar, 4, "Cd_CompCFOPCompraEstadual")
             .Parameters.Add("@Cd_CompCFOPCompraInterestadual", SqlDbType.VarChar, 4, "Cd_CompCFOPCompraInterestadual")
-            .Parameters.Add("@Cd_CompCFOPDevolucaoEstadual", SqlDbType.VarChar, 2, "Cd_CompCFOPDevolucaoEstadual")
-            .Parameters.Add("@Cd_CompCFOPDevolucaoInterestadual", SqlDbType.VarChar, 2, "Cd_CompCFOPDevolucaoInterestadual")
-            .Parameters.Add("@Cd_CompCFOPNotaCupomEstadual", SqlDbType.VarChar, 2, "Cd_CompCFOPNotaCupomEstadual")
-            .Parameters.Add("@Cd_CompCFOPNotaCupomInterestadual", SqlDbType.VarChar, 2, "Cd_CompCFOPNotaCupomInterestadual")
-            .Parameters.Add("@Cd_CompCFOPRemessaConsertoEstadual", SqlDbType.VarChar, 2, "Cd_CompCFOPRemessaConsertoEstadual")
-            .Parameters.Add("@Cd_CompCFOPSimplesRemessaEstadual", SqlDbType.VarChar, 2, "Cd_CompCFOPSimplesRemessaEstadual")
-            .Parameters.Add("@Cd_CompCFOPSimplesRemessaInterestadual", SqlDbType.VarChar, 2, "Cd_CompCFOPSimplesRemessaInterestadual")
-            .Parameters.Add("@Cd_CompCFOPVendaEstadual", SqlDbType.VarChar, 2, "Cd_CompCFOPVendaEstadual")
-            .Parameters.Add("@Cd_CompCFOPVendaInterestadual", SqlDbType.VarChar, 2, "Cd_CompCFOPVendaInterestadual")
+            .Parameters.Add("@Cd_CompCFOPDevolucaoEstadual", SqlDbType.VarChar, 4, "Cd_CompCFOPDevolucaoEstadual")
+            .Parameters.Add("@Cd_CompCFOPDevolucaoInterestadual", SqlDbType.VarChar, 4, "Cd_CompCFOPDevolucaoInterestadual")
+            .Parameters.Add("@Cd_CompCFOPNotaCupomEstadual", SqlDbType.VarChar, 4, "Cd_CompCFOPNotaCupomEstadual")
+            .Parameters.Add("@Cd_CompCFOPNotaCupomInterestadual", SqlDbType.VarChar, 4, "Cd_CompCFOPNotaCupomInterestadual")
+            .Parameters.Add("@Cd_CompCFOPRemessaConsertoEstadual", SqlDbType.VarChar, 4, "Cd_CompCFOPRemessaConsertoEstadual")
+            .Parameters.Add("@Cd_CompCFOPSimplesRemessaEstadual", SqlDbType.VarChar, 4, "Cd_CompCFOPSimplesRemessaEstadual")
+            .Parameters.Add("@Cd_CompCFOPSimplesRemessaInterestadual", SqlDbType.VarChar, 4, "Cd_CompCFOPSimplesRemessaInterestadual")
+            .Parameters.Add("@Cd_CompCFOPVendaEstadual", SqlDbType.VarChar, 4, "Cd_CompCFOPVendaEstadual")
+            .Parameters.Add("@Cd_CompCFOPVendaInterestadual", SqlDbType.VarChar, 4, "Cd_CompCFOPVendaInterestadual")
             ' Declared like every other parameter here. Whether the SQL uses it in a WHERE or a
             ' SET clause is decided by _consultarSQLUpdate.
             .Parameters.Add("@Cd_Natureza", SqlDbType.Int, 10, "Cd_Natureza")
@@ -658,6 +668,16 @@ Public Class NaturezaProdutoDALSqlServer
             .Parameters.Add("@No_SitTributaria", SqlDbType.VarChar, 4, "No_SitTributaria")
             .Parameters.Add("@Cd_CFOPComodatoEstadual", SqlDbType.VarChar, 4, "Cd_CFOPComodatoEstadual")
             .Parameters.Add("@Cd_CFOPComodatoInterestadual", SqlDbType.VarChar, 4, "Cd_CFOPComodatoInterestadual")
+            .Parameters.Add("@Cd_CFOPOutrasSaidasNaoEspecificadasEstadual", SqlDbType.VarChar, 4, "Cd_CFOPOutrasSaidasNaoEspecificadasEstadual")
+            .Parameters.Add("@Cd_CFOPOutrasSaidasNaoEspecificadasInterestadual", SqlDbType.VarChar, 4, "Cd_CFOPOutrasSaidasNaoEspecificadasInterestadual")
+            .Parameters.Add("@Cd_CFOPRestituicaoDeIcmsStAspectoQuantitativoEstadual", SqlDbType.VarChar, 4, "Cd_CFOPRestituicaoDeIcmsStAspectoQuantitativoEstadual")
+            .Parameters.Add("@Cd_CFOPRestituicaoDeIcmsStAspectoQuantitativoInterestadual", SqlDbType.VarChar, 4, "Cd_CFOPRestituicaoDeIcmsStAspectoQuantitativoInterestadual")
+            .Parameters.Add("@Cd_CFOPComplementoDeIcmsStAspectoQuantitativoEstadual", SqlDbType.VarChar, 4, "Cd_CFOPComplementoDeIcmsStAspectoQuantitativoEstadual")
+            .Parameters.Add("@Cd_CFOPComplementoDeIcmsStAspectoQuantitativoInterestadual", SqlDbType.VarChar, 4, "Cd_CFOPComplementoDeIcmsStAspectoQuantitativoInterestadual")
+            .Parameters.Add("@Cd_CFOPRetornoDeMercadoriaEstadual", SqlDbType.VarChar, 4, "Cd_CFOPRetornoDeMercadoriaEstadual")
+            .Parameters.Add("@Cd_CFOPRetornoDeMercadoriaInterestadual", SqlDbType.VarChar, 4, "Cd_CFOPRetornoDeMercadoriaInterestadual")
+            .Parameters.Add("@Cd_CFOPSubstituicaoEmGarantiaEstadual", SqlDbType.VarChar, 4, "Cd_CFOPSubstituicaoEmGarantiaEstadual")
+            .Parameters.Add("@Cd_CFOPSubstituicaoEmGarantiaInterestadual", SqlDbType.VarChar, 4, "Cd_CFOPSubstituicaoEmGarantiaInterestadual")
 
         End With
 

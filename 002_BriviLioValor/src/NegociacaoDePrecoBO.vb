@@ -294,7 +294,7 @@ Public Class NegociacaoDePrecoBO
                 If Not (_dataReader("Ic_AceitarProgramaFidelidadeAdministradora") Is DBNull.Value) Then Me.IcAceitarProgramaFidelidadeAdministradora = CType(_dataReader("Ic_AceitarProgramaFidelidadeAdministradora"), Boolean) Else Me.IcAceitarProgramaFidelidadeAdministradora = False
                 ' NoCheckSum is loaded with the other columns so that a later save in Alterar mode
                 ' can detect a concurrent change.
-                If Not (_dataReader("No_CheckSum") Is DBNull.Value) Then Me.NoCheckSum = CType(_dataReader("No_CheckSum"), Integer) Else Me.NoCheckSum = CType(String.Empty, Integer)
+                If Not (_dataReader("No_CheckSum") Is DBNull.Value) Then Me.NoCheckSum = CType(_dataReader("No_CheckSum"), Integer) Else Me.NoCheckSum = 0
             End If
             ' The setters above set the dirty flag while loading. It is cleared here so a freshly
             ' loaded object counts as unchanged.
@@ -579,7 +579,7 @@ Public Class NegociacaoDePrecoBO
                     If Not (_dataReader("Vl_PrecoVenda") Is DBNull.Value) Then .VlPrecoVenda = CType(_dataReader("Vl_PrecoVenda"), Decimal) Else .VlPrecoVenda = 0
                     If Not (_dataReader("Nm_Produto") Is DBNull.Value) Then .NmProduto = CType(_dataReader("Nm_Produto"), String) Else .NmProduto = String.Empty
                     If Not (_dataReader("Ds_TipoNegociacao") Is DBNull.Value) Then .DsTipoNegociacao = CType(_dataReader("Ds_TipoNegociacao"), String) Else .DsTipoNegociacao = String.Empty
-                    If Not (_dataReader("No_CheckSum") Is DBNull.Value) Then .NoCheckSum = CType(_dataReader("No_CheckSum"), Integer) Else .NoCheckSum = CType(String.Empty, Integer)
+                    If Not (_dataReader("No_CheckSum") Is DBNull.Value) Then .NoCheckSum = CType(_dataReader("No_CheckSum"), Integer) Else .NoCheckSum = 0
                 End With
             End If
         Catch ex As Exception
@@ -615,7 +615,7 @@ Public Class NegociacaoDePrecoBO
                     If Not (_dataReader("Nm_Produto") Is DBNull.Value) Then .NmProduto = CType(_dataReader("Nm_Produto"), String) Else .NmProduto = String.Empty
                     If Not (_dataReader("Vl_PrecoVenda") Is DBNull.Value) Then .VlPrecoVenda = CType(_dataReader("Vl_PrecoVenda"), Decimal) Else .VlPrecoVenda = 0
                     If Not (_dataReader("Ds_TipoNegociacao") Is DBNull.Value) Then .DsTipoNegociacao = CType(_dataReader("Ds_TipoNegociacao"), String) Else .DsTipoNegociacao = String.Empty
-                    If Not (_dataReader("No_CheckSum") Is DBNull.Value) Then .NoCheckSum = CType(_dataReader("No_CheckSum"), Integer) Else .NoCheckSum = CType(String.Empty, Integer)
+                    If Not (_dataReader("No_CheckSum") Is DBNull.Value) Then .NoCheckSum = CType(_dataReader("No_CheckSum"), Integer) Else .NoCheckSum = 0
                 End With
                 NegociacaoDePrecoProduto.Add(NegociacaoDePrecoProduto_Item)
             Loop

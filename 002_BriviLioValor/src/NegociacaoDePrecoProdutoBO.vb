@@ -213,6 +213,7 @@ Public Class NegociacaoDePrecoProdutoBO
         _vlPreco = 0
         _nmProduto = String.Empty
         _dsTipoNegociacao = String.Empty
+        _vlPrecoVenda = 0
         _noCheckSum = 0
     End Sub
 

@@ -113,7 +113,7 @@ Public Class NfeMDFeBP
                     If dr.Item("No_CheckSum") IsNot DBNull.Value Then
                         .NoCheckSum = CInt(dr.Item("No_CheckSum"))
                     Else
-                        .NoCheckSum = CInt(String.Empty)
+                        .NoCheckSum = 0
                     End If
                 End With
 
@@ -193,7 +193,7 @@ Public Class NfeMDFeBP
                     If dr.Item("No_CheckSum") IsNot DBNull.Value Then
                         .NoCheckSum = CInt(dr.Item("No_CheckSum"))
                     Else
-                        .NoCheckSum = CInt(String.Empty)
+                        .NoCheckSum = 0
                     End If
                 End With
             End If
@@ -262,7 +262,7 @@ Public Class NfeMDFeBP
                     If dr.Item("No_CheckSum") IsNot DBNull.Value Then
                         .NoCheckSum = CInt(dr.Item("No_CheckSum"))
                     Else
-                        .NoCheckSum = CInt(String.Empty)
+                        .NoCheckSum = 0
                     End If
                 End With
 
@@ -337,7 +337,7 @@ Public Class NfeMDFeBP
                     If dr.Item("No_CheckSum") IsNot DBNull.Value Then
                         .NoCheckSum = CInt(dr.Item("No_CheckSum"))
                     Else
-                        .NoCheckSum = CInt(String.Empty)
+                        .NoCheckSum = 0
                     End If
                 End With
             End If

@@ -12,7 +12,8 @@ Public Class NotaEntradaBO
 	Private Function RegistroDeEntradaICMS() As RegistroDeEntradaICMSBO
 		' The helper is rebuilt when none exists yet or when the context connection id differs
 		' from the id stored in _idConexaoCarregada. That stored id is shared with the other
-		' cached helpers, and rebuilding any one of them updates it.
+		' cached helpers, so a change of id drops all of them together.
+		_verificarConexao()
 		If _RegistroDeEntradaICMSBO Is Nothing Or _idConexaoCarregada <> Contexto.IdConexao Then
 			_RegistroDeEntradaICMSBO = New RegistroDeEntradaICMSBO(BDados)
 			_idConexaoCarregada = Contexto.IdConexao
@@ -20,8 +21,21 @@ Public Class NotaEntradaBO
 		Return _RegistroDeEntradaICMSBO
 	End Function
 
+	Private Sub _verificarConexao()
+		If _idConexaoCarregada <> Contexto.IdConexao Then
+			_RegistroDeEntradaICMSBO = Nothing
+			_ContaAPagarBO = Nothing
+			_pessoaBO = Nothing
+			_pessoaTransporteBO = Nothing
+			_tipoNFBO = Nothing
+			_DespesaBO = Nothing
+			_idConexaoCarregada = Contexto.IdConexao
+		End If
+	End Sub
+
 	Dim _ContaAPagarBO As ContaAPagarBO
 	Private Function ContaAPagar() As ContaAPagarBO
+		_verificarConexao()
 		If _ContaAPagarBO Is Nothing Or _idConexaoCarregada <> Contexto.IdConexao Then
 			_ContaAPagarBO = New ContaAPagarBO(BDados)
 			_idConexaoCarregada = Contexto.IdConexao
@@ -1233,10 +1247,10 @@ Public Class NotaEntradaBO
 				Else
 					VlFCP = 0
 				End If
-				If myDataReader.Item("Vl_FCP") Is DBNull.Value = False Then
-					VlFCP = myDataReader.Item("Vl_FCP")
+				If myDataReader.Item("Vl_FCPST") Is DBNull.Value = False Then
+					VlFCPST = myDataReader.Item("Vl_FCPST")
 				Else
-					VlFCP = 0
+					VlFCPST = 0
 				End If
 				If myDataReader.Item("Vl_FCPSTRet") Is DBNull.Value = False Then
 					VlFCPSTRet = myDataReader.Item("Vl_FCPSTRet")
@@ -1582,6 +1596,7 @@ Public Class NotaEntradaBO
 #Region "Métodos Internos"
 
 	Friend Function _obterPessoa(Optional ByVal IcRefresh As Boolean = False) As PessoaBO
+		_verificarConexao()
 		If _pessoaBO Is Nothing Or _idConexaoCarregada <> Contexto.IdConexao Then
 			_pessoaBO = New PessoaBO(BDados)
 			_idConexaoCarregada = Contexto.IdConexao
@@ -1608,6 +1623,7 @@ Public Class NotaEntradaBO
 	End Function
 
 	Friend Function _obterpessoaTransporte(Optional ByVal IcRefresh As Boolean = False) As PessoaBO
+		_verificarConexao()
 		If _pessoaTransporteBO Is Nothing Or _idConexaoCarregada <> Contexto.IdConexao Then
 			_pessoaTransporteBO = New PessoaBO(BDados)
 			_idConexaoCarregada = Contexto.IdConexao
@@ -1632,6 +1648,7 @@ Public Class NotaEntradaBO
 	End Function
 
 	Friend Function _obtertipoNF(Optional ByVal IcRefresh As Boolean = False) As TipoNFBO
+		_verificarConexao()
 		If _tipoNFBO Is Nothing Or _idConexaoCarregada <> Contexto.IdConexao Then
 			_tipoNFBO = New TipoNFBO(BDados)
 			_idConexaoCarregada = Contexto.IdConexao
@@ -1948,6 +1965,7 @@ Public Class NotaEntradaBO
 	End Function
 
 	Friend Function _obterDespesa(Optional ByVal IcRefresh As Boolean = False) As DespesaBO
+		_verificarConexao()
 		If _DespesaBO Is Nothing Or _idConexaoCarregada <> Contexto.IdConexao Then
 			_DespesaBO = New DespesaBO(BDados)
 			_idConexaoCarregada = Contexto.IdConexao
@@ -1961,7 +1979,7 @@ Public Class NotaEntradaBO
 			Throw (New Exception(" 'Na NotaEntradaBO' quando foi pesquisar Despesa não foi informado o código " & sCampos))
 		End If
 		If Not IcRefresh Then
-			If CdFornecedor = _DespesaBO.CdDespesa Then
+			If NoDespesa = _DespesaBO.NoDespesa And CdPessoaUsuaria = _DespesaBO.CdPessoaUsuaria Then
 				Return (_DespesaBO)
 			End If
 		End If
@@ -2036,7 +2054,7 @@ Public Class NotaEntradaBO
 		End If
 		' When no CFOP was set, it is taken from the note's items, which is why NoEntrada must
 		' already be assigned before validation.
-		If CdCfop = 0 Then
+		If Val(CdCfop) = 0 Then
 			CdCfop = dal._CFOPsItens(BDados, CdPessoaUsuaria, NoEntrada)
 		End If
 		If DsSerie = String.Empty Then
@@ -2281,7 +2299,7 @@ Public Class NotaEntradaBO
 			' The inner ElseIf chain then decides which formula names the parts in the
 			' message.
 			If Math.Abs(Math.Round(((VlTotProd + VlIcmsST + VlFrete + VlSeguro + VlOutrasDespesas + VlFCP + VlFCPST + VlIPI) - (VlTotal)), 2)) >= 1 AndAlso
-				Math.Abs(Math.Round(((VlTotProd + VlIcmsST + VlFrete + VlSeguro + VlOutrasDespesas + VlFCP + VlFCPST + VlIPI) - (VlTotal)), 2)) >= 1 AndAlso
+				Math.Abs(Math.Round(((VlTotProd - VlDescontoGeral + VlAcrescimoGeral + VlIcmsST + VlFrete + VlSeguro + VlOutrasDespesas + VlFCP + VlFCPST + VlIPI) - (VlTotal)), 2)) >= 1 AndAlso
 				Math.Abs(Math.Round(((VlTotProd + (VlIcmsST - VlIcms) + VlFrete + VlSeguro + VlOutrasDespesas + VlFCP + VlFCPST + VlIPI) - (VlTotal)), 2)) >= 1 AndAlso
 				Math.Abs(Math.Round(((VlTotProd + VlFrete + VlSeguro + VlOutrasDespesas + VlFCP + VlFCPST + VlIPI) - (VlTotal)), 2)) >= 1 Then
 
@@ -2397,7 +2415,7 @@ Public Class NotaEntradaBO
 			' the amounts with "##000", so they show no decimals.
 			If Math.Abs(Math.Round(((VlTotProd + VlIcmsST + VlFrete + VlSeguro + VlOutrasDespesas + VlFCP + VlFCPST + VlIPI) - (VlTotal)), 2)) > 2 AndAlso
 				Math.Abs(Math.Round(((VlTotProd - VlDescontoGeral + VlAcrescimoGeral + VlIcmsST + VlFrete + VlSeguro + VlFCP + VlFCPST + VlOutrasDespesas + VlIPI) - (VlTotal)), 2)) > 2 AndAlso
-				 Math.Abs(Math.Round(((VlTotProd - VlDescontoGeral + VlAcrescimoGeral + VlFrete + VlSeguro + VlFCP + VlFCPST + VlOutrasDespesas + VlFCP + VlFCPST + VlIPI) - (VlTotal)), 2)) <= 2 Then
+				 Math.Abs(Math.Round(((VlTotProd - VlDescontoGeral + VlAcrescimoGeral + VlFrete + VlSeguro + VlFCP + VlFCPST + VlOutrasDespesas + VlIPI) - (VlTotal)), 2)) <= 2 Then
 
 				If Math.Abs(Math.Round(((VlTotProd + VlIcmsST + VlFrete + VlSeguro + VlOutrasDespesas + VlFCP + VlFCPST + VlIPI) - (VlTotal)), 2)) > 2 Then
 					Dim msgErro As String = "Os valores informados na NF estão inconsistentes, o soma de "
@@ -2426,7 +2444,7 @@ Public Class NotaEntradaBO
 					If VlIPI > 0 Then
 						msgErro &= " + 'valor IPI'"
 					End If
-					msgErro &= " totaliza: " & Format(VlTotProd + VlIcmsST + VlFrete + VlSeguro + VlOutrasDespesas + VlIPI, "###,###,##0.00") & ", esse valor é diferente do valor total da nota: " & Format(VlTotal, "###,###,##0.00")
+					msgErro &= " totaliza: " & Format(VlTotProd + VlIcmsST + VlFrete + VlSeguro + VlOutrasDespesas + VlFCP + VlFCPST + VlIPI, "###,###,##0.00") & ", esse valor é diferente do valor total da nota: " & Format(VlTotal, "###,###,##0.00")
 
 					listaExcecoes.Add(New ExceptionValidacaoVO("CdPessoaUsuaria", msgErro))
 					lancaException = True
@@ -2993,11 +3011,12 @@ Public Class NotaEntradaBO
 						'Removendo arquivo
 						For Each Arquivo As String In files
 							' The local files are deleted only after the note was saved. Any
-							' error in this block is swallowed, and the files stay in place.
+							' error in this block is passed to the caller, and the files stay in place.
 							File.Delete(Arquivo)
 						Next
 					End If
-				Catch
+				Catch ex As Exception
+					Throw (ex)
 				End Try
 			End If
 			' Every reply, success or not, is written to DsMotivoRejeicao and saved through
@@ -3397,6 +3416,7 @@ Public Class NotaEntradaBO
 		Dim StrArquivo As New StreamReader(DsCaminhoDoArquivo)
 		Dim DsLinha As String = String.Empty
 		Dim IcDataDiferente As Boolean = False
+		Try
 		Do
 			DsLinha = StrArquivo.ReadLine
 			' Reads up to the first line starting with "N2" and compares its characters 69–72
@@ -3412,6 +3432,9 @@ Public Class NotaEntradaBO
 				Exit Do
 			End If
 		Loop
+		Finally
+			StrArquivo.Close()
+		End Try
 		Return IcDataDiferente
 	End Function
 

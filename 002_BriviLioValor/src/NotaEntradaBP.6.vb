@@ -216,6 +216,8 @@ Partial Public Class NotaEntradaBP
 
                 tran.Complete()
             End Using
+
+            Return True
         Catch ex As Exception
             Throw ex
         Finally

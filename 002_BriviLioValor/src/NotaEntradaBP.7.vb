@@ -188,12 +188,12 @@ Partial Public Class NotaEntradaBP
                 ' Net item value. It is the item total, minus the share of the general discount,
                 ' plus the share of the general surcharge, minus the item discount, minus the
                 ' percent discount. With total 100, quantity 2, discount share 1, surcharge share
-                ' 0.5, item discount 4 and 10%: 100 - 2 + 1 - 4 - 10 = 85. The CSng term makes VB
-                ' evaluate the sum in Single precision before it is stored in the Decimal.
+                ' 0.5, item discount 4 and 10%: 100 - 2 + 1 - 4 - 10 = 85. The CDec term keeps the
+                ' item discount at full precision instead of rounding it to Single.
                 _totalSemDesconto = _nota.VlTotalItem - ( _
                         _nota.QtUnidadeItem * _nota.VlRateioDescontoGeral) + ( _
                         _nota.QtUnidadeItem * _nota.VlRateioAcrescimoGeral) - ( _
-                        _nota.QtUnidadeItem * CSng(CDbl(_nota.VlDescontoItem) / _nota.QtUnidadeItem)) - (( _
+                        _nota.QtUnidadeItem * CDec(CDbl(_nota.VlDescontoItem) / _nota.QtUnidadeItem)) - (( _
                         _nota.VlTotalItem * _nota.TxDescontoItem) / 100)
 
                 ' ST, prior ST and IPI are summed for every item whatever its tax situation. Only
@@ -370,7 +370,7 @@ Partial Public Class NotaEntradaBP
                 ' Both the remaining total and the remaining freight shrink as each item is
                 ' handled, so later items are split over what is left.
                 _total -= Item.VlTotalItem
-                _meio -= Round(Item.VlRateioAcrescimoGeral * Item.QtUnidadeItem, 2)
+                _meio -= Round(.VlFrete * Item.QtUnidadeItem, 2)
                 ._alterar()
             End With
         Next

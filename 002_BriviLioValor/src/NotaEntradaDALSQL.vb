@@ -10,8 +10,11 @@ Friend Class NotaEntradaDALSQL
         ' sequencer 57 and No_BD 3 give '57' + '3' = 573. The join with Parametro has no
         ' condition, so each Parametro row returns its own line. A joined text longer than the
         ' integer range makes the conversion fail.
+        ' Both statements run in one transaction and the SELECT holds an update lock on the
+        ' counter row, so another session waits until the increment is committed.
+        sSQL.AppendLine("BEGIN TRANSACTION")
         sSQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        sSQL.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        sSQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         sSQL.AppendLine("WHERE  Nm_Atributo = 'No_Entrada'")
 
         ' The increment runs in the same batch, right after the read, so the next call gets the
@@ -19,6 +22,7 @@ Friend Class NotaEntradaDALSQL
         sSQL.AppendLine("UPDATE SequenciadorGeral ")
         sSQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         sSQL.AppendLine("WHERE  Nm_Atributo = 'No_Entrada'")
+        sSQL.AppendLine("COMMIT TRANSACTION")
 
         Return sSQL.ToString
 
@@ -35,10 +39,9 @@ Friend Class NotaEntradaDALSQL
 
         Dim sSQL As New System.Text.StringBuilder
 
-        ' Temporary table names in tempdb carry a generated suffix, so the check matches by
-        ' prefix. Dropping first lets the batch run again on a connection that still holds #NoNota
-        ' from an earlier call.
-        sSQL.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#NoNota%')")
+        ' OBJECT_ID resolves the name to this session's own temporary table. Dropping first lets
+        ' the batch run again on a connection that still holds #NoNota from an earlier call.
+        sSQL.AppendLine("If Object_Id('tempdb..#NoNota') Is Not Null")
         sSQL.AppendLine("DROP TABLE #NoNota")
         sSQL.AppendLine("")
         ' SELECT INTO creates #NoNota with the first candidate row, and the INSERT below adds the
@@ -798,7 +801,7 @@ Friend Class NotaEntradaDALSQL
         sSQL.AppendLine("Update NotaEntrada")
         ' The stored per-row checksum covers only the columns listed in this call. Columns left
         ' out, such as Ic_NotaAvulsa and the FCP values, can change without affecting it.
-        sSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Cfop")
+        sSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Cfop")
         sSQL.AppendLine("      ,Cd_ForFrete")
         sSQL.AppendLine("      ,Cd_Operacao")
         sSQL.AppendLine("      ,Cd_Veiculo1")
@@ -837,7 +840,7 @@ Friend Class NotaEntradaDALSQL
         sSQL.AppendLine("      ,Ic_Cancelada")
         sSQL.AppendLine("      ,Nm_Observacao")
         sSQL.AppendLine("      ,No_StatusNFe")
-        sSQL.AppendLine("      ,Ds_MesAnoReferencia")
+        sSQL.AppendLine("      ,Ds_MesAnoReferencia)")
         sSQL.AppendLine("WHERE Cd_Fornecedor = @Cd_Fornecedor")
         sSQL.AppendLine("      And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sSQL.AppendLine("      And Cd_TipoNF = @Cd_TipoNF")
@@ -883,7 +886,7 @@ Friend Class NotaEntradaDALSQL
 
         ' The result is the stored checksum minus the one recomputed from the columns listed here.
         ' It is zero only when the two are equal.
-        sSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Cfop")
+        sSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Cfop")
         sSQL.AppendLine("      ,Cd_ForFrete")
         sSQL.AppendLine("      ,Cd_Operacao")
         sSQL.AppendLine("      ,Cd_Veiculo1")
@@ -915,7 +918,15 @@ Friend Class NotaEntradaDALSQL
         sSQL.AppendLine("      ,Vl_Seguro")
         sSQL.AppendLine("      ,Vl_Total")
         sSQL.AppendLine("      ,Vl_TotProd")
-        sSQL.AppendLine("      ,Ds_MesAnoReferencia")
+        sSQL.AppendLine("      ,Ds_ChaveNfeOrigem")
+        sSQL.AppendLine("      ,Ds_MotivoRejeicao")
+        sSQL.AppendLine("      ,Ds_ProtocoloCancelamento")
+        sSQL.AppendLine("      ,Ds_ProtocoloNfe")
+        sSQL.AppendLine("      ,Ic_Cancelada")
+        sSQL.AppendLine("      ,Nm_Observacao")
+        sSQL.AppendLine("      ,No_StatusNFe")
+        sSQL.AppendLine("      ,Ds_MesAnoReferencia)")
+        sSQL.AppendLine("FROM   NotaEntrada")
         sSQL.AppendLine("WHERE  Cd_Fornecedor = @Cd_Fornecedor")
         sSQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sSQL.AppendLine("       And Cd_TipoNF = @Cd_TipoNF")
@@ -934,7 +945,7 @@ Friend Class NotaEntradaDALSQL
         ' items with operations 10, 10 and 41 give 2, and an invoice without items gives 0. The
         ' work table is dropped before and after, so repeated calls on one connection do not
         ' collide.
-        sSQL.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#TempItemNotaEntrada%') DROP TABLE #TempItemNotaEntrada")
+        sSQL.AppendLine("If Object_Id('tempdb..#TempItemNotaEntrada') Is Not Null DROP TABLE #TempItemNotaEntrada")
         sSQL.AppendLine("")
         sSQL.AppendLine("Select  Distinct")
         sSQL.AppendLine("        ItemNotaEntrada.Cd_Operacao")
@@ -1048,9 +1059,9 @@ Friend Class NotaEntradaDALSQL
 
         Dim sSQL As New System.Text.StringBuilder
 
-        ' The prefix check with Xtype 'U' finds the temporary table under its generated tempdb
-        ' name, so the batch can run again on the same connection.
-        sSQL.AppendLine("If Exists(Select * from Tempdb..SysObjects Where Substring(name,1,10) = '#PrecoNota' And Xtype='U')")
+        ' OBJECT_ID finds this session's own temporary table, so the batch can run again on the
+        ' same connection.
+        sSQL.AppendLine("If Object_Id('tempdb..#PrecoNota') Is Not Null")
         sSQL.AppendLine("DROP TABLE #PrecoNota")
         sSQL.AppendLine("")
         sSQL.AppendLine("SELECT   ItemNotaEntrada.Cd_ProdutoItem,")
@@ -1328,11 +1339,10 @@ Friend Class NotaEntradaDALSQL
         sSQL.AppendLine("            ParametroContaGerencial.Cd_ContaAtivoImobilizado As Cd_ContaGerencial,")
         sSQL.AppendLine("            NotaEntrada.Dt_Entrega As Dt_Lancamento,")
         sSQL.AppendLine("            '' As Nm_Historico,")
-        ' The fixed-asset value adds up, per product, each item's adjusted amount divided by its
-        ' quantity, then negates the result. For example, total 100, IPI 10 and quantity 2 with no
-        ' other adjustments give 110 / 2 = 55, written as -55. Freight is not part of this sum. A
-        ' zero quantity raises a divide-by-zero error and aborts the batch.
-        sSQL.AppendLine("            Sum((ItemNotaEntrada.Vl_TotalItem + ItemNotaEntrada.Vl_IpiItem +  ItemNotaEntrada.Vl_IcmsStItem - (ItemNotaEntrada.Qt_UnidadeItem * ItemNotaEntrada.Vl_RateioDescontoGeral) + (ItemNotaEntrada.Qt_UnidadeItem * ItemNotaEntrada.Vl_RateioAcrescimoGeral) - ItemNotaEntrada.Vl_DescontoItem - (ItemNotaEntrada.Vl_TotalItem * ItemNotaEntrada.Tx_DescontoItem / 100) + ItemNotaEntrada.Vl_Despesas) / ItemNotaEntrada.Qt_UnidadeItem) * -1 As Vl_Lancamento,")
+        ' The fixed-asset value adds up, per product, each item's adjusted amount, then negates
+        ' the result. For example, total 100, IPI 10 and quantity 2 with no other adjustments give
+        ' 110, written as -110. Freight is not part of this sum.
+        sSQL.AppendLine("            Sum((ItemNotaEntrada.Vl_TotalItem + ItemNotaEntrada.Vl_IpiItem +  ItemNotaEntrada.Vl_IcmsStItem - (ItemNotaEntrada.Qt_UnidadeItem * ItemNotaEntrada.Vl_RateioDescontoGeral) + (ItemNotaEntrada.Qt_UnidadeItem * ItemNotaEntrada.Vl_RateioAcrescimoGeral) - ItemNotaEntrada.Vl_DescontoItem - (ItemNotaEntrada.Vl_TotalItem * ItemNotaEntrada.Tx_DescontoItem / 100) + ItemNotaEntrada.Vl_Despesas)) * -1 As Vl_Lancamento,")
         sSQL.AppendLine("            0 As Fl_IncluidoPorFecDiario,")
         sSQL.AppendLine("            0 As No_OrdemLancFecDiario,")
         sSQL.AppendLine("            1 As Cd_CentroDeResultado,")
@@ -1609,7 +1619,7 @@ Friend Class NotaEntradaDALSQL
         ' date.
         sSQL.AppendLine("       AND (Convert(Date,Dt_Entrega) = @DtFechamento")
         sSQL.AppendLine("            OR Convert(Date,Dt_Saida) = @DtFechamento")
-        sSQL.AppendLine("            OR Convert(Date,Dt_Entrega) = @DtFechamento)")
+        sSQL.AppendLine("            OR Convert(Date,Dt_Emissao) = @DtFechamento)")
         sSQL.AppendLine("")
 
 

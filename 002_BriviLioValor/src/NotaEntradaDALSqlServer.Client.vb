@@ -201,7 +201,7 @@ Partial Public Class NotaEntradaDALSqlServer
             ' The Object result is converted to Int32 on return. An empty result (Nothing) becomes
             ' 0, but a DBNull result cannot be converted and throws InvalidCastException.
             Return cmd.ExecuteScalar
-        Catch ex As ExecuteSqlException
+        Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
             Throw ex
@@ -992,6 +992,10 @@ Partial Public Class NotaEntradaDALSqlServer
         Dim cmd As New SqlClient.SqlCommand(cmdString, BDados.Conexao)
         Dim bRET As Boolean
 
+        cmd.Parameters.Add("@Cd_Fornecedor", SqlDbType.Int)
+        cmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int)
+        cmd.Parameters.Add("@Cd_TipoNF", SqlDbType.Int)
+        cmd.Parameters.Add("@No_Nota", SqlDbType.Int)
         With NotaEntradaBO
             If .CdFornecedor <> 0 Then
                 cmd.Parameters("@Cd_Fornecedor").Value = .CdFornecedor
@@ -1106,12 +1110,10 @@ Partial Public Class NotaEntradaDALSqlServer
             .Parameters("@CdPessoaUsuaria").Value = CdPessoaUsuaria
         End With
 
-        If CdPessoaUsuaria <> 0 Then
-            With cmd
-                .Parameters.Add("@DtInicial", SqlDbType.Date)
-                .Parameters("@DtInicial").Value = DtInicial
-            End With
-        End If
+        With cmd
+            .Parameters.Add("@DtInicial", SqlDbType.Date)
+            .Parameters("@DtInicial").Value = DtInicial
+        End With
 
         With cmd
             ' SqlDbType.Date sends only the date part, so any time of day in DtFinal is dropped

@@ -269,7 +269,7 @@ Partial Public Class NotaSaidaBO
 
                     ' Middle entries only collapse runs of spaces. Tabs are replaced only in the
                     ' last entry.
-                    Observacao = Observacao & oObservacao.DsObservacao.Trim.Replace("  ", "").Replace("   ", " ").Replace("    ", "") & " ;"
+                    Observacao = Observacao & oObservacao.DsObservacao.Trim.Replace("  ", " ").Replace("   ", " ").Replace("    ", " ") & " ;"
 
                     ' This marker text pulls in the linked fiscal receipts from
                     ' _obterRelacaoDeCupons.
@@ -281,7 +281,7 @@ Partial Public Class NotaSaidaBO
                     ElseIf oObservacao.DsObservacao = "TRIBUTADO POR NFCE" Then
                         Dim RelacaoDeCupons As String = _obterRelacaoDeCuponsXML()
                         If RelacaoDeCupons IsNot Nothing Then
-                            Observacao = Observacao & " ;" & RelacaoDeCupons & " ;"
+                            Observacao = Observacao & RelacaoDeCupons & " ;"
                         End If
                     End If
                 End If

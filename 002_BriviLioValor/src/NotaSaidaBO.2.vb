@@ -346,7 +346,7 @@ Partial Public Class NotaSaidaBO
         _qtMediaKmPorLitro = Nothing
         _qtKmRodado = Nothing
         _noRequisicao = Nothing
-        _nmMotorista = CStr(0)
+        _nmMotorista = String.Empty
         _nmComputador = String.Empty
         _nmPessoaCaixa = String.Empty
         _nmClienteVeiculo = String.Empty

@@ -5,6 +5,11 @@ Partial Public Class NotaSaidaBO
 #Region "Atributos"
       
     'Inclusões
+    Private _idConexaoRecebimentoNotaSaida As Int32
+    Private _idConexaoPessoa As Int32
+    Private _idConexaoPessoaFornecedor As Int32
+    Private _idConexaoPessoaTransportador As Int32
+    Private _idConexaoTipoNF As Int32
 #End Region
 
 #Region "Propriedades"
@@ -421,9 +426,9 @@ Partial Public Class NotaSaidaBO
     ''' </summary>
     Friend Function _obterRecebimentoNotaSaida(Optional ByVal IcRefresh As Boolean = False) As RecebimentoNotaSaidaBO
         ' Verifica se a conexão foi desfeita
-        If _RecebimentoNotaSaidaBO Is Nothing Or Not _idConexaoCarregada = Contexto.IdConexao Then
+        If _RecebimentoNotaSaidaBO Is Nothing OrElse Not _idConexaoRecebimentoNotaSaida = Contexto.IdConexao Then
             _RecebimentoNotaSaidaBO = New RecebimentoNotaSaidaBO(BDados)
-            _idConexaoCarregada = Contexto.IdConexao
+            _idConexaoRecebimentoNotaSaida = Contexto.IdConexao
         End If
 
         ' Each key part is checked on its own, so the message names only the first missing one in
@@ -490,9 +495,9 @@ Partial Public Class NotaSaidaBO
     ''' </summary>
     Friend Function _obterPessoa(Optional ByVal IcRefresh As Boolean = False) As PessoaBO
         ' Verifica se a conexão foi desfeita
-        If _pessoaBO Is Nothing Or Not _idConexaoCarregada = Contexto.IdConexao Then
+        If _pessoaBO Is Nothing OrElse Not _idConexaoPessoa = Contexto.IdConexao Then
             _pessoaBO = New PessoaBO(BDados)
-            _idConexaoCarregada = Contexto.IdConexao
+            _idConexaoPessoa = Contexto.IdConexao
         End If
 
         ' CdPessoa 0 is rejected, so an invoice without a customer code cannot load one.
@@ -538,9 +543,9 @@ Partial Public Class NotaSaidaBO
     ''' </summary>
     Friend Function _obterPessoaFornecedor(ByVal CdPessoaFornecedor As Integer, Optional ByVal IcRefresh As Boolean = False) As PessoaBO
         ' Verifica se a conexão foi desfeita
-        If _pessoaFornecedorBO Is Nothing Or Not _idConexaoCarregada = Contexto.IdConexao Then
+        If _pessoaFornecedorBO Is Nothing OrElse Not _idConexaoPessoaFornecedor = Contexto.IdConexao Then
             _pessoaFornecedorBO = New PessoaBO(BDados)
-            _idConexaoCarregada = Contexto.IdConexao
+            _idConexaoPessoaFornecedor = Contexto.IdConexao
         End If
 
         If CdPessoaFornecedor = 0 Then
@@ -585,9 +590,9 @@ Partial Public Class NotaSaidaBO
     ''' </summary>
     Friend Function _obterPessoaTransportador(ByVal CdPessoaTransportador As Integer, Optional ByVal IcRefresh As Boolean = False) As PessoaBO
         ' Verifica se a conexão foi desfeita
-        If _pessoaTransportadorBO Is Nothing Or Not _idConexaoCarregada = Contexto.IdConexao Then
+        If _pessoaTransportadorBO Is Nothing OrElse Not _idConexaoPessoaTransportador = Contexto.IdConexao Then
             _pessoaTransportadorBO = New PessoaBO(BDados)
-            _idConexaoCarregada = Contexto.IdConexao
+            _idConexaoPessoaTransportador = Contexto.IdConexao
         End If
 
         If CdPessoaTransportador = 0 Then
@@ -630,9 +635,9 @@ Partial Public Class NotaSaidaBO
     ''' </summary>
     Friend Function _obtertipoNF(Optional ByVal IcRefresh As Boolean = False) As TipoNFBO
         ' Verifica se a conexão foi desfeita
-        If _tipoNFBO Is Nothing Or Not _idConexaoCarregada = Contexto.IdConexao Then
+        If _tipoNFBO Is Nothing OrElse Not _idConexaoTipoNF = Contexto.IdConexao Then
             _tipoNFBO = New TipoNFBO(BDados)
-            _idConexaoCarregada = Contexto.IdConexao
+            _idConexaoTipoNF = Contexto.IdConexao
         End If
 
         ' The message lists every missing key. Both zero gives "CdPessoaUsuaria ;CdTipoNF", and

@@ -45,7 +45,7 @@ Partial Public Class NotaSaidaBO
         ' Environment comes from the machine name: the listed development and test machines get
         ' homologation, all others production. The length test must stay before the Substring(0,
         ' 8) check, because Substring throws on names shorter than 8 characters.
-        If My.Computer.Name = "NBDEV01" Then
+        If My.Computer.Name = "NBDEV01" OrElse My.Computer.Name = "NBDEV02" Then
             tpAmb = BriviLio.ValorNFe.TipoAmbiente.Homologacao
         ElseIf My.Computer.Name.Length < 8 Then
             tpAmb = BriviLio.ValorNFe.TipoAmbiente.Producao
@@ -89,7 +89,7 @@ Partial Public Class NotaSaidaBO
 
         ' Same machine-name rules as above, evaluated again with the same inputs; keep both blocks
         ' in step if the machine list changes.
-        If My.Computer.Name = "NBDEV01" Then
+        If My.Computer.Name = "NBDEV01" OrElse My.Computer.Name = "NBDEV02" Then
             tpAmb = BriviLio.ValorNFe.TipoAmbiente.Homologacao
         ElseIf My.Computer.Name.Length < 8 Then
             tpAmb = BriviLio.ValorNFe.TipoAmbiente.Producao
@@ -836,12 +836,11 @@ Partial Public Class NotaSaidaBO
 
 
                         ' Sale type 12 sends the payment rounded to 2 places. Every other type
-                        ' sends the payment minus the note freight, unrounded; for example 100.00
-                        ' paid with 10.00 freight sends 90.00 on each payment line.
+                        ' sends the payment as recorded, unrounded.
                         If Me.CdTipoVenda = 12 Then
                             _tipoPagamento.vPag = Math.Round(.VlPagamento, 2, MidpointRounding.AwayFromZero)
                         Else
-                            _tipoPagamento.vPag = .VlPagamento - VlFrete
+                            _tipoPagamento.vPag = .VlPagamento
                         End If
 
 

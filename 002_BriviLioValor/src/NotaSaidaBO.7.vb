@@ -20,16 +20,16 @@ Partial Public Class NotaSaidaBO
             Tipo = ValorNFe.TipoAmbiente.Homologacao
         Else
 
-            ' The length check must come first: Substring(0, 8) below throws on machine names
-            ' shorter than 8 characters, so those always go to production.
-            If My.Computer.Name.Length < 8 Then
+            ' The prefix test below uses StartsWith, so names shorter than 8 characters are still
+            ' checked against the list. Only an empty name goes straight to production.
+            If String.IsNullOrEmpty(My.Computer.Name) Then
                 Tipo = ValorNFe.TipoAmbiente.Producao
             Else
                 ' Only these machine names, plus any name starting with the 8-character prefix,
                 ' send to the homologation environment. Every other machine sends to production.
                 If My.Computer.Name = "NBDEV02" OrElse
                     My.Computer.Name = "DESKTOP-DEV03" OrElse
-                    My.Computer.Name.Substring(0, 8) = "NBDEV004" OrElse
+                    My.Computer.Name.StartsWith("NBDEV004", StringComparison.Ordinal) OrElse
                     My.Computer.Name = "DESKTOP-DEV05" OrElse
                     My.Computer.Name = "SRV-TESTES" Then
 
@@ -74,6 +74,7 @@ Partial Public Class NotaSaidaBO
             Throw ex
         End Try
 
+TratarRetorno:
         Select Case Ret.cStat
             Case 104
                 'Lote Processado
@@ -103,6 +104,9 @@ Partial Public Class NotaSaidaBO
                             _atualizarAndamentoNotaDeSaida(Contexto.CdPessoaUsuaria, CdTipoNF, NoNota, "Problemas ao enviar a NFe: " & oRetLote.cStat & " - " & oRetLote.xMotivo & ", Consulta retornada sem protocolo.", False, 3, "", "", StatusNFE.Nenhum, -1, Date.MinValue, False, "")
                             Return False
                         End If
+                    Else
+                        _atualizarAndamentoNotaDeSaida(Contexto.CdPessoaUsuaria, CdTipoNF, NoNota, "Problemas ao enviar a NFe: " & oRetLote.cStat & " - " & oRetLote.xMotivo, False, 3, "", "", StatusNFE.Nenhum, -1, Date.MinValue, False, "")
+                        Return False
                     End If
 
                 End If
@@ -183,10 +187,13 @@ Partial Public Class NotaSaidaBO
                                         If Convert.ToBase64String(NfeResult.Signature.SignedInfo.Reference.DigestValue) = Convert.ToBase64String(oRetCons.protNFe.infProt.digVal) Then
                                             Exit For
                                         End If
+                                        NfeResult = Nothing
                                     Next
-                                    ' No matching file at all leaves NfeResult as Nothing.
+                                    ' No file, or no file with a matching digest, leaves NfeResult
+                                    ' as Nothing.
                                     If IsNothing(NfeResult) Then
                                         _atualizarAndamentoNotaDeSaida(Contexto.CdPessoaUsuaria, CdTipoNF, NoNota, "NFe não encontrada para o digestvalue do retono da SEFAZ.", False, 0, "", "", StatusNFE.Nenhum, -1, Date.MinValue, False, "")
+                                        Return False
                                     End If
 
                                     Dim Notapro2 As New ValorNFe.XML.TNfeProc(NfeResult, oRetCons.protNFe)
@@ -196,7 +203,7 @@ Partial Public Class NotaSaidaBO
                                         LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroHospedadoXmlNfe", ex.Message, ex, Contexto.IdClienteBD)
                                     End Try
                                     Notapro2.SalvarNotaSaidaBancoLocal(BDados.Conexao, CdPessoaUsuaria, CdTipoNF, NoNota)
-                                    _atualizarAndamentoNotaDeSaida(Contexto.CdPessoaUsuaria, CdTipoNF, NoNota, " ", False, 3, CType(Ret.Item, ValorNFe.XML.TProtNFe).infProt.chNFe, CType(Ret.Item, ValorNFe.XML.TProtNFe).infProt.nProt, StatusNFE.Autorizado, -1, Date.MinValue, True, "")
+                                    _atualizarAndamentoNotaDeSaida(Contexto.CdPessoaUsuaria, CdTipoNF, NoNota, " ", False, 3, oRetCons.protNFe.infProt.chNFe, oRetCons.protNFe.infProt.nProt, StatusNFE.Autorizado, -1, Date.MinValue, True, "")
                                     _consultar()
                                     If CdPessoa > 0 Then
                                         If CdTipoNF = 103 Then
@@ -215,9 +222,11 @@ Partial Public Class NotaSaidaBO
                                         If Convert.ToBase64String(NfeResult.Signature.SignedInfo.Reference.DigestValue) = Convert.ToBase64String(oRetCons.protNFe.infProt.digVal) Then
                                             Exit For
                                         End If
+                                        NfeResult = Nothing
                                     Next
                                     If IsNothing(NfeResult) Then
                                         _atualizarAndamentoNotaDeSaida(Contexto.CdPessoaUsuaria, CdTipoNF, NoNota, "NFe não encontrada para o digestvalue do retono da SEFAZ.", False, 0, "", "", StatusNFE.Nenhum, -1, Date.MinValue, False, "")
+                                        Return False
                                     End If
 
                                     Dim Notapro2 As New ValorNFe.XML.TNfeProc(NfeResult, oRetCons.protNFe)
@@ -228,8 +237,8 @@ Partial Public Class NotaSaidaBO
                                     End Try
                                     Notapro2.SalvarNotaSaidaBancoLocal(BDados.Conexao, CdPessoaUsuaria, CdTipoNF, NoNota)
                                     _atualizarAndamentoNotaDeSaida(Contexto.CdPessoaUsuaria, CdTipoNF, NoNota, " ", False, 3, 
-                                                                   CType(Ret.Item, ValorNFe.XML.TProtNFe).infProt.chNFe, 
-                                                                   CType(Ret.Item, ValorNFe.XML.TProtNFe).infProt.nProt, 
+                                                                   oRetCons.protNFe.infProt.chNFe,
+                                                                   oRetCons.protNFe.infProt.nProt,
                                                                    StatusNFE.Autorizado, -1, Date.MinValue, True, "")
                                     _consultar()
                                     If CdPessoa > 0 Then
@@ -277,8 +286,8 @@ Partial Public Class NotaSaidaBO
                 End Select
 
             ' The receipt is queried only when tMed is present. With an empty tMed the method just
-            ' waits 10 s. Nothing after this Select reads Item, so this branch ends with the
-            ' Boolean default, False.
+            ' waits 10 s. A protocol returned by the query is handled as a processed batch;
+            ' otherwise this branch ends with the Boolean default, False.
             Case 103 'Lote recebido com sucesso
                 If Ret.Item.ToString().Contains("TRetEnviNFeInfRec") Then
                     Dim infRec As ValorNFe.XML.TRetEnviNFeInfRec = CType(Ret.Item, ValorNFe.XML.TRetEnviNFeInfRec)
@@ -294,6 +303,8 @@ Partial Public Class NotaSaidaBO
                         If oRetLote.cStat = "104" Then
                             If Not oRetLote.protNFe Is Nothing Then
                                 Ret.Item = oRetLote.protNFe(0)
+                                Ret.cStat = oRetLote.cStat
+                                GoTo TratarRetorno
                             Else
                                 _atualizarAndamentoNotaDeSaida(Contexto.CdPessoaUsuaria, CdTipoNF, NoNota, "Problemas ao enviar a NFe: " & oRetLote.cStat & " - " & oRetLote.xMotivo & ", Consulta retornada sem protocolo.", False, 3, "", "", StatusNFE.Nenhum, -1, Date.MinValue, False, "")
                                 Return False

@@ -16,14 +16,14 @@ Partial Public Class NotaSaidaBO
         Dim RetorInternoDoSefaz As String = String.Empty
         Dim TipoAmb As ValorNFe.TipoAmbiente
         ' Homologation or production is picked from the machine name. The Length < 8 branch must
-        ' stay before the Substring(0, 8) test, which throws on shorter names. AndAlso binds
-        ' tighter than OrElse, so "PC-HOMOLOG" always gets homologation.
-        If My.Computer.Name = "NBDEV01" Then
+        ' stay before the Substring(0, 8) test, which throws on shorter names. Developer machines
+        ' and "PC-HOMOLOG" get homologation.
+        If My.Computer.Name = "NBDEV01" OrElse My.Computer.Name = "NBDEV02" Then
             TipoAmb = ValorNFe.TipoAmbiente.Homologacao
         ElseIf (My.Computer.Name.Length < 8) Then
             TipoAmb = ValorNFe.TipoAmbiente.Producao
-        ElseIf (My.Computer.Name <> "NBDEV02" AndAlso My.Computer.Name <> "DESKTOP-DEV04") AndAlso
-                My.Computer.Name.Substring(0, 8) <> "NBDEV003" AndAlso My.Computer.Name <> "DESKTOP-DEV05" OrElse My.Computer.Name = "PC-HOMOLOG" Then
+        ElseIf (My.Computer.Name = "NBDEV02" OrElse My.Computer.Name = "DESKTOP-DEV04") OrElse
+                My.Computer.Name.Substring(0, 8) = "NBDEV003" OrElse My.Computer.Name = "DESKTOP-DEV05" OrElse My.Computer.Name = "PC-HOMOLOG" Then
             TipoAmb = BriviLio.ValorNFe.TipoAmbiente.Homologacao
         Else
             TipoAmb = ValorNFe.TipoAmbiente.Producao
@@ -59,8 +59,9 @@ Partial Public Class NotaSaidaBO
                             If Convert.ToBase64String(TNFe.Signature.SignedInfo.Reference.DigestValue) = Convert.ToBase64String(RetConsSitNFe.protNFe.infProt.digVal) Then
                                 Exit For
                             End If
+                            TNFe = Nothing
                         Next
-                        ' TNFe stays Nothing only when no file was found in either folder.
+                        ' TNFe stays Nothing when no file's digest matched the protocol.
                         If Not IsNothing(TNFe) Then
                             Dim NFeProc As New ValorNFe.XML.TNfeProc(TNFe, RetConsSitNFe.protNFe)
 
@@ -216,12 +217,12 @@ Partial Public Class NotaSaidaBO
         ' Substring(0, 8).
         Dim TipoAmb As ValorNFe.TipoAmbiente = ValorNFe.TipoAmbiente.Producao
 
-        If My.Computer.Name = "NBDEV01" Then
+        If My.Computer.Name = "NBDEV01" OrElse My.Computer.Name = "NBDEV02" Then
             TipoAmb = ValorNFe.TipoAmbiente.Homologacao
         ElseIf (My.Computer.Name.Length < 8) Then
             TipoAmb = ValorNFe.TipoAmbiente.Producao
-        ElseIf (My.Computer.Name <> "NBDEV02" AndAlso My.Computer.Name <> "DESKTOP-DEV04") AndAlso
-                My.Computer.Name.Substring(0, 8) <> "NBDEV003" AndAlso My.Computer.Name <> "DESKTOP-DEV05" OrElse My.Computer.Name = "PC-HOMOLOG" Then
+        ElseIf (My.Computer.Name = "NBDEV02" OrElse My.Computer.Name = "DESKTOP-DEV04") OrElse
+                My.Computer.Name.Substring(0, 8) = "NBDEV003" OrElse My.Computer.Name = "DESKTOP-DEV05" OrElse My.Computer.Name = "PC-HOMOLOG" Then
             TipoAmb = ValorNFe.TipoAmbiente.Homologacao
         Else
             TipoAmb = ValorNFe.TipoAmbiente.Producao
@@ -321,12 +322,12 @@ Partial Public Class NotaSaidaBO
 
         Dim TipoAmb As ValorNFe.TipoAmbiente = ValorNFe.TipoAmbiente.Producao
 
-        If My.Computer.Name = "NBDEV01" Then
+        If My.Computer.Name = "NBDEV01" OrElse My.Computer.Name = "NBDEV02" Then
             TipoAmb = ValorNFe.TipoAmbiente.Homologacao
         ElseIf (My.Computer.Name.Length < 8) Then
             TipoAmb = ValorNFe.TipoAmbiente.Producao
-        ElseIf (My.Computer.Name <> "NBDEV02" AndAlso My.Computer.Name <> "DESKTOP-DEV04") AndAlso
-                My.Computer.Name.Substring(0, 8) <> "NBDEV003" AndAlso My.Computer.Name <> "DESKTOP-DEV05" OrElse My.Computer.Name = "PC-HOMOLOG" Then
+        ElseIf (My.Computer.Name = "NBDEV02" OrElse My.Computer.Name = "DESKTOP-DEV04") OrElse
+                My.Computer.Name.Substring(0, 8) = "NBDEV003" OrElse My.Computer.Name = "DESKTOP-DEV05" OrElse My.Computer.Name = "PC-HOMOLOG" Then
             TipoAmb = ValorNFe.TipoAmbiente.Homologacao
         Else
             TipoAmb = ValorNFe.TipoAmbiente.Producao
@@ -375,29 +376,29 @@ Partial Public Class NotaSaidaBO
                 ' Each cleanup step is isolated as in the single-number overload, so failures are
                 ' logged per number and the loop continues.
                 Try
-                    Me.ArquivoBeBlue.CancelamentoBeblue(False, Me.CdTipoNF, Me.NoNota, String.Empty, 0, 0)
+                    Me.ArquivoBeBlue.CancelamentoBeblue(False, CdTipoNF, PnInicial, String.Empty, 0, 0)
                 Catch ex As Exception
                     Call LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, _
                                                 "LogErroNotaSaida", _
                                                 ex.Message, ex, Contexto.IdClienteBD)
                 End Try
                 Try
-                    _desvincularNotaFaturadas(Me.CdPessoaUsuaria, Me.CdTipoNF, Me.NoNota)
+                    _desvincularNotaFaturadas(Me.CdPessoaUsuaria, CdTipoNF, PnInicial)
                 Catch ex As Exception
                     Call LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, _
                                                 "LogErroNotaSaida", _
                                                 ex.Message, ex, Contexto.IdClienteBD)
                 End Try
                 Try
-                    _desvincularCupomFiscal(Me.NoNota)
+                    _desvincularCupomFiscal(PnInicial)
                 Catch ex As Exception
                     Call LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, _
                                                 "LogErroNotaSaida", _
                                                 ex.Message, ex, Contexto.IdClienteBD)
                 End Try
                 Try
-                    If Me.CdTipoNF = 104 Then
-                        _desvincularAbastecimentoEKardexDoItemNotaSaida(Me.CdTipoNF, NoNota)
+                    If CdTipoNF = 104 Then
+                        _desvincularAbastecimentoEKardexDoItemNotaSaida(CdTipoNF, PnInicial)
                     End If
                 Catch ex As Exception
                     Call LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, _
@@ -405,8 +406,8 @@ Partial Public Class NotaSaidaBO
                                                 ex.Message, ex, Contexto.IdClienteBD)
                 End Try
                 Try
-                    If Me.CdTipoNF = 104 Then
-                        _excluirRecebimentoDeNFCeCancelada(Me.CdTipoNF, NoNota)
+                    If CdTipoNF = 104 Then
+                        _excluirRecebimentoDeNFCeCancelada(CdTipoNF, PnInicial)
                     End If
                 Catch ex As Exception
                     Call LogErrosEmTxt.Escrever(Constante.CAMIMHO_ARQUIVOS_COMUNS, _

@@ -300,7 +300,7 @@ Partial Public Class NotaSaidaBO
             ' Only two failures are absorbed, a missing XML for the key and a timeout. The
             ' missing-XML case is matched on the message text before the first ":". Both are
             ' recorded on the note and return False. Any other error is rethrown.
-            If ex.Message.Substring(0, ex.Message.IndexOf(":")).Trim = "Não foi encontrado Xml para nota de chave" Then
+            If ex.Message.IndexOf(":") >= 0 AndAlso ex.Message.Substring(0, ex.Message.IndexOf(":")).Trim = "Não foi encontrado Xml para nota de chave" Then
                 Me._atualizarAndamentoNotaDeSaida(Contexto.CdPessoaUsuaria, Me.CdTipoNF, Me.NoNota, "Não foi encontrado Xml para nota", False, 0)
                 ' A line with date, number and key is appended to "Notas Sem XML" under DsCaminho,
                 ' so notes without an XML can be listed later.

@@ -1135,7 +1135,7 @@ Partial Public Class NotaSaidaBO
         Set(value As Boolean)
             If Not _IcParaViagem = value Then
                 _IcParaViagem = value
-                _icFoiAtualizado = False
+                _icFoiAtualizado = True
             End If
         End Set
     End Property

@@ -227,7 +227,7 @@ Partial Public Class NotaSaidaBP
           If Not lDataReader("No_FormaPagamentoNfe") Is DBNull.Value Then .NoFormaPagamentoNfe = CInt(lDataReader("No_FormaPagamentoNfe")) Else .NoFormaPagamentoNfe = 0
           If Not lDataReader("No_TipoIntegracaoRecebimento") Is DBNull.Value Then .NoTipoIntegracaoRecebimento = CInt(lDataReader("No_TipoIntegracaoRecebimento")) Else .NoTipoIntegracaoRecebimento = 0
           If Not lDataReader("Cd_CgcCpf") Is DBNull.Value Then .CdCgcCpf = CStr(lDataReader("Cd_CgcCpf")) Else .CdCgcCpf = String.Empty
-          If Not lDataReader("Nm_TipoRecebimento") Is DBNull.Value Then .NmTipoRecebimento = CStr(lDataReader("Nm_TipoRecebimento")) Else .NmTipoRecebimento = 0
+          If Not lDataReader("Nm_TipoRecebimento") Is DBNull.Value Then .NmTipoRecebimento = CStr(lDataReader("Nm_TipoRecebimento")) Else .NmTipoRecebimento = String.Empty
         End With
         lFormasDePagamento.Add(lForma)
       Loop

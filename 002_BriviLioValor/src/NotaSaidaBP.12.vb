@@ -164,6 +164,8 @@ Partial Public Class NotaSaidaBP
 
         Catch ex As Exception
             Throw ex
+        Finally
+            BDados.FecharConexao()
         End Try
     End Function
 

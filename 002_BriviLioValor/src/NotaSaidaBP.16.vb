@@ -62,7 +62,7 @@ Partial Public Class NotaSaidaBP
                     If Not dr("Nm_Observacao") Is DBNull.Value Then
                         .NmObservacao = CStr(dr("Nm_Observacao"))
                     Else
-                        .NmObservacao = CStr(0)
+                        .NmObservacao = String.Empty
                     End If
                 End With
 

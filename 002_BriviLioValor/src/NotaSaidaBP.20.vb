@@ -584,6 +584,7 @@ Partial Public Class NotaSaidaBP
                 ' One sale without Produto aborts the whole batch before anything is sent. The
                 ' message names No_BandeiraNaConciliadoraCartao as the source of this value.
                 If vendaConciflexVO.Produto = String.Empty Then
+                    writer.Close()
                     Throw New Exception("A Bandeira Cartao :" & vendaConciflexVO.DescricaoTipoProduto & " ,está sem o valor no registro 'No_BandeiraNaConciliadoraCartao'")
                 Else
                     writer.WriteString(vendaConciflexVO.Produto.ToString)
@@ -661,8 +662,7 @@ Partial Public Class NotaSaidaBP
             writer.WriteEndDocument()
             writer.Close()
 
-            ' The service receives the text read back from disk, so the comma replacement in
-            ' LerArquivoXml applies to the whole body.
+            ' The service receives the text read back from disk.
             Dim ss As String = LerArquivoXml()
             ' The result is not checked here. A rejected reply surfaces only as the exception from
             ' validarXmlDeRetorno, so this method either returns True or throws.
@@ -686,8 +686,15 @@ Partial Public Class NotaSaidaBP
 
         Dim cliente As New WSCACliente.WSCAClienteClient
 
-        Dim tet As String = cliente.XmlVendaCliente(ParametroConciliadoraCartaoBO.DsEmpresaNaConciliadora,
+        Dim tet As String
+        Try
+            tet = cliente.XmlVendaCliente(ParametroConciliadoraCartaoBO.DsEmpresaNaConciliadora,
                                                     ParametroConciliadoraCartaoBO.DsSenhaNaConciliadora, body)
+            cliente.Close()
+        Catch
+            cliente.Abort()
+            Throw
+        End Try
 
         ' The reply is saved before it is checked, so Retorno.xml stays on disk for the error
         ' message to point to. Each call overwrites it.
@@ -702,9 +709,9 @@ Partial Public Class NotaSaidaBP
         Dim Sr As New System.IO.StreamReader(CAMIMHO_ARQUIVOS_COMUNS & "\VendaConciflex\VendaConciflex.xml")
         Dim iStr As String = String.Empty
 
-        ' Every comma in the file becomes a dot, not only decimal separators. Text values such as
-        ' the company name or MeioCaptura lose their commas too.
-        iStr = Sr.ReadToEnd.Replace(",", ".")
+        ' The file is returned as written. Decimal separators were already set to dots when the
+        ' values were written.
+        iStr = Sr.ReadToEnd
         Sr.Dispose()
         Sr.Close()
 

@@ -159,14 +159,17 @@ Partial Public Class NotaSaidaBP
                     End If
 
 
-                    If .DsJustificativa.Length < 15 Then
+                    While .DsJustificativa.Length < 15
                         RaiseEvent ProcessandoNotaDeSaida()
                         MsgBox("A justificativa tem que ter no minimo 15 caracteres", MsgBoxStyle.Information, "Aviso")
-                        ' Re-entering with the full list starts again from the first note, so
-                        ' notes already handled in this call go through the checks and prompts
-                        ' again.
-                        Return InutilizarNfe(NoNotaList)
-                    End If
+                        ' Only the current note is prompted again; notes already handled in
+                        ' this call are kept as they are.
+                        .DsJustificativa = InputBox("Digite a justificativa com no minimo de 15 caracteres para Nota : " & .NoNota, "Digite a Justificativa", _Justificativa)
+                        _Justificativa = .DsJustificativa
+                        If .DsJustificativa.Length = 0 Then
+                            Return False
+                        End If
+                    End While
 
                     _RetornoItem = ._inutilizarSefaz()
                     If Not _RetornoItem Then
@@ -379,13 +382,16 @@ Partial Public Class NotaSaidaBP
                         Return False
                     End If
 
-                    If .DsJustificativa.Length < 15 Then
+                    While .DsJustificativa.Length < 15
                         MsgBox("A justificativa tem que ter no minimo 15 caracteres", MsgBoxStyle.Information, "Aviso")
-                        ' Re-entering with the full list starts again from the first note, so
-                        ' notes already handled in this call go through the checks and prompts
-                        ' again.
-                        Return CancelarSefaz(NoNotaList)
-                    End If
+                        ' Only the current note is prompted again; notes already handled in
+                        ' this call are kept as they are.
+                        .DsJustificativa = InputBox("Digite a justificativa com no minimo de 15 caracteres para Nota : " & .NoNota, "Digite a Justificativa", _Justificativa)
+                        _Justificativa = .DsJustificativa
+                        If .DsJustificativa.Length = 0 Then
+                            Return False
+                        End If
+                    End While
 
                     RaiseEvent ProcessandoNotaDeSaida()
                     _resultadoInutilizar = ._verificarStatusDaNFNoSefaz(.DsChaveNfe)
@@ -519,9 +525,8 @@ Partial Public Class NotaSaidaBP
                                     If Not _Sefaz Then _Retorno = _Sefaz
                                     ' _HoraDeEnvio starts as DateTime.MinValue and is set only
                                     ' when a send is attempted. If no send has happened yet in
-                                    ' this call, the elapsed seconds exceed any limit and the
-                                    ' loop ends after that note.
-                                    If DateDiff(DateInterval.Second, _HoraDeEnvio, Now) > _TempoParaEntrarOffLine Then
+                                    ' this call, the time check is skipped.
+                                    If _HoraDeEnvio <> DateTime.MinValue AndAlso DateDiff(DateInterval.Second, _HoraDeEnvio, Now) > _TempoParaEntrarOffLine Then
                                         Exit For
                                     End If
                                 End If

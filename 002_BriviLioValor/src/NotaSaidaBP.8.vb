@@ -75,7 +75,9 @@ Partial Public Class NotaSaidaBP
 										If NotaDeSaida.DsChaveNfe.Substring(34, 1) = "9" Then
 											DtHoraParaEnviarParaSefaz = Now
 											EnviouParaSefaz = NotaDeSaida._enviarParaSefazOffLine(NotaDeSaida.DsChaveNfe, NotaDeSaida.NoStatusNFe)
-										ElseIf Integer.Parse(codigoERetorno(0)) = 704 Then
+										ElseIf NotaDeSaida.DsMotivoRejeicao <> String.Empty AndAlso NotaDeSaida.DsMotivoRejeicao.IndexOf("704") > -1 Then
+											' As for a note without a key, a stored rejection
+											' text holding "704" saves the receipt offline again.
 											NotaDeSaida._salvarNFCeOffLine()
 										Else
 											DtHoraParaEnviarParaSefaz = Now
@@ -102,8 +104,8 @@ Partial Public Class NotaSaidaBP
 							End If
 
 							' Before any send in this run, the start time is still
-							' DateTime.MinValue, so the difference already exceeds the limit.
-							If DateDiff(DateInterval.Second, DtHoraParaEnviarParaSefaz, Now) > TempoSefazOffLine Then
+							' DateTime.MinValue, so the limit is only checked after a send.
+							If DtHoraParaEnviarParaSefaz <> DateTime.MinValue AndAlso DateDiff(DateInterval.Second, DtHoraParaEnviarParaSefaz, Now) > TempoSefazOffLine Then
 								Exit For
 							End If
 
@@ -193,7 +195,7 @@ Partial Public Class NotaSaidaBP
 
 						' Uses a fixed 40-second limit instead of the computer's configured
 						' time.
-						If DateDiff(DateInterval.Second, DtHoraParaEnviarParaSefaz, Now) > 40 Then
+						If DtHoraParaEnviarParaSefaz <> DateTime.MinValue AndAlso DateDiff(DateInterval.Second, DtHoraParaEnviarParaSefaz, Now) > 40 Then
 							Exit For
 						End If
 
@@ -291,7 +293,7 @@ Partial Public Class NotaSaidaBP
 						' print does not stop the loop.
 						PrintPDF(PrinterName, "A4", BriviLio.Valor.Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS + "\Danfe\" + .DsChaveNfe + "-Nfe.pdf", 1)
 					ElseIf .CdTipoNF = 104 Then
-						PrintPDF(PrinterName, "A4", BriviLio.Valor.Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS + "\Danfe\" + .DsChaveNfe + "-Nfe.pdf", 1)
+						PrintPDF(PrinterName, "A4", BriviLio.Valor.Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS + "\Danfe\" + .DsChaveNfe + "-Nfce.pdf", 1)
 					End If
 				End With
 

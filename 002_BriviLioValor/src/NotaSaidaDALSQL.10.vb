@@ -275,6 +275,7 @@ Partial Class NotaSaidaDALSQL
         SQL.AppendLine("       And NotaSaida.Cd_TipoVenda Between 11 And 19")
         SQL.AppendLine("       And NotaSaida.No_StatusNFe In(0,1,4)")
         SQL.AppendLine("       And Month(NotaSaida.Dt_Emissao) = Month(GetDate())")
+        SQL.AppendLine("       And Year(NotaSaida.Dt_Emissao) = Year(GetDate())")
 
         Return SQL.ToString()
 

@@ -69,10 +69,10 @@ Partial Class NotaSaidaDALSQL
         sql.AppendLine("INSERT INTO BrindeConcedido ")
         sql.AppendLine("         (Cd_PessoaUsuaria , Cd_BrindeConcedido, Cd_Brinde, Cd_Produto, Qt_Produto, Qt_Brinde, Cd_TipoNF, No_Nota, Dt_Emissao, Ic_Sincronizado, No_Atualizacao, No_BDFezAtualizacao, Ic_ImprimirUmaUnidadePorRelatorio, Cd_Promocao)")
         sql.AppendLine("SELECT   Promocao.Cd_PessoaUsuaria,")
-        ' Next number after the highest Cd_BrindeConcedido already stored. An empty table gives 0
-        ' + 1 = 1.
-        sql.AppendLine("         (SELECT IsNull(MAX(BrindeConcedido.Cd_BrindeConcedido),0) + 1")
-        sql.AppendLine("          FROM   BrindeConcedido) As Cd_BrindeConcedido,")
+        ' Numbers follow the highest Cd_BrindeConcedido already stored, one per inserted row. An
+        ' empty table starts at 1.
+        sql.AppendLine("         (SELECT IsNull(MAX(BrindeConcedido.Cd_BrindeConcedido),0)")
+        sql.AppendLine("          FROM   BrindeConcedido) + ROW_NUMBER() OVER(ORDER BY Promocao.Cd_Promocao ASC) As Cd_BrindeConcedido,")
         sql.AppendLine("         Promocao.Cd_Brinde,")
         sql.AppendLine("         A.Cd_Produto,")
         sql.AppendLine("         A.Qt_Unidade,")
@@ -203,8 +203,8 @@ Partial Class NotaSaidaDALSQL
         sql.AppendLine("INSERT INTO BrindeConcedido ")
         sql.AppendLine("         (Cd_PessoaUsuaria , Cd_BrindeConcedido, Cd_Brinde, Cd_Produto, Qt_Produto, Qt_Brinde, Cd_TipoNF, No_Nota, Dt_Emissao, Ic_Sincronizado, No_Atualizacao, No_BDFezAtualizacao, Ic_ImprimirUmaUnidadePorRelatorio, Cd_Promocao)")
         sql.AppendLine("SELECT   Promocao.Cd_PessoaUsuaria,")
-        sql.AppendLine("         (SELECT IsNull(MAX(BrindeConcedido.Cd_BrindeConcedido),0) + 1")
-        sql.AppendLine("          FROM   BrindeConcedido) As Cd_BrindeConcedido,")
+        sql.AppendLine("         (SELECT IsNull(MAX(BrindeConcedido.Cd_BrindeConcedido),0)")
+        sql.AppendLine("          FROM   BrindeConcedido) + ROW_NUMBER() OVER(ORDER BY Promocao.Cd_Promocao ASC) As Cd_BrindeConcedido,")
         sql.AppendLine("         Promocao.Cd_Brinde,")
         sql.AppendLine("         A.Cd_Produto,")
         sql.AppendLine("         A.Qt_Unidade,")

@@ -260,6 +260,18 @@ Partial Friend Class NotaSaidaDALSQL
             sql.AppendLine("Pessoa.Nm_Pessoa Like @NmPessoa")
         End If
 
+        ' Incoming invoices carry no till, workstation or transmission deadline here, so none of
+        ' them can match these filters.
+        If CdCaixa <> 0 OrElse IcNotaFiscalFeitaOffLine OrElse DsSerieHD <> [String].Empty OrElse NmComputador <> [String].Empty Then
+            If Not bPrimeiroWhereNotaEntrada Then
+                sql.AppendLine("WHERE    ")
+                bPrimeiroWhereNotaEntrada = True
+            Else
+                sql.AppendLine("         And ")
+            End If
+            sql.AppendLine("1=0")
+        End If
+
         Return sql.ToString
 
     End Function

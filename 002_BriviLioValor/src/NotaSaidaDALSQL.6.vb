@@ -189,9 +189,10 @@ Partial Class NotaSaidaDALSQL
         sql.AppendLine("      ,RecebimentoNotaSaida.Cd_PessoaUsuaria")
         sql.AppendLine("INTO   #RecebimentoDeNFCeCancelada")
         sql.AppendLine("From   RecebimentoNotaSaida")
-        sql.AppendLine("       INNER JOIN NotaSaida ON NotaSaida.Cd_TipoNF = RecebimentoNotaSaida.Cd_TipoNF")
+        sql.AppendLine("       INNER JOIN NotaSaida ON NotaSaida.Cd_PessoaUsuaria = RecebimentoNotaSaida.Cd_PessoaUsuaria")
+        sql.AppendLine("                           AND NotaSaida.Cd_TipoNF = RecebimentoNotaSaida.Cd_TipoNF")
         sql.AppendLine("                           AND NotaSaida.No_Nota = RecebimentoNotaSaida.No_Nota")
-        ' The invoice join matches on type and number, and only invoices whose NFe status is
+        ' The invoice join matches on tenant, type and number, and only invoices whose NFe status is
         ' 2, 3 or 5 count. For any other status the temp table is empty, and every step joined
         ' to it changes nothing.
         sql.AppendLine("                           AND NotaSaida.No_StatusNFe In(2,3,5)")
@@ -268,14 +269,17 @@ Partial Class NotaSaidaDALSQL
         sql.AppendLine("")
         sql.AppendLine("UpDate Haver")
         sql.AppendLine("Set    Ic_HaverLiquidado = 0")
+        sql.AppendLine("From   Haver")
+        sql.AppendLine("       INNER Join #RecebimentoDeNFCeCancelada ON #RecebimentoDeNFCeCancelada.Cd_PessoaUsuaria = Haver.Cd_PessoaUsuaria")
+        sql.AppendLine("                                              AND #RecebimentoDeNFCeCancelada.No_Recebimento  = Haver.No_RecebimentoEmitido")
         sql.AppendLine("Where  Haver.Ic_HaverLiquidado = 1")
         sql.AppendLine("       And No_RecebimentoRecebido Is NULL")
         sql.AppendLine("")
 
         'se exitir abastecimento retirar o número do recebimento para não ficar sujeira no relatório 
         sql.AppendLine("UpDate Abastecimento")
-        ' Because of the inner join to TransacaoTEF below, only fuelings whose receipt also
-        ' has a TEF transaction are unlinked.
+        ' Every fueling linked to these receipts is unlinked, whether or not its receipt
+        ' has a TEF transaction.
         sql.AppendLine("Set    No_Recebimento = NULL")
         sql.AppendLine("From   Abastecimento")
         sql.AppendLine("       INNER JOIN #RecebimentoDeNFCeCancelada ON #RecebimentoDeNFCeCancelada.Cd_PessoaUsuaria = Abastecimento.Cd_PessoaUsuaria")
@@ -283,7 +287,7 @@ Partial Class NotaSaidaDALSQL
         ''As transações de TEF não podem ser apagadas permanentemente pois são autorizações de pagamentos.
         ''No caso de Troca, não terá cancelamento do pagamento e sim uma nova Venda que a crédito será efetivada com uma nova autorização.
         ''Sendo assim, a transação que tiver o abstecimento que teve a NotaFiscal cancelada deve voltar para o pré-recebimento 
-        sql.AppendLine("       INNER JOIN TransacaoTEF On TransacaoTEF.Cd_PessoaUsuaria = Abastecimento.Cd_PessoaUsuaria")
+        sql.AppendLine("       LEFT JOIN TransacaoTEF On TransacaoTEF.Cd_PessoaUsuaria = Abastecimento.Cd_PessoaUsuaria")
         sql.AppendLine("                              And TransacaoTEF.No_Recebimento = Abastecimento.No_Recebimento")
         sql.AppendLine("UpDate TransacaoTEF")
         sql.AppendLine("Set    Cd_TipoNF = NULL")

@@ -90,13 +90,15 @@ Partial Friend Class NotaSaidaDALSQL
 
         Dim _Sql As New System.Text.StringBuilder()
 
+        _Sql.AppendLine("BEGIN TRANSACTION")
         _Sql.AppendLine("Select  SequenciadorGeral.No_Sequencial")
-        _Sql.AppendLine("FROM    SequenciadorGeral")
+        _Sql.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK)")
         _Sql.AppendLine("WHERE   Nm_Atributo = 'Cd_Venda'")
 
         _Sql.AppendLine("UPDATE SequenciadorGeral ")
         _Sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         _Sql.AppendLine("WHERE  Nm_Atributo = 'Cd_Venda'")
+        _Sql.AppendLine("COMMIT TRANSACTION")
 
         Return _Sql.ToString()
     End Function
@@ -494,6 +496,17 @@ Partial Friend Class NotaSaidaDALSQL
             End If
             ' Written as a literal, so no parameter needs binding for this filter.
             _Sql.AppendLine("Not NotaSaida.Ds_XML Is NULL")
+        End If
+
+        If IcNotaEnviadaValidadaNoSefaz Then
+            If Not _Where Then
+                _Sql.AppendLine("WHERE    ")
+                _Where = True
+            Else
+                _Sql.AppendLine("         And ")
+            End If
+            ' Statuses 1 and 4 are the validated invoices, printed or not.
+            _Sql.AppendLine("(NotaSaida.No_StatusNFe = 1 Or NotaSaida.No_StatusNFe = 4)")
         End If
 
         If IcFazerEntrega <> -1 Then

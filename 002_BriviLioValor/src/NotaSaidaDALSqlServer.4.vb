@@ -16,7 +16,7 @@ Partial Public Class NotaSaidaDALSqlServer
                 ' exception so callers still see the server error.
                 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(CType(oComando, IDbCommand), SqlEx), SqlEx)
             Catch ex As Exception
-                Throw ex
+                Throw
             End Try
         End With
     End Sub
@@ -169,7 +169,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Try
                 Dim dtrLeitor As SqlClient.SqlDataReader = .ExecuteReader
                 Return dtrLeitor
-            Catch SqlEx As ExecuteSqlException
+            Catch SqlEx As System.Data.SqlClient.SqlException
                 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(CType(oComando, IDbCommand), SqlEx), SqlEx)
             Catch ex As Exception
                 Throw ex
@@ -186,7 +186,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Try
                 Dim dtrLeitor As SqlClient.SqlDataReader = .ExecuteReader
                 Return dtrLeitor
-            Catch SqlEx As ExecuteSqlException
+            Catch SqlEx As System.Data.SqlClient.SqlException
                 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(CType(oComando, IDbCommand), SqlEx), SqlEx)
             Catch ex As Exception
                 Throw ex
@@ -210,7 +210,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Try
                 Dim dtrLeitor As SqlClient.SqlDataReader = .ExecuteReader
                 Return dtrLeitor
-            Catch SqlEx As ExecuteSqlException
+            Catch SqlEx As System.Data.SqlClient.SqlException
                 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(CType(oComando, IDbCommand), SqlEx), SqlEx)
             Catch ex As Exception
                 Throw ex
@@ -348,7 +348,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
             Try
                 .ExecuteNonQuery()
-            Catch SqlEx As ExecuteSqlException
+            Catch SqlEx As System.Data.SqlClient.SqlException
                 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(CType(oComando, IDbCommand), SqlEx), SqlEx)
             Catch ex As Exception
                 Throw ex
@@ -378,7 +378,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
             Try
                 .ExecuteNonQuery()
-            Catch SqlEx As ExecuteSqlException
+            Catch SqlEx As System.Data.SqlClient.SqlException
                 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(CType(oComando, IDbCommand), SqlEx), SqlEx)
             Catch ex As Exception
                 Throw ex
@@ -408,7 +408,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
             Try
                 .ExecuteNonQuery()
-            Catch SqlEx As ExecuteSqlException
+            Catch SqlEx As System.Data.SqlClient.SqlException
                 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(CType(oComando, IDbCommand), SqlEx), SqlEx)
             Catch ex As Exception
                 Throw ex
@@ -437,7 +437,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
             Try
                 .ExecuteNonQuery()
-            Catch SqlEx As ExecuteSqlException
+            Catch SqlEx As System.Data.SqlClient.SqlException
                 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(CType(oComando, IDbCommand), SqlEx), SqlEx)
             Catch ex As Exception
                 Throw ex

@@ -341,4 +341,91 @@ Public Class BackOfficeTestes
         Assert.Equal({"NmCampo"}, Erro.ListaExceptionVO.Select(Function(E) E.NmAtributo))
     End Sub
 
+    ''' <summary>
+    ''' A fiscal printer's day summary loaded and edited (MapaResumoECFBP.Salvar in Alterar mode) is
+    ''' saved: its checksum is read back by the reductions counter of its key.
+    ''' </summary>
+    <Fact>
+    Public Sub AlterarMapaResumoECFGravaAMudanca()
+        Banco.Executar("INSERT INTO MapaResumoECF (Cd_PessoaUsuaria, Dt_Movimento, No_Impressora, Qt_ContReducoes, Qt_ContOperacoes, Vl_T01) VALUES (1, '2024-05-10', 19, 1901, 1950, 10)")
+        Dim BP As New MapaResumoECFBP(Enumerador.ModuloSistema.Caixa_ECF, BancoFixture.Usuario())
+
+        Try
+            Dim Mapa As MapaResumoECFBO = BP.Obter(1, #5/10/2024#, 19, 1901)
+            Mapa.VlT01 = 20
+            Mapa.NoEdicaoObjeto = Enumerador.TipoEdicao.Alterar
+            BP.Salvar(Mapa)
+
+            Assert.Equal(20D, BP.Obter(1, #5/10/2024#, 19, 1901).VlT01)
+        Finally
+            Banco.Executar("DELETE FROM MapaResumoECF WHERE No_Impressora = 19")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' One item of a fiscal memory receipt (MFDItensPorCupomBP.Excluir) is deleted by its order and
+    ''' receipt counter; the receipt's other item stays.
+    ''' </summary>
+    <Fact>
+    Public Sub ExcluirItemDoCupomDaMFDApagaSoOItem()
+        Banco.Executar("INSERT INTO MFDItensPorCupom (Ordem, contCOOCupom, CodigoItem, Quantidade, ValorTotal) VALUES (1, 1950, 5, 1, 10), (2, 1950, 6, 1, 20)")
+        Dim BP As New MFDItensPorCupomBP(Enumerador.ModuloSistema.Pdv, BancoFixture.Usuario())
+
+        Try
+            BP.Excluir(BP.Obter(1, 1950))
+
+            Assert.Equal({2}, BP.Consultar(contCOOCupom:=1950).Select(Function(Item) Item.Ordem))
+        Finally
+            Banco.Executar("DELETE FROM MFDItensPorCupom WHERE contCOOCupom = 1950")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A product nature edited (NaturezaProdutoBP.Alterar) keeps the CFOPs of the ten later
+    ''' operations, such as other outgoing operations within the state.
+    ''' </summary>
+    <Fact>
+    Public Sub AlterarNaturezaGravaOsCfopsDasOutrasOperacoes()
+        Banco.Executar("INSERT INTO NaturezaProduto (Cd_Natureza, Nm_Natureza) VALUES (1950, 'REVENDA')")
+        Dim BP As New NaturezaProdutoBP(Enumerador.ModuloSistema.APP, BancoFixture.Usuario())
+
+        Try
+            Dim Natureza As NaturezaProdutoBO = BP.Obter(1950)
+            Natureza.CdCFOPOutrasSaidasNaoEspecificadasEstadual = "5949"
+            BP.Alterar(Natureza)
+
+            Assert.Equal("5949", BP.Obter(1950).CdCFOPOutrasSaidasNaoEspecificadasEstadual)
+        Finally
+            Banco.Executar("DELETE FROM NaturezaProduto WHERE Cd_Natureza = 1950")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A sale of two products, each with a gift promotion (NotaSaidaBP.IncluirBrindeConcedido), gets
+    ''' one granted gift per promotion, each with a number of its own.
+    ''' </summary>
+    <Fact>
+    Public Sub BrindesDeDuasPromocoesNaMesmaNotaTemNumerosProprios()
+        Banco.Executar("INSERT INTO NotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, Dt_Emissao, No_StatusNFe) VALUES (1, 104, 1950, '2024-05-10', 1)")
+        Banco.Executar("INSERT INTO ItemNotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, No_Item, Cd_Produto, Qt_Unidade, Vl_UnitVenda) VALUES (1, 104, 1950, 1, 10, 10, 5), (1, 104, 1950, 2, 20, 10, 6)")
+        Banco.Executar("INSERT INTO Brinde (Cd_PessoaUsuaria, Cd_Brinde, Nm_Brinde) VALUES (1, 1950, 'BONE'), (1, 1951, 'CANECA')")
+        Banco.Executar("INSERT INTO Promocao (Cd_PessoaUsuaria, Cd_Promocao, Cd_Produto, Cd_Brinde, No_TipoPromocao, Qt_Produto, Qt_Minima, Qt_Brinde, Ic_PagarMultiplosBrindes) " &
+                       "VALUES (1, 1950, 10, 1950, 1, 1, 1, 1, 0), (1, 1951, 20, 1951, 1, 1, 1, 1, 0)")
+        Dim BP As New NotaSaidaBP(Enumerador.ModuloSistema.NF2, BancoFixture.Usuario())
+
+        Try
+            BP.IncluirBrindeConcedido(1, 104, 1950)
+
+            Dim Brindes As List(Of BrindeConcedidoBO) = New BrindeConcedidoBP(Enumerador.ModuloSistema.ValorBase, BancoFixture.Usuario()).Consultar(CdPessoaUsuaria:=1, NoNota:=1950)
+            Assert.Equal({1950, 1951}, Brindes.Select(Function(B) B.CdPromocao).OrderBy(Function(C) C))
+            Assert.Equal(2, Brindes.Select(Function(B) B.CdBrindeConcedido).Distinct().Count())
+        Finally
+            Banco.Executar("DELETE FROM BrindeConcedido WHERE No_Nota = 1950")
+            Banco.Executar("DELETE FROM Promocao WHERE Cd_Promocao IN (1950, 1951)")
+            Banco.Executar("DELETE FROM Brinde WHERE Cd_Brinde IN (1950, 1951)")
+            Banco.Executar("DELETE FROM ItemNotaSaida WHERE No_Nota = 1950")
+            Banco.Executar("DELETE FROM NotaSaida WHERE No_Nota = 1950")
+        End Try
+    End Sub
+
 End Class

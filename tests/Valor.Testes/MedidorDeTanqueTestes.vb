@@ -65,4 +65,33 @@ Public Class MedidorDeTanqueTestes
         Banco.Executar("DELETE FROM MensagemModuloSistema WHERE Nm_ModuloSistema = 'MedidorDeTanque'")
     End Sub
 
+    ''' <summary>
+    ''' A gauge's address (MedidorDeTanqueBP.Alterar), which keeps its port, and one of its stored
+    ''' tank readings (MedicaoDeTanqueBP.Salvar in Alterar mode) are edited, and both are saved.
+    ''' </summary>
+    <Fact>
+    Public Sub AlterarMedidorEMedicaoDeTanqueGravaAsMudancas()
+        Banco.Executar("INSERT INTO MedidorDeTanque (Cd_MedidorDeTanque, Cd_PessoaUsuaria, Cd_ModeloMedidorDeTanque, Nm_Computador, No_IP, No_PortaMedidor) VALUES (3021, 3021, 2, 'POSTO3021', '127.0.0.1', 4001)")
+        Banco.Executar("INSERT INTO MedicaoDeTanque (Cd_MedicaoDeTanque, Cd_MedidorDeTanque, Cd_PessoaUsuaria, Dt_MedicaoDoTanque, No_Tanque, Qt_Litros) VALUES (3021, 3021, 3021, '2024-05-10', 1, 100)")
+        Dim Medidores As New MedidorDeTanqueBP(Enumerador.ModuloSistema.VALOR, BancoFixture.Usuario())
+        Dim Medicoes As New MedicaoDeTanqueBP(Enumerador.ModuloSistema.Gestor, BancoFixture.Usuario())
+
+        Try
+            Dim Medidor As MedidorDeTanqueBO = Medidores.Obter(3021, 3021)
+            Medidor.NoIP = "127.0.0.2"
+            Medidores.Alterar(Medidor)
+            Dim Medicao As MedicaoDeTanqueBO = Medicoes.Obter(3021, 3021, 3021)
+            Medicao.QtLitros = 200
+            Medicao.NoEdicaoObjeto = Enumerador.TipoEdicao.Alterar
+            Medicoes.Salvar(Medicao)
+
+            Dim Gravado As MedidorDeTanqueBO = Medidores.Obter(3021, 3021)
+            Assert.Equal({"127.0.0.2", "4001"}, {Gravado.NoIP, Gravado.NoPortaMedidor})
+            Assert.Equal(200D, Medicoes.Obter(3021, 3021, 3021).QtLitros)
+        Finally
+            Banco.Executar("DELETE FROM MedicaoDeTanque WHERE Cd_PessoaUsuaria = 3021")
+            Banco.Executar("DELETE FROM MedidorDeTanque WHERE Cd_PessoaUsuaria = 3021")
+        End Try
+    End Sub
+
 End Class

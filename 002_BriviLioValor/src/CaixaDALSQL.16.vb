@@ -88,7 +88,7 @@ Partial Class CaixaDALSQL
         sql.AppendLine("                                     And A.Cd_TipoNF = NotaSaida.Cd_TipoNF")
         sql.AppendLine("                                     And A.No_Nota = NotaSaida.No_Nota")
         sql.AppendLine("                                     And B.Cd_TipoRecebimento = 5)")
-        sql.AppendLine("          ORDER BY NotaSaida.No_Nota Desc) As Cd_TipoNF,")
+        sql.AppendLine("          ORDER BY NotaSaida.No_Nota Desc, NotaSaida.Cd_TipoNF Desc) As Cd_TipoNF,")
         ' Every unlinked receipt goes to one invoice, the highest No_Nota among this register's
         ' sales of type 104/105 that already carry a cash (type 5) receipt. This subquery and the
         ' one in the filter below must stay identical, so the invoice tested is the invoice
@@ -108,7 +108,7 @@ Partial Class CaixaDALSQL
         sql.AppendLine("                                     And A.Cd_TipoNF = NotaSaida.Cd_TipoNF")
         sql.AppendLine("                                     And A.No_Nota = NotaSaida.No_Nota")
         sql.AppendLine("                                     And B.Cd_TipoRecebimento = 5)")
-        sql.AppendLine("          ORDER BY NotaSaida.No_Nota Desc) As No_Nota,")
+        sql.AppendLine("          ORDER BY NotaSaida.No_Nota Desc, NotaSaida.Cd_TipoNF Desc) As No_Nota,")
         sql.AppendLine("         Recebimento.No_Recebimento,")
         sql.AppendLine("         Recebimento.Vl_Recebimento")
         sql.AppendLine("INTO     #RecebimentoAVincular")
@@ -156,7 +156,7 @@ Partial Class CaixaDALSQL
         sql.AppendLine("                                         And A.Cd_TipoNF = NotaSaida.Cd_TipoNF")
         sql.AppendLine("                                         And A.No_Nota = NotaSaida.No_Nota")
         sql.AppendLine("                                         And B.Cd_TipoRecebimento = 5)")
-        sql.AppendLine("              ORDER BY NotaSaida.No_Nota Desc) = 3")
+        sql.AppendLine("              ORDER BY NotaSaida.No_Nota Desc, NotaSaida.Cd_TipoNF Desc) = 3")
 
         sql.AppendLine("")
         sql.AppendLine("-- 3) Guarda em tabela temporário o recebimento em dinheiro que deverá ser alterado para compensar os novo vinculos que serão feitos")

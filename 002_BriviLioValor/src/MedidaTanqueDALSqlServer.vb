@@ -270,7 +270,7 @@ Public Class MedidaTanqueDALSqlServer
         With Cmd
             ' _existeSQLSelect always filters on the depth, 0 cm included, so @QtCentimetros is
             ' always added. Comparing a Byte with Nothing is the same as comparing it with 0, so
-            ' the type matches the zero test in _consultar.
+            ' the TpMedidaTanque test below matches the zero test in _consultar.
             .Parameters.Add("@QtCentimetros", SqlDbType.Decimal)
             .Parameters("@QtCentimetros").Value = QtCentimetros
 

@@ -7,7 +7,8 @@ Imports System.Security.Cryptography.X509Certificates
 ''' store for the test, where certificado.GetCertificado looks it up by serial number. Under Mono
 ''' the store keeps only the certificate, so the key pair is also kept in Mono's key store under the
 ''' container name Mono gives the certificate. Mono's store leaves the key off some of openssl's key
-''' pairs (always the same ones); such a certificate is removed and made again. Dispose removes both.
+''' pairs (always the same ones), and now and then doesn't list one it was just given; such a
+''' certificate is removed and made again. Dispose removes both.
 ''' </summary>
 Public NotInheritable Class CertificadoDeTeste
     Implements IDisposable
@@ -18,7 +19,8 @@ Public NotInheritable Class CertificadoDeTeste
     Public Sub New()
         For Tentativa As Integer = 1 To 10
             Criar()
-            If Armazenado().HasPrivateKey Then Return
+            Dim Guardado As X509Certificate2 = Armazenado()
+            If Guardado IsNot Nothing AndAlso Guardado.HasPrivateKey Then Return
             Dispose()
         Next
         Throw New Exception("O repositório do Mono não guardou a chave de nenhum certificado de teste.")
@@ -28,7 +30,8 @@ Public NotInheritable Class CertificadoDeTeste
         Dim Repositorio As New X509Store(StoreName.My, StoreLocation.CurrentUser)
         Repositorio.Open(OpenFlags.ReadOnly)
         Try
-            Return Repositorio.Certificates.Find(X509FindType.FindBySerialNumber, Certificado.SerialNumber, False)(0)
+            Dim Achados As X509Certificate2Collection = Repositorio.Certificates.Find(X509FindType.FindBySerialNumber, Certificado.SerialNumber, False)
+            Return If(Achados.Count > 0, Achados(0), Nothing)
         Finally
             Repositorio.Close()
         End Try

@@ -311,7 +311,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
         Try
             comando.ExecuteNonQuery()
-        Catch erroSql As ExecuteSqlException
+        Catch erroSql As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, erroSql), erroSql)
         Catch Ex As Exception
             Throw Ex
@@ -354,7 +354,7 @@ Partial Public Class NotaSaidaDALSqlServer
         Try
             Dim dr As DbDataReader = comando.ExecuteReader
             Return dr
-        Catch erroSql As ExecuteSqlException
+        Catch erroSql As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, erroSql), erroSql)
         Catch Ex As Exception
             Throw Ex
@@ -390,7 +390,7 @@ Partial Public Class NotaSaidaDALSqlServer
         Try
             Dim dr As DbDataReader = comando.ExecuteReader
             Return dr
-        Catch erroSql As ExecuteSqlException
+        Catch erroSql As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, erroSql), erroSql)
         Catch Ex As Exception
             Throw Ex
@@ -426,7 +426,7 @@ Partial Public Class NotaSaidaDALSqlServer
         Try
             Dim dr As DbDataReader = comando.ExecuteReader
             Return dr
-        Catch erroSql As ExecuteSqlException
+        Catch erroSql As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, erroSql), erroSql)
         Catch Ex As Exception
             Throw Ex
@@ -465,7 +465,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
         Try
             comando.ExecuteNonQuery()
-        Catch erroSql As ExecuteSqlException
+        Catch erroSql As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, erroSql), erroSql)
         Catch Ex As Exception
             Throw Ex
@@ -504,7 +504,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
         Try
             comando.ExecuteNonQuery()
-        Catch erroSql As ExecuteSqlException
+        Catch erroSql As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, erroSql), erroSql)
         Catch Ex As Exception
             Throw Ex
@@ -558,7 +558,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
         Try
             comando.ExecuteNonQuery()
-        Catch erroSql As ExecuteSqlException
+        Catch erroSql As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, erroSql), erroSql)
         Catch Ex As Exception
             Throw Ex
@@ -625,7 +625,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End With
         Try
             comando.ExecuteNonQuery()
-        Catch erroSql As ExecuteSqlException
+        Catch erroSql As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, erroSql), erroSql)
         Catch Ex As Exception
             Throw Ex

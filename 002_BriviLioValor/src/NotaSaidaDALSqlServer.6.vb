@@ -20,7 +20,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
         Try
             cmd.ExecuteNonQuery()
-        Catch e As ExecuteSqlException
+        Catch e As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, e), e)
         Catch ex As Exception
             Throw ex
@@ -56,7 +56,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
         Try
             cmd.ExecuteNonQuery()
-        Catch e As ExecuteSqlException
+        Catch e As SqlException
             Throw New ExecuteSqlException( _
                     ParaString.MergeSqlEParametro(cmd, e), e)
         Catch ex As Exception
@@ -94,7 +94,7 @@ Partial Public Class NotaSaidaDALSqlServer
                 Return CType(cmd.ExecuteScalar, String)
             End If
 
-        Catch e As ExecuteSqlException
+        Catch e As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, e), e)
         Catch ex As Exception
             Throw ex
@@ -464,7 +464,7 @@ Partial Public Class NotaSaidaDALSqlServer
             ' InvalidCastException.
             Return CDec(cmd.ExecuteScalar)
 
-        Catch e As ExecuteSqlException
+        Catch e As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, e), e)
         Catch ex As Exception
             Throw ex
@@ -495,7 +495,7 @@ Partial Public Class NotaSaidaDALSqlServer
             ' points, and a NULL value throws.
             Return CDec(cmd.ExecuteScalar)
 
-        Catch e As ExecuteSqlException
+        Catch e As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, e), e)
         Catch ex As Exception
             Throw ex
@@ -546,7 +546,7 @@ Partial Public Class NotaSaidaDALSqlServer
             ' Only the first column of the first row is read. CInt rounds a fractional value to
             ' the nearest even integer, so 2.5 becomes 2 and 3.5 becomes 4. No row yields 0.
             Return CInt(cmd.ExecuteScalar)
-        Catch e As ExecuteSqlException
+        Catch e As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, e), e)
         Catch ex As Exception
             Throw ex
@@ -580,6 +580,7 @@ Partial Public Class NotaSaidaDALSqlServer
             If cmd.Parameters("@No_Retorno").Value > 0 Then
                 Throw New Exception(cmd.Parameters("@Ds_Erro").Value.ToString)
             End If
+            Return CInt(cmd.Parameters("@No_Retorno").Value)
 
         Catch e As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, e), e)

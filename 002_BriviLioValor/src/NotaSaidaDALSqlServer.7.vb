@@ -29,7 +29,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
         Try
             cmd.ExecuteNonQuery()
-        Catch ex As ExecuteSqlException
+        Catch ex As SqlException
             ' The SQL text and parameter values are merged into the new exception's message for
             ' diagnosis. The original exception is kept as the inner exception.
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
@@ -59,7 +59,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
         Try
             cmd.ExecuteNonQuery()
-        Catch ex As ExecuteSqlException
+        Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
             Throw ex
@@ -86,7 +86,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
         Try
             cmd.ExecuteNonQuery()
-        Catch ex As ExecuteSqlException
+        Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
             Throw ex
@@ -113,7 +113,7 @@ Partial Public Class NotaSaidaDALSqlServer
         Try
             ' CInt(Nothing) is 0, so a query that returns no row yields 0 instead of failing.
             Return CInt(cmd.ExecuteScalar)
-        Catch ex As ExecuteSqlException
+        Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
             Throw ex
@@ -141,7 +141,7 @@ Partial Public Class NotaSaidaDALSqlServer
         Try
             ' As above, no row yields 0, and callers see it as the same result as a count of zero.
             Return CInt(cmd.ExecuteScalar)
-        Catch ex As ExecuteSqlException
+        Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
             Throw ex
@@ -184,7 +184,7 @@ Partial Public Class NotaSaidaDALSqlServer
             If NoKm > 0 Then .Parameters("@NoKm").Value = NoKm Else .Parameters("@NoKm").Value = Convert.DBNull
 
             .Parameters.Add("@CdCliente", SqlDbType.Int)
-            If CdCliente > 0 Then .Parameters("@CdCliente").Value = CdCliente Else .Parameters("@CdCliente").Value = Convert.DBNull
+            If CdCliente <> String.Empty AndAlso CdCliente > 0 Then .Parameters("@CdCliente").Value = CdCliente Else .Parameters("@CdCliente").Value = Convert.DBNull
 
             .Parameters.Add("@CdVendedor", SqlDbType.Int)
             ' A seller code of 0 or below is stored as NULL, which clears the seller on the note.
@@ -199,7 +199,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
         Try
             cmd.ExecuteNonQuery()
-        Catch ex As ExecuteSqlException
+        Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
             Throw ex
@@ -245,7 +245,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
         Try
             Return CInt(cmd.ExecuteScalar)
-        Catch ex As ExecuteSqlException
+        Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
             Throw ex
@@ -287,7 +287,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
         Try
             Return CInt(cmd.ExecuteScalar)
-        Catch ex As ExecuteSqlException
+        Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
             Throw ex
@@ -322,7 +322,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
         Try
             cmd.ExecuteNonQuery()
-        Catch ex As ExecuteSqlException
+        Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
             Throw ex

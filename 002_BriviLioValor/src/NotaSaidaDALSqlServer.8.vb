@@ -60,7 +60,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Dim dr As DbDataReader = cmd.ExecuteReader()
             Return dr
 
-        Catch exSql As ExecuteSqlException
+        Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
         Catch ex As Exception
             Throw (ex)
@@ -203,7 +203,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Dim dr As DbDataReader = cmd.ExecuteReader()
             Return dr
 
-        Catch exSql As ExecuteSqlException
+        Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
         Catch ex As Exception
             Throw (ex)
@@ -244,7 +244,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Dim dr As DbDataReader = cmd.ExecuteReader()
             Return dr
 
-        Catch exSql As ExecuteSqlException
+        Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
         Catch ex As Exception
             Throw (ex)
@@ -286,7 +286,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Dim dr As DbDataReader = cmd.ExecuteReader()
             Return dr
 
-        Catch exSql As ExecuteSqlException
+        Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
         Catch ex As Exception
             Throw (ex)
@@ -328,7 +328,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Dim dr As DbDataReader = cmd.ExecuteReader()
             Return dr
 
-        Catch exSql As ExecuteSqlException
+        Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
         Catch ex As Exception
             Throw (ex)

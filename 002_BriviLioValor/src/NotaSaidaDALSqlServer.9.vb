@@ -66,7 +66,7 @@ Partial Public Class NotaSaidaDALSqlServer
             ' Nothing and so 0, while a database NULL cannot be converted and throws
             ' InvalidCastException.
             Return Comando.ExecuteScalar
-        Catch ex As ExecuteSqlException
+        Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
             Throw ex
@@ -107,7 +107,7 @@ Partial Public Class NotaSaidaDALSqlServer
             ' The row count is discarded, so an update that matches no row goes unnoticed.
             Comando.ExecuteNonQuery()
 
-        Catch ex As ExecuteSqlException
+        Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
             Throw ex

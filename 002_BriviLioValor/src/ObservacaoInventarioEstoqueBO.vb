@@ -201,7 +201,7 @@ Public Class ObservacaoInventarioEstoqueBO
                 If reader("No_CheckSum") IsNot DBNull.Value Then
                     NoCheckSum = CInt(reader("No_CheckSum"))
                 Else
-                    NoCheckSum = String.Empty
+                    NoCheckSum = Nothing
                 End If
             End If
             ' The setters above raise the changed flag while loading. Clearing it here makes a

@@ -230,9 +230,9 @@ Friend Class ObservacaoInventarioEstoqueDALSQL
 	Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
 		Dim SQL As New StringBuilder
 		SQL.AppendLine("Update ObservacaoInventarioEstoque")
-		SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_Observacao")
+		SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_Observacao")
 		SQL.AppendLine("      ,Ic_Sincronizado")
-		SQL.AppendLine("      ,Vl_IcmsARecuperar")
+		SQL.AppendLine("      ,Vl_IcmsARecuperar)")
 		SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 		SQL.AppendLine("       And Cd_Produto = @Cd_Produto")
 		SQL.AppendLine("       And Dt_Referencia = @Dt_Referencia")
@@ -265,9 +265,10 @@ Friend Class ObservacaoInventarioEstoqueDALSQL
 	End Function
 	Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
 		Dim SQL As New StringBuilder
-		SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_Observacao")
+		SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_Observacao")
 		SQL.AppendLine("      ,Ic_Sincronizado")
-		SQL.AppendLine("      ,Vl_IcmsARecuperar")
+		SQL.AppendLine("      ,Vl_IcmsARecuperar)")
+		SQL.AppendLine("FROM   ObservacaoInventarioEstoque")
 		SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 		SQL.AppendLine("       And Cd_Produto = @Cd_Produto")
 		SQL.AppendLine("       And Dt_Referencia = @Dt_Referencia")

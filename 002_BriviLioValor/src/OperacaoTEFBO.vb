@@ -197,7 +197,7 @@ Public Class OperacaoTEFBO
                 If reader("No_CheckSum") IsNot DBNull.Value Then
                     NoCheckSum = CInt(reader("No_CheckSum"))
                 Else
-                    NoCheckSum = String.Empty
+                    NoCheckSum = 0
                 End If
             End If
             ' The setters above raise the changed flag while loading. Clearing it here makes a

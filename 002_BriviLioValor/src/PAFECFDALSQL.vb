@@ -167,8 +167,8 @@ Friend Class PAFECFDALSQL
 	Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
 		Dim SQL As New StringBuilder
 		SQL.AppendLine("Update PAFECF")
-		SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Dt_Instalacao")
-		SQL.AppendLine("      ,Ic_Sincronizado")
+		SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca', Dt_Instalacao")
+		SQL.AppendLine("      ,Ic_Sincronizado)")
 		SQL.AppendLine("WHERE  No_Release = @No_Release")
 		SQL.AppendLine("       And No_Versao = @No_Versao")
 		Return SQL.ToString
@@ -198,8 +198,9 @@ Friend Class PAFECFDALSQL
 	End Function
 	Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
 		Dim SQL As New StringBuilder
-		SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Dt_Instalacao")
-		SQL.AppendLine("      ,Ic_Sincronizado")
+		SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca', Dt_Instalacao")
+		SQL.AppendLine("      ,Ic_Sincronizado)")
+		SQL.AppendLine("FROM   PAFECF")
 		SQL.AppendLine("WHERE  No_Release = @No_Release")
 		SQL.AppendLine("       And No_Versao = @No_Versao")
 		Return SQL.ToString

@@ -1019,7 +1019,7 @@ Public Class PagamentoBP
 
 	''' <summary>
 	''' Builds the 240-character file header line. The total comes to 240 only when CdBanco has
-	''' three digits and the company document has 14 digits after RetirarMarcadores. Widths: 3 + 4 +
+	''' three digits and the company document has at most 14 digits after RetirarMarcadores. Widths: 3 + 4 +
 	''' 1 + 9 + 1 + 14 + 20 + 5 + 1 + 12 + 1 + 1 + 30 + 30 + 10 + 1 + 8 + 6 + 6 + 3 + 5 + 20 + 20 +
 	''' 29.
 	''' </summary>
@@ -1036,10 +1036,10 @@ Public Class PagamentoBP
 			detalhe = detalhe & "0000"
 			detalhe = detalhe & "0"
 			detalhe = detalhe & New String(" ").PadLeft(9, CChar(" "))
-			' The payer type is "1" when the stored document has exactly 11 characters and "2"
-			' otherwise. So a document still holding its separators counts as type "2".
-			detalhe = detalhe & If(PessoaBONaoFuncionaria.CdCgcCpf.Length = 11, "1", "2")
-			detalhe = detalhe & ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdCgcCpf)
+			' The payer type is "1" when the document has exactly 11 digits once its separators
+			' are removed and "2" otherwise.
+			detalhe = detalhe & If(ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdCgcCpf).Length = 11, "1", "2")
+			detalhe = detalhe & ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdCgcCpf).PadLeft(14, "0")
 			detalhe = detalhe & PagamentoBO.DsConvenioNoBanco.ToString.PadRight(20, CChar(" "))
 			detalhe = detalhe & PagamentoBO.CdAgencia.ToString.PadLeft(5, "0")
 			detalhe = detalhe & PagamentoBO.DvAgencia.ToString.PadLeft(1, "0")
@@ -1062,7 +1062,7 @@ Public Class PagamentoBP
 			' The date and time fields assume RetirarMarcadores leaves only digits, giving 8 and 6
 			' characters. The header widths depend on that.
 			detalhe = detalhe & ValidarCampo.RetirarMarcadores(Format(Now.Date, "dd/MM/yyyy"))
-			detalhe = detalhe & ValidarCampo.RetirarMarcadores(Format(Now, "hh:mm:ss"))
+			detalhe = detalhe & ValidarCampo.RetirarMarcadores(Format(Now, "HH:mm:ss"))
 			detalhe = detalhe & LoteArquivoCNAB240BO.CdLoteArquivoCNAB240.ToString.PadLeft(6, "0")
 			detalhe = detalhe & "087"
 			detalhe = detalhe & "06250"
@@ -1187,14 +1187,14 @@ Public Class PagamentoBP
 			Else
 				Throw New Exception("O Conta do funcionário de código : " & CStr(RegistroLoteArquivoCNAB240BO.CdPessoa.ToString) & " está em branco")
 			End If
-			' A check digit equal to zero is rejected as blank. The same digit fills both
+			' A blank check digit is rejected. The same digit fills both
 			' one-character positions that follow the account number.
-			If Not RegistroLoteArquivoCNAB240BO.DvConta = 0 Then
+			If Not String.IsNullOrEmpty(RegistroLoteArquivoCNAB240BO.DvConta) Then
 				detalhe = detalhe & RegistroLoteArquivoCNAB240BO.DvConta.Substring(0, 1)
 			Else
 				Throw New Exception("O Digito da conta do funcionário de código : " & CStr(RegistroLoteArquivoCNAB240BO.CdPessoa.ToString) & " está em branco")
 			End If
-			If Not RegistroLoteArquivoCNAB240BO.DvConta = 0 Then
+			If Not String.IsNullOrEmpty(RegistroLoteArquivoCNAB240BO.DvConta) Then
 				detalhe = detalhe & RegistroLoteArquivoCNAB240BO.DvConta.Substring(0, 1)
 			Else
 				Throw New Exception("O Digito da conta do funcionário de código : " & CStr(RegistroLoteArquivoCNAB240BO.CdPessoa.ToString) & " está em branco")
@@ -1324,8 +1324,8 @@ Public Class PagamentoBP
 			' The total uses the same digits-only form as the segment values, for example 2500.75
 			' becomes "000000000000250075".
 			detalhe = detalhe & (Replace(Replace(Math.Abs(Math.Round(VlTotalRegistros, 2)), ".", ""), ",", "")).ToString.PadLeft(18, "0").Substring(0, 18)
-			detalhe = detalhe & New String(" ").PadLeft(18, CChar("0"))
-			detalhe = detalhe & New String(" ").PadLeft(6, CChar("0"))
+			detalhe = detalhe & New String("").PadLeft(18, CChar("0"))
+			detalhe = detalhe & New String("").PadLeft(6, CChar("0"))
 			detalhe = detalhe & New String(" ").PadLeft(165, CChar(" "))
 			detalhe = detalhe & New String(" ").PadLeft(10, CChar(" "))
 			Return detalhe

@@ -439,13 +439,13 @@ Friend Class PagamentoDALSQL
         Dim sql As New StringBuilder
 
         sql.AppendLine("Update Pagamento")
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Dt_Pagamento")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Dt_Pagamento")
         sql.AppendLine("      ,Ic_Sincronizado")
         sql.AppendLine("      ,No_PagamentoDe")
         sql.AppendLine("      ,No_PagamentoPor")
         sql.AppendLine("      ,Vl_MoraOuMulta")
         sql.AppendLine("      ,Vl_Pagamento")
-        sql.AppendLine("      ,Vl_Principal")
+        sql.AppendLine("      ,Vl_Principal)")
         sql.AppendLine("WHERE  Cd_Pagamento = @Cd_Pagamento")
         sql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 
@@ -456,7 +456,7 @@ Friend Class PagamentoDALSQL
         Dim sql As New StringBuilder
 
         sql.AppendLine("UPDATE CheckSumTabela")
-        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM Pagamento")
+        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM Pagamento)")
         sql.AppendLine("WHERE  Nm_Tabela = 'Pagamento'")
 
         Return sql.ToString()
@@ -468,7 +468,7 @@ Friend Class PagamentoDALSQL
         sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         sql.AppendLine("                             FROM   CheckSumTabela")
         sql.AppendLine("                            WHERE  Nm_Tabela = 'Pagamento') As Qt_DiferencaCheckSum")
-        sql.AppendLine("FROMPagamento")
+        sql.AppendLine("FROM   Pagamento")
 
         Return sql.ToString()
     End Function
@@ -476,13 +476,14 @@ Friend Class PagamentoDALSQL
 
         Dim sql As New StringBuilder
 
-        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Dt_Pagamento")
+        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Dt_Pagamento")
         sql.AppendLine("      ,Ic_Sincronizado")
         sql.AppendLine("      ,No_PagamentoDe")
         sql.AppendLine("      ,No_PagamentoPor")
         sql.AppendLine("      ,Vl_MoraOuMulta")
         sql.AppendLine("      ,Vl_Pagamento")
-        sql.AppendLine("      ,Vl_Principal")
+        sql.AppendLine("      ,Vl_Principal)")
+        sql.AppendLine("FROM   Pagamento")
         sql.AppendLine("WHERE  Cd_Pagamento = @Cd_Pagamento")
         sql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 

@@ -253,7 +253,7 @@ Public Class PagamentoDeContaBO
                     If reader.Item("No_CheckSum") IsNot Convert.DBNull Then
                         Me.NoCheckSum = CInt(reader.Item("No_CheckSum"))
                     Else
-                        Me.NoCheckSum = CInt(String.Empty)
+                        Me.NoCheckSum = Nothing
                     End If
 
                 End If
@@ -327,8 +327,9 @@ Public Class PagamentoDeContaBO
 
         Try
         Dim dal As IPagamentoDeContaDAL = FabricaDeDados.FabricarPagamentoDeContaDAL()
+        Me._validar()
         With dal
-            ' The row is removed by its three key fields, and _validar is not called on this path.
+            ' The row is removed by its three key fields, after _validar has run on this path.
             ._excluir(Me.BDados, CdPagamento, CdPessoaUsuaria, NoContasAPagar)
         End With
         Catch ex As Exception

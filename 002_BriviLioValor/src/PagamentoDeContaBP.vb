@@ -172,7 +172,7 @@ Public Class PagamentoDeContaBP
 
             If Not Me._acessoPermitido("Consultar") Then Throw New ErroGenericoException("Usuário não tem permissão para consultar")
 
-            Leitor = dao._consultar(Me.BDados, CdPagamento, CdPessoaUsuaria, NoContasAPagar, 0)
+            Leitor = dao._consultar(Me.BDados, 0, CdPagamento, CdPessoaUsuaria, NoContasAPagar)
 
             While Leitor.Read()  'Enquanto tem registro no Datareader
 

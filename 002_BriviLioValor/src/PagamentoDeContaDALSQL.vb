@@ -317,7 +317,7 @@ Friend Class PagamentoDeContaDALSQL
         Dim SQL As New System.Text.StringBuilder()
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM PagamentoDeConta")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM PagamentoDeConta)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'PagamentoDeConta'")
         Return SQL.ToString()
 
@@ -330,7 +330,7 @@ Friend Class PagamentoDeContaDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'PagamentoDeConta') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMPagamentoDeConta")
+        SQL.AppendLine("FROM   PagamentoDeConta")
         Return SQL.ToString()
 
     End Function
@@ -358,7 +358,7 @@ Friend Class PagamentoDeContaDALSQL
         SQL.AppendLine("WHERE  No_LanCcBancaria = (SELECT No_LanCcBancaria")
         SQL.AppendLine("                           FROM PagamentoPorLanCcBancaria")
         SQL.AppendLine("                           WHERE  Cd_PessoaUsuaria = @CdPessoaUsuaria")
-        SQL.AppendLine("                                  And Cd_Pagamento = @CdPagamento")
+        SQL.AppendLine("                                  And Cd_Pagamento = @CdPagamento)")
 
         Return SQL.ToString()
 
@@ -379,11 +379,11 @@ Friend Class PagamentoDeContaDALSQL
         SQL.AppendLine("                  And Pagamento.Cd_Pagamento = PagamentoDeConta.Cd_Pagamento")
         SQL.AppendLine("       INNER JOIN PagamentoPorLanCcPessoa On PagamentoPorLanCcPessoa.Cd_PessoaUsuaria = PagamentoDeConta.Cd_PessoaUsuaria")
         SQL.AppendLine("                  And PagamentoPorLanCcPessoa.Cd_Pagamento = PagamentoDeConta.Cd_Pagamento")
-        SQL.AppendLine("       INNER JOIN LanCcPessoa On LanCcPessoa.Cd_Pessoa = PagamentoDeConta.Cd_Pessoa")
-        SQL.AppendLine("                  And LanCcPessoa.Dt_Lancamento = PagamentoDeConta.Dt_Lancamento")
-        SQL.AppendLine("                  And LanCcPessoa.No_LancamentoCcPessoa = PagamentoDeConta.No_LancamentoCcPessoa")
-        SQL.AppendLine("WHERE A.Cd_PessoaUsuaria = @CdPessoaUsuaria")
-        SQL.AppendLine("       And A.No_ContasAPagar = @NoContasAPagar")
+        SQL.AppendLine("       INNER JOIN LanCcPessoa On LanCcPessoa.Cd_Pessoa = PagamentoPorLanCcPessoa.Cd_Pessoa")
+        SQL.AppendLine("                  And LanCcPessoa.Dt_Lancamento = PagamentoPorLanCcPessoa.Dt_Lancamento")
+        SQL.AppendLine("                  And LanCcPessoa.No_LancamentoCcPessoa = PagamentoPorLanCcPessoa.No_LancamentoCcPessoa")
+        SQL.AppendLine("WHERE PagamentoDeConta.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        SQL.AppendLine("       And PagamentoDeConta.No_ContasAPagar = @NoContasAPagar")
 
         Return SQL.ToString()
 

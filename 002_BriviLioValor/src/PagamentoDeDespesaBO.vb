@@ -177,7 +177,7 @@ Public Class PagamentoDeDespesaBO
                     If reader.Item("No_CheckSum") IsNot Convert.DBNull Then
                         Me.NoCheckSum = CInt(reader.Item("No_CheckSum"))
                     Else
-                        Me.NoCheckSum = CInt(String.Empty)
+                        Me.NoCheckSum = Nothing
                     End If
 
                 End If

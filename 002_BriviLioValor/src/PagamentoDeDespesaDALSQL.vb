@@ -281,7 +281,7 @@ Friend Class PagamentoDeDespesaDALSQL
         Dim SQL As New System.Text.StringBuilder()
 
         SQL.AppendLine("Update PagamentoDeDespesa")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca', Ic_Sincronizado)")
         SQL.AppendLine("WHERE  Cd_Pagamento = @Cd_Pagamento")
         SQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         SQL.AppendLine("       And No_Despesa = @No_Despesa")
@@ -294,7 +294,7 @@ Friend Class PagamentoDeDespesaDALSQL
         Dim SQL As New System.Text.StringBuilder()
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM PagamentoDeDespesa")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM PagamentoDeDespesa)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'PagamentoDeDespesa'")
         Return SQL.ToString()
 
@@ -307,7 +307,7 @@ Friend Class PagamentoDeDespesaDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'PagamentoDeDespesa') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMPagamentoDeDespesa")
+        SQL.AppendLine("FROM   PagamentoDeDespesa")
         Return SQL.ToString()
 
     End Function
@@ -316,7 +316,8 @@ Friend Class PagamentoDeDespesaDALSQL
 
         Dim SQL As New System.Text.StringBuilder()
 
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca', Ic_Sincronizado)")
+        SQL.AppendLine("FROM   PagamentoDeDespesa")
         SQL.AppendLine("WHERE  Cd_Pagamento = @Cd_Pagamento")
         SQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         SQL.AppendLine("       And No_Despesa = @No_Despesa")

@@ -324,7 +324,7 @@ Friend Class PagamentoPorCaixaDALSQL
     Friend Shared Function _selectUpDateCheckSumDeTabelaPAFSQL() As String
         Dim sql As New StringBuilder
         sql.AppendLine("UPDATE CheckSumTabela")
-        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM PagamentoPorCaixa")
+        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM PagamentoPorCaixa)")
         sql.AppendLine("WHERE  Nm_Tabela = 'PagamentoPorCaixa'")
         Return sql.ToString
     End Function
@@ -334,7 +334,7 @@ Friend Class PagamentoPorCaixaDALSQL
         sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         sql.AppendLine("                             FROM   CheckSumTabela")
         sql.AppendLine("                            WHERE  Nm_Tabela = 'PagamentoPorCaixa') As Qt_DiferencaCheckSum")
-        sql.AppendLine("FROMPagamentoPorCaixa")
+        sql.AppendLine("FROM   PagamentoPorCaixa")
         Return sql.ToString
     End Function
 

@@ -316,7 +316,7 @@ Friend Class PagamentoPorLanCcBancariaDALSQL
         Dim sql As New StringBuilder
 
         sql.AppendLine("UPDATE CheckSumTabela")
-        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM PagamentoPorLanCcBancaria")
+        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM PagamentoPorLanCcBancaria)")
         sql.AppendLine("WHERE  Nm_Tabela = 'PagamentoPorLanCcBancaria'")
 
         Return sql.ToString
@@ -328,7 +328,7 @@ Friend Class PagamentoPorLanCcBancariaDALSQL
         sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         sql.AppendLine("                             FROM   CheckSumTabela")
         sql.AppendLine("                            WHERE  Nm_Tabela = 'PagamentoPorLanCcBancaria') As Qt_DiferencaCheckSum")
-        sql.AppendLine("FROMPagamentoPorLanCcBancaria")
+        sql.AppendLine("FROM   PagamentoPorLanCcBancaria")
 
         Return sql.ToString
     End Function

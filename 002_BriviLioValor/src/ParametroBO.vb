@@ -265,6 +265,7 @@ Public Class ParametroBO
         Set(value As Boolean)
             If _icUtilizaGatecash = value = False Then
                 _icUtilizaGatecash = value
+                _icFoiAtualizado = True
             End If
         End Set
     End Property

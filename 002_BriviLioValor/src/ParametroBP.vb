@@ -1916,6 +1916,7 @@ Public Class ParametroBP
         If Usuario <> "sAtualizacao5" Then
             ' Segments are appended in order to ConnectionStringAlterada, each followed by ";",
             ' except the timeout segment.
+            ConnectionStringAlterada = String.Empty
             For Contador As Integer = 0 To ConnectionStringQuebrada.Length - 1 Step 1
                 If Contador = 2 Then
                     ' The segment at index 2 is replaced outright, so the user stored there is

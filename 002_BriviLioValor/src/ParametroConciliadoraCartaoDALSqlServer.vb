@@ -177,7 +177,9 @@ Public Class ParametroConciliadoraCartaoDALSqlServer
             ' With no row, ExecuteScalar gives Nothing. VB compares a Nothing string equal to
             ' String.Empty, so no row returns False, and so does a row whose first column is an
             ' empty string.
-            Dim ocnt_Existe As String = var_Comando.ExecuteScalar
+            Dim ocnt_Escalar As Object = var_Comando.ExecuteScalar
+            If IsDBNull(ocnt_Escalar) Then Return True
+            Dim ocnt_Existe As String = ocnt_Escalar
             If ocnt_Existe <> String.Empty Then Return True
             Return False
         Catch ex As SqlException

@@ -210,10 +210,10 @@ Friend Class ParametroCurvaABCDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim stb As New StringBuilder
         stb.AppendLine("Update ParametroCurvaABC")
-        stb.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_ParametroCurvaABC")
+        stb.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_ParametroCurvaABC")
         stb.AppendLine("      ,Ic_Sincronizado")
         stb.AppendLine("      ,Tx_AcumuladoA")
-        stb.AppendLine("      ,Tx_AcumuladoB")
+        stb.AppendLine("      ,Tx_AcumuladoB)")
         ' Limited to the one row identified by both keys.
         stb.AppendLine("WHERE  Cd_ParametroCurvaABC = @Cd_ParametroCurvaABC")
         stb.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
@@ -252,10 +252,11 @@ Friend Class ParametroCurvaABCDALSQL
 
         ' IsNull makes a record with no stored No_ChecksumPAF compare as 0 instead of producing
         ' NULL.
-        stb.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca'Ds_ParametroCurvaABC")
+        stb.AppendLine("SELECT IsNULL(No_ChecksumPAF,0) - BINARY_CHECKSUM('na67ca',Ds_ParametroCurvaABC")
         stb.AppendLine("      ,Ic_Sincronizado")
         stb.AppendLine("      ,Tx_AcumuladoA")
-        stb.AppendLine("      ,Tx_AcumuladoB")
+        stb.AppendLine("      ,Tx_AcumuladoB)")
+        stb.AppendLine("FROM   ParametroCurvaABC")
         stb.AppendLine("WHERE  Cd_ParametroCurvaABC = @Cd_ParametroCurvaABC")
         stb.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 

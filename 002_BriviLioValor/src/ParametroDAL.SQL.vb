@@ -158,7 +158,7 @@ Partial Friend Class ParametroDALSQL
         sql.AppendLine("    BEGIN TRY")
         ' The cursor covers every unlinked settlement of this user, not only those inserted in
         ' this run. Settlements left unmatched before get another attempt on each call.
-        sql.AppendLine("        DECLARE DbCursorBaixaRecebivelCartao CURSOR FOR")
+        sql.AppendLine("        DECLARE DbCursorBaixaRecebivelCartao CURSOR LOCAL FOR")
         sql.AppendLine("                SELECT    BaixaRecebivelCartao.Cd_BaixaRecebivelCartao,")
         sql.AppendLine("                          ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI,")
         sql.AppendLine("                          ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI,")
@@ -171,7 +171,7 @@ Partial Friend Class ParametroDALSQL
         sql.AppendLine("                                     And ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI = BaixaRecebivelCartao.Id_ResumoEletronicoCartaoEDI")
         sql.AppendLine("                WHERE     BaixaRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("				          And BaixaRecebivelCartao.Cd_RecebivelCartao IS NULL")
-        sql.AppendLine("				          And ResumoEletronicoCartaoEDI.Ic_Duplicado = 0")
+        sql.AppendLine("				          And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0")
         sql.AppendLine("				          And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)")
         sql.AppendLine("						  And ResumoEletronicoCartaoEDI.Dt_ResumoVenda >= @Dt_InicioControle")
         ' Earlier credits are matched first, so when two settlements fit the same sale, the
@@ -333,10 +333,10 @@ Partial Friend Class ParametroDALSQL
         ' left alone and not flagged.
         sql.AppendLine("        UPDATE   BaixaRecebivelCartao")
         sql.AppendLine("        SET      Dt_Recebimento = ResumoEletronicoCartaoEDI.Dt_Credito,")
-        sql.AppendLine("                 Vl_Recebido = ResumoEletronicoCartaoEDI.Vl_Liquido,")
+        sql.AppendLine("                 Vl_Recebido = Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then 0 Else ResumoEletronicoCartaoEDI.Vl_Liquido End,")
         sql.AppendLine("                 Vl_Desconto = (ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido),")
         sql.AppendLine("                 Vl_JurosAntecipacao = 0,")
-        sql.AppendLine("                 Vl_Ajuste = 0,")
+        sql.AppendLine("                 Vl_Ajuste = Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then ResumoEletronicoCartaoEDI.Vl_Liquido Else 0 End,")
         sql.AppendLine("                 Ic_Atualizar = 1")
         sql.AppendLine("        FROM     ResumoEletronicoCartaoEDI")
         sql.AppendLine("                 INNER JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria")
@@ -348,7 +348,7 @@ Partial Friend Class ParametroDALSQL
         sql.AppendLine("                 And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)")
         sql.AppendLine("                 And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0")
         sql.AppendLine("                 And (BaixaRecebivelCartao.Dt_Recebimento <> ResumoEletronicoCartaoEDI.Dt_Credito")
-        sql.AppendLine("                      Or BaixaRecebivelCartao.Vl_Recebido <> ResumoEletronicoCartaoEDI.Vl_Liquido")
+        sql.AppendLine("                      Or BaixaRecebivelCartao.Vl_Recebido <> Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then 0 Else ResumoEletronicoCartaoEDI.Vl_Liquido End")
         sql.AppendLine("                      Or BaixaRecebivelCartao.Vl_Desconto <> ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido)")
         sql.AppendLine("    END TRY")
         sql.AppendLine("    BEGIN CATCH")

@@ -63,11 +63,11 @@ Partial Friend Class ParametroDALSQL
         stbComandoSql.AppendLine("                                         And KardexUltimoCusto.Cd_Produto = Kardex.Cd_Produto")
         stbComandoSql.AppendLine("                                         And KardexUltimoCusto.Dt_Movimento <= Kardex.Dt_Movimento")
         stbComandoSql.AppendLine("                                ORDER BY KardexUltimoCusto.Dt_Movimento Desc),0)")
-        ' The inner join limits repricing to Kardex rows that already have an Estoque row with
-        ' the same key. This step is not bounded by @Dt_Inicio, so it covers the user's whole
-        ' history.
+        ' The left join keeps Kardex rows that have no Estoque row with the same key yet, so
+        ' they are repriced as well. This step is not bounded by @Dt_Inicio, so it covers the
+        ' user's whole history.
         stbComandoSql.AppendLine("   FROM   Kardex")
-        stbComandoSql.AppendLine("          INNER JOIN Estoque ON Estoque.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria")
+        stbComandoSql.AppendLine("          LEFT JOIN Estoque ON Estoque.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria")
         stbComandoSql.AppendLine("                     And Estoque.Cd_Produto = Kardex.Cd_Produto")
         stbComandoSql.AppendLine("                     And Estoque.Dt_Movimento = Kardex.Dt_Movimento")
         stbComandoSql.AppendLine("                     And Estoque.Cd_TipoKardex = Kardex.Cd_TipoKardex")
@@ -306,7 +306,7 @@ Partial Friend Class ParametroDALSQL
         stbComandoSql.AppendLine("          BEGIN")
         ' The cursor is declared inside the loop, so it has to be closed and deallocated
         ' before the next pass. Otherwise the next DECLARE of the same name fails.
-        stbComandoSql.AppendLine("              DECLARE Db_Cursor02 CURSOR FOR")
+        stbComandoSql.AppendLine("              DECLARE Db_Cursor02 CURSOR LOCAL FOR")
         stbComandoSql.AppendLine("                      SELECT   Dt_Movimento,")
         stbComandoSql.AppendLine("                               Qt_Entradas,")
         stbComandoSql.AppendLine("                               Vl_CustoMedioEntrada,")
@@ -556,8 +556,8 @@ Partial Friend Class ParametroDALSQL
         ' Both the success and error paths end here, so the outer cursor is closed on either
         ' path.
         stbComandoSql.AppendLine("FIM:")
-        stbComandoSql.AppendLine("   CLOSE Db_Cursor01 --FECHA E LIMPA O CURSOR.")
-        stbComandoSql.AppendLine("   DEALLOCATE Db_Cursor01")
+        stbComandoSql.AppendLine("   IF CURSOR_STATUS('global','Db_Cursor01') >= 0 CLOSE Db_Cursor01 --FECHA E LIMPA O CURSOR.")
+        stbComandoSql.AppendLine("   IF CURSOR_STATUS('global','Db_Cursor01') >= -1 DEALLOCATE Db_Cursor01")
         stbComandoSql.AppendLine("")
 
         ' Lines are joined with AppendLine, so every statement and comment in the script ends

@@ -197,6 +197,10 @@ Partial Friend Class ParametroDALSQL
 		' The three columns are added in one statement, so they succeed or fail together.
 		' Qt_MediaKmPorLitro and Qt_KmRodado state no nullability, so they follow the session's
 		' default setting.
+		sb.AppendLine("If Not Exists(Select *")
+		sb.AppendLine("              From   INFORMATION_SCHEMA.COLUMNS")
+		sb.AppendLine("              Where  TABLE_NAME = 'NotaSaida'")
+		sb.AppendLine("                     And COLUMN_NAME = 'No_KmAnterior')")
 		sb.AppendLine("ALTER Table NotaSaida")
 		sb.AppendLine("ADD   No_KmAnterior int NULL,")
 		sb.AppendLine("      Qt_MediaKmPorLitro money,")

@@ -362,13 +362,13 @@ Partial Class ParametroDALSQL
         ' Every CATCH above jumps here, so this block is the single exit for failures. It sets
         ' @No_Retorno to 1 and keeps the @Ds_Erro text set by the failing step.
         Criteria.AppendLine("Erro:")
-        Criteria.AppendLine("    CLOSE Db_Cursor01")
-        Criteria.AppendLine("    DEALLOCATE Db_Cursor01")
+        Criteria.AppendLine("    IF CURSOR_STATUS('global','Db_Cursor01') >= 0 CLOSE Db_Cursor01")
+        Criteria.AppendLine("    IF CURSOR_STATUS('global','Db_Cursor01') >= -1 DEALLOCATE Db_Cursor01")
         Criteria.AppendLine("")
-        Criteria.AppendLine("    CLOSE Db_Cursor02")
-        Criteria.AppendLine("    DEALLOCATE Db_Cursor02")
+        Criteria.AppendLine("    IF CURSOR_STATUS('global','Db_Cursor02') >= 0 CLOSE Db_Cursor02")
+        Criteria.AppendLine("    IF CURSOR_STATUS('global','Db_Cursor02') >= -1 DEALLOCATE Db_Cursor02")
         Criteria.AppendLine("")
-        Criteria.AppendLine("    ROLLBACK;")
+        Criteria.AppendLine("    --ROLLBACK;")
         Criteria.AppendLine("    SET @No_Retorno = 1")
         Criteria.AppendLine("END")
 

@@ -45,13 +45,14 @@ Partial Friend Class ParametroDALSQL
 		sql.AppendLine("      ,ConPag.No_BDFezAtualizacao")
 		' This cross join pairs every ConPag row with every company. Example: with 3 companies
 		' where only one has codes 1 and 2, each of the other two receives both, so 4 rows are
-		' inserted. If two companies already share code 1, a third company lacking it gets two
-		' code-1 rows, one from each source.
+		' inserted. If two companies already share code 1, a third company lacking it gets one
+		' code-1 row, copied from the source with the lowest Cd_PessoaUsuaria.
 		sql.AppendLine("FROM   ConPag,EmpresaUsuaria")
 		sql.AppendLine("WHERE  Not Exists(SELECT A.* ")
 		sql.AppendLine("                  FROM   Conpag As A")
 		sql.AppendLine("				  WHERE  A.Cd_PessoaUsuaria = EmpresaUsuaria.Cd_PessoaUsuaria")
 		sql.AppendLine("				         And A.Cd_ConPag = ConPag.Cd_ConPag)")
+		sql.AppendLine("       And ConPag.Cd_PessoaUsuaria = (SELECT MIN(B.Cd_PessoaUsuaria) FROM ConPag As B WHERE B.Cd_ConPag = ConPag.Cd_ConPag)")
 		sql.AppendLine("")
 		' This must run before the foreign key from ProgramaFidelidadeAdministradora to ConPag is
 		' added below, or rows holding 0 fail that check. The key then requires a ConPag row with
@@ -69,8 +70,8 @@ Partial Friend Class ParametroDALSQL
 		sql.AppendLine("							 Cd_GrupoTipoRecebimento,Ic_EHaverEmitido,Ic_EHaverRecebido,Ic_eGeradoDeTefOuTecban,Ic_PermitirSomenteUmCombustivelPorCupom,")
 		sql.AppendLine("							 Ic_EResgateFidelidade,Cd_AdministradoraFidelidade,No_FormaPagamentoNfe,No_TipoIntegracaoRecebimento,Cd_ModoAutorizacaoRecebimento,Ic_AceitoPOS)")
 		' Distinct drops only rows identical in every column. Two source companies holding the
-		' same Cd_TipoRecebimento with different settings still yield two rows for one target
-		' company, and the primary key added next then fails.
+		' same Cd_TipoRecebimento with different settings are therefore narrowed to the one with
+		' the lowest Cd_PessoaUsuaria, so each target company gets one row.
 		sql.AppendLine("SELECT   Distinct")
 		sql.AppendLine("         EmpresaUsuaria.Cd_PessoaUsuaria")
 		sql.AppendLine("        ,TipoRecebimento.Cd_TipoRecebimento")
@@ -123,6 +124,7 @@ Partial Friend Class ParametroDALSQL
 		sql.AppendLine("                    FROM   TipoRecebimento As A")
 		sql.AppendLine("					WHERE  A.Cd_PessoaUsuaria = EmpresaUsuaria.Cd_PessoaUsuaria")
 		sql.AppendLine("					       And A.Cd_TipoRecebimento = TipoRecebimento.Cd_TipoRecebimento)")
+		sql.AppendLine("         And TipoRecebimento.Cd_PessoaUsuaria = (SELECT MIN(B.Cd_PessoaUsuaria) FROM TipoRecebimento As B WHERE B.Cd_TipoRecebimento = TipoRecebimento.Cd_TipoRecebimento)")
 		' The order has no effect on which rows are inserted. It only sequences them by code, then
 		' company.
 		sql.AppendLine("ORDER BY 2,1")
@@ -291,6 +293,7 @@ Partial Friend Class ParametroDALSQL
 		sql.AppendLine("                    FROM   BandeiraCartao As A")
 		sql.AppendLine("					WHERE  A.Cd_PessoaUsuaria = EmpresaUsuaria.Cd_PessoaUsuaria")
 		sql.AppendLine("					       And A.Cd_BandeiraCartao = BandeiraCartao.Cd_BandeiraCartao)")
+		sql.AppendLine("         And BandeiraCartao.Cd_PessoaUsuaria = (SELECT MIN(B.Cd_PessoaUsuaria) FROM BandeiraCartao As B WHERE B.Cd_BandeiraCartao = BandeiraCartao.Cd_BandeiraCartao)")
 		sql.AppendLine("ORDER BY 2,1")
 		sql.AppendLine("")
 		sql.AppendLine("ALTER TABLE BandeiraCartaoContratoEDI")

@@ -394,6 +394,7 @@ Partial Class ParametroDALSQL
         comando.AppendLine("")
         ' Rows with a NULL Cd_TipoDocumentoDespesa satisfy this key, so existing payroll rows need
         ' no value.
+        comando.AppendLine("IF NOT EXISTS(SELECT * FROM sys.foreign_key_columns WHERE parent_object_id = OBJECT_ID('FolhaDePagamentoFuncionario') AND parent_column_id = COLUMNPROPERTY(OBJECT_ID('FolhaDePagamentoFuncionario'),'Cd_TipoDocumentoDespesa','ColumnId') AND referenced_object_id = OBJECT_ID('TipoDocumentoDespesa'))")
         comando.AppendLine("ALTER TABLE FolhaDePagamentoFuncionario")
         comando.AppendLine("	ADD  FOREIGN KEY (Cd_TipoDocumentoDespesa) REFERENCES TipoDocumentoDespesa(Cd_TipoDocumentoDespesa)")
         comando.AppendLine("")
@@ -445,6 +446,7 @@ Partial Class ParametroDALSQL
         comando.AppendLine("")
         ' A composite key is not checked for rows where any of its columns is NULL, so redemptions
         ' without Cd_TipoNF or No_Nota stay valid.
+        comando.AppendLine("IF NOT EXISTS(SELECT * FROM sys.foreign_key_columns WHERE parent_object_id = OBJECT_ID('ResgateFidelidadeAdministradora') AND parent_column_id = COLUMNPROPERTY(OBJECT_ID('ResgateFidelidadeAdministradora'),'No_Nota','ColumnId') AND referenced_object_id = OBJECT_ID('NotaSaida'))")
         comando.AppendLine("ALTER TABLE ResgateFidelidadeAdministradora")
         comando.AppendLine("	ADD  FOREIGN KEY (Cd_PessoaUsuaria,Cd_TipoNF,No_Nota) REFERENCES NotaSaida(Cd_PessoaUsuaria,Cd_TipoNF,No_Nota)")
         comando.AppendLine("")
@@ -462,6 +464,7 @@ Partial Class ParametroDALSQL
         comando.AppendLine("")
         ' WITH NOCHECK adds the key without validating existing items against NotaSaida. Only rows
         ' inserted or updated afterwards are checked, and SQL Server marks the key as not trusted.
+        comando.AppendLine("IF NOT EXISTS(SELECT * FROM sys.foreign_key_columns WHERE parent_object_id = OBJECT_ID('ItemNotaSaida') AND parent_column_id = COLUMNPROPERTY(OBJECT_ID('ItemNotaSaida'),'No_NotaFaturamento','ColumnId') AND referenced_object_id = OBJECT_ID('NotaSaida'))")
         comando.AppendLine("ALTER TABLE ItemNotaSaida WITH NOCHECK ")
         comando.AppendLine("	ADD  FOREIGN KEY (Cd_PessoaUsuaria,Cd_TipoNFFaturamento,No_NotaFaturamento) REFERENCES NotaSaida(Cd_PessoaUsuaria,Cd_TipoNF,No_Nota)")
         comando.AppendLine("")

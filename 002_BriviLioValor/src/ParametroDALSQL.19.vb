@@ -38,7 +38,7 @@ Partial Friend Class ParametroDALSQL
             sql.AppendLine("		           AND  COLUMN_NAME = 'No_NotaFaturamento')")
             ' This copy has to run before the DROP COLUMN below, or the NotaSaida values are lost.
             ' Only NotaSaida rows with Cd_TipoNF = 104 are copied.
-            sql.AppendLine("UPDATE ItemNotaSaida")
+            sql.AppendLine("EXEC('UPDATE ItemNotaSaida")
             sql.AppendLine("SET    Cd_TipoNFFaturamento = NotaSaida.Cd_TipoNFFaturamento,")
             sql.AppendLine("	   No_NotaFaturamento = NotaSaida.No_NotaFaturamento")
             sql.AppendLine("FROM   NotaSaida")
@@ -49,7 +49,7 @@ Partial Friend Class ParametroDALSQL
             ' Comparison example: item NULL and nota 15 gives 0 <> 15, so the row is copied. Item
             ' NULL and nota 0 gives 0 <> 0, so the row is skipped. If NotaSaida.No_NotaFaturamento
             ' is NULL, the comparison is unknown and the row is never updated.
-            sql.AppendLine("	   And IsNull(ItemNotaSaida.No_NotaFaturamento,0) <> NotaSaida.No_NotaFaturamento")
+            sql.AppendLine("	   And IsNull(ItemNotaSaida.No_NotaFaturamento,0) <> NotaSaida.No_NotaFaturamento')")
             sql.AppendLine("")
             ' This is checked again rather than reusing the first test, so that each statement
             ' stands alone when the script is run a second time.
@@ -87,7 +87,7 @@ Partial Friend Class ParametroDALSQL
             sql.AppendLine("              WHERE  TABLE_NAME = 'ItemNotaSaida'")
             sql.AppendLine("	                 AND COLUMN_NAME = 'Vl_Comissao')")
             sql.AppendLine("ALTER TABLE ItemNotaSaida")
-            sql.AppendLine("ALTER COLUMN Vl_Comissao Money NULL")
+            sql.AppendLine("ADD Vl_Comissao Money NULL")
             sql.AppendLine("")
 
             sql.AppendLine("IF NOT EXISTS(SELECT * FROM INFORMATION_SCHEMA.COLUMNS")
@@ -130,6 +130,7 @@ Partial Friend Class ParametroDALSQL
             sql.AppendLine("ALTER TABLE Produto")
             sql.AppendLine("ADD Cd_GrupoProdutoTef integer NULL")
             sql.AppendLine("")
+            sql.AppendLine("IF NOT EXISTS(SELECT * FROM sys.foreign_keys WHERE parent_object_id = OBJECT_ID(N'Produto') AND referenced_object_id = OBJECT_ID(N'GrupoProdutoTef'))")
             sql.AppendLine("ALTER TABLE Produto")
             sql.AppendLine("ADD  FOREIGN KEY (Cd_GrupoProdutoTef) REFERENCES GrupoProdutoTef(Cd_GrupoProdutoTef)")
             sql.AppendLine("")

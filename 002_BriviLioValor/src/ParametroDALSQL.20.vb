@@ -63,12 +63,15 @@ Partial Class ParametroDALSQL
         cmSql.AppendLine("")
         ' These keys are added before the UPDATEs below, so every account copied into D101 or D105
         ' must already exist in ContaContabil for the same Cd_PessoaUsuaria.
+        cmSql.AppendLine("IF NOT EXISTS(SELECT * FROM sys.foreign_key_columns WHERE parent_object_id = OBJECT_ID('ParametroSpedPisCofins') AND parent_column_id = COLUMNPROPERTY(OBJECT_ID('ParametroSpedPisCofins'), 'Ds_IdentificacaoContaContabilD100', 'ColumnId'))")
         cmSql.AppendLine("ALTER TABLE ParametroSpedPisCofins")
         cmSql.AppendLine("	ADD  FOREIGN KEY (Cd_PessoaUsuaria,Ds_IdentificacaoContaContabilD100) REFERENCES ContaContabil(Cd_PessoaUsuaria,Ds_IdentificacaoContaContabil)")
         cmSql.AppendLine("")
+        cmSql.AppendLine("IF NOT EXISTS(SELECT * FROM sys.foreign_key_columns WHERE parent_object_id = OBJECT_ID('ParametroSpedPisCofins') AND parent_column_id = COLUMNPROPERTY(OBJECT_ID('ParametroSpedPisCofins'), 'Ds_IdentificacaoContaContabilD101', 'ColumnId'))")
         cmSql.AppendLine("ALTER TABLE ParametroSpedPisCofins")
         cmSql.AppendLine("	ADD  FOREIGN KEY (Cd_PessoaUsuaria,Ds_IdentificacaoContaContabilD101) REFERENCES ContaContabil(Cd_PessoaUsuaria,Ds_IdentificacaoContaContabil)")
         cmSql.AppendLine("")
+        cmSql.AppendLine("IF NOT EXISTS(SELECT * FROM sys.foreign_key_columns WHERE parent_object_id = OBJECT_ID('ParametroSpedPisCofins') AND parent_column_id = COLUMNPROPERTY(OBJECT_ID('ParametroSpedPisCofins'), 'Ds_IdentificacaoContaContabilD105', 'ColumnId'))")
         cmSql.AppendLine("ALTER TABLE ParametroSpedPisCofins")
         cmSql.AppendLine("	ADD  FOREIGN KEY (Cd_PessoaUsuaria,Ds_IdentificacaoContaContabilD105) REFERENCES ContaContabil(Cd_PessoaUsuaria,Ds_IdentificacaoContaContabil)")
         cmSql.AppendLine("")
@@ -139,6 +142,7 @@ Partial Class ParametroDALSQL
         cmSql.AppendLine("Alter Table TransacaoPosSitef")
         cmSql.AppendLine("Add Cd_ResgateFidelidadeAdministradora Int NULL")
         cmSql.AppendLine("")
+        cmSql.AppendLine("IF NOT EXISTS(SELECT * FROM sys.foreign_key_columns WHERE parent_object_id = OBJECT_ID('TransacaoPosSitef') AND parent_column_id = COLUMNPROPERTY(OBJECT_ID('TransacaoPosSitef'), 'Cd_ResgateFidelidadeAdministradora', 'ColumnId'))")
         cmSql.AppendLine("ALTER TABLE TransacaoPosSitef")
         cmSql.AppendLine("ADD  FOREIGN KEY (Cd_PessoaUsuaria,Cd_ResgateFidelidadeAdministradora) REFERENCES ResgateFidelidadeAdministradora(Cd_PessoaUsuaria,Cd_ResgateFidelidadeAdministradora)")
         cmSql.AppendLine("")

@@ -348,6 +348,8 @@ Partial Friend Class ParametroDALSQL
       _sql.AppendLine("   END TRY")
       _sql.AppendLine("   BEGIN CATCH")
       _sql.AppendLine("      SET @Ds_Erro = 'Erro ao calcular o estoque (' + ERROR_MESSAGE() + ')'")
+      _sql.AppendLine("      IF CURSOR_STATUS('global','Db_Cursor02') >= 0 CLOSE Db_Cursor02")
+      _sql.AppendLine("      IF CURSOR_STATUS('global','Db_Cursor02') >= -1 DEALLOCATE Db_Cursor02")
       _sql.AppendLine("      GOTO Erros")
       _sql.AppendLine("   END CATCH")
       _sql.AppendLine("   -- FIM Calculo do estoque e do custo médio")

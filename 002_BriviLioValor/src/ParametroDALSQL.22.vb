@@ -190,7 +190,7 @@ Partial Class ParametroDALSQL
         ' and three qualifying rows the ids are 101, 102 and 103, and the update below then raises
         ' the counter to 103. The counter is raised only after both inserts, so both read the same
         ' base value; moving the UPDATE earlier would shift the ids.
-        str.AppendLine("         SELECT  (SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Id_Integracao') + Row_number() over(Order by Cd_PessoaUsuaria,Cd_TipoNF,No_Nota) As Id_Integracao,")
+        str.AppendLine("         SELECT  (SELECT No_Sequencial FROM SequenciadorGeral WITH (UPDLOCK) WHERE Nm_Atributo = 'Id_Integracao') + Row_number() over(Order by Cd_PessoaUsuaria,Cd_TipoNF,No_Nota) As Id_Integracao,")
         str.AppendLine("                 'A' As Ds_Evento, ")
         str.AppendLine("                 'NotaSaida' As Nm_Tabela,")
         ' The key is the company, invoice type and note number joined by ';', for example
@@ -214,7 +214,7 @@ Partial Class ParametroDALSQL
         ' The log only checks for earlier 'A' entries in LogIntegracao. A note can therefore be
         ' logged here even when the Integracao insert above skipped it.
         str.AppendLine("         SELECT  Distinct")
-        str.AppendLine("                 (SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Id_Integracao') + Row_number() over(Order by Cd_PessoaUsuaria,Cd_TipoNF,No_Nota) As Id_Integracao,")
+        str.AppendLine("                 (SELECT No_Sequencial FROM SequenciadorGeral WITH (UPDLOCK) WHERE Nm_Atributo = 'Id_Integracao') + Row_number() over(Order by Cd_PessoaUsuaria,Cd_TipoNF,No_Nota) As Id_Integracao,")
         str.AppendLine("                 'A' As Ds_Evento, ")
         str.AppendLine("                 'NotaSaida' As Nm_Tabela,")
         str.AppendLine("                 CONVERT(VarChar, Inserted.Cd_PessoaUsuaria) + ';' + CONVERT(VarChar, Inserted.Cd_TipoNF) + ';' + CONVERT(VarChar, Inserted.No_Nota) As Ds_Chave,")
@@ -232,6 +232,7 @@ Partial Class ParametroDALSQL
         ' move when nothing could have been queued.
         str.AppendLine("                 And (SYSTEM_USER <> 'sAtualizacao5') And (IsNull((SELECT TOP 1 Ic_UtilizaSinconizacaoDoBancoDeDados FROM Parametro),0) <> 0)")
         str.AppendLine("      END")
+        str.AppendLine("      RETURN")
         str.AppendLine("")
         str.AppendLine("ALTER TABLE NotaSaida ENABLE TRIGGER TriggerNotaSaida_Integracao")
 
@@ -289,6 +290,7 @@ Partial Class ParametroDALSQL
         str.AppendLine("         WHERE   Nm_Atributo = 'Id_Integracao'")
         str.AppendLine("                 And (SYSTEM_USER <> 'sAtualizacao5') And (IsNull((SELECT TOP 1 Ic_UtilizaSinconizacaoDoBancoDeDados FROM Parametro),0) <> 0)")
         str.AppendLine("      END")
+        str.AppendLine("      RETURN")
         str.AppendLine("")
         str.AppendLine("ALTER TABLE NotaSaida ENABLE TRIGGER TriggerNotaSaidaCancelamento_Integracao")
         str.AppendLine("")
@@ -351,6 +353,7 @@ Partial Class ParametroDALSQL
         str.AppendLine("         WHERE   Nm_Atributo = 'Id_Integracao'")
         str.AppendLine("                 And (SYSTEM_USER <> 'sAtualizacao5') And (IsNull((SELECT TOP 1 Ic_UtilizaSinconizacaoDoBancoDeDados FROM Parametro),0) <> 0)")
         str.AppendLine("      END")
+        str.AppendLine("      RETURN")
         str.AppendLine("")
         str.AppendLine("ALTER TABLE NotaSaida ENABLE TRIGGER TriggerNotaSaidaInutilizacao_Integracao")
         str.AppendLine("")

@@ -284,7 +284,7 @@ Partial Class ParametroDALSQL
       _stbComando.AppendLine("                 (SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Id_Integracao') + Row_number() over(Order by Cd_PessoaUsuaria,No_Recebimento) As Id_Integracao,")
       _stbComando.AppendLine("                 'A' As Ds_Evento, ")
       _stbComando.AppendLine("                 'Recebimento' As Nm_Tabela,")
-      _stbComando.AppendLine("                 CONVERT(VarChar, Inserted.Cd_PessoaUsuaria) + ';' + CONVERT(VarChar, Inserted.No_LancamentoCaixaGeral) As Ds_Chave,")
+      _stbComando.AppendLine("                 CONVERT(VarChar, Inserted.Cd_PessoaUsuaria) + ';' + CONVERT(VarChar, Inserted.No_Recebimento) As Ds_Chave,")
       _stbComando.AppendLine("                 GETDATE() As Dt_ExclusaoRegistro")
       _stbComando.AppendLine("         FROM    Inserted")
       _stbComando.AppendLine("         WHERE   (SYSTEM_USER <> 'sAtualizacao5') And (IsNull((SELECT TOP 1 Ic_UtilizaSinconizacaoDoBancoDeDados FROM Parametro),0) <> 0)")

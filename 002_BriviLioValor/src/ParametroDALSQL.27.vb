@@ -305,6 +305,7 @@ Partial Friend Class ParametroDALSQL
          .AppendLine("                              And ExtratoTEF.Vl_Transacao = TransacaoTEF.Vl_Transacao")
          .AppendLine("            WHERE  TransacaoTEF.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
          .AppendLine("                   And ExtratoTEF.Cd_ExtratoTef = @Cd_ExtratoTef")
+         .AppendLine("                   And TransacaoTEF.No_TransacaoTEF = @No_TransacaoTEF")
          .AppendLine("")
          .AppendLine("         --1.3) Altera o caixa para finalizado")
          .AppendLine("            UPDATE Caixa")
@@ -413,8 +414,8 @@ Partial Friend Class ParametroDALSQL
          .AppendLine("")
 
          .AppendLine("If Not Exists(Select *")
-         .AppendLine("      From INFORMATION_SCHEMA.COLUMNS")
-         .AppendLine("	  Where Table_Name = 'LocalRelatorioMostrado')")
+         .AppendLine("      From INFORMATION_SCHEMA.TABLE_CONSTRAINTS")
+         .AppendLine("	  Where Table_Name = 'LocalRelatorioMostrado' And Constraint_Type = 'PRIMARY KEY')")
          .AppendLine("ALTER TABLE LocalRelatorioMostrado")
          ' The key also includes Ds_LocalRelatorio, so one report can have several display
          ' locations per user.
@@ -422,8 +423,8 @@ Partial Friend Class ParametroDALSQL
          .AppendLine("")
 
          .AppendLine("If Not Exists(Select *")
-         .AppendLine("      From INFORMATION_SCHEMA.COLUMNS")
-         .AppendLine("	  Where Table_Name = 'LocalRelatorioMostrado')")
+         .AppendLine("      From INFORMATION_SCHEMA.TABLE_CONSTRAINTS")
+         .AppendLine("	  Where Table_Name = 'LocalRelatorioMostrado' And Constraint_Type = 'FOREIGN KEY')")
          .AppendLine("ALTER TABLE LocalRelatorioMostrado")
          ' Each display location must refer to an existing Relatorio row of the same user.
          .AppendLine("	ADD  FOREIGN KEY (Cd_PessoaUsuaria,Cd_Relatorio) REFERENCES Relatorio(Cd_PessoaUsuaria,Cd_Relatorio)")

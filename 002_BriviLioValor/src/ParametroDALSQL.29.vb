@@ -79,7 +79,7 @@ Partial Friend Class ParametroDALSQL
     sql.AppendLine("           ,Ds_CadastroECF,Cd_BandeiraCartao,Cd_GrupoTipoRecebimento,Ic_EHaverEmitido,Ic_EHaverRecebido,Ic_eGeradoDeTefOuTecban,No_ChecksumPAF,Ic_Sincronizado")
     sql.AppendLine("           ,No_Atualizacao,Ic_PermitirSomenteUmCombustivelPorCupom,No_BDFezAtualizacao,Ic_EResgateFidelidade,Cd_AdministradoraFidelidade,No_FormaPagamentoNfe,No_TipoIntegracaoRecebimento")
     sql.AppendLine("           ,Cd_ModoAutorizacaoRecebimento,Ic_AceitoPOS,Cd_PessoaUsuaria)")
-    sql.AppendLine("     VALUES (199,'PROGRAMA LITRUS',0,0,0,0,0,0,0,1,0,1,0,1,0,0,0,0,0,4,2,0,0,0,0,0,0,0,3,0,0,'VENDA A PRAZO',NULL,7,0,0,0,0,0,1,1,0,1,1,1,99,2,NULL,NULL,1)")
+    sql.AppendLine("     VALUES (199,'PROGRAMA LITRUS',0,0,0,0,0,0,0,1,0,1,0,1,0,0,0,0,0,NULL,4,2,0,0,0,0,0,0,0,3,0,0,'VENDA A PRAZO',NULL,7,0,0,0,0,0,1,1,0,1,1,99,2,NULL,NULL,1)")
     sql.AppendLine("")
     sql.AppendLine("If Not Exists(Select *")
     sql.AppendLine("              From   TipoRecebimento ")

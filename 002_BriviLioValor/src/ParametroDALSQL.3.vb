@@ -54,7 +54,7 @@ Partial Class ParametroDALSQL
         SQL.AppendLine("                        (SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Id_Integracao') + Row_number() over(Order by Cd_PessoaUsuaria,No_Recebimento) As Id_Integracao,")
         SQL.AppendLine("                        'A' As Ds_Evento, ")
         SQL.AppendLine("                        'Recebimento' As Nm_Tabela,")
-        SQL.AppendLine("                        CONVERT(VarChar, Inserted.Cd_PessoaUsuaria) + ';' + CONVERT(VarChar, Inserted.No_LancamentoCaixaGeral) As Ds_Chave,")
+        SQL.AppendLine("                        CONVERT(VarChar, Inserted.Cd_PessoaUsuaria) + ';' + CONVERT(VarChar, Inserted.No_Recebimento) As Ds_Chave,")
         SQL.AppendLine("                        GETDATE() As Dt_ExclusaoRegistro")
         SQL.AppendLine("                FROM    Inserted")
         SQL.AppendLine("                WHERE   (SYSTEM_USER <> 'sAtualizacao5') And (IsNull((SELECT TOP 1 Ic_UtilizaSinconizacaoDoBancoDeDados FROM Parametro),0) <> 0)")

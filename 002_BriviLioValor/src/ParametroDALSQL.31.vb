@@ -24,9 +24,9 @@ Partial Friend Class ParametroDALSQL
         ' already has rows.
         sql.AppendLine("ADD Cd_DesbloqueioBico bigint NULL")
         sql.AppendLine("")
-        sql.AppendLine("If Not Exists(Select * From  INFORMATION_SCHEMA.Columns")
-        sql.AppendLine("              Where  Table_Name = 'Abastecimento'")
-        sql.AppendLine("			         And Column_Name = 'Cd_DesbloqueioBico')")
+        sql.AppendLine("If Not Exists(Select * From  sys.indexes")
+        sql.AppendLine("              Where  object_id = OBJECT_ID('Abastecimento')")
+        sql.AppendLine("			         And name = 'XIF18Abastecimento')")
         sql.AppendLine("CREATE NONCLUSTERED INDEX XIF18Abastecimento ON Abastecimento(")
         sql.AppendLine("	Cd_PessoaUsuaria      ASC,")
         sql.AppendLine("	Cd_DesbloqueioBico    ASC)")
@@ -36,6 +36,10 @@ Partial Friend Class ParametroDALSQL
         ' have a primary key or unique constraint on exactly those two columns, and every
         ' Abastecimento row with both values filled must match a DesbloqueioBico row. Rows where
         ' either column is NULL are not checked against the key.
+        sql.AppendLine("If Not Exists(Select * From  sys.foreign_key_columns")
+        sql.AppendLine("              Where  parent_object_id = OBJECT_ID('Abastecimento')")
+        sql.AppendLine("			         And parent_column_id = COLUMNPROPERTY(OBJECT_ID('Abastecimento'), 'Cd_DesbloqueioBico', 'ColumnId')")
+        sql.AppendLine("			         And referenced_object_id = OBJECT_ID('DesbloqueioBico'))")
         sql.AppendLine("ALTER TABLE Abastecimento")
         sql.AppendLine("ADD  FOREIGN KEY (Cd_PessoaUsuaria,Cd_DesbloqueioBico) REFERENCES DesbloqueioBico(Cd_PessoaUsuaria,Cd_DesbloqueioBico)")
         sql.AppendLine("")

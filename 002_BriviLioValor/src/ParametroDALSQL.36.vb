@@ -115,6 +115,7 @@ Partial Class ParametroDALSQL
 		cm.AppendLine("")
 		' This has to follow the ADD of Cd_ClienteFidelidade, and ClienteFidelidade must exist. A
 		' freshly added column holds only NULLs, so existing rows pass the key check.
+		cm.AppendLine("If Not Exists(Select * From sys.foreign_key_columns Where parent_object_id = OBJECT_ID('Abastecimento') And parent_column_id = COLUMNPROPERTY(OBJECT_ID('Abastecimento'), 'Cd_ClienteFidelidade', 'ColumnId') And referenced_object_id = OBJECT_ID('ClienteFidelidade'))")
 		cm.AppendLine("ALTER TABLE Abastecimento")
 		cm.AppendLine("	ADD  FOREIGN KEY (Cd_ClienteFidelidade) REFERENCES ClienteFidelidade(Cd_ClienteFidelidade)")
 		cm.AppendLine("")

@@ -90,6 +90,7 @@ Partial Class ParametroDALSQL
       ' table matched.
       Sql.AppendLine("      WHERE  #IcmsStDoEstoqueDeveraExistir.Dt_Movimento IS NULL")
       Sql.AppendLine(vbTab & "         And IcmsStDoEstoque.Dt_Movimento >= @Dt_Inicio")
+      Sql.AppendLine("             And IcmsStDoEstoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
       Sql.AppendLine("")
       Sql.AppendLine("      -- Apaga tabela temporária")
       Sql.AppendLine("      if object_id('tempdb..#IcmsStDoEstoqueDeveraExistir') is not null")

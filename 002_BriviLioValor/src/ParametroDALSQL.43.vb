@@ -234,6 +234,8 @@ Partial Friend Class ParametroDALSQL
         comandoPrincipal.AppendLine("                    END TRY")
         comandoPrincipal.AppendLine("                    BEGIN CATCH")
         comandoPrincipal.AppendLine("                       SET @Ds_Erro = 'Erro associar baixa recebivel e recebivel (' + ERROR_MESSAGE() + ')'")
+        comandoPrincipal.AppendLine("                       CLOSE DbCursorBaixaRecebivelCartao")
+        comandoPrincipal.AppendLine("                       DEALLOCATE DbCursorBaixaRecebivelCartao")
         comandoPrincipal.AppendLine("                       GOTO Erros")
         comandoPrincipal.AppendLine("                    END CATCH")
         comandoPrincipal.AppendLine("                END")
@@ -266,10 +268,10 @@ Partial Friend Class ParametroDALSQL
         ' 423 / 10 is 42 in integer division, and 423 % 10 is 3. Codes ending in another digit
         ' are ignored. It must run after the insert in 1.2, or the next call would number its
         ' rows from the same starting value again.
-        comandoPrincipal.AppendLine("        SET      No_Sequencial = (SELECT   Max(Cd_BaixaRecebivelCartao / 10)")
+        comandoPrincipal.AppendLine("        SET      No_Sequencial = IsNull((SELECT   Max(Cd_BaixaRecebivelCartao / 10)")
         comandoPrincipal.AppendLine("                                  FROM     BaixaRecebivelCartao")
         comandoPrincipal.AppendLine("                                           CROSS JOIN Parametro")
-        comandoPrincipal.AppendLine("                                  WHERE    Cd_BaixaRecebivelCartao % 10 = Parametro.No_BD)")
+        comandoPrincipal.AppendLine("                                  WHERE    Cd_BaixaRecebivelCartao % 10 = Parametro.No_BD), No_Sequencial)")
         comandoPrincipal.AppendLine("        WHERE    Nm_Atributo = 'Cd_BaixaRecebivelCartao'")
         comandoPrincipal.AppendLine("    END TRY")
         comandoPrincipal.AppendLine("    BEGIN CATCH")
@@ -311,6 +313,19 @@ Partial Friend Class ParametroDALSQL
         comandoPrincipal.AppendLine("    -- 3) Excluir recebível sem correspondencia resumo")
         comandoPrincipal.AppendLine("    BEGIN TRY")
         ' A type 2 settlement is removed when the LEFT JOIN finds no summary pointing at it.
+        ' Receivables linked to those settlements are flagged first so step 4 recalculates them.
+        comandoPrincipal.AppendLine("        UPDATE   RecebivelCartao")
+        comandoPrincipal.AppendLine("        SET      Ic_Atualizar = 1")
+        comandoPrincipal.AppendLine("        FROM     BaixaRecebivelCartao")
+        comandoPrincipal.AppendLine("                 INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria")
+        comandoPrincipal.AppendLine("                           And RecebivelCartao.Cd_RecebivelCartao = BaixaRecebivelCartao.Cd_RecebivelCartao")
+        comandoPrincipal.AppendLine("                 LEFT JOIN ResumoEletronicoCartaoEDI ON ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria")
+        comandoPrincipal.AppendLine("                           And ResumoEletronicoCartaoEDI.Cd_BaixaRecebivelCartao = BaixaRecebivelCartao.Cd_BaixaRecebivelCartao")
+        comandoPrincipal.AppendLine("        WHERE    BaixaRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
+        comandoPrincipal.AppendLine("                 And BaixaRecebivelCartao.No_TipoBaixaRecebivelCartao = 2")
+        comandoPrincipal.AppendLine("                 And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0")
+        comandoPrincipal.AppendLine("                 And ResumoEletronicoCartaoEDI.Cd_BaixaRecebivelCartao IS NULL")
+        comandoPrincipal.AppendLine("        ")
         comandoPrincipal.AppendLine("        DELETE   BaixaRecebivelCartao")
         comandoPrincipal.AppendLine("        FROM     BaixaRecebivelCartao")
         comandoPrincipal.AppendLine("                 LEFT JOIN ResumoEletronicoCartaoEDI ON ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria = BaixaRecebivelCartao.Cd_PessoaUsuaria")
@@ -328,23 +343,24 @@ Partial Friend Class ParametroDALSQL
         comandoPrincipal.AppendLine("    -- 4) Atualizar o Vl_Saldo da tabela RecebivelCartao")
         comandoPrincipal.AppendLine("    BEGIN TRY")
         ' Settlements are summed per receivable when the receivable or the settlement is
-        ' flagged, or when the receivable has nothing recorded as received. Receivables
-        ' without any settlement are not joined, so their stored values stay as they are.
+        ' flagged, or when the receivable has nothing recorded as received. A flagged
+        ' receivable without any settlement gets zero sums; other receivables without any
+        ' settlement keep their stored values.
         comandoPrincipal.AppendLine("       SELECT   Recebivelcartao.Cd_PessoaUsuaria,")
         comandoPrincipal.AppendLine("                Recebivelcartao.Cd_RecebivelCartao,")
         comandoPrincipal.AppendLine("                Recebivelcartao.Vl_AReceber,")
-        comandoPrincipal.AppendLine("                Sum(BaixaRecebivelCartao.Vl_Recebido) As Vl_Recebido,")
-        comandoPrincipal.AppendLine("                Sum(BaixaRecebivelCartao.Vl_Desconto) As Vl_Desconto,")
-        comandoPrincipal.AppendLine("                Sum(BaixaRecebivelCartao.Vl_JurosAntecipacao) As Vl_JurosAntecipacao,")
-        comandoPrincipal.AppendLine("                Sum(BaixaRecebivelCartao.Vl_Ajuste) As Vl_Ajuste")
+        comandoPrincipal.AppendLine("                IsNull(Sum(BaixaRecebivelCartao.Vl_Recebido),0) As Vl_Recebido,")
+        comandoPrincipal.AppendLine("                IsNull(Sum(BaixaRecebivelCartao.Vl_Desconto),0) As Vl_Desconto,")
+        comandoPrincipal.AppendLine("                IsNull(Sum(BaixaRecebivelCartao.Vl_JurosAntecipacao),0) As Vl_JurosAntecipacao,")
+        comandoPrincipal.AppendLine("                IsNull(Sum(BaixaRecebivelCartao.Vl_Ajuste),0) As Vl_Ajuste")
         comandoPrincipal.AppendLine("       INTO     #SomaRecebido")
         comandoPrincipal.AppendLine("       FROM     Recebivelcartao ")
-        comandoPrincipal.AppendLine("                INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria")
+        comandoPrincipal.AppendLine("                LEFT JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria")
         comandoPrincipal.AppendLine("                           And BaixaRecebivelCartao.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao")
         comandoPrincipal.AppendLine("       WHERE    Recebivelcartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         comandoPrincipal.AppendLine("                And (Recebivelcartao.Ic_Atualizar <> 0 ")
         comandoPrincipal.AppendLine("                     Or BaixaRecebivelCartao.Ic_Atualizar <> 0")
-        comandoPrincipal.AppendLine("                     Or Recebivelcartao.Vl_Recebido = 0)")
+        comandoPrincipal.AppendLine("                     Or (Recebivelcartao.Vl_Recebido = 0 And BaixaRecebivelCartao.Cd_RecebivelCartao IS NOT NULL))")
         comandoPrincipal.AppendLine("       GROUP BY Recebivelcartao.Cd_PessoaUsuaria,")
         comandoPrincipal.AppendLine("                Recebivelcartao.Cd_RecebivelCartao,")
         comandoPrincipal.AppendLine("                Recebivelcartao.Vl_AReceber")

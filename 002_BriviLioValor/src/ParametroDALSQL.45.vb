@@ -165,8 +165,8 @@ Partial Friend Class ParametroDALSQL
         sql.AppendLine("    END CATCH")
         sql.AppendLine("    ")
         ' Only settlements already linked to a parcel are rewritten, and only when a stored field
-        ' differs from what the parcel and bank entry give now. The WHERE list mirrors the SET
-        ' list, so a field added to one must be added to the other.
+        ' differs from what the parcel and bank entry give now. The WHERE list mirrors the data
+        ' fields of the SET list, so a field added to one must be added to the other.
         sql.AppendLine("    -- 2) Atualiza registros caso data de venda, data de recebimento, ou valor esteja diferente entre Parcela e Recebível")
         sql.AppendLine("    BEGIN TRY")
         sql.AppendLine("       UPDATE   BaixaRecebivelCartao")
@@ -176,7 +176,8 @@ Partial Friend Class ParametroDALSQL
         sql.AppendLine("                Vl_Recebido = LanCcBancaria.Vl_Lancamento,")
         sql.AppendLine("                Vl_Desconto = ParcelaFechamentoCartaoBandeira.Vl_Venda - LanCcBancaria.Vl_Lancamento,")
         sql.AppendLine("                Vl_JurosAntecipacao = 0,")
-        sql.AppendLine("                Vl_Ajuste = 0")
+        sql.AppendLine("                Vl_Ajuste = 0,")
+        sql.AppendLine("                Ic_Atualizar = 1")
         sql.AppendLine("       FROM     ParcelaFechamentoCartaoBandeira")
         sql.AppendLine("                INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria")
         sql.AppendLine("                           And RecebivelCartao.Cd_RecebivelCartao = ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao")
@@ -245,7 +246,12 @@ Partial Friend Class ParametroDALSQL
         sql.AppendLine("       WHERE    Recebivelcartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         ' Either flag is enough. New settlements from step 1 carry Ic_Atualizar = 1 even when the
         ' receivable itself is not flagged.
-        sql.AppendLine("                And (Recebivelcartao.Ic_Atualizar <> 0 Or BaixaRecebivelCartao.Ic_Atualizar <> 0)")
+        sql.AppendLine("                And (Recebivelcartao.Ic_Atualizar <> 0")
+        sql.AppendLine("                     Or EXISTS (SELECT 1")
+        sql.AppendLine("                                FROM   BaixaRecebivelCartao BaixaAtualizar")
+        sql.AppendLine("                                WHERE  BaixaAtualizar.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria")
+        sql.AppendLine("                                       And BaixaAtualizar.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao")
+        sql.AppendLine("                                       And BaixaAtualizar.Ic_Atualizar <> 0))")
         sql.AppendLine("       GROUP BY Recebivelcartao.Cd_PessoaUsuaria,")
         sql.AppendLine("                Recebivelcartao.Cd_RecebivelCartao,")
         sql.AppendLine("                Recebivelcartao.Vl_AReceber")

@@ -457,7 +457,7 @@ Partial Friend Class ParametroDALSQL
         mComando.AppendLine("    --5.3) exclui da tabela MovimentoDiarioRecebivelCartao, os registros que não tem correspondencia na tabela temporária")
         mComando.AppendLine("    BEGIN TRY")
         ' This runs after the insert and update, so every key still present in the totals is kept.
-        ' Rows whose key got no total in this run are removed before the balances are recomputed.
+        ' This user's rows whose key got no total in this run are removed before the balances are recomputed.
         mComando.AppendLine("        DELETE   MovimentoDiarioRecebivelCartao ")
         mComando.AppendLine("        FROM     MovimentoDiarioRecebivelCartao ")
         mComando.AppendLine("                 LEFT JOIN #MovimentoTotal ON #MovimentoTotal.Cd_PessoaUsuaria = MovimentoDiarioRecebivelCartao.Cd_PessoaUsuaria")
@@ -465,6 +465,7 @@ Partial Friend Class ParametroDALSQL
         mComando.AppendLine("                           And #MovimentoTotal.Cd_BandeiraCartao = MovimentoDiarioRecebivelCartao.Cd_BandeiraCartao")
         mComando.AppendLine("                           And #MovimentoTotal.Dt_Movimento = MovimentoDiarioRecebivelCartao.Dt_Movimento")
         mComando.AppendLine("        WHERE    #MovimentoTotal.Cd_BandeiraCartao IS NULL")
+        mComando.AppendLine("                 And MovimentoDiarioRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         mComando.AppendLine("        ")
         mComando.AppendLine("    END TRY")
         mComando.AppendLine("    BEGIN CATCH")

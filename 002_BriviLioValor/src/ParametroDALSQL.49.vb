@@ -224,11 +224,11 @@ Partial Friend Class ParametroDALSQL
         ' The sequence is recovered by dropping the last digit, and only codes ending in No_BD
         ' count. With integer division, 12035 / 10 = 1203 and 12035 % 10 = 5. This matches the
         ' codes built in step 1.1 only while No_BD is a single digit. The maximum covers every
-        ' user's receivables with that suffix, and it is NULL when there are none.
-        _sql.AppendLine("        SET      No_Sequencial = (SELECT   Max(Cd_RecebivelCartao / 10)")
+        ' user's receivables with that suffix, and the current value is kept when there are none.
+        _sql.AppendLine("        SET      No_Sequencial = IsNull((SELECT   Max(Cd_RecebivelCartao / 10)")
         _sql.AppendLine("                                  FROM     RecebivelCartao")
         _sql.AppendLine("                                           CROSS JOIN Parametro")
-        _sql.AppendLine("                                  WHERE    Cd_RecebivelCartao % 10 = Parametro.No_BD)")
+        _sql.AppendLine("                                  WHERE    Cd_RecebivelCartao % 10 = Parametro.No_BD), No_Sequencial)")
         _sql.AppendLine("        WHERE    Nm_Atributo = 'Cd_RecebivelCartao'")
         _sql.AppendLine("    END TRY")
         _sql.AppendLine("    BEGIN CATCH")
@@ -238,13 +238,14 @@ Partial Friend Class ParametroDALSQL
         _sql.AppendLine("    ")
         _sql.AppendLine("    -- 2) Atualiza registros caso data de venda, data de recebimento, ou valor esteja diferente entre Resumo e Recebível")
         _sql.AppendLine("    BEGIN TRY")
-        ' Step 2 rewrites only the dates, the gross value and the discount. Vl_Saldo is left for
-        ' step 4.
+        ' Step 2 rewrites the dates, the gross value, the discount and Vl_Saldo. Step 4 recomputes
+        ' Vl_Saldo for receivables with write-offs.
         _sql.AppendLine("        UPDATE   RecebivelCartao")
         _sql.AppendLine("        SET      Dt_Venda = ResumoEletronicoCartaoEDI.Dt_CapturaTransacao,")
         _sql.AppendLine("                 Dt_Vencimento = ResumoEletronicoCartaoEDI.Dt_Credito,")
         _sql.AppendLine("                 Vl_AReceber = ResumoEletronicoCartaoEDI.Vl_Bruto,")
         _sql.AppendLine("                 Vl_Desconto = (ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido),")
+        _sql.AppendLine("                 Vl_Saldo = ResumoEletronicoCartaoEDI.Vl_Liquido,")
         ' This flags the changed row so that step 4 recomputes its totals.
         _sql.AppendLine("                 Ic_Atualizar = 1")
         _sql.AppendLine("        FROM     ResumoEletronicoCartaoEDI")
@@ -346,15 +347,17 @@ Partial Friend Class ParametroDALSQL
         _sql.AppendLine("    ")
         _sql.AppendLine("    -- 5) Limpa o campo Ic_Atualizar, esse campo é gravado nos registros novos, tem como objetivo marcar os registros que precisam ser totalizados")
         _sql.AppendLine("    BEGIN TRY")
-        ' There is no user filter, so flags are cleared for every user, including receivables that
-        ' step 4 skipped. This must stay after step 4, which reads the flags.
+        ' Flags are cleared only for this user, including receivables that step 4 skipped. This
+        ' must stay after step 4, which reads the flags.
         _sql.AppendLine("       UPDATE   RecebivelCartao")
         _sql.AppendLine("       SET      Ic_Atualizar = 0")
         _sql.AppendLine("       WHERE    Ic_Atualizar = 1")
+        _sql.AppendLine("                And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         _sql.AppendLine("       ")
         _sql.AppendLine("       UPDATE   BaixaRecebivelCartao")
         _sql.AppendLine("       SET      Ic_Atualizar = 0")
         _sql.AppendLine("       WHERE    Ic_Atualizar = 1")
+        _sql.AppendLine("                And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         _sql.AppendLine("    END TRY")
         _sql.AppendLine("    BEGIN CATCH")
         _sql.AppendLine("        SET @Ds_Erro = 'Erro ao limpar o campo atualizar para os registros em baixa (' + ERROR_MESSAGE() + ')'")

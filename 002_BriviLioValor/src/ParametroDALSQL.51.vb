@@ -92,6 +92,7 @@ Partial Friend Class ParametroDALSQL
       ' Dt_Movimento is a join key in the temp table and cannot be NULL in a match. NULL here
       ' means the IcmsStDoEstoque row has no current Kardex day behind it.
       strSQL.AppendLine("      WHERE  #IcmsStDoEstoqueDeveraExistir.Dt_Movimento IS NULL")
+      strSQL.AppendLine("             And IcmsStDoEstoque.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
       ' Rows dated before @Dt_Inicio are kept, because that history seeds the recalculation below.
       strSQL.AppendLine("             And IcmsStDoEstoque.Dt_Movimento >= @Dt_Inicio")
       strSQL.AppendLine("")
@@ -518,6 +519,20 @@ Partial Friend Class ParametroDALSQL
       strSQL.AppendLine("")
       strSQL.AppendLine("   BEGIN TRY")
       strSQL.AppendLine("      DEALLOCATE Db_Cursor01")
+      strSQL.AppendLine("   END TRY")
+      strSQL.AppendLine("   BEGIN CATCH")
+      strSQL.AppendLine("      ")
+      strSQL.AppendLine("   END CATCH")
+      strSQL.AppendLine("")
+      strSQL.AppendLine("   BEGIN TRY")
+      strSQL.AppendLine("      CLOSE Db_Cursor02")
+      strSQL.AppendLine("   END TRY")
+      strSQL.AppendLine("   BEGIN CATCH")
+      strSQL.AppendLine("      ")
+      strSQL.AppendLine("   END CATCH")
+      strSQL.AppendLine("")
+      strSQL.AppendLine("   BEGIN TRY")
+      strSQL.AppendLine("      DEALLOCATE Db_Cursor02")
       strSQL.AppendLine("   END TRY")
       strSQL.AppendLine("   BEGIN CATCH")
       strSQL.AppendLine("      ")

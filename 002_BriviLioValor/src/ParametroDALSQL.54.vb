@@ -75,7 +75,8 @@ Partial Friend Class ParametroDALSQL
     Friend Shared Function _obterComandoAtualizarEstruturaDoBancoParaVersao1569Parte1SQL() As String
         Dim Sql As StringBuilder = New StringBuilder()
         Sql.AppendLine("     -- Faz o Select em uma tabela que não existe")
-        Sql.AppendLine("     CREATE NONCLUSTERED INDEX [<Name of Missing Index, sysname,>]")
+        Sql.AppendLine("     If Not Exists(Select * From sys.indexes Where object_id = OBJECT_ID('Abastecimento') And name In ('IX_Abastecimento_PessoaUsuaria_TimeOutMarcadoPOS', '<Name of Missing Index, sysname,>'))")
+        Sql.AppendLine("     CREATE NONCLUSTERED INDEX [IX_Abastecimento_PessoaUsuaria_TimeOutMarcadoPOS]")
         Sql.AppendLine("     ON Abastecimento (Cd_PessoaUsuaria,Dt_TimeOutMarcadoPOS)")
         Sql.AppendLine("     INCLUDE (Ic_Baixado,Ic_MarcadoPOS,Cd_FuncionarioRecebeu,No_Recebimento)")
         Sql.AppendLine("")

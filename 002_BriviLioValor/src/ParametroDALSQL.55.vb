@@ -166,7 +166,7 @@ Partial Friend Class ParametroDALSQL
         str.AppendLine("                                     And ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI = BaixaRecebivelCartao.Id_ResumoEletronicoCartaoEDI")
         str.AppendLine("                WHERE     BaixaRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         str.AppendLine("				          And BaixaRecebivelCartao.Cd_RecebivelCartao IS NULL")
-        str.AppendLine("				          And ResumoEletronicoCartaoEDI.Ic_Duplicado = 0")
+        str.AppendLine("				          And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0")
         str.AppendLine("				          And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)")
         str.AppendLine("						  And ResumoEletronicoCartaoEDI.Dt_ResumoVenda >= @Dt_InicioControle")
         ' Earliest credit dates are matched first. Because each match is written inside the loop,
@@ -277,6 +277,8 @@ Partial Friend Class ParametroDALSQL
         str.AppendLine("                    END TRY")
         str.AppendLine("                    BEGIN CATCH")
         str.AppendLine("                       SET @Ds_Erro = 'Erro associar baixa recebivel e recebivel (' + ERROR_MESSAGE() + ')'")
+        str.AppendLine("                       CLOSE DbCursorBaixaRecebivelCartao")
+        str.AppendLine("                       DEALLOCATE DbCursorBaixaRecebivelCartao")
         str.AppendLine("                       GOTO Erros")
         str.AppendLine("                    END CATCH")
         str.AppendLine("                END")
@@ -322,14 +324,14 @@ Partial Friend Class ParametroDALSQL
         str.AppendLine("    --4) Atualiza registros caso data de venda, data de recebimento, ou valor esteja diferente entre Resumo e Recebível")
         str.AppendLine("    BEGIN TRY")
         ' Rewrites settlements whose credit date, net amount or discount no longer match the
-        ' linked type 2 or 3 statement. Anticipation interest and adjustment are reset to 0, and
-        ' the row is flagged for step 6.
+        ' linked type 2 or 3 statement. Anticipation interest is reset to 0, received and adjustment
+        ' follow the same rule as step 3.1, and the row is flagged for step 6.
         str.AppendLine("        UPDATE   BaixaRecebivelCartao")
         str.AppendLine("        SET      Dt_Recebimento = ResumoEletronicoCartaoEDI.Dt_Credito,")
-        str.AppendLine("                 Vl_Recebido = ResumoEletronicoCartaoEDI.Vl_Liquido,")
+        str.AppendLine("                 Vl_Recebido = Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then 0 Else ResumoEletronicoCartaoEDI.Vl_Liquido End,")
         str.AppendLine("                 Vl_Desconto = (ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido),")
         str.AppendLine("                 Vl_JurosAntecipacao = 0,")
-        str.AppendLine("                 Vl_Ajuste = 0,")
+        str.AppendLine("                 Vl_Ajuste = Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then Convert(Money,ResumoEletronicoCartaoEDI.Vl_Liquido) Else Convert(Money,0) End,")
         str.AppendLine("                 Ic_Atualizar = 1")
         str.AppendLine("        FROM     ResumoEletronicoCartaoEDI")
         str.AppendLine("                 INNER JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria")
@@ -341,7 +343,7 @@ Partial Friend Class ParametroDALSQL
         str.AppendLine("                 And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)")
         str.AppendLine("                 And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0")
         str.AppendLine("                 And (BaixaRecebivelCartao.Dt_Recebimento <> ResumoEletronicoCartaoEDI.Dt_Credito")
-        str.AppendLine("                      Or BaixaRecebivelCartao.Vl_Recebido <> ResumoEletronicoCartaoEDI.Vl_Liquido")
+        str.AppendLine("                      Or BaixaRecebivelCartao.Vl_Recebido <> Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then 0 Else ResumoEletronicoCartaoEDI.Vl_Liquido End")
         str.AppendLine("                      Or BaixaRecebivelCartao.Vl_Desconto <> ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido)")
         str.AppendLine("    END TRY")
         str.AppendLine("    BEGIN CATCH")

@@ -241,6 +241,7 @@ Partial Friend Class ParametroDALSQL
         cmd.AppendLine("                 Dt_Vencimento = ResumoEletronicoCartaoEDI.Dt_Credito,")
         cmd.AppendLine("                 Vl_AReceber = ResumoEletronicoCartaoEDI.Vl_Bruto,")
         cmd.AppendLine("                 Vl_Desconto = (ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido),")
+        cmd.AppendLine("                 Vl_Saldo = ResumoEletronicoCartaoEDI.Vl_Liquido,")
         ' Flags the receivable so that step 4 recomputes its balance.
         cmd.AppendLine("                 Ic_Atualizar = 1")
         cmd.AppendLine("        FROM     ResumoEletronicoCartaoEDI")
@@ -317,7 +318,8 @@ Partial Friend Class ParametroDALSQL
         cmd.AppendLine("                           And BaixaRecebivelCartao.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao")
         cmd.AppendLine("       WHERE    Recebivelcartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         ' Rows are picked when either the receivable or any of its settlements is flagged.
-        cmd.AppendLine("                And (Recebivelcartao.Ic_Atualizar <> 0 Or BaixaRecebivelCartao.Ic_Atualizar <> 0)")
+        cmd.AppendLine("                And (Recebivelcartao.Ic_Atualizar <> 0")
+        cmd.AppendLine("                     Or EXISTS (SELECT 1 FROM BaixaRecebivelCartao As BaixaMarcada WHERE BaixaMarcada.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria And BaixaMarcada.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao And BaixaMarcada.Ic_Atualizar <> 0))")
         cmd.AppendLine("       GROUP BY Recebivelcartao.Cd_PessoaUsuaria,")
         cmd.AppendLine("                Recebivelcartao.Cd_RecebivelCartao,")
         cmd.AppendLine("                Recebivelcartao.Vl_AReceber")
@@ -344,15 +346,17 @@ Partial Friend Class ParametroDALSQL
         cmd.AppendLine("    -- 5) Limpa o campo Ic_Atualizar, esse campo é gravado nos registros novos, tem como objetivo marcar os registros que precisam ser totalizados")
         cmd.AppendLine("    BEGIN TRY")
         ' This clears flags left on rows that step 4 did not total, such as new receivables
-        ' without settlements. These updates have no Cd_PessoaUsuaria filter, so the flags of
-        ' every user are cleared.
+        ' without settlements. These updates are limited to @Cd_PessoaUsuaria, so the flags of
+        ' other users stay for their own run.
         cmd.AppendLine("       UPDATE   RecebivelCartao")
         cmd.AppendLine("       SET      Ic_Atualizar = 0")
         cmd.AppendLine("       WHERE    Ic_Atualizar = 1")
+        cmd.AppendLine("                And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         cmd.AppendLine("       ")
         cmd.AppendLine("       UPDATE   BaixaRecebivelCartao")
         cmd.AppendLine("       SET      Ic_Atualizar = 0")
         cmd.AppendLine("       WHERE    Ic_Atualizar = 1")
+        cmd.AppendLine("                And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         cmd.AppendLine("    END TRY")
         cmd.AppendLine("    BEGIN CATCH")
         cmd.AppendLine("        SET @Ds_Erro = 'Erro ao limpar o campo atualizar para os registros em baixa (' + ERROR_MESSAGE() + ')'")

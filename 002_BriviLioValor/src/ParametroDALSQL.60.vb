@@ -263,7 +263,7 @@ Partial Friend Class ParametroDALSQL
         SQL.AppendLine("ALTER TABLE CTe")
         SQL.AppendLine("ADD Cd_ContaAReceber int NULL")
         SQL.AppendLine("")
-        SQL.AppendLine("IF (OBJECT_ID('XIF12CTe') IS NOT NULL)")
+        SQL.AppendLine("IF NOT EXISTS(SELECT * FROM sys.indexes WHERE name = 'XIF12CTe' AND object_id = OBJECT_ID('CTe'))")
         SQL.AppendLine("CREATE INDEX XIF12CTe ON CTe (")
         SQL.AppendLine("	Cd_PessoaUsuaria      ASC,")
         SQL.AppendLine("	Cd_ContaAReceber      ASC)")

@@ -60,6 +60,7 @@ Partial Friend Class ParametroDALSQL
       comandoSQL.AppendLine("      ,Ds_CampoFiltroNaoAtribuirParametro")
       comandoSQL.AppendLine("FROM  Relatorio")
       comandoSQL.AppendLine("WHERE Cd_Relatorio = 295")
+      comandoSQL.AppendLine("      And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
       comandoSQL.AppendLine("")
       ' The display flags come from this company's row for report 242. A company without a 242
       ' entry gets no display location for 296.
@@ -106,17 +107,19 @@ Partial Friend Class ParametroDALSQL
       Dim comandoSQL As New StringBuilder
       comandoSQL.AppendLine("If Not Exists(Select * From   INFORMATION_SCHEMA.COLUMNS Where TABLE_NAME = 'MDFe' And COLUMN_NAME = 'No_UnidadeDeMedidaDoPeso')")
       comandoSQL.AppendLine("Alter Table MDFe")
-      comandoSQL.AppendLine("Add No_UnidadeDeMedidaDoPeso Int NOT NULL")
+      comandoSQL.AppendLine("Add No_UnidadeDeMedidaDoPeso Int NULL")
       comandoSQL.AppendLine("")
       comandoSQL.AppendLine("If Not Exists(Select * From   INFORMATION_SCHEMA.COLUMNS Where TABLE_NAME = 'NfeMDFe' And COLUMN_NAME = 'Cd_CidadeDescarga')")
       comandoSQL.AppendLine("ALTER TABLE NfeMDFe")
-      ' The foreign key added below requires every Cd_CidadeDescarga to match a Cd_Cidade in
-      ' Cidade.
-      comandoSQL.AppendLine("ADD Cd_CidadeDescarga int NOT NULL")
+      ' The foreign key added below requires every non-NULL Cd_CidadeDescarga to match a
+      ' Cd_Cidade in Cidade.
+      comandoSQL.AppendLine("ADD Cd_CidadeDescarga int NULL")
       comandoSQL.AppendLine("")
+      comandoSQL.AppendLine("If Not EXISTS(SELECT NULL FROM SYS.SYSINDEXES WHERE NAME = 'XIF2NfeMDFe')")
       comandoSQL.AppendLine("CREATE INDEX XIF2NfeMDFe ON NfeMDFe ( ")
       comandoSQL.AppendLine("	Cd_CidadeDescarga     ASC)")
       comandoSQL.AppendLine("")
+      comandoSQL.AppendLine("If Not Exists(SELECT * FROM sys.foreign_keys WHERE parent_object_id = OBJECT_ID('NfeMDFe') And referenced_object_id = OBJECT_ID('Cidade'))")
       comandoSQL.AppendLine("ALTER TABLE NfeMDFe")
       comandoSQL.AppendLine("	ADD  FOREIGN KEY (Cd_CidadeDescarga) REFERENCES Cidade(Cd_Cidade)")
       comandoSQL.AppendLine("")
@@ -197,6 +200,7 @@ Partial Friend Class ParametroDALSQL
       ' database suppresses creation.
       comandoSQL.AppendLine("If Not EXISTS(SELECT NULL FROM SYS.SYSINDEXES WHERE NAME = 'XPKApuracaoICMS')")
       comandoSQL.AppendLine("CREATE UNIQUE INDEX XPKApuracaoICMS ON ApuracaoICMSST(")
+      comandoSQL.AppendLine("Cd_PessoaUsuaria      ASC,")
       comandoSQL.AppendLine("No_Ano                Asc,")
       comandoSQL.AppendLine("No_Mes                ASC)")
       comandoSQL.AppendLine("")

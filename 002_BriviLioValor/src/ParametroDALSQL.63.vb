@@ -546,8 +546,10 @@ Partial Friend Class ParametroDALSQL
         stbComandoSQL.AppendLine("FIM:")
         ' Db_Cursor01 is left open after its loop and is closed here. Both the success path and
         ' the Erros path reach this point.
-        stbComandoSQL.AppendLine("   CLOSE Db_Cursor01 --FECHA E LIMPA O CURSOR.")
-        stbComandoSQL.AppendLine("   DEALLOCATE Db_Cursor01")
+        stbComandoSQL.AppendLine("   IF CURSOR_STATUS('global','Db_Cursor01') >= 0")
+        stbComandoSQL.AppendLine("      CLOSE Db_Cursor01 --FECHA E LIMPA O CURSOR.")
+        stbComandoSQL.AppendLine("   IF CURSOR_STATUS('global','Db_Cursor01') > -3")
+        stbComandoSQL.AppendLine("      DEALLOCATE Db_Cursor01")
         stbComandoSQL.AppendLine("")
         Return stbComandoSQL.ToString()
     End Function

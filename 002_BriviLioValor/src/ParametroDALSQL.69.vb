@@ -174,7 +174,7 @@ Partial Class ParametroDALSQL
         strSQL.AppendLine("                                     And ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI = BaixaRecebivelCartao.Id_ResumoEletronicoCartaoEDI")
         strSQL.AppendLine("                WHERE     BaixaRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         strSQL.AppendLine("				          And BaixaRecebivelCartao.Cd_RecebivelCartao IS NULL")
-        strSQL.AppendLine("				          And ResumoEletronicoCartaoEDI.Ic_Duplicado = 0")
+        strSQL.AppendLine("				          And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0")
         strSQL.AppendLine("				          And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)")
         strSQL.AppendLine("						  And ResumoEletronicoCartaoEDI.Dt_ResumoVenda >= @Dt_InicioControle")
         strSQL.AppendLine("                ORDER BY  ResumoEletronicoCartaoEDI.Dt_Credito")
@@ -362,15 +362,15 @@ Partial Class ParametroDALSQL
         strSQL.AppendLine("    --4) Atualiza registros caso data de venda, data de recebimento, ou valor esteja diferente entre Resumo e Recebível")
         strSQL.AppendLine("    BEGIN TRY")
         ' This brings settlements already linked to a summary back in line when the date, net
-        ' or discount differ. Received becomes net, discount becomes gross minus net, and
-        ' interest and adjustment are cleared. A NULL on either side makes a comparison
+        ' or discount differ. Received and adjustment are set by summary type as in step 3.1,
+        ' discount becomes gross minus net, and interest is cleared. A NULL on either side makes a comparison
         ' unknown, so that comparison alone cannot select the row.
         strSQL.AppendLine("        UPDATE   BaixaRecebivelCartao")
         strSQL.AppendLine("        SET      Dt_Recebimento = ResumoEletronicoCartaoEDI.Dt_Credito,")
-        strSQL.AppendLine("                 Vl_Recebido = ResumoEletronicoCartaoEDI.Vl_Liquido,")
+        strSQL.AppendLine("                 Vl_Recebido = Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then 0 Else ResumoEletronicoCartaoEDI.Vl_Liquido End,")
         strSQL.AppendLine("                 Vl_Desconto = (ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido),")
         strSQL.AppendLine("                 Vl_JurosAntecipacao = 0,")
-        strSQL.AppendLine("                 Vl_Ajuste = 0,")
+        strSQL.AppendLine("                 Vl_Ajuste = Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then ResumoEletronicoCartaoEDI.Vl_Liquido Else 0 End,")
         strSQL.AppendLine("                 Ic_Atualizar = 1")
         strSQL.AppendLine("        FROM     ResumoEletronicoCartaoEDI")
         ' Summaries whose administrator and brand have no ContratoEDI row are left out of this
@@ -384,7 +384,7 @@ Partial Class ParametroDALSQL
         strSQL.AppendLine("                 And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)")
         strSQL.AppendLine("                 And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0")
         strSQL.AppendLine("                 And (BaixaRecebivelCartao.Dt_Recebimento <> ResumoEletronicoCartaoEDI.Dt_Credito")
-        strSQL.AppendLine("                      Or BaixaRecebivelCartao.Vl_Recebido <> ResumoEletronicoCartaoEDI.Vl_Liquido")
+        strSQL.AppendLine("                      Or BaixaRecebivelCartao.Vl_Recebido <> Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then 0 Else ResumoEletronicoCartaoEDI.Vl_Liquido End")
         strSQL.AppendLine("                      Or BaixaRecebivelCartao.Vl_Desconto <> ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido)")
         strSQL.AppendLine("    END TRY")
         strSQL.AppendLine("    BEGIN CATCH")
@@ -484,6 +484,11 @@ Partial Class ParametroDALSQL
         strSQL.AppendLine(" GOTO FIM")
         strSQL.AppendLine(" ")
         strSQL.AppendLine(" ERROS:")
+        strSQL.AppendLine("    IF CURSOR_STATUS('global','DbCursorBaixaRecebivelCartao') >= -1")
+        strSQL.AppendLine("    BEGIN")
+        strSQL.AppendLine("       IF CURSOR_STATUS('global','DbCursorBaixaRecebivelCartao') > -1 CLOSE DbCursorBaixaRecebivelCartao")
+        strSQL.AppendLine("       DEALLOCATE DbCursorBaixaRecebivelCartao")
+        strSQL.AppendLine("    END")
         ' On failure @No_Retorno is 1 and @Ds_Erro keeps the message set by the step that
         ' failed.
         strSQL.AppendLine("    ROLLBACK")

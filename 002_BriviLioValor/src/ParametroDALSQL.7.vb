@@ -251,7 +251,7 @@ Partial Friend Class ParametroDALSQL
     ' situation 060, 010 or 030. Example: 4.50 previous ST + 3.00 item ST + 100 base at 18%
     ' (18.00) = 25.50; divided by 10 units and rounded to 6 places, that gives 2.550000. If no
     ' invoice matches, the seed is 0.
-    strComando.AppendLine("                                                                    Round((ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + (Vl_BaseCalculoIcms * Tx_Icms / 100)) / ItemNotaEntrada.Qt_UnidadeItem,6) As Vl_IcmsSTPorUnidade")
+    strComando.AppendLine("                                                                    Round((ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + (Vl_BaseCalculoIcms * Tx_Icms / 100)) / NullIf(ItemNotaEntrada.Qt_UnidadeItem,0),6) As Vl_IcmsSTPorUnidade")
     strComando.AppendLine("                                                           FROM     NotaEntrada")
     strComando.AppendLine("                                                                    INNER JOIN ItemNotaEntrada ON ItemNotaEntrada.Cd_PessoaUsuaria = NotaEntrada.Cd_PessoaUsuaria")
     strComando.AppendLine("                                                                               And ItemNotaEntrada.No_Entrada = NotaEntrada.No_Entrada")
@@ -263,6 +263,7 @@ Partial Friend Class ParametroDALSQL
     strComando.AppendLine("					                                        	    And ItemNotaEntrada.Cd_ProdutoItem = @Cd_Produto")
     strComando.AppendLine("                                                            	    And ItemNotaEntrada.No_SitTributaria IN ('060','010','030')")
     strComando.AppendLine("																And (ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + Vl_BaseCalculoIcms) > 0")
+    strComando.AppendLine("																And ItemNotaEntrada.Qt_UnidadeItem <> 0")
     strComando.AppendLine("					                                       ORDER BY NotaEntrada.Dt_Emissao Desc),0)")
     strComando.AppendLine("				 END")
     strComando.AppendLine("			  ")
@@ -357,6 +358,20 @@ Partial Friend Class ParametroDALSQL
     strComando.AppendLine("   BEGIN CATCH")
     strComando.AppendLine("      ")
     strComando.AppendLine("   END CATCH ")
+    strComando.AppendLine("")
+    strComando.AppendLine("   BEGIN TRY")
+    strComando.AppendLine("      CLOSE Db_Cursor02")
+    strComando.AppendLine("   END TRY")
+    strComando.AppendLine("   BEGIN CATCH")
+    strComando.AppendLine("      ")
+    strComando.AppendLine("   END CATCH")
+    strComando.AppendLine("")
+    strComando.AppendLine("   BEGIN TRY")
+    strComando.AppendLine("      DEALLOCATE Db_Cursor02")
+    strComando.AppendLine("   END TRY")
+    strComando.AppendLine("   BEGIN CATCH")
+    strComando.AppendLine("      ")
+    strComando.AppendLine("   END CATCH")
 
     Return strComando.ToString()
   End Function

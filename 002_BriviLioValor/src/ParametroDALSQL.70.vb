@@ -22,7 +22,7 @@ Partial Friend Class ParametroDALSQL
         ' Ids are the current SequenciadorGeral value plus the row number, so with the counter at
         ' 100 and three rows deleted they come out as 101, 102 and 103. The counter is only
         ' advanced further down, so both INSERTs must stay above that UPDATE.
-        Sql.AppendLine("         SELECT  (SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Id_Sincronizacao') + Row_number() over(Order by Cd_PessoaUsuaria,Cd_TipoNF,No_Item,No_Nota) As Id_Sincronizacao,")
+        Sql.AppendLine("         SELECT  (SELECT No_Sequencial FROM SequenciadorGeral WITH (UPDLOCK, HOLDLOCK) WHERE Nm_Atributo = 'Id_Sincronizacao') + Row_number() over(Order by Cd_PessoaUsuaria,Cd_TipoNF,No_Item,No_Nota) As Id_Sincronizacao,")
         Sql.AppendLine("                 'E' As Ds_Evento, ")
         Sql.AppendLine("                 'ItemNotaSaida' As Nm_Tabela,")
         ' The key joins the four primary-key columns with ';', for example "1;104;2;5500". The
@@ -470,7 +470,7 @@ Partial Friend Class ParametroDALSQL
         Sql.AppendLine("ALTER TABLE CTe")
         Sql.AppendLine("ADD Cd_ContaAReceber int NULL")
         Sql.AppendLine("")
-        Sql.AppendLine("IF (OBJECT_ID('XIF12CTe') IS NOT NULL)")
+        Sql.AppendLine("If Not EXISTS(SELECT NULL FROM SYS.SYSINDEXES WHERE NAME = 'XIF12CTe')")
         Sql.AppendLine("CREATE INDEX XIF12CTe ON CTe (")
         Sql.AppendLine("	Cd_PessoaUsuaria      ASC,")
         Sql.AppendLine("	Cd_ContaAReceber      ASC)")

@@ -46,8 +46,8 @@ Partial Class ParametroDALSQL
 
         sql.AppendLine("IF NOT Exists (SELECT * FROM NCMSubItem WHERE Cd_NCMCapitulo = 39 And Cd_NCMPosicao = 23 And Cd_NCMSubPosicao = 30 And Cd_NCMItem = 9 And Cd_NCMSubItem = 0)")
         ' Ds_NCM joins the key parts in order: 39 | 23 | 30 | 9 | 0 gives '39233090'. Dt_Inicio
-        ' and the Dt_Fim set below are string literals, which SQL Server reads using the session's
-        ' date format. '13/01/2021' only converts under day-month-year.
+        ' is a string literal, which SQL Server reads using the session's date format. The Dt_Fim
+        ' set below uses the unseparated 'yyyymmdd' form, which converts under any date format.
         sql.AppendLine("INSERT INTO NCMSubItem (Cd_NCMCapitulo, Cd_NCMPosicao, Cd_NCMSubPosicao, Cd_NCMItem, Cd_NCMSubItem, Ds_NCM, Nm_NCMSubItem, Ic_Sincronizado, Dt_Inicio, Dt_Fim) VALUES(39, 23, 30, 9, 0, '39233090', 'GARRAFOES, GARRAFAS, FRASCOS E ARTIGOS SEMELHANTES', 0, '01/01/2016', NULL)")
         sql.AppendLine("")
 
@@ -57,7 +57,7 @@ Partial Class ParametroDALSQL
 
         'Preencher: Dt_Fim
         sql.AppendLine("UPDATE NCMSubItem")
-        sql.AppendLine("SET Dt_Fim = '13/01/2021'")
+        sql.AppendLine("SET Dt_Fim = '20210113'")
         sql.AppendLine("WHERE Cd_NCMCapitulo = 39")
         sql.AppendLine("      And Cd_NCMPosicao = 23")
         sql.AppendLine("	  And Cd_NCMSubPosicao = 30")
@@ -258,6 +258,20 @@ Partial Class ParametroDALSQL
         sql.AppendLine("       LEFT JOIN CartaoRfId ON CartaoRfId.Cd_PessoaUsuaria = #Excluir1.Cd_PessoaUsuaria")
         sql.AppendLine("	             And CartaoRfId.Cd_Veiculo = #Excluir1.Cd_Veiculo")
         sql.AppendLine("WHERE  CartaoRfId.Cd_Veiculo IS NOT NULL")
+        sql.AppendLine("")
+
+        sql.AppendLine("UPDATE Abastecimento")
+        sql.AppendLine("SET    Cd_Veiculo = Substring(#Excluir1.Cd_Veiculo,1,3) + '-' + Substring(#Excluir1.Cd_Veiculo,4,4)")
+        sql.AppendLine("FROM   #Excluir1")
+        sql.AppendLine("       INNER JOIN Abastecimento ON Abastecimento.Cd_PessoaUsuaria = #Excluir1.Cd_PessoaUsuaria")
+        sql.AppendLine("                              AND Abastecimento.Cd_Veiculo = #Excluir1.Cd_Veiculo")
+        sql.AppendLine("")
+
+        sql.AppendLine("UPDATE LogLiberacaoBico")
+        sql.AppendLine("SET    Cd_Veiculo = Substring(#Excluir1.Cd_Veiculo,1,3) + '-' + Substring(#Excluir1.Cd_Veiculo,4,4)")
+        sql.AppendLine("FROM   #Excluir1")
+        sql.AppendLine("       INNER JOIN LogLiberacaoBico ON LogLiberacaoBico.Cd_PessoaUsuaria = #Excluir1.Cd_PessoaUsuaria")
+        sql.AppendLine("                                 AND LogLiberacaoBico.Cd_Veiculo = #Excluir1.Cd_Veiculo")
         sql.AppendLine("")
 
         ' Removes the unhyphenated rows only after every listed reference has been switched to the

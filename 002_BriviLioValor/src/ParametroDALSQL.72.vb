@@ -433,7 +433,8 @@ Partial Friend Class ParametroDALSQL
     End Function
 
     ''' <summary>
-    ''' Fills the link table for every product sold at the pump. The INSERT has no column list, so
+    ''' Fills the link table for every product that the program's company sells at the pump and that
+    ''' is not linked yet. The INSERT has no column list, so
     ''' the SELECT order must match the table's column order from Parte7: company, product, program,
     ''' modality.
     ''' </summary>
@@ -444,8 +445,8 @@ Partial Friend Class ParametroDALSQL
         comando.AppendLine("INSERT INTO  ProdutoProgramaFidelidadeAdministradora")
         comando.AppendLine("SELECT Cd_PessoaUsuaria,")
         comando.AppendLine("       Cd_Produto,")
-        ' Expects exactly one program named 'POSTOAKI'. With none, the subquery gives NULL, which
-        ' the NOT NULL column rejects. With more than one, the subquery raises an error.
+        ' Expects exactly one program named 'POSTOAKI'. With none, no row is inserted. With more
+        ' than one, the subquery raises an error.
         comando.AppendLine("       (Select Cd_ProgramaFidelidadeAdministradora From ProgramaFidelidadeAdministradora Where Nm_ProgramaFidelidadeAdministradora = 'POSTOAKI') As Cd_ProgramaFidelidadeAdministradora,")
         ' Product codes 1 to 5 map to named fuel types. Any other pump product, for example code
         ' 6, gets 'OUTRO'.
@@ -461,6 +462,8 @@ Partial Friend Class ParametroDALSQL
         ' Rows with a NULL Fl_VendBomba are also left out, since a comparison with NULL yields
         ' unknown.
         comando.AppendLine("WHERE  Fl_VendBomba <> 0")
+        comando.AppendLine("       And Produto.Cd_PessoaUsuaria = (Select Cd_PessoaUsuaria From ProgramaFidelidadeAdministradora Where Nm_ProgramaFidelidadeAdministradora = 'POSTOAKI')")
+        comando.AppendLine("       And Not Exists(Select * From ProdutoProgramaFidelidadeAdministradora PP Where PP.Cd_PessoaUsuaria = Produto.Cd_PessoaUsuaria And PP.Cd_Produto = Produto.Cd_Produto And PP.Cd_ProgramaFidelidadeAdministradora = (Select Cd_ProgramaFidelidadeAdministradora From ProgramaFidelidadeAdministradora Where Nm_ProgramaFidelidadeAdministradora = 'POSTOAKI'))")
         comando.AppendLine("")
 
         _obterComandoAtualizarEstruturaDoBancoParaVersao1655Parte8SQL = comando.ToString()

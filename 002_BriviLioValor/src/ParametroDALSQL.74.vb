@@ -7,7 +7,7 @@ Partial Friend Class ParametroDALSQL
         Dim vSQL As New System.Text.StringBuilder
         ' The check matches any column of LmcEmAndamento, so it skips creation whenever the table
         ' already exists. Without BEGIN/END it covers only the CREATE TABLE, and the two ALTER
-        ' TABLE statements below run on every execution.
+        ' TABLE statements below each have their own check for an existing foreign key.
         vSQL.AppendLine("IF Not Exists(Select * From INFORMATION_SCHEMA.COLUMNS Where  Table_Name = 'LmcEmAndamento')")
         vSQL.AppendLine("CREATE TABLE LmcEmAndamento(")
         ' The slot columns are fixed. Opening stock, receipts and closing stock have 6 slots, and
@@ -226,10 +226,12 @@ Partial Friend Class ParametroDALSQL
         vSQL.AppendLine("")
         ' Produto must have a key on (Cd_PessoaUsuaria, Cd_Produto) for this reference to be
         ' accepted. WITH CHECK validates existing rows, and a freshly created table has none.
+        vSQL.AppendLine("If Not Exists(Select * From sys.foreign_keys Where parent_object_id = OBJECT_ID('LmcEmAndamento') And referenced_object_id = OBJECT_ID('Produto'))")
         vSQL.AppendLine("ALTER TABLE LmcEmAndamento  WITH CHECK ADD FOREIGN KEY(Cd_PessoaUsuaria, Cd_Produto)")
         vSQL.AppendLine("REFERENCES Produto (Cd_PessoaUsuaria, Cd_Produto)")
         vSQL.AppendLine("")
         ' Every row must belong to an existing EmpresaUsuaria.
+        vSQL.AppendLine("If Not Exists(Select * From sys.foreign_keys Where parent_object_id = OBJECT_ID('LmcEmAndamento') And referenced_object_id = OBJECT_ID('EmpresaUsuaria'))")
         vSQL.AppendLine("ALTER TABLE LmcEmAndamento  WITH CHECK ADD FOREIGN KEY(Cd_PessoaUsuaria)")
         vSQL.AppendLine("REFERENCES  EmpresaUsuaria (Cd_PessoaUsuaria)")
         vSQL.AppendLine("")

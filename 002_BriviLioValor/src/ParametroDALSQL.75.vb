@@ -472,6 +472,7 @@ Partial Class ParametroDALSQL
         stbComando.AppendLine("FROM   Produto")
         ' Only products with a nonzero pump-sale flag are linked.
         stbComando.AppendLine("WHERE  Fl_VendBomba <> 0")
+        stbComando.AppendLine("  AND  Cd_PessoaUsuaria IN (Select Cd_PessoaUsuaria From ProgramaFidelidadeAdministradora Where Nm_ProgramaFidelidadeAdministradora = 'POSTOAKI')")
         stbComando.AppendLine("")
 
         Return stbComando.ToString

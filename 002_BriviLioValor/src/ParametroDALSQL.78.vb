@@ -198,6 +198,10 @@ Partial Friend Class ParametroDALSQL
         stlComando.AppendLine("")
         ' ALTER COLUMN to NOT NULL requires that no row of EmpresaUsuaria has Ds_MensagemPDV NULL.
         ' If one does, the statement raises an error.
+        stlComando.AppendLine("UPDATE EmpresaUsuaria")
+        stlComando.AppendLine("SET    Ds_MensagemPDV = ''")
+        stlComando.AppendLine("WHERE  Ds_MensagemPDV IS NULL")
+        stlComando.AppendLine("")
         stlComando.AppendLine("ALTER TABLE EmpresaUsuaria")
         stlComando.AppendLine("ALTER COLUMN Ds_MensagemPDV Varchar(200) NOT NULL")
         stlComando.AppendLine("")

@@ -171,6 +171,7 @@ Partial Class ParametroDALSQL
         lsb.AppendLine("             		 	      And ExtratoTEF.Vl_Transacao = TransacaoTEF.Vl_Transacao")
         lsb.AppendLine("            WHERE  TransacaoTEF.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         lsb.AppendLine("             	   And ExtratoTEF.Cd_ExtratoTef = @Cd_ExtratoTef")
+        lsb.AppendLine("             	   And TransacaoTEF.No_TransacaoTEF = @No_TransacaoTEF")
         lsb.AppendLine("")
         lsb.AppendLine("			--1.3) Altera o caixa para finalizado")
         ' Only registers above state 2 are moved to 2, and one already at 2 or below is left as it
@@ -393,6 +394,7 @@ Partial Class ParametroDALSQL
         lsb.AppendLine("             		 	      And ExtratoTEF.Vl_Transacao = TransacaoTEF.Vl_Transacao")
         lsb.AppendLine("            WHERE  TransacaoTEF.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         lsb.AppendLine("             	   And ExtratoTEF.Cd_ExtratoTef = @Cd_ExtratoTef")
+        lsb.AppendLine("             	   And TransacaoTEF.No_TransacaoTEF = @No_TransacaoTEF")
         lsb.AppendLine("")
         lsb.AppendLine("			--1.3) Altera o caixa para finalizado")
         ' Only registers above state 2 are moved to 2, so repeated rows on one register change it

@@ -535,8 +535,14 @@ Partial Friend Class ParametroDALSQL
       sql.AppendLine("")
       sql.AppendLine("FIM:")
       ' Both the success path and the error path reach this label.
-      sql.AppendLine("   CLOSE Db_Cursor01 --FECHA E LIMPA O CURSOR.")
-      sql.AppendLine("   DEALLOCATE Db_Cursor01")
+      sql.AppendLine("   IF CURSOR_STATUS('local','Db_Cursor02') >= 0 Or CURSOR_STATUS('global','Db_Cursor02') >= 0")
+      sql.AppendLine("      CLOSE Db_Cursor02")
+      sql.AppendLine("   IF CURSOR_STATUS('local','Db_Cursor02') >= -1 Or CURSOR_STATUS('global','Db_Cursor02') >= -1")
+      sql.AppendLine("      DEALLOCATE Db_Cursor02")
+      sql.AppendLine("   IF CURSOR_STATUS('local','Db_Cursor01') >= 0 Or CURSOR_STATUS('global','Db_Cursor01') >= 0")
+      sql.AppendLine("      CLOSE Db_Cursor01 --FECHA E LIMPA O CURSOR.")
+      sql.AppendLine("   IF CURSOR_STATUS('local','Db_Cursor01') >= -1 Or CURSOR_STATUS('global','Db_Cursor01') >= -1")
+      sql.AppendLine("      DEALLOCATE Db_Cursor01")
       sql.AppendLine("")
 
       Return sql.ToString

@@ -464,10 +464,10 @@ Partial Friend Class ParametroDALSQL
         stbComandoSQL.AppendLine("DELETE FROM IncidenciaImposto WHERE Cd_FonteIncidenciaImposto = 2;")
         stbComandoSQL.AppendLine("")
 
-        ' The check tests only state and NCM, across all sources. If a source-1 row exists for
-        ' state 14 and this NCM, the fuel row is not inserted. The quoted NCM is converted
+        ' The check tests state, NCM and source 2, so a source-1 row for state 14 and this NCM
+        ' does not stop the fuel row from being inserted. The quoted NCM is converted
         ' implicitly to the int column.
-        stbComandoSQL.AppendLine("IF NOT EXISTS (SELECT * FROM  IncidenciaImposto WHERE  Cd_UF =14 AND Cd_NCM = '27101259')")
+        stbComandoSQL.AppendLine("IF NOT EXISTS (SELECT * FROM  IncidenciaImposto WHERE  Cd_UF =14 AND Cd_NCM = '27101259' AND Cd_FonteIncidenciaImposto = 2)")
         ' In this column list Vl_EstadualSeProdutoNacional comes before
         ' Vl_FederalSeProdutoNacional, the reverse of the table order. For gasoline this
         ' stores 1.8510 as the state value and 0.6889 as the federal value. Ic_Sincronizado is
@@ -478,14 +478,14 @@ Partial Friend Class ParametroDALSQL
         stbComandoSQL.AppendLine("(14,'27101259',-1,0,2,0,0,0,0,1.8510,0.6889) -- Gasolina comum ou aditivada")
         stbComandoSQL.AppendLine("")
 
-        stbComandoSQL.AppendLine("IF NOT EXISTS (SELECT * FROM  IncidenciaImposto WHERE  Cd_UF =14 AND Cd_NCM = '22071090')")
+        stbComandoSQL.AppendLine("IF NOT EXISTS (SELECT * FROM  IncidenciaImposto WHERE  Cd_UF =14 AND Cd_NCM = '22071090' AND Cd_FonteIncidenciaImposto = 2)")
         stbComandoSQL.AppendLine("INSERT INTO IncidenciaImposto (Cd_UF,Cd_NCM,No_Ex,No_Tipo,Cd_FonteIncidenciaImposto,Tx_AliquotaFederalSeProdutoNacional,Tx_AliquotaFederalSeProdutoImportado,Tx_AliquotaEstadual,Tx_AliquotaMunicipal,Vl_EstadualSeProdutoNacional,Vl_FederalSeProdutoNacional) Values")
         ' Same layout as the gasoline row: 0.6938 goes to the state value and 0.2418 to the
         ' federal value.
         stbComandoSQL.AppendLine("(14,'22071090',-1,0,2,0,0,0,0,0.6938,0.2418) -- Etanol Hidratado")
         stbComandoSQL.AppendLine("")
 
-        stbComandoSQL.AppendLine("IF NOT EXISTS (SELECT * FROM  IncidenciaImposto WHERE  Cd_UF =14 AND Cd_NCM = '27101921')")
+        stbComandoSQL.AppendLine("IF NOT EXISTS (SELECT * FROM  IncidenciaImposto WHERE  Cd_UF =14 AND Cd_NCM = '27101921' AND Cd_FonteIncidenciaImposto = 2)")
         stbComandoSQL.AppendLine("INSERT INTO IncidenciaImposto (Cd_UF,Cd_NCM,No_Ex,No_Tipo,Cd_FonteIncidenciaImposto,Tx_AliquotaFederalSeProdutoNacional,Tx_AliquotaFederalSeProdutoImportado,Tx_AliquotaEstadual,Tx_AliquotaMunicipal,Vl_EstadualSeProdutoNacional,Vl_FederalSeProdutoNacional) Values")
         ' Same layout: 0.6682 goes to the state value and 0.0192 to the federal value.
         stbComandoSQL.AppendLine("(14,'27101921',-1,0,2,0,0,0,0,0.6682,0.0192) -- Diesel S10")

@@ -22,6 +22,7 @@ Partial Friend Class ParametroDALSQL
 		' The constraint is unnamed, so SQL Server generates its name. FonteIncidenciaImposto
 		' needs a primary key or unique constraint on Cd_FonteIncidenciaImposto, or this statement
 		' fails.
+		sql.AppendLine("IF NOT EXISTS (SELECT * FROM sys.foreign_keys WHERE parent_object_id = OBJECT_ID('ItemNotaSaida') AND referenced_object_id = OBJECT_ID('FonteIncidenciaImposto'))")
 		sql.AppendLine("ALTER TABLE ItemNotaSaida")
 		sql.AppendLine("	ADD  FOREIGN KEY (Cd_FonteIncidenciaImposto) REFERENCES FonteIncidenciaImposto(Cd_FonteIncidenciaImposto);")
 		sql.AppendLine("")
@@ -42,6 +43,7 @@ Partial Friend Class ParametroDALSQL
 		sql.AppendLine("	Cd_FolhaDePagamento   ASC,")
 		sql.AppendLine("	Cd_Funcionario        ASC)")
 		sql.AppendLine("")
+		sql.AppendLine("IF NOT EXISTS (SELECT * FROM sys.foreign_keys WHERE parent_object_id = OBJECT_ID('Caixa') AND referenced_object_id = OBJECT_ID('FolhaDePagamentoFuncionario'))")
 		sql.AppendLine("ALTER TABLE Caixa")
 		' FolhaDePagamentoFuncionario needs a primary key or unique constraint on these three
 		' columns in this order. Existing rows keep Cd_FolhaDePagamento NULL, so the key is not

@@ -179,7 +179,7 @@ Partial Friend Class ParametroDALSQL
         comando.AppendLine("                                     And ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI = BaixaRecebivelCartao.Id_ResumoEletronicoCartaoEDI")
         comando.AppendLine("                WHERE     BaixaRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         comando.AppendLine("				          And BaixaRecebivelCartao.Cd_RecebivelCartao IS NULL")
-        comando.AppendLine("				          And ResumoEletronicoCartaoEDI.Ic_Duplicado = 0")
+        comando.AppendLine("				          And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0")
         comando.AppendLine("				          And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)")
         comando.AppendLine("						  And ResumoEletronicoCartaoEDI.Dt_ResumoVenda >= @Dt_InicioControle")
         comando.AppendLine("                ORDER BY  ResumoEletronicoCartaoEDI.Dt_Credito")
@@ -317,6 +317,8 @@ Partial Friend Class ParametroDALSQL
         comando.AppendLine("                    END TRY")
         comando.AppendLine("                    BEGIN CATCH")
         comando.AppendLine("                       SET @Ds_Erro = 'Erro associar baixa recebivel e recebivel (' + ERROR_MESSAGE() + ')'")
+        comando.AppendLine("                       CLOSE DbCursorBaixaRecebivelCartao")
+        comando.AppendLine("                       DEALLOCATE DbCursorBaixaRecebivelCartao")
         comando.AppendLine("                       GOTO Erros")
         comando.AppendLine("                    END CATCH")
         comando.AppendLine("                END")
@@ -365,15 +367,16 @@ Partial Friend Class ParametroDALSQL
         comando.AppendLine("    --4) Atualiza registros caso data de venda, data de recebimento, ou valor esteja diferente entre Resumo e Recebível")
         comando.AppendLine("    BEGIN TRY")
         ' Brings existing settlements in line with their resumo when the date, net amount or
-        ' discount has changed. Juros and ajuste are reset to 0, and the row is flagged so
+        ' discount has changed. Juros is reset to 0 and ajuste to 0 (the net amount for type
+        ' 3, whose received amount stays 0), and the row is flagged so
         ' step 6 recalculates its receivable. Rows that already match are left untouched,
         ' including their flag.
         comando.AppendLine("        UPDATE   BaixaRecebivelCartao")
         comando.AppendLine("        SET      Dt_Recebimento = ResumoEletronicoCartaoEDI.Dt_Credito,")
-        comando.AppendLine("                 Vl_Recebido = ResumoEletronicoCartaoEDI.Vl_Liquido,")
+        comando.AppendLine("                 Vl_Recebido = Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then 0 Else ResumoEletronicoCartaoEDI.Vl_Liquido End,")
         comando.AppendLine("                 Vl_Desconto = (ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido),")
         comando.AppendLine("                 Vl_JurosAntecipacao = 0,")
-        comando.AppendLine("                 Vl_Ajuste = 0,")
+        comando.AppendLine("                 Vl_Ajuste = Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then ResumoEletronicoCartaoEDI.Vl_Liquido Else 0 End,")
         comando.AppendLine("                 Ic_Atualizar = 1")
         comando.AppendLine("        FROM     ResumoEletronicoCartaoEDI")
         comando.AppendLine("                 INNER JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria")
@@ -385,7 +388,7 @@ Partial Friend Class ParametroDALSQL
         comando.AppendLine("                 And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)")
         comando.AppendLine("                 And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0")
         comando.AppendLine("                 And (BaixaRecebivelCartao.Dt_Recebimento <> ResumoEletronicoCartaoEDI.Dt_Credito")
-        comando.AppendLine("                      Or BaixaRecebivelCartao.Vl_Recebido <> ResumoEletronicoCartaoEDI.Vl_Liquido")
+        comando.AppendLine("                      Or BaixaRecebivelCartao.Vl_Recebido <> Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then 0 Else ResumoEletronicoCartaoEDI.Vl_Liquido End")
         comando.AppendLine("                      Or BaixaRecebivelCartao.Vl_Desconto <> ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido)")
         comando.AppendLine("    END TRY")
         comando.AppendLine("    BEGIN CATCH")

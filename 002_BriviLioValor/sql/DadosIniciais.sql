@@ -207,7 +207,6 @@ INSERT INTO FiltroRelatorio (Cd_FiltroRelatorio, Ds_FiltroRelatorio, Nm_FiltroRe
 
 INSERT INTO FonteIncidenciaImposto (Cd_FonteIncidenciaImposto, Nm_FonteIncidenciaImposto) VALUES (1, 'IBPT');
 INSERT INTO FonteIncidenciaImposto (Cd_FonteIncidenciaImposto, Nm_FonteIncidenciaImposto) VALUES (2, 'FECOMBUSTIVEIS');
-INSERT INTO FonteIncidenciaImposto (Cd_FonteIncidenciaImposto, Nm_FonteIncidenciaImposto) VALUES (9, 'COMPRAS ESTABELECIMENTO');
 
 INSERT INTO GrupoProduto (Cd_GrupoProduto, Ic_Sincronizado, Nm_GrupoProduto, Tx_Despesa, Tx_Margem, Vl_Despesa, No_Atualizacao, No_BDFezAtualizacao) VALUES (1, 0, 'APURAÇÃO ICMS ST', 0, 0, 0, 0, 0);
 

@@ -63,7 +63,7 @@ Partial Friend Class ParametroDALSQL
         Dim Texto As New StringBuilder
 
         Texto.AppendLine("--3) Excluir Fonte incidencia do imposto = 9")
-        Texto.AppendLine("IF NOT EXISTS (SELECT * FROM  INFORMATION_SCHEMA.COLUMNS WHERE  TABLE_NAME ='FonteIncidenciaImposto')")
+        Texto.AppendLine("IF EXISTS (SELECT * FROM  INFORMATION_SCHEMA.COLUMNS WHERE  TABLE_NAME ='FonteIncidenciaImposto')")
         Texto.AppendLine("DELETE ")
         Texto.AppendLine("FROM   FonteIncidenciaImposto")
         Texto.AppendLine("WHERE  Cd_FonteIncidenciaImposto = 9")

@@ -479,7 +479,7 @@ Partial Class ParametroDALSQL
     ' and three rows, the ids are 101, 102 and 103, and the update below moves the counter to 103.
     ' The counter is read here, before that update, so the update must stay after both inserts or
     ' the ids would shift past the reserved range.
-    strSQL.AppendLine("         SELECT  (SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Id_Sincronizacao') + Row_number() over(Order by " & DsCampoChavesDaTabela & ") As Id_Sincronizacao,")
+    strSQL.AppendLine("         SELECT  (SELECT No_Sequencial FROM SequenciadorGeral WITH (UPDLOCK, HOLDLOCK) WHERE Nm_Atributo = 'Id_Sincronizacao') + Row_number() over(Order by " & DsCampoChavesDaTabela & ") As Id_Sincronizacao,")
     strSQL.AppendLine("                 'AI' As Ds_Evento, ")
     strSQL.AppendLine("                 '" & NmTabela & "' As Nm_Tabela,")
     strSQL.AppendLine("                 " & DsCampoChavesParaGeracaoDsChaveDeTriggerInsert & " As Ds_Chave,")
@@ -502,7 +502,7 @@ Partial Class ParametroDALSQL
     strSQL.AppendLine("")
     strSQL.AppendLine("         INSERT INTO LogSincronizacao (Id_Sincronizacao,Ds_Evento,Nm_Tabela,Ds_Chave,Hr_Sincronizacao,Nm_UsuarioDB,No_BinaryChecksum)")
     strSQL.AppendLine("         SELECT  Distinct")
-    strSQL.AppendLine("                 (SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Id_Sincronizacao') + Row_number() over(Order by " & DsCampoChavesDaTabela & ") As Id_Sincronizacao,")
+    strSQL.AppendLine("                 (SELECT No_Sequencial FROM SequenciadorGeral WITH (UPDLOCK, HOLDLOCK) WHERE Nm_Atributo = 'Id_Sincronizacao') + Row_number() over(Order by " & DsCampoChavesDaTabela & ") As Id_Sincronizacao,")
     strSQL.AppendLine("                 'AI' As Ds_Evento, ")
     strSQL.AppendLine("                 '" & NmTabela & "' As Nm_Tabela,")
     strSQL.AppendLine("                 " & DsCampoChavesParaGeracaoDsChaveDeTriggerInsert & " As Ds_Chave,")
@@ -544,7 +544,7 @@ Partial Class ParametroDALSQL
     strSQL.AppendLine("      SET @QtLinhas = (SELECT COUNT(*) FROM deleted)")
     strSQL.AppendLine("      BEGIN")
     strSQL.AppendLine("         INSERT INTO Sincronizacao (Id_Sincronizacao,Ds_Evento,Nm_Tabela,Ds_Chave,Hr_Sincronizacao,Nm_UsuarioDB,No_BinaryChecksum)")
-    strSQL.AppendLine("         SELECT  (SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Id_Sincronizacao') + Row_number() over(Order by " & DsCampoChavesDaTabela & ") As Id_Sincronizacao,")
+    strSQL.AppendLine("         SELECT  (SELECT No_Sequencial FROM SequenciadorGeral WITH (UPDLOCK, HOLDLOCK) WHERE Nm_Atributo = 'Id_Sincronizacao') + Row_number() over(Order by " & DsCampoChavesDaTabela & ") As Id_Sincronizacao,")
     strSQL.AppendLine("                 'E' As Ds_Evento, ")
     strSQL.AppendLine("                 '" & NmTabela & "' As Nm_Tabela,")
     strSQL.AppendLine("                 " & DsCampoChavesParaGeracaoDsChaveDeTriggerDelete & " As Ds_Chave,")
@@ -556,7 +556,7 @@ Partial Class ParametroDALSQL
     strSQL.AppendLine("         ")
     strSQL.AppendLine("         INSERT INTO LogSincronizacao (Id_Sincronizacao,Ds_Evento,Nm_Tabela,Ds_Chave,Hr_Sincronizacao,Nm_UsuarioDB,No_BinaryChecksum)")
     strSQL.AppendLine("         SELECT Distinct")
-    strSQL.AppendLine("                (SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Id_Sincronizacao') + Row_number() over(Order by " & DsCampoChavesDaTabela & ") As Id_Sincronizacao,")
+    strSQL.AppendLine("                (SELECT No_Sequencial FROM SequenciadorGeral WITH (UPDLOCK, HOLDLOCK) WHERE Nm_Atributo = 'Id_Sincronizacao') + Row_number() over(Order by " & DsCampoChavesDaTabela & ") As Id_Sincronizacao,")
     strSQL.AppendLine("                'E' As Ds_Evento, ")
     strSQL.AppendLine("                '" & NmTabela & "' As Nm_Tabela,")
     strSQL.AppendLine("                 " & DsCampoChavesParaGeracaoDsChaveDeTriggerDelete & " As Ds_Chave,")

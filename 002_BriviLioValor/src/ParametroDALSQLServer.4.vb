@@ -442,7 +442,7 @@ Partial Public Class ParametroDALSqlServer
 
     Private Sub _obterComandoAtualizarEstruturaDoBancoParaVersao1448(ByRef BDados As BancoDeDados) Implements IParametroDAL._obterComandoAtualizarEstruturaDoBancoParaVersao1448
         Dim str_sql As String
-        str_sql = ParametroDALSQL._obterComandoAtualizarEstruturaDoBancoParaVersao1445Sql()
+        str_sql = ParametroDALSQL._obterComandoAtualizarEstruturaDoBancoParaVersao1448Sql()
         Dim exe_sql As New SqlClient.SqlCommand(str_sql, BDados.Conexao)
         Try
             exe_sql.ExecuteNonQuery()

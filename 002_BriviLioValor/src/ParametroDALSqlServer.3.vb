@@ -367,7 +367,7 @@ Partial Public Class ParametroDALSqlServer
     Private Sub _ObterComandoExcluirTabelaParaVersao1407Parte3(ByRef BDados As BancoDeDados) Implements IParametroDAL._ObterComandoExcluirTabelaParaVersao1407Parte3
         Dim sql As String = ParametroDALSQL._ObterComandoExcluirTabelaParaVersao1407Parte3Sql
         Dim cmd As New SqlClient.SqlCommand(sql, BDados.Conexao)
-        Dim reader As SqlDataReader
+        Dim reader As SqlDataReader = Nothing
         Dim arr As New ArrayList
 
         Try
@@ -405,6 +405,8 @@ Partial Public Class ParametroDALSqlServer
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex1), ex1)
         Catch ex As Exception
             Throw ex
+        Finally
+            If reader IsNot Nothing AndAlso Not reader.IsClosed Then reader.Close()
         End Try
     End Sub
 

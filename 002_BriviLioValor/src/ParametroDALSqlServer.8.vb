@@ -313,7 +313,7 @@ Partial Public Class ParametroDALSqlServer : Implements IParametroDAL
         Dim sSQL As String = ParametroDALSQL._obterOsBancoDeUmaIntanciaSQL()
         Dim comando = New SqlCommand(sSQL, BDados.Conexao)
         Dim listaBancos = New ArrayList
-        Dim reader As SqlDataReader
+        Dim reader As SqlDataReader = Nothing
         Try
             reader = comando.ExecuteReader()
             Do While (reader.Read())
@@ -343,6 +343,10 @@ Partial Public Class ParametroDALSqlServer : Implements IParametroDAL
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
             Throw ex
+        Finally
+            If reader IsNot Nothing AndAlso Not reader.IsClosed Then
+                reader.Close()
+            End If
         End Try
 
     End Sub

@@ -130,8 +130,8 @@ Friend Class ParametroEmpresaUsuariaDALSQL
 
         End If
 
-        ' The value of IcAtivo is never bound. Any value other than -1 adds the same test, keeping
-        ' only rows without an end date.
+        ' The value of IcAtivo is never bound. 0 keeps only rows with an end date; any other value
+        ' than -1 keeps only rows without an end date.
         If IcAtivo <> -1 Then
             If Not IcPrimeiraCondicao Then
                 Texto.AppendLine("WHERE    ")
@@ -139,7 +139,7 @@ Friend Class ParametroEmpresaUsuariaDALSQL
             Else
                 Texto.AppendLine("         And ")
             End If
-            Texto.AppendLine("ParametroEmpresaUsuaria.Dt_FinalVigencia IS NULL")
+            Texto.AppendLine(If(IcAtivo = 0, "ParametroEmpresaUsuaria.Dt_FinalVigencia IS NOT NULL", "ParametroEmpresaUsuaria.Dt_FinalVigencia IS NULL"))
         End If
 
         Return Texto.ToString()

@@ -227,7 +227,7 @@ Public Class ParametroImpressoraBO
 
         ' All four key parts are required. A CdPessoaUsuaria of 0 (Nothing for Integer) counts
         ' as missing, and so does an empty DsSerie, NmComputador or NoTipoImpresso.
-        If Not (CdPessoaUsuaria <> Nothing AndAlso DsSerie <> String.Empty AndAlso NmComputador <> String.Empty) OrElse NoTipoImpresso = String.Empty Then
+        If Not (CdPessoaUsuaria <> Nothing AndAlso DsSerie <> String.Empty AndAlso NmComputador <> String.Empty) OrElse NoTipoImpresso = Nothing Then
             Throw New Exception("Erro na consulta da ParametroImpressora, não foi informado o código para pesquisa")
         End If
 

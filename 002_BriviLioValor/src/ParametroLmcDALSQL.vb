@@ -243,8 +243,8 @@ Friend Class ParametroLmcDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim sql As New StringBuilder
         sql.AppendLine("Update ParametroLmc")
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_Observacao")
-        sql.AppendLine("      ,Ic_Sincronizado")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_Observacao")
+        sql.AppendLine("      ,Ic_Sincronizado)")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And Cd_Produto = @Cd_Produto")
 
@@ -282,8 +282,9 @@ Friend Class ParametroLmcDALSQL
 
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim sql As New StringBuilder
-        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_Observacao")
-        sql.AppendLine("      ,Ic_Sincronizado")
+        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_Observacao")
+        sql.AppendLine("      ,Ic_Sincronizado)")
+        sql.AppendLine("FROM   ParametroLmc")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And Cd_Produto = @Cd_Produto")
 

@@ -278,7 +278,7 @@ Public Class ParametroProgramaFidelidadeBO
                     IcSincronizado = CType(dr("Ic_Sincronizado"), Boolean)
                 End If
                 If dr("No_CheckSum") Is DBNull.Value Then
-                    NoCheckSum = CType(String.Empty, Integer)
+                    NoCheckSum = Nothing
                 Else
                     NoCheckSum = CType(dr("No_CheckSum"), Integer)
                 End If

@@ -204,7 +204,7 @@ Public Class ParametroRecebimentoTEFBO
                     NoBDFezAtualizacao = CType(dr("No_BDFezAtualizacao"), Integer)
                 End If
                 If dr("No_CheckSum") Is DBNull.Value Then
-                    NoCheckSum = CType(String.Empty, Integer)
+                    NoCheckSum = Nothing
                 Else
                     NoCheckSum = CType(dr("No_CheckSum"), Integer)
                 End If

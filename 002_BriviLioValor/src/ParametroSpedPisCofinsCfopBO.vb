@@ -202,7 +202,7 @@ Public Class ParametroSpedPisCofinsCfopBO
         Dim Dal As IParametroSpedPisCofinsCfopDAL = FabricaDeDados.FabricarParametroSpedPisCofinsCfopDAL
         Dim Reader As System.Data.Common.DbDataReader = Nothing
         Try
-            Reader = Dal._consultar(Me.BDados, Me.CdCfop, Me.CdPessoaUsuaria, Me.DsIdentificacaoContaContabil)
+            Reader = Dal._consultar(Me.BDados, Me.CdCfop, Me.CdPessoaUsuaria)
             ' When no row matches, the fields keep the values they had before the call.
             If (Reader.Read) Then
                 'Alimenta a parte
@@ -234,7 +234,7 @@ Public Class ParametroSpedPisCofinsCfopBO
                 If Not Reader.Item("No_CheckSum") Is System.DBNull.Value Then
                     Me.NoCheckSum = Reader.Item("No_CheckSum")
                 Else
-                    Me.NoCheckSum = String.Empty
+                    Me.NoCheckSum = 0
                 End If
             End If
             ' Cleared after every load, whether or not a row was found, so values filled from the

@@ -175,7 +175,7 @@ Public Class ParametroTEFBO
                 If Not Reader.Item("No_CheckSum") Is System.DBNull.Value Then
                     Me.NoCheckSum = Reader.Item("No_CheckSum")
                 Else
-                    Me.NoCheckSum = String.Empty
+                    Me.NoCheckSum = 0
                 End If
             End If
             ' Cleared after each load so that values read from the database do not count as edits.

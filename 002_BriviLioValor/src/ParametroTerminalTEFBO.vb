@@ -336,6 +336,8 @@ Public Class ParametroTerminalTEFBO
         _icPermitidoPreAbastecimento = False
         _noModoIdentificarFrentista = 0
         _noModoIdentificarCaixa = 0
+        _dsModoIdentificarFrentista = String.Empty
+        _dsModoIdentificarCaixa = String.Empty
         _dsServidorSitef = String.Empty
         _qtTempoMaximoMinutosMostrarAbastecimento = 0
         _qtMaximaDeParcelas = 0

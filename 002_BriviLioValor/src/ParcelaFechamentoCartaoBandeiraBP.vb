@@ -246,8 +246,8 @@ Public Class ParcelaFechamentoCartaoBandeiraBP
                     If (dr("Vl_Venda") Is DBNull.Value) = False Then .VlVenda = dr("Vl_Venda") Else .VlVenda = 0
                     If (dr("Cd_RecebivelCartao") Is DBNull.Value) = False Then .CdRecebivelCartao = dr("Cd_RecebivelCartao") Else .CdRecebivelCartao = 0
                     If (dr("Cd_BaixaRecebivelCartao") Is DBNull.Value) = False Then .CdBaixaRecebivelCartao = dr("Cd_BaixaRecebivelCartao") Else .CdBaixaRecebivelCartao = 0
-                    ' Nm_BandeiraCartao and No_Despesa are not read in this method, so those
-                    ' properties keep the values a new BO starts with, unlike Obter.
+                    If (dr("Nm_BandeiraCartao") Is DBNull.Value) = False Then .NmBandeiraCartao = dr("Nm_BandeiraCartao") Else .NmBandeiraCartao = String.Empty
+                    If (dr("No_Despesa") Is DBNull.Value) = False Then .NoDespesa = dr("No_Despesa") Else .NoDespesa = 0
                     If (dr("No_CheckSum") Is DBNull.Value) = False Then .NoCheckSum = dr("No_CheckSum") Else .NoCheckSum = 0
                 End With
                 ParcelaFechamentoCartaoBandeiraBO = item

@@ -809,6 +809,7 @@ Public Class PerdaComunicacaoBicoBO
             If Me.CdBico = 0 Then
                 Throw New ErroValidacaoException(String.Format("Erro na validação da  CdBico {0}", Me.CdBico.ToString & " é óbrigatorio "), Nothing, ocorrencias)
             End If
+            Throw New ErroValidacaoException("Erro na validação da PerdaComunicacaoBico, o registro esta desatualizado", Nothing, ocorrencias)
         End If
     End Sub
 

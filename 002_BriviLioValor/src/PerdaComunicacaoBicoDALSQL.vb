@@ -11,15 +11,17 @@ Friend Class PerdaComunicacaoBicoDALSQL
 		Dim sql As New System.Text.StringBuilder
 
 		'cdPerdaComunicacaoBico
+		sql.AppendLine("BEGIN TRAN")
 		sql.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
 		' The comma join pairs the counter row with every Parametro row, so a single identifier
 		' per call requires Parametro to hold exactly one row.
-		sql.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+		sql.AppendLine("FROM    SequenciadorGeral With (UpdLock, HoldLock), Parametro  ")
 		sql.AppendLine("WHERE  Nm_Atributo = 'Cd_PerdaComunicacaoBico'")
 
 		sql.AppendLine("UPDATE SequenciadorGeral ")
 		sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
 		sql.AppendLine("WHERE  Nm_Atributo = 'Cd_PerdaComunicacaoBico'")
+		sql.AppendLine("COMMIT TRAN")
 
 		Return sql.ToString
 

@@ -1799,10 +1799,9 @@ Public Class PessoaBO
             End If
 
             If Not dbDataReader("Ds_TipoPessoa") Is DBNull.Value Then
-                ' A null Ds_TipoPessoa becomes the text "0" through VB's implicit conversion,
-                ' where _consultar stores String.Empty.
+                ' A null Ds_TipoPessoa becomes String.Empty, as in _consultar.
                 Me.DsTipoPessoa = dbDataReader("Ds_TipoPessoa")
-            Else : Me.DsTipoPessoa = 0
+            Else : Me.DsTipoPessoa = String.Empty
             End If
 
             If Not dbDataReader("Ds_SiglaUF") Is DBNull.Value Then

@@ -703,7 +703,9 @@ Public Class PessoaDALSqlServer : Implements IPessoaDAL
 			End With
 
 			Try
-				Return CType(_Cmd.ExecuteScalar(), String)
+				Dim _Retorno As Object = _Cmd.ExecuteScalar()
+				If IsDBNull(_Retorno) Then Return String.Empty
+				Return CType(_Retorno, String)
 			Catch ex As SqlClient.SqlException
 				Throw New ExecuteSqlException(MergeSqlEParametro(_Cmd, ex), ex)
 			Catch ex As Exception

@@ -319,9 +319,9 @@ Friend Class PonVenDALSQL
         Dim SQL As New StringBuilder()
 
         SQL.AppendLine("Update PonVen")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Caixa")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Caixa")
         SQL.AppendLine("      ,Ic_Sincronizado")
-        SQL.AppendLine("      ,Nm_PonVen")
+        SQL.AppendLine("      ,Nm_PonVen)")
         SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         SQL.AppendLine("       And Cd_PonVen = @Cd_PonVen")
 
@@ -335,7 +335,7 @@ Friend Class PonVenDALSQL
         Dim SQL As New StringBuilder()
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM PonVen")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM PonVen)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'PonVen'")
 
 
@@ -350,7 +350,7 @@ Friend Class PonVenDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'PonVen') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMPonVen")
+        SQL.AppendLine("FROM   PonVen")
 
 
         Return SQL.ToString()
@@ -361,9 +361,10 @@ Friend Class PonVenDALSQL
 
         Dim SQL As New StringBuilder()
 
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Caixa")
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Caixa")
         SQL.AppendLine("      ,Ic_Sincronizado")
-        SQL.AppendLine("      ,Nm_PonVen")
+        SQL.AppendLine("      ,Nm_PonVen)")
+        SQL.AppendLine("FROM   PonVen")
         SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         SQL.AppendLine("       And Cd_PonVen = @Cd_PonVen")
 

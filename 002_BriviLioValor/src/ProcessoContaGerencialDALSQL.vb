@@ -228,7 +228,7 @@ Friend Class ProcessoContaGerencialDALSQL
         Dim SQL As New StringBuilder()
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ProcessoContaGerencial")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ProcessoContaGerencial)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'ProcessoContaGerencial'")
 
 
@@ -243,7 +243,7 @@ Friend Class ProcessoContaGerencialDALSQL
         SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         SQL.AppendLine("                             FROM   CheckSumTabela")
         SQL.AppendLine("                            WHERE  Nm_Tabela = 'ProcessoContaGerencial') As Qt_DiferencaCheckSum")
-        SQL.AppendLine("FROMProcessoContaGerencial")
+        SQL.AppendLine("FROM   ProcessoContaGerencial")
 
 
         Return SQL.ToString()

@@ -289,6 +289,7 @@ Public Class ProcessoContaGerencialDALSqlServer
         cmmValidar = New System.Data.SqlClient.SqlCommand(sqlValidar, CType(BDados.Conexao, System.Data.SqlClient.SqlConnection))
         With ProcessoContaGerencialBO
             If .CdProcessoContaGerencial <> 0 Then
+                cmmValidar.Parameters.Add("@Cd_ProcessoContaGerencial", System.Data.SqlDbType.Int, 10, "Cd_ProcessoContaGerencial")
                 cmmValidar.Parameters("@Cd_ProcessoContaGerencial").Value = .CdProcessoContaGerencial
             End If
         End With
@@ -355,8 +356,7 @@ Public Class ProcessoContaGerencialDALSqlServer
         sqlAtualizar = ProcessoContaGerencialDALSQL._selectUpDateCheckSumDeRegistroPAFSQL
         cmmAtualizar = New System.Data.SqlClient.SqlCommand(sqlAtualizar, CType(conexao, System.Data.SqlClient.SqlConnection))
         With cmmAtualizar
-            .Parameters.Add("@Cd_PessoaUsuaria", System.Data.SqlDbType.Int, 10, "Cd_PessoaUsuaria")
-            .Parameters.Add("@No_Nsu", System.Data.SqlDbType.Int, 10, "No_Nsu")
+            .Parameters.Add("@Cd_ProcessoContaGerencial", System.Data.SqlDbType.Int, 10, "Cd_ProcessoContaGerencial")
         End With
         Return cmmAtualizar
     End Function

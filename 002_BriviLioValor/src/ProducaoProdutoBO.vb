@@ -268,7 +268,7 @@ Public Class ProducaoProdutoBO
                     If Not DRCons.Item("No_CheckSum") Is DBNull.Value Then
                         NoCheckSum = DRCons.Item("No_CheckSum")
                     Else
-                        NoCheckSum = String.Empty
+                        NoCheckSum = 0
                     End If
                 
                 End If

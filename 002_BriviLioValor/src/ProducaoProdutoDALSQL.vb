@@ -15,14 +15,18 @@ Friend Class ProducaoProdutoDALSQL
         ' more digits gives Replicate a negative count, which yields NULL, and the joined number
         ' must fit in a 32-bit integer. The cross join assumes Parametro holds one row, since each
         ' further row returns another key.
+        ' The sequence row stays locked from the select until the commit, so each caller reads its
+        ' own value.
+        _sql.AppendLine("BEGIN TRANSACTION")
         _sql.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) +  Replicate('0',2 - Len(Convert(Varchar,Parametro.No_BD))) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        _sql.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        _sql.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         _sql.AppendLine("WHERE  Nm_Atributo = 'Cd_ProducaoProduto'")
         ' The increment runs after the select in the same batch, so the caller reads the value
         ' before the increment. Putting the update first would skip one number.
         _sql.AppendLine("UPDATE SequenciadorGeral ")
         _sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         _sql.AppendLine("WHERE  Nm_Atributo = 'Cd_ProducaoProduto'")
+        _sql.AppendLine("COMMIT TRANSACTION")
 
         Return _sql.ToString
 

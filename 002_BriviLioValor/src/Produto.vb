@@ -506,7 +506,7 @@ Public Class ProdutoImportacaoVendaECFBO
         ' All missing fields are collected before throwing, so the caller gets every error in
         ' one exception.
         If possuiErro Then
-            Throw New ErroValidacaoException(String.Format("Erro na validação da {0}", Me.CdProdutoVendaECF.ToString()), Nothing, erros)
+            Throw New ErroValidacaoException(String.Format("Erro na validação da {0}", Me.CdProdutoVendaECF), Nothing, erros)
         End If
     End Sub
 #End Region

@@ -187,8 +187,8 @@ Friend Class ProdutoANPDALSQL
         Dim _sql As New System.Text.StringBuilder
 
         _sql.AppendLine("Update ProdutoANP")
-        _sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-        _sql.AppendLine("      ,Nm_ProdutoANP")
+        _sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+        _sql.AppendLine("      ,Nm_ProdutoANP)")
         _sql.AppendLine("WHERE  Cd_ProdutoANP = @Cd_ProdutoANP")
 
         Return _sql.ToString
@@ -231,8 +231,9 @@ Friend Class ProdutoANPDALSQL
 
         Dim _sql As New System.Text.StringBuilder
 
-        _sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-        _sql.AppendLine("      ,Nm_ProdutoANP")
+        _sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+        _sql.AppendLine("      ,Nm_ProdutoANP)")
+        _sql.AppendLine("FROM   ProdutoANP")
         _sql.AppendLine("WHERE  Cd_ProdutoANP = @Cd_ProdutoANP")
 
         Return _sql.ToString

@@ -79,6 +79,8 @@ Public Class ProdutoBO
     Private _icFoiAtualizado As Boolean = False
     Private _IcFoiEncontradoRegistro As Boolean
     Private _idConexaoCarregada As Integer
+    Private _idConexaoCarregadaNatureza As Integer
+    Private _idConexaoCarregadaPis As Integer
 
 #End Region
 
@@ -1638,9 +1640,8 @@ Public Class ProdutoBO
 
     Friend Function _obterGrupoProduto(Optional ByVal IcRefresh As Boolean = False) As GrupoProdutoBO
         ' The cache is rebuilt when it is empty or when Contexto.IdConexao has changed since the
-        ' last load. _idConexaoCarregada is shared by the group, nature and PIS caches. Rebuilding
-        ' any one of them stamps the current id, and the other two are then treated as current on
-        ' the id test. The Or operator evaluates both sides.
+        ' last load. _idConexaoCarregada belongs to the group cache. The nature and PIS caches
+        ' keep their own stamps. The Or operator evaluates both sides.
         If _grupoProdutoBO Is Nothing Or Not _idConexaoCarregada = Contexto.IdConexao Then
 
             _grupoProdutoBO = New GrupoProdutoBO(Me.BDados)
@@ -1683,10 +1684,10 @@ Public Class ProdutoBO
     Friend _NaturezaProdutoBO As NaturezaProdutoBO
 
     Friend Function _obterNaturezaProduto(Optional ByVal IcRefresh As Boolean = False) As NaturezaProdutoBO
-        If _NaturezaProdutoBO Is Nothing Or Not _idConexaoCarregada = Contexto.IdConexao Then
+        If _NaturezaProdutoBO Is Nothing Or Not _idConexaoCarregadaNatureza = Contexto.IdConexao Then
 
             _NaturezaProdutoBO = New NaturezaProdutoBO(Me.BDados)
-            _idConexaoCarregada = Contexto.IdConexao
+            _idConexaoCarregadaNatureza = Contexto.IdConexao
         End If
 
         ' An unset nature code (0) throws before any lookup.
@@ -1723,10 +1724,10 @@ Public Class ProdutoBO
     Friend _grupoTributacaoPisBO As GrupoTributacaoPISBO
 
     Friend Function _obterGrupoTributacaoPis(Optional ByVal IcRefresh As Boolean = False) As GrupoTributacaoPISBO
-        If _grupoTributacaoPisBO Is Nothing Or Not _idConexaoCarregada = Contexto.IdConexao Then
+        If _grupoTributacaoPisBO Is Nothing Or Not _idConexaoCarregadaPis = Contexto.IdConexao Then
 
             _grupoTributacaoPisBO = New GrupoTributacaoPISBO(Me.BDados)
-            _idConexaoCarregada = Contexto.IdConexao
+            _idConexaoCarregadaPis = Contexto.IdConexao
         End If
 
         ' An unset PIS group code (0) throws before any lookup.
@@ -1850,11 +1851,11 @@ Public Class ProdutoBO
         End If
 
 
-        ' NoTribIcms is text and is converted with CDbl on each check below. An empty or
-        ' non-numeric value makes CDbl throw InvalidCastException. That exception escapes as a
-        ' plain exception, not as one of the collected validation entries. After Limpar the field
-        ' is String.Empty.
-        If CDbl(NoTribIcms) < 0 Then
+        ' NoTribIcms is text and is converted with CDbl on each check below. An empty value is
+        ' reported as required. A non-numeric value makes CDbl throw InvalidCastException. That
+        ' exception escapes as a plain exception, not as one of the collected validation entries.
+        ' After Limpar the field is String.Empty.
+        If NoTribIcms = String.Empty OrElse CDbl(NoTribIcms) < 0 Then
             exceptionValidacaoVO.Add(New ExceptionValidacaoVO("NoTribIcms", "Obrigatório"))
             existeErro = True
         End If
@@ -1887,7 +1888,7 @@ Public Class ProdutoBO
 
         ' With NoTribIcms = 0, both the base percentage and the ICMS rate must be nonzero. TxIcms
         ' is an Integer, so a fractional rate cannot be held here.
-        If CDbl(NoTribIcms) = 0 Then
+        If NoTribIcms <> String.Empty AndAlso CDbl(NoTribIcms) = 0 Then
             If TxBaseCalculo = 0 Then
                 exceptionValidacaoVO.Add(New ExceptionValidacaoVO("TxBaseCalculo", "Obrigatório"))
                 existeErro = True
@@ -1901,7 +1902,7 @@ Public Class ProdutoBO
 
         ' With NoTribIcms = 2 the base percentage must lie strictly between 0 and 100. For
         ' example, 61.11 passes, while 0 and 100 are both rejected. A rate is also required.
-        If CDbl(NoTribIcms) = 2 Then
+        If NoTribIcms <> String.Empty AndAlso CDbl(NoTribIcms) = 2 Then
             If TxBaseCalculo = 0 Then
                 exceptionValidacaoVO.Add(New ExceptionValidacaoVO("TxBaseCalculo", "Obrigatório"))
                 existeErro = True
@@ -1978,19 +1979,19 @@ Public Class ProdutoBO
             ' read here. They keep whatever the object held before.
             If dr.Read Then
                 If dr("Cd_PessoaUsuaria") IsNot DBNull.Value Then
-                    CdPessoaUsuaria = CInt(dr("Cd_PessoaUsuaria"))
+                    _cdPessoaUsuaria = CInt(dr("Cd_PessoaUsuaria"))
                 Else
-                    CdPessoaUsuaria = 0
+                    _cdPessoaUsuaria = 0
                 End If
                 If dr("Cd_Produto") IsNot DBNull.Value Then
-                    CdProduto = CInt(dr("Cd_Produto"))
+                    _cdProduto = CInt(dr("Cd_Produto"))
                 Else
-                    CdProduto = 0
+                    _cdProduto = 0
                 End If
                 If dr("Cd_CodBarras") IsNot DBNull.Value Then
-                    CdCodBarras = CInt(dr("Cd_CodBarras"))
+                    _cdCodBarras = CStr(dr("Cd_CodBarras"))
                 Else
-                    CdCodBarras = 0
+                    _cdCodBarras = String.Empty
                 End If
                 If dr("Cd_ContaMargemContribuicao") IsNot DBNull.Value Then
                     _cdContaMargemContribuicao = CInt(dr("Cd_ContaMargemContribuicao"))

@@ -141,7 +141,7 @@ Partial Friend Class ParametroDALSQL
         ' the ids are 101, 102 and 103, and the UPDATE below then moves the counter to 103.
         ' Both INSERTs must run before that UPDATE; otherwise they would read the already
         ' advanced value and skip a block.
-        _SQL.AppendLine("                SELECT  (SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Id_Integracao') + Row_number() over(Order by Cd_PessoaUsuaria,Cd_TipoNF,No_Nota) As Id_Integracao,")
+        _SQL.AppendLine("                SELECT  (SELECT No_Sequencial FROM SequenciadorGeral WITH (UPDLOCK) WHERE Nm_Atributo = 'Id_Integracao') + Row_number() over(Order by Cd_PessoaUsuaria,Cd_TipoNF,No_Nota) As Id_Integracao,")
         _SQL.AppendLine("                        'A' As Ds_Evento, ")
         _SQL.AppendLine("                        'NotaSaida' As Nm_Tabela,")
         ' The key is the three values joined by ';', for example '3;55;1024'. The duplicate
@@ -168,7 +168,7 @@ Partial Friend Class ParametroDALSQL
         _SQL.AppendLine("                SELECT  Distinct")
         ' This numbering is recomputed separately from the Integracao insert. A key gets the
         ' same id in both tables only when both WHERE clauses keep the same set of rows.
-        _SQL.AppendLine("                        (SELECT No_Sequencial FROM SequenciadorGeral WHERE Nm_Atributo = 'Id_Integracao') + Row_number() over(Order by Cd_PessoaUsuaria,Cd_TipoNF,No_Nota) As Id_Integracao,")
+        _SQL.AppendLine("                        (SELECT No_Sequencial FROM SequenciadorGeral WITH (UPDLOCK) WHERE Nm_Atributo = 'Id_Integracao') + Row_number() over(Order by Cd_PessoaUsuaria,Cd_TipoNF,No_Nota) As Id_Integracao,")
         _SQL.AppendLine("                        'A' As Ds_Evento, ")
         _SQL.AppendLine("                        'NotaSaida' As Nm_Tabela,")
         _SQL.AppendLine("                        CONVERT(VarChar, Inserted.Cd_PessoaUsuaria) + ';' + CONVERT(VarChar, Inserted.Cd_TipoNF) + ';' + CONVERT(VarChar, Inserted.No_Nota) As Ds_Chave,")

@@ -1098,8 +1098,8 @@ Public Class PagamentoBP
 			detalhe = detalhe & LoteArquivoCNAB240BO.NoFormaLancamento.ToString.PadLeft(2, "0")
 			detalhe = detalhe & "045"
 			detalhe = detalhe & New String(" ").PadLeft(1, CChar(" "))
-			detalhe = detalhe & If(PessoaBONaoFuncionaria.CdCgcCpf.Length = 11, "1", "2")
-			detalhe = detalhe & ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdCgcCpf)
+			detalhe = detalhe & If(ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdCgcCpf).Length = 11, "1", "2")
+			detalhe = detalhe & ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdCgcCpf).PadLeft(14, "0")
 			detalhe = detalhe & PagamentoBO.DsConvenioNoBanco.ToString.PadRight(20, CChar(" "))
 			detalhe = detalhe & PagamentoBO.CdAgencia.ToString.PadLeft(5, "0")
 			detalhe = detalhe & PagamentoBO.DvAgencia.ToString.PadLeft(1, "0")
@@ -1256,7 +1256,7 @@ Public Class PagamentoBP
 			Detalhe = Detalhe & QtSequencialDoRegistroNoLote.ToString.PadLeft(5, "0").Substring(0, 5)
 			Detalhe = Detalhe & "B"
 			Detalhe = Detalhe & New String(" ").PadLeft(3, CChar(" "))
-			Detalhe = Detalhe & If(PessoaBONaoFuncionaria.CdCgcCpf.Length = 11, "1", "2")
+			Detalhe = Detalhe & If(ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdCgcCpf).Length = 11, "1", "2")
 			Detalhe = Detalhe & ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdCgcCpf).PadLeft(14, "0").Substring(0, 14)
 			If Not PessoaBONaoFuncionaria.NmLogradouro = Nothing Then
 				Detalhe = Detalhe & BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmLogradouro).PadRight(30, CChar(" ")).Substring(0, 30)

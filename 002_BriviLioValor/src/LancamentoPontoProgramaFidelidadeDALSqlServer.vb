@@ -585,7 +585,7 @@ Public Class LancamentoPontoProgramaFidelidadeDALSqlServer
 
     ''' <summary>
     ''' Recalculates a loyalty account's balance through a stored procedure. Errors arrive only as
-    ''' exceptions. No Return is executed, so the function result is always 0.
+    ''' exceptions. The function returns the procedure's @No_Retorno.
     ''' </summary>
     Private Function ILancamentoPontoProgramaFidelidadeDAL_atualizaSaldoLancamentoPontoProgramaFidelidade(ByRef BDados As BancoDeDados, CdContaFidelidade As Integer) As Integer Implements ILancamentoPontoProgramaFidelidadeDAL._atualizaSaldoLancamentoPontoProgramaFidelidade
         Dim vComando As New SqlClient.SqlCommand("pLancamentoPontoProgramaFidelidade_AtualizaSaldo", BDados.Conexao)
@@ -612,6 +612,7 @@ Public Class LancamentoPontoProgramaFidelidadeDALSqlServer
                 ' message, not an ExecuteSqlException.
                 Throw New Exception(vComando.Parameters.Item("@Ds_Erro").Value.ToString)
             End If
+            Return CInt(vComando.Parameters.Item("@No_Retorno").Value)
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(vComando.MergeSqlEParametro(ex), ex)
         Catch ex As Exception

@@ -369,7 +369,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Dim dr As DbDataReader = cmd.ExecuteReader()
             Return dr
 
-        Catch exSql As ExecuteSqlException
+        Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
         Catch ex As Exception
             Throw (ex)
@@ -404,7 +404,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Dim dr As DbDataReader = cmd.ExecuteReader()
             Return dr
 
-        Catch exSql As ExecuteSqlException
+        Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
         Catch ex As Exception
             Throw (ex)
@@ -439,7 +439,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Dim dr As DbDataReader = cmd.ExecuteReader()
             Return dr
 
-        Catch exSql As ExecuteSqlException
+        Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
         Catch ex As Exception
             Throw (ex)
@@ -480,7 +480,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Dim dr As DbDataReader = cmd.ExecuteReader()
             Return dr
 
-        Catch exSql As ExecuteSqlException
+        Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
         Catch ex As Exception
             Throw (ex)
@@ -521,7 +521,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Dim dr As DbDataReader = cmd.ExecuteReader()
             Return dr
 
-        Catch exSql As ExecuteSqlException
+        Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
         Catch ex As Exception
             Throw (ex)
@@ -562,7 +562,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Dim dr As DbDataReader = cmd.ExecuteReader()
             Return dr
 
-        Catch exSql As ExecuteSqlException
+        Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
         Catch ex As Exception
             Throw (ex)
@@ -620,7 +620,7 @@ Partial Public Class NotaSaidaDALSqlServer
             Dim dr As DbDataReader = cmd.ExecuteReader()
             Return dr
 
-        Catch exSql As ExecuteSqlException
+        Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
         Catch ex As Exception
             Throw (ex)

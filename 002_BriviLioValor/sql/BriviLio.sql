@@ -9621,7 +9621,7 @@ BEGIN
     SET NOCOUNT ON;
 
     DECLARE @Cd_Veiculo as Varchar(8)
-    DECLARE @Dt_Emissao As date
+    DECLARE @Dt_Emissao As datetime
     DECLARE @No_Km As Integer
     DECLARE @No_KmAnterior as Integer
     DECLARE @Qt_KmRodado As Money
@@ -9911,11 +9911,11 @@ BEGIN
     Return 
     
 Erro:
-    CLOSE Db_Cursor01
-    DEALLOCATE Db_Cursor01
+    IF CURSOR_STATUS('global','Db_Cursor01') >= 0 CLOSE Db_Cursor01
+    IF CURSOR_STATUS('global','Db_Cursor01') >= -1 DEALLOCATE Db_Cursor01
 
-    CLOSE Db_Cursor02
-    DEALLOCATE Db_Cursor02
+    IF CURSOR_STATUS('global','Db_Cursor02') >= 0 CLOSE Db_Cursor02
+    IF CURSOR_STATUS('global','Db_Cursor02') >= -1 DEALLOCATE Db_Cursor02
 
     --ROLLBACK;
     SET @No_Retorno = 1
@@ -10054,7 +10054,8 @@ AS
                 Vl_Recebido = LanCcBancaria.Vl_Lancamento,
                 Vl_Desconto = ParcelaFechamentoCartaoBandeira.Vl_Venda - LanCcBancaria.Vl_Lancamento,
                 Vl_JurosAntecipacao = 0,
-                Vl_Ajuste = 0
+                Vl_Ajuste = 0,
+                Ic_Atualizar = 1
        FROM     ParcelaFechamentoCartaoBandeira
                 INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria
                            And RecebivelCartao.Cd_RecebivelCartao = ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao
@@ -10116,7 +10117,12 @@ AS
                 INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria
                            And BaixaRecebivelCartao.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao
        WHERE    Recebivelcartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
-                And (Recebivelcartao.Ic_Atualizar <> 0 Or BaixaRecebivelCartao.Ic_Atualizar <> 0)
+                And (Recebivelcartao.Ic_Atualizar <> 0
+                     Or EXISTS (SELECT 1
+                                FROM   BaixaRecebivelCartao BaixaAtualizar
+                                WHERE  BaixaAtualizar.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria
+                                       And BaixaAtualizar.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao
+                                       And BaixaAtualizar.Ic_Atualizar <> 0))
        GROUP BY Recebivelcartao.Cd_PessoaUsuaria,
                 Recebivelcartao.Cd_RecebivelCartao,
                 Recebivelcartao.Vl_AReceber
@@ -10963,6 +10969,7 @@ AS
                            And #MovimentoTotal.Cd_BandeiraCartao = MovimentoDiarioRecebivelCartao.Cd_BandeiraCartao
                            And #MovimentoTotal.Dt_Movimento = MovimentoDiarioRecebivelCartao.Dt_Movimento
         WHERE    #MovimentoTotal.Cd_BandeiraCartao IS NULL
+                 And MovimentoDiarioRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
         
     END TRY
     BEGIN CATCH
@@ -11552,6 +11559,7 @@ AS
                  Dt_Vencimento = ResumoEletronicoCartaoEDI.Dt_Credito,
                  Vl_AReceber = ResumoEletronicoCartaoEDI.Vl_Bruto,
                  Vl_Desconto = (ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido),
+                 Vl_Saldo = ResumoEletronicoCartaoEDI.Vl_Liquido,
                  Ic_Atualizar = 1
         FROM     ResumoEletronicoCartaoEDI
                  INNER JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
@@ -11618,7 +11626,8 @@ AS
                 INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria
                            And BaixaRecebivelCartao.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao
        WHERE    Recebivelcartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
-                And (Recebivelcartao.Ic_Atualizar <> 0 Or BaixaRecebivelCartao.Ic_Atualizar <> 0)
+                And (Recebivelcartao.Ic_Atualizar <> 0
+                     Or EXISTS (SELECT 1 FROM BaixaRecebivelCartao As BaixaMarcada WHERE BaixaMarcada.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria And BaixaMarcada.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao And BaixaMarcada.Ic_Atualizar <> 0))
        GROUP BY Recebivelcartao.Cd_PessoaUsuaria,
                 Recebivelcartao.Cd_RecebivelCartao,
                 Recebivelcartao.Vl_AReceber
@@ -11644,10 +11653,12 @@ AS
        UPDATE   RecebivelCartao
        SET      Ic_Atualizar = 0
        WHERE    Ic_Atualizar = 1
+                And Cd_PessoaUsuaria = @Cd_PessoaUsuaria
        
        UPDATE   BaixaRecebivelCartao
        SET      Ic_Atualizar = 0
        WHERE    Ic_Atualizar = 1
+                And Cd_PessoaUsuaria = @Cd_PessoaUsuaria
     END TRY
     BEGIN CATCH
         SET @Ds_Erro = 'Erro ao limpar o campo atualizar para os registros em baixa (' + ERROR_MESSAGE() + ')'

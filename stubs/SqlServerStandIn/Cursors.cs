@@ -1,5 +1,5 @@
 // Stands in for SQL Server (a stub, not a product): what the procedures' bodies use beyond single
-// statements — cursors (DECLARE ... CURSOR FOR, OPEN, FETCH, CLOSE, DEALLOCATE, @@FETCH_STATUS),
+// statements — cursors (DECLARE ... CURSOR FOR, OPEN, FETCH, CLOSE, DEALLOCATE, @@FETCH_STATUS, CURSOR_STATUS),
 // GOTO with labels, and the temporary tables a procedure creates, dropped when it ends.
 using Microsoft.SqlServer.TransactSql.ScriptDom;
 
@@ -14,6 +14,7 @@ public partial class Session
         public List<object[]> Rows;
         public List<Col> Cols;
         public int Pos = -1;
+        public bool Local;
     }
 
     readonly Dictionary<string, Cursor> cursors = new(StringComparer.OrdinalIgnoreCase);
@@ -26,13 +27,18 @@ public partial class Session
     Cursor FindCursor(CursorId id) => cursors.TryGetValue(CursorName(id), out var c) ? c
         : throw new SqlError(16916, $"A cursor with the name '{CursorName(id)}' does not exist.");
 
+    /// <summary>CURSOR_STATUS('local' or 'global', name): 1 open with rows, 0 open and empty, -1 closed, -3 no such cursor in that scope.</summary>
+    public int CursorStatus(string scope, string name) =>
+        !cursors.TryGetValue(name, out var c) || !scope.Equals(c.Local ? "local" : "global", StringComparison.OrdinalIgnoreCase) ? -3
+        : c.Rows == null ? -1 : c.Rows.Count > 0 ? 1 : 0;
+
     /// <summary>The cursor and GOTO statements; false for any other statement.</summary>
     bool ExecCursorOrGoto(TSqlStatement st)
     {
         switch (st)
         {
             case DeclareCursorStatement dc:
-                cursors[dc.Name.Value] = new Cursor(dc.CursorDefinition.Select);
+                cursors[dc.Name.Value] = new Cursor(dc.CursorDefinition.Select) { Local = dc.CursorDefinition.Options.Any(o => o.OptionKind == CursorOptionKind.Local) };
                 return true;
             case OpenCursorStatement oc:
             {

@@ -546,6 +546,7 @@ public class Translator(Session s)
             case "IDENT_CURRENT": return new E(Bind("IDENT_CURRENT", s.IdentCurrent(((StringLiteral)ps[0]).Value)), SqlType.Identity);
             case "NEWID": return new E("ts_newid()", SqlType.Guid);
             case "OBJECT_ID": return new E(s.ObjectId(((StringLiteral)ps[0]).Value)?.ToString(Inv) ?? "NULL", SqlType.Int);
+            case "CURSOR_STATUS": return new E("(" + s.CursorStatus(((StringLiteral)ps[0]).Value, ((StringLiteral)ps[1]).Value).ToString(Inv) + ")", SqlType.Int);
             case "OBJECT_NAME": return new E($"(SELECT name FROM sys_objects WHERE object_id = {P(0).Sql})", new SqlType(K.NVarChar, 128));
             case "COL_LENGTH":
                 return new E(s.TableColumns(((StringLiteral)ps[0]).Value)?.Find(c => Eq(c.Name, ((StringLiteral)ps[1]).Value)) is { } col ? (col.Type.Len != 0 ? col.Type.Len : 8).ToString(Inv) : "NULL", new SqlType(K.SmallInt));

@@ -9179,7 +9179,8 @@ BEGIN
                EstoqueSisTubulacao.Cd_SisTubulacao
       FROM     EstoqueSisTubulacao
       WHERE    EstoqueSisTubulacao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
-               And Qt_Estoque Is Null
+               And (Qt_Estoque Is Null
+                    Or (Qt_EstoqueAnt Is Null And EstoqueSisTubulacao.Dt_Estoque >= @Dt_Inicio))
       ORDER BY EstoqueSisTubulacao.Dt_Estoque,
                EstoqueSisTubulacao.Cd_SisTubulacao
       
@@ -9249,18 +9250,20 @@ BEGIN
 Erros:
    SET @No_Retorno = 1
 Fim:
-   DROP TABLE #DiaESistemaComMovimento
-   DROP TABLE #Descarga
-   DROP TABLE #Sobras
-   DROP TABLE #Venda2
-   DROP TABLE #Perdas
-   DROP TABLE #Todomovimento
-   DROP TABLE #Data
-   DROP TABLE #SistemaComMovimento
-   DROP TABLE #EstoqueCalculado
+   IF OBJECT_ID('tempdb..#DiaESistemaComMovimento') IS NOT NULL DROP TABLE #DiaESistemaComMovimento
+   IF OBJECT_ID('tempdb..#Descarga') IS NOT NULL DROP TABLE #Descarga
+   IF OBJECT_ID('tempdb..#Sobras') IS NOT NULL DROP TABLE #Sobras
+   IF OBJECT_ID('tempdb..#Venda2') IS NOT NULL DROP TABLE #Venda2
+   IF OBJECT_ID('tempdb..#Perdas') IS NOT NULL DROP TABLE #Perdas
+   IF OBJECT_ID('tempdb..#Todomovimento') IS NOT NULL DROP TABLE #Todomovimento
+   IF OBJECT_ID('tempdb..#Data') IS NOT NULL DROP TABLE #Data
+   IF OBJECT_ID('tempdb..#SistemaComMovimento') IS NOT NULL DROP TABLE #SistemaComMovimento
+   IF OBJECT_ID('tempdb..#EstoqueCalculado') IS NOT NULL DROP TABLE #EstoqueCalculado
 
-   CLOSE Db_CursorNulo --FECHA E LIMPA O CURSOR.
-   DEALLOCATE Db_CursorNulo
+   IF CURSOR_STATUS('global','Db_CursorNulo') >= 0 OR CURSOR_STATUS('local','Db_CursorNulo') >= 0
+      CLOSE Db_CursorNulo --FECHA E LIMPA O CURSOR.
+   IF CURSOR_STATUS('global','Db_CursorNulo') >= -1 OR CURSOR_STATUS('local','Db_CursorNulo') >= -1
+      DEALLOCATE Db_CursorNulo
 END
 GO
 -- ExtratoEletronicoCartaoEDI_Processar: script 1664 part 1

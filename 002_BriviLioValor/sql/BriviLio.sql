@@ -9334,7 +9334,8 @@ AS
                          ResumoEletronicoCartaoEDI.No_Agencia,
                          ResumoEletronicoCartaoEDI.No_Conta,
                          ResumoEletronicoCartaoEDI.Dt_Credito,
-                         Sum(ResumoEletronicoCartaoEDI.Vl_Liquido) As Vl_Liquido
+                         Sum(ResumoEletronicoCartaoEDI.Vl_Liquido) As Vl_Liquido,
+                         Case When BandeiraCartaoEDI.Nm_BandeiraCartaoEDI = 'OUTRAS' Then ResumoEletronicoCartaoEDI.No_ResumoDeVenda Else 0 End As No_ResumoDeVenda
                 FROM     ResumoEletronicoCartaoEDI
                          INNER JOIN AdministradoraCartaoEDI ON AdministradoraCartaoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
                          INNER JOIN BandeiraCartaoEDI ON BandeiraCartaoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
@@ -9367,17 +9368,18 @@ AS
                          Case When BandeiraCartaoEDI.Nm_BandeiraCartaoEDI = 'OUTRAS' Then ResumoEletronicoCartaoEDI.No_ResumoDeVenda
                               Else 0
                          End
-                UNION
+                UNION ALL
                 SELECT   ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI,
                       ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI,
                          AdministradoraCartaoEDI.Nm_AdministradoraCartaoEDI,
                          ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI,
-                         BandeiraCartaoEDI.Nm_BandeiraCartaoEDI + ' (' + Upper(AjusteEDI.Ds_TipoAjusteEDI) + ')' As Nm_BandeiraCartaoEDI,
+                         IsNull(BandeiraCartaoEDI.Nm_BandeiraCartaoEDI, '') + ' (' + Upper(AjusteEDI.Ds_TipoAjusteEDI) + ')' As Nm_BandeiraCartaoEDI,
                          ResumoEletronicoCartaoEDI.No_Banco,
                          ResumoEletronicoCartaoEDI.No_Agencia,
                          ResumoEletronicoCartaoEDI.No_Conta,
                          ResumoEletronicoCartaoEDI.Dt_Credito,
-                         ResumoEletronicoCartaoEDI.Vl_Liquido
+                         ResumoEletronicoCartaoEDI.Vl_Liquido,
+                         0 As No_ResumoDeVenda
                 FROM     ResumoEletronicoCartaoEDI
                          INNER JOIN AdministradoraCartaoEDI ON AdministradoraCartaoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
                          LEFT  JOIN BandeiraCartaoEDI ON BandeiraCartaoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
@@ -9403,7 +9405,7 @@ AS
     END CATCH
     
     --Varre todos os registros encontrados carregados no cursor, relação dos créditos por: administradora, bandeira, conta banco e data de crédito
-    FETCH NEXT FROM DbCursorLancamentos INTO @Id_ResumoEletronicoCartaoEDI, @Cd_AdministradoraCartaoEDI, @Nm_AdministradoraCartaoEDI, @Cd_BandeiraCartaoEDI, @Nm_BandeiraCartaoEDI, @No_Banco, @No_Agencia, @No_Conta, @Dt_Credito, @Vl_Liquido
+    FETCH NEXT FROM DbCursorLancamentos INTO @Id_ResumoEletronicoCartaoEDI, @Cd_AdministradoraCartaoEDI, @Nm_AdministradoraCartaoEDI, @Cd_BandeiraCartaoEDI, @Nm_BandeiraCartaoEDI, @No_Banco, @No_Agencia, @No_Conta, @Dt_Credito, @Vl_Liquido, @No_ResumoDeVenda
         WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
             BEGIN
                 --Verifica se a conta onde será feito o lançamento, existe na tabeerla ConBan
@@ -9494,7 +9496,21 @@ AS
                              And ResumoEletronicoCartaoEDI.No_Conta = @No_Conta
                              And ResumoEletronicoCartaoEDI.Dt_Credito = @Dt_Credito
                              And (ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI = @Id_ResumoEletronicoCartaoEDI
-                               Or @Id_ResumoEletronicoCartaoEDI = 0) -- Quanto é soma ele traz o ID com valor zero
+                               Or (@Id_ResumoEletronicoCartaoEDI = 0 -- Quanto é soma ele traz o ID com valor zero
+                                   And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3,5)
+                                   And ResumoEletronicoCartaoEDI.No_LanCcBancaria IS NULL
+                                   And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0
+                                   And Not Exists (SELECT 1 FROM AjusteEDI
+                                                   WHERE AjusteEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                                                         And AjusteEDI.Id_ResumoEletronicoCartaoEDI = ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI)
+                                   And Not Exists (SELECT 1 FROM ContratoEDI
+                                                   WHERE ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                                                         And ContratoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
+                                                         And ContratoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
+                                                         And ContratoEDI.Dt_InicioUtilizacaoEDI IS NOT NULL
+                                                         And (ResumoEletronicoCartaoEDI.Dt_ResumoVenda < ContratoEDI.Dt_InicioUtilizacaoEDI Or ResumoEletronicoCartaoEDI.Dt_ResumoVenda IS NULL))
+                                   And (Case When @Nm_BandeiraCartaoEDI = 'OUTRAS' Then ResumoEletronicoCartaoEDI.No_ResumoDeVenda Else 0 End = @No_ResumoDeVenda
+                                        Or (@Nm_BandeiraCartaoEDI = 'OUTRAS' And ResumoEletronicoCartaoEDI.No_ResumoDeVenda IS NULL And @No_ResumoDeVenda IS NULL))))
                 END TRY
                 BEGIN CATCH
                     CLOSE DbCursorLancamentos 
@@ -9503,7 +9519,7 @@ AS
                     GOTO Erros
                 END CATCH
                 
-                FETCH NEXT FROM DbCursorLancamentos INTO @Id_ResumoEletronicoCartaoEDI, @Cd_AdministradoraCartaoEDI, @Nm_AdministradoraCartaoEDI, @Cd_BandeiraCartaoEDI, @Nm_BandeiraCartaoEDI, @No_Banco, @No_Agencia, @No_Conta, @Dt_Credito, @Vl_Liquido
+                FETCH NEXT FROM DbCursorLancamentos INTO @Id_ResumoEletronicoCartaoEDI, @Cd_AdministradoraCartaoEDI, @Nm_AdministradoraCartaoEDI, @Cd_BandeiraCartaoEDI, @Nm_BandeiraCartaoEDI, @No_Banco, @No_Agencia, @No_Conta, @Dt_Credito, @Vl_Liquido, @No_ResumoDeVenda
             END
     CLOSE DbCursorLancamentos 
     DEALLOCATE DbCursorLancamentos

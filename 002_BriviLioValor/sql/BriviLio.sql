@@ -8053,7 +8053,7 @@ AS
                                          And KardexUltimoCusto.Dt_Movimento <= Kardex.Dt_Movimento
                                 ORDER BY KardexUltimoCusto.Dt_Movimento Desc),0)
    FROM   Kardex
-          INNER JOIN Estoque ON Estoque.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria
+          LEFT JOIN Estoque ON Estoque.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria
                      And Estoque.Cd_Produto = Kardex.Cd_Produto
                      And Estoque.Dt_Movimento = Kardex.Dt_Movimento
                      And Estoque.Cd_TipoKardex = Kardex.Cd_TipoKardex
@@ -8465,8 +8465,14 @@ ERROS:
    SET @No_Retorno = 1
 
 FIM:
-   CLOSE Db_Cursor01 --FECHA E LIMPA O CURSOR.
-   DEALLOCATE Db_Cursor01
+   IF CURSOR_STATUS('local','Db_Cursor02') >= 0 Or CURSOR_STATUS('global','Db_Cursor02') >= 0
+      CLOSE Db_Cursor02
+   IF CURSOR_STATUS('local','Db_Cursor02') >= -1 Or CURSOR_STATUS('global','Db_Cursor02') >= -1
+      DEALLOCATE Db_Cursor02
+   IF CURSOR_STATUS('local','Db_Cursor01') >= 0 Or CURSOR_STATUS('global','Db_Cursor01') >= 0
+      CLOSE Db_Cursor01 --FECHA E LIMPA O CURSOR.
+   IF CURSOR_STATUS('local','Db_Cursor01') >= -1 Or CURSOR_STATUS('global','Db_Cursor01') >= -1
+      DEALLOCATE Db_Cursor01
 GO
 -- Estoque_AtualizarEstoquePorProduto: script 1442 part 3
 -- ============================================================

@@ -43,8 +43,8 @@ Partial Friend Class ParametroDALSQL
       sql.AppendLine("   ")
       sql.AppendLine("   -- **************************************************************************************************************************")
       sql.AppendLine("   -- INICIO: Para as sobras e as perdas, atribui ao Vl_Unitário o valor de custo da última compra")
-      ' This step covers every date of the user, not only those from @Dt_Inicio, and only Kardex
-      ' rows that already have a matching Estoque row. Each row of types 11, 14, 21 or 24 takes
+      ' This step covers every date of the user, not only those from @Dt_Inicio, including Kardex
+      ' rows that have no matching Estoque row yet. Each row of types 11, 14, 21 or 24 takes
       ' the price of the latest type 10 row of the same product on or before its own date. If
       ' there is no such row, the price becomes 0.
       sql.AppendLine("   Update Kardex")
@@ -58,7 +58,7 @@ Partial Friend Class ParametroDALSQL
       sql.AppendLine("                                         And KardexUltimoCusto.Dt_Movimento <= Kardex.Dt_Movimento")
       sql.AppendLine("                                ORDER BY KardexUltimoCusto.Dt_Movimento Desc),0)")
       sql.AppendLine("   FROM   Kardex")
-      sql.AppendLine("          INNER JOIN Estoque ON Estoque.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria")
+      sql.AppendLine("          LEFT JOIN Estoque ON Estoque.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria")
       sql.AppendLine("                     And Estoque.Cd_Produto = Kardex.Cd_Produto")
       sql.AppendLine("                     And Estoque.Dt_Movimento = Kardex.Dt_Movimento")
       sql.AppendLine("                     And Estoque.Cd_TipoKardex = Kardex.Cd_TipoKardex")

@@ -10332,7 +10332,7 @@ AS
                                      And ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI = BaixaRecebivelCartao.Id_ResumoEletronicoCartaoEDI
                 WHERE     BaixaRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
 				          And BaixaRecebivelCartao.Cd_RecebivelCartao IS NULL
-				          And ResumoEletronicoCartaoEDI.Ic_Duplicado = 0
+				          And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0
 				          And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)
 						  And ResumoEletronicoCartaoEDI.Dt_ResumoVenda >= @Dt_InicioControle
                 ORDER BY  ResumoEletronicoCartaoEDI.Dt_Credito
@@ -10452,6 +10452,8 @@ AS
                     END TRY
                     BEGIN CATCH
                        SET @Ds_Erro = 'Erro associar baixa recebivel e recebivel (' + ERROR_MESSAGE() + ')'
+                       CLOSE DbCursorBaixaRecebivelCartao
+                       DEALLOCATE DbCursorBaixaRecebivelCartao
                        GOTO Erros
                     END CATCH
                 END
@@ -10492,10 +10494,10 @@ AS
     BEGIN TRY
         UPDATE   BaixaRecebivelCartao
         SET      Dt_Recebimento = ResumoEletronicoCartaoEDI.Dt_Credito,
-                 Vl_Recebido = ResumoEletronicoCartaoEDI.Vl_Liquido,
+                 Vl_Recebido = Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then 0 Else ResumoEletronicoCartaoEDI.Vl_Liquido End,
                  Vl_Desconto = (ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido),
                  Vl_JurosAntecipacao = 0,
-                 Vl_Ajuste = 0,
+                 Vl_Ajuste = Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then ResumoEletronicoCartaoEDI.Vl_Liquido Else 0 End,
                  Ic_Atualizar = 1
         FROM     ResumoEletronicoCartaoEDI
                  INNER JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
@@ -10507,7 +10509,7 @@ AS
                  And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)
                  And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0
                  And (BaixaRecebivelCartao.Dt_Recebimento <> ResumoEletronicoCartaoEDI.Dt_Credito
-                      Or BaixaRecebivelCartao.Vl_Recebido <> ResumoEletronicoCartaoEDI.Vl_Liquido
+                      Or BaixaRecebivelCartao.Vl_Recebido <> Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then 0 Else ResumoEletronicoCartaoEDI.Vl_Liquido End
                       Or BaixaRecebivelCartao.Vl_Desconto <> ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido)
     END TRY
     BEGIN CATCH

@@ -11288,7 +11288,7 @@ AS
                  And (FechamentoCartao.Dt_FechamentoCartao <> RecebivelCartao.Dt_Venda
                       Or ParcelaFechamentoCartaoBandeira.Dt_CreditoBanco <> RecebivelCartao.Dt_Vencimento
                       Or ParcelaFechamentoCartaoBandeira.Vl_Venda <> RecebivelCartao.Vl_AReceber
-                      Or ItemDespesa.Vl_Lancamento <> RecebivelCartao.Vl_Desconto)
+                      Or IsNull(ItemDespesa.Vl_Lancamento,0) <> RecebivelCartao.Vl_Desconto)
     END TRY
     BEGIN CATCH
         SET @Ds_Erro = 'Erro ao atualizar recebível cartão (' + ERROR_MESSAGE() + ')'
@@ -11334,7 +11334,12 @@ AS
                 INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria
                            And BaixaRecebivelCartao.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao
        WHERE    Recebivelcartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
-                And (Recebivelcartao.Ic_Atualizar <> 0 Or BaixaRecebivelCartao.Ic_Atualizar <> 0)
+                And (Recebivelcartao.Ic_Atualizar <> 0
+                     Or EXISTS (SELECT 1
+                                FROM   BaixaRecebivelCartao BaixaAtualizar
+                                WHERE  BaixaAtualizar.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria
+                                       And BaixaAtualizar.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao
+                                       And BaixaAtualizar.Ic_Atualizar <> 0))
        GROUP BY Recebivelcartao.Cd_PessoaUsuaria,
                 Recebivelcartao.Cd_RecebivelCartao,
                 Recebivelcartao.Vl_AReceber

@@ -184,8 +184,7 @@ Partial Friend Class ParametroDALSQL
       stSQL.AppendLine("    END CATCH")
       stSQL.AppendLine("    ")
       ' Only receivables already linked to a parcel are compared. When a parcel has no fee
-      ' item, Vl_Lancamento is NULL and the discount test is unknown, so only the date and sale
-      ' value tests can select that row.
+      ' item, Vl_Lancamento counts as 0 in the discount test, as it does in the SET.
       stSQL.AppendLine("    -- 2) Atualiza registros caso data de venda, data de recebimento, ou valor esteja diferente entre Parcela e Recebível")
       stSQL.AppendLine("    BEGIN TRY")
       stSQL.AppendLine("        UPDATE   RecebivelCartao")
@@ -211,7 +210,7 @@ Partial Friend Class ParametroDALSQL
       stSQL.AppendLine("                 And (FechamentoCartao.Dt_FechamentoCartao <> RecebivelCartao.Dt_Venda")
       stSQL.AppendLine("                      Or ParcelaFechamentoCartaoBandeira.Dt_CreditoBanco <> RecebivelCartao.Dt_Vencimento")
       stSQL.AppendLine("                      Or ParcelaFechamentoCartaoBandeira.Vl_Venda <> RecebivelCartao.Vl_AReceber")
-      stSQL.AppendLine("                      Or ItemDespesa.Vl_Lancamento <> RecebivelCartao.Vl_Desconto)")
+      stSQL.AppendLine("                      Or IsNull(ItemDespesa.Vl_Lancamento,0) <> RecebivelCartao.Vl_Desconto)")
       stSQL.AppendLine("    END TRY")
       stSQL.AppendLine("    BEGIN CATCH")
       stSQL.AppendLine("        SET @Ds_Erro = 'Erro ao atualizar recebível cartão (' + ERROR_MESSAGE() + ')'")
@@ -267,7 +266,12 @@ Partial Friend Class ParametroDALSQL
       stSQL.AppendLine("       WHERE    Recebivelcartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
       ' A receivable is recalculated when either it or any of its settlements is flagged. All
       ' of its settlements are then summed, not only the flagged ones.
-      stSQL.AppendLine("                And (Recebivelcartao.Ic_Atualizar <> 0 Or BaixaRecebivelCartao.Ic_Atualizar <> 0)")
+      stSQL.AppendLine("                And (Recebivelcartao.Ic_Atualizar <> 0")
+      stSQL.AppendLine("                     Or EXISTS (SELECT 1")
+      stSQL.AppendLine("                                FROM   BaixaRecebivelCartao BaixaAtualizar")
+      stSQL.AppendLine("                                WHERE  BaixaAtualizar.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria")
+      stSQL.AppendLine("                                       And BaixaAtualizar.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao")
+      stSQL.AppendLine("                                       And BaixaAtualizar.Ic_Atualizar <> 0))")
       stSQL.AppendLine("       GROUP BY Recebivelcartao.Cd_PessoaUsuaria,")
       stSQL.AppendLine("                Recebivelcartao.Cd_RecebivelCartao,")
       stSQL.AppendLine("                Recebivelcartao.Vl_AReceber")

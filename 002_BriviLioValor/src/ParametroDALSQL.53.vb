@@ -360,12 +360,11 @@ Partial Class ParametroDALSQL
       ' takes the most recently issued entry item delivered before @Dt_Inicio: previous ST plus
       ' item ST plus base times rate / 100, divided by the item quantity and rounded to 6
       ' decimals. Example: 0 + 12.00 + 100.00 * 18 / 100 = 30.00 over 20 units gives 1.500000. An
-      ' item with zero quantity that passes the filter makes the division fail, which rolls back
-      ' the whole run.
+      ' item with zero quantity is skipped.
       Sql.AppendLine("              If @Vl_IcmsStFinalCalculado <= 0")
       Sql.AppendLine("                 BEGIN")
       Sql.AppendLine("                    SET @Vl_IcmsStFinalCalculado = IsNull((SELECT   TOP 1 ")
-      Sql.AppendLine("                                                                    Round((ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + (Vl_BaseCalculoIcms * Tx_Icms / 100)) / ItemNotaEntrada.Qt_UnidadeItem,6) As Vl_IcmsSTPorUnidade")
+      Sql.AppendLine("                                                                    Round((ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + (Vl_BaseCalculoIcms * Tx_Icms / 100)) / NullIf(ItemNotaEntrada.Qt_UnidadeItem,0),6) As Vl_IcmsSTPorUnidade")
       Sql.AppendLine("                                                           FROM     NotaEntrada")
       Sql.AppendLine("                                                                    INNER JOIN ItemNotaEntrada ON ItemNotaEntrada.Cd_PessoaUsuaria = NotaEntrada.Cd_PessoaUsuaria")
       Sql.AppendLine("                                                                               And ItemNotaEntrada.No_Entrada = NotaEntrada.No_Entrada")
@@ -379,6 +378,7 @@ Partial Class ParametroDALSQL
       ' both lookups pick from the same items.
       Sql.AppendLine("                                                                    And ItemNotaEntrada.No_SitTributaria IN ('010','110','210','310','410','510','610','710','030','130','230','330','430','530','630','730','060','160','260','360','460','560','660','760')")
       Sql.AppendLine("                                                                    And (ItemNotaEntrada.Vl_IcmsStAnterior + ItemNotaEntrada.Vl_IcmsSTItem + Vl_BaseCalculoIcms) > 0")
+      Sql.AppendLine("                                                                    And ItemNotaEntrada.Qt_UnidadeItem <> 0")
       Sql.AppendLine("                                                           ORDER BY NotaEntrada.Dt_Emissao Desc),0)")
       Sql.AppendLine("                 END")
       Sql.AppendLine("")

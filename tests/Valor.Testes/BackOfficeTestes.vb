@@ -428,4 +428,79 @@ Public Class BackOfficeTestes
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The card reconciliation settings of a company without a reconciler (code 0, kept as NULL)
+    ''' saved a second time replace the first ones.
+    ''' </summary>
+    <Fact>
+    Public Sub ParametroConciliadoraCartaoSemConciliadoraSalvoDuasVezes()
+        Dim BP As New ParametroConciliadoraCartaoBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario())
+
+        Try
+            For Each DsChaveAPI As String In {"CHAVE1985A", "CHAVE1985B"}
+                Dim Parametro As ParametroConciliadoraCartaoBO = BP.Novo()
+                Parametro.CdPessoaUsuaria = 1985
+                Parametro.DsChaveAPI = DsChaveAPI
+                BP.Salvar(Parametro)
+            Next
+
+            Assert.Equal({"CHAVE1985B"}, BP.Consultar(1985).Select(Function(P) P.DsChaveAPI))
+        Finally
+            Banco.Executar("DELETE FROM ParametroConciliadoraCartao WHERE Cd_PessoaUsuaria = 1985")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The tax number of a person saved without one (PessoaBP.ObterCnpjOuCPF, asked for the seller of a
+    ''' card sale) is empty.
+    ''' </summary>
+    <Fact>
+    Public Sub CnpjOuCpfDePessoaSemDocumentoEVazio()
+        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, No_TipoPessoa) VALUES (1980, 'FRENTISTA SEM CPF', 1)")
+
+        Try
+            Assert.Equal("", New PessoaBP(Enumerador.ModuloSistema.ValorPosSitef, BancoFixture.Usuario()).ObterCnpjOuCPF(1980))
+        Finally
+            Banco.Executar("DELETE FROM Pessoa WHERE Cd_Pessoa = 1980")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' An ECF product mapping included without its ECF product code (ProdutoImportacaoVendaECFBP.Incluir)
+    ''' is refused with the validation error that lists the code as required.
+    ''' </summary>
+    <Fact>
+    Public Sub IncluirMapeamentoECFSemCodigoRecusaComErroDeValidacao()
+        Dim BP As New ProdutoImportacaoVendaECFBP(Enumerador.ModuloSistema.WEB, BancoFixture.Usuario())
+        Dim Mapeamento As ProdutoImportacaoVendaECFBO = BP.Novo()
+        Mapeamento.CdPessoaUsuaria = 1 : Mapeamento.CdTipoImportacaoVendaECF = 1 : Mapeamento.CdProduto = 10
+
+        Dim Erro As ErroValidacaoException = Assert.Throws(Of ErroValidacaoException)(Sub() BP.Incluir(Mapeamento))
+
+        Assert.Equal({"CdProdutoVendaECF"}, Erro.ListaExceptionVO.Select(Function(E) E.NmAtributo))
+    End Sub
+
+    ''' <summary>
+    ''' A nozzle outage loaded, then changed by someone else and saved in edit mode
+    ''' (PerdaComunicacaoBicoBP.Alterar), is refused as out of date and keeps the other change.
+    ''' </summary>
+    <Fact>
+    Public Sub AlterarPerdaDeComunicacaoDesatualizadaRecusa()
+        Banco.Executar("INSERT INTO PerdaComunicacaoBico (Cd_Bico, Cd_PerdaComunicacaoBico, Cd_PessoaUsuaria, No_AndamentoRegistro) VALUES (19, 1990, 1, 1)")
+        Dim BP As New PerdaComunicacaoBicoBP(Enumerador.ModuloSistema.AutoPosto, BancoFixture.Usuario())
+
+        Try
+            Dim Perda As PerdaComunicacaoBicoBO = BP.Obter(19, 1990, 1)
+            Banco.Executar("UPDATE PerdaComunicacaoBico SET No_AndamentoRegistro = 2 WHERE Cd_PerdaComunicacaoBico = 1990")
+            Perda.NoAndamentoImpressao = 3
+            Perda.NoEdicaoObjeto = Enumerador.TipoEdicao.Alterar
+
+            Assert.Throws(Of ErroValidacaoException)(Sub() BP.Alterar(Perda))
+
+            Assert.Equal(2, BP.Obter(19, 1990, 1).NoAndamentoRegistro)
+        Finally
+            Banco.Executar("DELETE FROM PerdaComunicacaoBico WHERE Cd_PerdaComunicacaoBico = 1990")
+        End Try
+    End Sub
+
 End Class

@@ -207,4 +207,19 @@ Public Class CaixaBPTestes
         Assert.Equal(5.5D, CDec(Assert.Single(BP.ObterAbatecimentoQueForamBaixadoComoAfericao(1, "542,541")).VlTotal))
     End Sub
 
+    ''' <summary>
+    ''' Issue 52: the seller, mileage and vehicle of a sale's note updated with no customer (an empty
+    ''' customer code, NotaSaidaBP.AtualizarVendedorNaNotaSaida) are saved, the note left without one.
+    ''' </summary>
+    <Fact>
+    Public Sub AtualizarVendedorNaNotaSemClienteGravaOVendedor()
+        Banco.Executar("INSERT INTO NotaSaida (Cd_PessoaUsuaria, Cd_TipoNF, No_Nota, No_StatusNFe, Cd_Pessoa) VALUES (1, 104, 551, 1, 4)")
+        Dim BP As New NotaSaidaBP(Enumerador.ModuloSistema.NF2, BancoFixture.Usuario())
+
+        BP.AtualizarVendedorNaNotaSaida(1, 104, 551, "ABC1D23", "", 521, 1234, "ENTREGA")
+
+        Assert.Equal(521, CInt(Consultar("SELECT Cd_Vendedor FROM NotaSaida WHERE Cd_TipoNF = 104 AND No_Nota = 551")))
+        Assert.Equal(0, CInt(Consultar("SELECT COUNT(*) FROM NotaSaida WHERE No_Nota = 551 AND Cd_Pessoa IS NOT NULL")))
+    End Sub
+
 End Class

@@ -143,4 +143,41 @@ Public Class EstruturaESincronizacaoTestes
         Dim NoTipoBD As Enumerador.TipoBD = FabricaDeDados.NoTipoBD(Enumerador.ModuloSistema.ValorPosSitef)
     End Sub
 
+    ''' <summary>
+    ''' 4: a company that never set the message its PDV prints (Ds_MensagemPDV NULL) doesn't stop the
+    ''' upgrade: script 1661 makes the column required after filling it with an empty message.
+    ''' </summary>
+    <Fact>
+    Public Sub AtualizarEstruturaDoBancoComEmpresaSemMensagemDoPDV()
+        Dim Porta As Integer = Banco.OutroBanco("versao1600semmensagem.db", " --load tests/Valor.Testes/Posto.sql")
+        BancoFixture.Executar(Porta, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "Versao1600.sql")))
+        BancoFixture.Executar(Porta, "UPDATE Parametro SET No_VersaoBD = 1600")
+        BancoFixture.Executar(Porta, "UPDATE EmpresaUsuaria SET Ds_MensagemPDV = NULL")
+        Configurar("ValorWindowns", Porta)
+
+        Call New ParametroBP(Enumerador.ModuloSistema.Sincronizador, BancoFixture.Usuario()).AtualizarEstruturaDoBanco()
+
+        Assert.Equal({"1674"}, Consultar(Porta, "SELECT No_VersaoBD FROM Parametro"))
+        Assert.Equal({""}, Consultar(Porta, "SELECT Ds_MensagemPDV FROM EmpresaUsuaria"))
+    End Sub
+
+    ''' <summary>
+    ''' 5: with two companies, each with its report 295, script 1603 gives each company one report 296
+    ''' of its own and the upgrade goes on to 1674.
+    ''' </summary>
+    <Fact>
+    Public Sub AtualizarEstruturaDoBancoComDuasEmpresas()
+        Dim Porta As Integer = Banco.OutroBanco("versao1600duasempresas.db", " --load tests/Valor.Testes/Posto.sql")
+        BancoFixture.Executar(Porta, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "Versao1600.sql")))
+        BancoFixture.Executar(Porta, "UPDATE Parametro SET No_VersaoBD = 1600")
+        BancoFixture.Executar(Porta, "INSERT INTO EmpresaUsuaria (Cd_PessoaUsuaria, Cd_AtividadeEconomica, Ds_MensagemPDV) VALUES (2, '4731800', 'VOLTE SEMPRE')")
+        BancoFixture.Executar(Porta, "INSERT INTO Relatorio (Cd_PessoaUsuaria, Cd_Relatorio, Cd_FiltroRelatorio, Nm_ArquivoRelatorio) VALUES (1, 295, 46, 'RelContaAPagar9.rpt'), (2, 295, 46, 'RelContaAPagar9.rpt')")
+        Configurar("ValorWindowns", Porta)
+
+        Call New ParametroBP(Enumerador.ModuloSistema.Sincronizador, BancoFixture.Usuario()).AtualizarEstruturaDoBanco()
+
+        Assert.Equal({"1674"}, Consultar(Porta, "SELECT No_VersaoBD FROM Parametro"))
+        Assert.Equal({"1|47", "2|47"}, Consultar(Porta, "SELECT Cd_PessoaUsuaria, Cd_FiltroRelatorio FROM Relatorio WHERE Cd_Relatorio = 296 ORDER BY Cd_PessoaUsuaria"))
+    End Sub
+
 End Class

@@ -273,4 +273,58 @@ Public Class FinanceiroTestes
         Assert.Equal("CLIENTE FIEL 3094", Lancamento.NmClienteFidelidade)
     End Sub
 
+    ''' <summary>
+    ''' Issue 52: two bills' payments (3096, 3097) summed into one bank entry: deleting one of them
+    ''' (PagamentoDeContaBP.Excluir) is refused, and the payment stays.
+    ''' </summary>
+    <Fact>
+    Public Sub PagamentoSomadoNoMesmoLancamentoBancarioNaoEExcluido()
+        Banco.Executar("INSERT INTO PagamentoDeConta (Cd_PessoaUsuaria, Cd_Pagamento, No_ContasAPagar, Ic_Sincronizado) VALUES (1, 3096, 3096, 0), (1, 3097, 3097, 0)")
+        Banco.Executar("INSERT INTO PagamentoPorLanCcBancaria (Cd_PessoaUsuaria, Cd_Pagamento, No_LanCcBancaria) VALUES (1, 3096, 3096), (1, 3097, 3096)")
+        Dim BP As New PagamentoDeContaBP(Enumerador.ModuloSistema.Compras, BancoFixture.Usuario())
+        Dim Pagamento As PagamentoDeContaBO = BP.Obter(3096, 1, 3096)
+        Pagamento.NoEdicaoObjeto = Enumerador.TipoEdicao.Exclusao
+
+        Assert.Throws(Of ErroValidacaoException)(Sub() BP.Excluir(Pagamento))
+
+        Assert.Equal(1, CInt(Consultar("SELECT COUNT(*) FROM PagamentoDeConta WHERE Cd_PessoaUsuaria = 1 AND Cd_Pagamento = 3096")))
+    End Sub
+
+    ''' <summary>
+    ''' Issue 52: the card receivables job of station 3041 leaves the daily card movement of another
+    ''' station (3042) as it is.
+    ''' </summary>
+    <Fact>
+    Public Sub AtualizarRecebiveisDeCartaoMantemOMovimentoDeOutraEmpresa()
+        Banco.Executar("INSERT INTO MovimentoDiarioRecebivelCartao (Cd_PessoaUsuaria, Cd_AdministradoraCartao, Cd_BandeiraCartao, Dt_Movimento, Vl_Venda) VALUES (3042, 1, 1, '2024-05-10', 80)")
+        Banco.Executar("INSERT INTO ParametroModoControleVendaCartao (Cd_PessoaUsuaria, No_ModoControleVendaCartao, Dt_Inicial) VALUES (3041, 2, '2024-01-01')")
+        Dim BP As New FechamentoCartaoBandeiraBP(Enumerador.ModuloSistema.Desktop, BancoFixture.Usuario())
+        Dim Avisos(4) As String
+
+        Assert.True(BP.AtualizarMovimentoDiarioRecebivelCartao(3041, Avisos(0), Avisos(1), Avisos(2), Avisos(3), Avisos(4)))
+
+        Assert.Equal(80D, CDec(Consultar("SELECT Vl_Venda FROM MovimentoDiarioRecebivelCartao WHERE Cd_PessoaUsuaria = 3042")))
+    End Sub
+
+    ''' <summary>
+    ''' Issue 52: an instalment of 150.00 credited at 145.00, then the bank entry corrected to 140.00:
+    ''' the next run of the job brings the receivable to 140.00 received.
+    ''' </summary>
+    <Fact>
+    Public Sub AtualizarRecebiveisDeCartaoSegueOLancamentoBancarioCorrigido()
+        Banco.Executar("INSERT INTO ParametroModoControleVendaCartao (Cd_PessoaUsuaria, No_ModoControleVendaCartao, Dt_Inicial) VALUES (3043, 2, '2024-01-01')")
+        Banco.Executar("INSERT INTO FechamentoCartao (Cd_PessoaUsuaria, Cd_FechamentoCartao, Cd_AdministradoraCartao, Dt_FechamentoCartao) VALUES (3043, 3043, 1, '2024-05-10')")
+        Banco.Executar("INSERT INTO FechamentoCartaoBandeira (Cd_PessoaUsuaria, Cd_FechamentoCartao, Cd_BandeiraCartao, Vl_Venda) VALUES (3043, 3043, 1, 150)")
+        Banco.Executar("INSERT INTO LanCcBancaria (Cd_PessoaUsuaria, No_LanCcBancaria, Vl_Lancamento) VALUES (3043, 3043, 145)")
+        Banco.Executar("INSERT INTO ParcelaFechamentoCartaoBandeira (Cd_PessoaUsuaria, Cd_FechamentoCartao, Cd_BandeiraCartao, No_Parcela, Dt_CreditoBanco, Vl_Venda, No_LanCcBancaria) VALUES (3043, 3043, 1, 1, '2024-06-10', 150, 3043)")
+        Dim BP As New FechamentoCartaoBandeiraBP(Enumerador.ModuloSistema.Desktop, BancoFixture.Usuario())
+        Dim Avisos(4) As String
+        Assert.True(BP.AtualizarMovimentoDiarioRecebivelCartao(3043, Avisos(0), Avisos(1), Avisos(2), Avisos(3), Avisos(4)))
+        Banco.Executar("UPDATE LanCcBancaria SET Vl_Lancamento = 140 WHERE Cd_PessoaUsuaria = 3043 AND No_LanCcBancaria = 3043")
+
+        Assert.True(BP.AtualizarMovimentoDiarioRecebivelCartao(3043, Avisos(0), Avisos(1), Avisos(2), Avisos(3), Avisos(4)))
+
+        Assert.Equal(140D, CDec(Consultar("SELECT Vl_Recebido FROM RecebivelCartao WHERE Cd_PessoaUsuaria = 3043")))
+    End Sub
+
 End Class

@@ -205,4 +205,21 @@ Public Class ProcedimentosTestes
         Assert.Empty(Consultar("SELECT * FROM Kardex WHERE Cd_PessoaUsuaria = 1 AND Cd_Kardex = " & CdKardex))
     End Sub
 
+    ''' <summary>
+    ''' Issue 52: a surplus (type 11, entered at 4.50) on a day that has no Estoque row yet takes the
+    ''' last purchase's cost (5.00) in the same Estoque_AtualizarEstoque run, so that day's entry cost
+    ''' and average stay 5.00.
+    ''' </summary>
+    <Fact>
+    Public Sub AtualizaEstoqueKardexRepreciaSobraDeDiaSemEstoque()
+        Banco.Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto) VALUES (1, 225, 'GASOLINA ADITIVADA')")
+        Banco.Executar("INSERT INTO Kardex (Cd_Kardex, Cd_PessoaUsuaria, Cd_Produto, Dt_Movimento, Cd_TipoKardex, Cd_TipoMovimentoKardex, Qt_Unidade, Vl_Unitario) VALUES " &
+                       "(5251, 1, 225, '2024-06-03', 1, 10, 1000, 5.00), (5252, 1, 225, '2024-06-04', 1, 11, 100, 4.50)")
+
+        Assert.True(New KardexBP(Enumerador.ModuloSistema.Gerencial, BancoFixture.Usuario()).AtualizaEstoqueKardex(1, New Date(2024, 6, 1)))
+
+        Assert.Equal(5D, CDec(Assert.Single(Consultar("SELECT Vl_Unitario FROM Kardex WHERE Cd_PessoaUsuaria = 1 AND Cd_Kardex = 5252"))(0)))
+        Assert.Equal({5D, 5D}, Assert.Single(Consultar("SELECT Vl_CustoMedioEntrada, Vl_CustoMedioFinal FROM Estoque WHERE Cd_PessoaUsuaria = 1 AND Cd_Produto = 225 AND Dt_Movimento = '2024-06-04'")).Select(Function(x) CDec(x)))
+    End Sub
+
 End Class

@@ -8053,7 +8053,7 @@ AS
                                          And KardexUltimoCusto.Dt_Movimento <= Kardex.Dt_Movimento
                                 ORDER BY KardexUltimoCusto.Dt_Movimento Desc),0)
    FROM   Kardex
-          INNER JOIN Estoque ON Estoque.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria
+          LEFT JOIN Estoque ON Estoque.Cd_PessoaUsuaria = Kardex.Cd_PessoaUsuaria
                      And Estoque.Cd_Produto = Kardex.Cd_Produto
                      And Estoque.Dt_Movimento = Kardex.Dt_Movimento
                      And Estoque.Cd_TipoKardex = Kardex.Cd_TipoKardex
@@ -8465,8 +8465,14 @@ ERROS:
    SET @No_Retorno = 1
 
 FIM:
-   CLOSE Db_Cursor01 --FECHA E LIMPA O CURSOR.
-   DEALLOCATE Db_Cursor01
+   IF CURSOR_STATUS('local','Db_Cursor02') >= 0 Or CURSOR_STATUS('global','Db_Cursor02') >= 0
+      CLOSE Db_Cursor02
+   IF CURSOR_STATUS('local','Db_Cursor02') >= -1 Or CURSOR_STATUS('global','Db_Cursor02') >= -1
+      DEALLOCATE Db_Cursor02
+   IF CURSOR_STATUS('local','Db_Cursor01') >= 0 Or CURSOR_STATUS('global','Db_Cursor01') >= 0
+      CLOSE Db_Cursor01 --FECHA E LIMPA O CURSOR.
+   IF CURSOR_STATUS('local','Db_Cursor01') >= -1 Or CURSOR_STATUS('global','Db_Cursor01') >= -1
+      DEALLOCATE Db_Cursor01
 GO
 -- Estoque_AtualizarEstoquePorProduto: script 1442 part 3
 -- ============================================================
@@ -9179,7 +9185,8 @@ BEGIN
                EstoqueSisTubulacao.Cd_SisTubulacao
       FROM     EstoqueSisTubulacao
       WHERE    EstoqueSisTubulacao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
-               And Qt_Estoque Is Null
+               And (Qt_Estoque Is Null
+                    Or (Qt_EstoqueAnt Is Null And EstoqueSisTubulacao.Dt_Estoque >= @Dt_Inicio))
       ORDER BY EstoqueSisTubulacao.Dt_Estoque,
                EstoqueSisTubulacao.Cd_SisTubulacao
       
@@ -9249,18 +9256,20 @@ BEGIN
 Erros:
    SET @No_Retorno = 1
 Fim:
-   DROP TABLE #DiaESistemaComMovimento
-   DROP TABLE #Descarga
-   DROP TABLE #Sobras
-   DROP TABLE #Venda2
-   DROP TABLE #Perdas
-   DROP TABLE #Todomovimento
-   DROP TABLE #Data
-   DROP TABLE #SistemaComMovimento
-   DROP TABLE #EstoqueCalculado
+   IF OBJECT_ID('tempdb..#DiaESistemaComMovimento') IS NOT NULL DROP TABLE #DiaESistemaComMovimento
+   IF OBJECT_ID('tempdb..#Descarga') IS NOT NULL DROP TABLE #Descarga
+   IF OBJECT_ID('tempdb..#Sobras') IS NOT NULL DROP TABLE #Sobras
+   IF OBJECT_ID('tempdb..#Venda2') IS NOT NULL DROP TABLE #Venda2
+   IF OBJECT_ID('tempdb..#Perdas') IS NOT NULL DROP TABLE #Perdas
+   IF OBJECT_ID('tempdb..#Todomovimento') IS NOT NULL DROP TABLE #Todomovimento
+   IF OBJECT_ID('tempdb..#Data') IS NOT NULL DROP TABLE #Data
+   IF OBJECT_ID('tempdb..#SistemaComMovimento') IS NOT NULL DROP TABLE #SistemaComMovimento
+   IF OBJECT_ID('tempdb..#EstoqueCalculado') IS NOT NULL DROP TABLE #EstoqueCalculado
 
-   CLOSE Db_CursorNulo --FECHA E LIMPA O CURSOR.
-   DEALLOCATE Db_CursorNulo
+   IF CURSOR_STATUS('global','Db_CursorNulo') >= 0 OR CURSOR_STATUS('local','Db_CursorNulo') >= 0
+      CLOSE Db_CursorNulo --FECHA E LIMPA O CURSOR.
+   IF CURSOR_STATUS('global','Db_CursorNulo') >= -1 OR CURSOR_STATUS('local','Db_CursorNulo') >= -1
+      DEALLOCATE Db_CursorNulo
 END
 GO
 -- ExtratoEletronicoCartaoEDI_Processar: script 1664 part 1
@@ -9331,7 +9340,8 @@ AS
                          ResumoEletronicoCartaoEDI.No_Agencia,
                          ResumoEletronicoCartaoEDI.No_Conta,
                          ResumoEletronicoCartaoEDI.Dt_Credito,
-                         Sum(ResumoEletronicoCartaoEDI.Vl_Liquido) As Vl_Liquido
+                         Sum(ResumoEletronicoCartaoEDI.Vl_Liquido) As Vl_Liquido,
+                         Case When BandeiraCartaoEDI.Nm_BandeiraCartaoEDI = 'OUTRAS' Then ResumoEletronicoCartaoEDI.No_ResumoDeVenda Else 0 End As No_ResumoDeVenda
                 FROM     ResumoEletronicoCartaoEDI
                          INNER JOIN AdministradoraCartaoEDI ON AdministradoraCartaoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
                          INNER JOIN BandeiraCartaoEDI ON BandeiraCartaoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
@@ -9364,17 +9374,18 @@ AS
                          Case When BandeiraCartaoEDI.Nm_BandeiraCartaoEDI = 'OUTRAS' Then ResumoEletronicoCartaoEDI.No_ResumoDeVenda
                               Else 0
                          End
-                UNION
+                UNION ALL
                 SELECT   ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI,
                       ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI,
                          AdministradoraCartaoEDI.Nm_AdministradoraCartaoEDI,
                          ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI,
-                         BandeiraCartaoEDI.Nm_BandeiraCartaoEDI + ' (' + Upper(AjusteEDI.Ds_TipoAjusteEDI) + ')' As Nm_BandeiraCartaoEDI,
+                         IsNull(BandeiraCartaoEDI.Nm_BandeiraCartaoEDI, '') + ' (' + Upper(AjusteEDI.Ds_TipoAjusteEDI) + ')' As Nm_BandeiraCartaoEDI,
                          ResumoEletronicoCartaoEDI.No_Banco,
                          ResumoEletronicoCartaoEDI.No_Agencia,
                          ResumoEletronicoCartaoEDI.No_Conta,
                          ResumoEletronicoCartaoEDI.Dt_Credito,
-                         ResumoEletronicoCartaoEDI.Vl_Liquido
+                         ResumoEletronicoCartaoEDI.Vl_Liquido,
+                         0 As No_ResumoDeVenda
                 FROM     ResumoEletronicoCartaoEDI
                          INNER JOIN AdministradoraCartaoEDI ON AdministradoraCartaoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
                          LEFT  JOIN BandeiraCartaoEDI ON BandeiraCartaoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
@@ -9400,7 +9411,7 @@ AS
     END CATCH
     
     --Varre todos os registros encontrados carregados no cursor, relação dos créditos por: administradora, bandeira, conta banco e data de crédito
-    FETCH NEXT FROM DbCursorLancamentos INTO @Id_ResumoEletronicoCartaoEDI, @Cd_AdministradoraCartaoEDI, @Nm_AdministradoraCartaoEDI, @Cd_BandeiraCartaoEDI, @Nm_BandeiraCartaoEDI, @No_Banco, @No_Agencia, @No_Conta, @Dt_Credito, @Vl_Liquido
+    FETCH NEXT FROM DbCursorLancamentos INTO @Id_ResumoEletronicoCartaoEDI, @Cd_AdministradoraCartaoEDI, @Nm_AdministradoraCartaoEDI, @Cd_BandeiraCartaoEDI, @Nm_BandeiraCartaoEDI, @No_Banco, @No_Agencia, @No_Conta, @Dt_Credito, @Vl_Liquido, @No_ResumoDeVenda
         WHILE @@FETCH_STATUS = 0 --PERCORRE ENQUANTO HOUVER REGISTROS
             BEGIN
                 --Verifica se a conta onde será feito o lançamento, existe na tabeerla ConBan
@@ -9491,7 +9502,21 @@ AS
                              And ResumoEletronicoCartaoEDI.No_Conta = @No_Conta
                              And ResumoEletronicoCartaoEDI.Dt_Credito = @Dt_Credito
                              And (ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI = @Id_ResumoEletronicoCartaoEDI
-                               Or @Id_ResumoEletronicoCartaoEDI = 0) -- Quanto é soma ele traz o ID com valor zero
+                               Or (@Id_ResumoEletronicoCartaoEDI = 0 -- Quanto é soma ele traz o ID com valor zero
+                                   And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3,5)
+                                   And ResumoEletronicoCartaoEDI.No_LanCcBancaria IS NULL
+                                   And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0
+                                   And Not Exists (SELECT 1 FROM AjusteEDI
+                                                   WHERE AjusteEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                                                         And AjusteEDI.Id_ResumoEletronicoCartaoEDI = ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI)
+                                   And Not Exists (SELECT 1 FROM ContratoEDI
+                                                   WHERE ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
+                                                         And ContratoEDI.Cd_AdministradoraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_AdministradoraCartaoEDI
+                                                         And ContratoEDI.Cd_BandeiraCartaoEDI = ResumoEletronicoCartaoEDI.Cd_BandeiraCartaoEDI
+                                                         And ContratoEDI.Dt_InicioUtilizacaoEDI IS NOT NULL
+                                                         And (ResumoEletronicoCartaoEDI.Dt_ResumoVenda < ContratoEDI.Dt_InicioUtilizacaoEDI Or ResumoEletronicoCartaoEDI.Dt_ResumoVenda IS NULL))
+                                   And (Case When @Nm_BandeiraCartaoEDI = 'OUTRAS' Then ResumoEletronicoCartaoEDI.No_ResumoDeVenda Else 0 End = @No_ResumoDeVenda
+                                        Or (@Nm_BandeiraCartaoEDI = 'OUTRAS' And ResumoEletronicoCartaoEDI.No_ResumoDeVenda IS NULL And @No_ResumoDeVenda IS NULL))))
                 END TRY
                 BEGIN CATCH
                     CLOSE DbCursorLancamentos 
@@ -9500,7 +9525,7 @@ AS
                     GOTO Erros
                 END CATCH
                 
-                FETCH NEXT FROM DbCursorLancamentos INTO @Id_ResumoEletronicoCartaoEDI, @Cd_AdministradoraCartaoEDI, @Nm_AdministradoraCartaoEDI, @Cd_BandeiraCartaoEDI, @Nm_BandeiraCartaoEDI, @No_Banco, @No_Agencia, @No_Conta, @Dt_Credito, @Vl_Liquido
+                FETCH NEXT FROM DbCursorLancamentos INTO @Id_ResumoEletronicoCartaoEDI, @Cd_AdministradoraCartaoEDI, @Nm_AdministradoraCartaoEDI, @Cd_BandeiraCartaoEDI, @Nm_BandeiraCartaoEDI, @No_Banco, @No_Agencia, @No_Conta, @Dt_Credito, @Vl_Liquido, @No_ResumoDeVenda
             END
     CLOSE DbCursorLancamentos 
     DEALLOCATE DbCursorLancamentos
@@ -9621,7 +9646,7 @@ BEGIN
     SET NOCOUNT ON;
 
     DECLARE @Cd_Veiculo as Varchar(8)
-    DECLARE @Dt_Emissao As date
+    DECLARE @Dt_Emissao As datetime
     DECLARE @No_Km As Integer
     DECLARE @No_KmAnterior as Integer
     DECLARE @Qt_KmRodado As Money
@@ -9911,11 +9936,11 @@ BEGIN
     Return 
     
 Erro:
-    CLOSE Db_Cursor01
-    DEALLOCATE Db_Cursor01
+    IF CURSOR_STATUS('global','Db_Cursor01') >= 0 CLOSE Db_Cursor01
+    IF CURSOR_STATUS('global','Db_Cursor01') >= -1 DEALLOCATE Db_Cursor01
 
-    CLOSE Db_Cursor02
-    DEALLOCATE Db_Cursor02
+    IF CURSOR_STATUS('global','Db_Cursor02') >= 0 CLOSE Db_Cursor02
+    IF CURSOR_STATUS('global','Db_Cursor02') >= -1 DEALLOCATE Db_Cursor02
 
     --ROLLBACK;
     SET @No_Retorno = 1
@@ -10054,7 +10079,8 @@ AS
                 Vl_Recebido = LanCcBancaria.Vl_Lancamento,
                 Vl_Desconto = ParcelaFechamentoCartaoBandeira.Vl_Venda - LanCcBancaria.Vl_Lancamento,
                 Vl_JurosAntecipacao = 0,
-                Vl_Ajuste = 0
+                Vl_Ajuste = 0,
+                Ic_Atualizar = 1
        FROM     ParcelaFechamentoCartaoBandeira
                 INNER JOIN RecebivelCartao ON RecebivelCartao.Cd_PessoaUsuaria = ParcelaFechamentoCartaoBandeira.Cd_PessoaUsuaria
                            And RecebivelCartao.Cd_RecebivelCartao = ParcelaFechamentoCartaoBandeira.Cd_RecebivelCartao
@@ -10116,7 +10142,12 @@ AS
                 INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria
                            And BaixaRecebivelCartao.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao
        WHERE    Recebivelcartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
-                And (Recebivelcartao.Ic_Atualizar <> 0 Or BaixaRecebivelCartao.Ic_Atualizar <> 0)
+                And (Recebivelcartao.Ic_Atualizar <> 0
+                     Or EXISTS (SELECT 1
+                                FROM   BaixaRecebivelCartao BaixaAtualizar
+                                WHERE  BaixaAtualizar.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria
+                                       And BaixaAtualizar.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao
+                                       And BaixaAtualizar.Ic_Atualizar <> 0))
        GROUP BY Recebivelcartao.Cd_PessoaUsuaria,
                 Recebivelcartao.Cd_RecebivelCartao,
                 Recebivelcartao.Vl_AReceber
@@ -10301,7 +10332,7 @@ AS
                                      And ResumoEletronicoCartaoEDI.Id_ResumoEletronicoCartaoEDI = BaixaRecebivelCartao.Id_ResumoEletronicoCartaoEDI
                 WHERE     BaixaRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
 				          And BaixaRecebivelCartao.Cd_RecebivelCartao IS NULL
-				          And ResumoEletronicoCartaoEDI.Ic_Duplicado = 0
+				          And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0
 				          And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)
 						  And ResumoEletronicoCartaoEDI.Dt_ResumoVenda >= @Dt_InicioControle
                 ORDER BY  ResumoEletronicoCartaoEDI.Dt_Credito
@@ -10421,6 +10452,8 @@ AS
                     END TRY
                     BEGIN CATCH
                        SET @Ds_Erro = 'Erro associar baixa recebivel e recebivel (' + ERROR_MESSAGE() + ')'
+                       CLOSE DbCursorBaixaRecebivelCartao
+                       DEALLOCATE DbCursorBaixaRecebivelCartao
                        GOTO Erros
                     END CATCH
                 END
@@ -10461,10 +10494,10 @@ AS
     BEGIN TRY
         UPDATE   BaixaRecebivelCartao
         SET      Dt_Recebimento = ResumoEletronicoCartaoEDI.Dt_Credito,
-                 Vl_Recebido = ResumoEletronicoCartaoEDI.Vl_Liquido,
+                 Vl_Recebido = Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then 0 Else ResumoEletronicoCartaoEDI.Vl_Liquido End,
                  Vl_Desconto = (ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido),
                  Vl_JurosAntecipacao = 0,
-                 Vl_Ajuste = 0,
+                 Vl_Ajuste = Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then ResumoEletronicoCartaoEDI.Vl_Liquido Else 0 End,
                  Ic_Atualizar = 1
         FROM     ResumoEletronicoCartaoEDI
                  INNER JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
@@ -10476,7 +10509,7 @@ AS
                  And ResumoEletronicoCartaoEDI.No_TipoResumoVenda IN (2,3)
                  And IsNull(ResumoEletronicoCartaoEDI.Ic_Duplicado,0) = 0
                  And (BaixaRecebivelCartao.Dt_Recebimento <> ResumoEletronicoCartaoEDI.Dt_Credito
-                      Or BaixaRecebivelCartao.Vl_Recebido <> ResumoEletronicoCartaoEDI.Vl_Liquido
+                      Or BaixaRecebivelCartao.Vl_Recebido <> Case When ResumoEletronicoCartaoEDI.No_TipoResumoVenda = 3 Then 0 Else ResumoEletronicoCartaoEDI.Vl_Liquido End
                       Or BaixaRecebivelCartao.Vl_Desconto <> ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido)
     END TRY
     BEGIN CATCH
@@ -10963,6 +10996,7 @@ AS
                            And #MovimentoTotal.Cd_BandeiraCartao = MovimentoDiarioRecebivelCartao.Cd_BandeiraCartao
                            And #MovimentoTotal.Dt_Movimento = MovimentoDiarioRecebivelCartao.Dt_Movimento
         WHERE    #MovimentoTotal.Cd_BandeiraCartao IS NULL
+                 And MovimentoDiarioRecebivelCartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
         
     END TRY
     BEGIN CATCH
@@ -11254,7 +11288,7 @@ AS
                  And (FechamentoCartao.Dt_FechamentoCartao <> RecebivelCartao.Dt_Venda
                       Or ParcelaFechamentoCartaoBandeira.Dt_CreditoBanco <> RecebivelCartao.Dt_Vencimento
                       Or ParcelaFechamentoCartaoBandeira.Vl_Venda <> RecebivelCartao.Vl_AReceber
-                      Or ItemDespesa.Vl_Lancamento <> RecebivelCartao.Vl_Desconto)
+                      Or IsNull(ItemDespesa.Vl_Lancamento,0) <> RecebivelCartao.Vl_Desconto)
     END TRY
     BEGIN CATCH
         SET @Ds_Erro = 'Erro ao atualizar recebível cartão (' + ERROR_MESSAGE() + ')'
@@ -11300,7 +11334,12 @@ AS
                 INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria
                            And BaixaRecebivelCartao.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao
        WHERE    Recebivelcartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
-                And (Recebivelcartao.Ic_Atualizar <> 0 Or BaixaRecebivelCartao.Ic_Atualizar <> 0)
+                And (Recebivelcartao.Ic_Atualizar <> 0
+                     Or EXISTS (SELECT 1
+                                FROM   BaixaRecebivelCartao BaixaAtualizar
+                                WHERE  BaixaAtualizar.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria
+                                       And BaixaAtualizar.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao
+                                       And BaixaAtualizar.Ic_Atualizar <> 0))
        GROUP BY Recebivelcartao.Cd_PessoaUsuaria,
                 Recebivelcartao.Cd_RecebivelCartao,
                 Recebivelcartao.Vl_AReceber
@@ -11552,6 +11591,7 @@ AS
                  Dt_Vencimento = ResumoEletronicoCartaoEDI.Dt_Credito,
                  Vl_AReceber = ResumoEletronicoCartaoEDI.Vl_Bruto,
                  Vl_Desconto = (ResumoEletronicoCartaoEDI.Vl_Bruto - ResumoEletronicoCartaoEDI.Vl_Liquido),
+                 Vl_Saldo = ResumoEletronicoCartaoEDI.Vl_Liquido,
                  Ic_Atualizar = 1
         FROM     ResumoEletronicoCartaoEDI
                  INNER JOIN ContratoEDI ON ContratoEDI.Cd_PessoaUsuaria = ResumoEletronicoCartaoEDI.Cd_PessoaUsuaria
@@ -11618,7 +11658,8 @@ AS
                 INNER JOIN BaixaRecebivelCartao ON BaixaRecebivelCartao.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria
                            And BaixaRecebivelCartao.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao
        WHERE    Recebivelcartao.Cd_PessoaUsuaria = @Cd_PessoaUsuaria
-                And (Recebivelcartao.Ic_Atualizar <> 0 Or BaixaRecebivelCartao.Ic_Atualizar <> 0)
+                And (Recebivelcartao.Ic_Atualizar <> 0
+                     Or EXISTS (SELECT 1 FROM BaixaRecebivelCartao As BaixaMarcada WHERE BaixaMarcada.Cd_PessoaUsuaria = Recebivelcartao.Cd_PessoaUsuaria And BaixaMarcada.Cd_RecebivelCartao = Recebivelcartao.Cd_RecebivelCartao And BaixaMarcada.Ic_Atualizar <> 0))
        GROUP BY Recebivelcartao.Cd_PessoaUsuaria,
                 Recebivelcartao.Cd_RecebivelCartao,
                 Recebivelcartao.Vl_AReceber
@@ -11644,10 +11685,12 @@ AS
        UPDATE   RecebivelCartao
        SET      Ic_Atualizar = 0
        WHERE    Ic_Atualizar = 1
+                And Cd_PessoaUsuaria = @Cd_PessoaUsuaria
        
        UPDATE   BaixaRecebivelCartao
        SET      Ic_Atualizar = 0
        WHERE    Ic_Atualizar = 1
+                And Cd_PessoaUsuaria = @Cd_PessoaUsuaria
     END TRY
     BEGIN CATCH
         SET @Ds_Erro = 'Erro ao limpar o campo atualizar para os registros em baixa (' + ERROR_MESSAGE() + ')'

@@ -1643,7 +1643,7 @@ Public Class ProdutoBP
 			codigo = Produto._incluir()
 
 			If Produto.CdProdutoIntegracao > 0 Then
-				_salvarProdutoIntegracao(Produto.CdPessoaUsuaria, Produto.CdProduto, codigo)
+				_salvarProdutoIntegracao(Produto.CdPessoaUsuaria, Produto.CdProduto, Produto.CdProdutoIntegracao)
 			End If
 			_BicoBP()._enviarPrecoParaBicos(Produto.CdPessoaUsuaria, Produto.CdProduto)
 
@@ -3329,11 +3329,11 @@ Public Class ProdutoBP
 			My.Computer.FileSystem.CreateDirectory(NmDirectorio)
 		End If
 		If IcIcluirEstoque = True Then
-			' The file name is the current time as yyyyMMddhhmmss, plus T when stock is
-			' included or P otherwise. In this format hh is the 12-hour hour.
-			_nomeArquivo = Format(Now(), "yyyyMMddhhmmss") & "T.txt"
+			' The file name is the current time as yyyyMMddHHmmss, plus T when stock is
+			' included or P otherwise. In this format HH is the 24-hour hour.
+			_nomeArquivo = Format(Now(), "yyyyMMddHHmmss") & "T.txt"
 		Else
-			_nomeArquivo = Format(Now(), "yyyyMMddhhmmss") & "P.txt"
+			_nomeArquivo = Format(Now(), "yyyyMMddHHmmss") & "P.txt"
 		End If
 		Dim StreamWriter As StreamWriter
 		' This StreamWriter constructor replaces a file of the same name and writes UTF-8

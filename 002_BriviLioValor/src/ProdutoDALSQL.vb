@@ -747,7 +747,7 @@ Friend Class ProdutoDALSQL
             AuConexao.AppendLine("Upper(A.Cd_CodBarras) Like @CdCodBarras")
         End If
 
-        If IcRestaurarDefaulSeNaoEcontrarRegistro Then
+        If IcRestaurarDefaulSeNaoEcontrarRegistro AndAlso CdCodBarras <> 0 Then
             If IcAcescentaraClausulaWhere = False Then
                 AuConexao.AppendLine("WHERE    ")
                 IcAcescentaraClausulaWhere = True
@@ -757,7 +757,7 @@ Friend Class ProdutoDALSQL
             AuConexao.AppendLine("Upper(A.Cd_CodBarras) Like @CdCodBarras")
         End If
 
-        If IcConsultaUltimoCusto Then
+        If IcConsultaUltimoCusto AndAlso CdCodBarras <> 0 Then
             If IcAcescentaraClausulaWhere = False Then
                 AuConexao.AppendLine("WHERE    ")
                 IcAcescentaraClausulaWhere = True
@@ -889,7 +889,7 @@ Friend Class ProdutoDALSQL
         Dim AuConexao As New Text.StringBuilder
         ' The DROP at the start lets the batch run repeatedly on one connection. The DROP at the
         ' end removes the table once Qt_Venda is written.
-        AuConexao.AppendLine("If EXISTS( SELECT * from Tempdb ..SysObjects Where Name Like '#Venda%')")
+        AuConexao.AppendLine("If OBJECT_ID('tempdb..#Venda') IS NOT NULL")
         AuConexao.AppendLine("DROP TABLE #Venda")
         AuConexao.AppendLine()
         AuConexao.AppendLine("CREATE TABLE #Venda(")
@@ -936,13 +936,14 @@ Friend Class ProdutoDALSQL
         AuConexao.AppendLine("WHERE    Cd_PessoaUsuaria = @CdPessoaUsuaria")
         AuConexao.AppendLine("         And Qt_DiasVenda > DateDiff(d,@DtInicial,@DtFinal)")
         AuConexao.AppendLine()
-        ' This update has no WHERE, so every Produto row is rewritten. Products with no type 20
+        ' This update rewrites every Produto row of @CdPessoaUsuaria. Products with no type 20
         ' movement in the period get 0.
         AuConexao.AppendLine("Update   Produto")
-        AuConexao.AppendLine("SET      Qt_Venda = Isnull((SELECT   B.Qt_Unidade / Qt_DiasVenda")
+        AuConexao.AppendLine("SET      Qt_Venda = Isnull((SELECT   B.Qt_Unidade / NullIf(Qt_DiasVenda,0)")
         AuConexao.AppendLine("                            FROM     #Venda B")
         AuConexao.AppendLine("                            WHERE    B.Cd_PessoaUsuaria = Produto.Cd_PessoaUsuaria")
         AuConexao.AppendLine("                                     And B.Cd_Produto = Produto.Cd_Produto),0)")
+        AuConexao.AppendLine("WHERE    Produto.Cd_PessoaUsuaria = @CdPessoaUsuaria")
         AuConexao.AppendLine("If EXISTS( SELECT * from Tempdb ..SysObjects Where Name Like '#Venda%')")
         AuConexao.AppendLine("DROP TABLE #Venda")
         AuConexao.AppendLine()
@@ -1127,11 +1128,11 @@ Friend Class ProdutoDALSQL
         Dim AuConexao As New Text.StringBuilder
         ' The temp tables are dropped first so the batch can run again on the same connection
         ' without a "table already exists" error. Temp table names are stored in tempdb with a
-        ' suffix, hence the LIKE.
-        AuConexao.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#TempProdutos%')")
+        ' suffix, hence OBJECT_ID with the tempdb prefix.
+        AuConexao.AppendLine("If OBJECT_ID('tempdb..#TempProdutos') IS NOT NULL")
         AuConexao.AppendLine("DROP TABLE #TempProdutos")
         AuConexao.AppendLine()
-        AuConexao.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#VendaPeriodo%')")
+        AuConexao.AppendLine("If OBJECT_ID('tempdb..#VendaPeriodo') IS NOT NULL")
         AuConexao.AppendLine("DROP TABLE #VendaPeriodo")
         AuConexao.AppendLine()
         AuConexao.AppendLine("-- Identificar quais produtos serão incluídos na relação de compra")
@@ -1207,13 +1208,14 @@ Friend Class ProdutoDALSQL
         AuConexao.AppendLine("WHERE    Produto.Cd_PessoaUsuaria = @CdPessoaUsuaria -- Parametro")
         AuConexao.AppendLine("         And Produto.Qt_Venda <> 0")
         AuConexao.AppendLine()
-        ' This update has no WHERE, so it rewrites Qt_Venda on every Produto row. Products absent
+        ' This update rewrites Qt_Venda on every Produto row of @CdPessoaUsuaria. Products absent
         ' from #VendaPeriodo get 0.
         AuConexao.AppendLine("Update   Produto")
-        AuConexao.AppendLine("SET      Qt_Venda = Isnull((SELECT   B.Qt_Unidade / Qt_DiasVenda")
+        AuConexao.AppendLine("SET      Qt_Venda = Isnull((SELECT   B.Qt_Unidade / NullIf(Qt_DiasVenda,0)")
         AuConexao.AppendLine("                            FROM     #VendaPeriodo B")
         AuConexao.AppendLine("                            WHERE    B.Cd_PessoaUsuaria = Produto.Cd_PessoaUsuaria")
         AuConexao.AppendLine("                                     And B.Cd_Produto = Produto.Cd_Produto),0)")
+        AuConexao.AppendLine("WHERE    Produto.Cd_PessoaUsuaria = @CdPessoaUsuaria -- Parametro")
         AuConexao.AppendLine()
         AuConexao.AppendLine("Update Produto")
         ' The suggestion is the forecast demand over @QtDiasSugestaoDeCompra days minus the stock,
@@ -1311,6 +1313,7 @@ Friend Class ProdutoDALSQL
         AuConexao.AppendLine("FROM   Cliente")
         AuConexao.AppendLine("       LEFT JOIN  RestricaoDeVenda ON RestricaoDeVenda.Cd_PessoaUsuaria = Cliente.Cd_PessoaUsuaria")
         AuConexao.AppendLine("	              And RestricaoDeVenda.Cd_Cliente = Cliente.Cd_Cliente")
+        AuConexao.AppendLine("	              And RestricaoDeVenda.Cd_Produto = @CdProduto")
         AuConexao.AppendLine("WHERE  Cliente.Cd_PessoaUsuaria = @CdPessoaUsuaria")
         AuConexao.AppendLine("       And Cliente.Cd_Cliente = @CdCliente")
         AuConexao.AppendLine("	   And Cliente.No_RestricaoDeVenda = 1")

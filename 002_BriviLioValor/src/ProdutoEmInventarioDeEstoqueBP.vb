@@ -347,6 +347,12 @@ Public Class ProdutoEmInventarioDeEstoqueBP
                         .QtEstoqueSistema = Nothing
                     End If
 
+                    If Not SQLDataReader("Cd_Kardex") Is DBNull.Value Then
+                        .CdKardex = SQLDataReader("Cd_Kardex")
+                    Else
+                        .CdKardex = 0
+                    End If
+
                     If Not SQLDataReader("No_CheckSum") Is DBNull.Value Then
                         .NoCheckSum = SQLDataReader("No_CheckSum")
                     Else
@@ -434,6 +440,12 @@ Public Class ProdutoEmInventarioDeEstoqueBP
                         .QtEstoqueSistema = SQLDataReader("Qt_EstoqueSistema")
                     Else
                         .QtEstoqueSistema = Nothing
+                    End If
+
+                    If Not SQLDataReader("Cd_Kardex") Is DBNull.Value Then
+                        .CdKardex = SQLDataReader("Cd_Kardex")
+                    Else
+                        .CdKardex = 0
                     End If
 
                     If Not SQLDataReader("No_CheckSum") Is DBNull.Value Then

@@ -524,6 +524,9 @@ Public Class ProdutoEmInventarioDeEstoqueDALSqlServer
         Dim _sql As String
         _sql = ProdutoEmInventarioDeEstoqueDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
         Dim _cmd As New SqlClient.SqlCommand(_sql, CType(BDados.Conexao, SqlClient.SqlConnection))
+        _cmd.Parameters.Add("@Cd_InventarioDeEstoque", System.Data.SqlDbType.Int, 10, "Cd_InventarioDeEstoque")
+        _cmd.Parameters.Add("@Cd_PessoaUsuaria", System.Data.SqlDbType.Int, 10, "Cd_PessoaUsuaria")
+        _cmd.Parameters.Add("@Cd_Produto", System.Data.SqlDbType.Int, 10, "Cd_Produto")
 
         With ProdutoEmInventarioDeEstoqueBO
             If .CdInventarioDeEstoque <> Nothing Then

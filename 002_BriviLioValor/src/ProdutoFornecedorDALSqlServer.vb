@@ -407,16 +407,21 @@ Public Class ProdutoFornecedorDALSqlServer
         Dim comando As New SqlClient.SqlCommand(sql.ToString, BDados.Conexao)
         Dim resultado As Boolean
         With ProdutoFornecedorBO
-            ' Zero keys and an empty code add no parameter at all here, while the checksum update
-            ' sends DBNull for them.
+            ' Zero keys and an empty code are sent as DBNull, as the checksum update does.
             If Not (.CdFornecedor = Nothing) Then
                 comando.Parameters.AddWithValue("@Cd_Fornecedor", .CdFornecedor)
+            Else
+                comando.Parameters.AddWithValue("@Cd_Fornecedor", System.Convert.DBNull)
             End If
             If Not (.CdPessoaUsuaria = Nothing) Then
                 comando.Parameters.AddWithValue("@Cd_PessoaUsuaria", .CdPessoaUsuaria)
+            Else
+                comando.Parameters.AddWithValue("@Cd_PessoaUsuaria", System.Convert.DBNull)
             End If
             If .CdProdutoFornecedor <> String.Empty Then
                 comando.Parameters.AddWithValue("@Cd_ProdutoFornecedor", .CdProdutoFornecedor)
+            Else
+                comando.Parameters.AddWithValue("@Cd_ProdutoFornecedor", System.Convert.DBNull)
             End If
         End With
         Try

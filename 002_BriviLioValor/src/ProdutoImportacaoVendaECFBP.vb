@@ -190,7 +190,7 @@ Public Class ProdutoImportacaoVendaECFBP
         ' The guard throws only when all three keys pass their empty test. Nothing for an Integer
         ' is 0, so supplying any one key lets the lookup proceed.
         If CdPessoaUsuaria = Nothing And
-            CdProdutoVendaECF = 0 And
+            (String.IsNullOrEmpty(CdProdutoVendaECF) OrElse CdProdutoVendaECF = "0") And
             CdTipoImportacaoVendaECF = Nothing Then
             Throw New Exception("Erro na consulta da ProdutoImportacaoVendaECF, não foi informado o código para pesquisa")
         End If
@@ -409,7 +409,7 @@ Public Class ProdutoImportacaoVendaECFBP
                            ByRef CdProdutoVendaECF As String,
                            ByRef CdTipoImportacaoVendaECF As Integer) As ProdutoImportacaoVendaECFBO
         If CdPessoaUsuaria = Nothing And
-            CdProdutoVendaECF = 0 And
+            (String.IsNullOrEmpty(CdProdutoVendaECF) OrElse CdProdutoVendaECF = "0") And
             CdTipoImportacaoVendaECF = Nothing Then
             Throw New Exception("Erro na consulta da ProdutoImportacaoVendaECF, não foi informado o código para pesquisa")
         End If

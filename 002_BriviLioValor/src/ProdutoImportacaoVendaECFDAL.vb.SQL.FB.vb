@@ -36,7 +36,7 @@ Friend Class ProdutoImportacaoVendaECFDALSQL
         Sql.AppendLine("FROM   ProdutoImportacaoVendaECF")
         Sql.AppendLine("       INNER JOIN Produto On Produto.Cd_Produto = ProdutoImportacaoVendaECF.Cd_Produto")
         Sql.AppendLine("       INNER JOIN TipoImportacaoVendaECF On TipoImportacaoVendaECF.Cd_TipoImportacaoVendaECF = ProdutoImportacaoVendaECF.Cd_TipoImportacaoVendaECF")
-        Sql.AppendLine("       INNER JOIN MFDItensCadastrados On MFDItensCadastrados.IDCodigoItem = ProdutoImportacaoVendaECF.Cd_ProdutoVendaECF")
+        Sql.AppendLine("       INNER JOIN MFDItensCadastrados On MFDItensCadastrados.Codigo = ProdutoImportacaoVendaECF.Cd_ProdutoVendaECF")
 
         ' The first condition writes WHERE and sets this flag, and later conditions then start
         ' with And. A new filter must follow the same pattern, or the text gets two WHERE keywords
@@ -97,7 +97,7 @@ Friend Class ProdutoImportacaoVendaECFDALSQL
         Sql.AppendLine("FROM   ProdutoImportacaoVendaECF")
         Sql.AppendLine("       INNER JOIN Produto On Produto.Cd_Produto = ProdutoImportacaoVendaECF.Cd_Produto")
         Sql.AppendLine("       INNER JOIN TipoImportacaoVendaECF On TipoImportacaoVendaECF.Cd_TipoImportacaoVendaECF = ProdutoImportacaoVendaECF.Cd_TipoImportacaoVendaECF")
-        Sql.AppendLine("       INNER JOIN MFDItensCadastrados On MFDItensCadastrados.IDCodigoItem = ProdutoImportacaoVendaECF.Cd_ProdutoVendaECF")
+        Sql.AppendLine("       INNER JOIN MFDItensCadastrados On MFDItensCadastrados.Codigo = ProdutoImportacaoVendaECF.Cd_ProdutoVendaECF")
         Dim _where As Boolean
         If CdPessoaUsuaria <> 0 Then
             If _where = False Then
@@ -188,7 +188,7 @@ Friend Class ProdutoImportacaoVendaECFDALSQL
         Sql.AppendLine("FROM   ProdutoImportacaoVendaECF")
         Sql.AppendLine("       INNER JOIN Produto On Produto.Cd_Produto = ProdutoImportacaoVendaECF.Cd_Produto")
         Sql.AppendLine("       INNER JOIN TipoImportacaoVendaECF On TipoImportacaoVendaECF.Cd_TipoImportacaoVendaECF = ProdutoImportacaoVendaECF.Cd_TipoImportacaoVendaECF")
-        Sql.AppendLine("       INNER JOIN MFDItensCadastrados On MFDItensCadastrados.IDCodigoItem = ProdutoImportacaoVendaECF.Cd_ProdutoVendaECF")
+        Sql.AppendLine("       INNER JOIN MFDItensCadastrados On MFDItensCadastrados.Codigo = ProdutoImportacaoVendaECF.Cd_ProdutoVendaECF")
 
         Dim _where As Boolean
         If CdPessoaUsuaria <> 0 Then
@@ -294,8 +294,8 @@ Friend Class ProdutoImportacaoVendaECFDALSQL
         Sql.AppendLine("       Produto.Nm_Produto,")
         Sql.AppendLine("       ProdutoImportacaoVendaECF.Tx_Conversao")
         Sql.AppendLine("FROM MFDItensCadastrados")
-        ' This query matches Cd_ProdutoVendaECF against MFDItensCadastrados.Codigo, while the
-        ' listing queries match it against IDCodigoItem.
+        ' This query matches Cd_ProdutoVendaECF against MFDItensCadastrados.Codigo, as the
+        ' listing queries do.
         Sql.AppendLine("       LEFT JOIN ProdutoImportacaoVendaECF On ProdutoImportacaoVendaECF.Cd_ProdutoVendaECF  = MFDItensCadastrados.Codigo")
         Sql.AppendLine("       LEFT JOIN Produto On Produto.Cd_Produto = ProdutoImportacaoVendaECF.Cd_Produto")
         Sql.AppendLine("       LEFT JOIN TipoImportacaoVendaECF On TipoImportacaoVendaECF.Cd_TipoImportacaoVendaECF = ProdutoImportacaoVendaECF.Cd_TipoImportacaoVendaECF")

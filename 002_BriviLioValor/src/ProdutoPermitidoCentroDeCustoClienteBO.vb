@@ -234,7 +234,7 @@ Public Class ProdutoPermitidoCentroDeCustoClienteBO
                 If dr.Item("No_CheckSum") IsNot DBNull.Value Then
                         NoCheckSum = dr.Item("No_CheckSum")
                 Else 
-                        NoCheckSum = String.Empty 
+                        NoCheckSum = Nothing 
                 End If
             End If
             ' Loading goes through the setters, which raise the changed flag. Clearing it here

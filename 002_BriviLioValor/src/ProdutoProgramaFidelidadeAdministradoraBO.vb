@@ -190,7 +190,7 @@ Public Class ProdutoProgramaFidelidadeAdministradoraBO
                 If dr.Item("No_CheckSum") IsNot DBNull.Value Then
                         NoCheckSum = dr.Item("No_CheckSum")
                 Else 
-                        NoCheckSum = String.Empty 
+                        NoCheckSum = Nothing 
                 End If
             End If
             ' Loading through the setters raises the changed flag. Clearing it makes a freshly

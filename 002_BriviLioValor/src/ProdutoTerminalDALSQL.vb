@@ -216,8 +216,8 @@ Friend Class ProdutoTerminalDALSQL
 
         ' SQL para atualizar o CheckSum do registro
         mySQL.AppendLine("Update ProdutoTerminal")
-        mySQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-        mySQL.AppendLine("      ,Nm_ProdutoTerminal")
+        mySQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+        mySQL.AppendLine("      ,Nm_ProdutoTerminal)")
         mySQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         mySQL.AppendLine("       And Cd_ProdutoTerminal = @Cd_ProdutoTerminal")
         Return mySQL.ToString
@@ -265,8 +265,9 @@ Friend Class ProdutoTerminalDALSQL
         ' SQL para validacao do CheckSum de registro filho.
         ' Obs: Retorna 0 se estiver OK.
         ' Obs: Para tabelas filhas, o CheckSum é calculado pelas chaves estrangeiras
-        mySQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-        mySQL.AppendLine("      ,Nm_ProdutoTerminal")
+        mySQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+        mySQL.AppendLine("      ,Nm_ProdutoTerminal)")
+        mySQL.AppendLine("FROM   ProdutoTerminal")
         mySQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         mySQL.AppendLine("       And Cd_ProdutoTerminal = @Cd_ProdutoTerminal")
         Return mySQL.ToString

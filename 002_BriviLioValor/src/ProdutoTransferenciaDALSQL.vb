@@ -282,9 +282,9 @@ Friend Class ProdutoTransferenciaDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim sql = New StringBuilder
         sql.AppendLine("Update ProdutoTransferencia")
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         sql.AppendLine("      ,Ic_TransferenciaAutomatica")
-        sql.AppendLine("      ,Qt_FatorMultiplicacao")
+        sql.AppendLine("      ,Qt_FatorMultiplicacao)")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And Cd_ProdutoBaixa = @Cd_ProdutoBaixa")
         sql.AppendLine("       And Cd_ProdutoEntrada = @Cd_ProdutoEntrada")
@@ -296,7 +296,7 @@ Friend Class ProdutoTransferenciaDALSQL
     Friend Shared Function _selectUpDateCheckSumDeTabelaPAFSQL() As String
         Dim sql = New StringBuilder
         sql.AppendLine("UPDATE CheckSumTabela")
-        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ProdutoTransferencia")
+        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ProdutoTransferencia)")
         sql.AppendLine("WHERE  Nm_Tabela = 'ProdutoTransferencia'")
         Return sql.ToString
     End Function
@@ -308,16 +308,17 @@ Friend Class ProdutoTransferenciaDALSQL
         sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         sql.AppendLine("                             FROM   CheckSumTabela")
         sql.AppendLine("                            WHERE  Nm_Tabela = 'ProdutoTransferencia') As Qt_DiferencaCheckSum")
-        sql.AppendLine("FROMProdutoTransferencia")
+        sql.AppendLine("FROM   ProdutoTransferencia")
         Return sql.ToString
     End Function
 #End Region
 #Region "_selectValidarCheckSumDeRegistroPAFSQL"
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim sql = New StringBuilder
-        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         sql.AppendLine("      ,Ic_TransferenciaAutomatica")
-        sql.AppendLine("      ,Qt_FatorMultiplicacao")
+        sql.AppendLine("      ,Qt_FatorMultiplicacao)")
+        sql.AppendLine("FROM   ProdutoTransferencia")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And Cd_ProdutoBaixa = @Cd_ProdutoBaixa")
         sql.AppendLine("       And Cd_ProdutoEntrada = @Cd_ProdutoEntrada")

@@ -10,21 +10,23 @@ Friend Class ProdutoTransportadorDALSQL
 
 #Region "_consultarSQLSelectIdentificador"
     ''' <summary>
-    ''' This is one batch with two statements. The SELECT returns the counter before the UPDATE
+    ''' One transaction: the SELECT, locking the counter's row, returns the counter before the UPDATE
     ''' advances it by 1. The id is the counter's digits followed by Parametro.No_BD's digits:
     ''' No_Sequencial 57 and No_BD 3 give 573, and the counter then becomes 58. Once the joined
     ''' digits exceed 2147483647, the Convert to integer fails.
     ''' </summary>
     Friend Shared Function _consultarSQLSelectIdentificador() As String
         Dim sql = New StringBuilder
+        sql.AppendLine("BEGIN TRANSACTION")
         sql.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
         ' The two tables are listed with no join condition, so each Parametro row yields its
         ' own id, and more than one Parametro row returns several.
-        sql.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        sql.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         sql.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
         sql.AppendLine("UPDATE SequenciadorGeral ")
         sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         sql.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
+        sql.AppendLine("COMMIT TRANSACTION")
         Return sql.ToString
     End Function
 #End Region

@@ -405,8 +405,8 @@ Public Class ProgramaFidelidadeAdministradoraDALSqlServer
         End If
         Try
             RetorNo = Comm.ExecuteScalar()
-            ' Only a DBNull result gives False. Any other result, whatever its value, gives True.
-            If IsDBNull(RetorNo) Then
+            ' No row or a DBNull result gives False. Any other result, whatever its value, gives True.
+            If RetorNo Is Nothing OrElse IsDBNull(RetorNo) Then
                 Return False
             Else
                 Return True

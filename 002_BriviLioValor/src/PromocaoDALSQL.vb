@@ -338,12 +338,12 @@ Friend Class PromocaoDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim _SQL As New StringBuilder
         _SQL.AppendLine("Update Promocao")
-        _SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Brinde")
+        _SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Brinde")
         _SQL.AppendLine("      ,Cd_Produto")
         _SQL.AppendLine("      ,Ic_Sincronizado")
         _SQL.AppendLine("      ,No_TipoPromocao")
         _SQL.AppendLine("      ,Qt_Brinde")
-        _SQL.AppendLine("      ,Qt_Produto")
+        _SQL.AppendLine("      ,Qt_Produto)")
         _SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         _SQL.AppendLine("       And Cd_Promocao = @Cd_Promocao")
         Return _SQL.ToString
@@ -377,12 +377,13 @@ Friend Class PromocaoDALSQL
 
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim _SQL As New StringBuilder
-        _SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Brinde")
+        _SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Brinde")
         _SQL.AppendLine("      ,Cd_Produto")
         _SQL.AppendLine("      ,Ic_Sincronizado")
         _SQL.AppendLine("      ,No_TipoPromocao")
         _SQL.AppendLine("      ,Qt_Brinde")
-        _SQL.AppendLine("      ,Qt_Produto")
+        _SQL.AppendLine("      ,Qt_Produto)")
+        _SQL.AppendLine("FROM   Promocao")
         _SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         _SQL.AppendLine("       And Cd_Promocao = @Cd_Promocao")
         Return _SQL.ToString

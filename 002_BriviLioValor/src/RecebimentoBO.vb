@@ -1258,7 +1258,7 @@ Public Class RecebimentoBO
 				_incluirOuAlterarRecebimentoNotaSaida()
 
 
-			If _obterTipoRecebimento(False).IcEHaverRecebido AndAlso NmIdDocumentoRec <> String.Empty Then
+			If _obterTipoRecebimento(False).IcEHaverRecebido AndAlso (NmIdDocumentoRec <> String.Empty OrElse CdHaver <> 0) Then
 				_baixarHaver()
 			End If
 
@@ -1733,7 +1733,7 @@ Public Class RecebimentoBO
 
 
 			' When the type does not ask for a CMC7, the code is cleared. As a result the
-			' duplicate check further down runs against an empty string for such types.
+			' duplicate check further down is skipped for such types.
 			If TipoRecebimentoBO.FlDigCmc7 And Not TipoRecebimentoBO.FleChequeTrocoRetornado Then
 				If Not Validador.CMC7.ValidarCMC7(Me.CdCmc7Rec) Then
 					LisExceptionValidacaoVO.Add(New ExceptionValidacaoVO("CdCmc7Rec", "Cmc7 do recebimento é inválido"))
@@ -1764,6 +1764,7 @@ Public Class RecebimentoBO
 			If TipoRecebimentoBO.FlDigConta Or TipoRecebimentoBO.FleTransferenciaBanco Then
 				If Me.CdContaRec = "" Then
 					LisExceptionValidacaoVO.Add(New ExceptionValidacaoVO("NoRecebimento", "Codigo da conta nao informado ou invalido"))
+					IcTemErro = True
 				End If
 			ElseIf TipoRecebimentoBO.FlDigCmc7 = False And TipoRecebimentoBO.FleChequeTroco = False Then
 				Me.CdContaRec = ""
@@ -1789,7 +1790,7 @@ Public Class RecebimentoBO
 
 			' A return is registered when the type becomes a returned change cheque, or when
 			' it already is one and the CMC7 differs from the stored one.
-			If _obterTipoRecebimento(False).FleChequeTrocoRetornado AndAlso Not RecebimentoAlteradoBO._obterTipoRecebimento(False).FleChequeTrocoRetornado Then
+			If _obterTipoRecebimento(False).FleChequeTrocoRetornado AndAlso (RecebimentoAlteradoBO.CdTipoRecebimento = 0 OrElse Not RecebimentoAlteradoBO._obterTipoRecebimento(False).FleChequeTrocoRetornado) Then
 				IcRegistrarRetornoChequeTroco = True
 			End If
 
@@ -1805,9 +1806,10 @@ Public Class RecebimentoBO
 		End If
 
 		If TipoRecebimentoBO.FleCheque = True Then
-			If Not Me.IcAjusteTipoRecebimento Then
+			If Not Me.IcAjusteTipoRecebimento AndAlso Me.CdCmc7Rec <> "" Then
 				If dalRecebimento._verificaQuantidadeRecebimentoMesmoCmc7(BDados, CdPessoaUsuaria, NoRecebimento, CdCmc7Rec) > 0 Then
 					LisExceptionValidacaoVO.Add(New ExceptionValidacaoVO("VlRecebimento", "Esse cheque já foi lançado, já existe ocorrencia desse CMC7"))
+					IcTemErro = True
 				End If
 			End If
 		End If
@@ -2118,7 +2120,7 @@ Public Class RecebimentoBO
 				.NoSequenciaHistoricoChequeTroco = ChequeTrocoBO.NoSequenciaHistoricoChequeTroco
 				._consultar()
 				.NoSequenciaHistoricoChequeTroco = 5
-				.DsHistoricoChequeTroco = "RETORNO NO CAIXA DO FUNCIONÁRIO :" & Me.CdFuncionario & ", ABERTO EM:" & Format(Contexto.DtCaixa.ToString, "dd/mm/yyyy") & ", SEQUENCIA:" & Me.NoSequencial & ", RECEBIMENTO:" & Me.NoRecebimento & " UTILIZADO PARA PAGAMENTO NFCe, Nota :" & Me.NoNota & ", EMISSÃO:" & Format(Me.DtRecebimento, "dd/MM/yyyy") & " NFCe:" & Me.NoNota & "."
+				.DsHistoricoChequeTroco = "RETORNO NO CAIXA DO FUNCIONÁRIO :" & Me.CdFuncionario & ", ABERTO EM:" & Format(Contexto.DtCaixa, "dd/MM/yyyy") & ", SEQUENCIA:" & Me.NoSequencial & ", RECEBIMENTO:" & Me.NoRecebimento & " UTILIZADO PARA PAGAMENTO NFCe, Nota :" & Me.NoNota & ", EMISSÃO:" & Format(Me.DtRecebimento, "dd/MM/yyyy") & " NFCe:" & Me.NoNota & "."
 				._alterar()
 			End With
 

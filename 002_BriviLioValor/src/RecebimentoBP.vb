@@ -2658,6 +2658,7 @@ Public Class RecebimentoBP
       Dim _LanCcBancariaBO As New LanCcBancariaBO(BDados)
       Dim _LanCaixaGeralBO As New LanCaixaGeralBO(BDados)
 
+      Try
       BDados.AbrirConexao()
       With _RecebimentoBOAntigo
          .CdPessoaUsuaria = RecebimentoBO.CdPessoaUsuaria
@@ -2688,7 +2689,9 @@ Public Class RecebimentoBP
          End If
       End With
       _TipoRecebimentoBO = _tipoRecebimentoBP._obter(RecebimentoBO.CdPessoaUsuaria, RecebimentoBO.CdTipoRecebimento)
-      BDados.FecharConexao()
+      Finally
+         BDados.FecharConexao()
+      End Try
       Try
          Using ts As New TransactionScope(TransactionScopeOption.RequiresNew)
             BDados.AbrirConexao()
@@ -3040,7 +3043,7 @@ Public Class RecebimentoBP
                If Not dbDataReader.Item("Ic_Depositado") Is DBNull.Value Then
                   .IcDepositado = CType(dbDataReader.Item("Ic_Depositado"), Boolean)
                Else
-                  .IcDepositado = True
+                  .IcDepositado = False
                End If
                If Not dbDataReader.Item("Cd_CaixaOrigem") Is DBNull.Value Then
                   .CdCaixaOrigem = CType(dbDataReader.Item("Cd_CaixaOrigem"), Integer)

@@ -389,7 +389,8 @@ Friend Class RecebimentoCupomDALSQL
         'Tabela: RecebimentoCupom 
         '-----------------------------------------------------------------------------------------
         Dim sqlSelect As New Text.StringBuilder
-        sqlSelect.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        sqlSelect.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca', Ic_Sincronizado)")
+        sqlSelect.AppendLine("FROM   RecebimentoCupom")
         sqlSelect.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sqlSelect.AppendLine("       And Dt_Emissao = @Dt_Emissao")
         sqlSelect.AppendLine("       And No_CupomFiscal = @No_CupomFiscal")

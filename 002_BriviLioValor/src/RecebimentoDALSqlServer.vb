@@ -837,7 +837,7 @@ Public Class RecebimentoDALSqlServer
         End With
         Try
             Return CType(_comando.ExecuteScalar, String)
-        Catch ex As ExecuteSqlException
+        Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception
             Throw ex
@@ -1650,7 +1650,7 @@ Public Class RecebimentoDALSqlServer
         End If
 
         Try
-            _comando.ExecuteNonQuery()
+            Return _comando.ExecuteScalar
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception

@@ -470,9 +470,9 @@ ByRef NoRecebimento As Integer) As String
 
         Dim sQuery As New StringBuilder
 
-        ' Local temp tables are stored in tempdb under a padded, suffixed name, which is why the
-        ' test uses LIKE instead of equality.
-        sQuery.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '#TempRecebimento%')")
+        ' Local temp tables are stored in tempdb under a padded, suffixed name, so the test
+        ' resolves the name through OBJECT_ID, which finds only this connection's table.
+        sQuery.AppendLine("If OBJECT_ID('tempdb..#TempRecebimento') Is Not Null")
         sQuery.AppendLine("DROP TABLE #TempRecebimento")
         sQuery.AppendLine("")
         ' The links are copied first because once they are deleted nothing would remain to tell

@@ -307,7 +307,7 @@ Friend Class RecebimentoPorCaixaDALSQL
         Dim vStringBuilder As New System.Text.StringBuilder
 
         vStringBuilder.AppendLine("Update RecebimentoPorCaixa")
-        vStringBuilder.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        vStringBuilder.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca', Ic_Sincronizado)")
         vStringBuilder.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         vStringBuilder.AppendLine("       And No_LancamentoCaixaGeral = @No_LancamentoCaixaGeral")
         vStringBuilder.AppendLine("       And No_Recebimento = @No_Recebimento")
@@ -345,7 +345,8 @@ Friend Class RecebimentoPorCaixaDALSQL
 
         Dim vStringBuilder As New System.Text.StringBuilder
 
-        vStringBuilder.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        vStringBuilder.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca', Ic_Sincronizado)")
+        vStringBuilder.AppendLine("FROM   RecebimentoPorCaixa")
         vStringBuilder.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         vStringBuilder.AppendLine("       And No_LancamentoCaixaGeral = @No_LancamentoCaixaGeral")
         vStringBuilder.AppendLine("       And No_Recebimento = @No_Recebimento")

@@ -293,7 +293,7 @@ Class RecebimentoPorLanCcBancariaDALSQL
 		Dim Sql As New Text.StringBuilder
 
 		Sql.AppendLine("Update RecebimentoPorLanCcBancaria")
-        Sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        Sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado)")
 		Sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 		Sql.AppendLine("       And No_LanCcBancaria = @No_LanCcBancaria")
 		Sql.AppendLine("       And No_Recebimento = @No_Recebimento")
@@ -338,7 +338,8 @@ Class RecebimentoPorLanCcBancariaDALSQL
 	Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
 		Dim Sql As New Text.StringBuilder
 
-        Sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        Sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado)")
+		Sql.AppendLine("FROM   RecebimentoPorLanCcBancaria")
 		Sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 		Sql.AppendLine("       And No_LanCcBancaria = @No_LanCcBancaria")
 		Sql.AppendLine("       And No_Recebimento = @No_Recebimento")

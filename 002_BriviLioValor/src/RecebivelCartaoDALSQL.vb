@@ -312,7 +312,12 @@ Friend Class RecebivelCartaoDALSQL
         SQL.AppendLine("             End) As Vl_RecebivelNaoRecebido")
         SQL.AppendLine("INTO     #Recebivel")
         SQL.AppendLine("FROM     RecebivelCartao")
-        SQL.AppendLine("         LEFT JOIN BaixaRecebivelCartao On BaixaRecebivelCartao.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria")
+        ' Payments are grouped to one row per receivable so the join cannot repeat a receivable.
+        SQL.AppendLine("         LEFT JOIN (SELECT   Cd_PessoaUsuaria, Cd_RecebivelCartao,")
+        SQL.AppendLine("                             Min(Cd_BaixaRecebivelCartao) As Cd_BaixaRecebivelCartao")
+        SQL.AppendLine("                    FROM     BaixaRecebivelCartao")
+        SQL.AppendLine("                    GROUP BY Cd_PessoaUsuaria, Cd_RecebivelCartao) As BaixaRecebivelCartao")
+        SQL.AppendLine("                   On BaixaRecebivelCartao.Cd_PessoaUsuaria = RecebivelCartao.Cd_PessoaUsuaria")
         SQL.AppendLine("                   And BaixaRecebivelCartao.Cd_RecebivelCartao = RecebivelCartao.Cd_RecebivelCartao")
         SQL.AppendLine("WHERE    RecebivelCartao.Cd_PessoaUsuaria = @CdPessoaUsuaria")
         ' BETWEEN includes both @DtInicial and @DtFinal.

@@ -586,7 +586,7 @@ Public Class ReceitaBP
     ''' Deletes a receita and everything hanging off it, all in one RequiresNew scope, so a failure
     ''' at any step rolls back every earlier deletion. Bank, person-account and cash counterparts go
     ''' first, then management-account postings, then receivables, then line items. The receita row
-    ''' itself goes last, after every row keyed by its CdPessoaUsuaria and NoReceita.
+    ''' itself goes last, after every row that hangs off it.
     ''' </summary>
     Public Sub ExcluirReceita(ByRef ReceitaBO As ReceitaBO)
         Dim DAL As IReceitaDAL = FabricaDeDados.FabricarReceitaDAL()
@@ -601,7 +601,7 @@ Public Class ReceitaBP
 
                 _excluirContrapartidaPorContaAReceber(ReceitaBO.CdPessoaUsuaria, ReceitaBO.NoReceita)
 
-                _excluirItemReceita(ReceitaBO.CdPessoaUsuaria, ReceitaBO.NoReceita)
+                If ReceitaBO.CdSeqReceita <> 0 Then _excluirItemReceita(ReceitaBO.CdPessoaUsuaria, ReceitaBO.CdSeqReceita)
 
                 ReceitaBO._excluir()
 

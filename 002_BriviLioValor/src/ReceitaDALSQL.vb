@@ -343,7 +343,7 @@ Friend Class ReceitaDALSQL
         Dim lSql As New StringBuilder
 
         lSql.AppendLine("Update Receita")
-        lSql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Cliente")
+        lSql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Cliente")
         lSql.AppendLine("      ,Cd_Receita")
         lSql.AppendLine("      ,Cd_SeqReceita")
         lSql.AppendLine("      ,Ds_Receita")
@@ -353,7 +353,7 @@ Friend Class ReceitaDALSQL
         lSql.AppendLine("      ,Ic_Sincronizado")
         lSql.AppendLine("      ,No_Nota")
         lSql.AppendLine("      ,No_TipoLiquidacao")
-        lSql.AppendLine("      ,Vl_Total")
+        lSql.AppendLine("      ,Vl_Total)")
         lSql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         lSql.AppendLine("       And No_Receita = @No_Receita")
 
@@ -404,7 +404,7 @@ Friend Class ReceitaDALSQL
 
         Dim lSql As New StringBuilder
 
-        lSql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Cliente")
+        lSql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Cliente")
         lSql.AppendLine("      ,Cd_Receita")
         lSql.AppendLine("      ,Cd_SeqReceita")
         lSql.AppendLine("      ,Ds_Receita")
@@ -414,7 +414,8 @@ Friend Class ReceitaDALSQL
         lSql.AppendLine("      ,Ic_Sincronizado")
         lSql.AppendLine("      ,No_Nota")
         lSql.AppendLine("      ,No_TipoLiquidacao")
-        lSql.AppendLine("      ,Vl_Total")
+        lSql.AppendLine("      ,Vl_Total)")
+        lSql.AppendLine("FROM   Receita")
         lSql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         lSql.AppendLine("       And No_Receita = @No_Receita")
 
@@ -519,7 +520,7 @@ Friend Class ReceitaDALSQL
         lSql.AppendLine("SELECT Distinct")
         lSql.AppendLine("       Receita.No_Receita,")
         lSql.AppendLine("       Case When RecebimentoDeReceita.No_Recebimento Is NULL Then RecebimentoPorLanCcPessoa.No_Recebimento")
-        lSql.AppendLine("       End As No_Recebimento,")
+        lSql.AppendLine("       Else RecebimentoDeReceita.No_Recebimento End As No_Recebimento,")
         lSql.AppendLine("       RecebimentoPorLanCcPessoa.Cd_PessoaUsuaria,")
         lSql.AppendLine("       RecebimentoPorLanCcPessoa.Cd_Pessoa,")
         lSql.AppendLine("       RecebimentoPorLanCcPessoa.Dt_Lancamento,")

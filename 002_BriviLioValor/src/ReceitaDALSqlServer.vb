@@ -452,6 +452,8 @@ Public Class ReceitaDALSqlServer
         Dim CmdString As String
         CmdString = ReceitaDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
         Dim Cmd As New SqlCommand(CmdString, BDados.Conexao)
+        Cmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
+        Cmd.Parameters.Add("@No_Receita", SqlDbType.Int, 10, "No_Receita")
         Dim CheckSumValido As Boolean
         With ReceitaBO
             If .CdPessoaUsuaria Then

@@ -15,7 +15,7 @@ Public Class ReducaoZAliqDALFirebird
     ''' commands while the reader is open.
     ''' </summary>
     Private Function _consultar(ByRef Conexao As FbConnection, ByRef CodReducao As Integer) As FbDataReader Implements IReducaoZAliq._consultar
-        Dim sqlSelect As String = ReducaoZDALSQLFirebird._consultarSQL(CodReducao)
+        Dim sqlSelect As String = ReducaoZAliqDALSQLFirebird._consultarSQL(CodReducao)
         Dim cmd As FbCommand = New FbCommand(sqlSelect, Conexao)
 
         ' A zero code leaves @CodReducao unbound. The SQL text is built from the same value, so
@@ -212,7 +212,7 @@ Public Class ReducaoZAliqDALFirebird
     End Function
 
     Private Function _consultarComandoAtualizar(ByRef Conexao As FbConnection) As FbCommand
-        Dim sqlUpdate As String = ReducaoZPgtosDALSQLFirebird._consultarSQLUpdate()
+        Dim sqlUpdate As String = ReducaoZAliqDALSQLFirebird._consultarSQLUpdate()
         Dim cmd As FbCommand = New FbCommand(sqlUpdate, Conexao)
 
         With cmd
@@ -229,7 +229,7 @@ Public Class ReducaoZAliqDALFirebird
     End Function
 
     Private Function _consultarComandoExcluir(ByRef Conexao As FbConnection, ByRef CodReducao As Integer) As FbCommand
-        Dim sqlDelete As String = ReducaoZPgtosDALSQLFirebird._consultarSQLDelete()
+        Dim sqlDelete As String = ReducaoZAliqDALSQLFirebird._consultarSQLDelete()
         Dim cmd As FbCommand = New FbCommand(sqlDelete, Conexao)
 
         With cmd

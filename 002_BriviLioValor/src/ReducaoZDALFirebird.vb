@@ -27,7 +27,7 @@ Public Class ReducaoZDALFirebird
         End If
         Try
             Return Comando.ExecuteReader
-        Catch ex As SqlException
+        Catch ex As FbException
             ' Wrapping puts the SQL text and the parameter values into the message, so a
             ' failed query can be repeated by hand.
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
@@ -186,6 +186,8 @@ Public Class ReducaoZDALFirebird
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
             Throw ex
+        Finally
+            Comando.Dispose()
         End Try
     End Sub
 
@@ -312,6 +314,11 @@ Public Class ReducaoZDALFirebird
             Else
                 Comando.Parameters("@VERIFICADO").Value = System.Convert.DBNull
             End If
+            If .DtDataReducao <> Nothing Then
+                Comando.Parameters("@DATAREDUCAO").Value = .DtDataReducao
+            Else
+                Comando.Parameters("@DATAREDUCAO").Value = System.Convert.DBNull
+            End If
         End With
         Try
             Comando.Transaction = FbTransacao
@@ -320,6 +327,8 @@ Public Class ReducaoZDALFirebird
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
             Throw ex
+        Finally
+            Comando.Dispose()
         End Try
     End Sub
 
@@ -337,6 +346,8 @@ Public Class ReducaoZDALFirebird
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
             Throw ex
+        Finally
+            Comando.Dispose()
         End Try
     End Sub
 

@@ -1052,7 +1052,7 @@ Friend Class ReducaoZDALSQL
 
         ' The literal and column order here must match _selectUpDateCheckSumDeRegistroPAFSQL
         ' exactly, since BINARY_CHECKSUM is order sensitive.
-        sql.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - ABS(BINARY_CHECKSUM('na67ca',Cd_PessoaUsuaria,Dt_Movimento,No_Impressora,No_ModoEmissaoReducaoZ,Qt_ContReducoes,Dt_EmissaoReducaoZ,No_OrdemUsuario,No_ContadorReinicioDeOperacao,No_ContadorReducaoZ,Qt_ContOperacoes")
+        sql.AppendLine("SELECT ABS(IsNULL(No_CheckSum,0)) - ABS(BINARY_CHECKSUM('na67ca',Cd_PessoaUsuaria,Dt_Movimento,No_Impressora,No_ModoEmissaoReducaoZ,Qt_ContReducoes,Dt_EmissaoReducaoZ,No_OrdemUsuario,No_ContadorReinicioDeOperacao,No_ContadorReducaoZ,Qt_ContOperacoes")
         sql.AppendLine("                                                    ,No_ContadorGeralOperacoesNaoFiscais,No_ContadorCupomFiscal,No_ContadorGeralRelatorioGerencial,No_ContadorFitaDetalheEmitida,No_ContadorOperacaoNaoFiscalCancelada,No_ContadorCupomFiscalCancelado")
         sql.AppendLine("                                                    ,Ds_ContadorEspecificoOperacoesNaoFiscais,Ds_ContadorEspecificoRelatoriosGerenciais,No_ContadorComprovantesDebitoOuCredito,No_ContadorComprovantesDeDebitoOuCreditoNaoEmitidos")
         sql.AppendLine("                                                    ,No_ContadorComprovantesDebitoOuCreditoCancelados,Vl_GTotalFinal,Tp_T01,Vl_T01,Al_T01,Tp_T02,Vl_T02,Al_T02,Tp_T03,Vl_T03,Al_T03,Tp_T04,Vl_T04,Al_T04,Tp_T05,Vl_T05,Al_T05,Tp_T06,Vl_T06")

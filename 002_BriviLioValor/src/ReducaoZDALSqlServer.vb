@@ -1611,16 +1611,25 @@ Public Class ReducaoZDALSqlServer
             If .CdPessoaUsuaria <> Nothing Then
                 cmdSelect.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int)
                 cmdSelect.Parameters.Item("@Cd_PessoaUsuaria").Value = .CdPessoaUsuaria
+            Else
+                cmdSelect.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int)
+                cmdSelect.Parameters.Item("@Cd_PessoaUsuaria").Value = DBNull.Value
             End If
             If Not .DtMovimento = Nothing Then
                 cmdSelect.Parameters.Add("@Dt_Movimento", SqlDbType.DateTime)
                 cmdSelect.Parameters.Item("@Dt_Movimento").Value = .DtMovimento
+            Else
+                cmdSelect.Parameters.Add("@Dt_Movimento", SqlDbType.DateTime)
+                cmdSelect.Parameters.Item("@Dt_Movimento").Value = DBNull.Value
             End If
             If .NoImpressora <> Nothing Then
                 ' The printer number is sent as BigInt here and as Int in the other commands. Both
                 ' hold every Byte value, so the value sent is the same 0 to 255.
                 cmdSelect.Parameters.Add("@No_Impressora", SqlDbType.BigInt)
                 cmdSelect.Parameters.Item("@No_Impressora").Value = .NoImpressora
+            Else
+                cmdSelect.Parameters.Add("@No_Impressora", SqlDbType.BigInt)
+                cmdSelect.Parameters.Item("@No_Impressora").Value = DBNull.Value
             End If
         End With
 

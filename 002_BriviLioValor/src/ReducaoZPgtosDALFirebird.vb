@@ -20,10 +20,10 @@ Public Class ReducaoZPgtosDALFirebird
         Dim strSQL As String = ReducaoZPgtosDALSQLFirebird._consultarSQLInsert
         Dim Comando As New FbCommand(strSQL, Conexao)
         With Comando
-            .Parameters.Add("@CODREDUCAO", SqlDbType.Int, 10, "CODREDUCAO")
-            .Parameters.Add("@CODPGTOS", SqlDbType.Int, 10, "CODPGTOS")
-            .Parameters.Add("@DESCRICAO", SqlDbType.NVarChar, 30, "DESCRICAO")
-            .Parameters.Add("@VALOR", SqlDbType.Decimal, 15, "VALOR")
+            .Parameters.Add("@CODREDUCAO", FbDbType.Integer, 10, "CODREDUCAO")
+            .Parameters.Add("@CODPGTOS", FbDbType.Integer, 10, "CODPGTOS")
+            .Parameters.Add("@DESCRICAO", FbDbType.VarChar, 30, "DESCRICAO")
+            .Parameters.Add("@VALOR", FbDbType.Decimal, 15, "VALOR")
         End With
         Return Comando
     End Function
@@ -33,10 +33,10 @@ Public Class ReducaoZPgtosDALFirebird
         Dim strSQL As String = ReducaoZPgtosDALSQLFirebird._consultarSQLUpdate
         Dim Comando As New FbCommand(strSQL, Conexao)
         With Comando
-            .Parameters.Add("@CODREDUCAO", SqlDbType.Int, 10, "CODREDUCAO")
-            .Parameters.Add("@CODPGTOS", SqlDbType.Int, 10, "CODPGTOS")
-            .Parameters.Add("@DESCRICAO", SqlDbType.NVarChar, 30, "DESCRICAO")
-            .Parameters.Add("@VALOR", SqlDbType.Decimal, 15, "VALOR")
+            .Parameters.Add("@CODREDUCAO", FbDbType.Integer, 10, "CODREDUCAO")
+            .Parameters.Add("@CODPGTOS", FbDbType.Integer, 10, "CODPGTOS")
+            .Parameters.Add("@DESCRICAO", FbDbType.VarChar, 30, "DESCRICAO")
+            .Parameters.Add("@VALOR", FbDbType.Decimal, 15, "VALOR")
         End With
         Return Comando
     End Function
@@ -75,7 +75,7 @@ Public Class ReducaoZPgtosDALFirebird
         Try
             Dim dsDados As FbDataReader = Command.ExecuteReader
             Return dsDados
-        Catch ex As SqlException
+        Catch ex As FbException
             Throw New Valor.ExecuteSqlException(ParaString.MergeSqlEParametro(Command, ex), ex)
         Catch ex As Exception
             Throw ex
@@ -112,6 +112,8 @@ Public Class ReducaoZPgtosDALFirebird
             Throw New Valor.ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
             Throw ex
+        Finally
+            Comando.Dispose()
         End Try
     End Sub
 
@@ -136,6 +138,8 @@ Public Class ReducaoZPgtosDALFirebird
             Throw New Valor.ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
             Throw ex
+        Finally
+            Comando.Dispose()
         End Try
     End Sub
 
@@ -156,6 +160,8 @@ Public Class ReducaoZPgtosDALFirebird
             Throw New Valor.ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
             Throw ex
+        Finally
+            Comando.Dispose()
         End Try
     End Sub
 

@@ -20,7 +20,7 @@ Friend Class ReducaoZPgtosDALSQLFirebird
             Else
                 minhaStringSQL.AppendLine("         And ")
             End If
-            minhaStringSQL.AppendLine("REDUCAOZ.No_Impressora=@CodReducao")
+            minhaStringSQL.AppendLine("CODREDUCAO=@CodReducao")
         End If
         Return minhaStringSQL.ToString()
     End Function

@@ -757,7 +757,7 @@ Public Class RegistroDeEntradaICMSBP
             End If
             Me.BDados.FecharConexao()
             Using t As New TransactionScope(TransactionScopeOption.RequiresNew)
-                Me.BDados.FecharConexao()
+                Me.BDados.AbrirConexao()
                 RegistroDeEntradaICMSBO.DefinirBDados(Me.BDados)
                 RegistroDeEntradaICMSBO._salvar()
                 t.Complete()

@@ -922,7 +922,7 @@ Friend Class RegistroDeEntradaICMSDALSQL
         Dim vsb As New System.Text.StringBuilder
 
         vsb.AppendLine("Update RegistroDeEntradaICMS")
-        vsb.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_ObservacaoUsuario")
+        vsb.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_ObservacaoUsuario")
         vsb.AppendLine("      ,Dt_Escrituracao")
         vsb.AppendLine("      ,Ic_Sincronizado")
         vsb.AppendLine("      ,No_Entrada")
@@ -934,7 +934,7 @@ Friend Class RegistroDeEntradaICMSDALSQL
         vsb.AppendLine("      ,Vl_IcmsNF")
         vsb.AppendLine("      ,Vl_IcmsSTNF")
         vsb.AppendLine("      ,Vl_IsentasOuNaoTributada")
-        vsb.AppendLine("      ,Vl_Outras")
+        vsb.AppendLine("      ,Vl_Outras)")
         vsb.AppendLine("WHERE  Cd_Cfop = @Cd_Cfop")
         vsb.AppendLine("       And Cd_Pessoa = @Cd_Pessoa")
         vsb.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
@@ -1003,7 +1003,7 @@ Friend Class RegistroDeEntradaICMSDALSQL
 
         Dim vsb As New System.Text.StringBuilder
 
-        vsb.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_ObservacaoUsuario")
+        vsb.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_ObservacaoUsuario")
         vsb.AppendLine("      ,Dt_Escrituracao")
         vsb.AppendLine("      ,Ic_Sincronizado")
         vsb.AppendLine("      ,No_Entrada")
@@ -1015,7 +1015,8 @@ Friend Class RegistroDeEntradaICMSDALSQL
         vsb.AppendLine("      ,Vl_IcmsNF")
         vsb.AppendLine("      ,Vl_IcmsSTNF")
         vsb.AppendLine("      ,Vl_IsentasOuNaoTributada")
-        vsb.AppendLine("      ,Vl_Outras")
+        vsb.AppendLine("      ,Vl_Outras)")
+        vsb.AppendLine("FROM   RegistroDeEntradaICMS")
         vsb.AppendLine("WHERE  Cd_Cfop = @Cd_Cfop")
         vsb.AppendLine("       And Cd_Pessoa = @Cd_Pessoa")
         vsb.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
@@ -1257,9 +1258,9 @@ Friend Class RegistroDeEntradaICMSDALSQL
         vsb.AppendLine("         And No_Entrada = @NoEntrada")
         vsb.AppendLine("         And Vl_IcmsSTNF > 0")
         ' Sets every row of the entry from the saved copy, matched on all eight key columns. A row
-        ' with no saved match gets NULL from the subquery.
+        ' with no saved match, or a NULL saved note, keeps the note built above.
         vsb.AppendLine("Update RegistroDeEntradaICMS")
-        vsb.AppendLine("SET    Ds_ObservacaoUsuario = (SELECT Ds_ObservacaoUsuario")
+        vsb.AppendLine("SET    Ds_ObservacaoUsuario = IsNull((SELECT Ds_ObservacaoUsuario")
         vsb.AppendLine("                               FROM   #RegistroDeEntradaICMSAnterior")
         vsb.AppendLine("                               WHERE  #RegistroDeEntradaICMSAnterior.Cd_PessoaUsuaria = RegistroDeEntradaICMS.Cd_PessoaUsuaria")
         vsb.AppendLine("                                      And #RegistroDeEntradaICMSAnterior.No_Ano       = RegistroDeEntradaICMS.No_Ano")
@@ -1268,7 +1269,7 @@ Friend Class RegistroDeEntradaICMSDALSQL
         vsb.AppendLine("                                      And #RegistroDeEntradaICMSAnterior.No_DocumentoFiscal = RegistroDeEntradaICMS.No_DocumentoFiscal")
         vsb.AppendLine("                                      And #RegistroDeEntradaICMSAnterior.Cd_Pessoa    = RegistroDeEntradaICMS.Cd_Pessoa")
         vsb.AppendLine("                                      And #RegistroDeEntradaICMSAnterior.Cd_Cfop      = RegistroDeEntradaICMS.Cd_Cfop")
-        vsb.AppendLine("                                      And #RegistroDeEntradaICMSAnterior.Tx_Icms      = RegistroDeEntradaICMS.Tx_Icms)")
+        vsb.AppendLine("                                      And #RegistroDeEntradaICMSAnterior.Tx_Icms      = RegistroDeEntradaICMS.Tx_Icms), Ds_ObservacaoUsuario)")
         vsb.AppendLine("WHERE  RegistroDeEntradaICMS.Cd_PessoaUsuaria = @CdPessoaUsuaria")
         vsb.AppendLine("       And RegistroDeEntradaICMS.No_Entrada = @NoEntrada")
         vsb.AppendLine("")

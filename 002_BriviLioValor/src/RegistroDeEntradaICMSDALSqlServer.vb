@@ -93,7 +93,7 @@ Public Class RegistroDeEntradaICMSDALSqlServer
         ' rate. To match every rate, the caller must pass -1.
         If Not TxIcms = -1 Then
             With comando
-                .Parameters.Add("@TxIcms", SqlDbType.Int)
+                .Parameters.Add("@TxIcms", SqlDbType.Decimal)
                 .Parameters("@TxIcms").Value = TxIcms
             End With
         End If
@@ -194,7 +194,7 @@ Public Class RegistroDeEntradaICMSDALSqlServer
 
         If Not TxIcms = -1 Then
             With comando
-                .Parameters.Add("@TxIcms", SqlDbType.Int)
+                .Parameters.Add("@TxIcms", SqlDbType.Decimal)
                 .Parameters("@TxIcms").Value = TxIcms
             End With
         End If
@@ -621,7 +621,7 @@ Public Class RegistroDeEntradaICMSDALSqlServer
 
         If Not TxIcms = -1 Then
             With comando
-                .Parameters.Add("@TxIcms", SqlDbType.Int)
+                .Parameters.Add("@TxIcms", SqlDbType.Decimal)
                 .Parameters("@TxIcms").Value = TxIcms
             End With
         End If
@@ -740,7 +740,7 @@ Public Class RegistroDeEntradaICMSDALSqlServer
 
         If Not TxIcms = -1 Then
             With comando
-                .Parameters.Add("@TxIcms", SqlDbType.Int)
+                .Parameters.Add("@TxIcms", SqlDbType.Decimal)
                 .Parameters("@TxIcms").Value = TxIcms
             End With
         End If
@@ -814,10 +814,10 @@ Public Class RegistroDeEntradaICMSDALSqlServer
                 comando.Parameters("@No_Mes").Value = Convert.DBNull
             End If
 
-            ' Here a zero rate is sent as NULL. In the query methods 0 is a real rate and only -1
-            ' means "none", so the two conventions must not be mixed when the same key is passed
-            ' around.
-            If Not .TxIcms = 0 Then
+            ' Here a zero rate is sent as 0, as the insert stores it. In the query methods 0 is a
+            ' real rate and only -1 means "none", so the two conventions must not be mixed when
+            ' the same key is passed around.
+            If Not IsDBNull(.TxIcms) Then
                 comando.Parameters("@Tx_Icms").Value = .TxIcms
             Else
                 comando.Parameters("@Tx_Icms").Value = Convert.DBNull
@@ -949,9 +949,9 @@ Public Class RegistroDeEntradaICMSDALSqlServer
                 comando.Parameters("@No_Mes").Value = Convert.DBNull
             End If
 
-            ' As in the checksum update, a zero rate becomes NULL here. The key sent for
-            ' validation must therefore match how the row was keyed when its checksum was written.
-            If Not .TxIcms = 0 Then
+            ' As in the checksum update, a zero rate is sent as 0, as the insert stores it. The key
+            ' sent for validation must match how the row was keyed when its checksum was written.
+            If Not IsDBNull(.TxIcms) Then
                 comando.Parameters("@Tx_Icms").Value = .TxIcms
             Else
                 comando.Parameters("@Tx_Icms").Value = Convert.DBNull

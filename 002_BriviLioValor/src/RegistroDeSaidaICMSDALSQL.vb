@@ -876,7 +876,7 @@ Friend Class RegistroDeSaidaICMSDALSQL
         instrucaoSql.AppendLine("Update RegistroDeSaidaICMS")
         ' This expression list must stay identical, in content and in order, to the one in
         ' _selectValidarCheckSumDeRegistroPAFSQL. Otherwise every record fails validation.
-        instrucaoSql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_UFDestino")
+        instrucaoSql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_UFDestino")
         instrucaoSql.AppendLine("      ,Ds_ObservacaoSistema")
         instrucaoSql.AppendLine("      ,Ds_ObservacaoUsuario")
         instrucaoSql.AppendLine("      ,Dt_Movimento")
@@ -889,7 +889,7 @@ Friend Class RegistroDeSaidaICMSDALSQL
         instrucaoSql.AppendLine("      ,Vl_Contabil")
         instrucaoSql.AppendLine("      ,Vl_Icms")
         instrucaoSql.AppendLine("      ,Vl_IsentasOuNaoTributada")
-        instrucaoSql.AppendLine("      ,Vl_Outras")
+        instrucaoSql.AppendLine("      ,Vl_Outras)")
         instrucaoSql.AppendLine("WHERE  Cd_Cfop = @Cd_Cfop")
         instrucaoSql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         instrucaoSql.AppendLine("       And Cd_TipoNF = @Cd_TipoNF")
@@ -943,7 +943,7 @@ Friend Class RegistroDeSaidaICMSDALSQL
         ' Stored checksum minus the recomputed one. A result of 0 means the record's non-key
         ' columns are unchanged since _selectUpDateCheckSumDeRegistroPAFSQL last ran, and any
         ' other value means they differ. A NULL stored value gives NULL, not a number.
-        instrucaoSql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_UFDestino")
+        instrucaoSql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_UFDestino")
         instrucaoSql.AppendLine("      ,Ds_ObservacaoSistema")
         instrucaoSql.AppendLine("      ,Ds_ObservacaoUsuario")
         instrucaoSql.AppendLine("      ,Dt_Movimento")
@@ -956,7 +956,8 @@ Friend Class RegistroDeSaidaICMSDALSQL
         instrucaoSql.AppendLine("      ,Vl_Contabil")
         instrucaoSql.AppendLine("      ,Vl_Icms")
         instrucaoSql.AppendLine("      ,Vl_IsentasOuNaoTributada")
-        instrucaoSql.AppendLine("      ,Vl_Outras")
+        instrucaoSql.AppendLine("      ,Vl_Outras)")
+        instrucaoSql.AppendLine("FROM   RegistroDeSaidaICMS")
         instrucaoSql.AppendLine("WHERE  Cd_Cfop = @Cd_Cfop")
         instrucaoSql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         instrucaoSql.AppendLine("       And Cd_TipoNF = @Cd_TipoNF")

@@ -383,7 +383,7 @@ Public Class RegraProgramaFidelidadeBO
                 If Not dr("No_CheckSum") Is DBNull.Value Then
                     Me.NoCheckSum = CType(dr("No_CheckSum"), Integer)
                 Else
-                    Me.NoCheckSum = CType(String.Empty, Integer)
+                    Me.NoCheckSum = 0
                 End If
             End If
             ' Loading goes through the setters, which raise the change flag. Resetting it here
@@ -790,7 +790,7 @@ Public Class RegraProgramaFidelidadeBO
                     If Not dr("No_CheckSum") Is DBNull.Value Then
                         .NoCheckSum = CType(dr("No_CheckSum"), Integer)
                     Else
-                        .NoCheckSum = CType(String.Empty, Integer)
+                        .NoCheckSum = 0
                     End If
                 End With
             End If
@@ -890,7 +890,7 @@ Public Class RegraProgramaFidelidadeBO
                     If Not dr("No_CheckSum") Is DBNull.Value Then
                         .NoCheckSum = CType(dr("No_CheckSum"), Integer)
                     Else
-                        .NoCheckSum = CType(String.Empty, Integer)
+                        .NoCheckSum = 0
                     End If
                 End With
                 lista.Add(objMyBO)

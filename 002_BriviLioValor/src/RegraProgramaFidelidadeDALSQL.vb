@@ -6,20 +6,22 @@ Friend Class RegraProgramaFidelidadeDALSQL
 
 
     ''' <summary>
-    ''' Returns the number for a new rule and advances the sequence in the same batch. The SELECT
-    ''' runs before the UPDATE, so the caller reads the value before the increment. With
-    ''' No_Sequencial at 41, the batch yields 41 and leaves 42 for the next call. Swapping the two
-    ''' statements would hand out the already-advanced number.
+    ''' Returns the number for a new rule and advances the sequence in one transaction. The SELECT,
+    ''' which locks the counter's row, runs before the UPDATE, so the caller reads the value before
+    ''' the increment. With No_Sequencial at 41, the batch yields 41 and leaves 42 for the next call.
+    ''' Swapping the two statements would hand out the already-advanced number.
     ''' </summary>
     Friend Shared Function _consultarSQLSelectIdentificador() As String
         Dim ComandoSQL As New System.Text.StringBuilder
+        ComandoSQL.AppendLine("BEGIN TRANSACTION")
         ComandoSQL.AppendLine("Select  SequenciadorGeral.No_Sequencial")
-        ComandoSQL.AppendLine("FROM    SequenciadorGeral")
+        ComandoSQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK)")
         ComandoSQL.AppendLine("WHERE   Nm_Atributo = 'Cd_RegraProgramaFidelidade'")
 
         ComandoSQL.AppendLine("UPDATE SequenciadorGeral ")
         ComandoSQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         ComandoSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_RegraProgramaFidelidade'")
+        ComandoSQL.AppendLine("COMMIT TRANSACTION")
 
         Return ComandoSQL.ToString
     End Function

@@ -5,13 +5,10 @@ Imports BriviLio.Valor.Comum
 ''' data layer alone decides which row is read, checked, updated or deleted.
 ''' </summary>
 Public Class RelFinanceiro1BO
-    ''' <summary>
-    ''' The text columns are held as single Char values, not strings.
-    ''' </summary>
-    Private _dsObservacao As Char
+    Private _dsObservacao As String = String.Empty
     Private _icSincronizado As Boolean
-    Private _nmDescricao As Char
-    Private _nmGrupo As Char
+    Private _nmDescricao As String = String.Empty
+    Private _nmGrupo As String = String.Empty
     Private _vlSoma1 As Decimal
     Private _noEdicaoObjeto As Enumerador.TipoEdicao
     Private _icSincronizando As Boolean
@@ -21,11 +18,11 @@ Public Class RelFinanceiro1BO
         Me._BDados = BDados
     End Sub
 
-    Public Property DsObservacao As Char
+    Public Property DsObservacao As String
         Get
             Return _dsObservacao
         End Get
-        Set(value As Char)
+        Set(value As String)
             If _dsObservacao <> value Then
                 _dsObservacao = value
                 _icFoiAtualizado = True
@@ -45,11 +42,11 @@ Public Class RelFinanceiro1BO
         End Set
     End Property
 
-    Public Property NmDescricao As Char
+    Public Property NmDescricao As String
         Get
             Return _nmDescricao
         End Get
-        Set(value As Char)
+        Set(value As String)
             If _nmDescricao <> value Then
                 _nmDescricao = value
                 _icFoiAtualizado = True
@@ -57,11 +54,11 @@ Public Class RelFinanceiro1BO
         End Set
     End Property
 
-    Public Property NmGrupo As Char
+    Public Property NmGrupo As String
         Get
             Return _nmGrupo
         End Get
-        Set(value As Char)
+        Set(value As String)
             If _nmGrupo <> value Then
                 _nmGrupo = value
                 _icFoiAtualizado = True

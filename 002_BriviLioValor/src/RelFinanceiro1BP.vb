@@ -90,9 +90,9 @@ Public Class RelFinanceiro1BP
                 With RelFinanceiro1_
 
                     If dr.Item("Ds_Observacao") IsNot DBNull.Value Then
-                        .DsObservacao = CChar(dr.Item("Ds_Observacao"))
+                        .DsObservacao = CStr(dr.Item("Ds_Observacao"))
                     Else
-                        .DsObservacao = CChar(String.Empty)
+                        .DsObservacao = String.Empty
                     End If
 
                     If dr.Item("Ic_Sincronizado") IsNot DBNull.Value Then
@@ -102,15 +102,15 @@ Public Class RelFinanceiro1BP
                     End If
 
                     If dr.Item("Nm_Descricao") IsNot DBNull.Value Then
-                        .NmDescricao = CChar(dr.Item("Nm_Descricao"))
+                        .NmDescricao = CStr(dr.Item("Nm_Descricao"))
                     Else
-                        .NmDescricao = CChar(String.Empty)
+                        .NmDescricao = String.Empty
                     End If
 
                     If dr.Item("Nm_Grupo") IsNot DBNull.Value Then
-                        .NmGrupo = CChar(dr.Item("Nm_Grupo"))
+                        .NmGrupo = CStr(dr.Item("Nm_Grupo"))
                     Else
-                        .NmGrupo = CChar(String.Empty)
+                        .NmGrupo = String.Empty
                     End If
 
                     If dr.Item("Vl_Soma1") IsNot DBNull.Value Then
@@ -162,9 +162,9 @@ Public Class RelFinanceiro1BP
                 With RelFinanceiro1_
 
                     If dr.Item("Ds_Observacao") IsNot DBNull.Value Then
-                        .DsObservacao = CChar(dr.Item("Ds_Observacao"))
+                        .DsObservacao = CStr(dr.Item("Ds_Observacao"))
                     Else
-                        .DsObservacao = CChar(String.Empty)
+                        .DsObservacao = String.Empty
                     End If
 
                     If dr.Item("Ic_Sincronizado") IsNot DBNull.Value Then
@@ -174,15 +174,15 @@ Public Class RelFinanceiro1BP
                     End If
 
                     If dr.Item("Nm_Descricao") IsNot DBNull.Value Then
-                        .NmDescricao = CChar(dr.Item("Nm_Descricao"))
+                        .NmDescricao = CStr(dr.Item("Nm_Descricao"))
                     Else
-                        .NmDescricao = CChar(String.Empty)
+                        .NmDescricao = String.Empty
                     End If
 
                     If dr.Item("Nm_Grupo") IsNot DBNull.Value Then
-                        .NmGrupo = CChar(dr.Item("Nm_Grupo"))
+                        .NmGrupo = CStr(dr.Item("Nm_Grupo"))
                     Else
-                        .NmGrupo = CChar(String.Empty)
+                        .NmGrupo = String.Empty
                     End If
 
                     If dr.Item("Vl_Soma1") IsNot DBNull.Value Then
@@ -226,9 +226,9 @@ Public Class RelFinanceiro1BP
                 With RelFinanceiro1_
 
                     If dr.Item("Ds_Observacao") IsNot DBNull.Value Then
-                        .DsObservacao = CChar(dr.Item("Ds_Observacao"))
+                        .DsObservacao = CStr(dr.Item("Ds_Observacao"))
                     Else
-                        .DsObservacao = CChar(String.Empty)
+                        .DsObservacao = String.Empty
                     End If
 
                     If dr.Item("Ic_Sincronizado") IsNot DBNull.Value Then
@@ -238,15 +238,15 @@ Public Class RelFinanceiro1BP
                     End If
 
                     If dr.Item("Nm_Descricao") IsNot DBNull.Value Then
-                        .NmDescricao = CChar(dr.Item("Nm_Descricao"))
+                        .NmDescricao = CStr(dr.Item("Nm_Descricao"))
                     Else
-                        .NmDescricao = CChar(String.Empty)
+                        .NmDescricao = String.Empty
                     End If
 
                     If dr.Item("Nm_Grupo") IsNot DBNull.Value Then
-                        .NmGrupo = CChar(dr.Item("Nm_Grupo"))
+                        .NmGrupo = CStr(dr.Item("Nm_Grupo"))
                     Else
-                        .NmGrupo = CChar(String.Empty)
+                        .NmGrupo = String.Empty
                     End If
 
                     If dr.Item("Vl_Soma1") IsNot DBNull.Value Then
@@ -266,7 +266,7 @@ Public Class RelFinanceiro1BP
             'Envia a excessao para a camada de cima
             Throw ex
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
         End Try
 
         Return ListaRelFinanceiro1
@@ -289,9 +289,9 @@ Public Class RelFinanceiro1BP
                 With RelFinanceiro1_
 
                     If dr.Item("Ds_Observacao") IsNot DBNull.Value Then
-                        .DsObservacao = CChar(dr.Item("Ds_Observacao"))
+                        .DsObservacao = CStr(dr.Item("Ds_Observacao"))
                     Else
-                        .DsObservacao = CChar(String.Empty)
+                        .DsObservacao = String.Empty
                     End If
 
                     If dr.Item("Ic_Sincronizado") IsNot DBNull.Value Then
@@ -301,15 +301,15 @@ Public Class RelFinanceiro1BP
                     End If
 
                     If dr.Item("Nm_Descricao") IsNot DBNull.Value Then
-                        .NmDescricao = CChar(dr.Item("Nm_Descricao"))
+                        .NmDescricao = CStr(dr.Item("Nm_Descricao"))
                     Else
-                        .NmDescricao = CChar(String.Empty)
+                        .NmDescricao = String.Empty
                     End If
 
                     If dr.Item("Nm_Grupo") IsNot DBNull.Value Then
-                        .NmGrupo = CChar(dr.Item("Nm_Grupo"))
+                        .NmGrupo = CStr(dr.Item("Nm_Grupo"))
                     Else
-                        .NmGrupo = CChar(String.Empty)
+                        .NmGrupo = String.Empty
                     End If
 
                     If dr.Item("Vl_Soma1") IsNot DBNull.Value Then
@@ -327,7 +327,7 @@ Public Class RelFinanceiro1BP
             'Envia a excessao para a camada de cima
             Throw ex
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
         End Try
         Return RelFinanceiro1_
     End Function

@@ -143,11 +143,11 @@ Friend Class RelFinanceiro1DALSQL
         Dim sql As New StringBuilder
 
         sql.AppendLine("Update RelFinanceiro1")
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_Observacao")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca', Ds_Observacao")
         sql.AppendLine("      ,Ic_Sincronizado")
         sql.AppendLine("      ,Nm_Descricao")
         sql.AppendLine("      ,Nm_Grupo")
-        sql.AppendLine("      ,Vl_Soma1")
+        sql.AppendLine("      ,Vl_Soma1)")
 
         Return sql.ToString
 
@@ -158,7 +158,7 @@ Friend Class RelFinanceiro1DALSQL
         Dim sql As New StringBuilder
 
         sql.AppendLine("UPDATE CheckSumTabela")
-        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM RelFinanceiro1")
+        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM RelFinanceiro1)")
         sql.AppendLine("WHERE  Nm_Tabela = 'RelFinanceiro1'")
 
         Return sql.ToString
@@ -172,7 +172,7 @@ Friend Class RelFinanceiro1DALSQL
         sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         sql.AppendLine("                             FROM   CheckSumTabela")
         sql.AppendLine("                            WHERE  Nm_Tabela = 'RelFinanceiro1') As Qt_DiferencaCheckSum")
-        sql.AppendLine("FROMRelFinanceiro1")
+        sql.AppendLine("FROM   RelFinanceiro1")
 
         Return sql.ToString
 
@@ -182,11 +182,12 @@ Friend Class RelFinanceiro1DALSQL
 
         Dim sql As New StringBuilder
 
-        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_Observacao")
+        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca', Ds_Observacao")
         sql.AppendLine("      ,Ic_Sincronizado")
         sql.AppendLine("      ,Nm_Descricao")
         sql.AppendLine("      ,Nm_Grupo")
-        sql.AppendLine("      ,Vl_Soma1")
+        sql.AppendLine("      ,Vl_Soma1)")
+        sql.AppendLine("FROM   RelFinanceiro1")
 
         Return sql.ToString
 

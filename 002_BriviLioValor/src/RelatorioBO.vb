@@ -351,7 +351,7 @@ Public Class RelatorioBO
         _dsFiltroRelatorio = String.Empty
         _icIncluirOuExcluirRelatorioDoFavorito = False
         _icAlertarSobreFechamentoDiarioAtrasado = False
-        _dsCamposFiltrosDesabilitar = 0
+        _dsCamposFiltrosDesabilitar = String.Empty
         _icUtilizadoSistema01 = False
         _icUtilizadoSistema05 = False
         _icExigirSincronizacao = False
@@ -621,9 +621,9 @@ Public Class RelatorioBO
 
     ''' <summary>
     ''' Copies the keys and the fields that _objetoEIgual compares. DsFiltroRelatorio,
-    ''' IcUtilizadoSistema01, IcUtilizadoSistema05, IcExigirSincronizacao,
-    ''' IcIncluirOuExcluirRelatorioDoFavorito, NoCheckSum, NoEdicaoObjeto and IcSincronizando are
-    ''' not copied. The clone's edit flag ends up True.
+    ''' IcUtilizadoSistema01 and IcUtilizadoSistema05 (read from the joined tables, not columns of
+    ''' Relatorio), IcIncluirOuExcluirRelatorioDoFavorito, NoCheckSum, NoEdicaoObjeto and
+    ''' IcSincronizando are not copied. The clone's edit flag ends up True.
     ''' </summary>
     Friend Function _clonarObjeto() As RelatorioBO
 
@@ -645,6 +645,7 @@ Public Class RelatorioBO
             .DsCamposFiltrosDesabilitar = DsCamposFiltrosDesabilitar
             .DsCamposFiltrosObrigatorio = DsCamposFiltrosObrigatorio
             .DsCampoFiltroNaoAtribuirParametro = DsCampoFiltroNaoAtribuirParametro
+            .IcExigirSincronizacao = IcExigirSincronizacao
 
         End With
 
@@ -654,8 +655,8 @@ Public Class RelatorioBO
 
     ''' <summary>
     ''' Returns True when every listed field matches. A change made only to a field missing from
-    ''' this list, such as DsFiltroRelatorio or IcExigirSincronizacao, counts as equal, so _alterar
-    ''' does not write it.
+    ''' this list, such as DsFiltroRelatorio or IcIncluirOuExcluirRelatorioDoFavorito, counts as
+    ''' equal; those are not columns of Relatorio, which _alterar would not write anyway.
     ''' </summary>
     Friend Function _objetoEIgual(ByVal RelatorioBO As RelatorioBO) As Boolean
         With RelatorioBO
@@ -675,6 +676,7 @@ Public Class RelatorioBO
             If .DsCamposFiltrosDesabilitar <> DsCamposFiltrosDesabilitar Then Return False
             If .DsCamposFiltrosObrigatorio <> DsCamposFiltrosObrigatorio Then Return False
             If .DsCampoFiltroNaoAtribuirParametro <> DsCampoFiltroNaoAtribuirParametro Then Return False
+            If .IcExigirSincronizacao <> IcExigirSincronizacao Then Return False
 
         End With
 

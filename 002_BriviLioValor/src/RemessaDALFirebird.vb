@@ -27,7 +27,7 @@ Public Class RemessaDALFirebird
             ' The returned reader stays open on Conexao. The caller owns it and must close it
             ' before running other commands on that connection.
             Return Cmd.ExecuteReader()
-        Catch ex As SqlClient.SqlException
+        Catch ex As FirebirdSql.Data.FirebirdClient.FbException
             Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(Cmd, ex), ex)
         Catch ex As Exception
             Throw ex
@@ -217,7 +217,7 @@ Public Class RemessaDALFirebird
 
     Private Function _consultarComandoExcluir(ByRef Conexao As FbConnection, ByRef Id As Integer) As FbCommand
 
-        Dim Sql As String = VendaDALSQLFirebird._consultarSQLDelete()
+        Dim Sql As String = RemessaDALSQLFirebird._consultarSQLDelete()
 
         Dim Cmd As New FbCommand(Sql, Conexao)
         With Cmd

@@ -495,6 +495,20 @@ Public Class ResgateDeChequeBO
     Private Function _consultarIdentificadorResgateDeCheque(ByRef dal As IResgateDeChequeDAL) As Integer
         Return dal._consultarIdentificador(Me.BDados)
     End Function
+    ''' <summary>
+    ''' True when this redemption is already stored with the same NoRecebimento, so the receipt's
+    ''' redeemed flag was set by this very redemption.
+    ''' </summary>
+    Private Function _recebimentoJaVinculado() As Boolean
+        If Me.CdPessoaUsuaria = 0 OrElse Me.CdResgateDeCheque = 0 Then Return False
+        Dim dal As IResgateDeChequeDAL = FabricaDeDados.FabricarResgateDeChequeDAL
+        If Not dal._existe(Me.BDados, Me.CdPessoaUsuaria, Me.CdResgateDeCheque) Then Return False
+        Dim armazenado As ResgateDeChequeBO = Me._clonarObjeto
+        ' Looked up by key only, so a changed date does not hide the stored row.
+        armazenado.DtResgateCheque = Nothing
+        armazenado._consultar()
+        Return armazenado.NoRecebimento = Me.NoRecebimento
+    End Function
     Private Sub _validar()
         Dim DalResgateDeCheque As IResgateDeChequeDAL = FabricaDeDados.FabricarResgateDeChequeDAL
 
@@ -528,7 +542,7 @@ Public Class ResgateDeChequeBO
         If Me.NoRecebimento = 0 Then
             lstErros.Add(New ExceptionValidacaoVO("NoRecebimento", "Obrigatório"))
             existeErro = True
-        ElseIf DalResgateDeCheque._consutarSituacaoRecebimento(Me.BDados, Me.CdPessoaUsuaria, Me.NoRecebimento) Then
+        ElseIf Not Me._recebimentoJaVinculado() AndAlso DalResgateDeCheque._consutarSituacaoRecebimento(Me.BDados, Me.CdPessoaUsuaria, Me.NoRecebimento) Then
             lstErros.Add(New ExceptionValidacaoVO("NoRecebimento", "Resgate de cheque ja realizado"))
             existeErro = True
         End If

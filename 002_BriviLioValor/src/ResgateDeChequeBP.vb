@@ -327,7 +327,7 @@ Public Class ResgateDeChequeBP
 
             dr = iResgateDeChequeDAL._consultar(Me.BDados, _
                                     CdPessoaUsuaria, _
-                                    CdResgateDeCheque, Nothing, Nothing, "")
+                                    CdResgateDeCheque, DtResgateCheque, VlRecebimento, NmPessoa)
 
             Do While dr.Read
                 Dim ResgateDeCheque As New ResgateDeChequeBO(Me.BDados)

@@ -348,7 +348,7 @@ Friend Class ResgateDeChequeDALSQL
         Dim sql As New StringBuilder
 
         sql.AppendLine("UPDATE CheckSumTabela")
-        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ResgateDeCheque")
+        sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM ResgateDeCheque)")
         sql.AppendLine("WHERE  Nm_Tabela = 'ResgateDeCheque'")
 
         Return sql.ToString
@@ -362,7 +362,7 @@ Friend Class ResgateDeChequeDALSQL
         sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         sql.AppendLine("                             FROM   CheckSumTabela")
         sql.AppendLine("                            WHERE  Nm_Tabela = 'ResgateDeCheque') As Qt_DiferencaCheckSum")
-        sql.AppendLine("FROMResgateDeCheque")
+        sql.AppendLine("FROM   ResgateDeCheque")
 
         Return sql.ToString
 

@@ -41,7 +41,7 @@ Public Class ResgateDeChequeDALSqlServer
 
         If (VlRecebimento <> Nothing) Then
             With cmd
-                .Parameters.Add("@VlRecebimento", System.Data.SqlDbType.Int)
+                .Parameters.Add("@VlRecebimento", System.Data.SqlDbType.Decimal)
                 .Parameters("@VlRecebimento").Value = VlRecebimento
             End With
         End If

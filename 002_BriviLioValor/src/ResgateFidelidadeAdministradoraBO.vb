@@ -1598,6 +1598,12 @@ __ResgateFidelidadeAdministradoraDAL = FabricaDeDados.FabricarResgateFidelidadeA
 
                 End If
 
+                If _dataReader.Item("Nm_Usuario") IsNot DBNull.Value Then
+                    NmUsuario = CStr(_dataReader.Item("Nm_Usuario"))
+                Else
+                    NmUsuario = String.Empty
+                End If
+
 
                 If (_dataReader.Item("No_CheckSum") IsNot DBNull.Value) Then
                     Me.NoCheckSum = CInt(_dataReader.Item("No_CheckSum"))

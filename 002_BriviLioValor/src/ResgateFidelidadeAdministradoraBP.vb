@@ -1043,9 +1043,9 @@ Public Class ResgateFidelidadeAdministradoraBP
                     .DtVencimento = Now
                     .DtFechamento = Now
                     .VlPagoPeloCliente = 0
-                    .DsMensagemRetorno = 0
-                    .DsStringEnviada = 0
-                    .DsStringRecebida = 0
+                    .DsMensagemRetorno = If(.DsMensagemRetorno, String.Empty)
+                    .DsStringEnviada = If(.DsStringEnviada, String.Empty)
+                    .DsStringRecebida = If(.DsStringRecebida, String.Empty)
                     ' Any non-zero value replaces the stored progress number, including a negative
                     ' one. Only 0 keeps the loaded value, unlike the amount fields, which need a
                     ' value above 0.

@@ -14,14 +14,16 @@ Friend Class ResgateFidelidadeAdministradoraDALSQL
         ' example, sequence 123 and No_BD 7 give "1237", which becomes 1237. The combined digits
         ' must fit in an int, or the outer Convert raises an error. The FROM is a cross join, so
         ' one row comes back per Parametro row.
+        SQL.AppendLine("BEGIN TRANSACTION")
         SQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        SQL.AppendLine("FROM    SequenciadorGeral, Parametro")
+        SQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro")
         SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_ResgateFidelidadeAdministradora'")
         ' The SELECT runs before the UPDATE in the same batch, so the caller receives the value
         ' held before the increment. The next call sees that value plus one.
         SQL.AppendLine("UPDATE SequenciadorGeral ")
         SQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_ResgateFidelidadeAdministradora'")
+        SQL.AppendLine("COMMIT TRANSACTION")
 
 
         Return SQL.ToString()
@@ -647,7 +649,7 @@ Friend Class ResgateFidelidadeAdministradoraDALSQL
         SQL.AppendLine("       And No_Nota = @NoNota")
         SQL.AppendLine("	   And Ds_IdentificacaoVenda = @DsIdentificacaoVenda")
         SQL.AppendLine("	   And (Ds_IdentificacaoRecebimento Is Not NULL")
-        SQL.AppendLine("	        Or Not Ds_IdentificacaoRecebimento = '')")
+        SQL.AppendLine("	        And Not Ds_IdentificacaoRecebimento = '')")
         SQL.Append("       And ResgateFidelidadeAdministradora.No_Andamento = ").Append(CInt(StatusTransacaoResgateCashback.Autorizado))
         SQL.AppendLine("")
         SQL.AppendLine("       And ResgateFidelidadeAdministradora.No_Recebimento Is NULL")

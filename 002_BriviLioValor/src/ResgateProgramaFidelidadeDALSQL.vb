@@ -15,12 +15,14 @@ Friend Class ResgateProgramaFidelidadeDALSQL
     Friend Shared Function _consultarSQLSelectIdentificador() As String
         Dim SQL As New StringBuilder
 
+        SQL.AppendLine("BEGIN TRANSACTION")
         SQL.AppendLine("Select  SequenciadorGeral.No_Sequencial")
-        SQL.AppendLine("FROM    SequenciadorGeral")
+        SQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK)")
         SQL.AppendLine("WHERE   Nm_Atributo = 'No_ResgateProgramaFidelidade'")
         SQL.AppendLine("UPDATE SequenciadorGeral ")
         SQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         SQL.AppendLine("WHERE  Nm_Atributo = 'No_ResgateProgramaFidelidade'")
+        SQL.AppendLine("COMMIT TRANSACTION")
 
         Return SQL.ToString
     End Function
@@ -248,6 +250,7 @@ Friend Class ResgateProgramaFidelidadeDALSQL
     Friend Shared Function _incluirResgateProgramaFidelidadeSQL() As String
         Dim SQL As New StringBuilder
 
+        SQL.AppendLine("BEGIN TRANSACTION")
         ' In T-SQL this IF governs only the INSERT that follows. The sequencer UPDATE and
         ' everything after it run whether or not a vehicle account already existed.
         SQL.AppendLine("IF NOT Exists(SELECT * FROM ContaFidelidade WHERE No_TipoContaFidelidade = 2 And Cd_Veiculo = @CdVeiculo)")
@@ -260,7 +263,7 @@ Friend Class ResgateProgramaFidelidadeDALSQL
         ' The new account code is the next sequence value followed by Parametro.No_BD, as text.
         ' For example, sequence 41 and No_BD 3 give '423'. Parametro must hold exactly one row, or
         ' this scalar subquery returns several values and the statement fails.
-        SQL.AppendLine("           ((SELECT Convert(Varchar,(SequenciadorGeral.No_Sequencial + 1)) + Convert(Varchar,Parametro.No_BD) FROM SequenciadorGeral,Parametro WHERE Nm_Atributo = 'Cd_ContaFidelidade')")
+        SQL.AppendLine("           ((SELECT Convert(Varchar,(SequenciadorGeral.No_Sequencial + 1)) + Convert(Varchar,Parametro.No_BD) FROM SequenciadorGeral WITH (UPDLOCK, HOLDLOCK),Parametro WHERE Nm_Atributo = 'Cd_ContaFidelidade')")
         SQL.AppendLine("           ,2 -- Tipo Conta por veículo")
         SQL.AppendLine("           ,@CdVeiculo")
         SQL.AppendLine("           ,NULL)")
@@ -292,7 +295,7 @@ Friend Class ResgateProgramaFidelidadeDALSQL
         SQL.AppendLine("      ,Cd_ContaFidelidade)")
         ' Same key scheme as the account code: next No_LancamentoPontoProgramaFidelidade sequence
         ' value followed by No_BD.
-        SQL.AppendLine("SELECT (SELECT Convert(Varchar,(SequenciadorGeral.No_Sequencial + 1)) + Convert(Varchar,Parametro.No_BD) FROM SequenciadorGeral,Parametro WHERE Nm_Atributo = 'No_LancamentoPontoProgramaFidelidade') As No_LancamentoPontoProgramaFidelidade")
+        SQL.AppendLine("SELECT (SELECT Convert(Varchar,(SequenciadorGeral.No_Sequencial + 1)) + Convert(Varchar,Parametro.No_BD) FROM SequenciadorGeral WITH (UPDLOCK, HOLDLOCK),Parametro WHERE Nm_Atributo = 'No_LancamentoPontoProgramaFidelidade') As No_LancamentoPontoProgramaFidelidade")
         SQL.AppendLine("      ,Getdate() As Hr_Lancamento")
         SQL.AppendLine("      ,4 As No_ModoIdentificacao -- Placa do veículo")
         SQL.AppendLine("      ,99 As No_Operacao -- Resgate via sistema")
@@ -322,6 +325,7 @@ Friend Class ResgateProgramaFidelidadeDALSQL
         SQL.AppendLine("Update SequenciadorGeral")
         SQL.AppendLine("Set    No_Sequencial = No_Sequencial + 1")
         SQL.AppendLine("WHERE  Nm_Atributo = 'No_LancamentoPontoProgramaFidelidade'")
+        SQL.AppendLine("COMMIT TRANSACTION")
         SQL.AppendLine("")
         ' Returns the vehicle account row, new or existing, as the batch's result set.
         SQL.AppendLine("SELECT * ")

@@ -360,8 +360,9 @@ Public Class ResgateProgramaFidelidadeDALSqlServer
 #End Region
 
 	''' <summary>
-	''' The SQL text here does not depend on the arguments, unlike _consultar. A parameter
-	''' skipped below therefore still has its placeholder in the query.
+	''' The SQL text here does not depend on the arguments, unlike _consultar. Every
+	''' placeholder in the query therefore gets a parameter below, except @CdVeiculo when the
+	''' vehicle is empty: the accounts are by vehicle, so that insert still fails.
 	''' </summary>
 	Private Function _incluirResgateProgramaFidelidade(ByRef BDados As BancoDeDados,
 			ByVal CdPessoaUsuaria As Integer,
@@ -373,12 +374,14 @@ Public Class ResgateProgramaFidelidadeDALSqlServer
 		Dim Cmd As New SqlCommand(SQL, BDados.Conexao)
 
 		' For an Integer, Not X = Nothing is true only when X is not 0, so 0 means the
-		' parameter is not sent.
+		' parameter is sent as NULL.
 		If Not CdPessoaUsuaria = Nothing Then
 			With Cmd
 				.Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int)
 				.Parameters("@CdPessoaUsuaria").Value = CdPessoaUsuaria
 			End With
+		Else
+			Cmd.Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int).Value = Convert.DBNull
 		End If
 
 		If Not CdFuncionario = Nothing Then
@@ -386,6 +389,8 @@ Public Class ResgateProgramaFidelidadeDALSqlServer
 				.Parameters.Add("@CdFuncionario", SqlDbType.Int)
 				.Parameters("@CdFuncionario").Value = CdFuncionario
 			End With
+		Else
+			Cmd.Parameters.Add("@CdFuncionario", SqlDbType.Int).Value = Convert.DBNull
 		End If
 
 		' A vehicle code of Nothing also equals String.Empty in VB, so it is skipped as well.
@@ -401,6 +406,8 @@ Public Class ResgateProgramaFidelidadeDALSqlServer
 				.Parameters.Add("@NoResgateProgramaFidelidade", SqlDbType.Int)
 				.Parameters("@NoResgateProgramaFidelidade").Value = NoResgateProgramaFidelidade
 			End With
+		Else
+			Cmd.Parameters.Add("@NoResgateProgramaFidelidade", SqlDbType.Int).Value = Convert.DBNull
 		End If
 
 		' The scalar result is converted to Integer on return.

@@ -412,12 +412,12 @@ Friend Class RespBicoDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim SQL As New System.Text.StringBuilder
         SQL.AppendLine("Update RespBico")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         SQL.AppendLine("      ,No_EncerranteEletronicoAbertura")
         SQL.AppendLine("      ,No_EncerranteEletronicoFechamento")
         SQL.AppendLine("      ,No_EncerranteMecanicoAbertura")
         SQL.AppendLine("      ,No_EncerranteMecanicoFechamento")
-        SQL.AppendLine("      ,Qt_Venda")
+        SQL.AppendLine("      ,Qt_Venda)")
         SQL.AppendLine("WHERE  Cd_Bico = @Cd_Bico")
         SQL.AppendLine("       And Cd_Caixa = @Cd_Caixa")
         SQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
@@ -450,12 +450,13 @@ Friend Class RespBicoDALSQL
 
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim SQL As New System.Text.StringBuilder
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         SQL.AppendLine("      ,No_EncerranteEletronicoAbertura")
         SQL.AppendLine("      ,No_EncerranteEletronicoFechamento")
         SQL.AppendLine("      ,No_EncerranteMecanicoAbertura")
         SQL.AppendLine("      ,No_EncerranteMecanicoFechamento")
-        SQL.AppendLine("      ,Qt_Venda")
+        SQL.AppendLine("      ,Qt_Venda)")
+        SQL.AppendLine("FROM   RespBico")
         SQL.AppendLine("WHERE  Cd_Bico = @Cd_Bico")
         SQL.AppendLine("       And Cd_Caixa = @Cd_Caixa")
         SQL.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")

@@ -429,6 +429,9 @@ Public Class ResumoEletronicoCartaoEDIBO
         _idResumoEletronicoCartaoEDI = 0
         _nmAdministradoraCartao = String.Empty
         _nmBandeira = String.Empty
+        _cdBandeiraCartaoEDI = 0
+        CdAdministradoraCartaoEDI = 0
+        _IcDuplicado = 0
         _noAgencia = 0
         _noBanco = 0
         _noConta = 0

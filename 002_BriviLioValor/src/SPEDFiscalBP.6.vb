@@ -124,7 +124,7 @@ Partial Public Class SpedFiscalBP
                         If Not _registro("DtEmissao") Is DBNull.Value Then
                             .DtEmissao = CDate(_registro("DtEmissao"))
                         Else
-                            .DtEmissao = CDate("0")
+                            .DtEmissao = Date.MinValue
                         End If
                     End With
 
@@ -160,6 +160,10 @@ Partial Public Class SpedFiscalBP
             End With
         Catch ex As Exception
             Throw New Exception("Houve erro ao gerar os registros C114 (Cupom fiscal referenciado na NF); " & ex.Message)
+        Finally
+            If _registro IsNot Nothing Then
+                _registro.Close()
+            End If
         End Try
     End Sub
 

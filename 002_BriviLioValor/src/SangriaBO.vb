@@ -661,7 +661,7 @@ Public Class SangriaBO
 		If NoEdicaoObjeto = Comum.Enumerador.TipoEdicao.Alterando Then
 			_noCheckSumTemp = _dal._obterNoCheckSum(BDados, CdPessoaUsuaria, CdSangria)
 			If Me.NoCheckSum <> _noCheckSumTemp Then
-				Dim _ex As New ExceptionValidacaoVO("NoImpressora", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'")
+				Dim _ex As New ExceptionValidacaoVO("NoCheckSum", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'")
 				_colExc.Add(_ex)
 				_icEx = True
 			End If

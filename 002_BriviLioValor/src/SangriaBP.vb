@@ -972,6 +972,8 @@ Public Class SangriaBP
             BDados.AbrirConexao()
             ValorDinheiro = dao._obterValorTotalSagriaDoCaixa(BDados, CdPessoaUsuaria, CdCaixa)
         Catch ob As Exception
+            Throw ob
+        Finally
             BDados.FecharConexao()
         End Try
 
@@ -1707,6 +1709,8 @@ Public Class SangriaBP
             BDados.AbrirConexao()
             Existe = _existe(CdPessoaUsuaria, CdBanco, CdAgencia, CdConta, IdLancamento)
         Catch ob As Exception
+            Throw ob
+        Finally
             BDados.FecharConexao()
         End Try
     End Function

@@ -587,12 +587,14 @@ Friend Class SangriaDALSQL
     Friend Shared Function _consultarConferenciaDeColetaDeSangriaSQL() As String
         Dim Sql As New StringBuilder
 
-        ' This UPDATE runs before the SELECT and is not limited by the parameters. Every
-        ' withdrawal of every user whose conference value is null gets its own amount copied in.
+        ' This UPDATE runs before the SELECT and is limited to the user and collection given by
+        ' the parameters. Each such withdrawal whose conference value is null gets its own amount copied in.
         ' Running this command changes data; it does not only read it.
         Sql.AppendLine("Update Sangria")
         Sql.AppendLine("Set    Vl_ConferenciaDeSangria = Vl_Sangria")
         Sql.AppendLine("WHERE  Vl_ConferenciaDeSangria Is Null")
+        Sql.AppendLine("       And Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        Sql.AppendLine("       And IsNull(No_ColetaDeSangria,0) = @NoColetaDeSangria")
         Sql.AppendLine("")
         Sql.AppendLine("SELECT   IsNull(Sangria.No_Impressora,0) As No_Impressora,")
         Sql.AppendLine("         Sangria.No_Coo,")
@@ -612,7 +614,8 @@ Friend Class SangriaDALSQL
         Sql.AppendLine("         TipoSangria.Cd_TipoSangria,")
         Sql.AppendLine("         TipoSangria.Nm_TipoSangria")
         Sql.AppendLine("FROM     Sangria")
-        Sql.AppendLine("         INNER JOIN TipoSangria ON TipoSangria.Cd_TipoSangria = Sangria.Cd_TipoSangria")
+        Sql.AppendLine("         INNER JOIN TipoSangria ON TipoSangria.Cd_PessoaUsuaria = Sangria.Cd_PessoaUsuaria")
+        Sql.AppendLine("                    And TipoSangria.Cd_TipoSangria = Sangria.Cd_TipoSangria")
         Sql.AppendLine("         INNER JOIN TipoRecebimento ON TipoRecebimento.Cd_PessoaUsuaria = Sangria.Cd_PessoaUsuaria")
         Sql.AppendLine("                    And TipoRecebimento.Cd_TipoRecebimento = Sangria.Cd_TipoRecebimento")
         Sql.AppendLine("         INNER JOIN Caixa ON Caixa.Cd_PessoaUsuaria = Sangria.Cd_PessoaUsuaria")
@@ -639,7 +642,8 @@ Friend Class SangriaDALSQL
         Sql.AppendLine("         TipoSangria.Cd_TipoSangria,")
         Sql.AppendLine("         TipoSangria.Nm_TipoSangria")
         Sql.AppendLine("FROM     SangriaNaoRegistrada")
-        Sql.AppendLine("         INNER JOIN TipoSangria ON TipoSangria.Cd_TipoSangria = SangriaNaoRegistrada.Cd_TipoSangria")
+        Sql.AppendLine("         INNER JOIN TipoSangria ON TipoSangria.Cd_PessoaUsuaria = SangriaNaoRegistrada.Cd_PessoaUsuaria")
+        Sql.AppendLine("                    And TipoSangria.Cd_TipoSangria = SangriaNaoRegistrada.Cd_TipoSangria")
         Sql.AppendLine("         INNER JOIN TipoRecebimento ON TipoRecebimento.Cd_PessoaUsuaria = SangriaNaoRegistrada.Cd_PessoaUsuaria")
         Sql.AppendLine("                    And TipoRecebimento.Cd_TipoRecebimento = SangriaNaoRegistrada.Cd_TipoRecebimento")
         Sql.AppendLine("         INNER JOIN Caixa ON Caixa.Cd_PessoaUsuaria = SangriaNaoRegistrada.Cd_PessoaUsuaria")
@@ -670,8 +674,8 @@ Friend Class SangriaDALSQL
         Sql.AppendLine("DROP TABLE #TodasSangrias")
         Sql.AppendLine("")
         Sql.AppendLine("CREATE TABLE #TodasSangrias(")
-        Sql.AppendLine("    Vl_Sangria decimal NOT NULL,")
-        Sql.AppendLine("    Vl_ConferenciaDeSangria decimal NOT NULL)")
+        Sql.AppendLine("    Vl_Sangria money NOT NULL,")
+        Sql.AppendLine("    Vl_ConferenciaDeSangria money NOT NULL)")
         Sql.AppendLine("")
         Sql.AppendLine("DELETE FROM #TodasSangrias")
         Sql.AppendLine("")

@@ -512,6 +512,8 @@ Public Class SangriaNaoRegistradaDALSqlServer
         Dim SQL As String = SangriaNaoRegistradaDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
         Dim cmd As New SqlCommand(SQL, BDados.Conexao)
         Dim ValidarCheckSum As Boolean
+        cmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
+        cmd.Parameters.Add("@No_SangriaNaoRegistrada", SqlDbType.Int, 10, "No_SangriaNaoRegistrada")
         With SangriaNaoRegistradaBO
             If .CdPessoaUsuaria <> 0 Then cmd.Parameters("@Cd_PessoaUsuaria").Value = .CdPessoaUsuaria
 

@@ -842,7 +842,7 @@ Public Class SaqueConBanBP
                     .CdConta = SaqueConBanBO.CdConta
                     .CdTipoLanCCBancaria = SaqueConBanBO.CdTipoLanCCBancaria
                     .IcConciliado = False
-                    .DtLanPrevisto = Date.Parse(SaqueConBanBO.DtSaque)
+                    .DtLanPrevisto = SaqueConBanBO.DtSaque
                     .VlLancamento = SaqueConBanBO.VlSaque * -1
                     .IdLancamento = SaqueConBanBO.IdLancamento
                     .DsHistorico = "SAQUE - " & Trim(SaqueConBanBO.DsHistorico)

@@ -347,7 +347,7 @@ Friend Class SaqueConBanDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim strSQL As New Text.StringBuilder
         strSQL.AppendLine("Update SaqueConBan")
-        strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Agencia")
+        strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Agencia")
         strSQL.AppendLine("      ,Cd_Banco")
         strSQL.AppendLine("      ,Cd_Conta")
         strSQL.AppendLine("      ,Cd_TipoLanCCBancaria")
@@ -357,7 +357,7 @@ Friend Class SaqueConBanDALSQL
         strSQL.AppendLine("      ,Id_Lancamento")
         strSQL.AppendLine("      ,No_LancamentoCaixaGeral")
         strSQL.AppendLine("      ,No_LanCcBancaria")
-        strSQL.AppendLine("      ,Vl_Saque")
+        strSQL.AppendLine("      ,Vl_Saque)")
         strSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         strSQL.AppendLine("       And No_SaqueConBan = @No_SaqueConBan")
 
@@ -368,7 +368,7 @@ Friend Class SaqueConBanDALSQL
     Friend Shared Function _selectUpDateCheckSumDeTabelaPAFSQL() As String
         Dim strSQL As New Text.StringBuilder
         strSQL.AppendLine("UPDATE CheckSumTabela")
-        strSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM SaqueConBan")
+        strSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM SaqueConBan)")
         strSQL.AppendLine("WHERE  Nm_Tabela = 'SaqueConBan'")
         Return strSQL.ToString
     End Function
@@ -379,7 +379,7 @@ Friend Class SaqueConBanDALSQL
         strSQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         strSQL.AppendLine("                             FROM   CheckSumTabela")
         strSQL.AppendLine("                            WHERE  Nm_Tabela = 'SaqueConBan') As Qt_DiferencaCheckSum")
-        strSQL.AppendLine("FROMSaqueConBan")
+        strSQL.AppendLine("FROM   SaqueConBan")
 
         Return strSQL.ToString
     End Function
@@ -387,7 +387,7 @@ Friend Class SaqueConBanDALSQL
 #Region "_selectValidarCheckSumDeRegistroPAFSQL"
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim strSQL As New Text.StringBuilder
-        strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Agencia")
+        strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Agencia")
         strSQL.AppendLine("      ,Cd_Banco")
         strSQL.AppendLine("      ,Cd_Conta")
         strSQL.AppendLine("      ,Cd_TipoLanCCBancaria")
@@ -397,7 +397,8 @@ Friend Class SaqueConBanDALSQL
         strSQL.AppendLine("      ,Id_Lancamento")
         strSQL.AppendLine("      ,No_LancamentoCaixaGeral")
         strSQL.AppendLine("      ,No_LanCcBancaria")
-        strSQL.AppendLine("      ,Vl_Saque")
+        strSQL.AppendLine("      ,Vl_Saque)")
+        strSQL.AppendLine("FROM   SaqueConBan")
         strSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         strSQL.AppendLine("       And No_SaqueConBan = @No_SaqueConBan")
 

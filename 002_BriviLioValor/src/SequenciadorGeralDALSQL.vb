@@ -160,8 +160,8 @@ Friend Class SequenciadorGeralDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim strSQL As New Text.StringBuilder
         strSQL.AppendLine("Update SequenciadorGeral")
-        strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-        strSQL.AppendLine("      ,No_Sequencial")
+        strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+        strSQL.AppendLine("      ,No_Sequencial)")
         strSQL.AppendLine("WHERE  Nm_Atributo = @Nm_Atributo")
         Return strSQL.ToString
     End Function
@@ -170,7 +170,7 @@ Friend Class SequenciadorGeralDALSQL
     Friend Shared Function _selectUpDateCheckSumDeTabelaPAFSQL() As String
         Dim strSQL As New Text.StringBuilder
         strSQL.AppendLine("UPDATE CheckSumTabela")
-        strSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM SequenciadorGeral")
+        strSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM SequenciadorGeral)")
         strSQL.AppendLine("WHERE  Nm_Tabela = 'SequenciadorGeral'")
         Return strSQL.ToString
     End Function
@@ -181,7 +181,7 @@ Friend Class SequenciadorGeralDALSQL
         strSQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         strSQL.AppendLine("                             FROM   CheckSumTabela")
         strSQL.AppendLine("                            WHERE  Nm_Tabela = 'SequenciadorGeral') As Qt_DiferencaCheckSum")
-        strSQL.AppendLine("FROMSequenciadorGeral")
+        strSQL.AppendLine("FROM   SequenciadorGeral")
 
         Return strSQL.ToString
     End Function
@@ -189,8 +189,9 @@ Friend Class SequenciadorGeralDALSQL
 #Region "_selectValidarCheckSumDeRegistroPAFSQL"
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim strSQL As New Text.StringBuilder
-        strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
-        strSQL.AppendLine("      ,No_Sequencial")
+        strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
+        strSQL.AppendLine("      ,No_Sequencial)")
+        strSQL.AppendLine("FROM   SequenciadorGeral")
         strSQL.AppendLine("WHERE  Nm_Atributo = @Nm_Atributo")
         Return strSQL.ToString
     End Function

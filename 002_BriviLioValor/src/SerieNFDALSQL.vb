@@ -333,7 +333,7 @@ Friend Class SerieNFDALSQL
 		Dim sql As New Text.StringBuilder
 
 		sql.AppendLine("Update SerieNF")
-		sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_ObrigatorioDigPessoa")
+		sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_ObrigatorioDigPessoa")
 		sql.AppendLine("      ,Ic_PermitirCompra")
 		sql.AppendLine("      ,Ic_PermitirDevolucoes")
 		sql.AppendLine("      ,Ic_PermitirOutrasSaidas")
@@ -342,7 +342,7 @@ Friend Class SerieNFDALSQL
 		sql.AppendLine("      ,Ic_Utilizado")
 		sql.AppendLine("      ,Nm_Serie")
 		sql.AppendLine("      ,Tp_Emissao")
-		sql.AppendLine("      ,Tp_Numeracao")
+		sql.AppendLine("      ,Tp_Numeracao)")
 		sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 		sql.AppendLine("       And Cd_Serie = @Cd_Serie")
 
@@ -387,7 +387,7 @@ Friend Class SerieNFDALSQL
 
 		Dim sql As New Text.StringBuilder
 
-		sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_ObrigatorioDigPessoa")
+		sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_ObrigatorioDigPessoa")
 		sql.AppendLine("      ,Ic_PermitirCompra")
 		sql.AppendLine("      ,Ic_PermitirDevolucoes")
 		sql.AppendLine("      ,Ic_PermitirOutrasSaidas")
@@ -396,7 +396,8 @@ Friend Class SerieNFDALSQL
 		sql.AppendLine("      ,Ic_Utilizado")
 		sql.AppendLine("      ,Nm_Serie")
 		sql.AppendLine("      ,Tp_Emissao")
-		sql.AppendLine("      ,Tp_Numeracao")
+		sql.AppendLine("      ,Tp_Numeracao)")
+		sql.AppendLine("FROM   SerieNF")
 		sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 		sql.AppendLine("       And Cd_Serie = @Cd_Serie")
 

@@ -273,7 +273,7 @@ Public Class ServicoCTeBO
 				If reader("No_CheckSum") IsNot DBNull.Value Then
 					NoCheckSum = reader( "No_CheckSum" )
 				Else 
-					NoCheckSum = String.Empty
+					NoCheckSum = Nothing
 				End If
 			End If
 			' Must stay after the assignments above, or a fresh load would report the object

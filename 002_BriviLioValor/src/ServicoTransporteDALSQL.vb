@@ -19,13 +19,15 @@ Friend Class ServicoTransporteDALSQL
 		' The code is the counter digits followed by the Parametro.No_BD digits. For example,
 		' counter 15 and No_BD 3 give 153. A concatenation above 2147483647 fails the integer
 		' conversion.
+		sql.AppendLine("BEGIN TRANSACTION")
 		sql.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-		sql.AppendLine("FROM    SequenciadorGeral, Parametro")
+		sql.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro")
 		sql.AppendLine("WHERE  Nm_Atributo = 'Cd_ServicoTransporte'")
 
 		sql.AppendLine("UPDATE SequenciadorGeral ")
 		sql.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
 		sql.AppendLine("WHERE  Nm_Atributo = 'Cd_ServicoTransporte'")
+		sql.AppendLine("COMMIT TRANSACTION")
 
 		Return sql.ToString
 

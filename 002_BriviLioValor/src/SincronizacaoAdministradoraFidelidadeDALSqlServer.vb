@@ -190,10 +190,10 @@ Public Class SincronizacaoAdministradoraFidelidadeDALSqlServer
         End If
         Dim strReturn As String
         Try
-            strReturn = CType(cmd.ExecuteScalar(), String)
-            ' In VB a Nothing string compares equal to String.Empty, so both "no row" and an
-            ' empty value give False.
-            If strReturn <> String.Empty Then
+            Dim objReturn As Object = cmd.ExecuteScalar()
+            ' ExecuteScalar gives Nothing only when no row is found. An empty or NULL first
+            ' column still means the row exists.
+            If objReturn IsNot Nothing Then
                 Return True
             Else
                 Return False

@@ -294,6 +294,7 @@ Public Class SincronizacaoBO
             ' reaches the data layer.
             Me._validar()
             sincronizacaoDAL._incluir(Me.BDados, Me)
+            Return Me.IdSincronizacao
 
         Catch ex As Exception
             Throw ex

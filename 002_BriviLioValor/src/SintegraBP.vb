@@ -401,7 +401,7 @@ Public Class SintegraBP
             linha = linha + PessoaEmitenteBO.DsSiglaUF.ToString.PadRight(2, " ")
 
             ' Telefone (Fax da Empresa) somente os numeros
-            Dim Telefone As String = Comum.ValidarCampo.RetirarMarcadores(PessoaEmitenteBO.CdTelefone.Substring(0, 15))
+            Dim Telefone As String = Comum.ValidarCampo.RetirarMarcadores(Left(PessoaEmitenteBO.CdTelefone, 15))
 
             ' The fax field is 10 digits. An empty value gives ten zeros, and up to 10 digits
             ' is left-filled with zeros. When a longer number has 9 as its third digit, that
@@ -420,7 +420,7 @@ Public Class SintegraBP
                     linha = linha + Telefone.Substring(0, 2) + Telefone.Substring(3, 8)
                 Else
                     ' DD com 3 digitos onde o primeiro não é o nove
-                    linha = linha + Telefone.Substring(0, 9)
+                    linha = linha + Telefone.Substring(0, 10)
                 End If
             End If
             '   Data de Início a que se refere o arquivo magnético – AAAAMMDD
@@ -537,7 +537,7 @@ Public Class SintegraBP
 
             ' The fax here is 12 digits. Empty gives 12 zeros, up to 12 digits is left-filled
             ' with zeros, and more than 12 keeps the first 12.
-            Telefone = BriviLio.Valor.Comum.ValidarCampo.RetirarMarcadores(PessoaEmitenteBO.CdTelefone.Substring(0, 15))
+            Telefone = BriviLio.Valor.Comum.ValidarCampo.RetirarMarcadores(Left(PessoaEmitenteBO.CdTelefone, 15))
 
             '   115 126	n(12)           Telefone/Fax – o número informado nesse campo deve ser o do Fax
 
@@ -874,7 +874,7 @@ Public Class SintegraBP
                 '                           da série do documento, informar os três espaços, obedecendo ao leiaute
                 '                           dos registros.
 
-                If NotasFiscaisDataReader.Item("DsSerie") = String.Empty OrElse NotasFiscaisDataReader.Item("DsSerie") Is DBNull.Value Then
+                If NotasFiscaisDataReader.Item("DsSerie") Is DBNull.Value OrElse NotasFiscaisDataReader.Item("DsSerie") = String.Empty Then
                     linha = linha + "   "
                 Else
                     linha = linha + NotasFiscaisDataReader.Item("DsSerie").ToString.PadRight(3, " ")
@@ -1069,7 +1069,7 @@ Public Class SintegraBP
                     ' 45         3               Série do Documento Fiscal - Caso o contribuinte não possua código de
                     '                            identificação da série do documento, informar os três espaços, obedecendo
                     '                            ao leiaute dos registros.
-                    If NotasFiscaisDataReader.Item("DsSerie") = String.Empty OrElse NotasFiscaisDataReader.Item("DsSerie") Is DBNull.Value Then
+                    If NotasFiscaisDataReader.Item("DsSerie") Is DBNull.Value OrElse NotasFiscaisDataReader.Item("DsSerie") = String.Empty Then
                         linha = linha + "   "
                     Else
                         linha = linha + NotasFiscaisDataReader.Item("DsSerie").ToString.PadRight(3, " ")
@@ -1231,7 +1231,7 @@ Public Class SintegraBP
                     '                            identificação da série do documento, informar os três espaços, obedecendo
                     '                            ao leiaute dos registros.
 
-                    If NotasFiscaisDataReader.Item("DsSerie") = String.Empty OrElse NotasFiscaisDataReader.Item("DsSerie") Is DBNull.Value Then
+                    If NotasFiscaisDataReader.Item("DsSerie") Is DBNull.Value OrElse NotasFiscaisDataReader.Item("DsSerie") = String.Empty Then
                         linha = linha + "   "
                     Else
                         linha = linha & NotasFiscaisDataReader.Item("DsSerie").PadRight(3, " ")
@@ -1370,7 +1370,7 @@ Public Class SintegraBP
                 linha = linha + NotasFiscaisDataReader.Item("DsModeloNF").ToString.PadLeft(2, "0")
 
                 '    17        3               Série do Documento Fiscal
-                If NotasFiscaisDataReader.Item("DsSerie") = String.Empty OrElse NotasFiscaisDataReader.Item("DsSerie") Is DBNull.Value Then
+                If NotasFiscaisDataReader.Item("DsSerie") Is DBNull.Value OrElse NotasFiscaisDataReader.Item("DsSerie") = String.Empty Then
                     linha = linha + "   "
                 Else
                     linha = linha + NotasFiscaisDataReader.Item("DsSerie").ToString.PadRight(3, " ")
@@ -1497,7 +1497,7 @@ Public Class SintegraBP
                 linha = linha + NotasFiscaisDataReader.Item("DsModeloNF").ToString.PadLeft(2, "0")
 
                 '    17        3               Série do Documento Fiscal
-                If NotasFiscaisDataReader.Item("DsSerie") = String.Empty OrElse NotasFiscaisDataReader.Item("DsSerie") Is DBNull.Value Then
+                If NotasFiscaisDataReader.Item("DsSerie") Is DBNull.Value OrElse NotasFiscaisDataReader.Item("DsSerie") = String.Empty Then
                     linha = linha + "   "
                 Else
                     linha = linha + NotasFiscaisDataReader.Item("DsSerie").ToString.PadRight(3, " ")
@@ -1774,7 +1774,7 @@ Public Class SintegraBP
                 linha += "M"
                 linha += Format(NotasFiscaisDataReader("DtEmissao"), "yyyyMMdd")
 
-                If NotasFiscaisDataReader("NoSerie") = String.Empty OrElse NotasFiscaisDataReader("NoSerie") Is Nothing Then
+                If NotasFiscaisDataReader("NoSerie") Is System.DBNull.Value OrElse NotasFiscaisDataReader("NoSerie") = String.Empty Then
                     linha += " ".PadRight(20, " ")
                 Else
                     linha += Format(NotasFiscaisDataReader("NoSerie"), "").ToString.PadRight(20, " ")
@@ -1987,7 +1987,7 @@ Public Class SintegraBP
 
                         linha += Format(NotasFiscaisDataReader("DtEmissao"), "yyyyMMdd")
 
-                        If NotasFiscaisDataReader("NoSerie") = System.String.Empty OrElse NotasFiscaisDataReader("NoSerie") Is System.DBNull.Value Then
+                        If NotasFiscaisDataReader("NoSerie") Is System.DBNull.Value OrElse NotasFiscaisDataReader("NoSerie") = System.String.Empty Then
                             linha += " ".ToString.PadRight(20, " ")
                         Else
                             linha += Format(NotasFiscaisDataReader("NoSerie"), "").ToString.PadRight(20, " ")
@@ -2041,7 +2041,7 @@ Public Class SintegraBP
                 linha += "D"
                 linha += Format(NotasFiscaisDataReader("DtMovimento"), "yyyyMMdd")
 
-                If NotasFiscaisDataReader("NoSerie") = String.Empty OrElse NotasFiscaisDataReader("NoSerie") Is System.DBNull.Value Then
+                If NotasFiscaisDataReader("NoSerie") Is System.DBNull.Value OrElse NotasFiscaisDataReader("NoSerie") = String.Empty Then
                     linha += " ".PadRight(20, " ")
                 Else
                     linha += Format(NotasFiscaisDataReader("NoSerie"), "").PadRight(20, " ")
@@ -2080,10 +2080,10 @@ Public Class SintegraBP
                         linha = linha + Format(NotasFiscaisDataReader("TxIcms") * 100, "0000")
                 End Select
                 ' ICMS is VlTotal times base percent times rate percent, in cents: 10.00 at
-                ' 100% and 18% gives 180. With any positive base rate, an ICMS under one cent
-                ' writes 1, and that includes a zero rate. This check does not round first,
+                ' 100% and 18% gives 180. With positive base and ICMS rates, an ICMS under one
+                ' cent writes 1. This check does not round first,
                 ' unlike the base check above.
-                If NotasFiscaisDataReader("TxBaseCalculo") > 0 And (NotasFiscaisDataReader("VlTotal") * (NotasFiscaisDataReader("TxBaseCalculo") / 100) * (NotasFiscaisDataReader("TxIcms") / 100) * 100) < 1 Then
+                If NotasFiscaisDataReader("TxBaseCalculo") > 0 And NotasFiscaisDataReader("TxIcms") > 0 And (NotasFiscaisDataReader("VlTotal") * (NotasFiscaisDataReader("TxBaseCalculo") / 100) * (NotasFiscaisDataReader("TxIcms") / 100) * 100) < 1 Then
                     linha = linha + Format(1, "0000000000000")
                 Else
                     linha = linha + Format(NotasFiscaisDataReader("VlTotal") * (NotasFiscaisDataReader("TxBaseCalculo") / 100) * (NotasFiscaisDataReader("TxIcms") / 100) * 100, "0000000000000")
@@ -2130,7 +2130,7 @@ Public Class SintegraBP
                 linha += "I"
                 linha += Format(NotasFiscaisDataReader("DtMovimento"), "yyyyMMdd")
 
-                If NotasFiscaisDataReader("NoSerie") = String.Empty OrElse NotasFiscaisDataReader("NoSerie") Is System.DBNull.Value Then
+                If NotasFiscaisDataReader("NoSerie") Is System.DBNull.Value OrElse NotasFiscaisDataReader("NoSerie") = String.Empty Then
                     linha += " ".PadRight(20, " ")
                 Else
                     linha += NotasFiscaisDataReader("NoSerie").ToString.PadRight(20, " ")
@@ -2336,7 +2336,7 @@ Public Class SintegraBP
                 '                               – Conhecimento de Transporte Rodoviário de Cargas
                 '                               14 – CTA – Conhec. de Transp. Aquaviário de Cargas
                 '                               18 – ECF – Emissor de Cupom Fiscal 8B - ECF-SAT
-                linha = linha & NotasFiscaisDataReader.Item("DsModeloNF").PadRight(2, "0")
+                linha = linha & NotasFiscaisDataReader.Item("DsModeloNF").ToString.PadLeft(2, "0")
 
 
                 '	  41 43	        n(03)	    Número de Série do Documento Fiscal – Utilizar número de série do documento.
@@ -2356,7 +2356,7 @@ Public Class SintegraBP
                 '	                            Armazenados em Eletronicamente (000)
 
                 '	  44 46	        n(03)	    CÓDIGO do SubSérie ( “001” à “127” )
-                Dim DsSubSerieECF As String = NotasFiscaisDataReader.Item("CdSubSerie")
+                Dim DsSubSerieECF As String = NotasFiscaisDataReader.Item("CdSubSerie").ToString
                 ' The subseries takes two characters, with spaces when empty.
                 If DsSubSerieECF = String.Empty OrElse DsSubSerieECF Is System.DBNull.Value Then
                     linha = linha + "  "
@@ -2739,10 +2739,10 @@ Public Class SintegraBP
                 '	31 38	    n(08)	        Data de Emissão do documento Fiscal
                 linha = linha + Format(NotasFiscaisDataReader.Item("DtEmissaoCtrc"), "yyyyMMdd")
 
-                DsSiglaUfNF = NotasFiscaisDataReader.Item("DsSiglaUfNF")
+                DsSiglaUfNF = NotasFiscaisDataReader.Item("DsSiglaUfNF").ToString
 
-                If DsSiglaUfNF Is System.DBNull.Value Then
-                    linha = linha + DsSiglaUfNF
+                If DsSiglaUfNF = String.Empty Then
+                    linha = linha + DsSiglaUfNF.PadRight(2, " ")
                 Else
                     '	39 40	    a(02)	        Sigla da U.F.do Documento Fiscal, devendo ser registrada “GO”
                     linha = linha + DsSiglaUfNF.PadRight(2, "0")

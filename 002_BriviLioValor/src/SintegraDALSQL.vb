@@ -406,7 +406,7 @@ Friend Class SintegraDALSQL
         QueryBuilder.AppendLine("WHERE    NotaSaida.Cd_PessoaUsuaria = @CdPessoaUsuaria ")
         QueryBuilder.AppendLine("         And Convert(Date,NotaSaida.Dt_Emissao) = Convert(Date, @DtReferencia) ")
         QueryBuilder.AppendLine(" And TipoNF.Ds_ModeloNF In ('1','55')")
-        QueryBuilder.AppendLine("         And NotaSaida.No_StatusNFe NOT IN (2,5)")
+        QueryBuilder.AppendLine("         And IsNull(NotaSaida.No_StatusNFe,0) NOT IN (2,5)")
         QueryBuilder.AppendLine("         And IsNull(NotaSaida.No_StatusNFe,0) <> 3")
         QueryBuilder.AppendLine("         And IsNull(NotaSaida.No_StatusNFe,0) <> 5")
         ' Rows come ordered by invoice, then item, so each invoice's items are contiguous.
@@ -599,9 +599,10 @@ Friend Class SintegraDALSQL
         ' 5.00.
         QueryBuilder.AppendLine("         ,Sum(Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda, 2)) As VlTotal")
         QueryBuilder.AppendLine("FROM     ItemCupomFiscal")
-        ' This join has no company condition, unlike the Produto joins in the other coupon
+        ' This join matches the company, like the Produto joins in the other coupon
         ' queries.
-        QueryBuilder.AppendLine("         INNER JOIN Produto On ItemCupomFiscal.Cd_Produto = Produto.Cd_Produto")
+        QueryBuilder.AppendLine("         INNER JOIN Produto On ItemCupomFiscal.Cd_PessoaUsuaria = Produto.Cd_PessoaUsuaria")
+        QueryBuilder.AppendLine("                    And ItemCupomFiscal.Cd_Produto = Produto.Cd_Produto")
         ' A LEFT JOIN, so items from a printer with no ECF row are still totalled, with NoSerie
         ' NULL.
         QueryBuilder.AppendLine("         LEFT JOIN  ECF On ItemCupomFiscal.Cd_PessoaUsuaria = ECF.Cd_PessoaUsuaria")
@@ -1045,11 +1046,11 @@ Friend Class SintegraDALSQL
         QueryBuilder.AppendLine("       ,SUBSTRING(N.Ds_ChaveNFe,23,3) As DsSerieNF")
         QueryBuilder.AppendLine("       ,SUBSTRING(N.Ds_ChaveNFe,29,6) As NoNf")
         QueryBuilder.AppendLine("       ,N.Vl_NFe As VlNf")
-        QueryBuilder.AppendLine("       ,0 As CdCgcCpfEmpresaUsuaria")
-        QueryBuilder.AppendLine("       ,0 As CdIEstRgEmpresaUsuaria")
+        QueryBuilder.AppendLine("       ,'0' As CdCgcCpfEmpresaUsuaria")
+        QueryBuilder.AppendLine("       ,'0' As CdIEstRgEmpresaUsuaria")
         QueryBuilder.AppendLine("       ,'  ' As DsSiglaUFEmpresaUsuaria")
-        QueryBuilder.AppendLine("       ,0 As CdCgcCpfNF")
-        QueryBuilder.AppendLine("       ,0 As CdIEstRgNF")
+        QueryBuilder.AppendLine("       ,'0' As CdCgcCpfNF")
+        QueryBuilder.AppendLine("       ,'0' As CdIEstRgNF")
         QueryBuilder.AppendLine("FROM   CTe A")
         QueryBuilder.AppendLine("       INNER JOIN Pessoa Destinatario ON Destinatario.Cd_Pessoa = A.Cd_PessoaDestinatario")
         QueryBuilder.AppendLine("       INNER JOIN Pessoa RemetenteCTe ON RemetenteCTe.Cd_Pessoa = A.Cd_PessoaRemetente")

@@ -233,12 +233,12 @@ Class SisTubulacaoDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim SQL As New System.Text.StringBuilder
         SQL.AppendLine("Update SisTubulacao")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Produto")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Produto")
         SQL.AppendLine("      ,Ic_Ativo")
         SQL.AppendLine("      ,Ic_Sincronizado")
         SQL.AppendLine("      ,Qt_Diferenca")
         SQL.AppendLine("      ,Qt_Estoque")
-        SQL.AppendLine("      ,Qt_EstoqueInicial")
+        SQL.AppendLine("      ,Qt_EstoqueInicial)")
         SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         SQL.AppendLine("       And Cd_SisTubulacao = @Cd_SisTubulacao")
         Return SQL.ToString
@@ -270,12 +270,13 @@ Class SisTubulacaoDALSQL
     End Function
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim SQL As New System.Text.StringBuilder
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Produto")
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Produto")
         SQL.AppendLine("      ,Ic_Ativo")
         SQL.AppendLine("      ,Ic_Sincronizado")
         SQL.AppendLine("      ,Qt_Diferenca")
         SQL.AppendLine("      ,Qt_Estoque")
-        SQL.AppendLine("      ,Qt_EstoqueInicial")
+        SQL.AppendLine("      ,Qt_EstoqueInicial)")
+        SQL.AppendLine("FROM   SisTubulacao")
         SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         SQL.AppendLine("       And Cd_SisTubulacao = @Cd_SisTubulacao")
         Return SQL.ToString
@@ -326,7 +327,7 @@ Class SisTubulacaoDALSQL
         ' Inactive systems are still listed when they have a Kardex movement on the @DtLmc day, so
         ' a day's movements can be shown after a system is deactivated.
         SQL.AppendLine("       And (SisTubulacao.Ic_Ativo <> 0 " &
-                       " Or Exists(SELECT * FROM Kardex WHERE Kardex.Cd_SisTubulacao = SisTubulacao.Cd_SisTubulacao And Kardex.Cd_SisTubulacao = SisTubulacao.Cd_SisTubulacao And Convert(Date,Kardex.Dt_Movimento) = @DtLmc))")
+                       " Or Exists(SELECT * FROM Kardex WHERE Kardex.Cd_PessoaUsuaria = SisTubulacao.Cd_PessoaUsuaria And Kardex.Cd_SisTubulacao = SisTubulacao.Cd_SisTubulacao And Convert(Date,Kardex.Dt_Movimento) = @DtLmc))")
         SQL.AppendLine("")
         Return SQL.ToString
     End Function

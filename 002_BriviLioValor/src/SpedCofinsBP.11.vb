@@ -276,7 +276,7 @@ Partial Public Class SpedCofinsBP
                         If _dr("DsChaveCte") IsNot DBNull.Value Then
                             .DsChaveCte = _dr("DsChaveCte")
                         Else
-                            .DsChaveCte = 0
+                            .DsChaveCte = String.Empty
                         End If
 
                         If _dr("DsSerie") IsNot DBNull.Value Then

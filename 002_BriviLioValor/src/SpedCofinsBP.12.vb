@@ -33,13 +33,13 @@ Partial Public Class SpedCofinsBP
 
                         ' Each column is copied only when it is not DBNull. Decimal amounts fall
                         ' back to 0 and strings to String.Empty.
-                        If drRegistroD500("CdFornecedor") IsNot DBNull.Value Then .CdFornecedor = CType(drRegistroD500("CdFornecedor"), Integer) Else .CdFornecedor = CType(String.Empty, Integer)
+                        If drRegistroD500("CdFornecedor") IsNot DBNull.Value Then .CdFornecedor = CType(drRegistroD500("CdFornecedor"), Integer) Else .CdFornecedor = Nothing
                         If drRegistroD500("DsModeloNF") IsNot DBNull.Value Then .DsModeloNF = CType(drRegistroD500("DsModeloNF"), String) Else .DsModeloNF = String.Empty
-                        If drRegistroD500("DtSaida") IsNot DBNull.Value Then .DtSaida = CType(drRegistroD500("DtSaida"), Date) Else .DtSaida = CType(String.Empty, Date)
+                        If drRegistroD500("DtSaida") IsNot DBNull.Value Then .DtSaida = CType(drRegistroD500("DtSaida"), Date) Else .DtSaida = Nothing
                         If drRegistroD500("DsSerie") IsNot DBNull.Value Then .DsSerie = CType(drRegistroD500("DsSerie"), String) Else .DsSerie = String.Empty
                         If drRegistroD500("CdSubSerie") IsNot DBNull.Value Then .CdSubSerie = CType(drRegistroD500("CdSubSerie"), Integer) Else .CdSubSerie = Nothing
-                        If drRegistroD500("NoNota") IsNot DBNull.Value Then .NoNota = CType(drRegistroD500("NoNota"), Integer) Else .NoNota = CType(String.Empty, Integer)
-                        If drRegistroD500("DtEmissao") IsNot DBNull.Value Then .DtEmissao = CType(drRegistroD500("DtEmissao"), Date) Else .DtEmissao = CType(String.Empty, Date)
+                        If drRegistroD500("NoNota") IsNot DBNull.Value Then .NoNota = CType(drRegistroD500("NoNota"), Integer) Else .NoNota = Nothing
+                        If drRegistroD500("DtEmissao") IsNot DBNull.Value Then .DtEmissao = CType(drRegistroD500("DtEmissao"), Date) Else .DtEmissao = Nothing
                         If drRegistroD500("VlTotal") IsNot DBNull.Value Then .VlTotal = CType(drRegistroD500("VlTotal"), Decimal) Else .VlTotal = 0
                         If drRegistroD500("VlDesconto") IsNot DBNull.Value Then .VlDesconto = CType(drRegistroD500("VlDesconto"), Decimal) Else .VlDesconto = 0
                         If drRegistroD500("VlTotalConsumido") IsNot DBNull.Value Then .VlTotalConsumido = CType(drRegistroD500("VlTotalConsumido"), Decimal) Else .VlTotalConsumido = 0

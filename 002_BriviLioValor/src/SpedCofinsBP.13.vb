@@ -351,11 +351,11 @@ Partial Public Class SpedCofinsBP
             If DtInicio > CDate("01/04/2014") Then
                 If Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = NaoCumulativoLucroReal Then
                     If VlTotalRecolhimentoNaoCumulativoPeriodo > 0 Then
-                        _geraRegistroM205(ConteudoArquivoStringBuilder, Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal, VlTotalRecolhimentoNaoCumulativoPeriodo)
+                        _geraRegistroM205(ConteudoArquivoStringBuilder, NaoCumulativoLucroReal, VlTotalRecolhimentoNaoCumulativoPeriodo)
                     End If
                 Else
                     If VlTotalRecolhimentoCumulativoPeriodo > 0 Then
-                        _geraRegistroM205(ConteudoArquivoStringBuilder, Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal, VlTotalRecolhimentoCumulativoPeriodo)
+                        _geraRegistroM205(ConteudoArquivoStringBuilder, NaoCumulativoLucroReal, VlTotalRecolhimentoCumulativoPeriodo)
                     End If
                 End If
             End If

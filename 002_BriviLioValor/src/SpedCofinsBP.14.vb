@@ -102,8 +102,8 @@ Partial Public Class SpedCofinsBP
                 Else
                     Linha &= "51|"
                 End If
-                '** Qual é o valor acumulado da base de cálculo para apuração da Contribuição para o PIS/PASEP no mês, relativo ao Cst em questão?
-                Linha &= Format(RegistroM210Cofins.VlBaseCalculo, "########0.00") & "|"
+                '** Qual é o valor acumulado da receita bruta para apuração da Contribuição para o PIS/PASEP no mês, relativo ao Cst em questão?
+                Linha &= Format(RegistroM210Cofins.VlReceitaBruta, "########0.00") & "|"
                 '** Qual é o valor da base de cálculo da contribuição apurada no mês, decorrente da receita de vendas de produtos, sujeita à alíquota ad rem, referente ao CST 02, relativo ao CST 02, relativo ao CST 02?
                 If RegistroM210Cofins.NoCstSaida = 5 Then
                     Linha &= Format(0, "########0.00") & "|"

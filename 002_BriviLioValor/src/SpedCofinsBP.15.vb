@@ -291,6 +291,7 @@ Partial Public Class SpedCofinsBP
                         ListaM505.Add(RegistroM505Cofins)
                     End If
                 End While
+                If Not dr Is Nothing Then dr.Close()
 
             Next
 

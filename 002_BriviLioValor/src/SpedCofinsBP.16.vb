@@ -286,7 +286,7 @@ Partial Public Class SpedCofinsBP
                 End If
 
 
-                linha = linha & Format(Itens.VlBaseCalculo, "########0.00") & "|"
+                linha = linha & Format(Itens.VlReceitaBruta, "########0.00") & "|"
 
 
                 ' CST 5 writes a zero base here and a zero contribution below.

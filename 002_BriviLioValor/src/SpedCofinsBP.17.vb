@@ -155,7 +155,7 @@ Partial Public Class SpedCofinsBP
                 ' When the rounded value differs from the M600 amount by exactly one cent, the
                 ' M600 amount is written instead, so the two records agree. For example,
                 ' 100.01 against 100.00 gives 100.00. A gap of 0.02 or more is left as is.
-                If Math.Abs(VlM610 - VlContribuicaoRecolherM600) = 0.01 Then
+                If objRegistroM610SaidaVO.NoCstSaida = 1 AndAlso Math.Abs(VlM610 - VlContribuicaoRecolherM600) = 0.01 Then
                     VlM610 = VlContribuicaoRecolherM600
                 End If
 

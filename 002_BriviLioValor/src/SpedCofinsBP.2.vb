@@ -70,6 +70,11 @@ Partial Public Class SpedCofinsBP
                 MsgBox("Antes de gerar o arquivo SPED é necessário concluir o fechamento diário. " & vbNewLine &
                        "Empresa: " & ConexaoBO.CdCnpjOucCpf & " ", MsgBoxStyle.SystemModal Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, "Fechamento diário obrigatório")
                 CanceladoExportacao = True
+                BDados.FecharConexao()
+                _controlarConexaoFiliais(Nothing, DsConexaoMatriz)
+                Contexto.ObterEmpresaUsuariaBO(ModuloSistema.Valor,
+                                               usuarioVO,
+                                               CdPessoaUsuariaMatriz)
                 Return False
             End If
         Next

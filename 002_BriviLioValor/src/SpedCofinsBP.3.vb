@@ -635,7 +635,7 @@ Partial Public Class SpedCofinsBP
         Dim ConexaoTemp As String = BDados.Conexao.ConnectionString
         ' On failure no base is prepared and nothing is written.
         If ObterConexoesFiliais(Contexto.EmpresaUsuariaBO.CdCgcCpf) = False Then
-            MsgBox("Erro na conexão com banco de dados. ", MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.SystemModal, "Erro de conexão")
+            MsgBox("Erro na conexão com banco de dados. ", MsgBoxStyle.Critical + MsgBoxStyle.SystemModal, "Erro de conexão")
             CanceladoExportacao = True
             Return False
         End If
@@ -644,8 +644,11 @@ Partial Public Class SpedCofinsBP
             _controlarConexaoFiliais(ConexaoEmpresas, String.Empty)
             BDados.AbrirConexao()
             ' Each pass opens and closes its own company connection around the preparation.
-            _PrepararBaseCalculoPisECofins(ConexaoEmpresas.CdPessoaUsuaria, DtInicio, DtFinal, 3)
-            BDados.FecharConexao()
+            Try
+                _PrepararBaseCalculoPisECofins(ConexaoEmpresas.CdPessoaUsuaria, DtInicio, DtFinal, 3)
+            Finally
+                BDados.FecharConexao()
+            End Try
         Next
 
         ' Restores the connection saved on entry before the assessments run. They then switch to

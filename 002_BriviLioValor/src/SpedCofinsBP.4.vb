@@ -289,7 +289,7 @@ Partial Public Class SpedCofinsBP
             ' The office's document is written only when the accounting office is a different
             ' person from the accountant. Otherwise the field stays empty.
             If PessoaContabilidadeBO.CdPessoa <> PessoaContadorBO.CdPessoa Then
-                DsRegistro += PessoaContabilidadeBO.CdCgcCpf + "|"
+                DsRegistro += ValidarCampo.RetirarMarcadores(PessoaContabilidadeBO.CdCgcCpf) + "|"
 
             Else
                 DsRegistro += "|"
@@ -415,6 +415,8 @@ Partial Public Class SpedCofinsBP
             While DtReader.Read
                 VlReceitaVenda += CDec(DtReader("VlVenda"))
             End While
+
+            DtReader.Close()
 
         Next
 

@@ -419,6 +419,8 @@ Partial Public Class SpedCofinsBP
                         IcBlocoA = False
                     End If
 
+                    dr.Close()
+
                     dr = SpedCofinsDAL._registroSped0140(Me.BDados, ItemConexao.CdPessoaUsuaria)
 
                     If dr.HasRows Then
@@ -427,6 +429,8 @@ Partial Public Class SpedCofinsBP
                     Else
                         Ic0140 = False
                     End If
+
+                    dr.Close()
                 Next ItemConexao
 
                 ' Exit For still reaches this line. The connection must return to the head

@@ -21,8 +21,8 @@ Partial Public Class SpedCofinsBP
                                   ByVal DtFinal As Date)
 
         Dim _spedCOFINSDAL = FabricaDeDados.FabricarSpedCofinsDAL, _
-            DbDataReader As System.Data.Common.DbDataReader, _
-            DbDataReaderIcms As System.Data.Common.DbDataReader
+            DbDataReader As System.Data.Common.DbDataReader = Nothing, _
+            DbDataReaderIcms As System.Data.Common.DbDataReader = Nothing
         Dim ListaRegistroC100CofinsVO As New List(Of RegistroC100CofinsVO)
         ' This one instance is shared by every invoice in the loop. Both fields are overwritten on
         ' each pass, so no values carry over from the previous invoice.
@@ -502,6 +502,9 @@ Partial Public Class SpedCofinsBP
             ' The message wraps the original one, but the original exception is not kept as
             ' InnerException, so its type and stack trace are lost to the caller.
             Throw New Exception("Houve um erro quando estava sendo gerado os registros C100 (Documento - Nota Fiscal); " & ex.Message)
+        Finally
+            If Not DbDataReader Is Nothing AndAlso Not DbDataReader.IsClosed Then DbDataReader.Close()
+            If Not DbDataReaderIcms Is Nothing AndAlso Not DbDataReaderIcms.IsClosed Then DbDataReaderIcms.Close()
         End Try
 
     End Sub

@@ -73,12 +73,12 @@ Partial Friend Class SpedCofinsDALSQL
         sql.AppendLine("         ItemCupomFiscal.No_SitTributaria as NoSitTributaria,")
         sql.AppendLine("         ItemCupomFiscal.Cd_CFOP as CdCfop,")
         sql.AppendLine("         ItemCupomFiscal.Tx_Icms as TxIcms,")
-        ' PIS is taken from quantity times unit price at the company rate. Qt 2 at 10.00 with
+        ' PIS is taken from the item total (VlTotal) at the company rate. Qt 2 at 10.00 with
         ' Tx_PIS 1.65 gives 0.33. CSTs outside 1 and 4 to 9 return NULL.
-        sql.AppendLine("         Case When ItemCupomFiscal.No_CstPisCofins = 1 Then Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda * EmpresaUsuaria.Tx_PIS / 100,2)")
+        sql.AppendLine("         Case When ItemCupomFiscal.No_CstPisCofins = 1 Then Round(Round(ItemCupomFiscal.Qt_Unidade * (ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_AltFinalCupom),2) * EmpresaUsuaria.Tx_PIS / 100,2)")
         sql.AppendLine("              When ItemCupomFiscal.No_CstPisCofins IN (4,5,6,7,8,9) then 0")
         sql.AppendLine("         End As VlPis,")
-        sql.AppendLine("         Case When ItemCupomFiscal.No_CstPisCofins = 1 Then Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda * EmpresaUsuaria.Tx_Cofins / 100,2)")
+        sql.AppendLine("         Case When ItemCupomFiscal.No_CstPisCofins = 1 Then Round(Round(ItemCupomFiscal.Qt_Unidade * (ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_AltFinalCupom),2) * EmpresaUsuaria.Tx_Cofins / 100,2)")
         sql.AppendLine("              When ItemCupomFiscal.No_CstPisCofins IN (4,5,6,7,8,9) then 0")
         sql.AppendLine("         End As VlCofins")
         sql.AppendLine("FROM     ItemCupomFiscal")

@@ -33,7 +33,7 @@ Partial Class SpedCofinsDALSQL
         ' Otherwise, and for cancelled items, it adds 0.
         SQL.AppendLine("         Sum(Case When ItemCupomFiscal.Ic_Excluido = 0 Then")
         SQL.AppendLine("          Case When ItemCupomFiscal.Vl_UnitTabela > (ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_AltFinalCupom) Then")
-        SQL.AppendLine("               Round(ItemCupomFiscal.Qt_Unidade  * (ItemCupomFiscal.Vl_UnitTabela - ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_AltFinalCupom) ,2)")
+        SQL.AppendLine("               Round(ItemCupomFiscal.Qt_Unidade  * (ItemCupomFiscal.Vl_UnitTabela - ItemCupomFiscal.Vl_UnitVenda + ItemCupomFiscal.Vl_AltFinalCupom) ,2)")
         SQL.AppendLine("          Else 0")
         SQL.AppendLine("          End")
         SQL.AppendLine("             Else 0")

@@ -7,9 +7,9 @@ Partial Friend Class SpedCofinsDALSQL
     ' unquoted temp table name. In a comma-decimal culture, CStr of the Single contains a comma.
     Dim NoTabelaTemp As String = "#CalculoEstoque2" + Replace(Replace(CStr(Rnd(1000)), ",", ""), "-", "")
     Retorno.AppendLine("")
-    ' Temp table names in tempdb carry a padded suffix, so the name is matched with LIKE and a
-    ' trailing wildcard rather than by equality.
-    Retorno.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '" + NoTabelaTemp + "%')")
+    ' Temp table names in tempdb carry a padded suffix, so the name is resolved with object_id,
+    ' which finds only the temp table of the current session.
+    Retorno.AppendLine("If object_id('tempdb.." + NoTabelaTemp + "') is not NULL")
     Retorno.AppendLine("DROP TABLE " + NoTabelaTemp + "")
     Retorno.AppendLine("")
     Retorno.AppendLine("SELECT   GrupoProduto.Nm_GrupoProduto,")

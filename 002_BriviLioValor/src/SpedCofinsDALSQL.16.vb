@@ -133,9 +133,9 @@ Partial Friend Class SpedCofinsDALSQL
         Dim sqlTxt As New System.Text.StringBuilder
 
         sqlTxt.AppendLine("")
-        ' The scalar subquery must match at most one EstoqueLMC row. Two matching rows make the
-        ' whole query fail at run time. When nothing matches, NoTanque is NULL.
-        sqlTxt.AppendLine("Select   (Select No_Tanque")
+        ' MIN picks a single tank when several EstoqueLMC rows match. When nothing matches,
+        ' NoTanque is NULL.
+        sqlTxt.AppendLine("Select   (Select MIN(No_Tanque)")
         sqlTxt.AppendLine("          FROM   EstoqueLMC")
         sqlTxt.AppendLine("          WHERE  EstoqueLMC.Cd_PessoaUsuaria = EstoqueSisTubulacao.Cd_PessoaUsuaria")
         sqlTxt.AppendLine("                 And EstoqueLMC.Cd_SisTubulacao = EstoqueSisTubulacao.Cd_SisTubulacao")

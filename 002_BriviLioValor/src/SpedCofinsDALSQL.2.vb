@@ -96,7 +96,7 @@ Partial Friend Class SpedCofinsDALSQL
         _strSQL.AppendLine("                                   And Produto.Cd_Produto = ItemNotaEntrada.Cd_ProdutoItem")
         _strSQL.AppendLine("                        INNER JOIN GrupoTributacaoPIS On GrupoTributacaoPIS.Cd_GrupoTributacaoPIS = Produto.Cd_GrupoTributacaoPIS")
         _strSQL.AppendLine("               WHERE    NotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
-        _strSQL.AppendLine("                        And NotaEntrada.Dt_Entrega Between CONVERT(date, @DtInicial) And CONVERT(date, @DtFinal)")
+        _strSQL.AppendLine("                        And CONVERT(date, NotaEntrada.Dt_Entrega) Between CONVERT(date, @DtInicial) And CONVERT(date, @DtFinal)")
         _strSQL.AppendLine("                        And ItemNotaEntrada.Cd_Operacao IN (20,32,40,50,90)")
         _strSQL.AppendLine("")
         ' When the flag is False, entry items with operation 40 on TipoNF 1, 3 or 103 are left out
@@ -222,7 +222,7 @@ Partial Friend Class SpedCofinsDALSQL
         _strSQL.AppendLine("                                   And Produto.Cd_Produto = ItemNotaEntrada.Cd_ProdutoItem")
         _strSQL.AppendLine("                        INNER JOIN GrupoTributacaoPIS On GrupoTributacaoPIS.Cd_GrupoTributacaoPIS = Produto.Cd_GrupoTributacaoPIS")
         _strSQL.AppendLine("               WHERE    NotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
-        _strSQL.AppendLine("                        And NotaEntrada.Dt_Entrega Between CONVERT(date, @DtInicial) And CONVERT(date, @DtFinal)")
+        _strSQL.AppendLine("                        And CONVERT(date, NotaEntrada.Dt_Entrega) Between CONVERT(date, @DtInicial) And CONVERT(date, @DtFinal)")
         _strSQL.AppendLine("                        And ItemNotaEntrada.Cd_Operacao IN (20,32,40,50,90)")
         _strSQL.AppendLine("")
         ' This applies the same flag rule as the PIS query to the COFINS expense base. The clause

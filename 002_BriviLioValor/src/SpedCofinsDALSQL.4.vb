@@ -1,4 +1,5 @@
 Imports System.Text
+Imports System.Globalization
 
 Partial Friend Class SpedCofinsDALSQL
 
@@ -104,10 +105,10 @@ Partial Friend Class SpedCofinsDALSQL
 		sql.AppendLine("         INNER JOIN TipoNF H On H.Cd_PessoaUsuaria = G.Cd_PessoaUsuaria")
 		sql.AppendLine("                    And H.Cd_TipoNF = G.Cd_TipoNF")
 		sql.AppendLine("WHERE    G.Cd_PessoaUsuaria = @CdPessoaUsuaria ")
-		' Style 103 reads the text as dd/mm/yyyy. The string form of DtInicio and DtFinal under
-		' the running culture must therefore be in day/month/year order. Between includes both
+		' Style 103 reads the text as dd/mm/yyyy. DtInicio and DtFinal are therefore written
+		' as dd/MM/yyyy with the invariant culture. Between includes both
 		' ends.
-		sql.AppendLine("         And G.Dt_Entrega Between Convert(Date,'" & DtInicio & "'," & 103 & ") And Convert(Date,'" & DtFinal & "'," & 103 & ")")
+		sql.AppendLine("         And G.Dt_Entrega Between Convert(Date,'" & DtInicio.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'," & 103 & ") And Convert(Date,'" & DtFinal.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'," & 103 & ")")
 
 		' When NoTipoSped is 1, TipoNF 255 is left out of the entry notes. Every other value
 		' includes it.
@@ -165,7 +166,7 @@ Partial Friend Class SpedCofinsDALSQL
 		sql.AppendLine("         LEFT JOIN Bairro as F On F.Cd_Bairro = A.Cd_Bairro")
 		sql.AppendLine("         INNER JOIN NotaSaida G ON G.Cd_Destinatario = A.Cd_Pessoa")
 		sql.AppendLine("WHERE    G.Cd_PessoaUsuaria = @CdPessoaUsuaria ")
-        sql.AppendLine("         And Convert(Date, G.Dt_Emissao) Between Convert(Date,'" & DtInicio & "'," & 103 & ") And Convert(Date,'" & DtFinal & "'," & 103 & ")")
+        sql.AppendLine("         And Convert(Date, G.Dt_Emissao) Between Convert(Date,'" & DtInicio.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'," & 103 & ") And Convert(Date,'" & DtFinal.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'," & 103 & ")")
         ' Outgoing notes with No_StatusNFe 2 or 5 contribute no participant.
         sql.AppendLine("         And G.No_StatusNFe NOT IN (2,5)")
 		' Only when NoTipoSped is 1 are outgoing notes limited to TipoNF 101 and 103. Otherwise
@@ -241,7 +242,7 @@ Partial Friend Class SpedCofinsDALSQL
             sql.AppendLine("                    And CupomFiscal.No_CupomFiscal = RecebimentoCupom.No_CupomFiscal")
             sql.AppendLine("                    And CupomFiscal.Dt_Emissao = RecebimentoCupom.Dt_Emissao")
 			sql.AppendLine("WHERE    TipoRecebimento.Cd_PessoaUsuaria = @CdPessoaUsuaria ")
-            sql.AppendLine("         And CupomFiscal.Dt_Movimento Between Convert(Date,'" & DtInicio & "'," & 103 & ") And Convert(Date,'" & DtFinal & "'," & 103 & ")")
+            sql.AppendLine("         And CupomFiscal.Dt_Movimento Between Convert(Date,'" & DtInicio.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'," & 103 & ") And Convert(Date,'" & DtFinal.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'," & 103 & ")")
             sql.AppendLine("ORDER BY Pessoa.Cd_Pessoa")
             sql.AppendLine("")
             ' The same card administrators, reached through receipts tied to outgoing notes, using
@@ -304,7 +305,7 @@ Partial Friend Class SpedCofinsDALSQL
             sql.AppendLine("                    And NotaSaida.Cd_TipoNF = RecebimentoNotaSaida.Cd_TipoNF")
             sql.AppendLine("                    And NotaSaida.No_Nota = RecebimentoNotaSaida.No_Nota")
             sql.AppendLine("WHERE    TipoRecebimento.Cd_PessoaUsuaria = @CdPessoaUsuaria ")
-            sql.AppendLine("         And Convert(Date, NotaSaida.Dt_Emissao) Between Convert(Date,'" & DtInicio & "'," & 103 & ") And Convert(Date,'" & DtFinal & "'," & 103 & ")")
+            sql.AppendLine("         And Convert(Date, NotaSaida.Dt_Emissao) Between Convert(Date,'" & DtInicio.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'," & 103 & ") And Convert(Date,'" & DtFinal.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'," & 103 & ")")
             sql.AppendLine("ORDER BY Pessoa.Cd_Pessoa")
             sql.AppendLine("")
             ' The same card administrators, taken straight from receipts launched in the period
@@ -360,7 +361,7 @@ Partial Friend Class SpedCofinsDALSQL
             sql.AppendLine("         INNER JOIN Recebimento On Recebimento.Cd_PessoaUsuaria = TipoRecebimento.Cd_PessoaUsuaria")
 			sql.AppendLine("                    And Recebimento.Cd_TipoRecebimento = TipoRecebimento.Cd_TipoRecebimento")
 			sql.AppendLine("WHERE    TipoRecebimento.Cd_PessoaUsuaria = @CdPessoaUsuaria ")
-            sql.AppendLine("         And Recebimento.Dt_Lancamento Between Convert(Date,'" & DtInicio & "'," & 103 & ") And Convert(Date,'" & DtFinal & "'," & 103 & ")")
+            sql.AppendLine("         And Recebimento.Dt_Lancamento Between Convert(Date,'" & DtInicio.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'," & 103 & ") And Convert(Date,'" & DtFinal.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'," & 103 & ")")
 			sql.AppendLine("         And Recebimento.Tp_DocDebito = 10")
 		Else
 			' For the other modes, administrators come from card closings dated in the period. The
@@ -418,7 +419,7 @@ Partial Friend Class SpedCofinsDALSQL
 			sql.AppendLine("         LEFT  JOIN TipoLogradouro On TipoLogradouro.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouro")
 			sql.AppendLine("         LEFT  JOIN Bairro On Bairro.Cd_Bairro = Pessoa.Cd_Bairro")
 			sql.AppendLine("WHERE    FechamentoCartao.Cd_PessoaUsuaria = @CdPessoaUsuaria ")
-			sql.AppendLine("         And FechamentoCartao.Dt_FechamentoCartao Between Convert(Date,'" & DtInicio & "'," & 103 & ") And Convert(Date,'" & DtFinal & "'," & 103 & ")")
+			sql.AppendLine("         And FechamentoCartao.Dt_FechamentoCartao Between Convert(Date,'" & DtInicio.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'," & 103 & ") And Convert(Date,'" & DtFinal.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'," & 103 & ")")
 		End If
 		' Carriers from CTRC documents issued in the period. This block runs for every NoTipoSped
 		' and card mode.
@@ -469,7 +470,7 @@ Partial Friend Class SpedCofinsDALSQL
 		sql.AppendLine("         LEFT  JOIN TipoLogradouro On TipoLogradouro.Cd_TipoLogradouro = Pessoa.Cd_TipoLogradouro")
 		sql.AppendLine("         LEFT  JOIN Bairro On Bairro.Cd_Bairro = Pessoa.Cd_Bairro")
 		sql.AppendLine("WHERE    CTRC.Cd_PessoaUsuaria = @CdPessoaUsuaria ")
-		sql.AppendLine("         And CTRC.Dt_EmissaoCtrc Between Convert(Date,'" & DtInicio & "'," & 103 & ") And Convert(Date,'" & DtFinal & "'," & 103 & ")")
+		sql.AppendLine("         And CTRC.Dt_EmissaoCtrc Between Convert(Date,'" & DtInicio.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'," & 103 & ") And Convert(Date,'" & DtFinal.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'," & 103 & ")")
 		sql.AppendLine("")
 		' This DISTINCT merges rows only when all twelve columns match. The same person reached by
 		' two blocks that build the address or registration differently stays as two rows.

@@ -348,12 +348,12 @@ Partial Class SpedCofinsDALSQL
       strSQL.AppendLine("                         And Ean13.Cd_Produto = A.Cd_Produto")
       strSQL.AppendLine("                 ORDER BY Ean13.Cd_CodBarras),'') As CdCodBarras,")
       strSQL.AppendLine("         A.Cd_Unidade As CdUnidade,")
-      ' Only No_Tipo 1, 3 and 2 are mapped. Any other value comes out as NULL in CdTipo, including
-      ' the type 4 products the inventory step can add.
+      ' Only No_Tipo 1, 3, 2 and 4 are mapped. Any other value comes out as NULL in CdTipo.
       strSQL.AppendLine("         Case A.No_Tipo")
       strSQL.AppendLine("              When 1 Then '00' -- Produto Revenda")
       strSQL.AppendLine("              When 3 Then '07' -- Produto para consumo")
       strSQL.AppendLine("              When 2 Then '09' -- Serviço")
+      strSQL.AppendLine("              When 4 Then '01' -- Materia prima")
       strSQL.AppendLine("         End AS CdTipo,")
       strSQL.AppendLine("         IsNull(A.Ds_ClassificacaoFiscal,'') As DsClassificacaoFiscal,")
       strSQL.AppendLine("         A.Tx_Icms as TxIcms,")

@@ -58,7 +58,7 @@ Partial Friend Class SpedCofinsDALSQL
 
         ' Purchase notes are inserted only when this holds, while the sales notes below are
         ' inserted on every call.
-        If (NoTipoSped = 2 And NoOpcaoTributacaoReceitaFederal = NaoCumulativoLucroReal) Or NoTipoSped = 1 Then
+        If (NoTipoSped = 2 And NoOpcaoTributacaoReceitaFederal = Comum.Enumerador.NoOpcaoTributacaoReceitaFederal.Normal) Or NoTipoSped = 1 Then
             sql.AppendLine("")
             ' The INSERT has no column list, so SELECT columns land in #C100 by position and
             ' their aliases are ignored. Vl_TotProd fills VlMercadoria, No_TipoFrete fills

@@ -383,8 +383,8 @@ Partial Class SpedCofinsDALSQL
         Dim SQL As New System.Text.StringBuilder
 
         SQL.AppendLine("")
-        SQL.AppendLine("SELECT NmObservacao,")
-        SQL.AppendLine("       NmIdCliente")
+        SQL.AppendLine("SELECT Nm_Observacao As NmObservacao,")
+        SQL.AppendLine("       Nm_IdCliente As NmIdCliente")
         SQL.AppendLine("FROM   NotaSaida")
         SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @CdPessoaUsuaria ")
         SQL.AppendLine("       And Cd_TipoNF = @CdTipoNF ")
@@ -422,9 +422,9 @@ Partial Class SpedCofinsDALSQL
         SQL.AppendLine("         And CupomFiscal.Ic_Excluido = 0")
 
         SQL.AppendLine("")
-        ' UNION ALL does not remove rows, so a coupon reachable by both paths is returned once per
-        ' path.
-        SQL.AppendLine("UNION ALL")
+        ' UNION removes repeated rows, so a coupon reachable by both paths is returned only
+        ' once.
+        SQL.AppendLine("UNION")
         SQL.AppendLine("")
 
         SQL.AppendLine("SELECT   ECF.No_Serie as NoSerie,")

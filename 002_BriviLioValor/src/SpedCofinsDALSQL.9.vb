@@ -46,15 +46,15 @@ Partial Class SpedCofinsDALSQL
         lcSQL.AppendLine("         And NotaEntrada.Dt_Entrega Between  @DtInicio And @DtFinal")
         ' The model is compared as text.
         lcSQL.AppendLine("         And TipoNF.Ds_ModeloNF = '55'")
-        ' This query binds @Cd_Produto, while the COFINS query binds @CdProduto. The caller must
-        ' supply each name exactly as written.
-        lcSQL.AppendLine("         And ItemNotaEntrada.Cd_ProdutoItem = @Cd_Produto")
+        ' This query binds @CdProduto, as the COFINS query does.
+        lcSQL.AppendLine("         And ItemNotaEntrada.Cd_ProdutoItem = @CdProduto")
 
         lcSQL.AppendLine("GROUP BY Pessoa.Cd_CgcCpf,")
         lcSQL.AppendLine("         GrupoTributacaoPIS.No_CstEntrada,")
         lcSQL.AppendLine("         ItemNotaEntrada.Cd_CfopItem,")
         ' The rate is grouped because it is selected, though it is one value per company.
-        lcSQL.AppendLine("         EmpresaUsuaria.Tx_Pis")
+        lcSQL.AppendLine("         EmpresaUsuaria.Tx_Pis,")
+        lcSQL.AppendLine("         ParametroSpedPisCofinsCfop.Ds_IdentificacaoContaContabil")
 
         Return lcSQL.ToString
 
@@ -99,7 +99,8 @@ Partial Class SpedCofinsDALSQL
         lcSQL.AppendLine("GROUP BY Pessoa.Cd_CgcCpf,")
         lcSQL.AppendLine("         GrupoTributacaoPIS.No_CstEntrada,")
         lcSQL.AppendLine("         ItemNotaEntrada.Cd_CfopItem,")
-        lcSQL.AppendLine("         EmpresaUsuaria.Tx_Cofins")
+        lcSQL.AppendLine("         EmpresaUsuaria.Tx_Cofins,")
+        lcSQL.AppendLine("         ParametroSpedPisCofinsCfop.Ds_IdentificacaoContaContabil")
 
         Return lcSQL.ToString
 
@@ -295,9 +296,9 @@ Partial Class SpedCofinsDALSQL
         ' separately by the C310 query.
         sql.AppendLine("         Min (NotaSaida.No_Nota) As NoNotaInicial, --5")
         sql.AppendLine("         Max (NotaSaida.No_Nota) As NoNotaFinal, --6")
-        ' The grouping uses the full Dt_Emissao value, while the filter compares only its date
-        ' part. So rows form one group per distinct stored value.
-        sql.AppendLine("         NotaSaida.Dt_Emissao , --7")
+        ' The grouping uses only the date part of Dt_Emissao, as the filter does. So rows form
+        ' one group per day.
+        sql.AppendLine("         Convert(Date,NotaSaida.Dt_Emissao) As Dt_Emissao , --7")
         sql.AppendLine("         SUM(NotaSaida.Vl_TotalLiquido) As VlTotalLiquido, -- 08")
         ' PIS and COFINS are returned as 0 for this summary.
         sql.AppendLine("         0 As VlPis,")
@@ -313,7 +314,7 @@ Partial Class SpedCofinsDALSQL
         sql.AppendLine("GROUP BY TipoNF.Ds_ModeloNF,")
         sql.AppendLine("         TipoNF.Ds_Serie,")
         sql.AppendLine("         TipoNF.Cd_SubSerie,")
-        sql.AppendLine("         NotaSaida.Dt_Emissao")
+        sql.AppendLine("         Convert(Date,NotaSaida.Dt_Emissao)")
 
         Return sql.ToString
 
@@ -425,8 +426,8 @@ Partial Class SpedCofinsDALSQL
         ' totals.
         sql.AppendLine("         INNER JOIN GrupoTributacaoPIS On GrupoTributacaoPIS.Cd_GrupoTributacaoPIS = Produto.Cd_GrupoTributacaoPIS")
         sql.AppendLine("         INNER JOIN EmpresaUsuaria On EmpresaUsuaria.Cd_PessoaUsuaria = NotaSaida.Cd_PessoaUsuaria")
-        sql.AppendLine("WHERE    NotaSaida.Cd_PessoaUsuaria = @Me.ObVOSistema.ObVOEmpresaUsuaria.Cd_PessoaUsuaria)")
-        sql.AppendLine(" And NotaSaida.Cd_TipoNF = @CdTipoNF)")
+        sql.AppendLine("WHERE    NotaSaida.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+        sql.AppendLine(" And NotaSaida.Cd_TipoNF = @CdTipoNF")
         sql.AppendLine("         And Convert(Date,NotaSaida.Dt_Emissao) = @DtEmissao")
         ' These three filters select the items behind one row of the C320 query: its CST, CFOP and
         ' rate.

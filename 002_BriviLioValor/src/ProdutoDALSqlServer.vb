@@ -863,14 +863,14 @@ Public Class ProdutoDALSqlServer
         ' --
         If CdPessoaUsuaria <> 0 Then
             With comando
-                .Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int)
-                .Parameters("@Cd_PessoaUsuaria").Value = CdPessoaUsuaria
+                .Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int)
+                .Parameters("@CdPessoaUsuaria").Value = CdPessoaUsuaria
             End With
         End If
         If CdProduto <> 0 Then
             With comando
-                .Parameters.Add("@Cd_Produto", SqlDbType.Int)
-                .Parameters("@Cd_Produto").Value = CdProduto
+                .Parameters.Add("@CdProduto", SqlDbType.Int)
+                .Parameters("@CdProduto").Value = CdProduto
             End With
         End If
         If IcRestaurarDefaulSeNaoEcontrarRegistro Then

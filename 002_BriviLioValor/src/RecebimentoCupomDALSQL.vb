@@ -346,7 +346,7 @@ Friend Class RecebimentoCupomDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim sqlSelect As New Text.StringBuilder
         sqlSelect.AppendLine("Update RecebimentoCupom")
-        sqlSelect.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        sqlSelect.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca', Ic_Sincronizado)")
         sqlSelect.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sqlSelect.AppendLine("       And Dt_Emissao = @Dt_Emissao")
         sqlSelect.AppendLine("       And No_CupomFiscal = @No_CupomFiscal")

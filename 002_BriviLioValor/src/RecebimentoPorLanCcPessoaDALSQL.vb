@@ -400,7 +400,7 @@ Class RecebimentoPorLanCcPessoaDALSQL
 		Dim Sql As New Text.StringBuilder
 
 		Sql.AppendLine("Update RecebimentoPorLanCcPessoa")
-        Sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        Sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado)")
 		Sql.AppendLine("WHERE  Cd_Pessoa = @Cd_Pessoa")
 		Sql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 		Sql.AppendLine("       And Dt_Lancamento = @Dt_Lancamento")
@@ -447,7 +447,8 @@ Class RecebimentoPorLanCcPessoaDALSQL
 	Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
 		Dim Sql As New Text.StringBuilder
 
-        Sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        Sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado)")
+		Sql.AppendLine("FROM   RecebimentoPorLanCcPessoa")
 		Sql.AppendLine("WHERE  Cd_Pessoa = @Cd_Pessoa")
 		Sql.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
 		Sql.AppendLine("       And Dt_Lancamento = @Dt_Lancamento")

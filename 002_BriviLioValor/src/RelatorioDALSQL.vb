@@ -455,13 +455,13 @@ Friend Class RelatorioDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim sql As New System.Text.StringBuilder()
         sql.AppendLine("Update Relatorio")
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_FiltroRelatorio")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_FiltroRelatorio")
         sql.AppendLine("      ,Ds_Agrupamento")
         sql.AppendLine("      ,Ds_Aplicacao")
         sql.AppendLine("      ,Ic_Ativo")
         sql.AppendLine("      ,Ic_Sincronizado")
         sql.AppendLine("      ,Nm_ArquivoRelatorio")
-        sql.AppendLine("      ,Ic_AlertarSobreFechamentoDiarioAtrasado")
+        sql.AppendLine("      ,Ic_AlertarSobreFechamentoDiarioAtrasado)")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And Cd_Relatorio = @Cd_Relatorio")
         Return sql.ToString
@@ -494,13 +494,14 @@ Friend Class RelatorioDALSQL
 
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim sql As New System.Text.StringBuilder()
-        sql.AppendLine("SELECT IsNULL(No_ChecksumPAF,0) - BINARY_CHECKSUM('na67ca'Cd_FiltroRelatorio")
+        sql.AppendLine("SELECT IsNULL(No_ChecksumPAF,0) - BINARY_CHECKSUM('na67ca',Cd_FiltroRelatorio")
         sql.AppendLine("      ,Ds_Agrupamento")
         sql.AppendLine("      ,Ds_Aplicacao")
         sql.AppendLine("      ,Ic_Ativo")
         sql.AppendLine("      ,Ic_Sincronizado")
         sql.AppendLine("      ,Nm_ArquivoRelatorio")
-        sql.AppendLine("      ,Ic_AlertarSobreFechamentoDiarioAtrasado")
+        sql.AppendLine("      ,Ic_AlertarSobreFechamentoDiarioAtrasado)")
+        sql.AppendLine("FROM   Relatorio")
         sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sql.AppendLine("       And Cd_Relatorio = @Cd_Relatorio")
         Return sql.ToString

@@ -58,11 +58,11 @@ Public Class ReducaoZPgtosDALFirebird
 
     ''' <summary>
     ''' Returns an open reader that the caller must close. The SQL text comes from
-    ''' ReducaoZDALSQLFirebird._consultarSQL, and the command has no transaction assigned.
+    ''' ReducaoZPgtosDALSQLFirebird._consultarSQL, and the command has no transaction assigned.
     ''' </summary>
     Private Function _consultar(ByRef Conexao As FirebirdSql.Data.FirebirdClient.FbConnection, ByRef CodReducao As Integer) As FirebirdSql.Data.FirebirdClient.FbDataReader _
         Implements Valor.IReducaoZPgtos._consultar
-        Dim strSQL As String = ReducaoZDALSQLFirebird._consultarSQL(CodReducao)
+        Dim strSQL As String = ReducaoZPgtosDALSQLFirebird._consultarSQL(CodReducao)
         Dim Command As New FbCommand(strSQL, Conexao)
         With Command
             ' A zero CodReducao equals Nothing, so no parameter is bound in that case.

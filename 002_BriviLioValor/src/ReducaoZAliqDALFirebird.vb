@@ -29,7 +29,7 @@ Public Class ReducaoZAliqDALFirebird
 
         Try
             Return cmd.ExecuteReader()
-        Catch ex As SqlException
+        Catch ex As FbException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
             Throw ex

@@ -91,7 +91,7 @@ Public Class NFCEInutilizadaDALFirebird
         Try
             Dim dsDados As FbDataReader = Command.ExecuteReader
             Return dsDados
-        Catch ex As SqlException
+        Catch ex As FbException
             Throw New Valor.ExecuteSqlException(ParaString.MergeSqlEParametro(Command, ex), ex)
         Catch ex As Exception
             Throw ex

@@ -400,7 +400,8 @@ Partial Friend Class CaixaDALSQL
         sql.AppendLine("		            And Sangria.Cd_Caixa = Caixa.Cd_Caixa")
         sql.AppendLine("         INNER JOIN TipoRecebimento ON TipoRecebimento.Cd_PessoaUsuaria = Sangria.Cd_PessoaUsuaria")
         sql.AppendLine("                    And TipoRecebimento.Cd_TipoRecebimento = Sangria.Cd_TipoRecebimento")
-        sql.AppendLine("         INNER JOIN TipoSangria ON TipoSangria.Cd_TipoSangria = Sangria.Cd_TipoSangria")
+        sql.AppendLine("         INNER JOIN TipoSangria ON TipoSangria.Cd_PessoaUsuaria = Sangria.Cd_PessoaUsuaria")
+        sql.AppendLine("                    And TipoSangria.Cd_TipoSangria = Sangria.Cd_TipoSangria")
         sql.AppendLine("WHERE    Caixa.Cd_PessoaUsuaria = @CdPessoaUsuaria")
         sql.AppendLine("         And Caixa.Cd_Caixa = @CdCaixa")
         ' Sangria rows are added only when the register's mode is 2. In that mode, type-5 receipts

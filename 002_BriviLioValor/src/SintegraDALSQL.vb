@@ -800,9 +800,8 @@ Friend Class SintegraDALSQL
         ' This filters by the type key, not by model. TipoNF keys belong to each company through
         ' Cd_PessoaUsuaria, and the same fixed list of keys is applied to every company.
         QueryBuilder.AppendLine("         And NotaSaida.Cd_TipoNF IN (1,3,101,103,104,105)")
-        ' NOT IN is never true for a NULL status, so invoices without NFe status are left out of
-        ' this summary.
-        QueryBuilder.AppendLine("         And NotaSaida.No_StatusNFe NOT IN (2,3,5)")
+        ' A NULL status counts as 0, so invoices without NFe status are kept, as in record 54.
+        QueryBuilder.AppendLine("         And IsNull(NotaSaida.No_StatusNFe,0) NOT IN (2,3,5)")
         QueryBuilder.AppendLine("GROUP BY ItemNotaSaida.Cd_Produto,")
         QueryBuilder.AppendLine("         ItemNotaSaida.Tx_Icms")
 
@@ -1246,9 +1245,9 @@ Friend Class SintegraDALSQL
         ' Dt_Emissao is unqualified, so the query relies on it resolving to a single joined table.
         QueryBuilder.AppendLine("         And CONVERT(Date, Dt_Emissao) Between @DtInicio And @DtFinal ")
         QueryBuilder.AppendLine("         And TipoNF.Ds_ModeloNF In ('1','55','65')")
-        ' NOT IN is never true for a NULL status, so issued invoices without NFe status add no
-        ' products here.
-        QueryBuilder.AppendLine("         And NotaSaida.No_StatusNFe NOT IN (2,3,5)")
+        ' A NULL status counts as 0, so the products of issued invoices without NFe status, which
+        ' record 54 lists, are added here too.
+        QueryBuilder.AppendLine("         And IsNull(NotaSaida.No_StatusNFe,0) NOT IN (2,3,5)")
 
         ' When no inventory date is given, no stock-based products are added and
         ' @DtInventarioEstoque need not be bound.

@@ -130,7 +130,7 @@ Partial Public Class SpedCofinsBP
                 ' the M200 amount is used, so the M210 line agrees with the summary record. For
                 ' example, 1234.56 against 1234.57 becomes 1234.57. Any other difference is
                 ' written unchanged.
-                If System.Convert.ToDouble(Math.Abs(vlPis - VlContribuicaoRecolherM200)) = 0.01 Then
+                If RegistroM210Cofins.NoCstSaida = 1 AndAlso System.Convert.ToDouble(Math.Abs(vlPis - VlContribuicaoRecolherM200)) = 0.01 Then
                     vlPis = VlContribuicaoRecolherM200
                 End If
                 Linha &= Format(vlPis, "########0.00") & "|" 'VL_CONT_PER
@@ -299,7 +299,7 @@ Partial Public Class SpedCofinsBP
                 End If
                 ' The same one-cent rule as the pre-2019 layout: a difference of exactly 0.01 from
                 ' the M200 amount is replaced by the M200 amount.
-                If System.Convert.ToDouble(Math.Abs(vlPis - VlContribuicaoRecolherM200)) = 0.01 Then
+                If RegistroM210Cofins.NoCstSaida = 1 AndAlso System.Convert.ToDouble(Math.Abs(vlPis - VlContribuicaoRecolherM200)) = 0.01 Then
                     vlPis = VlContribuicaoRecolherM200
                 End If
                 Linha &= Format(vlPis, "########0.00") & "|" 'VL_CONT_PER

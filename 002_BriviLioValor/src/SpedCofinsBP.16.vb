@@ -318,7 +318,7 @@ Partial Public Class SpedCofinsBP
                 ' When the CST total differs from the M600 amount by exactly one cent, the M600
                 ' amount is used so the two records agree. For example, M610 1234,57 against M600
                 ' 1234,56 gives 1234,56. A gap of two cents or more is written unchanged.
-                If Math.Abs(VlContribuicaoRecolher - VlContribuicaoRecolherM600) = 0.01 Then
+                If Itens.NoCstSaida <> 5 AndAlso Math.Abs(VlContribuicaoRecolher - VlContribuicaoRecolherM600) = 0.01 Then
                     VlContribuicaoRecolher = VlContribuicaoRecolherM600
                 End If
 

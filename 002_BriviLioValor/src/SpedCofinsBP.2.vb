@@ -52,7 +52,7 @@ Partial Public Class SpedCofinsBP
         ' If the establishment connections cannot be obtained, the export stops before any
         ' closing check or preparation runs.
         If Not ObterConexoesFiliais(DsCNPJMatriz) Then
-            MsgBox("Erro na conexão com banco de dados. ", MsgBoxStyle.SystemModal Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, "Erro de conexão")
+            MsgBox("Erro na conexão com banco de dados. ", MsgBoxStyle.SystemModal Or MsgBoxStyle.Critical, "Erro de conexão")
             CanceladoExportacao = True
             Return False
         End If

@@ -33,7 +33,7 @@ Partial Public Class SpedCofinsBP
         Dim ListConexaoBO = ConexaoBP.ConsultarConexao(0, 0, 1, 0, DsPC, DsHd, "", DsCNPJMatriz.Substring(0, 11))
 
         If ListConexaoBO Is Nothing Then
-            MsgBox("Erro na conexão com banco de dados. ", MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.SystemModal, "Erro de conexão")
+            MsgBox("Erro na conexão com banco de dados. ", MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal, "Erro de conexão")
             CanceladoExportacao = True
             Return False
         ElseIf ListConexaoBO.Select(Function(conexao) conexao.CdCnpjOucCpf).Distinct.Count < ListConexaoBO.Count Then

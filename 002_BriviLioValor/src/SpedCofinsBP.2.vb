@@ -100,8 +100,11 @@ Partial Public Class SpedCofinsBP
                 If IcAtualizarCstENatureza Then
                     _AtualizarCstENaturezaPisCofins(ConexaoBO.CdPessoaUsuaria, DtInicio, DtFinal)
                 End If
-                _PrepararBaseCalculoPisECofins(ConexaoBO.CdPessoaUsuaria, DtInicio, DtFinal, TipoDeTributacao)
-                BDados.FecharConexao()
+                Try
+                    _PrepararBaseCalculoPisECofins(ConexaoBO.CdPessoaUsuaria, DtInicio, DtFinal, TipoDeTributacao)
+                Finally
+                    BDados.FecharConexao()
+                End Try
             Next
             ' The PIS and COFINS totals are saved on the head office connection, after all
             ' establishments are prepared.

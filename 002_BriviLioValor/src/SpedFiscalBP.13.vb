@@ -96,7 +96,7 @@ Partial Public Class SpedFiscalBP
                     If Not drNotas("DtSaida") Is DBNull.Value Then
                         .DtSaida = drNotas("DtSaida")
                     Else
-                        .DtSaida = String.Empty
+                        .DtSaida = Nothing
                     End If
                     If Not drNotas("DsSerie") Is DBNull.Value Then
                         .DsSerie = drNotas("DsSerie")
@@ -116,7 +116,7 @@ Partial Public Class SpedFiscalBP
                     If Not drNotas("DtEmissao") Is DBNull.Value Then
                         .DtEmissao = drNotas("DtEmissao")
                     Else
-                        .DtEmissao = String.Empty
+                        .DtEmissao = Nothing
                     End If
                     If Not drNotas("VlTotal") Is DBNull.Value Then
                         .VlTotal = drNotas("VlTotal")

@@ -282,13 +282,13 @@ Partial Friend Class SpedFiscalDALSQL
         instrucao.AppendLine("         ItemCupomFiscal.No_SitTributaria as NoSitTributaria,")
         instrucao.AppendLine("         ItemCupomFiscal.Cd_CFOP as CdCfop,")
         instrucao.AppendLine("         ItemCupomFiscal.Tx_Icms as TxIcms,")
-        ' Tax here is Qt × Vl_UnitVenda × rate / 100, rounded to 2 decimals, without the
-        ' Vl_AltFinalCupom deduction. With Qt 2, unit price 10.00 and Tx_PIS 1.65, that is
-        ' 0.33. With Tx_Cofins 7.6, it is 1.52. Items with CST other than 1 get 0.
-        instrucao.AppendLine("         Case When ItemCupomFiscal.No_CstPisCofins = 1 Then Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda * EmpresaUsuaria.Tx_PIS / 100,2)")
+        ' Tax here is the item total (VlTotal) × rate / 100, rounded to 2 decimals. With Qt 2,
+        ' unit price 10.00 and Tx_PIS 1.65, that is 0.33. With Tx_Cofins 7.6, it is 1.52. Items
+        ' with CST other than 1 get 0.
+        instrucao.AppendLine("         Case When ItemCupomFiscal.No_CstPisCofins = 1 Then Round(Round(ItemCupomFiscal.Qt_Unidade * (ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_AltFinalCupom),2) * EmpresaUsuaria.Tx_PIS / 100,2)")
         instrucao.AppendLine("                  Else 0")
         instrucao.AppendLine("         End As VlPis,")
-        instrucao.AppendLine("         Case When ItemCupomFiscal.No_CstPisCofins = 1 Then Round(ItemCupomFiscal.Qt_Unidade * ItemCupomFiscal.Vl_UnitVenda * EmpresaUsuaria.Tx_Cofins / 100,2)")
+        instrucao.AppendLine("         Case When ItemCupomFiscal.No_CstPisCofins = 1 Then Round(Round(ItemCupomFiscal.Qt_Unidade * (ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_AltFinalCupom),2) * EmpresaUsuaria.Tx_Cofins / 100,2)")
         instrucao.AppendLine("                  Else 0")
         instrucao.AppendLine("         End As VlCofins")
         instrucao.AppendLine("FROM     ItemCupomFiscal")

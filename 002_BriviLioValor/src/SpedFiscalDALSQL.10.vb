@@ -216,7 +216,7 @@ Partial Class SpedFiscalDALSQL
         ' the item adds 0.
         query.AppendLine("         Sum(Case When ItemCupomFiscal.Ic_Excluido = 0 Then")
         query.AppendLine("          Case When ItemCupomFiscal.Vl_UnitTabela > (ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_AltFinalCupom) Then")
-        query.AppendLine("               Round(ItemCupomFiscal.Qt_Unidade  * (ItemCupomFiscal.Vl_UnitTabela - ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_AltFinalCupom) ,2)")
+        query.AppendLine("               Round(ItemCupomFiscal.Qt_Unidade  * (ItemCupomFiscal.Vl_UnitTabela - ItemCupomFiscal.Vl_UnitVenda + ItemCupomFiscal.Vl_AltFinalCupom) ,2)")
         query.AppendLine("          Else 0")
         query.AppendLine("          End")
         query.AppendLine("             Else 0")

@@ -376,9 +376,9 @@ Partial Friend Class SpedFiscalDALSQL
 
 
         sbSql.AppendLine("")
-        ' UNION ALL keeps duplicates. A coupon linked by both the receivable and the invoice
-        ' number is returned twice.
-        sbSql.AppendLine("UNION ALL")
+        ' UNION removes repeated rows, so a coupon linked by both the receivable and the
+        ' invoice number is returned only once.
+        sbSql.AppendLine("UNION")
         sbSql.AppendLine("")
 
         ' Second route: the coupon records the invoice type and number directly.

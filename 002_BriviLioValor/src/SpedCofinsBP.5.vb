@@ -265,7 +265,7 @@ Partial Public Class SpedCofinsBP
 
                     ' "And" does not short-circuit, so the column is read on every row even
                     ' after the flag is set.
-                    If Not dr.Item("NmIdCliente") Is DBNull.Value And NmIdCliente = False Then
+                    If Trim(dr.Item("NmIdCliente") & "") <> "" And NmIdCliente = False Then
                         Conteudo = "|"
                         Conteudo &= "0450|"
                         Conteudo &= "01|"
@@ -279,7 +279,7 @@ Partial Public Class SpedCofinsBP
                     End If
 
 
-                    If Not dr.Item("NmObservacao") Is DBNull.Value And NmObservacao = False Then
+                    If Trim(dr.Item("NmObservacao") & "") <> "" And NmObservacao = False Then
                         Conteudo = "|"
                         Conteudo &= "0450|"
                         Conteudo &= "02|"

@@ -503,4 +503,65 @@ Public Class BackOfficeTestes
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A client who may buy every item except those forbidden to him (restriction mode 1), with one
+    ''' item forbidden, may buy another item (ProdutoBP.VereficarSeEPermitidoVendaDoItem), not the
+    ''' forbidden one.
+    ''' </summary>
+    <Fact>
+    Public Sub ClienteComUmItemProibidoCompraOsOutros()
+        Banco.Executar("INSERT INTO Cliente (Cd_PessoaUsuaria, Cd_Cliente, No_RestricaoDeVenda) VALUES (1, 1930, 1)")
+        Banco.Executar("INSERT INTO RestricaoDeVenda (Cd_PessoaUsuaria, Cd_Cliente, Cd_Produto, No_PermitirVenda) VALUES (1, 1930, 20, 0)")
+        Dim BP As New ProdutoBP(Enumerador.ModuloSistema.Comercio, BancoFixture.Usuario())
+
+        Try
+            Assert.Equal("", BP.VereficarSeEPermitidoVendaDoItem(1, 1930, "", "", 0, 10, 20D, Nothing))
+            Assert.NotEqual("", BP.VereficarSeEPermitidoVendaDoItem(1, 1930, "", "", 0, 20, 1D, Nothing))
+        Finally
+            Banco.Executar("DELETE FROM RestricaoDeVenda WHERE Cd_Cliente = 1930")
+            Banco.Executar("DELETE FROM Cliente WHERE Cd_Cliente = 1930")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The purchase suggestion of one company (ProdutoBP.ConsultarGestaoEstoque) recomputes the average
+    ''' sales only of its own products: another company's product keeps its own.
+    ''' </summary>
+    <Fact>
+    Public Sub GestaoDeEstoqueAfetaSoAEmpresa()
+        Banco.Executar("INSERT INTO Produto (Cd_PessoaUsuaria, Cd_Produto, Nm_Produto, Qt_Venda) VALUES (1931, 1931, 'ARLA 32', 4.5)")
+        Dim BP As New ProdutoBP(Enumerador.ModuloSistema.Comercio, BancoFixture.Usuario())
+
+        Try
+            BP.ConsultarGestaoEstoque(1930, 0, 0, #5/1/2024#, #5/31/2024#, 15, 1)
+
+            Assert.Equal(4.5D, BP.Obter(1931, 1931).QtVenda)
+        Finally
+            Banco.Executar("DELETE FROM Produto WHERE Cd_PessoaUsuaria = 1931")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' An ECF product mapping whose register item code has letters (ProdutoImportacaoVendaECFBP.Obter)
+    ''' is found, with the product it maps to.
+    ''' </summary>
+    <Fact>
+    Public Sub ObterMapeamentoECFComCodigoAlfanumerico()
+        Banco.Executar("INSERT INTO MFDItensCadastrados (Codigo, Descricao, IDCodigoItem, UnidMedida) VALUES ('A1932', 'OLEO 1L', 1932, 'UN')")
+        Banco.Executar("INSERT INTO TipoImportacaoVendaECF (Cd_TipoImportacaoVendaECF, Nm_ImportacaoVendaECF) VALUES (1932, 'MFD')")
+        Banco.Executar("INSERT INTO ProdutoImportacaoVendaECF (Cd_PessoaUsuaria, Cd_Produto, Cd_ProdutoVendaECF, Cd_TipoImportacaoVendaECF, Tx_Conversao) VALUES (1, 10, 'A1932', 1932, 1)")
+        Dim BP As New ProdutoImportacaoVendaECFBP(Enumerador.ModuloSistema.WEB, BancoFixture.Usuario())
+
+        Try
+            Dim Mapeamento As ProdutoImportacaoVendaECFBO = BP.Obter(1, "A1932", 1932)
+
+            Assert.NotNull(Mapeamento)
+            Assert.Equal(10, Mapeamento.CdProduto)
+        Finally
+            Banco.Executar("DELETE FROM ProdutoImportacaoVendaECF WHERE Cd_TipoImportacaoVendaECF = 1932")
+            Banco.Executar("DELETE FROM TipoImportacaoVendaECF WHERE Cd_TipoImportacaoVendaECF = 1932")
+            Banco.Executar("DELETE FROM MFDItensCadastrados WHERE Codigo = 'A1932'")
+        End Try
+    End Sub
+
 End Class

@@ -81,4 +81,34 @@ Public Class CaixaAjustesTestes
         Assert.Equal(NoCancelamento, CInt(Consultar("SELECT No_TransacaoTEF FROM LogNtkPosWeb WHERE No_LogNtkPosWeb = 3010")))
     End Sub
 
+    ''' <summary>
+    ''' Issue 54: a collection (3003) of cash withdrawals of 10.25 and 20.50 counted as such, and
+    ''' an unregistered one of 5.10: its sums keep the cents, 30.75 withdrawn and 35.85 counted.
+    ''' </summary>
+    <Fact>
+    Public Sub SomaDaColetaDeSangriaComCentavos()
+        Banco.Executar("INSERT INTO Sangria (Cd_PessoaUsuaria, Cd_Sangria, No_ColetaDeSangria, Cd_TipoRecebimento, Vl_Sangria, Vl_ConferenciaDeSangria) VALUES (1, 3003, 3003, 5, 10.25, 10.25), (1, 3004, 3003, 5, 20.50, 20.50)")
+        Banco.Executar("INSERT INTO SangriaNaoRegistrada (Cd_PessoaUsuaria, No_SangriaNaoRegistrada, No_ColetaDeSangria, Cd_TipoRecebimento, Vl_Sangria) VALUES (1, 3003, 3003, 5, 5.10)")
+
+        Dim Soma As SangriaBO = New SangriaBP(Enumerador.ModuloSistema.Caixa, BancoFixture.Usuario()).ConsultarSomaDaColeta(1, 3003)
+
+        Assert.Equal(30.75D, Soma.SomaDeVlSangria)
+        Assert.Equal(35.85D, Soma.SomaDeVlConferenciaDeSangria)
+    End Sub
+
+    ''' <summary>
+    ''' Issue 54: collection 3005 listed for its conference fills in the counted value of its own
+    ''' withdrawal not yet counted (40.00), and only that one: another collection's (3006) stays
+    ''' uncounted.
+    ''' </summary>
+    <Fact>
+    Public Sub ConferenciaDaColetaNaoMexeEmOutraColeta()
+        Banco.Executar("INSERT INTO Sangria (Cd_PessoaUsuaria, Cd_Sangria, No_ColetaDeSangria, Cd_TipoRecebimento, Vl_Sangria) VALUES (1, 3005, 3005, 5, 40), (1, 3006, 3006, 5, 60)")
+
+        Call New SangriaBP(Enumerador.ModuloSistema.Caixa, BancoFixture.Usuario()).ConsultarConferenciaDeColetaDeSangria(1, 3005)
+
+        Assert.Equal(40D, CDec(Consultar("SELECT Vl_ConferenciaDeSangria FROM Sangria WHERE Cd_PessoaUsuaria = 1 AND Cd_Sangria = 3005")))
+        Assert.IsType(Of DBNull)(Consultar("SELECT Vl_ConferenciaDeSangria FROM Sangria WHERE Cd_PessoaUsuaria = 1 AND Cd_Sangria = 3006"))
+    End Sub
+
 End Class

@@ -327,4 +327,85 @@ Public Class FinanceiroTestes
         Assert.Equal(140D, CDec(Consultar("SELECT Vl_Recebido FROM RecebivelCartao WHERE Cd_PessoaUsuaria = 3043")))
     End Sub
 
+    ''' <summary>
+    ''' Issue 54: a cheque whose CMC7 is already on receipt 3075 brought again on a new receipt (3076)
+    ''' is refused, and the new receipt is not written.
+    ''' </summary>
+    <Fact>
+    Public Sub ChequeComCmc7JaLancadoERecusado()
+        Const Cmc7 As String = "341000120180030751600003075124"
+        Banco.Executar("INSERT INTO TipoRecebimento (Cd_PessoaUsuaria, Cd_GrupoTipoRecebimento, Cd_TipoRecebimento, Nm_TipoRecebimento, Fl_eCheque, Fl_DigCmc7, Fl_AceitarValorPositivo, Fl_AceitarDataAtual) VALUES (1, 9, 75, 'CHEQUE 3075', 1, 1, 1, 1)")
+        Banco.Executar("INSERT INTO Recebimento (Cd_PessoaUsuaria, No_Recebimento, Cd_TipoRecebimento, Cd_Cmc7Rec, Dt_Recebimento, Dt_Lancamento, Vl_Recebimento) VALUES (1, 3075, 75, '" & Cmc7 & "', '2024-05-02', '2024-05-02', 120)")
+        Banco.Executar("UPDATE EmpresaUsuaria SET Dt_UltimoFechamento = '2024-04-30' WHERE Cd_PessoaUsuaria = 1")
+        Contexto.ObterEmpresaUsuariaBO(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario(), BancoFixture.CdPessoaUsuaria)
+        Dim BP As New RecebimentoBP(Enumerador.ModuloSistema.ValorPosSitef, BancoFixture.Usuario())
+        Dim Recebimento As RecebimentoBO = BP.Novo()
+        With Recebimento
+            .CdPessoaUsuaria = 1
+            .NoRecebimento = 3076
+            .CdTipoRecebimento = 75
+            .CdCmc7Rec = Cmc7
+            .VlRecebimento = 120
+            .VlAmortizacao = 120
+            .DtRecebimento = Date.Today
+            .DtLancamento = Date.Today
+        End With
+
+        Assert.Throws(Of ErroValidacaoException)(Function() BP.Incluir(Recebimento))
+
+        Assert.Equal(0, CInt(Consultar("SELECT COUNT(*) FROM Recebimento WHERE Cd_PessoaUsuaria = 1 AND No_Recebimento = 3076")))
+    End Sub
+
+    ''' <summary>
+    ''' Issue 54: station 3077's card receivable of 100.00 (3.00 discount) falling due on 2024-06-10,
+    ''' paid in two parts of 50.00 and 47.00: the reconciliation expects 97.00 that day, once.
+    ''' </summary>
+    <Fact>
+    Public Sub ConciliacaoDeRecebiveisContaORecebivelPagoEmDuasVezesUmaVez()
+        Banco.Executar("INSERT INTO RecebivelCartao (Cd_PessoaUsuaria, Cd_RecebivelCartao, Dt_Vencimento, Vl_AReceber, Vl_Desconto, Vl_JurosAntecipacao, Vl_Ajuste, Vl_Saldo) VALUES (3077, 3077, '2024-06-10', 100, 3, 0, 0, 0)")
+        Banco.Executar("INSERT INTO BaixaRecebivelCartao (Cd_PessoaUsuaria, Cd_BaixaRecebivelCartao, Cd_RecebivelCartao, Dt_Recebimento, Vl_Recebido) VALUES (3077, 3077, 3077, '2024-06-10', 50), (3077, 3078, 3077, '2024-06-10', 47)")
+        Dim BP As New RecebivelCartaoBP(Enumerador.ModuloSistema.Contas_Receber, BancoFixture.Usuario())
+
+        Dim Dia As ConciliacaoRecebimentoVO = BP.ConciliacaoRecebimento(3077, New Date(2024, 6, 1), New Date(2024, 6, 30)).Single()
+
+        Assert.Equal({10D, 97D, 0D}, {CDec(Dia.NoDia), Dia.VlRecebivel, Dia.VlRecebivelNaoRecebido})
+    End Sub
+
+    ''' <summary>
+    ''' Issue 54: deleting receita 3078 (items under sequence 3079) takes its own item and leaves the
+    ''' item of receita 3079, whose sequence (3078) is the deleted receita's number.
+    ''' </summary>
+    <Fact>
+    Public Sub ExcluirReceitaApagaSoOsSeusItens()
+        Banco.Executar("INSERT INTO Receita (Cd_PessoaUsuaria, No_Receita, Cd_SeqReceita, Ds_Receita, Dt_Lancamento, Vl_Total) VALUES (1, 3078, 3079, 'RECEITA 3078', '2024-05-02', 40), (1, 3079, 3078, 'RECEITA 3079', '2024-05-02', 60)")
+        Banco.Executar("INSERT INTO ItemReceita (Cd_PessoaUsuaria, Cd_SeqReceita, No_ItemReceita, Vl_Lancamento) VALUES (1, 3079, 1, 40), (1, 3078, 1, 60)")
+        Dim BP As New ReceitaBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario())
+
+        BP.ExcluirReceita(BP.Obter(1, 3078))
+
+        Assert.Equal(0, CInt(Consultar("SELECT COUNT(*) FROM ItemReceita WHERE Cd_PessoaUsuaria = 1 AND Cd_SeqReceita = 3079")))
+        Assert.Equal(1, CInt(Consultar("SELECT COUNT(*) FROM ItemReceita WHERE Cd_PessoaUsuaria = 1 AND Cd_SeqReceita = 3078")))
+    End Sub
+
+    ''' <summary>
+    ''' Issue 54: a returned cheque's redemption (3098), whose receipt it flagged as redeemed, given
+    ''' to another client (3099) and saved again (ResgateDeChequeBP.Alterar): the change is stored,
+    ''' not refused as a cheque already redeemed.
+    ''' </summary>
+    <Fact>
+    Public Sub ResgateDeChequeAlteradoGuardaOOutroCliente()
+        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, No_TipoPessoa) VALUES (3098, 'CLIENTE 3098', 1), (3099, 'CLIENTE 3099', 1)")
+        Banco.Executar("INSERT INTO Cliente (Cd_Cliente, Cd_PessoaUsuaria) VALUES (3098, 1), (3099, 1)")
+        Banco.Executar("INSERT INTO Recebimento (Cd_PessoaUsuaria, No_Recebimento, Cd_Cmc7Rec, Vl_Recebimento, Dt_Recebimento, Ic_Depositado) VALUES (1, 3098, '0013098000309800000000030980000', 150, '2024-05-02', 1)")
+        Banco.Executar("INSERT INTO ContaAReceber (Cd_PessoaUsuaria, Cd_ContaAReceber, Cd_Pessoa, Vl_Debito, Vl_Saldo) VALUES (1, 3098, 3098, 150, 150)")
+        Banco.Executar("INSERT INTO ResgateDeCheque (Cd_PessoaUsuaria, Cd_ResgateDeCheque, Cd_Cliente, Cd_ContaAReceber, Dt_ResgateCheque, No_Recebimento, Ic_Sincronizado) VALUES (1, 3098, 3098, 3098, '2024-05-10', 3098, 0)")
+        Dim BP As New ResgateDeChequeBP(Enumerador.ModuloSistema.Valor_Financeiro_ContasAPagar, BancoFixture.Usuario())
+        Dim Resgate As ResgateDeChequeBO = BP.Obter(1, 3098)
+        Resgate.CdCliente = 3099
+
+        BP.Alterar(Resgate)
+
+        Assert.Equal(3099, CInt(Consultar("SELECT Cd_Cliente FROM ResgateDeCheque WHERE Cd_PessoaUsuaria = 1 AND Cd_ResgateDeCheque = 3098")))
+    End Sub
+
 End Class

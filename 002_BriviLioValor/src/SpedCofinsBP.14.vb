@@ -102,8 +102,8 @@ Partial Public Class SpedCofinsBP
                 Else
                     Linha &= "51|"
                 End If
-                '** Qual é o valor acumulado da base de cálculo para apuração da Contribuição para o PIS/PASEP no mês, relativo ao Cst em questão?
-                Linha &= Format(RegistroM210Cofins.VlBaseCalculo, "########0.00") & "|"
+                '** Qual é o valor acumulado da receita bruta para apuração da Contribuição para o PIS/PASEP no mês, relativo ao Cst em questão?
+                Linha &= Format(RegistroM210Cofins.VlReceitaBruta, "########0.00") & "|"
                 '** Qual é o valor da base de cálculo da contribuição apurada no mês, decorrente da receita de vendas de produtos, sujeita à alíquota ad rem, referente ao CST 02, relativo ao CST 02, relativo ao CST 02?
                 If RegistroM210Cofins.NoCstSaida = 5 Then
                     Linha &= Format(0, "########0.00") & "|"
@@ -130,7 +130,7 @@ Partial Public Class SpedCofinsBP
                 ' the M200 amount is used, so the M210 line agrees with the summary record. For
                 ' example, 1234.56 against 1234.57 becomes 1234.57. Any other difference is
                 ' written unchanged.
-                If System.Convert.ToDouble(Math.Abs(vlPis - VlContribuicaoRecolherM200)) = 0.01 Then
+                If RegistroM210Cofins.NoCstSaida = 1 AndAlso System.Convert.ToDouble(Math.Abs(vlPis - VlContribuicaoRecolherM200)) = 0.01 Then
                     vlPis = VlContribuicaoRecolherM200
                 End If
                 Linha &= Format(vlPis, "########0.00") & "|" 'VL_CONT_PER
@@ -299,7 +299,7 @@ Partial Public Class SpedCofinsBP
                 End If
                 ' The same one-cent rule as the pre-2019 layout: a difference of exactly 0.01 from
                 ' the M200 amount is replaced by the M200 amount.
-                If System.Convert.ToDouble(Math.Abs(vlPis - VlContribuicaoRecolherM200)) = 0.01 Then
+                If RegistroM210Cofins.NoCstSaida = 1 AndAlso System.Convert.ToDouble(Math.Abs(vlPis - VlContribuicaoRecolherM200)) = 0.01 Then
                     vlPis = VlContribuicaoRecolherM200
                 End If
                 Linha &= Format(vlPis, "########0.00") & "|" 'VL_CONT_PER

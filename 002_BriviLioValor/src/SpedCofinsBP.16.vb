@@ -286,7 +286,7 @@ Partial Public Class SpedCofinsBP
                 End If
 
 
-                linha = linha & Format(Itens.VlBaseCalculo, "########0.00") & "|"
+                linha = linha & Format(Itens.VlReceitaBruta, "########0.00") & "|"
 
 
                 ' CST 5 writes a zero base here and a zero contribution below.
@@ -318,7 +318,7 @@ Partial Public Class SpedCofinsBP
                 ' When the CST total differs from the M600 amount by exactly one cent, the M600
                 ' amount is used so the two records agree. For example, M610 1234,57 against M600
                 ' 1234,56 gives 1234,56. A gap of two cents or more is written unchanged.
-                If Math.Abs(VlContribuicaoRecolher - VlContribuicaoRecolherM600) = 0.01 Then
+                If Itens.NoCstSaida <> 5 AndAlso Math.Abs(VlContribuicaoRecolher - VlContribuicaoRecolherM600) = 0.01 Then
                     VlContribuicaoRecolher = VlContribuicaoRecolherM600
                 End If
 

@@ -52,7 +52,7 @@ Partial Public Class SpedCofinsBP
         ' If the establishment connections cannot be obtained, the export stops before any
         ' closing check or preparation runs.
         If Not ObterConexoesFiliais(DsCNPJMatriz) Then
-            MsgBox("Erro na conexão com banco de dados. ", MsgBoxStyle.SystemModal Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, "Erro de conexão")
+            MsgBox("Erro na conexão com banco de dados. ", MsgBoxStyle.SystemModal Or MsgBoxStyle.Critical, "Erro de conexão")
             CanceladoExportacao = True
             Return False
         End If
@@ -70,6 +70,11 @@ Partial Public Class SpedCofinsBP
                 MsgBox("Antes de gerar o arquivo SPED é necessário concluir o fechamento diário. " & vbNewLine &
                        "Empresa: " & ConexaoBO.CdCnpjOucCpf & " ", MsgBoxStyle.SystemModal Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, "Fechamento diário obrigatório")
                 CanceladoExportacao = True
+                BDados.FecharConexao()
+                _controlarConexaoFiliais(Nothing, DsConexaoMatriz)
+                Contexto.ObterEmpresaUsuariaBO(ModuloSistema.Valor,
+                                               usuarioVO,
+                                               CdPessoaUsuariaMatriz)
                 Return False
             End If
         Next
@@ -95,8 +100,11 @@ Partial Public Class SpedCofinsBP
                 If IcAtualizarCstENatureza Then
                     _AtualizarCstENaturezaPisCofins(ConexaoBO.CdPessoaUsuaria, DtInicio, DtFinal)
                 End If
-                _PrepararBaseCalculoPisECofins(ConexaoBO.CdPessoaUsuaria, DtInicio, DtFinal, TipoDeTributacao)
-                BDados.FecharConexao()
+                Try
+                    _PrepararBaseCalculoPisECofins(ConexaoBO.CdPessoaUsuaria, DtInicio, DtFinal, TipoDeTributacao)
+                Finally
+                    BDados.FecharConexao()
+                End Try
             Next
             ' The PIS and COFINS totals are saved on the head office connection, after all
             ' establishments are prepared.

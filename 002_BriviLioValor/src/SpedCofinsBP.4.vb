@@ -33,7 +33,7 @@ Partial Public Class SpedCofinsBP
         Dim ListConexaoBO = ConexaoBP.ConsultarConexao(0, 0, 1, 0, DsPC, DsHd, "", DsCNPJMatriz.Substring(0, 11))
 
         If ListConexaoBO Is Nothing Then
-            MsgBox("Erro na conexão com banco de dados. ", MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.SystemModal, "Erro de conexão")
+            MsgBox("Erro na conexão com banco de dados. ", MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal, "Erro de conexão")
             CanceladoExportacao = True
             Return False
         ElseIf ListConexaoBO.Select(Function(conexao) conexao.CdCnpjOucCpf).Distinct.Count < ListConexaoBO.Count Then
@@ -289,7 +289,7 @@ Partial Public Class SpedCofinsBP
             ' The office's document is written only when the accounting office is a different
             ' person from the accountant. Otherwise the field stays empty.
             If PessoaContabilidadeBO.CdPessoa <> PessoaContadorBO.CdPessoa Then
-                DsRegistro += PessoaContabilidadeBO.CdCgcCpf + "|"
+                DsRegistro += ValidarCampo.RetirarMarcadores(PessoaContabilidadeBO.CdCgcCpf) + "|"
 
             Else
                 DsRegistro += "|"
@@ -415,6 +415,8 @@ Partial Public Class SpedCofinsBP
             While DtReader.Read
                 VlReceitaVenda += CDec(DtReader("VlVenda"))
             End While
+
+            DtReader.Close()
 
         Next
 

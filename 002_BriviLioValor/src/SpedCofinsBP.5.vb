@@ -265,7 +265,7 @@ Partial Public Class SpedCofinsBP
 
                     ' "And" does not short-circuit, so the column is read on every row even
                     ' after the flag is set.
-                    If Not dr.Item("NmIdCliente") Is DBNull.Value And NmIdCliente = False Then
+                    If Trim(dr.Item("NmIdCliente") & "") <> "" And NmIdCliente = False Then
                         Conteudo = "|"
                         Conteudo &= "0450|"
                         Conteudo &= "01|"
@@ -279,7 +279,7 @@ Partial Public Class SpedCofinsBP
                     End If
 
 
-                    If Not dr.Item("NmObservacao") Is DBNull.Value And NmObservacao = False Then
+                    If Trim(dr.Item("NmObservacao") & "") <> "" And NmObservacao = False Then
                         Conteudo = "|"
                         Conteudo &= "0450|"
                         Conteudo &= "02|"
@@ -419,6 +419,8 @@ Partial Public Class SpedCofinsBP
                         IcBlocoA = False
                     End If
 
+                    dr.Close()
+
                     dr = SpedCofinsDAL._registroSped0140(Me.BDados, ItemConexao.CdPessoaUsuaria)
 
                     If dr.HasRows Then
@@ -427,6 +429,8 @@ Partial Public Class SpedCofinsBP
                     Else
                         Ic0140 = False
                     End If
+
+                    dr.Close()
                 Next ItemConexao
 
                 ' Exit For still reaches this line. The connection must return to the head

@@ -41,11 +41,15 @@ Partial Class SpedCofinsDALSQL
         lSql.AppendLine("WHERE    Convert(Date,NotaSaida.Dt_Emissao) Between @DtInicial And @DtFinal")
         lSql.AppendLine("         And NotaSaida.Cd_TipoNF IN (101,103,104,105,6,21,28,29,255)")
         lSql.AppendLine("         And (IsNull(Vl_BCPis,0) <> IsNull(Case When NotaSaida.Ic_Cancelada <> 0 Then 0")
+        lSql.AppendLine("                                                When NotaSaida.No_StatusNFe = 2 Then 0")
+        lSql.AppendLine("                                                When NotaSaida.No_StatusNFe = 3 Then 0")
         lSql.AppendLine("                                                When NotaSaida.No_StatusNFe = 5 Then 0")
         lSql.AppendLine("                                                When ItemNotaSaida.No_CstPisCofins IN(1,2,3) Then Round(ItemNotaSaida.Qt_Unidade * ItemNotaSaida.Vl_UnitVenda,2)")
         lSql.AppendLine("                                                Else 0")
         lSql.AppendLine("                                           End,0) Or ")
         lSql.AppendLine("              IsNull(Vl_BCCofins,0) <> IsNull(Case When NotaSaida.Ic_Cancelada <> 0 Then 0")
+        lSql.AppendLine("                                                   When NotaSaida.No_StatusNFe = 2 Then 0")
+        lSql.AppendLine("                                                   When NotaSaida.No_StatusNFe = 3 Then 0")
         lSql.AppendLine("                                                   When NotaSaida.No_StatusNFe = 5 Then 0")
         lSql.AppendLine("                                                   When ItemNotaSaida.No_CstPisCofins IN(1,2,3) Then Round(ItemNotaSaida.Qt_Unidade * ItemNotaSaida.Vl_UnitVenda,2)")
         lSql.AppendLine("                                                   Else 0")
@@ -85,7 +89,7 @@ Partial Class SpedCofinsDALSQL
         lSql.AppendLine("                                              End,0))")
 
         ' Purchase items only carry a credit base under this tax option. Under any other option,
-        ' the Else branch zeroes every entry in the period.
+        ' the Else branch zeroes every entry of this company in the period.
         If Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = NaoCumulativoLucroReal Then
             lSql.AppendLine("UPDATE ItemNotaEntrada")
             ' This correlated subquery returns no row when the item's product or tax group is not
@@ -106,9 +110,11 @@ Partial Class SpedCofinsDALSQL
             lSql.AppendLine("                          INNER JOIN GrupoTributacaoPIS ON GrupoTributacaoPIS.Cd_GrupoTributacaoPIS = Produto.Cd_GrupoTributacaoPIS")
             lSql.AppendLine("                   WHERE  Produto.Cd_PessoaUsuaria = ItemNotaEntrada.Cd_PessoaUsuaria")
             lSql.AppendLine("                          And Produto.Cd_Produto = ItemNotaEntrada.Cd_ProdutoItem)")
-            lSql.AppendLine("WHERE  ItemNotaEntrada.No_Entrada In (SELECT No_Entrada")
+            lSql.AppendLine("WHERE  ItemNotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+            lSql.AppendLine("       And ItemNotaEntrada.No_Entrada In (SELECT No_Entrada")
             lSql.AppendLine("                                      FROM   NotaEntrada")
-            lSql.AppendLine("                                      WHERE  NotaEntrada.Dt_Entrega Between @DtInicial And @DtFinal)")
+            lSql.AppendLine("                                      WHERE  NotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+            lSql.AppendLine("                                             And NotaEntrada.Dt_Entrega Between @DtInicial And @DtFinal)")
             lSql.AppendLine("UPDATE ItemNotaEntrada")
             lSql.AppendLine("SET    Vl_BCCofins = (SELECT Case When ItemNotaEntrada.Cd_CfopItem IN (SELECT CFOP.Cd_Cfop")
             lSql.AppendLine("                                                                       FROM   CFOP")
@@ -121,9 +127,11 @@ Partial Class SpedCofinsDALSQL
             lSql.AppendLine("                             INNER JOIN GrupoTributacaoPIS ON GrupoTributacaoPIS.Cd_GrupoTributacaoPIS = Produto.Cd_GrupoTributacaoPIS")
             lSql.AppendLine("                      WHERE  Produto.Cd_PessoaUsuaria = ItemNotaEntrada.Cd_PessoaUsuaria")
             lSql.AppendLine("                             And Produto.Cd_Produto = ItemNotaEntrada.Cd_ProdutoItem)")
-            lSql.AppendLine("WHERE  ItemNotaEntrada.No_Entrada In (SELECT No_Entrada")
+            lSql.AppendLine("WHERE  ItemNotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+            lSql.AppendLine("       And ItemNotaEntrada.No_Entrada In (SELECT No_Entrada")
             lSql.AppendLine("                                      FROM   NotaEntrada")
-            lSql.AppendLine("                                      WHERE  NotaEntrada.Dt_Entrega Between @DtInicial And @DtFinal)")
+            lSql.AppendLine("                                      WHERE  NotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+            lSql.AppendLine("                                             And NotaEntrada.Dt_Entrega Between @DtInicial And @DtFinal)")
             ' Must stay after the two per-item calculations so that entries of note types 1, 3 and
             ' 22 end with a zero base, except items with Cd_Operacao 10. It must also stay before
             ' the header update, so that the header sums include the zeroing.
@@ -134,8 +142,10 @@ Partial Class SpedCofinsDALSQL
             lSql.AppendLine("                      FROM   NotaEntrada")
             lSql.AppendLine("                             INNER JOIN TipoNF ON TipoNF.Cd_TipoNF = NotaEntrada.Cd_TipoNF")
             lSql.AppendLine("                      WHERE  NotaEntrada.Dt_Entrega Between @DtInicial And @DtFinal")
+            lSql.AppendLine("                             And NotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
             lSql.AppendLine("                             And NotaEntrada.Cd_TipoNF In (1,3,22))")
             lSql.AppendLine("       And Cd_Operacao <> 10")
+            lSql.AppendLine("       And ItemNotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
             ' Each header base is the sum of its item bases. IsNull makes an item with a NULL base
             ' count as 0. An entry with no items gets NULL, because SUM over no rows is NULL.
             lSql.AppendLine("Update NotaEntrada")
@@ -147,18 +157,22 @@ Partial Class SpedCofinsDALSQL
             lSql.AppendLine("                      FROM   ItemNotaEntrada")
             lSql.AppendLine("                      WHERE  ItemNotaEntrada.Cd_PessoaUsuaria = NotaEntrada.Cd_PessoaUsuaria")
             lSql.AppendLine("                             And ItemNotaEntrada.No_Entrada = NotaEntrada.No_Entrada)")
-            lSql.AppendLine("WHERE  NotaEntrada.Dt_Entrega Between @DtInicial And @DtFinal")
+            lSql.AppendLine("WHERE  NotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+            lSql.AppendLine("       And NotaEntrada.Dt_Entrega Between @DtInicial And @DtFinal")
         Else
             lSql.AppendLine("UPDATE ItemNotaEntrada")
             lSql.AppendLine("SET    Vl_BCPis = 0,")
             lSql.AppendLine("       Vl_BCCofins = 0")
-            lSql.AppendLine("WHERE  ItemNotaEntrada.No_Entrada In (SELECT No_Entrada")
+            lSql.AppendLine("WHERE  ItemNotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+            lSql.AppendLine("       And ItemNotaEntrada.No_Entrada In (SELECT No_Entrada")
             lSql.AppendLine("                                      FROM   NotaEntrada")
-            lSql.AppendLine("                                      WHERE  NotaEntrada.Dt_Entrega Between @DtInicial And @DtFinal)")
+            lSql.AppendLine("                                      WHERE  NotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+            lSql.AppendLine("                                             And NotaEntrada.Dt_Entrega Between @DtInicial And @DtFinal)")
             lSql.AppendLine("Update NotaEntrada")
             lSql.AppendLine("SET    Vl_BCPis = 0,")
             lSql.AppendLine("       Vl_BCCofins = 0")
-            lSql.AppendLine("WHERE  NotaEntrada.Dt_Entrega Between @DtInicial And @DtFinal")
+            lSql.AppendLine("WHERE  NotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
+            lSql.AppendLine("       And NotaEntrada.Dt_Entrega Between @DtInicial And @DtFinal")
         End If
 
         Return lSql.ToString()

@@ -81,17 +81,17 @@ Partial Public Class SpedFiscalBP
                     If Not drRegistroSpedC460("IcExcluido") Is DBNull.Value Then
                         .IcExcluido = drRegistroSpedC460("IcExcluido")
                     Else
-                        .IcExcluido = CBool(String.Empty)
+                        .IcExcluido = False
                     End If
                     If Not drRegistroSpedC460("NoCupomFiscal") Is DBNull.Value Then
                         .NoCupomFiscal = drRegistroSpedC460("NoCupomFiscal")
                     Else
-                        .NoCupomFiscal = CInt(String.Empty)
+                        .NoCupomFiscal = CInt(0)
                     End If
                     If Not drRegistroSpedC460("DtEmissao") Is DBNull.Value Then
                         .DtEmissao = drRegistroSpedC460("DtEmissao")
                     Else
-                        .DtEmissao = CDate(String.Empty)
+                        .DtEmissao = Nothing
                     End If
                     If Not drRegistroSpedC460("VlVenda") Is DBNull.Value Then
                         .VlVenda = drRegistroSpedC460("VlVenda")
@@ -245,7 +245,7 @@ Partial Public Class SpedFiscalBP
                     If Not drRegistroSpedC490("CdCfop") Is DBNull.Value Then
                         .CdCfop = drRegistroSpedC490("CdCfop")
                     Else
-                        .CdCfop = CInt(String.Empty)
+                        .CdCfop = CInt(0)
                     End If
                     If Not drRegistroSpedC490("VlVenda") Is DBNull.Value Then
                         .VlVenda = drRegistroSpedC490("VlVenda")

@@ -77,10 +77,11 @@ Partial Public Class SpedFiscalBP
                         If rdr("AlT11") IsNot DBNull.Value Then .AlT11 = CInt(rdr("AlT11")) Else .AlT11 = 0
 
                         If rdr("TpT12") IsNot DBNull.Value Then .TpT12 = CInt(rdr("TpT12")) Else .TpT12 = 0
-                        If rdr("VlT12") IsNot DBNull.Value Then .VlT12 = CInt(rdr("VlT12")) Else .VlT12 = 0
+                        If rdr("VlT12") IsNot DBNull.Value Then .VlT12 = CDec(rdr("VlT12")) Else .VlT12 = 0
                         If rdr("AlT12") IsNot DBNull.Value Then .AlT12 = CInt(rdr("AlT12")) Else .AlT12 = 0
 
                         If rdr("TpT13") IsNot DBNull.Value Then .TpT13 = CInt(rdr("TpT13")) Else .TpT13 = 0
+                        If rdr("VlT13") IsNot DBNull.Value Then .VlT13 = CDec(rdr("VlT13")) Else .VlT13 = 0
                         If rdr("AlT13") IsNot DBNull.Value Then .AlT13 = CInt(rdr("AlT13")) Else .AlT13 = 0
 
                         If rdr("TpT14") IsNot DBNull.Value Then .TpT14 = CInt(rdr("TpT14")) Else .TpT14 = 0
@@ -97,6 +98,7 @@ Partial Public Class SpedFiscalBP
 
                         If rdr("TpT17") IsNot DBNull.Value Then .TpT17 = CInt(rdr("TpT17")) Else .TpT17 = 0
                         If rdr("VlT17") IsNot DBNull.Value Then .VlT17 = CDec(rdr("VlT17")) Else .VlT17 = 0
+                        If rdr("AlT17") IsNot DBNull.Value Then .AlT17 = CInt(rdr("AlT17")) Else .AlT17 = 0
 
                         If rdr("TpT18") IsNot DBNull.Value Then .TpT18 = CInt(rdr("TpT18")) Else .TpT18 = 0
                         If rdr("VlT18") IsNot DBNull.Value Then .VlT18 = CDec(rdr("VlT18")) Else .VlT18 = 0
@@ -107,7 +109,7 @@ Partial Public Class SpedFiscalBP
                         If rdr("AlT19") IsNot DBNull.Value Then .AlT19 = CInt(rdr("AlT19")) Else .AlT19 = 0
 
                         If rdr("TpT20") IsNot DBNull.Value Then .TpT20 = CInt(rdr("TpT20")) Else .TpT20 = 0
-                        If rdr("VlT20") IsNot DBNull.Value Then .VlT20 = CInt(rdr("VlT20")) Else .VlT20 = 0
+                        If rdr("VlT20") IsNot DBNull.Value Then .VlT20 = CDec(rdr("VlT20")) Else .VlT20 = 0
                         If rdr("AlT20") IsNot DBNull.Value Then .AlT20 = CInt(rdr("AlT20")) Else .AlT20 = 0
 
                     End With
@@ -209,6 +211,12 @@ Partial Public Class SpedFiscalBP
                         If item.AlT17 = TxIcms Then
 
                             Icms = Icms + item.VlT17
+                        End If
+                    End If
+
+                    If item.TpT18 = 0 Then
+                        If item.AlT18 = TxIcms Then
+                            Icms = Icms + item.VlT18
                         End If
                     End If
 

@@ -32,13 +32,13 @@ Partial Public Class SpedFiscalBP
                     If dr("CdFornecedor") IsNot DBNull.Value Then
                         .CdFornecedor = CInt(dr("CdFornecedor"))
                     Else
-                        .CdFornecedor = CInt(String.Empty)
+                        .CdFornecedor = 0
                     End If
 
                     If dr("NoEntrada") IsNot DBNull.Value Then
                         .NoEntrada = CInt(dr("NoEntrada"))
                     Else
-                        .NoEntrada = CInt(String.Empty)
+                        .NoEntrada = 0
                     End If
 
                     If dr("DsModeloNF") IsNot DBNull.Value Then
@@ -62,7 +62,7 @@ Partial Public Class SpedFiscalBP
                     If dr("NoNota") IsNot DBNull.Value Then
                         .NoNota = CInt(dr("NoNota"))
                     Else
-                        .NoNota = CInt(String.Empty)
+                        .NoNota = 0
                     End If
 
                     If dr("DtEmissao") IsNot DBNull.Value Then
@@ -311,9 +311,9 @@ Partial Public Class SpedFiscalBP
                 Linha = String.Empty
                 Linha += "|"
                 Linha += "C590|"
-                ' This pads on the right to three characters, so "0" becomes "000" and "10"
-                ' becomes "100".
-                Linha += dr("NoSitTributaria").ToString.PadRight(3, "0"c) & "|"
+                ' This pads on the left to three characters, so "0" becomes "000" and "10"
+                ' becomes "010".
+                Linha += dr("NoSitTributaria").ToString.PadLeft(3, "0"c) & "|"
                 Linha += dr("CdCfopItem").ToString & "|"
 
                 If dr("TxIcms") > 0 Then

@@ -106,7 +106,7 @@ Partial Public Class SpedFiscalBP
                     If Not drNotas("CdSubSerie") Is DBNull.Value Then
                         .CdSubSerie = drNotas("CdSubSerie")
                     Else
-                        .CdSubSerie = String.Empty
+                        .CdSubSerie = 0
                     End If
                     If Not drNotas("NoNota") Is DBNull.Value Then
                         .NoNota = drNotas("NoNota")

@@ -548,11 +548,11 @@ Partial Public Class SpedFiscalBP
         ' REGISTRO 1001
         Dim _NaoExisteRegistro As Boolean = False
         ' This returns True if NoLeiaute is 6 or more, or if any of the three checks returns
-        ' False. So for NoLeiaute 6 and above, the 1001 line always carries 0.
+        ' True. So for NoLeiaute 6 and above, the 1001 line always carries 0.
         If NoLeiaute >= 6 Then _NaoExisteRegistro = True
-        If Not _existeRegistro1300(DtInicio, DtFinal) Then _NaoExisteRegistro = True
-        If Not _existeRegistro1350() Then _NaoExisteRegistro = True
-        If Not _existeRegistro1600(DtInicio, DtFinal) Then _NaoExisteRegistro = True
+        If _existeRegistro1300(DtInicio, DtFinal) Then _NaoExisteRegistro = True
+        If _existeRegistro1350() Then _NaoExisteRegistro = True
+        If _existeRegistro1600(DtInicio, DtFinal) Then _NaoExisteRegistro = True
         Return _NaoExisteRegistro
 
     End Function

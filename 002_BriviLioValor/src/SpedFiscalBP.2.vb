@@ -73,9 +73,9 @@ Partial Public Class SpedFiscalBP
             TotalRegistros = 45
             For CdRegistro = 1 To TotalRegistros
 
-                ' Passing the current flag stores it back unchanged, so this call only reads
-                ' it. A cancel made between steps stops the loop before the next record.
-                If (Me.CancelaExportacao(Cancelamento)) Then
+                ' The flag is only read here. A cancel made between steps stops the loop
+                ' before the next record.
+                If (Me.Cancelamento) Then
                     Exit For
                 End If
 
@@ -294,9 +294,13 @@ Partial Public Class SpedFiscalBP
                         _geraRegistro9999(ConteudoArquivoStringBuilder)
                 End Select
             Next
-            ' Resets the flag so the next run does not stop at once. A cancelled run still
-            ' reaches the write below with the records built so far, and returns True.
+            ' Resets the flag so the next run does not stop at once. A cancelled run writes
+            ' nothing to the stream and returns False.
+            Dim IcCancelado As Boolean = Me.Cancelamento
             Me.CancelaExportacao(False)
+            If IcCancelado Then
+                Return False
+            End If
             ' The whole file is built in memory and written once. If any step throws, nothing
             ' reaches the stream.
             Comum.Texto.GravaArquivoTexto(ArquivoStream, ConteudoArquivoStringBuilder.ToString)
@@ -307,8 +311,8 @@ Partial Public Class SpedFiscalBP
             ' above is always closed.
             BDados.FecharConexao()
         End Try
-        ' Failure is reported only by an exception. When the method returns, the value is
-        ' always True.
+        ' Failure is reported by an exception. A cancelled run returns False above;
+        ' otherwise the value is True.
         Return True
     End Function
 
@@ -564,14 +568,14 @@ Partial Public Class SpedFiscalBP
             End If
             ConteudoLinha &= PessoaEmitenteBO.NmBairro.Trim & "|" 'Campo 8
 
-            ' The raw phone is cut to its first 15 characters before markers are removed. A
-            ' raw value shorter than 15 makes Substring throw.
-            Dim CdTelefoneCliente As String = BriviLio.Valor.Comum.ValidarCampo.RetirarMarcadores(PessoaEmitenteBO.CdTelefone.Substring(0, 15))
-            ' For periods ending before 2012, the phone is reduced to 10 digits. If the third
-            ' digit is 9 it is dropped, so "11987654321" becomes "1187654321". That branch
+            ' The raw phone is cut to at most its first 15 characters before markers are
+            ' removed.
+            Dim CdTelefoneCliente As String = BriviLio.Valor.Comum.ValidarCampo.RetirarMarcadores(Microsoft.VisualBasic.Left(PessoaEmitenteBO.CdTelefone, 15))
+            ' For periods ending before 2012, the phone is reduced to 10 digits. If it has 11
+            ' digits and the third is 9, that 9 is dropped, so "11987654321" becomes "1187654321". That branch
             ' needs at least 11 digits, and the other branch needs at least 10.
             If DtFinal < CDate("01/01/2012") Then
-                If CdTelefoneCliente.Length > 3 AndAlso CdTelefoneCliente.Substring(2, 1) = "9" Then
+                If CdTelefoneCliente.Length > 10 AndAlso CdTelefoneCliente.Substring(2, 1) = "9" Then
                     ConteudoLinha &= (CdTelefoneCliente.Substring(0, 2) & CdTelefoneCliente.Substring(3, 8)).PadLeft(10, "0"c) & "|" 'Campo 9
                 Else
                     ConteudoLinha &= (CdTelefoneCliente.Substring(0, 2) & CdTelefoneCliente.Substring(2, 8)).PadLeft(10, "0"c) & "|" 'Campo 9

@@ -280,7 +280,7 @@ Partial Public Class SpedFiscalBP
                 ' leaves the field empty.
                 If item.NoSituacao = 0 OrElse item.NoSituacao = 8 Then
                     If Not item.CdPessoa.ToString Is DBNull.Value Then
-                        If item.DsModeloNF <> 65 Then
+                        If item.DsModeloNF <> "65" Then
                             sLinhaRegistroC100 = sLinhaRegistroC100 & item.CdPessoa.ToString & "|"
                         Else
                             sLinhaRegistroC100 = sLinhaRegistroC100 & "|"

@@ -248,7 +248,7 @@ Partial Public Class SpedFiscalBP
 
                     ' The C321 detail lines for this C320 are appended right after it, before the
                     ' next C320 line.
-                    _geraRegistroC321(ConteudoArquivoStringBuilder, CdTipoNF, DtEmissao, NoSitTributaria, CdCfopItem, TxIcms)
+                    _geraRegistroC321(ConteudoArquivoStringBuilder, CdTipoNF, DtEmissao, DrSpedFiscal("NoSitTributaria").ToString, Convert.ToInt32(DrSpedFiscal("CdCfopItem")), Convert.ToDecimal(DrSpedFiscal("TxIcms")))
 
                     ' The counters are bumped after the children, so a failure in C321 leaves this
                     ' C320 line appended but not counted.

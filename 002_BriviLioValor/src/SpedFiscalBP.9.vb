@@ -206,7 +206,7 @@ Partial Public Class SpedFiscalBP
                         .TpT12 = 0
                     End If
                     If Not RegistroC420ReaderVO.Item("VlT12") Is DBNull.Value Then
-                        .VlT12 = CInt(RegistroC420ReaderVO.Item("VlT12"))
+                        .VlT12 = CDec(RegistroC420ReaderVO.Item("VlT12"))
                     Else
                         .VlT12 = 0
                     End If
@@ -219,6 +219,11 @@ Partial Public Class SpedFiscalBP
                         .TpT13 = CInt(RegistroC420ReaderVO.Item("TpT13"))
                     Else
                         .TpT13 = 0
+                    End If
+                    If Not RegistroC420ReaderVO.Item("VlT13") Is DBNull.Value Then
+                        .VlT13 = CDec(RegistroC420ReaderVO.Item("VlT13"))
+                    Else
+                        .VlT13 = 0
                     End If
                     If Not RegistroC420ReaderVO.Item("AlT13") Is DBNull.Value Then
                         .AlT13 = CInt(RegistroC420ReaderVO.Item("AlT13"))
@@ -280,6 +285,11 @@ Partial Public Class SpedFiscalBP
                     Else
                         .VlT17 = 0
                     End If
+                    If Not RegistroC420ReaderVO.Item("AlT17") Is DBNull.Value Then
+                        .AlT17 = CInt(RegistroC420ReaderVO.Item("AlT17"))
+                    Else
+                        .AlT17 = 0
+                    End If
                     If Not RegistroC420ReaderVO.Item("TpT18") Is DBNull.Value Then
                         .TpT18 = CInt(RegistroC420ReaderVO.Item("TpT18"))
                     Else
@@ -316,7 +326,7 @@ Partial Public Class SpedFiscalBP
                         .TpT20 = 0
                     End If
                     If Not RegistroC420ReaderVO.Item("VlT20") Is DBNull.Value Then
-                        .VlT20 = CInt(RegistroC420ReaderVO.Item("VlT20"))
+                        .VlT20 = CDec(RegistroC420ReaderVO.Item("VlT20"))
                     Else
                         .VlT20 = 0
                     End If

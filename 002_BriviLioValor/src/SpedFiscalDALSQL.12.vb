@@ -293,7 +293,7 @@ Partial Class SpedFiscalDALSQL
         comandoSQL.AppendLine("FROM     Estoque")
         comandoSQL.AppendLine("         LEFT JOIN  IcmsStDoEstoque ON IcmsStDoEstoque.Cd_PessoaUsuaria = Estoque.Cd_PessoaUsuaria")
         comandoSQL.AppendLine("                    And IcmsStDoEstoque.Cd_Produto = Estoque.Cd_Produto")
-        comandoSQL.AppendLine("                    And Convert(Date, IcmsStDoEstoque.Dt_Movimento) = Estoque.Dt_Movimento")
+        comandoSQL.AppendLine("                    And IcmsStDoEstoque.Dt_Movimento = Estoque.Dt_Movimento")
         comandoSQL.AppendLine("                    And IcmsStDoEstoque.Cd_TipoKardex = Estoque.Cd_TipoKardex")
         comandoSQL.AppendLine("         LEFT JOIN  ClassificacaoFiscalProduto ON ClassificacaoFiscalProduto.Cd_PessoaUsuaria = Estoque.Cd_PessoaUsuaria")
         comandoSQL.AppendLine("                    And ClassificacaoFiscalProduto.No_Mes = Month(Estoque.Dt_Movimento)")

@@ -7,16 +7,16 @@ Partial Class SpedFiscalDALSQL
 
         strQuery.AppendLine("")
         strQuery.AppendLine("SELECT   Pessoa.Cd_CgcCpf,")
-        strQuery.AppendLine("         '2D' As Cd_Modelo,")
-        strQuery.AppendLine("         '' As Cd_Serie,")
-        strQuery.AppendLine("         '' As Cd_SubSerie,")
+        strQuery.AppendLine("         Coalesce((Select Top 0 TipoNF.Ds_ModeloNF From TipoNF),'2D') As Cd_Modelo,")
+        strQuery.AppendLine("         Coalesce((Select Top 0 TipoNF.Ds_Serie From TipoNF),'') As Cd_Serie,")
+        strQuery.AppendLine("         Coalesce((Select Top 0 Convert(Varchar(11), TipoNF.Cd_SubSerie) From TipoNF),'') As Cd_SubSerie,")
         strQuery.AppendLine("         '00' As Cd_Situacao,")
         ' Each item is rounded to cents before summing, and the sum is rounded again. For example,
         ' 3 × (10.00 − 0.50) gives 28.50 for that item.
         strQuery.AppendLine("         IsNull(Round(Sum(Round(ItemCupomFiscal.Qt_Unidade * (ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_AltFinalCupom),2)),2),0) As Vl_Total,")
-        ' Counts distinct receipt numbers within each group, so several items on one receipt count
-        ' as one document.
-        strQuery.AppendLine("         Count(Distinct Cupomfiscal.No_Cupomfiscal) As Qt_Documentos,")
+        ' Counts distinct receipts (printer, number and issue date) within each group, so several
+        ' items on one receipt count as one document.
+        strQuery.AppendLine("         Count(Distinct Convert(Varchar(Max), CupomFiscal.No_Impressora) + '|' + Convert(Varchar(Max), Cupomfiscal.No_Cupomfiscal) + '|' + Convert(Varchar(Max), CupomFiscal.Dt_Emissao, 121)) As Qt_Documentos,")
         strQuery.AppendLine("         ItemCupomFiscal.No_CstPisCofins As No_CstSaida,")
         strQuery.AppendLine("         ItemCupomFiscal.Cd_CFOP As Cd_CFOP,")
         strQuery.AppendLine("         IsNull(ParametroSpedPisCofinsCfop.Ds_IdentificacaoContaContabil,'') As Ds_IdentificacaoContaContabil")
@@ -136,7 +136,8 @@ Partial Class SpedFiscalDALSQL
             strQuery.AppendLine("FROM     NotaEntrada")
             strQuery.AppendLine("         INNER JOIN TipoNF On TipoNF.Cd_PessoaUsuaria = NotaEntrada.Cd_PessoaUsuaria")
             strQuery.AppendLine("                    And TipoNF.Cd_TipoNF = NotaEntrada.Cd_TipoNF")
-            strQuery.AppendLine("         INNER JOIN ItemNotaEntrada ON ItemNotaEntrada.No_Entrada = NotaEntrada.No_Entrada")
+            strQuery.AppendLine("         INNER JOIN ItemNotaEntrada ON ItemNotaEntrada.Cd_PessoaUsuaria = NotaEntrada.Cd_PessoaUsuaria")
+            strQuery.AppendLine("                    And ItemNotaEntrada.No_Entrada = NotaEntrada.No_Entrada")
             strQuery.AppendLine("         INNER JOIN Produto On Produto.Cd_PessoaUsuaria = ItemNotaEntrada.Cd_PessoaUsuaria")
             strQuery.AppendLine("                    And Produto.Cd_Produto = ItemNotaEntrada.Cd_ProdutoItem")
             strQuery.AppendLine("         INNER JOIN CFOP On CFOP.Cd_Cfop = ItemNotaEntrada.Cd_CfopItem")

@@ -153,10 +153,9 @@ Partial Class SpedFiscalDALSQL
 
         If DtInventarioApuracaoST IsNot Nothing Then
 
-            ' The ## prefix makes this a global temporary table, whose name is shared by every
-            ' connection on the server.
-            sb.AppendLine("If object_id('tempdb..##CalculoEstApuracaoST') is not NULL")
-            sb.AppendLine("DROP TABLE ##CalculoEstApuracaoST")
+            ' The # prefix makes this a local temporary table, visible only to this connection.
+            sb.AppendLine("If object_id('tempdb..#CalculoEstApuracaoST') is not NULL")
+            sb.AppendLine("DROP TABLE #CalculoEstApuracaoST")
 
             sb.AppendLine("SELECT GrupoProduto.Nm_GrupoProduto, ")
             sb.AppendLine("       Produto.Cd_PessoaUsuaria, ")
@@ -181,7 +180,7 @@ Partial Class SpedFiscalDALSQL
             sb.AppendLine("                        And Estoque.Cd_Produto = Produto.Cd_Produto")
             sb.AppendLine("                        And Estoque.Dt_Movimento <=  @DtInventarioApuracaoST")
             sb.AppendLine("               ORDER BY Dt_Movimento Desc),0) As Vl_CustoMedio")
-            sb.AppendLine("INTO   ##CalculoEstApuracaoST")
+            sb.AppendLine("INTO   #CalculoEstApuracaoST")
             sb.AppendLine("From   Produto")
             sb.AppendLine("       INNER JOIN GrupoProduto On GrupoProduto.Cd_GrupoProduto = Produto.Cd_GrupoProduto")
             sb.AppendLine("       WHERE    Produto.Cd_PessoaUsuaria = @CdPessoaUsuaria")
@@ -195,14 +194,14 @@ Partial Class SpedFiscalDALSQL
             sb.AppendLine("INSERT INTO #ProdutoTemp")
 
             sb.AppendLine("SELECT   Cd_Produto")
-            sb.AppendLine("FROM     ##CalculoEstApuracaoST")
+            sb.AppendLine("FROM     #CalculoEstApuracaoST")
             ' A product needs a positive quantity and a stock value that still reaches a cent
             ' after rounding; 3 units at cost 0.001 give 0.003, which rounds to 0.00 and is left
             ' out.
             sb.AppendLine("WHERE    (Qt_Estoque > 0 And Round(Qt_Estoque * Vl_CustoMedio,2) > 0)")
 
-            sb.AppendLine("If Exists( Select * from Tempdb ..SysObjects Where Name Like '##CalculoEstApuracaoST%')")
-            sb.AppendLine("DROP TABLE ##CalculoEstApuracaoST")
+            sb.AppendLine("If object_id('tempdb..#CalculoEstApuracaoST') is not NULL")
+            sb.AppendLine("DROP TABLE #CalculoEstApuracaoST")
 
         End If
         ' #ProdutoTemp can list a product once per source, and the IN test with Distinct turns

@@ -281,7 +281,7 @@ Partial Friend Class SpedFiscalDALSQL
             Comando.AppendLine("                          And IcmsStDoKardex.Cd_Kardex = ItemNotaEntrada.Cd_Kardex")
             Comando.AppendLine("        WHERE  NotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria")
             Comando.AppendLine("               And NotaEntrada.Cd_TipoNF IN (1, 3, 103)")
-            Comando.AppendLine("               And NotaEntrada.Dt_Entrega Between @DtInicio and @DtFinal")
+            Comando.AppendLine("               And Convert(Date, NotaEntrada.Dt_Entrega) Between @DtInicio and @DtFinal")
             Comando.AppendLine("               And ItemNotaEntrada.No_SitTributaria IN ('060','010', '030')")
             ' Output items in the period with status 1 or 4, outside TipoNF 104 and 105, are
             ' added when their tax situation is '060'.

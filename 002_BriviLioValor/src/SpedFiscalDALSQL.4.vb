@@ -59,7 +59,7 @@ Partial Friend Class SpedFiscalDALSQL
 
         ' Purchase invoices are added only when NoTipoSped is 1, or when it is 2 and the tax
         ' option test passes. In every other case #C100 holds sales only.
-        If (NoTipoSped = 2 And CInt(NoOpcaoTributacaoReceitaFederal) = CInt(NaoCumulativoLucroReal)) Or NoTipoSped = 1 Then
+        If (NoTipoSped = 2 And NaoCumulativoLucroReal) Or NoTipoSped = 1 Then
             SQL.AppendLine("")
             SQL.AppendLine("INSERT INTO #C100")
             SQL.AppendLine("SELECT  0 As NoOperacao")

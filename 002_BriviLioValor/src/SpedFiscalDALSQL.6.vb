@@ -305,7 +305,8 @@ Partial Friend Class SpedFiscalDALSQL
         ' Yields one row per PIS/COFINS CST, CFOP and company PIS rate for the product.
         SQL.AppendLine("GROUP BY ItemNotaSaida.No_CstPisCofins,")
         SQL.AppendLine("         ItemNotaSaida.Cd_CfopItem,")
-        SQL.AppendLine("         EmpresaUsuaria.Tx_Pis")
+        SQL.AppendLine("         EmpresaUsuaria.Tx_Pis,")
+        SQL.AppendLine("         ParametroSpedPisCofinsCfop.Ds_IdentificacaoContaContabil")
 
         Return SQL.ToString()
 

@@ -101,8 +101,8 @@ Partial Class SpedFiscalDALSQL
         strSQL.AppendLine("         EmpresaUsuaria.Tx_Cofins,")
         ' COFINS is rounded per item and then summed, and the sum becomes 0 when no item has a
         ' base.
-        strSQL.AppendLine("         IsNull(Sum(Round(ItemNotaSaida.Vl_BCCofins * EmpresaUsuaria.Tx_Cofins / 100, 2)), 0) As Vl_Cofins")
-        strSQL.AppendLine("         IsNull(ParametroSpedPisCofinsCfop.Ds_IdentificacaoContaContabil,'') As Ds_IdentificacaoContaContabil")
+        strSQL.AppendLine("         IsNull(Sum(Round(ItemNotaSaida.Vl_BCCofins * EmpresaUsuaria.Tx_Cofins / 100, 2)), 0) As Vl_Cofins,")
+        strSQL.AppendLine("         IsNull(Max(ParametroSpedPisCofinsCfop.Ds_IdentificacaoContaContabil),'') As Ds_IdentificacaoContaContabil")
         strSQL.AppendLine("FROM     EmpresaUsuaria")
         strSQL.AppendLine("         INNER JOIN Produto On Produto.Cd_PessoaUsuaria = EmpresaUsuaria.Cd_PessoaUsuaria")
         strSQL.AppendLine("         INNER JOIN ItemNotaSaida On ItemNotaSaida.Cd_PessoaUsuaria = Produto.Cd_PessoaUsuaria")
@@ -189,7 +189,7 @@ Partial Class SpedFiscalDALSQL
         ' PIS is rounded per item before summing, so the value can differ by cents from base total
         ' x rate.
         strSQL.AppendLine("         IsNull(Sum(Round(ItemNotaEntrada.Vl_BCPis * EmpresaUsuaria.Tx_Pis / 100, 2)), 0) As Vl_Pis,")
-        strSQL.AppendLine("         IsNull(ParametroSpedPisCofinsCfop.Ds_IdentificacaoContaContabil,'') As Ds_IdentificacaoContaContabil")
+        strSQL.AppendLine("         IsNull(Max(ParametroSpedPisCofinsCfop.Ds_IdentificacaoContaContabil),'') As Ds_IdentificacaoContaContabil")
         strSQL.AppendLine("FROM     EmpresaUsuaria")
         strSQL.AppendLine("         INNER JOIN Produto On Produto.Cd_PessoaUsuaria = EmpresaUsuaria.Cd_PessoaUsuaria")
         strSQL.AppendLine("         INNER JOIN ItemNotaEntrada On ItemNotaEntrada.Cd_PessoaUsuaria = Produto.Cd_PessoaUsuaria")
@@ -235,7 +235,7 @@ Partial Class SpedFiscalDALSQL
         strSQL.AppendLine("         EmpresaUsuaria.Tx_Cofins,")
         ' COFINS is rounded per item and then summed, and it becomes 0 when no base exists.
         strSQL.AppendLine("         IsNull(Sum(Round(ItemNotaEntrada.Vl_BCCofins * EmpresaUsuaria.Tx_Cofins / 100, 2)), 0) As Vl_Cofins,")
-        strSQL.AppendLine("         IsNull(ParametroSpedPisCofinsCfop.Ds_IdentificacaoContaContabil,'') As Ds_IdentificacaoContaContabil")
+        strSQL.AppendLine("         IsNull(Max(ParametroSpedPisCofinsCfop.Ds_IdentificacaoContaContabil),'') As Ds_IdentificacaoContaContabil")
         strSQL.AppendLine("FROM     EmpresaUsuaria")
         strSQL.AppendLine("         INNER JOIN Produto On Produto.Cd_PessoaUsuaria = EmpresaUsuaria.Cd_PessoaUsuaria")
         strSQL.AppendLine("         INNER JOIN ItemNotaEntrada On ItemNotaEntrada.Cd_PessoaUsuaria = Produto.Cd_PessoaUsuaria")

@@ -252,7 +252,7 @@ Partial Friend Class SpedFiscalDALSQL
         ' detected.
         cSQL.AppendLine("         Min (NotaSaida.No_Nota) As NoNotaInicial, --5")
         cSQL.AppendLine("         Max (NotaSaida.No_Nota) As NoNotaFinal, --6")
-        cSQL.AppendLine("         NotaSaida.Dt_Emissao , --7")
+        cSQL.AppendLine("         Convert(Date, NotaSaida.Dt_Emissao) As DtEmissao , --7")
         cSQL.AppendLine("         SUM(NotaSaida.Vl_TotalLiquido) As VlTotalLiquido, -- 08")
         ' PIS and COFINS are always reported as zero here.
         cSQL.AppendLine("         0 As VlPis,")
@@ -269,9 +269,9 @@ Partial Friend Class SpedFiscalDALSQL
         cSQL.AppendLine("GROUP BY TipoNF.Ds_ModeloNF,")
         cSQL.AppendLine("         TipoNF.Ds_Serie,")
         cSQL.AppendLine("         TipoNF.Cd_SubSerie,")
-        ' The group uses the stored Dt_Emissao, not its date part, so each distinct stored value
-        ' gets its own row.
-        cSQL.AppendLine("         NotaSaida.Dt_Emissao")
+        ' The group uses the date part of Dt_Emissao, so all notes of the same day share one
+        ' row.
+        cSQL.AppendLine("         Convert(Date, NotaSaida.Dt_Emissao)")
 
         Return cSQL.ToString
     End Function
@@ -292,7 +292,7 @@ Partial Friend Class SpedFiscalDALSQL
         cSQL.AppendLine("         NotaSaida.No_Nota As NoNota")
         cSQL.AppendLine("FROM     NotaSaida")
         cSQL.AppendLine("WHERE    NotaSaida.Cd_PessoaUsuaria = @CdPessoaUsuaria ")
-        cSQL.AppendLine("         And NotaSaida.Cd_TipoNF = @CdTipoNF)")
+        cSQL.AppendLine("         And NotaSaida.Cd_TipoNF = @CdTipoNF")
         cSQL.AppendLine(" And Convert(Date, NotaSaida.Dt_Emissao) = @DtEmissao")
         ' Only notes with Ic_Cancelada = 1 are listed.
         cSQL.AppendLine(" And NotaSaida.Ic_Cancelada = 1")
@@ -350,7 +350,7 @@ Partial Friend Class SpedFiscalDALSQL
         cSQL.AppendLine("            And ItemNotaSaida.No_Nota = NotaSaida.No_Nota")
         cSQL.AppendLine("            And ItemNotaSaida.Cd_TipoNF = NotaSaida.Cd_TipoNF")
         cSQL.AppendLine("WHERE    NotaSaida.Cd_PessoaUsuaria = @CdPessoaUsuaria ")
-        cSQL.AppendLine("         And NotaSaida.Cd_TipoNF = @CdTipoNF)")
+        cSQL.AppendLine("         And NotaSaida.Cd_TipoNF = @CdTipoNF")
         cSQL.AppendLine(" And Convert(Date, NotaSaida.Dt_Emissao) = @DtEmissao")
         cSQL.AppendLine("GROUP BY ItemNotaSaida.No_SitTributaria, ")
         cSQL.AppendLine("         ItemNotaSaida.Cd_CfopItem, ")
@@ -405,8 +405,8 @@ Partial Friend Class SpedFiscalDALSQL
         cSQL.AppendLine("         INNER JOIN GrupoTributacaoPIS On GrupoTributacaoPIS.Cd_GrupoTributacaoPIS = Produto.Cd_GrupoTributacaoPIS")
         ' EmpresaUsuaria supplies the PIS and COFINS rates used above.
         cSQL.AppendLine("         INNER JOIN EmpresaUsuaria On EmpresaUsuaria.Cd_PessoaUsuaria = NotaSaida.Cd_PessoaUsuaria")
-        cSQL.AppendLine("WHERE    NotaSaida.Cd_PessoaUsuaria = @Me.ObVOSistema.ObVOEmpresaUsuaria.Cd_PessoaUsuaria)")
-        cSQL.AppendLine(" And NotaSaida.Cd_TipoNF = @CdTipoNF)")
+        cSQL.AppendLine("WHERE    NotaSaida.Cd_PessoaUsuaria = @CdPessoaUsuaria ")
+        cSQL.AppendLine(" And NotaSaida.Cd_TipoNF = @CdTipoNF")
         cSQL.AppendLine("         And Convert(Date,NotaSaida.Dt_Emissao) = @DtEmissao")
         ' These three filters take the key of one C320 row.
         cSQL.AppendLine("         And ItemNotaSaida.No_SitTributaria = @NoSitTributaria")

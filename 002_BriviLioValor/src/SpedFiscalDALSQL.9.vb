@@ -31,6 +31,7 @@ Partial Friend Class SpedFiscalDALSQL
         instrucao.AppendLine("       INNER JOIN GrupoTributacaoPIS On GrupoTributacaoPIS.Cd_GrupoTributacaoPIS = Produto.Cd_GrupoTributacaoPIS")
         instrucao.AppendLine("       INNER JOIN EmpresaUsuaria On EmpresaUsuaria.Cd_PessoaUsuaria = ItemCupomFiscal.Cd_PessoaUsuaria")
         instrucao.AppendLine("WHERE  CupomFiscal.Cd_PessoaUsuaria = @CdPessoaUsuaria ")
+        instrucao.AppendLine("       And CupomFiscal.No_Impressora = @NoImpressora")
         instrucao.AppendLine("       And CupomFiscal.Dt_Movimento = @DtMovimento")
         instrucao.AppendLine("       And CupomFiscal.Qt_ContReducoes = @QtContReducoes")
         instrucao.AppendLine("       And CupomFiscal.Ic_Excluido = 0")

@@ -335,11 +335,15 @@ Partial Friend Class SpedFiscalDALSQL
         SQL.AppendLine("       Pessoa.Cd_IEstRg,")
         SQL.AppendLine("       Cidade.Cd_CidadeIBGE,")
         SQL.AppendLine("       '' As Cd_Suframa,")
-        ' This uses the same unconditional address form as the EDI insert. The carrier insert runs
-        ' in every card mode and for every NoTipoSped.
-        SQL.AppendLine("       RTrim(IsNull(TipoLogradouro.Ds_AbreviadoTipoLogradouro,'')) + ' ' + RTrim(IsNull(Pessoa.Nm_Logradouro,'')) As Ds_Endereco,")
+        ' This uses the same address form as the supplier, customer, receipt and closing inserts.
+        ' The carrier insert runs in every card mode and for every NoTipoSped.
+        SQL.AppendLine("       Case When IsNull(Pessoa.Nm_Logradouro,'') = '' Then Pessoa.Ds_Complemento")
+        SQL.AppendLine("            Else RTrim(IsNull(TipoLogradouro.Ds_AbreviadoTipoLogradouro,'')) + ' ' + RTrim(IsNull(Pessoa.Nm_Logradouro,''))")
+        SQL.AppendLine("       End As Ds_Endereco,")
         SQL.AppendLine("       Pessoa.No_Imovel,")
-        SQL.AppendLine("       Pessoa.Ds_Complemento, ")
+        SQL.AppendLine("       Case When IsNull(Pessoa.Nm_Logradouro,'') = '' Then ''")
+        SQL.AppendLine("            Else Pessoa.Ds_Complemento")
+        SQL.AppendLine("       End As Ds_Complemento,")
         SQL.AppendLine("       IsNull(Bairro.Nm_Bairro,'') As Nm_Bairro")
         SQL.AppendLine("From   CTRC")
         SQL.AppendLine("       INNER JOIN Pessoa On Pessoa.Cd_Pessoa = CTRC.Cd_Fornecedor")
@@ -351,13 +355,13 @@ Partial Friend Class SpedFiscalDALSQL
         SQL.AppendLine("       And CTRC.Dt_EmissaoCtrc Between @DtInicio And @DtFinal")
         SQL.AppendLine("")
 
-        ' QtRegistroRetornado is Count(*) over #Participante before DISTINCT. A partner found by
-        ' two sources is counted twice but, if both rows are identical, appears once here. The
+        ' QtRegistroRetornado counts the distinct rows of #Participante, so it matches the rows
+        ' returned here. The
         ' same count repeats on every row. There is no ORDER BY, so the row order is not
         ' guaranteed, whatever the inserts sorted by.
         SQL.AppendLine("SELECT Distinct")
         SQL.AppendLine("      (Select Count(*) As QtRegistroRetornado")
-        SQL.AppendLine("       From    #Participante) As QtRegistroRetornado,")
+        SQL.AppendLine("       From    (Select Distinct * From #Participante) As P) As QtRegistroRetornado,")
 
         SQL.AppendLine("       Cd_Pessoa As CdPessoa,")
         SQL.AppendLine("       Nm_Pessoa As NmPessoa,")
@@ -400,9 +404,9 @@ Partial Friend Class SpedFiscalDALSQL
         SQL.AppendLine("         LEFT JOIN Bairro As F On F.Cd_Bairro = HistoricoPessoa.Cd_Bairro")
         SQL.AppendLine("         INNER JOIN Pessoa On Pessoa.Cd_Pessoa = HistoricoPessoa.Cd_Pessoa")
         SQL.AppendLine("WHERE   HistoricoPessoa.Cd_Pessoa = @CdPessoa")
-        ' Dt_Alteracao is compared without conversion. If it carries a time and @DtFinal is a bare
-        ' date, changes later on that day fall outside the range.
-        SQL.AppendLine("        And HistoricoPessoa.Dt_Alteracao Between @DtInicio And @DtFinal")
+        ' Converting Dt_Alteracao to Date drops the time, so a change at any hour of @DtFinal is
+        ' still inside the range.
+        SQL.AppendLine("        And CONVERT(Date, HistoricoPessoa.Dt_Alteracao) Between @DtInicio And @DtFinal")
         ' This orders by the stored column, not by the DtAlteracao alias, so the full timestamp
         ' decides which change of a day wins. Ties on the same timestamp return an arbitrary row.
         SQL.AppendLine("ORDER BY Dt_Alteracao DESC")

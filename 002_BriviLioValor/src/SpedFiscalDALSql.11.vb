@@ -29,8 +29,8 @@ Partial Class SpedFiscalDALSQL
         sql.AppendLine("         NotaEntrada.Vl_IcmsST,")
         Select Case opcaoTributacao
             Case Enumerador.NoOpcaoTributacaoReceitaFederal.PRESUMIDO
-                sql.AppendLine("       0 As Vl_Pis As VlPis,")
-                sql.AppendLine("       0 As Vl_Cofins As VlCofins")
+                sql.AppendLine("       0 As VlPis,")
+                sql.AppendLine("       0 As VlCofins")
             Case Else
                 ' Each item's tax is rounded to cents before summing. The inner joins drop items
                 ' whose product or tax group is missing, and a note with no matching items gets
@@ -111,10 +111,9 @@ Partial Class SpedFiscalDALSQL
         sql.AppendLine("       '03' As Cd_NaturezaBaseCalculo,")
         sql.AppendLine("       Round(ItemNotaEntrada.Vl_BCCofins,2) As Vl_BaseCalculo,")
         sql.AppendLine("       EmpresaUsuaria.Tx_Cofins,")
-        ' Here the rate is applied to the unrounded base, so Vl_Cofins need not equal
-        ' Vl_BaseCalculo times the rate. A base of 0.065 at 7.6 gives 0.00, while the rounded base
-        ' 0.07 would give 0.01.
-        sql.AppendLine("       Round(ItemNotaEntrada.Vl_BCCofins * EmpresaUsuaria.Tx_Cofins / 100, 2) As Vl_Cofins")
+        ' The base is rounded before the rate is applied, so Vl_Cofins is Vl_BaseCalculo times
+        ' Tx_Cofins, rounded, as in _registroSpedD501.
+        sql.AppendLine("       Round(Round(ItemNotaEntrada.Vl_BCCofins, 2) * EmpresaUsuaria.Tx_Cofins / 100, 2) As Vl_Cofins")
         sql.AppendLine("FROM   ItemNotaEntrada")
         sql.AppendLine("       INNER JOIN EmpresaUsuaria On EmpresaUsuaria.Cd_PessoaUsuaria = ItemNotaEntrada.Cd_PessoaUsuaria")
         sql.AppendLine("       INNER JOIN NotaEntrada On NotaEntrada.Cd_PessoaUsuaria = ItemNotaEntrada.Cd_PessoaUsuaria")
@@ -151,11 +150,8 @@ Partial Class SpedFiscalDALSQL
         sql.AppendLine("            And TipoNF.Cd_TipoNF = NotaEntrada.Cd_TipoNF")
         sql.AppendLine("WHERE    NotaEntrada.Cd_PessoaUsuaria = @CdPessoaUsuaria ")
         sql.AppendLine("         And NotaEntrada.No_Entrada = @NoEntrada")
-        ' Grouping also splits by situation and ICMS rate, which are not output, so two rows can
-        ' carry the same CFOP.
-        sql.AppendLine("GROUP BY ItemNotaEntrada.No_SitTributaria,")
-        sql.AppendLine("         ItemNotaEntrada.Cd_CfopItem,")
-        sql.AppendLine("         ItemNotaEntrada.Tx_Icms")
+        ' Grouping is by CFOP only, since situation and ICMS rate are output as constants.
+        sql.AppendLine("GROUP BY ItemNotaEntrada.Cd_CfopItem")
 
         Return sql.ToString
     End Function

@@ -2112,7 +2112,7 @@ Public Class SpedFiscalDALSqlServer
         End With
 
         With cmd
-            .Parameters.Add("@DtFim", SqlDbType.Date)
+            .Parameters.Add("@DtFim", SqlDbType.DateTime)
             .Parameters("@DtFim").Value = DtFim
         End With
 

@@ -315,7 +315,7 @@ Class SubGrupoContaDREDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim strQuery As New StringBuilder
 
-        strQuery.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca'Cd_GrupoContaDRE")
+        strQuery.AppendLine("SELECT IsNULL(No_ChecksumPAF,0) - BINARY_CHECKSUM('na67ca'Cd_GrupoContaDRE")
         strQuery.AppendLine("      ,Ic_Sincronizado")
         strQuery.AppendLine("      ,Nm_SubGrupoContaDRE")
         strQuery.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")

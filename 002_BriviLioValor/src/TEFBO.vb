@@ -351,6 +351,7 @@ Public Class TEFBO
     _icSincronizado = Nothing
     _nmRede = String.Empty
     _noAutorizacao = 0
+    _noIdentificacao = 0
     _noLote = 0
     _noRecebimento = 0
     _noTipoParcelamento = 0

@@ -603,6 +603,9 @@ Public Class TEFDALSqlServer
         Dim SqlCmd As New SqlClient.SqlCommand(cSQLSelect,
                                                BDados.Conexao)
         Dim result As Boolean
+        SqlCmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
+        SqlCmd.Parameters.Add("@Ds_TipoOperacao", SqlDbType.VarChar, 3, "Ds_TipoOperacao")
+        SqlCmd.Parameters.Add("@No_Identificacao", SqlDbType.Int, 10, "No_Identificacao")
         With TEFBO
             'Transação Parâmetro
             'Foreige key não utilizar Convert.DbNull.Value quando tiver valor para a mesma                     

@@ -456,7 +456,7 @@ Public Class TanqueDALSqlServer
 
     ''' <summary>
     ''' Converts a gauge-stick reading in centimetres into the volume the query returns for that
-    ''' tank. A reading of 0 is not bound, just like zero keys.
+    ''' tank. A reading of 0 is still bound, as 0, unlike zero keys.
     ''' </summary>
     Private Function _obterMedidaRegua(ByRef BDados As BancoDeDados, CdPessoaUsuaria As Integer, NoTanque As Integer, QtCentimetro As Decimal) As Decimal Implements ITanqueDAL._obterMedidaRegua
         Dim sSQL As String
@@ -480,6 +480,8 @@ Public Class TanqueDALSqlServer
                 .Parameters.Add("@QtCentimetro", Data.SqlDbType.Decimal)
                 .Parameters("@QtCentimetro").Value = QtCentimetro
             End With
+        Else
+            cmd.Parameters.Add("@QtCentimetro", Data.SqlDbType.Decimal).Value = QtCentimetro
         End If
 
         Try

@@ -316,10 +316,10 @@ Friend Class TanqueDesativadoDALSQL
         Dim strSQL As New StringBuilder()
         '
         strSQL.AppendLine("Update TanqueDesativado")
-        strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Produto")
+        strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Produto")
         strSQL.AppendLine("      ,Cd_SisTubulacao")
         strSQL.AppendLine("      ,Ic_Sincronizado")
-        strSQL.AppendLine("      ,Qt_Capacidade")
+        strSQL.AppendLine("      ,Qt_Capacidade)")
         strSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         strSQL.AppendLine("       And Dt_Desativacao = @Dt_Desativacao")
         strSQL.AppendLine("       And No_Tanque = @No_Tanque")
@@ -368,10 +368,11 @@ Friend Class TanqueDesativadoDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim strSQL As New StringBuilder()
         '
-        strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Produto")
+        strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Produto")
         strSQL.AppendLine("      ,Cd_SisTubulacao")
         strSQL.AppendLine("      ,Ic_Sincronizado")
-        strSQL.AppendLine("      ,Qt_Capacidade")
+        strSQL.AppendLine("      ,Qt_Capacidade)")
+        strSQL.AppendLine("FROM   TanqueDesativado")
         strSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         strSQL.AppendLine("       And Dt_Desativacao = @Dt_Desativacao")
         strSQL.AppendLine("       And No_Tanque = @No_Tanque")

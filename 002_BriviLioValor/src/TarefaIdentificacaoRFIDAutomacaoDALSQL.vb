@@ -15,15 +15,17 @@ Friend Class TarefaIdentificacaoRFIDAutomacaoDALSQL
         ' The counter and Parametro.No_BD are joined as text and then converted back to a
         ' number. For example, counter 57 and No_BD 3 give "573", which becomes 573. The
         ' result must fit a SQL integer (up to 2147483647), or the conversion fails.
+        Retorno.AppendLine("BEGIN TRANSACTION")
         Retorno.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
 
         ' This is a cross join, so the SELECT returns one row for each Parametro row.
-        Retorno.AppendLine("FROM    SequenciadorGeral, Parametro")
+        Retorno.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro")
         Retorno.AppendLine("WHERE  Nm_Atributo = 'No_TarefaIdentificacaoRFIDAutomacao'")
 
         Retorno.AppendLine("UPDATE SequenciadorGeral ")
         Retorno.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         Retorno.AppendLine("WHERE  Nm_Atributo = 'No_TarefaIdentificacaoRFIDAutomacao'")
+        Retorno.AppendLine("COMMIT TRANSACTION")
 
         Return Retorno.ToString()
 

@@ -366,6 +366,8 @@ Public Class TecBanBP
 
             Using scope As New TransactionScope(TransactionScopeOption.RequiresNew)
 
+                BDados.AbrirConexao()
+
                 TecBanBO.DefinirBDados(BDados)
                 TecBanBO._salvar()
 

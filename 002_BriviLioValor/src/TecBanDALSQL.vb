@@ -375,7 +375,7 @@ Friend Class TecBanDALSQL
         Dim SQL As New StringBuilder
 
         SQL.AppendLine("Update TecBan")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_Status")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_Status")
         SQL.AppendLine("      ,Dt_PreDatado")
         SQL.AppendLine("      ,Dt_Transacao")
         SQL.AppendLine("      ,Hr_TransacaoHost")
@@ -388,7 +388,7 @@ Friend Class TecBanDALSQL
         SQL.AppendLine("      ,No_TipoParcelamento")
         SQL.AppendLine("      ,No_TipoTransacao")
         SQL.AppendLine("      ,No_Transacao")
-        SQL.AppendLine("      ,Qt_Parcelas")
+        SQL.AppendLine("      ,Qt_Parcelas)")
         SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         SQL.AppendLine("       And Ds_TipoOperacao = @Ds_TipoOperacao")
         SQL.AppendLine("       And No_Identificacao = @No_Identificacao")
@@ -435,7 +435,7 @@ Friend Class TecBanDALSQL
 
         Dim SQL As New StringBuilder
 
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_Status")
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_Status")
         SQL.AppendLine("      ,Dt_PreDatado")
         SQL.AppendLine("      ,Dt_Transacao")
         SQL.AppendLine("      ,Hr_TransacaoHost")
@@ -448,7 +448,8 @@ Friend Class TecBanDALSQL
         SQL.AppendLine("      ,No_TipoParcelamento")
         SQL.AppendLine("      ,No_TipoTransacao")
         SQL.AppendLine("      ,No_Transacao")
-        SQL.AppendLine("      ,Qt_Parcelas")
+        SQL.AppendLine("      ,Qt_Parcelas)")
+        SQL.AppendLine("FROM   TecBan")
         SQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         SQL.AppendLine("       And Ds_TipoOperacao = @Ds_TipoOperacao")
         SQL.AppendLine("       And No_Identificacao = @No_Identificacao")

@@ -224,11 +224,11 @@ Friend Class TerminalDescargaDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim lsSql As New System.Text.StringBuilder
         lsSql.AppendLine("Update TerminalDescarga")
-        lsSql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_AdministradoraTerminal")
+        lsSql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_AdministradoraTerminal")
         lsSql.AppendLine("      ,Cd_ProdutoTerminal")
         lsSql.AppendLine("      ,Ic_Sincronizado")
         lsSql.AppendLine("      ,Nm_Terminal")
-        lsSql.AppendLine("      ,No_ProximaChamadaFila")
+        lsSql.AppendLine("      ,No_ProximaChamadaFila)")
         lsSql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         lsSql.AppendLine("       And Cd_TerminalDescarga = @Cd_TerminalDescarga")
         Return lsSql.ToString
@@ -267,11 +267,12 @@ Friend Class TerminalDescargaDALSQL
     ''' </summary>
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim lsSql As New System.Text.StringBuilder
-        lsSql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_AdministradoraTerminal")
+        lsSql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_AdministradoraTerminal")
         lsSql.AppendLine("      ,Cd_ProdutoTerminal")
         lsSql.AppendLine("      ,Ic_Sincronizado")
         lsSql.AppendLine("      ,Nm_Terminal")
-        lsSql.AppendLine("      ,No_ProximaChamadaFila")
+        lsSql.AppendLine("      ,No_ProximaChamadaFila)")
+        lsSql.AppendLine("FROM   TerminalDescarga")
         lsSql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         lsSql.AppendLine("       And Cd_TerminalDescarga = @Cd_TerminalDescarga")
         Return lsSql.ToString

@@ -382,10 +382,10 @@ Public Class TerminalDescargaDALSqlServer
 
     With TerminalDescargaBO
       If .CdPessoaUsuaria <> 0 Then
-        cmd.Parameters("@Cd_PessoaUsuaria").Value = .CdPessoaUsuaria
+        cmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int).Value = .CdPessoaUsuaria
       End If
       If .CdTerminalDescarga <> 0 Then
-        cmd.Parameters("@Cd_TerminalDescarga").Value = .CdTerminalDescarga
+        cmd.Parameters.Add("@Cd_TerminalDescarga", SqlDbType.Int).Value = .CdTerminalDescarga
       End If
 
     End With

@@ -214,7 +214,7 @@ Friend Class TermoLMCDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim sql As New StringBuilder
         sql.AppendLine("Update TermoLMC")
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_CgcCpf")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_CgcCpf")
         sql.AppendLine("      ,Cd_IEstRg")
         sql.AppendLine("      ,Ds_DataExtenso")
         sql.AppendLine("      ,Ds_Endereco")
@@ -227,7 +227,7 @@ Friend Class TermoLMCDALSQL
         sql.AppendLine("      ,No_PaginaFinal")
         sql.AppendLine("      ,No_PaginaInicial")
         sql.AppendLine("      ,Qt_CapacidadeTanque")
-        sql.AppendLine("      ,Qt_Paginas")
+        sql.AppendLine("      ,Qt_Paginas)")
         sql.AppendLine("WHERE  Ds_Termo = @Ds_Termo")
         Return sql.ToString
     End Function
@@ -260,7 +260,7 @@ Friend Class TermoLMCDALSQL
 
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim sql As New StringBuilder
-        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_CgcCpf")
+        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_CgcCpf")
         sql.AppendLine("      ,Cd_IEstRg")
         sql.AppendLine("      ,Ds_DataExtenso")
         sql.AppendLine("      ,Ds_Endereco")
@@ -273,7 +273,8 @@ Friend Class TermoLMCDALSQL
         sql.AppendLine("      ,No_PaginaFinal")
         sql.AppendLine("      ,No_PaginaInicial")
         sql.AppendLine("      ,Qt_CapacidadeTanque")
-        sql.AppendLine("      ,Qt_Paginas")
+        sql.AppendLine("      ,Qt_Paginas)")
+        sql.AppendLine("FROM   TermoLMC")
         sql.AppendLine("WHERE  Ds_Termo = @Ds_Termo")
         Return sql.ToString
     End Function

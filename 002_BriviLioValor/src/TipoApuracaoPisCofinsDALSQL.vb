@@ -139,8 +139,8 @@ Friend Class TipoApuracaoPisCofinsDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim sql As New StringBuilder
         sql.AppendLine("Update TipoApuracaoPisCofins")
-        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_TipoApuracaoPisCofins")
-        sql.AppendLine("      ,Ic_Sincronizado")
+        sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_TipoApuracaoPisCofins")
+        sql.AppendLine("      ,Ic_Sincronizado)")
         sql.AppendLine("WHERE  No_OpcaoTributacaoReceitaFederal = @No_OpcaoTributacaoReceitaFederal")
         Return sql.ToString
     End Function
@@ -173,8 +173,9 @@ Friend Class TipoApuracaoPisCofinsDALSQL
 
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim sql As New StringBuilder
-        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_TipoApuracaoPisCofins")
-        sql.AppendLine("      ,Ic_Sincronizado")
+        sql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_TipoApuracaoPisCofins")
+        sql.AppendLine("      ,Ic_Sincronizado)")
+        sql.AppendLine("FROM   TipoApuracaoPisCofins")
         sql.AppendLine("WHERE  No_OpcaoTributacaoReceitaFederal = @No_OpcaoTributacaoReceitaFederal")
         Return sql.ToString
     End Function

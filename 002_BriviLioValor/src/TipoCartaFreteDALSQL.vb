@@ -229,14 +229,14 @@ Friend Class TipoCartaFreteDALSQL
         Dim CSQLUpdate As New StringBuilder
 
         CSQLUpdate.AppendLine("Update TipoCartaFrete")
-        CSQLUpdate.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_DigitarAdiantamento")
+        CSQLUpdate.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_DigitarAdiantamento")
         CSQLUpdate.AppendLine("      ,Ic_DigitarCustoMercadoria")
         CSQLUpdate.AppendLine("      ,Ic_DigitarDescontoQuebra")
         CSQLUpdate.AppendLine("      ,Ic_DigitarDescontos")
         CSQLUpdate.AppendLine("      ,Ic_DigitarPeso")
         CSQLUpdate.AppendLine("      ,Ic_DigitarValorMercadoria")
         CSQLUpdate.AppendLine("      ,Ic_Sincronizado")
-        CSQLUpdate.AppendLine("      ,Nm_TipoCartaFrete")
+        CSQLUpdate.AppendLine("      ,Nm_TipoCartaFrete)")
         CSQLUpdate.AppendLine("WHERE  Cd_TipoCartaFrete = @Cd_TipoCartaFrete")
 
         Return CSQLUpdate.ToString
@@ -246,7 +246,7 @@ Friend Class TipoCartaFreteDALSQL
         Dim CSQLSelect As New StringBuilder
 
         CSQLSelect.AppendLine("UPDATE CheckSumTabela")
-        CSQLSelect.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoCartaFrete")
+        CSQLSelect.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoCartaFrete)")
         CSQLSelect.AppendLine("WHERE  Nm_Tabela = 'TipoCartaFrete'")
 
         Return CSQLSelect.ToString
@@ -258,7 +258,7 @@ Friend Class TipoCartaFreteDALSQL
         CSQLSelect.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         CSQLSelect.AppendLine("                             FROM   CheckSumTabela")
         CSQLSelect.AppendLine("                            WHERE  Nm_Tabela = 'TipoCartaFrete') As Qt_DiferencaCheckSum")
-        CSQLSelect.AppendLine("FROMTipoCartaFrete")
+        CSQLSelect.AppendLine("FROM   TipoCartaFrete")
 
         Return CSQLSelect.ToString
     End Function
@@ -266,14 +266,15 @@ Friend Class TipoCartaFreteDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim CSQLSelect As New StringBuilder
 
-        CSQLSelect.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_DigitarAdiantamento")
+        CSQLSelect.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_DigitarAdiantamento")
         CSQLSelect.AppendLine("      ,Ic_DigitarCustoMercadoria")
         CSQLSelect.AppendLine("      ,Ic_DigitarDescontoQuebra")
         CSQLSelect.AppendLine("      ,Ic_DigitarDescontos")
         CSQLSelect.AppendLine("      ,Ic_DigitarPeso")
         CSQLSelect.AppendLine("      ,Ic_DigitarValorMercadoria")
         CSQLSelect.AppendLine("      ,Ic_Sincronizado")
-        CSQLSelect.AppendLine("      ,Nm_TipoCartaFrete")
+        CSQLSelect.AppendLine("      ,Nm_TipoCartaFrete)")
+        CSQLSelect.AppendLine("FROM   TipoCartaFrete")
         CSQLSelect.AppendLine("WHERE  Cd_TipoCartaFrete = @Cd_TipoCartaFrete")
 
         Return CSQLSelect.ToString

@@ -366,7 +366,7 @@ Public Class TipoCartaoClienteBP
             BDados.FecharConexao()
 
             Using Scope As New TransactionScope(TransactionScopeOption.RequiresNew)
-                BDados.FecharConexao()
+                BDados.AbrirConexao()
                 For Each LinhaTipoCartaoCliente As TipoCartaoClienteBO In TipoCartaoClienteBO
                     If LinhaTipoCartaoCliente.FoiAtualizado() Then
                         LinhaTipoCartaoCliente.DefinirBDados(BDados)

@@ -221,11 +221,11 @@ Friend Class TipoCartaoClienteDALSQL
         Dim CSQLUpdate As New StringBuilder
 
         CSQLUpdate.AppendLine("Update TipoCartaoCliente")
-        CSQLUpdate.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Cliente")
+        CSQLUpdate.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Cliente")
         CSQLUpdate.AppendLine("      ,Cd_PessoaUsuaria")
         CSQLUpdate.AppendLine("      ,Ic_Sincronizado")
         CSQLUpdate.AppendLine("      ,No_Estabelecimento")
-        CSQLUpdate.AppendLine("      ,No_ProcedimentoAutorizacao")
+        CSQLUpdate.AppendLine("      ,No_ProcedimentoAutorizacao)")
         CSQLUpdate.AppendLine("WHERE  Cd_TipoCartao = @Cd_TipoCartao")
 
         Return CSQLUpdate.ToString
@@ -235,7 +235,7 @@ Friend Class TipoCartaoClienteDALSQL
         Dim CSQLSelect As New StringBuilder
 
         CSQLSelect.AppendLine("UPDATE CheckSumTabela")
-        CSQLSelect.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoCartaoCliente")
+        CSQLSelect.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoCartaoCliente)")
         CSQLSelect.AppendLine("WHERE  Nm_Tabela = 'TipoCartaoCliente'")
 
         Return CSQLSelect.ToString
@@ -247,7 +247,7 @@ Friend Class TipoCartaoClienteDALSQL
         CSQLSelect.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         CSQLSelect.AppendLine("                             FROM   CheckSumTabela")
         CSQLSelect.AppendLine("                            WHERE  Nm_Tabela = 'TipoCartaoCliente') As Qt_DiferencaCheckSum")
-        CSQLSelect.AppendLine("FROMTipoCartaoCliente")
+        CSQLSelect.AppendLine("FROM   TipoCartaoCliente")
 
         Return CSQLSelect.ToString
     End Function
@@ -255,11 +255,12 @@ Friend Class TipoCartaoClienteDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim CSQLSelect As New StringBuilder
 
-        CSQLSelect.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Cliente")
+        CSQLSelect.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Cliente")
         CSQLSelect.AppendLine("      ,Cd_PessoaUsuaria")
         CSQLSelect.AppendLine("      ,Ic_Sincronizado")
         CSQLSelect.AppendLine("      ,No_Estabelecimento")
-        CSQLSelect.AppendLine("      ,No_ProcedimentoAutorizacao")
+        CSQLSelect.AppendLine("      ,No_ProcedimentoAutorizacao)")
+        CSQLSelect.AppendLine("FROM   TipoCartaoCliente")
         CSQLSelect.AppendLine("WHERE  Cd_TipoCartao = @Cd_TipoCartao")
 
         Return CSQLSelect.ToString

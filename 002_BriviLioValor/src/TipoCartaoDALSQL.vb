@@ -201,10 +201,10 @@ Friend Class TipoCartaoDALSQL
         Dim CSQLUpdate As New StringBuilder
 
         CSQLUpdate.AppendLine("Update TipoCartao")
-        CSQLUpdate.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        CSQLUpdate.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         CSQLUpdate.AppendLine("      ,Nm_TipoCartao")
         CSQLUpdate.AppendLine("      ,No_PessoaImpressaNoCupom")
-        CSQLUpdate.AppendLine("      ,Qt_PendenciasPermitidas")
+        CSQLUpdate.AppendLine("      ,Qt_PendenciasPermitidas)")
         CSQLUpdate.AppendLine("WHERE  Cd_TipoCartao = @Cd_TipoCartao")
 
         Return CSQLUpdate.ToString
@@ -214,7 +214,7 @@ Friend Class TipoCartaoDALSQL
         Dim CSQLSelect As New StringBuilder
 
         CSQLSelect.AppendLine("UPDATE CheckSumTabela")
-        CSQLSelect.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoCartao")
+        CSQLSelect.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoCartao)")
         CSQLSelect.AppendLine("WHERE  Nm_Tabela = 'TipoCartao'")
 
         Return CSQLSelect.ToString
@@ -226,7 +226,7 @@ Friend Class TipoCartaoDALSQL
         CSQLSelect.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         CSQLSelect.AppendLine("                             FROM   CheckSumTabela")
         CSQLSelect.AppendLine("                            WHERE  Nm_Tabela = 'TipoCartao') As Qt_DiferencaCheckSum")
-        CSQLSelect.AppendLine("FROMTipoCartao")
+        CSQLSelect.AppendLine("FROM   TipoCartao")
 
         Return CSQLSelect.ToString
     End Function
@@ -234,10 +234,11 @@ Friend Class TipoCartaoDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim CSQLSelect As New StringBuilder
 
-        CSQLSelect.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        CSQLSelect.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ic_Sincronizado")
         CSQLSelect.AppendLine("      ,Nm_TipoCartao")
         CSQLSelect.AppendLine("      ,No_PessoaImpressaNoCupom")
-        CSQLSelect.AppendLine("      ,Qt_PendenciasPermitidas")
+        CSQLSelect.AppendLine("      ,Qt_PendenciasPermitidas)")
+        CSQLSelect.AppendLine("FROM   TipoCartao")
         CSQLSelect.AppendLine("WHERE  Cd_TipoCartao = @Cd_TipoCartao")
 
         Return CSQLSelect.ToString

@@ -356,7 +356,7 @@ Public Class TipoCartaoDALSqlServer
             Throw ex
         End Try
 
-        Return False
+        Return CheckSumDiferente
 
     End Function
 
@@ -364,6 +364,8 @@ Public Class TipoCartaoDALSqlServer
         Dim strSQL = TipoCartaoDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
         Dim comando As New SqlCommand(strSQL, BDados.Conexao)
         Dim CheckSumDiferente As Boolean
+
+        comando.Parameters.Add("@Cd_TipoCartao", SqlDbType.Int, 10, "Cd_TipoCartao")
 
         With TipoCartaoBO
             If .CdTipoCartao <> 0 Then

@@ -191,7 +191,7 @@ Friend Class TipoContaAPagarDALSQL
         Dim oStringBuilder As New StringBuilder()
 
         oStringBuilder.AppendLine("UPDATE CheckSumTabela")
-        oStringBuilder.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoContaAPagar")
+        oStringBuilder.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoContaAPagar)")
         oStringBuilder.AppendLine("WHERE  Nm_Tabela = 'TipoContaAPagar'")
 
         Return oStringBuilder.ToString()
@@ -204,7 +204,7 @@ Friend Class TipoContaAPagarDALSQL
         oStringBuilder.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         oStringBuilder.AppendLine("                             FROM   CheckSumTabela")
         oStringBuilder.AppendLine("                            WHERE  Nm_Tabela = 'TipoContaAPagar') As Qt_DiferencaCheckSum")
-        oStringBuilder.AppendLine("FROMTipoContaAPagar")
+        oStringBuilder.AppendLine("FROM   TipoContaAPagar")
 
         Return oStringBuilder.ToString()
     End Function

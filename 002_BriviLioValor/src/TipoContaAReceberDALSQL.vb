@@ -301,7 +301,7 @@ Friend Class TipoContaAReceberDALSQL
         Dim oStringBuilder As New StringBuilder()
 
         oStringBuilder.AppendLine("UPDATE CheckSumTabela")
-        oStringBuilder.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoContaAReceber")
+        oStringBuilder.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoContaAReceber)")
         oStringBuilder.AppendLine("WHERE  Nm_Tabela = 'TipoContaAReceber'")
 
         Return oStringBuilder.ToString()
@@ -314,7 +314,7 @@ Friend Class TipoContaAReceberDALSQL
         oStringBuilder.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         oStringBuilder.AppendLine("                             FROM   CheckSumTabela")
         oStringBuilder.AppendLine("                            WHERE  Nm_Tabela = 'TipoContaAReceber') As Qt_DiferencaCheckSum")
-        oStringBuilder.AppendLine("FROMTipoContaAReceber")
+        oStringBuilder.AppendLine("FROM   TipoContaAReceber")
 
         Return oStringBuilder.ToString()
     End Function

@@ -182,11 +182,11 @@ Friend Class TipoCorrecaoNotaSaidaDALSQL
         Dim oStringBuilder As New StringBuilder()
 
         oStringBuilder.AppendLine("Update TipoCtrc")
-        oStringBuilder.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Modelo")
+        oStringBuilder.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Modelo")
         oStringBuilder.AppendLine("      ,Cd_SubSerie")
         oStringBuilder.AppendLine("      ,Ds_Serie")
         oStringBuilder.AppendLine("      ,Ds_TipoCtrc")
-        oStringBuilder.AppendLine("      ,Ic_Sincronizado")
+        oStringBuilder.AppendLine("      ,Ic_Sincronizado)")
         oStringBuilder.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         oStringBuilder.AppendLine("       And Cd_TipoCtrc = @Cd_TipoCtrc")
 
@@ -198,7 +198,7 @@ Friend Class TipoCorrecaoNotaSaidaDALSQL
         Dim oStringBuilder As New StringBuilder()
 
         oStringBuilder.AppendLine("UPDATE CheckSumTabela")
-        oStringBuilder.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoCtrc")
+        oStringBuilder.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoCtrc)")
         oStringBuilder.AppendLine("WHERE  Nm_Tabela = 'TipoCtrc'")
 
         Return oStringBuilder.ToString()
@@ -211,7 +211,7 @@ Friend Class TipoCorrecaoNotaSaidaDALSQL
         oStringBuilder.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         oStringBuilder.AppendLine("                             FROM   CheckSumTabela")
         oStringBuilder.AppendLine("                            WHERE  Nm_Tabela = 'TipoCtrc') As Qt_DiferencaCheckSum")
-        oStringBuilder.AppendLine("FROMTipoCtrc")
+        oStringBuilder.AppendLine("FROM   TipoCtrc")
 
         Return oStringBuilder.ToString()
     End Function
@@ -220,11 +220,12 @@ Friend Class TipoCorrecaoNotaSaidaDALSQL
 
         Dim oStringBuilder As New StringBuilder()
 
-        oStringBuilder.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Modelo")
+        oStringBuilder.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Modelo")
         oStringBuilder.AppendLine("      ,Cd_SubSerie")
         oStringBuilder.AppendLine("      ,Ds_Serie")
         oStringBuilder.AppendLine("      ,Ds_TipoCtrc")
-        oStringBuilder.AppendLine("      ,Ic_Sincronizado")
+        oStringBuilder.AppendLine("      ,Ic_Sincronizado)")
+        oStringBuilder.AppendLine("FROM   TipoCtrc")
         oStringBuilder.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         oStringBuilder.AppendLine("       And Cd_TipoCtrc = @Cd_TipoCtrc")
 

@@ -274,11 +274,11 @@ Friend Class TipoCtrcDALSQL
     Dim strRetorno As New System.Text.StringBuilder
 
     strRetorno.AppendLine("Update TipoCtrc")
-    strRetorno.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Modelo")
+    strRetorno.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Modelo")
     strRetorno.AppendLine("      ,Cd_SubSerie")
     strRetorno.AppendLine("      ,Ds_Serie")
     strRetorno.AppendLine("      ,Ds_TipoCtrc")
-    strRetorno.AppendLine("      ,Ic_Sincronizado")
+    strRetorno.AppendLine("      ,Ic_Sincronizado)")
     strRetorno.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
     strRetorno.AppendLine("       And Cd_TipoCtrc = @Cd_TipoCtrc")
 
@@ -331,11 +331,12 @@ Friend Class TipoCtrcDALSQL
     ' Zero when the stored No_CheckSumPAF still matches the current column values of the keyed
     ' row.
     Dim strRetorno As New System.Text.StringBuilder
-    strRetorno.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Modelo")
+    strRetorno.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Modelo")
     strRetorno.AppendLine("      ,Cd_SubSerie")
     strRetorno.AppendLine("      ,Ds_Serie")
     strRetorno.AppendLine("      ,Ds_TipoCtrc")
-    strRetorno.AppendLine("      ,Ic_Sincronizado")
+    strRetorno.AppendLine("      ,Ic_Sincronizado)")
+    strRetorno.AppendLine("FROM   TipoCtrc")
     strRetorno.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
     strRetorno.AppendLine("       And Cd_TipoCtrc = @Cd_TipoCtrc")
 

@@ -256,7 +256,7 @@ Friend Class TipoDespesaDALSQL
     Dim strRetorno As New System.Text.StringBuilder
 
     strRetorno.AppendLine("Update TipoDespesa")
-    strRetorno.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Fl_DigFornecedor")
+    strRetorno.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Fl_DigFornecedor")
     strRetorno.AppendLine("      ,Fl_DigNotaFiscal")
     strRetorno.AppendLine("      ,Fl_HabContaPagar")
     strRetorno.AppendLine("      ,Fl_HabLanBan")
@@ -265,7 +265,7 @@ Friend Class TipoDespesaDALSQL
     strRetorno.AppendLine("      ,Nm_Despesa")
     strRetorno.AppendLine("      ,Te_HistoricoComplementar")
     strRetorno.AppendLine("      ,Tx_Provisao13")
-    strRetorno.AppendLine("      ,Tx_ProvisaoFerias")
+    strRetorno.AppendLine("      ,Tx_ProvisaoFerias)")
     strRetorno.AppendLine("WHERE  Cd_Despesa = @Cd_Despesa")
 
     Return strRetorno.ToString
@@ -316,7 +316,7 @@ Friend Class TipoDespesaDALSQL
     ' Zero when the stored No_CheckSumPAF still matches the current values of the row with this
     ' Cd_Despesa.
     Dim strRetorno As New System.Text.StringBuilder
-    strRetorno.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Fl_DigFornecedor")
+    strRetorno.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Fl_DigFornecedor")
     strRetorno.AppendLine("      ,Fl_DigNotaFiscal")
     strRetorno.AppendLine("      ,Fl_HabContaPagar")
     strRetorno.AppendLine("      ,Fl_HabLanBan")
@@ -325,7 +325,8 @@ Friend Class TipoDespesaDALSQL
     strRetorno.AppendLine("      ,Nm_Despesa")
     strRetorno.AppendLine("      ,Te_HistoricoComplementar")
     strRetorno.AppendLine("      ,Tx_Provisao13")
-    strRetorno.AppendLine("      ,Tx_ProvisaoFerias")
+    strRetorno.AppendLine("      ,Tx_ProvisaoFerias)")
+    strRetorno.AppendLine("FROM   TipoDespesa")
     strRetorno.AppendLine("WHERE  Cd_Despesa = @Cd_Despesa")
 
     Return strRetorno.ToString

@@ -198,9 +198,9 @@ Friend Class TipoDivergenciaCaixaDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim _SQL As New StringBuilder
         _SQL.AppendLine("Update TipoDivergenciaCaixa")
-        _SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_DivergenciaCaixa")
+        _SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_DivergenciaCaixa")
         _SQL.AppendLine("      ,Ic_Sincronizado")
-        _SQL.AppendLine("      ,No_NaturezaDivergencia")
+        _SQL.AppendLine("      ,No_NaturezaDivergencia)")
         _SQL.AppendLine("WHERE  Cd_TipoDivergenciaCaixa = @Cd_TipoDivergenciaCaixa")
         Return _SQL.ToString
     End Function
@@ -208,7 +208,7 @@ Friend Class TipoDivergenciaCaixaDALSQL
     Friend Shared Function _selectUpDateCheckSumDeTabelaPAFSQL() As String
         Dim _SQL As New StringBuilder
         _SQL.AppendLine("UPDATE CheckSumTabela")
-        _SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoDivergenciaCaixa")
+        _SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoDivergenciaCaixa)")
         _SQL.AppendLine("WHERE  Nm_Tabela = 'TipoDivergenciaCaixa'")
         Return _SQL.ToString
     End Function
@@ -218,15 +218,16 @@ Friend Class TipoDivergenciaCaixaDALSQL
         _SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         _SQL.AppendLine("                             FROM   CheckSumTabela")
         _SQL.AppendLine("                            WHERE  Nm_Tabela = 'TipoDivergenciaCaixa') As Qt_DiferencaCheckSum")
-        _SQL.AppendLine("FROMTipoDivergenciaCaixa")
+        _SQL.AppendLine("FROM   TipoDivergenciaCaixa")
         Return _SQL.ToString
     End Function
 
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim _SQL As New StringBuilder
-        _SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_DivergenciaCaixa")
+        _SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_DivergenciaCaixa")
         _SQL.AppendLine("      ,Ic_Sincronizado")
-        _SQL.AppendLine("      ,No_NaturezaDivergencia")
+        _SQL.AppendLine("      ,No_NaturezaDivergencia)")
+        _SQL.AppendLine("FROM   TipoDivergenciaCaixa")
         _SQL.AppendLine("WHERE  Cd_TipoDivergenciaCaixa = @Cd_TipoDivergenciaCaixa")
         Return _SQL.ToString
     End Function

@@ -168,7 +168,7 @@ Friend Class TipoDocumentoECFDALSQL
     Friend Shared Function _selectUpDateCheckSumDeTabelaPAFSQL() As String
         Dim _SQL As New StringBuilder
         _SQL.AppendLine("UPDATE CheckSumTabela")
-        _SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoDocumentoECF")
+        _SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoDocumentoECF)")
         _SQL.AppendLine("WHERE  Nm_Tabela = 'TipoDocumentoECF'")
         Return _SQL.ToString
     End Function
@@ -178,7 +178,7 @@ Friend Class TipoDocumentoECFDALSQL
         _SQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         _SQL.AppendLine("                             FROM   CheckSumTabela")
         _SQL.AppendLine("                            WHERE  Nm_Tabela = 'TipoDocumentoECF') As Qt_DiferencaCheckSum")
-        _SQL.AppendLine("FROMTipoDocumentoECF")
+        _SQL.AppendLine("FROM   TipoDocumentoECF")
         Return _SQL.ToString
     End Function
 

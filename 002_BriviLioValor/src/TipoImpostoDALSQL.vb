@@ -157,7 +157,7 @@ Friend Class TipoImpostoDALSQL
       Dim query As New System.Text.StringBuilder
 
       query.AppendLine("UPDATE CheckSumTabela")
-      query.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoImposto")
+      query.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoImposto)")
       query.AppendLine("WHERE  Nm_Tabela = 'TipoImposto'")
 
       Return query.ToString()
@@ -169,7 +169,7 @@ Friend Class TipoImpostoDALSQL
       query.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
       query.AppendLine("                             FROM   CheckSumTabela")
       query.AppendLine("                            WHERE  Nm_Tabela = 'TipoImposto') As Qt_DiferencaCheckSum")
-      query.AppendLine("FROMTipoImposto")
+      query.AppendLine("FROM   TipoImposto")
 
       Return query.ToString()
    End Function

@@ -213,7 +213,7 @@ Friend Class TipoLanCCBancariaDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim CSQL As New System.Text.StringBuilder
         CSQL.AppendLine("Update TipoLanCCBancaria")
-        CSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_ContaDespesa")
+        CSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_ContaDespesa")
         CSQL.AppendLine("      ,Fl_DigitarNumero")
         CSQL.AppendLine("      ,Fl_PermitirDuplicidadeNumero")
         CSQL.AppendLine("      ,Fl_PermitirFavorecido")
@@ -221,7 +221,7 @@ Friend Class TipoLanCCBancariaDALSQL
         CSQL.AppendLine("      ,Fl_PermitirValorNegativo")
         CSQL.AppendLine("      ,Fl_PermitirValorPositivo")
         CSQL.AppendLine("      ,Ic_Sincronizado")
-        CSQL.AppendLine("      ,Nm_TipoLanCCBancaria")
+        CSQL.AppendLine("      ,Nm_TipoLanCCBancaria)")
         CSQL.AppendLine("WHERE  Cd_TipoLanCCBancaria = @Cd_TipoLanCCBancaria")
         Return CSQL.ToString
     End Function
@@ -232,7 +232,7 @@ Friend Class TipoLanCCBancariaDALSQL
     Friend Shared Function _selectUpDateCheckSumDeTabelaPAFSQL() As String
         Dim CSQL As New System.Text.StringBuilder()
         CSQL.AppendLine("UPDATE CheckSumTabela")
-        CSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoLanCCBancaria")
+        CSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoLanCCBancaria)")
         CSQL.AppendLine("WHERE  Nm_Tabela = 'TipoLanCCBancaria'")
         Return CSQL.ToString
     End Function
@@ -245,7 +245,7 @@ Friend Class TipoLanCCBancariaDALSQL
         CSQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         CSQL.AppendLine("                             FROM   CheckSumTabela")
         CSQL.AppendLine("                            WHERE  Nm_Tabela = 'TipoLanCCBancaria') As Qt_DiferencaCheckSum")
-        CSQL.AppendLine("FROMTipoLanCCBancaria")
+        CSQL.AppendLine("FROM   TipoLanCCBancaria")
         Return CSQL.ToString
     End Function
     ''' <summary>
@@ -254,7 +254,7 @@ Friend Class TipoLanCCBancariaDALSQL
     ''' </summary>
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim CSQL As New System.Text.StringBuilder
-        CSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_ContaDespesa")
+        CSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_ContaDespesa")
         CSQL.AppendLine("      ,Fl_DigitarNumero")
         CSQL.AppendLine("      ,Fl_PermitirDuplicidadeNumero")
         CSQL.AppendLine("      ,Fl_PermitirFavorecido")
@@ -262,7 +262,8 @@ Friend Class TipoLanCCBancariaDALSQL
         CSQL.AppendLine("      ,Fl_PermitirValorNegativo")
         CSQL.AppendLine("      ,Fl_PermitirValorPositivo")
         CSQL.AppendLine("      ,Ic_Sincronizado")
-        CSQL.AppendLine("      ,Nm_TipoLanCCBancaria")
+        CSQL.AppendLine("      ,Nm_TipoLanCCBancaria)")
+        CSQL.AppendLine("FROM   TipoLanCCBancaria")
         CSQL.AppendLine("WHERE  Cd_TipoLanCCBancaria = @Cd_TipoLanCCBancaria")
         Return CSQL.ToString
     End Function

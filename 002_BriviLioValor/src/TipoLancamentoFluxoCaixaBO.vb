@@ -168,7 +168,7 @@ Public Class TipoLancamentoFluxoCaixaBO
                 If Not _reader("No_CheckSum") Is DBNull.Value Then
                     Me.NoCheckSum = CInt(_reader("No_CheckSum"))
                 Else
-                    Me.NoCheckSum = CInt(String.Empty)
+                    Me.NoCheckSum = 0
                 End If
 
             End If

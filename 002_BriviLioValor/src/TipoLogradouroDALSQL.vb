@@ -187,9 +187,9 @@ Friend Class TipoLogradouroDALSQL
     Friend Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim CSQL As New System.Text.StringBuilder
         CSQL.AppendLine("Update TipoLogradouro")
-        CSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_AbreviadoTipoLogradouro")
+        CSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_AbreviadoTipoLogradouro")
         CSQL.AppendLine("      ,Ic_Sincronizado")
-        CSQL.AppendLine("      ,Nm_TipoLogradouro")
+        CSQL.AppendLine("      ,Nm_TipoLogradouro)")
         CSQL.AppendLine("WHERE  Cd_TipoLogradouro = @Cd_TipoLogradouro")
         Return CSQL.ToString
     End Function
@@ -199,7 +199,7 @@ Friend Class TipoLogradouroDALSQL
     Friend Shared Function _selectUpDateCheckSumDeTabelaPAFSQL() As String
         Dim CSQL As New System.Text.StringBuilder()
         CSQL.AppendLine("UPDATE CheckSumTabela")
-        CSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoLogradouro")
+        CSQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoLogradouro)")
         CSQL.AppendLine("WHERE  Nm_Tabela = 'TipoLogradouro'")
         Return CSQL.ToString
     End Function
@@ -211,14 +211,15 @@ Friend Class TipoLogradouroDALSQL
         CSQL.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         CSQL.AppendLine("                             FROM   CheckSumTabela")
         CSQL.AppendLine("                            WHERE  Nm_Tabela = 'TipoLogradouro') As Qt_DiferencaCheckSum")
-        CSQL.AppendLine("FROMTipoLogradouro")
+        CSQL.AppendLine("FROM   TipoLogradouro")
         Return CSQL.ToString
     End Function
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim CSQL As New System.Text.StringBuilder
-        CSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Ds_AbreviadoTipoLogradouro")
+        CSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Ds_AbreviadoTipoLogradouro")
         CSQL.AppendLine("      ,Ic_Sincronizado")
-        CSQL.AppendLine("      ,Nm_TipoLogradouro")
+        CSQL.AppendLine("      ,Nm_TipoLogradouro)")
+        CSQL.AppendLine("FROM   TipoLogradouro")
         CSQL.AppendLine("WHERE  Cd_TipoLogradouro = @Cd_TipoLogradouro")
         Return CSQL.ToString
     End Function

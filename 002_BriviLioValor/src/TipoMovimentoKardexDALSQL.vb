@@ -18,14 +18,16 @@ Friend Class TipoMovimentoKardexDALSQL
         ' No_BD must have at most two digits, because with three Replicate gets a negative count
         ' and returns NULL, making the result NULL. The comma join repeats the row for each
         ' Parametro row. Convert to integer overflows once No_Sequencial exceeds 21474836.
+        CSQL.AppendLine("BEGIN TRAN")
         CSQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) +  Replicate('0',2 - Len(Convert(Varchar,Parametro.No_BD))) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        CSQL.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        CSQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         CSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_TipoMovimentoKardex'")
         ' The SELECT runs before the UPDATE, so the value returned is the number before the
         ' increment, and the next call gets the following one.
         CSQL.AppendLine("UPDATE SequenciadorGeral ")
         CSQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         CSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_TipoMovimentoKardex'")
+        CSQL.AppendLine("COMMIT TRAN")
         Return CSQL.ToString
     End Function
     ''' <summary>

@@ -178,7 +178,7 @@ Public Class TipoNFDALSqlServer
                 dbCommand.Parameters("@Ds_ModeloNF").Value = DBNull.Value
             End If
 
-            If Not IsDBNull(.DsSerie) AndAlso Not .DsSerie.Trim Is Nothing Then
+            If Not IsDBNull(.DsSerie) AndAlso Not .DsSerie Is Nothing Then
                 dbCommand.Parameters("@Ds_Serie").Value = .DsSerie
             Else
                 dbCommand.Parameters("@Ds_Serie").Value = DBNull.Value
@@ -391,7 +391,7 @@ Public Class TipoNFDALSqlServer
                 dbCommand.Parameters("@Ds_ModeloNF").Value = DBNull.Value
             End If
 
-            If Not IsDBNull(.DsSerie) AndAlso Not .DsSerie.Trim Is Nothing Then
+            If Not IsDBNull(.DsSerie) AndAlso Not .DsSerie Is Nothing Then
                 dbCommand.Parameters("@Ds_Serie").Value = .DsSerie
             Else
                 dbCommand.Parameters("@Ds_Serie").Value = DBNull.Value

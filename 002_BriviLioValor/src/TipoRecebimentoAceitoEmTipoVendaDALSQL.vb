@@ -340,7 +340,8 @@ Friend Class TipoRecebimentoAceitoEmTipoVendaDALSQL
 
         Dim strSQL As New StringBuilder
 
-        strSQL.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca'Ic_Sincronizado")
+        strSQL.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca',Ic_Sincronizado)")
+        strSQL.AppendLine("FROM   TipoRecebimentoAceitoEmTipoVenda")
         strSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         strSQL.AppendLine("       And Cd_TipoRecebimento = @Cd_TipoRecebimento")
         strSQL.AppendLine("       And Cd_TipoVenda = @Cd_TipoVenda")

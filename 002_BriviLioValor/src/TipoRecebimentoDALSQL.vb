@@ -989,7 +989,8 @@ Friend Class TipoRecebimentoDALSQL
             ' to be exactly 1. A NULL or any other value leaves a method out of every column.
             bld.AppendLine("SELECT (SELECT Count(TipoRecebimento.Cd_TipoRecebimento)")
             bld.AppendLine("        FROM   TipoRecebimento")
-            bld.AppendLine("        WHERE  TipoRecebimento.Fl_DisCobranca = 1")
+            bld.AppendLine("        WHERE  TipoRecebimento.Cd_PessoaUsuaria= @CdPessoaUsuaria")
+            bld.AppendLine("               And TipoRecebimento.Fl_DisCobranca = 1")
             ' Append rather than AppendLine keeps the alias on the same line as the number. The
             ' AppendLine("") that follows supplies the line break before the next subquery.
             bld.Append("			   And TipoRecebimento.Cd_TipoRecebimento = ").Append(5).Append(") As QtRecebimentoDinheiro,")

@@ -166,7 +166,12 @@ Public Class TipoRecebimentoIntegracaoDALSqlServer
             ' With no row, ExecuteScalar gives Nothing. VB compares Nothing as equal to
             ' String.Empty, so the method returns False. A row whose value is an empty string also
             ' counts as absent.
-            result = comando.ExecuteScalar
+            ' A row whose value is NULL still counts as present.
+            Dim valor As Object = comando.ExecuteScalar
+            If IsDBNull(valor) Then
+                Return True
+            End If
+            result = valor
             If result <> String.Empty Then
                 Return True
             End If

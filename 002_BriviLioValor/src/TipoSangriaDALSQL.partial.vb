@@ -353,7 +353,7 @@ Friend Class TipoSangriaDALSQL
         ' The table-level value is a row count, not a content hash. Only inserts and deletes
         ' change it; edits to existing rows do not.
         _sql.AppendLine("UPDATE CheckSumTabela")
-        _sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoSangria")
+        _sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoSangria)")
         _sql.AppendLine("WHERE  Nm_Tabela = 'TipoSangria'")
 
         Return _sql.ToString
@@ -368,7 +368,7 @@ Friend Class TipoSangriaDALSQL
         _sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         _sql.AppendLine("                             FROM   CheckSumTabela")
         _sql.AppendLine("                            WHERE  Nm_Tabela = 'TipoSangria') As Qt_DiferencaCheckSum")
-        _sql.AppendLine("FROMTipoSangria")
+        _sql.AppendLine("FROM   TipoSangria")
 
         Return _sql.ToString
     End Function

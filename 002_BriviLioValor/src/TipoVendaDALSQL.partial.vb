@@ -322,12 +322,12 @@ Friend Class TipoVendaDALSQL
         _sql.AppendLine("Update TipoVenda")
         ' The key columns are not in this list. BINARY_CHECKSUM depends on value order, so this
         ' list must match the one in _selectValidarCheckSumDeRegistroPAFSQL column for column.
-        _sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Ds_TipoVenda")
+        _sql.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Ds_TipoVenda")
         _sql.AppendLine("      ,Ic_Ativo")
         _sql.AppendLine("      ,Ic_ExigirCliente")
         _sql.AppendLine("      ,Ic_GerarNfNaVenda")
         _sql.AppendLine("      ,Ic_Sincronizado")
-        _sql.AppendLine("      ,No_FormaRecebimento")
+        _sql.AppendLine("      ,No_FormaRecebimento)")
         _sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         _sql.AppendLine("       And Cd_TipoVenda = @Cd_TipoVenda")
 
@@ -344,7 +344,7 @@ Friend Class TipoVendaDALSQL
         ' The table-level value is a row count, not a content hash. Only inserts and deletes
         ' change it.
         _sql.AppendLine("UPDATE CheckSumTabela")
-        _sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoVenda")
+        _sql.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM TipoVenda)")
         _sql.AppendLine("WHERE  Nm_Tabela = 'TipoVenda'")
 
         Return _sql.ToString
@@ -359,7 +359,7 @@ Friend Class TipoVendaDALSQL
         _sql.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         _sql.AppendLine("                             FROM   CheckSumTabela")
         _sql.AppendLine("                            WHERE  Nm_Tabela = 'TipoVenda') As Qt_DiferencaCheckSum")
-        _sql.AppendLine("FROMTipoVenda")
+        _sql.AppendLine("FROM   TipoVenda")
 
         Return _sql.ToString
     End Function
@@ -370,12 +370,13 @@ Friend Class TipoVendaDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim _sql As New StringBuilder
 
-        _sql.AppendLine("SELECT ABS(IsNULL(No_ChecksumPAF,0)) - BINARY_CHECKSUM('na67ca'Ds_TipoVenda")
+        _sql.AppendLine("SELECT IsNULL(No_ChecksumPAF,0) - BINARY_CHECKSUM('na67ca',Ds_TipoVenda")
         _sql.AppendLine("      ,Ic_Ativo")
         _sql.AppendLine("      ,Ic_ExigirCliente")
         _sql.AppendLine("      ,Ic_GerarNfNaVenda")
         _sql.AppendLine("      ,Ic_Sincronizado")
-        _sql.AppendLine("      ,No_FormaRecebimento")
+        _sql.AppendLine("      ,No_FormaRecebimento)")
+        _sql.AppendLine("FROM   TipoVenda")
         _sql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         _sql.AppendLine("       And Cd_TipoVenda = @Cd_TipoVenda")
 

@@ -908,7 +908,7 @@ Public Class TransacaoTEFDALSqlServer
 
         With comando
             .Parameters.Add("@Ds_ImpressaoVia1", Data.SqlDbType.VarChar)
-            If DsMensagemOperador <> String.Empty Then
+            If DsImpressaoVia1 <> String.Empty Then
                 .Parameters("@Ds_ImpressaoVia1").Value = DsImpressaoVia1
             Else
                 comando.Parameters("@Ds_ImpressaoVia1").Value = DBNull.Value
@@ -919,7 +919,7 @@ Public Class TransacaoTEFDALSqlServer
         With comando
             .Parameters.Add("@Ds_ImpressaoVia2", Data.SqlDbType.VarChar)
 
-            If DsMensagemOperador <> String.Empty Then
+            If DsImpressaoVia2 <> String.Empty Then
                 .Parameters("@Ds_ImpressaoVia2").Value = DsImpressaoVia2
             Else
                 comando.Parameters("@Ds_ImpressaoVia2").Value = DBNull.Value
@@ -976,7 +976,11 @@ Public Class TransacaoTEFDALSqlServer
 
         With comando
             .Parameters.Add("@NmRede", Data.SqlDbType.VarChar)
-            .Parameters("@NmRede").Value = NmRede
+            If NmRede IsNot Nothing Then
+                .Parameters("@NmRede").Value = NmRede
+            Else
+                .Parameters("@NmRede").Value = DBNull.Value
+            End If
         End With
 
         With comando

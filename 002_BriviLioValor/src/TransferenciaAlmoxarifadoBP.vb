@@ -75,7 +75,7 @@ Public Class TransferenciaAlmoxarifadoBP
           If Dr("Nm_Pessoa") IsNot DBNull.Value Then .NmPessoa = CStr(Dr("Nm_Pessoa")) Else .NmPessoa = String.Empty
           If Dr("Nm_AlmoxarifadoSaida") IsNot DBNull.Value Then .NmAlmoxarifadoSaida = CStr(Dr("Nm_AlmoxarifadoSaida")) Else .NmAlmoxarifadoSaida = String.Empty
           If Dr("Nm_AlmoxarifadoEntrada") IsNot DBNull.Value Then .NmAlmoxarifadoEntrada = CStr(Dr("Nm_AlmoxarifadoEntrada")) Else .NmAlmoxarifadoEntrada = String.Empty
-          If Dr("No_CheckSum") IsNot DBNull.Value Then .NoCheckSum = CInt(Dr("No_CheckSum")) Else .NoCheckSum = CInt(String.Empty)
+          If Dr("No_CheckSum") IsNot DBNull.Value Then .NoCheckSum = CInt(Dr("No_CheckSum")) Else .NoCheckSum = 0
         End With
         TransferenciaAlmoxarifadoLista.Add(ObjBOLista)
       End While
@@ -112,7 +112,7 @@ Public Class TransferenciaAlmoxarifadoBP
           If Dr("Nm_Pessoa") IsNot DBNull.Value Then .NmPessoa = CStr(Dr("Nm_Pessoa")) Else .NmPessoa = String.Empty
           If Dr("Nm_AlmoxarifadoSaida") IsNot DBNull.Value Then .NmAlmoxarifadoSaida = CStr(Dr("Nm_AlmoxarifadoSaida")) Else .NmAlmoxarifadoSaida = String.Empty
           If Dr("Nm_AlmoxarifadoEntrada") IsNot DBNull.Value Then .NmAlmoxarifadoEntrada = CStr(Dr("Nm_AlmoxarifadoEntrada")) Else .NmAlmoxarifadoEntrada = String.Empty
-          If Dr("No_CheckSum") IsNot DBNull.Value Then .NoCheckSum = CInt(Dr("No_CheckSum")) Else .NoCheckSum = CInt(String.Empty)
+          If Dr("No_CheckSum") IsNot DBNull.Value Then .NoCheckSum = CInt(Dr("No_CheckSum")) Else .NoCheckSum = 0
         End With
         TransferenciaAlmoxarifado = TransferenciaAlmoxarifadoReg
       End If
@@ -147,7 +147,7 @@ Public Class TransferenciaAlmoxarifadoBP
           If Dr("Nm_Pessoa") IsNot DBNull.Value Then .NmPessoa = CStr(Dr("Nm_Pessoa")) Else .NmPessoa = String.Empty
           If Dr("Nm_AlmoxarifadoSaida") IsNot DBNull.Value Then .NmAlmoxarifadoSaida = CStr(Dr("Nm_AlmoxarifadoSaida")) Else .NmAlmoxarifadoSaida = String.Empty
           If Dr("Nm_AlmoxarifadoEntrada") IsNot DBNull.Value Then .NmAlmoxarifadoEntrada = CStr(Dr("Nm_AlmoxarifadoEntrada")) Else .NmAlmoxarifadoEntrada = String.Empty
-          If Dr("No_CheckSum") IsNot DBNull.Value Then .NoCheckSum = CInt(Dr("No_CheckSum")) Else .NoCheckSum = CInt(String.Empty)
+          If Dr("No_CheckSum") IsNot DBNull.Value Then .NoCheckSum = CInt(Dr("No_CheckSum")) Else .NoCheckSum = 0
         End With
         TransferenciaAlmoxarifadoLista.Add(TransferenciaAlmoxarifadoReg)
       End While
@@ -182,7 +182,7 @@ Public Class TransferenciaAlmoxarifadoBP
           If Dr("Nm_Pessoa") IsNot DBNull.Value Then .NmPessoa = CStr(Dr("Nm_Pessoa")) Else .NmPessoa = String.Empty
           If Dr("Nm_AlmoxarifadoSaida") IsNot DBNull.Value Then .NmAlmoxarifadoSaida = CStr(Dr("Nm_AlmoxarifadoSaida")) Else .NmAlmoxarifadoSaida = String.Empty
           If Dr("Nm_AlmoxarifadoEntrada") IsNot DBNull.Value Then .NmAlmoxarifadoEntrada = CStr(Dr("Nm_AlmoxarifadoEntrada")) Else .NmAlmoxarifadoEntrada = String.Empty
-          If Dr("No_CheckSum") IsNot DBNull.Value Then .NoCheckSum = CInt(Dr("No_CheckSum")) Else .NoCheckSum = CInt(String.Empty)
+          If Dr("No_CheckSum") IsNot DBNull.Value Then .NoCheckSum = CInt(Dr("No_CheckSum")) Else .NoCheckSum = 0
         End With
         TransferenciaAlmoxarifado = TransferenciaAlmoxarifadoReg
       End If
@@ -501,7 +501,7 @@ Public Class TransferenciaAlmoxarifadoBP
           If Dr("No_ItemTransferenciaAlmoxarifado") IsNot DBNull.Value Then .NoItemTransferenciaAlmoxarifado = CInt(Dr("No_ItemTransferenciaAlmoxarifado")) Else .NoItemTransferenciaAlmoxarifado = 0
           If Dr("Qt_Unidade") IsNot DBNull.Value Then .QtUnidade = CDec(Dr("Qt_Unidade")) Else .QtUnidade = 0
           If Dr("Nm_Produto") IsNot DBNull.Value Then .NmProduto = CStr(Dr("Nm_Produto")) Else .NmProduto = String.Empty
-          If Dr("No_CheckSum") IsNot DBNull.Value Then .NoCheckSum = CInt(Dr("No_CheckSum")) Else .NoCheckSum = CInt(String.Empty)
+          If Dr("No_CheckSum") IsNot DBNull.Value Then .NoCheckSum = CInt(Dr("No_CheckSum")) Else .NoCheckSum = 0
         End With
         ItemTransferenciaAlmoxarifado = ItemTransferenciaAlmoxarifadoReg
       End If
@@ -534,7 +534,7 @@ Public Class TransferenciaAlmoxarifadoBP
           If Dr("No_ItemTransferenciaAlmoxarifado") IsNot DBNull.Value Then .NoItemTransferenciaAlmoxarifado = CInt(Dr("No_ItemTransferenciaAlmoxarifado")) Else .NoItemTransferenciaAlmoxarifado = 0
           If Dr("Qt_Unidade") IsNot DBNull.Value Then .QtUnidade = CDec(Dr("Qt_Unidade")) Else .QtUnidade = 0
           If Dr("Nm_Produto") IsNot DBNull.Value Then .NmProduto = CStr(Dr("Nm_Produto")) Else .NmProduto = String.Empty
-          If Dr("No_CheckSum") IsNot DBNull.Value Then .NoCheckSum = CInt(Dr("No_CheckSum")) Else .NoCheckSum = CInt(String.Empty)
+          If Dr("No_CheckSum") IsNot DBNull.Value Then .NoCheckSum = CInt(Dr("No_CheckSum")) Else .NoCheckSum = 0
         End With
         ItemTransferenciaAlmoxarifadoLista.Add(ItemTransferenciaAlmoxarifadoReg)
       End While

@@ -11,6 +11,8 @@ Class TransferenciaAlmoxarifadoDALSQL
 
     Dim SQL As New System.Text.StringBuilder
 
+    SQL.AppendLine("BEGIN TRANSACTION")
+
     ' Builds the code as the sequence followed by No_BD padded to two digits. For example,
     ' No_Sequencial 15 and No_BD 3 give "15" + "0" + "3" = 1503. A No_BD of three or more digits
     ' makes Replicate return NULL, so the whole value is NULL. A sequence of 21474837 or more
@@ -18,7 +20,7 @@ Class TransferenciaAlmoxarifadoDALSQL
     SQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) +  Replicate('0',2 - Len(Convert(Varchar,Parametro.No_BD))) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
     ' This is a cross join, so one row comes back per Parametro row. It yields a single code only
     ' while Parametro holds one row.
-    SQL.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+    SQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
     SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_TransferenciaAlmoxarifado'")
 
     ' Runs after the Select, so the code returned uses the value before the increment. Swapping
@@ -26,6 +28,7 @@ Class TransferenciaAlmoxarifadoDALSQL
     SQL.AppendLine("UPDATE SequenciadorGeral ")
     SQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
     SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_TransferenciaAlmoxarifado'")
+    SQL.AppendLine("COMMIT TRANSACTION")
 
     Return SQL.ToString
 

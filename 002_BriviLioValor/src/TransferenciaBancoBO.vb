@@ -292,6 +292,8 @@ Public Class TransferenciaBancoBO
         _noLanCcBancariaOrigem = Nothing
         _vlLancamento = Nothing
         _dsHistorico = String.Empty
+        _icConciliadoOrigem = Nothing
+        _icConciliadoDestino = Nothing
         _cdBancoOrigem = Nothing
         _cdAgenciaOrigem = Nothing
         _cdContaOrigem = String.Empty
@@ -370,7 +372,7 @@ Public Class TransferenciaBancoBO
                     If (Not dr("No_CheckSum") Is DBNull.Value) Then
                         Me.NoCheckSum = CInt(dr("No_CheckSum"))
                     Else
-                        Me.NoCheckSum = CInt(String.Empty)
+                        Me.NoCheckSum = Nothing
                     End If
 
                 End If

@@ -16,13 +16,15 @@ Class TransferenciaBancoDALSQL
 
     ' Appends No_BD with no padding. For example, No_Sequencial 15 with No_BD 3 gives 153, and
     ' with No_BD 12 gives 1512. There is one result row per Parametro row.
+    SQL.AppendLine("BEGIN TRANSACTION")
     SQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-    SQL.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+    SQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
     SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_TransferenciaBanco'")
 
     SQL.AppendLine("UPDATE SequenciadorGeral ")
     SQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
     SQL.AppendLine("WHERE  Nm_Atributo = 'Cd_TransferenciaBanco'")
+    SQL.AppendLine("COMMIT TRANSACTION")
 
     Return SQL.ToString
 
@@ -341,12 +343,12 @@ Class TransferenciaBancoDALSQL
     Dim SQL As New System.Text.StringBuilder
 
     SQL.AppendLine("Update TransferenciaBanco")
-    SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_PessoaUsuariaDestino")
+    SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_PessoaUsuariaDestino")
     SQL.AppendLine("      ,Cd_PessoaUsuariaOrigem")
     SQL.AppendLine("      ,Dt_TransferenciaBanco")
     SQL.AppendLine("      ,Ic_Sincronizado")
     SQL.AppendLine("      ,No_LanCcBancariaDestino")
-    SQL.AppendLine("      ,No_LanCcBancariaOrigem")
+    SQL.AppendLine("      ,No_LanCcBancariaOrigem)")
     SQL.AppendLine("WHERE  Cd_TransferenciaBanco = @Cd_TransferenciaBanco")
 
     Return SQL.ToString
@@ -401,12 +403,13 @@ Class TransferenciaBancoDALSQL
 
     Dim SQL As New System.Text.StringBuilder
 
-    SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_PessoaUsuariaDestino")
+    SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_PessoaUsuariaDestino")
     SQL.AppendLine("      ,Cd_PessoaUsuariaOrigem")
     SQL.AppendLine("      ,Dt_TransferenciaBanco")
     SQL.AppendLine("      ,Ic_Sincronizado")
     SQL.AppendLine("      ,No_LanCcBancariaDestino")
-    SQL.AppendLine("      ,No_LanCcBancariaOrigem")
+    SQL.AppendLine("      ,No_LanCcBancariaOrigem)")
+    SQL.AppendLine("FROM   TransferenciaBanco")
     SQL.AppendLine("WHERE  Cd_TransferenciaBanco = @Cd_TransferenciaBanco")
 
     Return SQL.ToString

@@ -428,7 +428,7 @@ Public Class TransportadorBO
         _dsTipoPessoa = String.Empty
         _dsSiglaUF = String.Empty
         _nmCidade = String.Empty
-        _nmLogradouro = String.Empty
+        _nmFantasia = String.Empty
         _NmBairro = String.Empty
         _noCheckSum = 0
     End Sub

@@ -12,14 +12,16 @@ Friend Class TransportadorDALSQL
         ' The code joins the digits of the counter and of Parametro.No_BD as text and then
         ' converts the result. For example, counter 123 and No_BD 4 give 1234. If the joined
         ' digits exceed the integer range (2147483647), the conversion raises an error.
+        strSQL.AppendLine("BEGIN TRANSACTION")
         strSQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
         ' Parametro is cross joined, so the SELECT returns one row per Parametro row. If Parametro
         ' is empty, no row comes back, but the UPDATE still increments the counter.
-        strSQL.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        strSQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         strSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
         strSQL.AppendLine("UPDATE SequenciadorGeral ")
         strSQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         strSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_Pessoa'")
+        strSQL.AppendLine("COMMIT TRANSACTION")
 
         Return strSQL.ToString
     End Function

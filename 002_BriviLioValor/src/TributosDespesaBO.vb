@@ -263,7 +263,7 @@ Public Class TributosDespesaBO
                     If (Not dr("No_CheckSum") Is DBNull.Value) Then
                         Me.NoCheckSum = CInt(dr("No_CheckSum"))
                     Else
-                        Me.NoCheckSum = CInt(String.Empty)
+                        Me.NoCheckSum = Nothing
                     End If
 
                 End If

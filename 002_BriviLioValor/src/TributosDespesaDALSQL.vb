@@ -411,9 +411,9 @@ Friend Class TributosDespesaDALSQL
     colunas.AppendLine("Update TributosDespesa")
     ' BINARY_CHECKSUM depends on argument order, so this column list must stay in the same order
     ' as in _selectValidarCheckSumDeRegistroPAFSQL.
-    colunas.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'" & "Ic_Sincronizado")
+    colunas.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'," & "Ic_Sincronizado")
     colunas.AppendLine("      ,Vl_Icms")
-    colunas.AppendLine("      ,Vl_TotalItem")
+    colunas.AppendLine("      ,Vl_TotalItem)")
     ' Uses the same key filter as _consultarSQLUpdate, so the checksum lands on the row that the
     ' update wrote.
     colunas.AppendLine("WHERE  Cd_Cfop = @Cd_Cfop")
@@ -431,7 +431,7 @@ Friend Class TributosDespesaDALSQL
     Dim colunas As New System.Text.StringBuilder
 
     colunas.AppendLine("UPDATE CheckSumTabela")
-    colunas.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) " & "FROM TributosDespesa")
+    colunas.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) " & "FROM TributosDespesa)")
     ' This Nm_Tabela literal must equal the one read in _selectValidarCheckSumDeTabelaPAFSQL, or
     ' the two commands refer to different rows.
     colunas.AppendLine("WHERE  Nm_Tabela = 'TributosDespesa'")
@@ -448,7 +448,7 @@ Friend Class TributosDespesaDALSQL
     colunas.AppendLine("                             FROM   CheckSumTabela")
     ' Must name the same CheckSumTabela row that _selectUpDateCheckSumDeTabelaPAFSQL writes.
     colunas.AppendLine("                            WHERE  Nm_Tabela = " & "'TributosDespesa') As Qt_DiferencaCheckSum")
-    colunas.AppendLine("FROM" & "TributosDespesa")
+    colunas.AppendLine("FROM   " & "TributosDespesa")
 
     Return colunas.ToString
 
@@ -460,9 +460,10 @@ Friend Class TributosDespesaDALSQL
 
     ' The column order here must match _selectUpDateCheckSumDeRegistroPAFSQL, because a
     ' different order gives a different checksum.
-    colunas.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'" & "Ic_Sincronizado")
+    colunas.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'," & "Ic_Sincronizado")
     colunas.AppendLine("      ,Vl_Icms")
-    colunas.AppendLine("      ,Vl_TotalItem")
+    colunas.AppendLine("      ,Vl_TotalItem)")
+    colunas.AppendLine("FROM   TributosDespesa")
     ' Uses the same five-column key as the checksum update, so both commands address one row.
     colunas.AppendLine("WHERE  Cd_Cfop = @Cd_Cfop")
     colunas.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")

@@ -611,6 +611,11 @@ Public Class TributosDespesaDALSqlServer
         Dim cmdSQL As String = TributosDespesaDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
 
         Dim cmd As New SqlClient.SqlCommand(cmdSQL, BDados.Conexao)
+        cmd.Parameters.Add("@Cd_Cfop", SqlDbType.Int, 10, "Cd_Cfop")
+        cmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
+        cmd.Parameters.Add("@No_Despesa", SqlDbType.Int, 10, "No_Despesa")
+        cmd.Parameters.Add("@No_SitTributaria", SqlDbType.VarChar, 3, "No_SitTributaria")
+        cmd.Parameters.Add("@Tx_Icms", SqlDbType.Decimal, 15, "Tx_Icms")
 
         With TributosDespesaBO
             If Not .CdCfop = 0 Then

@@ -114,6 +114,12 @@ Public Class UFBP
                         .NmUF = String.Empty
                     End If
 
+                    If Not DR.Item("No_CheckSum") Is DBNull.Value Then
+                        .NoCheckSum = DR.Item("No_CheckSum")
+                    Else
+                        .NoCheckSum = 0
+                    End If
+
                 End With
                 listaUFBO.Add(UFBO)
             Loop

@@ -242,11 +242,11 @@ Friend Class UFDALSQL
     colunas.AppendLine("Update UF")
     ' BINARY_CHECKSUM depends on argument order, so this column list must stay in the same order
     ' as in _selectValidarCheckSumDeRegistroPAFSQL.
-    colunas.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'" & "Cd_UfIBGE")
+    colunas.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'" & ",Cd_UfIBGE")
     colunas.AppendLine("      ,Ds_PerfilPAF")
     colunas.AppendLine("      ,Ds_SiglaUF")
     colunas.AppendLine("      ,Ic_Sincronizado")
-    colunas.AppendLine("      ,Nm_UF")
+    colunas.AppendLine("      ,Nm_UF)")
     ' Uses the same key as _consultarSQLUpdate, so the checksum lands on the row that the update
     ' wrote.
     colunas.AppendLine("WHERE  Cd_UF = @Cd_UF")
@@ -260,7 +260,7 @@ Friend Class UFDALSQL
     Dim colunas As New System.Text.StringBuilder
 
     colunas.AppendLine("UPDATE CheckSumTabela")
-    colunas.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) " & "FROM UF")
+    colunas.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) " & "FROM UF)")
     ' This literal must equal the Nm_Tabela read in _selectValidarCheckSumDeTabelaPAFSQL.
     colunas.AppendLine("WHERE  Nm_Tabela = 'UF'")
 
@@ -276,7 +276,7 @@ Friend Class UFDALSQL
     colunas.AppendLine("                             FROM   CheckSumTabela")
     ' Must name the same CheckSumTabela row that _selectUpDateCheckSumDeTabelaPAFSQL writes.
     colunas.AppendLine("                            WHERE  Nm_Tabela = " & "'UF') As Qt_DiferencaCheckSum")
-    colunas.AppendLine("FROM" & "UF")
+    colunas.AppendLine("FROM   " & "UF")
 
     Return colunas.ToString
 
@@ -288,11 +288,12 @@ Friend Class UFDALSQL
 
     ' The column order here must match _selectUpDateCheckSumDeRegistroPAFSQL, because a
     ' different order gives a different checksum.
-    colunas.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'" & "Cd_UfIBGE")
+    colunas.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'" & ",Cd_UfIBGE")
     colunas.AppendLine("      ,Ds_PerfilPAF")
     colunas.AppendLine("      ,Ds_SiglaUF")
     colunas.AppendLine("      ,Ic_Sincronizado")
-    colunas.AppendLine("      ,Nm_UF")
+    colunas.AppendLine("      ,Nm_UF)")
+    colunas.AppendLine("FROM   UF")
     colunas.AppendLine("WHERE  Cd_UF = @Cd_UF")
 
     Return colunas.ToString

@@ -202,11 +202,11 @@ Friend Class UFDALSQLPostGreSql
     Friend Overloads Shared Function _selectUpDateCheckSumDeRegistroPAFSQL() As String
         Dim SQL As New Text.StringBuilder
         SQL.AppendLine("Update UF")
-        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_UfIBGE")
+        SQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_UfIBGE")
         SQL.AppendLine("      ,Ds_PerfilPAF")
         SQL.AppendLine("      ,Ds_SiglaUF")
         SQL.AppendLine("      ,Ic_Sincronizado")
-        SQL.AppendLine("      ,Nm_UF")
+        SQL.AppendLine("      ,Nm_UF)")
         SQL.AppendLine("WHERE  Cd_UF = @Cd_UF")
 
         Return SQL.ToString
@@ -217,7 +217,7 @@ Friend Class UFDALSQLPostGreSql
         Dim SQL As New Text.StringBuilder
 
         SQL.AppendLine("UPDATE CheckSumTabela")
-        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM UF")
+        SQL.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM UF)")
         SQL.AppendLine("WHERE  Nm_Tabela = 'UF'")
 
         Return SQL.ToString
@@ -242,11 +242,12 @@ Friend Class UFDALSQLPostGreSql
     Friend Overloads Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
 
         Dim SQL As New Text.StringBuilder
-        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_UfIBGE")
+        SQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_UfIBGE")
         SQL.AppendLine("      ,Ds_PerfilPAF")
         SQL.AppendLine("      ,Ds_SiglaUF")
         SQL.AppendLine("      ,Ic_Sincronizado")
-        SQL.AppendLine("      ,Nm_UF")
+        SQL.AppendLine("      ,Nm_UF)")
+        SQL.AppendLine("FROM   UF")
         SQL.AppendLine("WHERE  Cd_UF = @Cd_UF")
 
         Return SQL.ToString

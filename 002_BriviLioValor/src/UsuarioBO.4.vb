@@ -945,10 +945,10 @@ Partial Public Class UsuarioBO
         ' This is zero days after a reset. The property setter accepts any Integer, so zero here
         ' is just the starting value, not a minimum.
         _qtMaximoDiasPermitidoGerarNfeDeNfce = 0
-        _icIncluirFechamentoCartao = False
-        _icAlterarFechamentoCartao = False
-        _icConsultarFechamentoCartao = False
-        _icExcluirFechamentoCartao = False
+        _icIncluirFechamentoCartao = String.Empty
+        _icAlterarFechamentoCartao = String.Empty
+        _icConsultarFechamentoCartao = String.Empty
+        _icExcluirFechamentoCartao = String.Empty
 
         _icExcluirItemDeNfce = String.Empty
         _icCancelarNfce = String.Empty

@@ -74,8 +74,8 @@ Partial Public Class UsuarioBO
             ' the DAL update is never called.
             If _registroFoiAlterado() = True Then
                 Call odUsuarioDAL._alterar(BDados, Me)
-                Return CdUsuario
             End If
+            Return CdUsuario
         Catch ex As Exception
             Throw ex
         End Try

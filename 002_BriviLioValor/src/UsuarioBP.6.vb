@@ -227,7 +227,7 @@ Partial Public Class UsuarioBP
             Case "Consultar"
                 permitido = True
             Case "Alterar"
-                permitido = True
+                permitido = _usuarioVO.FlCUsuariosA = 1
             Case "Incluir"
                 permitido = _usuarioVO.FlCUsuariosI = 1
             Case "Excluir"

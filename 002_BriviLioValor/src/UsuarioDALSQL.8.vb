@@ -4,7 +4,7 @@ Partial Class UsuarioDALSQL
 
       Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
             Dim vSql As New System.Text.StringBuilder
-            vSql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Funcionario")
+            vSql.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Funcionario")
             vSql.AppendLine("      ,Ds_CriptoSenha")
             vSql.AppendLine("      ,Fl_DescontoAbastecimento")
             ' The columns come back in the order listed here. A reader that looks a column up by
@@ -274,7 +274,8 @@ Partial Class UsuarioDALSQL
             vSql.AppendLine("      ,Ic_ExcluirItemDeNfce")
             vSql.AppendLine("      ,Ic_CancelarNfce")
             vSql.AppendLine("      ,Ic_InutilizarNfce")
-            vSql.AppendLine("      ,Ic_PermitidoInformarDataAberturaCaixaNoGerencial")
+            vSql.AppendLine("      ,Ic_PermitidoInformarDataAberturaCaixaNoGerencial)")
+            vSql.AppendLine("FROM   Usuario")
             ' The filter is on both keys together, so one row comes back per user of that company.
             ' An unknown pair returns no row rather than a row of nulls.
             vSql.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")

@@ -7,7 +7,7 @@ Partial Friend Class UsuarioDALSQL
     ''' </summary>
     Friend Shared Function _consultarSQLSelectIdentificador() As String
 
-        ' The batch holds two statements: a SELECT that reads the code and an UPDATE that advances
+        ' The batch runs, in one transaction, a SELECT that reads the code and an UPDATE that advances
         ' the counter. The caller gets the code from the SELECT's result set, and the UPDATE
         ' returns no rows.
         Dim mSQL As New Text.StringBuilder
@@ -16,10 +16,11 @@ Partial Friend Class UsuarioDALSQL
         ' '3' = '423', converted to 423, so No_BD becomes the trailing digits of every code. If
         ' the joined text exceeds the int range (2147483647), Convert raises an error and no code
         ' is returned.
+        mSQL.AppendLine("BEGIN TRANSACTION")
         mSQL.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
         ' Both tables are listed with no join condition, so each counter row is paired with every
         ' Parametro row. One code row comes back per Parametro row.
-        mSQL.AppendLine("FROM    SequenciadorGeral, Parametro")
+        mSQL.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro")
         ' If no counter row has Nm_Atributo 'Cd_Usuario', the SELECT returns no rows and the
         ' UPDATE changes nothing.
         mSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_Usuario'")
@@ -29,6 +30,7 @@ Partial Friend Class UsuarioDALSQL
         mSQL.AppendLine("UPDATE SequenciadorGeral ")
         mSQL.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         mSQL.AppendLine("WHERE  Nm_Atributo = 'Cd_Usuario'")
+        mSQL.AppendLine("COMMIT TRANSACTION")
 
         Return mSQL.ToString
     End Function

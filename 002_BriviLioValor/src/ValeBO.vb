@@ -330,6 +330,7 @@ Public Class ValeBO
         _vlVale = Nothing
         _dsAbertura = String.Empty
         _noSequencial = String.Empty
+        _cdCaixaOrigem = Nothing
         _nmCliente = String.Empty
         _nmFuncionarioCaixa = String.Empty
         _noCheckSum = Nothing

@@ -292,13 +292,13 @@ Public Class ValeBP
                         .IcSincronizado = False
                     End If
 
-                    If drValeBO.IsDBNull(drValeBO.GetOrdinal("Nm_Motorista")) = False And drValeBO("Nm_Motorista") <> String.Empty Then
+                    If drValeBO.IsDBNull(drValeBO.GetOrdinal("Nm_Motorista")) = False AndAlso drValeBO("Nm_Motorista") <> String.Empty Then
                         .NmMotorista = drValeBO("Nm_Motorista")
                     Else
                         .NmMotorista = "-"
                     End If
 
-                    If drValeBO.IsDBNull(drValeBO.GetOrdinal("Nm_PessoaAutorizou")) = False And drValeBO("Nm_PessoaAutorizou") <> String.Empty Then
+                    If drValeBO.IsDBNull(drValeBO.GetOrdinal("Nm_PessoaAutorizou")) = False AndAlso drValeBO("Nm_PessoaAutorizou") <> String.Empty Then
                         .NmPessoaAutorizou = drValeBO("Nm_PessoaAutorizou")
                     Else
                         .NmPessoaAutorizou = "-"
@@ -936,13 +936,13 @@ Public Class ValeBP
                         .IcSincronizado = False
                     End If
 
-                    If drValeBO.IsDBNull(drValeBO.GetOrdinal("Nm_Motorista")) = False And drValeBO("Nm_Motorista") <> String.Empty Then
+                    If drValeBO.IsDBNull(drValeBO.GetOrdinal("Nm_Motorista")) = False AndAlso drValeBO("Nm_Motorista") <> String.Empty Then
                         .NmMotorista = drValeBO("Nm_Motorista")
                     Else
                         .NmMotorista = "-"
                     End If
 
-                    If drValeBO.IsDBNull(drValeBO.GetOrdinal("Nm_PessoaAutorizou")) = False And drValeBO("Nm_PessoaAutorizou") <> String.Empty Then
+                    If drValeBO.IsDBNull(drValeBO.GetOrdinal("Nm_PessoaAutorizou")) = False AndAlso drValeBO("Nm_PessoaAutorizou") <> String.Empty Then
                         .NmPessoaAutorizou = drValeBO("Nm_PessoaAutorizou")
                     Else
                         .NmPessoaAutorizou = "-"

@@ -440,7 +440,7 @@ Friend Class ValeDALSQL
         Dim strSQL As New StringBuilder
 
         strSQL.AppendLine("Update Vale")
-        strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Caixa")
+        strSQL.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Caixa")
         strSQL.AppendLine("      ,Cd_Cliente")
         strSQL.AppendLine("      ,Cd_ContaAReceber")
         strSQL.AppendLine("      ,Cd_Veiculo")
@@ -451,7 +451,7 @@ Friend Class ValeDALSQL
         strSQL.AppendLine("      ,Nm_Motorista")
         strSQL.AppendLine("      ,Nm_PessoaAutorizou")
         strSQL.AppendLine("      ,No_RecebimentoContrapartida")
-        strSQL.AppendLine("      ,Vl_Vale")
+        strSQL.AppendLine("      ,Vl_Vale)")
         strSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         strSQL.AppendLine("       And Cd_Vale = @Cd_Vale")
         Return strSQL.ToString
@@ -486,7 +486,7 @@ Friend Class ValeDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim strSQL As New StringBuilder
 
-        strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Caixa")
+        strSQL.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Caixa")
         strSQL.AppendLine("      ,Cd_Cliente")
         strSQL.AppendLine("      ,Cd_ContaAReceber")
         strSQL.AppendLine("      ,Cd_Veiculo")
@@ -497,7 +497,8 @@ Friend Class ValeDALSQL
         strSQL.AppendLine("      ,Nm_Motorista")
         strSQL.AppendLine("      ,Nm_PessoaAutorizou")
         strSQL.AppendLine("      ,No_RecebimentoContrapartida")
-        strSQL.AppendLine("      ,Vl_Vale")
+        strSQL.AppendLine("      ,Vl_Vale)")
+        strSQL.AppendLine("FROM   Vale")
         strSQL.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         strSQL.AppendLine("       And Cd_Vale = @Cd_Vale")
         Return strSQL.ToString

@@ -345,7 +345,7 @@ Friend Class VeiculoDALSQL
         Dim sqlQuery As New System.Text.StringBuilder
 
         sqlQuery.AppendLine("Update Veiculo")
-        sqlQuery.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca'Cd_Cliente")
+        sqlQuery.AppendLine("Set    No_CheckSumPAF = BINARY_CHECKSUM('na67ca',Cd_Cliente")
 		sqlQuery.AppendLine("      ,Ds_SituacaoCredito")
 		sqlQuery.AppendLine("      ,Fl_AbastecerSomento1VezDia")
 		sqlQuery.AppendLine("      ,Ic_Sincronizado")
@@ -356,7 +356,7 @@ Friend Class VeiculoDALSQL
 		sqlQuery.AppendLine("      ,No_SituacaoCredito")
 		sqlQuery.AppendLine("      ,Tx_DesPag")
 		sqlQuery.AppendLine("      ,Vl_Limite")
-        sqlQuery.AppendLine("      ,Cd_CentroDeCustoCliente")
+        sqlQuery.AppendLine("      ,Cd_CentroDeCustoCliente)")
 
         sqlQuery.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sqlQuery.AppendLine("       And Cd_Veiculo = @Cd_Veiculo")
@@ -368,7 +368,7 @@ Friend Class VeiculoDALSQL
         Dim sqlQuery As New System.Text.StringBuilder
 
         sqlQuery.AppendLine("UPDATE CheckSumTabela")
-        sqlQuery.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM Veiculo")
+        sqlQuery.AppendLine("SET    No_CheckSum = (SELECT IsNull(Count(*),0) FROM Veiculo)")
         sqlQuery.AppendLine("WHERE  Nm_Tabela = 'Veiculo'")
 
         Return sqlQuery.ToString()
@@ -380,7 +380,7 @@ Friend Class VeiculoDALSQL
         sqlQuery.AppendLine("SELECT IsNull(Count(*),0) - (SELECT CheckSumTabela.No_CheckSum")
         sqlQuery.AppendLine("                             FROM   CheckSumTabela")
         sqlQuery.AppendLine("                            WHERE  Nm_Tabela = 'Veiculo') As Qt_DiferencaCheckSum")
-        sqlQuery.AppendLine("FROMVeiculo")
+        sqlQuery.AppendLine("FROM   Veiculo")
 
         Return sqlQuery.ToString()
     End Function
@@ -388,7 +388,7 @@ Friend Class VeiculoDALSQL
     Friend Shared Function _selectValidarCheckSumDeRegistroPAFSQL() As String
         Dim sqlQuery As New System.Text.StringBuilder
 
-        sqlQuery.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Cd_Cliente")
+        sqlQuery.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Cd_Cliente")
         sqlQuery.AppendLine("      ,Ds_SituacaoCredito")
         sqlQuery.AppendLine("      ,Fl_AbastecerSomento1VezDia")
         sqlQuery.AppendLine("      ,Ic_Sincronizado")
@@ -399,7 +399,8 @@ Friend Class VeiculoDALSQL
         sqlQuery.AppendLine("      ,No_SituacaoCredito")
         sqlQuery.AppendLine("      ,Tx_DesPag")
         sqlQuery.AppendLine("      ,Vl_Limite")
-        sqlQuery.AppendLine("      ,Cd_CentroDeCustoCliente")
+        sqlQuery.AppendLine("      ,Cd_CentroDeCustoCliente)")
+        sqlQuery.AppendLine("FROM   Veiculo")
         sqlQuery.AppendLine("WHERE  Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         sqlQuery.AppendLine("       And Cd_Veiculo = @Cd_Veiculo")
 

@@ -394,6 +394,7 @@ Public Class VeiculoTransportadorBO
             _validar()
 
             dal._incluir(BDados, Me)
+            Return CdVeiculoTransportador
 
         Catch ex As Exception
             Throw ex

@@ -8,8 +8,9 @@ Friend Class VeiculoTransportadorDALSQL
         ' Parametro.No_BD's digits as text, then reading the result as an integer. For
         ' example, counter 57 and No_BD 3 give "573", which becomes 573. Once the joined
         ' digits pass 2147483647, Convert(integer) raises an error.
+        StrStatement.AppendLine("BEGIN TRANSACTION")
         StrStatement.AppendLine("Select Convert(integer, Convert(Varchar,SequenciadorGeral.No_Sequencial) + Convert(Varchar,Parametro.No_BD)) As No_Sequencial")
-        StrStatement.AppendLine("FROM    SequenciadorGeral, Parametro  ")
+        StrStatement.AppendLine("FROM    SequenciadorGeral WITH (UPDLOCK, HOLDLOCK), Parametro  ")
         StrStatement.AppendLine("WHERE  Nm_Atributo = 'Cd_VeiculoTransportador'")
         ' The SELECT runs before the UPDATE in the same batch. The code returned is therefore
         ' built from the counter value before it is incremented, and the next call gets that
@@ -17,6 +18,7 @@ Friend Class VeiculoTransportadorDALSQL
         StrStatement.AppendLine("UPDATE SequenciadorGeral ")
         StrStatement.AppendLine("SET    No_Sequencial = No_Sequencial + 1")
         StrStatement.AppendLine("WHERE  Nm_Atributo = 'Cd_VeiculoTransportador'")
+        StrStatement.AppendLine("COMMIT TRANSACTION")
 
         Return StrStatement.ToString()
 

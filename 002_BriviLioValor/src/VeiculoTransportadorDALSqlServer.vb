@@ -23,7 +23,7 @@ Public Class VeiculoTransportadorDALSqlServer
         Dim Cmd As SqlCommand
         Dim Reader As SqlDataReader
 
-        SQL = VeiculoTransportadorDALSQL._consultarSQLSelect(CdVeiculoTransportador, "")
+        SQL = VeiculoTransportadorDALSQL._consultarSQLSelect(CdVeiculoTransportador, DsPlaca)
         Cmd = New SqlCommand(SQL, BDados.Conexao)
 
         ' For an Integer, Nothing is 0, so a zero code adds no @CdVeiculoTransportador parameter.
@@ -38,8 +38,8 @@ Public Class VeiculoTransportadorDALSqlServer
 
         If Not DsPlaca = String.Empty Then
             With Cmd
-                .Parameters.Add("@DsPlaca", SqlDbType.VarChar)
-                .Parameters("@DsPlaca").Value = DsPlaca
+                .Parameters.Add("@Ds_Placa", SqlDbType.VarChar)
+                .Parameters("@Ds_Placa").Value = DsPlaca
             End With
         End If
 

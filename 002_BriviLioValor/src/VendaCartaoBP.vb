@@ -367,7 +367,7 @@ Public Class VendaCartaoBP
                 Throw New ErroGenericoException("Usuário não tem permissão para salvar")
             End If
 
-            BDados.AbrirConexao()
+            BDados.FecharConexao()
 
             Using _Tran As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
                 BDados.AbrirConexao()
@@ -515,6 +515,7 @@ Public Class VendaCartaoBP
             BDados.FecharConexao()
 
             Using _Tran As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
+                BDados.AbrirConexao()
 
                 VendaCartaoBO.DefinirBDados(BDados)
                 VendaCartaoBO._excluir()

@@ -528,7 +528,7 @@ Friend Class VendaCartaoDALSQL
         mcSQL.AppendLine("                           INNER JOIN Pessoa ON Pessoa.Cd_Pessoa = Caixa.Cd_Funcionario")
         mcSQL.AppendLine("                           INNER JOIN Pessoa As PessoaAdministradora ON PessoaAdministradora.Cd_Pessoa = BandeiraCartao.Cd_AdministradoraCartao ")
         mcSQL.AppendLine("                  WHERE    Recebimento.Cd_PessoaUsuaria = @CdPessoaUsuaria")
-        mcSQL.AppendLine("                           And Caixa.Dt_Abertura = #DiaComMovimento.Dt_Movimento")
+        mcSQL.AppendLine("                           And Convert(Date,Caixa.Dt_Abertura) = #DiaComMovimento.Dt_Movimento")
         mcSQL.AppendLine("                           And IsNull(TransacaoTEF.Nm_Rede,'') <> 'CALU'),0) As Vl_SomaRecebimentoCartaoNosCaixa,")
         mcSQL.AppendLine("          -- Fechamento cartão")
         ' Uses the same EDI cutoff as the closing days above, so closings after a brand's EDI

@@ -41,7 +41,7 @@ Public Class VendaCartaoDALSqlServer
             ' message can reflect the query and parameters that failed.
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
-            Throw ex
+            Throw
         End Try
     End Function
 

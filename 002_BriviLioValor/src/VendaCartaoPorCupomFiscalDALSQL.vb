@@ -62,9 +62,10 @@ Partial Class VendaCartaoPorCupomFiscalDALSQL
         ' The stored checksum minus the recomputed one gives 0 when the row has not changed
         ' since its checksum was stored.
         Dim wResultado As New StringBuilder
-        wResultado.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca'Dt_Aprovacao")
+        wResultado.AppendLine("SELECT No_ChecksumPAF - BINARY_CHECKSUM('na67ca',Dt_Aprovacao")
         wResultado.AppendLine("      ,Ic_Aprovado")
-        wResultado.AppendLine("      ,Ic_Sincronizado")
+        wResultado.AppendLine("      ,Ic_Sincronizado)")
+        wResultado.AppendLine("FROM   VendaCartaoPorCupomFiscal")
         wResultado.AppendLine("WHERE  Cd_Cartao = @Cd_Cartao")
         wResultado.AppendLine("       And Cd_PessoaUsuaria = @Cd_PessoaUsuaria")
         wResultado.AppendLine("       And Cd_TipoCartao = @Cd_TipoCartao")

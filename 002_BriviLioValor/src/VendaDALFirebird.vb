@@ -152,6 +152,8 @@ Public Class VendaDALFirebird
             Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(cmd, FbEx), FbEx)
         Catch ex As Exception
             Throw ex
+        Finally
+            cmd.Dispose()
         End Try
 
     End Sub
@@ -226,6 +228,8 @@ Public Class VendaDALFirebird
             Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(cmd, FbEx), FbEx)
         Catch ex As Exception
             Throw ex
+        Finally
+            cmd.Dispose()
         End Try
 
     End Sub
@@ -260,6 +264,8 @@ Public Class VendaDALFirebird
             Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(cmd, FbEx), FbEx)
         Catch ex As Exception
             Throw ex
+        Finally
+            cmd.Dispose()
         End Try
 
     End Sub

@@ -356,7 +356,7 @@ Public Class EZInterface
                                                              ByRef HosePhysicalNumber As Integer,
                                                              ByRef GradeID As Integer,
                                                              ByRef GradeNumber As Integer,
-                                                             ByRef GradeName As Integer,
+                                                             ByRef GradeName As String,
                                                              ByRef ShortGradeName As String,
                                                              ByRef PriceLevel As Integer,
                                                              ByRef Price As Double,
@@ -386,7 +386,7 @@ Public Class EZInterface
                                                              ByRef CardClientID As Integer,
                                                              ByRef CardClientNumber As Integer,
                                                              ByRef CardClientName As String,
-                                                             CardClientTag As Integer,
+                                                             ByRef CardClientTag As Integer,
                                                              ByRef CurFlowRate As Double,
                                                              ByRef PeakFlowRate As Double) As Object
     'Pump Event retrieval functions <end>
@@ -1396,7 +1396,7 @@ Public Class EZInterface
                                      ByRef State As Integer,
                                      ByRef Type As Integer,
                                      ByRef Volume As Double,
-                                     ByRef PriceLevel As Double,
+                                     ByRef PriceLevel As Integer,
                                      ByRef Price As Double,
                                      ByRef Value As Double,
                                      ByRef Volume2 As Double,
@@ -1447,7 +1447,7 @@ Public Class EZInterface
                                       ByRef CompletedDT As Date,
                                       ByRef LockedBy As Integer,
                                       ByRef ReservedBy As Integer,
-                                      ByRef AttendantID As Double,
+                                      ByRef AttendantID As Integer,
                                       ByRef Age As Integer) As Object
 
 
@@ -1524,7 +1524,7 @@ Public Class EZInterface
                                        ByRef NewVolumeETot As Double,
                                        ByRef NewVolume2ETot As Double,
                                        ByRef NewValueETot As Double,
-                                       ByRef Tag As Double,
+                                       ByRef Tag As Integer,
                                        ByRef Duration As Integer,
                                        ByRef CardClientID As Integer) As Object
 
@@ -1842,7 +1842,7 @@ Public Class EZInterface
                                                         ByRef Odometer2 As Double,
                                                         ByRef ExtTransactionID As String,
                                                         ByRef DriverID As String,
-                                                        ByRef AuthID As Double, ByRef AuthType As Double) As Object
+                                                        ByRef AuthID As String, ByRef AuthType As Integer) As Object
 
     'Pump delivery property functions
     Public Declare Function GetPumpDeliveryProperties Lib "C:\Valor5\Ezetec\EZClient.dll" (ByRef ID As Integer,
@@ -1873,7 +1873,7 @@ Public Class EZInterface
                                   ByRef DeliveryID As Integer,
                                   ByRef Type As Double,
                                   ByRef State As Double,
-                                  ByRef HoseID As Double,
+                                  ByRef HoseID As Integer,
                                   ByRef HoseNum As Double,
                                   ByRef GradeID As Integer,
                                   ByRef GradeName As String, ByRef ShortGradeName As String,
@@ -1936,7 +1936,7 @@ Public Class EZInterface
                                     ByRef PriceLevel As Double,
                                     ByRef Price As Double,
                                     ByRef Volume As Double,
-                                    ByRef Value As Integer,
+                                    ByRef Value As Double,
                                     ByRef LockedBy As Integer,
                                     ByRef ReservedBy As Integer,
                                     ByRef Age As Integer,
@@ -2111,7 +2111,7 @@ Public Class EZInterface
                                    ByRef PhysicalNumber As Integer,
                                    ByRef MtrTheoValue As Double,
                                    ByRef MtrTheoVolume As Double,
-                                   ByRef MtrElecValue As Integer,
+                                   ByRef MtrElecValue As Double,
                                    ByRef MtrElecVolume As Double,
                                    ByRef UVEAntenna As Integer) As Object
 
@@ -2127,7 +2127,7 @@ Public Class EZInterface
                                      ByRef MtrTheoVolume As Double,
                                      ByRef MtrElecValue As Double,
                                      ByRef MtrElecVolume As Double,
-                                     ByRef UVEAntenna As Double,
+                                     ByRef UVEAntenna As Integer,
                                      ByRef Price1 As Double,
                                      ByRef Price2 As Double,
                                      ByRef Enabled As Integer) As Object
@@ -2476,8 +2476,8 @@ Public Class EZInterface
                                       ByRef Capacity As Double,
                                       ByRef Diameter As Double,
                                       ByRef TheoVolume As Double,
-                                     ByVal GaugeVolume As Double,
-                                     ByVal GaugeTCVolume As Double,
+                                     ByRef GaugeVolume As Double,
+                                     ByRef GaugeTCVolume As Double,
                                      ByRef GaugeUllage As Double,
                                      ByRef GaugeTemperature As Double,
                                      ByRef GaugeLevel As Double,
@@ -2856,7 +2856,7 @@ Public Class EZInterface
     ''' </summary>
     Public Declare Function SetSensorProperties Lib "C:\Valor5\Ezetec\EZClient.dll" (ByRef ID As Integer,
                                    ByRef Number As Integer,
-                                   ByRef Name As Integer,
+                                   ByRef Name As String,
                                    ByRef PortID As Integer,
                                    ByRef Type As Integer,
                                    ByRef Address As Integer,
@@ -2874,7 +2874,7 @@ Public Class EZInterface
     ''' </summary>
     Public Declare Function GetSensorStatus Lib "C:\Valor5\Ezetec\EZClient.dll" (ByRef ID As Integer,
                                    ByRef Stateref As Integer,
-                                   IsResponding As Integer) As Object
+                                   ByRef IsResponding As Integer) As Object
 
     ''' <summary>
     ''' Only ID is passed, by reference.

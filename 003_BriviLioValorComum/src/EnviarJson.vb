@@ -14,7 +14,7 @@ Public Class EnviarJson
             Dim response As New HttpResponseMessage()
             Dim jsonString As String = String.Empty
             Try
-                Dim httpClient As HttpClient = New HttpClient()
+                Using httpClient As HttpClient = New HttpClient()
                 If String.IsNullOrEmpty(apiKey) = False Then
                     httpClient.DefaultRequestHeaders.Add("api-key", apiKey)
                 End If
@@ -82,8 +82,11 @@ Public Class EnviarJson
                         Throw New Exception("Status do retorno: " & Integer.Parse(CStr(response.StatusCode)).ToString & ",Mensagem : " & response.Content.ReadAsStringAsync().Result)
                     End If
                 End If
+                End Using
             Catch ex As Exception
                 Throw ex
+            Finally
+                response.Dispose()
             End Try
         Catch ex As Exception
             Throw ex

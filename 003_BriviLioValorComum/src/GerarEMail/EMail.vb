@@ -59,9 +59,13 @@ Public Class EMail
                 '====================================
                 'Enviar e-mail
                 '====================================
-                SMTP.Send(MensagemEmail)
-                ' Releases the attachment file handles before the next recipient.
-                MensagemEmail.Dispose()
+                Try
+                    SMTP.Send(MensagemEmail)
+                Finally
+                    ' Releases the attachment file handles and the SMTP connection before the next recipient.
+                    MensagemEmail.Dispose()
+                    SMTP.Dispose()
+                End Try
             Next
             Return True
         Catch ex As Exception

@@ -16,12 +16,18 @@ Public Class GetSocket
             Dim endPoint As New IPEndPoint(address, port)
             Dim tempSocket As New Socket(endPoint.AddressFamily, SocketType.Stream, ProtocolType.Tcp)
 
-            tempSocket.Connect(endPoint)
+            Try
+                tempSocket.Connect(endPoint)
+            Catch ex As SocketException
+                tempSocket.Close()
+                Continue For
+            End Try
 
             If tempSocket.Connected Then
                 s = tempSocket
                 Exit For
             Else
+                tempSocket.Close()
                 Continue For
             End If
         Next

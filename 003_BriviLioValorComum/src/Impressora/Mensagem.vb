@@ -712,8 +712,8 @@ Namespace Impressora
             System.Globalization.CultureInfo.DefaultThreadCurrentCulture = Cultura
             System.Globalization.CultureInfo.DefaultThreadCurrentUICulture = Cultura
             System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("pt-BR", False)
-            Dim VlTransfCH As Decimal
-            Dim VlTransfTotal As Decimal
+            Dim VlTransfCH As String
+            Dim VlTransfTotal As String
             If NoModeloImpressora = 5 Then
                 sb.AppendLine(Texto.FixaTamanhoVariavel("-------------------------------------------", 43, " ", ContentAlignment.MiddleCenter))
                 sb.AppendLine(Texto.FixaTamanhoVariavel(NmPessoa, 43, " ", ContentAlignment.MiddleCenter))
@@ -753,8 +753,8 @@ Namespace Impressora
                 sb.AppendLine("|---|------|------|-----|---------|------------|")
                 ' "|TOTAL     |" spans the BCO and CH INI columns (3 + 1 + 6 = 10 characters),
                 ' which keeps the quantity and amount under their headers. The quantity comes from
-                ' QtTotalCheques. The amount is the same VlTransfTotal printed in the row above.
-                sb.Append("|TOTAL     |      |" & QtTotalCheques.ToString.PadLeft(5, "0") & "|         |" & VlTransfTotal.ToString.PadLeft(12, CType(" ", Char)) & "|")
+                ' QtTotalCheques. The amount is the overall total from VlTotalCheques.
+                sb.Append("|TOTAL     |      |" & QtTotalCheques.ToString.PadLeft(5, "0") & "|         |" & Format(VlTotalCheques, "#,###,##0.00").PadLeft(12, CType(" ", Char)) & "|")
                 sb.AppendLine("")
                 sb.AppendLine("")
                 sb.AppendLine("")
@@ -797,7 +797,7 @@ Namespace Impressora
                 sb.AppendLine("|---|------|------|-----|---------|------------|")
                 ' The TOTAL row uses the same spanning cell as above. In this branch no line break
                 ' follows it before the trailer.
-                sb.Append("|TOTAL     |      |" & QtTotalCheques.ToString.PadLeft(5, "0") & "|         |" & VlTransfTotal.ToString.PadLeft(12, CType(" ", Char)) & "|")
+                sb.Append("|TOTAL     |      |" & QtTotalCheques.ToString.PadLeft(5, "0") & "|         |" & Format(VlTotalCheques, "#,###,##0.00").PadLeft(12, CType(" ", Char)) & "|")
                 If NoModeloImpressora = 1 Then
                     sb.AppendLine("<sl>3</sl> ")
                     sb.AppendLine("<gui></gui>")
@@ -1043,7 +1043,7 @@ Namespace Impressora
                 ' starts at position 4 and returns characters 4 to 12.
                 If CdGrupoAnterior = "8.2" Then
                     sb.Append(Texto.FixaTamanhoVariavel(ResumoDeCaixaTipoVO.NmItem, 18, " ", ContentAlignment.MiddleLeft) & " " &
-                                Texto.FixaTamanhoVariavel(Mid(ResumoDeCaixaTipoVO.NmItem, Len(ResumoDeCaixaTipoVO.NmItem) - 8, 9), 9, " ", ContentAlignment.MiddleLeft) & " " &
+                                Texto.FixaTamanhoVariavel(Mid(ResumoDeCaixaTipoVO.NmItem, Math.Max(1, Len(ResumoDeCaixaTipoVO.NmItem) - 8), 9), 9, " ", ContentAlignment.MiddleLeft) & " " &
                                 Texto.FixaTamanhoVariavel(Format(ResumoDeCaixaTipoVO.Valor1, "########0"), 9, " ", ContentAlignment.MiddleRight) & " " &
                                 Texto.FixaTamanhoVariavel(Format(ResumoDeCaixaTipoVO.Valor3, "###,##0.00"), 9, " ", ContentAlignment.MiddleRight))
                 Else
@@ -1174,7 +1174,7 @@ Namespace Impressora
                         ' Item rows total 18 + 1 + 10 + 1 + 10 + 1 + 9 = 50 characters, the same
                         ' width as the dash rules and the TOTAL line.
                         sb.Append(Texto.FixaTamanhoVariavel(ResumoDeCaixaTipoVO.NmItem, 18, " ", ContentAlignment.MiddleLeft) & " " &
-                                    Texto.FixaTamanhoVariavel(Mid(ResumoDeCaixaTipoVO.NmItem, Len(ResumoDeCaixaTipoVO.NmItem) - 8, 9), 10, " ", ContentAlignment.MiddleLeft) & " " &
+                                    Texto.FixaTamanhoVariavel(Mid(ResumoDeCaixaTipoVO.NmItem, Math.Max(1, Len(ResumoDeCaixaTipoVO.NmItem) - 8), 9), 10, " ", ContentAlignment.MiddleLeft) & " " &
                                     Texto.FixaTamanhoVariavel(Format(ResumoDeCaixaTipoVO.Valor1, "########0"), 10, " ", ContentAlignment.MiddleRight) & " " &
                                     Texto.FixaTamanhoVariavel(Format(ResumoDeCaixaTipoVO.Valor3, "###,##0.00"), 9, " ", ContentAlignment.MiddleRight))
                     Else
@@ -1252,7 +1252,7 @@ Namespace Impressora
 
                     If CdGrupoAnterior = "8.2" Then
                         sb.Append(Texto.FixaTamanhoVariavel(ResumoDeCaixaTipoVO.NmItem, 18, " ", ContentAlignment.MiddleLeft) & " " &
-                                    Texto.FixaTamanhoVariavel(Mid(ResumoDeCaixaTipoVO.NmItem, Len(ResumoDeCaixaTipoVO.NmItem) - 8, 9), 10, " ", ContentAlignment.MiddleLeft) & " " &
+                                    Texto.FixaTamanhoVariavel(Mid(ResumoDeCaixaTipoVO.NmItem, Math.Max(1, Len(ResumoDeCaixaTipoVO.NmItem) - 8), 9), 10, " ", ContentAlignment.MiddleLeft) & " " &
                                     Texto.FixaTamanhoVariavel(Format(ResumoDeCaixaTipoVO.Valor1, "########0"), 10, " ", ContentAlignment.MiddleRight) & " " &
                                     Texto.FixaTamanhoVariavel(Format(ResumoDeCaixaTipoVO.Valor3, "###,##0.00"), 9, " ", ContentAlignment.MiddleRight))
                     Else
@@ -1418,7 +1418,7 @@ Namespace Impressora
             System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("pt-BR", False)
 
             If NoModeloImpressora = 5 Then
-                sb.AppendLine(Texto.FixaTamanhoVariavel("-------------------------------------------", 48, " ", ContentAlignment.MiddleCenter))
+                sb.AppendLine(Texto.FixaTamanhoVariavel("-------------------------------------------", 43, " ", ContentAlignment.MiddleCenter))
                 sb.AppendLine(Texto.FixaTamanhoVariavel(NmPessoa, 43, " ", ContentAlignment.MiddleCenter))
                 sb.AppendLine(Texto.FixaTamanhoVariavel(CdCgcCpf, 43, " ", ContentAlignment.MiddleCenter))
                 sb.AppendLine(Texto.FixaTamanhoVariavel(CdIEstRg, 43, " ", ContentAlignment.MiddleCenter))
@@ -1524,7 +1524,7 @@ Namespace Impressora
             System.Globalization.CultureInfo.DefaultThreadCurrentUICulture = Cultura
             System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("pt-BR", False)
             If NoModeloImpressora = 5 Then
-                sb.AppendLine(Texto.FixaTamanhoVariavel("-------------------------------------------", 48, " ", ContentAlignment.MiddleCenter))
+                sb.AppendLine(Texto.FixaTamanhoVariavel("-------------------------------------------", 43, " ", ContentAlignment.MiddleCenter))
                 sb.AppendLine(Texto.FixaTamanhoVariavel(NmPessoa, 43, " ", ContentAlignment.MiddleCenter))
                 sb.AppendLine(Texto.FixaTamanhoVariavel(CdCgcCpf, 43, " ", ContentAlignment.MiddleCenter))
                 sb.AppendLine(Texto.FixaTamanhoVariavel(CdIEstRg, 43, " ", ContentAlignment.MiddleCenter))

@@ -280,7 +280,7 @@ Public Class InterfaceGunnebo
     ''' <returns>Retorna Integer</returns>
     ''' <remarks></remarks>
     <DllImport("C:\Valor5\Gunnebo\GCPlug.dll", EntryPoint:="GATECASH_Desmagnetizacao")>
-    Public Shared Function GATECASH_Desmagnetizacao() As Long
+    Public Shared Function GATECASH_Desmagnetizacao() As Integer
     End Function
 
     ''' <summary>
@@ -358,7 +358,7 @@ Public Class InterfaceGunnebo
     ''' <returns>Retorna Integer</returns>
     ''' <remarks></remarks>
     <DllImport("C:\Valor5\Gunnebo\GCPlug.dll", EntryPoint:="GATECASH_DiferencaItemEx")>
-    Public Shared Function GATECASH_DiferencaItemEx(ByVal Sequencia As Long, ByVal Diferenca As Double, ByVal Motivo As String) As Integer
+    Public Shared Function GATECASH_DiferencaItemEx(ByVal Sequencia As Integer, ByVal Diferenca As Double, ByVal Motivo As String) As Integer
     End Function
 #End Region
 

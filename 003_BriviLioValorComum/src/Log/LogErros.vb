@@ -23,7 +23,7 @@ Public Class LogErros
         Dim tempEx As New Exception(sbLog.ToString)
 
         ' Grava o Log de erro no arquivo.
-        logs.WriteException(tempEx, TraceEventType.Error, sbLog.ToString)
+        logs.WriteException(tempEx, severity, sbLog.ToString)
 
     End Sub
     Public Shared Sub EscreverLogTexto0909(ByVal DsCaminhoLog As String, ByVal msgLog As String)

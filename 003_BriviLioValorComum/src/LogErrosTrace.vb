@@ -9,7 +9,7 @@ Public Class LogErrosTrace
         Dim QualMetodo3 As New StackFrame(3)
         Dim QualMetodo4 As New StackFrame(4)
 
-        Dim Local As String = QualMetodo.GetMethod().Name & " - " & QualMetodo2.GetMethod().Name & " - " & QualMetodo3.GetMethod().Name & " - " & QualMetodo4.GetMethod().Name
+        Dim Local As String = NomeMetodo(QualMetodo) & " - " & NomeMetodo(QualMetodo2) & " - " & NomeMetodo(QualMetodo3) & " - " & NomeMetodo(QualMetodo4)
 
         Dim sbLog As New Text.StringBuilder
         'Não existindo o diretório que deseja gravar o log
@@ -105,4 +105,10 @@ Public Class LogErrosTrace
         Next
 
     End Sub
+
+    Private Shared Function NomeMetodo(ByVal Quadro As StackFrame) As String
+        Dim Metodo As Reflection.MethodBase = Quadro.GetMethod()
+        If Metodo Is Nothing Then Return String.Empty
+        Return Metodo.Name
+    End Function
 End Class

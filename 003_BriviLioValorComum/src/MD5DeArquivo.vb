@@ -24,17 +24,17 @@ Public Class MD5DeArquivo
         Try
 
 
-            Dim fs As New System.IO.FileStream(DsCaminhoArq1, IO.FileMode.Open)
+            Dim fs As New System.IO.FileStream(DsCaminhoArq1, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
             Dim sr As New System.IO.StreamReader(fs)
-            Dim bytesArq1() As Byte = objEncodificador.GetBytes(sr.ReadToEnd())
-            Dim md5Arq1 As String = objEncodificador.GetString(objMD5DeArquivo.ComputeHash(bytesArq1))
+            Dim bytesArq1() As Byte = objMD5DeArquivo.ComputeHash(fs)
+            Dim md5Arq1 As String = BitConverter.ToString(bytesArq1)
             sr.Close()
             fs.Close()
 
-            fs = New System.IO.FileStream(DsCaminhoArq2, IO.FileMode.Open)
+            fs = New System.IO.FileStream(DsCaminhoArq2, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
             sr = New System.IO.StreamReader(fs)
-            Dim bytesArq2() As Byte = objEncodificador.GetBytes(sr.ReadToEnd())
-            Dim md5Arq2 As String = objEncodificador.GetString(objMD5DeArquivo.ComputeHash(bytesArq2))
+            Dim bytesArq2() As Byte = objMD5DeArquivo.ComputeHash(fs)
+            Dim md5Arq2 As String = BitConverter.ToString(bytesArq2)
             CompararAquivo = (md5Arq1 = md5Arq2)
             sr.Close()
             fs.Close()
@@ -176,7 +176,7 @@ Public Class MD5DeArquivo
             If Not (IO.File.Exists(filepath)) Then
                 Throw New Exception("Arquivo inexistente")
             End If
-            Dim myFile As FileStream = New FileStream(filepath, FileMode.Open)
+            Dim myFile As FileStream = New FileStream(filepath, FileMode.Open, FileAccess.Read, FileShare.Read)
             Dim objMD5 As MD5CryptoServiceProvider = New MD5CryptoServiceProvider()
             objMD5.ComputeHash(myFile)
             myFile.Close()
@@ -192,7 +192,7 @@ Public Class MD5DeArquivo
             Return retVal
 
         Catch ex As Exception
-            Return ex.Message
+            Throw
         End Try
     End Function
 End Class

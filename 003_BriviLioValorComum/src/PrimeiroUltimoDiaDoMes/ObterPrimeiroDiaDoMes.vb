@@ -3,7 +3,7 @@ Public Class ObterPrimeiroDiaDoMes
 
     Public Shared Function PrimeiroDiaMes(ByVal DtInicioEvento As DateTime) As DateTime
         Dim PrimeiroDia As DateTime
-        PrimeiroDia = CDate("01" & "/ " & Month(DtInicioEvento) & "/ " & Year(DtInicioEvento))
+        PrimeiroDia = DateSerial(Year(DtInicioEvento), Month(DtInicioEvento), 1)
 
         Return PrimeiroDia
     End Function

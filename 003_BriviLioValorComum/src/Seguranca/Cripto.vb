@@ -158,9 +158,16 @@ Namespace Seguranca
 
             Dim decryptedByteCount As Integer
 
-            decryptedByteCount = cryptoStream.Read(plainTextBytes, _
-                                                   0, _
-                                                   plainTextBytes.Length)
+            decryptedByteCount = 0
+
+            Dim bytesRead As Integer
+
+            Do
+                bytesRead = cryptoStream.Read(plainTextBytes, _
+                                              decryptedByteCount, _
+                                              plainTextBytes.Length - decryptedByteCount)
+                decryptedByteCount += bytesRead
+            Loop While bytesRead > 0
 
             memoryStream.Close()
             cryptoStream.Close()

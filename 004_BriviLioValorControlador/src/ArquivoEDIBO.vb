@@ -72,7 +72,7 @@ Public Class ArquivoEDIBO
     Private _vlTotalRejeitado As Decimal
 
 
-    Private _vlTotalRotativo As Integer
+    Private _vlTotalRotativo As Decimal
 
 
     Private _noCheckSum As Integer
@@ -340,11 +340,11 @@ Public Class ArquivoEDIBO
         End Set
     End Property
 
-    Public Property VlTotalRotativo As Integer
+    Public Property VlTotalRotativo As Decimal
         Get
             Return Me._vlTotalRotativo
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             If Not Me._vlTotalRotativo = value Then
                 Me._vlTotalRotativo = value
                 Me._icFoiAtualizado = True

@@ -755,7 +755,7 @@ Public Class ArquivoEDIDALSqlServer
 			.Parameters.Add("@VlTotalLiquido", SqlDbType.Decimal, 15, "VlTotalLiquido")
 			.Parameters.Add("@VlTotalParceladoSemJuros", SqlDbType.Decimal, 15, "VlTotalParceladoSemJuros")
 			.Parameters.Add("@VlTotalRejeitado", SqlDbType.Decimal, 15, "VlTotalRejeitado")
-			.Parameters.Add("@VlTotalRotativo", SqlDbType.Int, 10, "VlTotalRotativo")
+			.Parameters.Add("@VlTotalRotativo", SqlDbType.Decimal, 15, "VlTotalRotativo")
 		End With
 
 		Return cmd
@@ -789,7 +789,7 @@ Public Class ArquivoEDIDALSqlServer
 			.Parameters.Add("@VlTotalLiquido", SqlDbType.Decimal, 15, "VlTotalLiquido")
 			.Parameters.Add("@VlTotalParceladoSemJuros", SqlDbType.Decimal, 15, "VlTotalParceladoSemJuros")
 			.Parameters.Add("@VlTotalRejeitado", SqlDbType.Decimal, 15, "VlTotalRejeitado")
-			.Parameters.Add("@VlTotalRotativo", SqlDbType.Int, 10, "VlTotalRotativo")
+			.Parameters.Add("@VlTotalRotativo", SqlDbType.Decimal, 15, "VlTotalRotativo")
 		End With
 		Return cmd
 	End Function

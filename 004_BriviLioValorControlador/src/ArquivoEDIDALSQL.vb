@@ -496,19 +496,21 @@ Friend Class ArquivoEDIDALSQL
         sql.AppendLine("       And IdArquivoEDI =@IdArquivoEDI")
         sql.AppendLine("       And IdAdministradoraCartao =@IdAdministradoraCartao")
         sql.AppendLine(vbCrLf)
-        ' This second statement is limited to the file being updated. It deletes this
-        ' administrator's ArquivoEDI row for the file when it has no ResumoDeVendaEDI row with the
-        ' same file id, administrator and establishment. It runs after the update in the same
-        ' batch, so the header is removed if its summaries are not stored yet at that moment.
-        sql.AppendLine(" delete arquivoedi ")
-        sql.AppendLine(" from arquivoedi ")
-        sql.AppendLine(" where  not exists (select 1 ")
-        sql.AppendLine("					from ResumoDeVendaEDI  ")
-        sql.AppendLine("					where arquivoedi.IdArquivoEDI = ResumoDeVendaEDI.IdArquivoEDI ")
-        sql.AppendLine("							and arquivoedi.IdAdministradoraCartao = ResumoDeVendaEDI.IdAdministradoraCartao ")
-        sql.AppendLine("							and arquivoedi.NoEstabelecimento = ResumoDeVendaEDI.NoEstabelecimento)  ")
-        sql.AppendLine("        and arquivoedi.IdArquivoEDI = @IdArquivoEDI ")
-        sql.AppendLine("        and arquivoedi.IdAdministradoraCartao = @IdAdministradoraCartao ")
+        ' This second statement is written only when HrFinalImportacao is given and is limited
+        ' to the file being updated. It deletes this administrator's ArquivoEDI row for the file
+        ' when it has no ResumoDeVendaEDI row with the same file id, administrator and
+        ' establishment. It runs after the update in the same batch.
+        If HrFinalImportacao <> Nothing Then
+            sql.AppendLine(" delete arquivoedi ")
+            sql.AppendLine(" from arquivoedi ")
+            sql.AppendLine(" where  not exists (select 1 ")
+            sql.AppendLine("					from ResumoDeVendaEDI  ")
+            sql.AppendLine("					where arquivoedi.IdArquivoEDI = ResumoDeVendaEDI.IdArquivoEDI ")
+            sql.AppendLine("							and arquivoedi.IdAdministradoraCartao = ResumoDeVendaEDI.IdAdministradoraCartao ")
+            sql.AppendLine("							and arquivoedi.NoEstabelecimento = ResumoDeVendaEDI.NoEstabelecimento)  ")
+            sql.AppendLine("        and arquivoedi.IdArquivoEDI = @IdArquivoEDI ")
+            sql.AppendLine("        and arquivoedi.IdAdministradoraCartao = @IdAdministradoraCartao ")
+        End If
 
         Return sql.ToString()
 
@@ -1225,16 +1227,14 @@ Friend Class ArquivoEDIDALSQL
         sql.AppendLine("DELETE parcela_comprovante_ee")
         sql.AppendLine("FROM   arquivo_ee")
         sql.AppendLine("       INNER JOIN resumo_ee ON resumo_ee.id_arquivo_ee = arquivo_ee.id_arquivo_ee")
-        sql.AppendLine("	   INNER JOIN parcela_resumo_ee ON parcela_resumo_ee.id_resumo_ee = resumo_ee.id_resumo_ee")
-        ' Receipts are reached only through summaries that have at least one parcela_resumo_ee
-        ' row.
+        ' Receipts are reached through their summaries whether or not those have any
+        ' parcela_resumo_ee row.
         sql.AppendLine("	   INNER JOIN comprovante_ee ON comprovante_ee.id_resumo_ee = resumo_ee.id_resumo_ee")
         sql.AppendLine("	   INNER JOIN parcela_comprovante_ee ON parcela_comprovante_ee.id_comprovante_ee = comprovante_ee.id_comprovante_ee")
         sql.AppendLine("WHERE  arquivo_ee.dt_emissao < DATEADD(DAY,-180,GETDATE())")
         sql.AppendLine("DELETE comprovante_ee")
         sql.AppendLine("FROM   arquivo_ee")
         sql.AppendLine("       INNER JOIN resumo_ee ON resumo_ee.id_arquivo_ee = arquivo_ee.id_arquivo_ee")
-        sql.AppendLine("	   INNER JOIN parcela_resumo_ee ON parcela_resumo_ee.id_resumo_ee = resumo_ee.id_resumo_ee")
         sql.AppendLine("	   INNER JOIN comprovante_ee ON comprovante_ee.id_resumo_ee = resumo_ee.id_resumo_ee")
         sql.AppendLine("WHERE  arquivo_ee.dt_emissao < DATEADD(DAY,-180,GETDATE())")
         sql.AppendLine("DELETE ajuste_ee")
@@ -1242,8 +1242,7 @@ Friend Class ArquivoEDIDALSQL
         sql.AppendLine("       INNER JOIN resumo_ee ON resumo_ee.id_arquivo_ee = arquivo_ee.id_arquivo_ee")
         sql.AppendLine("	   INNER JOIN ajuste_ee ON ajuste_ee.id_resumo_ee = resumo_ee.id_resumo_ee")
         sql.AppendLine("WHERE  arquivo_ee.dt_emissao < DATEADD(DAY,-180,GETDATE())")
-        ' parcela_resumo_ee is deleted only after the receipt and receipt-instalment deletes
-        ' above, because those deletes find their rows through it.
+        ' parcela_resumo_ee is deleted after the receipt and receipt-instalment deletes above.
         sql.AppendLine("DELETE parcela_resumo_ee")
         sql.AppendLine("FROM   arquivo_ee")
         sql.AppendLine("       INNER JOIN resumo_ee ON resumo_ee.id_arquivo_ee = arquivo_ee.id_arquivo_ee")

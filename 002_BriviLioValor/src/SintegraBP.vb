@@ -167,7 +167,7 @@ Public Class SintegraBP
                 ' Senão, grava o último registro que foi gerado antes do cancelamento solicitado
                 ' pelo cliente
 
-                If Me.CancelaExportacao(Me.Cancelamento) Then
+                If Me.Cancelamento Then
                     ' Leaving the loop skips the remaining groups, but the lines built so far
                     ' are still written below. If the stop comes before group 14, the file has
                     ' no totals record.

@@ -229,7 +229,7 @@ Partial Class SpedFiscalDALSQL
         ' units at table 10.00 sold at 10.50 with no final adjustment gives 2 × 0.50 = 1.00.
         query.AppendLine("         Sum(Case When ItemCupomFiscal.Ic_Excluido = 0 Then")
         query.AppendLine("          Case When ItemCupomFiscal.Vl_UnitTabela < (ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_AltFinalCupom) Then")
-        query.AppendLine("               Round(ItemCupomFiscal.Qt_Unidade  * (ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_UnitTabela ) ,2)")
+        query.AppendLine("               Round(ItemCupomFiscal.Qt_Unidade  * (ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_AltFinalCupom - ItemCupomFiscal.Vl_UnitTabela ) ,2)")
         query.AppendLine("          Else 0")
         query.AppendLine("          End")
         query.AppendLine("             Else 0")

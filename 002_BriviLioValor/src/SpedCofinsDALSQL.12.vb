@@ -44,7 +44,7 @@ Partial Class SpedCofinsDALSQL
         SQL.AppendLine("             End) As VlCancelamentoItem,")
         SQL.AppendLine("         Sum(Case When ItemCupomFiscal.Ic_Excluido = 0 Then")
         SQL.AppendLine("          Case When ItemCupomFiscal.Vl_UnitTabela < (ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_AltFinalCupom) Then")
-        SQL.AppendLine("               Round(ItemCupomFiscal.Qt_Unidade  * (ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_UnitTabela ) ,2)")
+        SQL.AppendLine("               Round(ItemCupomFiscal.Qt_Unidade  * (ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_AltFinalCupom - ItemCupomFiscal.Vl_UnitTabela ) ,2)")
         SQL.AppendLine("          Else 0")
         SQL.AppendLine("          End")
         SQL.AppendLine("             Else 0")

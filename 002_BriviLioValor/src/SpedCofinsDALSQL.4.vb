@@ -453,15 +453,17 @@ Partial Friend Class SpedCofinsDALSQL
 		sql.AppendLine("         End As Cd_IEst,")
 		sql.AppendLine("         Cidade.Cd_CidadeIBGE,")
 		sql.AppendLine("         '' As Cd_Suframa,")
-        ' The address here is always abbreviation plus street, without the Ds_Complemento fallback
-        ' used above. An empty street with no abbreviation yields a single space, and
-        ' Ds_Complemento is copied as stored.
-        sql.AppendLine("         RTrim(IsNull(TipoLogradouro.Ds_AbreviadoTipoLogradouro,'')) + ' ' + RTrim(IsNull(Pessoa.Nm_Logradouro,'')) As Ds_Endereco,")
+        ' This uses the same address form as the supplier, customer, receipt and closing inserts.
+        sql.AppendLine("         Case When IsNull(Pessoa.Nm_Logradouro,'') = '' Then Pessoa.Ds_Complemento")
+        sql.AppendLine("              Else RTrim(IsNull(TipoLogradouro.Ds_AbreviadoTipoLogradouro,'')) + ' ' + RTrim(IsNull(Pessoa.Nm_Logradouro,''))")
+        sql.AppendLine("         End As Ds_Endereco,")
 		sql.AppendLine("         Case IsNull(Pessoa.No_Imovel, 0)")
 		sql.AppendLine("              When 0 Then 'S/N'")
 		sql.AppendLine("              Else CAST(Pessoa.No_Imovel As Varchar)")
 		sql.AppendLine("         End As No_Imovel,")
-        sql.AppendLine("         Pessoa.Ds_Complemento,")
+        sql.AppendLine("         Case When IsNull(Pessoa.Nm_Logradouro,'') = '' Then ''")
+        sql.AppendLine("              Else Pessoa.Ds_Complemento")
+        sql.AppendLine("         End As Ds_Complemento,")
 		sql.AppendLine("         IsNull(Bairro.Nm_Bairro,'') As Nm_Bairro")
 		sql.AppendLine("FROM     CTRC")
 		sql.AppendLine("         INNER JOIN Pessoa On Pessoa.Cd_Pessoa = CTRC.Cd_Fornecedor")

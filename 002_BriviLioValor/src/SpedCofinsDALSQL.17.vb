@@ -150,18 +150,18 @@ Partial Class SpedCofinsDALSQL
         VarLinha.AppendLine("")
         VarLinha.AppendLine("SELECT   Pessoa.Cd_CgcCpf,")
         ' These fixed values become the coupon rows' model, series, sub-series and situation.
-        ' Because SELECT INTO takes its column types from these expressions, changing a literal
-        ' changes what the invoice insert must fit.
-        VarLinha.AppendLine("         '2D' As Cd_Modelo,")
-        VarLinha.AppendLine("         '' As Cd_Serie,")
-        VarLinha.AppendLine("         '' As Cd_SubSerie,")
+        ' SELECT INTO takes its column types from these expressions; the empty TipoNF subqueries
+        ' give the first three TipoNF's types and allow NULL, so the invoice insert below fits.
+        VarLinha.AppendLine("         Coalesce((Select Top 0 TipoNF.Ds_ModeloNF From TipoNF),'2D') As Cd_Modelo,")
+        VarLinha.AppendLine("         Coalesce((Select Top 0 TipoNF.Ds_Serie From TipoNF),'') As Cd_Serie,")
+        VarLinha.AppendLine("         Coalesce((Select Top 0 Convert(Varchar(11), TipoNF.Cd_SubSerie) From TipoNF),'') As Cd_SubSerie,")
         VarLinha.AppendLine("         '00' As Cd_Situacao,")
         ' Each item is rounded to 2 places before summing. For example, two items of 1 × 0.333
         ' give 0.33 + 0.33 = 0.66, where rounding the sum would give 0.67. The amount is net of
         ' Vl_AltFinalCupom.
         VarLinha.AppendLine("         IsNull(Round(Sum(Round(ItemCupomFiscal.Qt_Unidade * (ItemCupomFiscal.Vl_UnitVenda - ItemCupomFiscal.Vl_AltFinalCupom),2)),2),0) As Vl_Total,")
-        ' Counts distinct coupon numbers within each group, not item rows.
-        VarLinha.AppendLine("         Count(Distinct Cupomfiscal.No_Cupomfiscal) As Qt_Documentos,")
+        ' Counts distinct coupons (printer, number and issue date) within each group, not item rows.
+        VarLinha.AppendLine("         Count(Distinct Convert(Varchar(Max), CupomFiscal.No_Impressora) + '|' + Convert(Varchar(Max), Cupomfiscal.No_Cupomfiscal) + '|' + Convert(Varchar(Max), CupomFiscal.Dt_Emissao, 121)) As Qt_Documentos,")
         VarLinha.AppendLine("         ItemCupomFiscal.No_CstPisCofins As No_CstSaida,")
         VarLinha.AppendLine("         ItemCupomFiscal.Cd_CFOP As Cd_CFOP,")
         VarLinha.AppendLine("         IsNull(ParametroSpedPisCofinsCfop.Ds_IdentificacaoContaContabil,'') As Ds_IdentificacaoContaContabil")

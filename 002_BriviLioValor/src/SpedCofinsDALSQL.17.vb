@@ -284,7 +284,8 @@ Partial Class SpedCofinsDALSQL
             VarLinha.AppendLine("FROM     NotaEntrada")
             VarLinha.AppendLine("         INNER JOIN TipoNF On TipoNF.Cd_PessoaUsuaria = NotaEntrada.Cd_PessoaUsuaria")
             VarLinha.AppendLine("                    And TipoNF.Cd_TipoNF = NotaEntrada.Cd_TipoNF")
-            VarLinha.AppendLine("         INNER JOIN ItemNotaEntrada ON ItemNotaEntrada.No_Entrada = NotaEntrada.No_Entrada")
+            VarLinha.AppendLine("         INNER JOIN ItemNotaEntrada ON ItemNotaEntrada.Cd_PessoaUsuaria = NotaEntrada.Cd_PessoaUsuaria")
+            VarLinha.AppendLine("                    And ItemNotaEntrada.No_Entrada = NotaEntrada.No_Entrada")
             ' The inner joins on Produto and CFOP drop items lacking either, from the totals and
             ' from the count.
             VarLinha.AppendLine("         INNER JOIN Produto On Produto.Cd_PessoaUsuaria = ItemNotaEntrada.Cd_PessoaUsuaria")

@@ -23,7 +23,7 @@ Partial Class SpedFiscalDALSQL
         sb.AppendLine("        INNER JOIN Produto D ON D.Cd_PessoaUsuaria = A.Cd_PessoaUsuaria")
         sb.AppendLine("                   And D.Cd_Produto = A.Cd_ProdutoItem")
         sb.AppendLine("WHERE   B.Cd_PessoaUsuaria = @CdPessoaUsuaria")
-        sb.AppendLine("        And B.Dt_Entrega Between @DtInicio And @DtFinal")
+        sb.AppendLine("        And Convert(Date, B.Dt_Entrega) Between @DtInicio And @DtFinal")
         ' Only type 1 limits receipts to these note types; any other value takes receipts of every
         ' type.
         If NoTipoSped = 1 Then    ' Sped Fiscal

@@ -63,7 +63,7 @@ Partial Friend Class SpedFiscalDALSQL
         SQL.AppendLine("       INNER JOIN TipoNF H On H.Cd_PessoaUsuaria = G.Cd_PessoaUsuaria")
         SQL.AppendLine("                  And H.Cd_TipoNF = G.Cd_TipoNF")
         SQL.AppendLine("WHERE  G.Cd_PessoaUsuaria = @CdPessoaUsuaria")
-        SQL.AppendLine("       And G.Dt_Entrega Between  @DtInicio  and  @DtFinal")
+        SQL.AppendLine("       And Convert(Date, G.Dt_Entrega) Between  @DtInicio  and  @DtFinal")
 
 
         ' The two lists differ only in type 255, which is included unless NoTipoSped is 1.
@@ -106,7 +106,7 @@ Partial Friend Class SpedFiscalDALSQL
         SQL.AppendLine("       INNER JOIN NotaSaida G ON G.Cd_Destinatario = A.Cd_Pessoa")
         SQL.AppendLine("WHERE  G.Cd_PessoaUsuaria = @CdPessoaUsuaria")
         ' Converting to Date drops the time, so a note issued at any hour of @DtFinal is still
-        ' inside BETWEEN. Dt_Entrega in the incoming-note insert is compared as stored.
+        ' inside BETWEEN, as Dt_Entrega is in the incoming-note insert.
         SQL.AppendLine("       And Convert(Date,G.Dt_Emissao) Between @DtInicio  and @DtFinal")
         ' Rows whose No_StatusNFe is NULL are also dropped, because NOT IN yields unknown for
         ' NULL.

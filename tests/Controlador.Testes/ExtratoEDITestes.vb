@@ -128,4 +128,19 @@ Public Class ExtratoEDITestes
         Assert.Equal({5D, 5D}, Vendas.Select(Function(r) r.VlRejeitado))
     End Sub
 
+    ''' <summary>
+    ''' A header stored with a revolving total in cents, then given its company name before its
+    ''' summaries: it stays, with its cents.
+    ''' </summary>
+    <Fact>
+    Public Sub CabecalhoComNomeDaEmpresaAntesDosResumosFicaComOsCentavos()
+        Dim BP As New ArquivoEDIBP(ControladorBancoFixture.Usuario())
+        Dim Arquivo As ArquivoEDIBO = BP.Novo()
+        Arquivo.IdAdministradoraCartao = 6101 : Arquivo.NoEstabelecimento = 6101 : Arquivo.NoAquivoEDI = 1 : Arquivo.DtEmissao = #3/2/2024# : Arquivo.VlTotalRotativo = 12.34D
+        BP.Incluir(Arquivo)
+        BP.AtualizarArquivoEDI(Arquivo, NmEmpresa:="POSTO 61")
+        Dim Lido As ArquivoEDIBO = Assert.Single(BP.Consultar(IdAdministradoraCartao:=6101))
+        Assert.Equal("POSTO 61 12.34", Lido.NmEmpresa & " " & Lido.VlTotalRotativo.ToString("0.##", Globalization.CultureInfo.InvariantCulture))
+    End Sub
+
 End Class

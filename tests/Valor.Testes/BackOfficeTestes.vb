@@ -564,4 +564,99 @@ Public Class BackOfficeTestes
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A dipstick reading of 0 cm (TanqueBP.ObterMedidaRegua) gives the volume the tank's table holds
+    ''' at 0 cm.
+    ''' </summary>
+    <Fact>
+    Public Sub MedidaReguaDeZeroCentimetros()
+        Banco.Executar("INSERT INTO Tanque (Cd_PessoaUsuaria, No_Tanque, Tp_MedidaTanque) VALUES (6401, 1, 6401)")
+        Banco.Executar("INSERT INTO MedidaTanque (Tp_MedidaTanque, Qt_Centimetros, Qt_Litros) VALUES (6401, 0, 12), (6401, 10, 150)")
+        Dim BP As New TanqueBP(Enumerador.ModuloSistema.VALOR_POSTO, BancoFixture.Usuario())
+
+        Try
+            Assert.Equal(12D, BP.ObterMedidaRegua(6401, 1, 0D))
+        Finally
+            Banco.Executar("DELETE FROM MedidaTanque WHERE Tp_MedidaTanque = 6401")
+            Banco.Executar("DELETE FROM Tanque WHERE Cd_PessoaUsuaria = 6401")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A new TecBan transaction saved alone (TecBanBP.Salvar) and a card type's customer link saved in
+    ''' a list (TipoCartaoClienteBP.Salvar) are stored.
+    ''' </summary>
+    <Fact>
+    Public Sub SalvarTecBanETipoCartaoClienteGrava()
+        Dim TecBan As New TecBanBP(Enumerador.ModuloSistema.APIBriviLio, BancoFixture.Usuario())
+        Dim Cartoes As New TipoCartaoClienteBP(Enumerador.ModuloSistema.BackOffice, BancoFixture.Usuario())
+
+        Try
+            Dim Transacao As TecBanBO = TecBan.Novo()
+            Transacao.CdPessoaUsuaria = 6402
+            Transacao.DsTipoOperacao = "VEN"
+            Transacao.NoIdentificacao = 6402
+            Transacao.NoAutorizacao = 77
+            TecBan.Salvar(Transacao)
+            Dim Link As TipoCartaoClienteBO = Cartoes.Novo()
+            Link.CdTipoCartao = 6403
+            Link.CdCliente = 1
+            Link.CdPessoaUsuaria = 1
+            Link.NoEstabelecimento = 6403
+            Cartoes.Salvar(New List(Of TipoCartaoClienteBO) From {Link})
+
+            Assert.Equal(77, TecBan.Obter(6402, "VEN", 6402).NoAutorizacao)
+            Assert.Equal(6403, Cartoes.Obter(6403).NoEstabelecimento)
+        Finally
+            Banco.Executar("DELETE FROM TecBan WHERE Cd_PessoaUsuaria = 6402")
+            Banco.Executar("DELETE FROM TipoCartaoCliente WHERE Cd_TipoCartao = 6403")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' An invoice type included with no series (TipoNFBP.Incluir) is stored (its series NULL).
+    ''' </summary>
+    <Fact>
+    Public Sub IncluirTipoNFSemSerie()
+        Dim BP As New TipoNFBP(Enumerador.ModuloSistema.ValorGestor, BancoFixture.Usuario())
+        Dim TipoNF As TipoNFBO = BP.Novo()
+        TipoNF.CdPessoaUsuaria = 6500
+        TipoNF.CdTipoNF = 65
+        TipoNF.DsTipoNF = "NF 6500"
+
+        BP.Incluir(TipoNF)
+
+        Assert.Equal("NF 6500", BP.Obter(6500, 65).DsTipoNF)
+    End Sub
+
+    ''' <summary>
+    ''' The ECF count of cash payment types (TipoRecebimentoBP.VerificarQtTipoDeRecebimento) counts
+    ''' only the company's own, not another company's.
+    ''' </summary>
+    <Fact>
+    Public Sub QtRecebimentoDinheiroEcfSoDaEmpresa()
+        Banco.Executar("INSERT INTO TipoRecebimento (Cd_PessoaUsuaria, Cd_TipoRecebimento, Nm_TipoRecebimento, Fl_DisCobranca) VALUES (6500, 5, 'DINHEIRO', 1), (6501, 5, 'DINHEIRO', 1)")
+        Dim BP As New TipoRecebimentoBP(Enumerador.ModuloSistema.ValorPosSitef, BancoFixture.Usuario())
+
+        Assert.Equal(1, BP.VerificarQtTipoDeRecebimento(6500, 0, Enumerador.OrigemRecebimento.Ecf).QtRecebimentoDinheiro)
+    End Sub
+
+    ''' <summary>
+    ''' A payment type's integration saved with no edit mode (TipoRecebimentoIntegracaoBP.Salvar) updates
+    ''' the stored row of its payment type, also when that row has no operator (NULL).
+    ''' </summary>
+    <Fact>
+    Public Sub SalvarIntegracaoDeRecebimentoSemOperadora()
+        Banco.Executar("INSERT INTO TipoRecebimentoIntegracao (Cd_PessoaUsuaria, Cd_Operadora, Cd_TipoRecebimento, Cd_TipoRecebimentoIntegracao) VALUES (6500, NULL, 65, 6500)")
+        Dim BP As New TipoRecebimentoIntegracaoBP(Enumerador.ModuloSistema.ValorCtrc, BancoFixture.Usuario())
+        Dim Integracao As TipoRecebimentoIntegracaoBO = BP.Novo()
+        Integracao.CdTipoRecebimento = 65
+        Integracao.CdOperadora = 7
+        Integracao.CdTipoRecebimentoIntegracao = 6500
+
+        BP.Salvar(Integracao)
+
+        Assert.Equal(7, Assert.Single(BP.Consultar(65)).CdOperadora)
+    End Sub
+
 End Class

@@ -408,4 +408,66 @@ Public Class FinanceiroTestes
         Assert.Equal(3099, CInt(Consultar("SELECT Cd_Cliente FROM ResgateDeCheque WHERE Cd_PessoaUsuaria = 1 AND Cd_ResgateDeCheque = 3098")))
     End Sub
 
+    ''' <summary>
+    ''' Issue 56: a state (6603) listed by UFBP.Consultar, renamed and saved as a change: the new name
+    ''' is stored, not refused as an outdated record.
+    ''' </summary>
+    <Fact>
+    Public Sub UFConsultadaEAlteradaGuardaONome()
+        Banco.Executar("INSERT INTO UF (Cd_UF, Ds_SiglaUF, Nm_UF) VALUES (6603, 'ZZ', 'UF 6603')")
+        Dim BP As New UFBP(Enumerador.ModuloSistema.ERP_Financeiro, BancoFixture.Usuario())
+        Dim UF As UFBO = BP.Consultar(CdUF:=6603).Single()
+        UF.NmUF = "UF 6603 NOVA"
+        UF.NoEdicaoObjeto = Enumerador.TipoEdicao.Alterar
+
+        BP.Alterar(UF)
+
+        Assert.Equal("UF 6603 NOVA", Consultar("SELECT Nm_UF FROM UF WHERE Cd_UF = 6603"))
+    End Sub
+
+    ''' <summary>
+    ''' Issue 56: voucher 6701 with no driver and no authoriser is read (ValeBP.Obter) and listed to
+    ''' bill (ConsultarValeAFaturar) with "-" for both.
+    ''' </summary>
+    <Fact>
+    Public Sub ValeSemMotoristaNemAutorizadorTrazTraco()
+        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, No_TipoPessoa) VALUES (6701, 'CAIXA 6701', 1), (6702, 'CLIENTE 6702', 1)")
+        Banco.Executar("INSERT INTO Caixa (Cd_PessoaUsuaria, Cd_Caixa, Cd_Funcionario, Dt_Abertura, No_Sequencial) VALUES (1, 6701, 6701, '2024-06-03', 1)")
+        Banco.Executar("INSERT INTO Vale (Cd_PessoaUsuaria, Cd_Vale, Cd_Caixa, Cd_Cliente, Dt_Vale, Vl_Vale) VALUES (1, 6701, 6701, 6702, '2024-06-03', 50)")
+        Dim BP As New ValeBP(Enumerador.ModuloSistema.ValorFinancas, BancoFixture.Usuario())
+
+        Assert.Equal("-", BP.Obter(1, 6701).NmMotorista)
+        Assert.Equal("-", BP.ConsultarValeAFaturar(1, 6702).Single().NmPessoaAutorizou)
+    End Sub
+
+    ''' <summary>
+    ''' Issue 56: of two transport vehicles (6701, 6702), the search by plate brings only its own;
+    ''' vehicle 6703 included with its code gets that code back.
+    ''' </summary>
+    <Fact>
+    Public Sub VeiculoTransportadorPorPlacaEIncluidoComSeuCodigo()
+        Banco.Executar("INSERT INTO VeiculoTransportador (Cd_VeiculoTransportador, Ds_Placa) VALUES (6701, 'VTA6701'), (6702, 'VTA6702')")
+        Dim BP As New VeiculoTransportadorBP(Enumerador.ModuloSistema.Terraplenagem, BancoFixture.Usuario())
+        Dim Veiculo As VeiculoTransportadorBO = BP.Novo()
+        Veiculo.CdVeiculoTransportador = 6703
+        Veiculo.DsPlaca = "VTA6703"
+
+        Assert.Equal(6701, BP.Consultar(DsPlaca:="VTA6701").Single().CdVeiculoTransportador)
+        Assert.Equal(6703, BP.Incluir(Veiculo))
+    End Sub
+
+    ''' <summary>
+    ''' Issue 56: card sale 6701 deleted alone (VendaCartaoBP.Excluir) is gone.
+    ''' </summary>
+    <Fact>
+    Public Sub ExcluirVendaCartaoApagaAVenda()
+        Banco.Executar("INSERT INTO BandeiraCartao (Cd_PessoaUsuaria, Cd_BandeiraCartao, Nm_BandeiraCartao) VALUES (1, 6701, 'BANDEIRA 6701')")
+        Banco.Executar("INSERT INTO VendaCartao (Cd_PessoaUsuaria, Cd_VendaCartao, Cd_BandeiraCartao, No_Parcela, Vl_VendaCartao) VALUES (1, 6701, 6701, 1, 80)")
+        Dim BP As New VendaCartaoBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario())
+
+        BP.Excluir(BP.Obter(1, 6701))
+
+        Assert.Equal(0, CInt(Consultar("SELECT COUNT(*) FROM VendaCartao WHERE Cd_PessoaUsuaria = 1 AND Cd_VendaCartao = 6701")))
+    End Sub
+
 End Class

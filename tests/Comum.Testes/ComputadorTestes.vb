@@ -4,7 +4,7 @@ Imports Xunit
 Public Class ComputadorTestes
 
     ''' <summary>
-    ''' Issue 20: the program's own CreateObject("Scripting.FileSystemObject") call makes the class
+    ''' The program's own CreateObject("Scripting.FileSystemObject") call makes the class
     ''' whose ProgId fits among the loaded assemblies (the web host loads all of bin/; here the
     ''' expected value loads it), and the drive serial comes back as text without its sign.
     ''' </summary>

@@ -4,7 +4,7 @@ Imports Xunit
 Public Class ComumTestes
 
     ''' <summary>
-    ''' Issue 56 (Mensagem mend): the transfer slip's TOTAL row shows the overall cheque total,
+    ''' The transfer slip's TOTAL row shows the overall cheque total,
     ''' grouped by thousands.
     ''' </summary>
     <Fact>

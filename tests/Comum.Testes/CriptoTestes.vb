@@ -11,7 +11,7 @@ Public Class CriptoTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 56 (MD5DeArquivo mend): files that differ only in accented letters are not equal.
+    ''' Files that differ only in accented letters are not equal.
     ''' </summary>
     <Fact>
     Public Sub CompararAquivoDistingueArquivosQueDiferemEmAcentos()

@@ -4,7 +4,7 @@ Imports Xunit
 Public Class InscricaoEstadualTOeProdutorSPTestes
 
     ''' <summary>
-    ''' Issue 19, item 4: the check digits of Tocantins (11 digits, weights 9 to 2 over digits 1-2
+    ''' The check digits of Tocantins (11 digits, weights 9 to 2 over digits 1-2
     ''' and 5-10) and of the São Paulo rural producer ("P" + 12 digits, weights 1, 3, 4, 5, 6, 7, 8,
     ''' 10 over the eight digits after the P, the digit in the tenth place).
     ''' </summary>

@@ -16,7 +16,7 @@ Public Class ConexaoBPNovoTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 19, item 6: a user whose group may include connections, but not change them, gets a
+    ''' A user whose group may include connections, but not change them, gets a
     ''' new connection from Novo.
     ''' </summary>
     <Fact>

@@ -120,7 +120,7 @@ Public Class ExtratoEDITestes
         Dim Resumos = New ResumoDeVendaEDIBP(ControladorBancoFixture.Usuario()).Consultar(IdAdministradoraCartao:=Adm)
         Assert.Equal({"1 1/2 3", "1 2/2 3", "2 1/2 3", "2 2/2 3"}, Resumos.Select(
             Function(r) r.NoTipoResumoVenda & " " & Parcela(r.IdResumoDeVenda) & " " & Comprovantes.Where(Function(c) c.IdResumoDeVenda = r.IdResumoDeVenda).Count).OrderBy(Function(s) s))
-        ' Issue 35: each instalment's slips add up to it (the cut cents go to its first slip) and the
+        ' Each instalment's slips add up to it (the cut cents go to its first slip) and the
         ' 10,00 rejected is split over the two instalments.
         Dim Vendas = Resumos.Where(Function(r) r.NoTipoResumoVenda = 1).OrderBy(Function(r) Parcela(r.IdResumoDeVenda))
         Assert.Equal({160D, 140D}, Vendas.Select(Function(r) Comprovantes.Where(Function(c) c.IdResumoDeVenda = r.IdResumoDeVenda).Sum(Function(c) c.VlComprovanteVenda)))

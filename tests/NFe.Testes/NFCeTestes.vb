@@ -52,7 +52,7 @@ Public Class NFCeTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 29: under pt-BR, as the program runs, the offline NFC-e's thermal slip on the Bematech
+    ''' Under pt-BR, as the program runs, the offline NFC-e's thermal slip on the Bematech
     ''' MP-4200, the MP-4000 and the Epson (the ESC/POS stand-in printing to a file) shows the item's
     ''' unit price and total of the XML. Type 103 reads the note from its file, with no database.
     ''' </summary>

@@ -55,7 +55,7 @@ Public Class BancoXmlNFe
 End Class
 
 ''' <summary>
-''' Issue 15: what 008 keeps in the xmlNFe database comes back out of it as PDFs, with no copy in the
+''' What 008 keeps in the xmlNFe database comes back out of it as PDFs, with no copy in the
 ''' contingency folder.
 ''' </summary>
 Public Class XmlNFeTestes

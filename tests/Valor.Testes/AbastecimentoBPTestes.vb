@@ -19,7 +19,7 @@ Public Class AbastecimentoBPTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 4: the pending fuelings a POS terminal is offered, asked for as the web app asks
+    ''' The pending fuelings a POS terminal is offered, asked for as the web app asks
     ''' (HomeController: IcBaixado 0, for sale at the POS, its terminal, newest first), come back from
     ''' Abastecimento through AbastecimentoDALSqlServer with the product's name. Of this class's (1xx), left out: one ended
     ''' more than 15 minutes ago and one another terminal has taken.

@@ -17,7 +17,7 @@ Public Class AutomacaoFusionTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 14: under pt-BR, the culture the program runs in (001's Web.config), the fuel sale the
+    ''' Under pt-BR, the culture the program runs in (001's Web.config), the fuel sale the
     ''' Fusion pump controller reports with dots ("120.75") is read through AutomacaoBombaBP with the
     ''' litres, amount and meter readings the controller sent. The controller is played on a free
     ''' loopback port; the automation's address (No_IP) is 127.0.0.1 and FUSIONCLASS_PORTA points at it.
@@ -52,7 +52,7 @@ Public Class AutomacaoFusionTestes
             Assert.Equal(1234.567D, CDec(Abastecimento.NoEncerranteInicial))
             Assert.Equal(1255.068D, CDec(Abastecimento.NoEncerranteFechamento))
 
-            ' Issue 38: the controller hands the same fueling again as sale 2 (same closing meter), then
+            ' The controller hands the same fueling again as sale 2 (same closing meter), then
             ' sale 3: the repeat is skipped and sale 3 is read, so the nozzle has one row for each.
             Dim Repetida As String = String.Join(vbTab, "2", "20261214", "101530", "120.75", "5.890", "20.501", "1234.567", "14", "1", "")
             Dim Proxima As String = String.Join(vbTab, "3", "20261214", "102000", "60.00", "6.000", "10.000", "1255.068", "14", "1", "")
@@ -65,7 +65,7 @@ Public Class AutomacaoFusionTestes
             Assert.Equal({1255.068D, 1265.068D}, Gravados.Select(Function(A) CDec(A.NoEncerranteFechamento)).OrderBy(Function(E) E))
             Assert.Equal(3, CInt(Abastecimento.NoContador))
 
-            ' Issue 38: nozzle 140 to authorise for R$ 50.50; the preset reaches the controller with a dot.
+            ' Nozzle 140 to authorise for R$ 50.50; the preset reaches the controller with a dot.
             Banco.Executar("UPDATE Bico SET Fl_AutorizarAbastecimento = 1, Vl_Abastecimento = 50.50 WHERE Cd_Bico = 140")
             Pedidos = Task.Run(Function() Responder(Controlador, "1", "1"))
 

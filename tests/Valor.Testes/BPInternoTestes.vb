@@ -6,7 +6,7 @@ Imports BriviLio.Valor.Comum
 Imports Xunit
 
 ''' <summary>
-''' Issue 27: a BP builds the BPs it needs inside with a module of its own choosing (here
+''' A BP builds the BPs it needs inside with a module of its own choosing (here
 ''' AdiantamentoClienteBP's _tipoRecebimentoBP, TipoRecebimentoBP(ValorDesktop)); the inner BP's
 ''' public constructor serves that module, which FabricaDeDados maps to ValorWindows, the database
 ''' of the fixture. A customer advance recorded from its public start, with the company loaded

@@ -5,7 +5,7 @@ Imports BriviLio.Valor.Comum
 Imports Xunit
 
 ''' <summary>
-''' Issue 19: jobs of the back-office screens on the stand-in database (nozzle releases, TEF
+''' Jobs of the back-office screens on the stand-in database (nozzle releases, TEF
 ''' transactions, OFX statements, bank slips).
 ''' </summary>
 <Collection("Banco")>
@@ -88,7 +88,7 @@ Public Class BackOfficeTestes
     ''' <summary>
     ''' Item 7: an Itaú slip (portfolio 109) of a receivable comes out as its PDF, with the typed
     ''' line worked out by the FEBRABAN rules, and as a CNAB 400 remittance file; paid, its write-off
-    ''' shows in the account's list of entries as a credit (type 99, issue 32).
+    ''' shows in the account's list of entries as a credit (type 99).
     ''' </summary>
     <Fact>
     Public Sub GerarBoletoItau()
@@ -132,7 +132,7 @@ Public Class BackOfficeTestes
         Dim Detalhes As String() = File.ReadAllLines(Remessa2).Where(Function(L) L.StartsWith("1")).ToArray()
         Assert.Equal({"00001921"}, Detalhes.Select(Function(L) L.Substring(62, 8)))
 
-        ' Issue 32: the slip paid (written off from the bank's return) is a credit in its account, and a
+        ' The slip paid (written off from the bank's return) is a credit in its account, and a
         ' returned cheque debited in the same account a debit; the account's list shows both. (The slip's
         ' receivable is of a DM type: saving a receivable of another type that debits nothing drops its entry.)
         Contexto.ObterEmpresaUsuariaBO(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario(), 1)
@@ -152,7 +152,7 @@ Public Class BackOfficeTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 38: an address looked up by a CEP the database does not know yet (CEPBP.ObterEnderecoPeloCEP)
+    ''' An address looked up by a CEP the database does not know yet (CEPBP.ObterEnderecoPeloCEP)
     ''' is stored with the street name after its type, without the type and without a leading space.
     ''' </summary>
     <Fact>
@@ -199,7 +199,7 @@ Public Class BackOfficeTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 44: the daily routine of one company (EmpresaUsuariaBP.RotinaDiaria) zeroes the average
+    ''' The daily routine of one company (EmpresaUsuariaBP.RotinaDiaria) zeroes the average
     ''' sales only of its own products, and saving its run date keeps the company's other settings.
     ''' </summary>
     <Fact>
@@ -217,7 +217,7 @@ Public Class BackOfficeTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 44: a new customer group (GrupoClienteBP.Incluir) returns the code it was given.
+    ''' A new customer group (GrupoClienteBP.Incluir) returns the code it was given.
     ''' </summary>
     <Fact>
     Public Sub IncluirGrupoClienteRetornaOCodigo()
@@ -232,7 +232,7 @@ Public Class BackOfficeTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 44: a courier is looked up by tax number within the given company only
+    ''' A courier is looked up by tax number within the given company only
     ''' (EntregadorBP.ObteEntregadorPeloCdCgcCpf).
     ''' </summary>
     <Fact>

@@ -12,7 +12,7 @@ Public Class BicoBPTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 6: the schema and first rows load without a failed batch, and a nozzle put in by
+    ''' The schema and first rows load without a failed batch, and a nozzle put in by
     ''' BicoBP.Incluir comes back from BicoBP.Consultar through BicoDALSqlServer, with its types and
     ''' the product's name from the join.
     ''' </summary>
@@ -84,7 +84,7 @@ Public Class BicoBPTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 44: an unlock put in by DesbloqueioBicoBP.Incluir with key 0 gets the next key (after
+    ''' An unlock put in by DesbloqueioBicoBP.Incluir with key 0 gets the next key (after
     ''' company 1's 3610), and Incluir returns that key, the one stored.
     ''' </summary>
     <Fact>

@@ -4,7 +4,7 @@ Imports BriviLio.Valor.Comum
 Imports Xunit
 
 ''' <summary>
-''' Issue 29: what the cash screen and the POS adjust in a shift of its own (keys 30xx): a
+''' What the cash screen and the POS adjust in a shift of its own (keys 30xx): a
 ''' withdrawal by value of a receipt type (SangriaBP.IncluirSangria) and the cancellation a POS
 ''' made (CaixaBP.IncluirCancelamentoFeitoNoPOS).
 ''' </summary>
@@ -82,7 +82,7 @@ Public Class CaixaAjustesTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 54: a collection (3003) of cash withdrawals of 10.25 and 20.50 counted as such, and
+    ''' A collection (3003) of cash withdrawals of 10.25 and 20.50 counted as such, and
     ''' an unregistered one of 5.10: its sums keep the cents, 30.75 withdrawn and 35.85 counted.
     ''' </summary>
     <Fact>
@@ -97,7 +97,7 @@ Public Class CaixaAjustesTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 54: collection 3005 listed for its conference fills in the counted value of its own
+    ''' Collection 3005 listed for its conference fills in the counted value of its own
     ''' withdrawal not yet counted (40.00), and only that one: another collection's (3006) stays
     ''' uncounted.
     ''' </summary>

@@ -5,7 +5,7 @@ Imports BriviLio.Valor.Comum.VO
 Imports Xunit
 
 ''' <summary>
-''' Issue 21: the cash desk of a station of our own (nozzle 6 on piping system 1 with tank 3,
+''' The cash desk of a station of our own (nozzle 6 on piping system 1 with tank 3,
 ''' fuel sales, attendants), as the program's screens run it on the POS web app's database: a
 ''' shift opened by CaixaBP.AbrirCaixa, fuel sales paid in it, a withdrawal, the posting to the
 ''' general cash book and the closing, the daily closing. Each job opens its own attendant's shift.
@@ -208,7 +208,7 @@ Public Class CaixaBPTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 52: the seller, mileage and vehicle of a sale's note updated with no customer (an empty
+    ''' The seller, mileage and vehicle of a sale's note updated with no customer (an empty
     ''' customer code, NotaSaidaBP.AtualizarVendedorNaNotaSaida) are saved, the note left without one.
     ''' </summary>
     <Fact>

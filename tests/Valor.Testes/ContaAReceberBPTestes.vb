@@ -13,7 +13,7 @@ Public Class ContaAReceberBPTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 13: a BP built through its public constructor with a screen module of the suite (CONTAS,
+    ''' A BP built through its public constructor with a screen module of the suite (CONTAS,
     ''' no case of its own in FabricaDeDados.ObterConexao) reaches the back-office database named in
     ''' ValorWindowns.Config, and its Consultar returns the receivable put there.
     ''' </summary>

@@ -20,7 +20,7 @@ Public Class DispositivosTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 20: an EZTEC gauge (model 2) answers a queued "MedirTanque" through the EZClient
+    ''' An EZTEC gauge (model 2) answers a queued "MedirTanque" through the EZClient
     ''' stand-in: the reply filed in the queue carries the number and volume of the tank given in
     ''' the stand-in's tank file.
     ''' </summary>
@@ -58,7 +58,7 @@ Public Class DispositivosTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 20: with Gatecash in use, a new NFC-e sale opens a coupon on the cash safe under the
+    ''' With Gatecash in use, a new NFC-e sale opens a coupon on the cash safe under the
     ''' note's number and hands it each item, and the gap to the table price, through the GCPlug
     ''' stand-in, which records them.
     ''' </summary>
@@ -79,7 +79,7 @@ Public Class DispositivosTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 20: printing an NFC-e on a Daruma DR800 hands the printer the note's XML from the
+    ''' Printing an NFC-e on a Daruma DR800 hands the printer the note's XML from the
     ''' contingency folder; the DarumaFramework stand-in prints it to its file.
     ''' </summary>
     <Fact>

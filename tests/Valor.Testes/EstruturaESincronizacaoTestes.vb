@@ -6,7 +6,7 @@ Imports BriviLio.Valor.Comum.Seguranca
 Imports Xunit
 
 ''' <summary>
-''' Issue 16: the database upgrade, the sync triggers and the local/server sync, each on databases of
+''' The database upgrade, the sync triggers and the local/server sync, each on databases of
 ''' its own (BancoFixture.OutroBanco), reached through the connection files the program reads from
 ''' CAMIMHO_ARQUIVOS_COMUNS: ValorWindowns.Config for the screen modules, ValorSincronizadorLocal.Config
 ''' and ValorSincronizadorServidor.Config for the sync.
@@ -81,7 +81,7 @@ Public Class EstruturaESincronizacaoTestes
     ''' 2: CriarTriggerControleSincronizacao puts an insert/update and a delete trigger on the tables
     ''' with a key; a change made by another login is queued in Sincronizacao and logged in
     ''' LogSincronizacao, and a delete leaves only its 'E' entry in the queue; the last update received
-    ''' (ObterNoUltimaAtualizacao) reads 0 (issue 32).
+    ''' (ObterNoUltimaAtualizacao) reads 0.
     ''' </summary>
     <Fact>
     Public Sub TriggersDeSincronizacaoRegistramAsAlteracoes()

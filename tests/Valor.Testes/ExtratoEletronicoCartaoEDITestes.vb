@@ -6,7 +6,7 @@ Imports BriviLio.Valor.Comum.Seguranca
 Imports Xunit
 
 ''' <summary>
-''' Issue 31: the station's card statements come from the card-statement database (controller
+''' The station's card statements come from the card-statement database (controller
 ''' "ServidorBriviLio38", 002_BriviLioValor/sql/ExtratoEletronico.sql, which BancoFixture loads into the
 ''' stand-in as ./start does), found through the setting DSCONEXAOBDEXTRATOELETRONICO, never at the fixed
 ''' address. The networks' rows are entered here by hand, as the program that fills them would.

@@ -4,9 +4,9 @@ Imports BriviLio.Valor.Comum
 Imports Xunit
 
 ''' <summary>
-''' Issue 29: the back office's financial jobs on rows of its own (keys 30xx): paying a supplier's
-''' bill from the general cash and bringing the card receivables up to date; issue 35: statement
-''' lines booked as deposits and expenses, and the cash flow of reconciled bank entries; issue 44:
+''' The back office's financial jobs on rows of its own (keys 30xx): paying a supplier's
+''' bill from the general cash and bringing the card receivables up to date; statement
+''' lines booked as deposits and expenses, and the cash flow of reconciled bank entries;
 ''' credits and payroll entries found by receipt, card contracts deleted as a list, an expense's bank
 ''' account, commitments with a text identifier and their items, a TEF import with nothing new.
 ''' </summary>
@@ -82,7 +82,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 35: statement lines booked as deposits (account 3060) and as expenses (account 3061),
+    ''' Statement lines booked as deposits (account 3060) and as expenses (account 3061),
     ''' each line as one whole: two good lines are booked; a new line imported with one of them
     ''' again books the new line and refuses the old one with nothing of it left (no second deposit
     ''' or expense, bank entry or reconciliation).
@@ -113,7 +113,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 35: reconciling plain bank entries, a fee and a transfer received (3070, 3071), writes
+    ''' Reconciling plain bank entries, a fee and a transfer received (3070, 3071), writes
     ''' their cash-flow rows of type 23, "OUTRAS LANCAMENTOS BANCARIOS".
     ''' </summary>
     <Fact>
@@ -130,7 +130,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 44: two credits of user 1 (3080, 3081), each issued by its own receipt: filtering by
+    ''' Two credits of user 1 (3080, 3081), each issued by its own receipt: filtering by
     ''' one receipt number brings only that receipt's credit.
     ''' </summary>
     <Fact>
@@ -144,7 +144,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 44: employee 3082's payroll event in two payrolls, each paid by its own receipt:
+    ''' Employee 3082's payroll event in two payrolls, each paid by its own receipt:
     ''' filtering by one receipt number brings only that payroll's entry.
     ''' </summary>
     <Fact>
@@ -160,7 +160,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 44: two card administrators' contracts (3084, 3085) deleted together are gone.
+    ''' Two card administrators' contracts (3084, 3085) deleted together are gone.
     ''' </summary>
     <Fact>
     Public Sub ExcluirListaDeContratosDeAdministradoraApagaOsContratos()
@@ -175,7 +175,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 44: bank 3086's account 3086 at agency 3087 is found by bank, agency and account.
+    ''' Bank 3086's account 3086 at agency 3087 is found by bank, agency and account.
     ''' </summary>
     <Fact>
     Public Sub ObterContaBancariaDaDespesaPorBancoEAgencia()
@@ -187,7 +187,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 44: a commitment with a text identifier ("A12") is saved with its item.
+    ''' A commitment with a text identifier ("A12") is saved with its item.
     ''' </summary>
     <Fact>
     Public Sub EmpenhoComIdentificadorDeTextoSalvaComSeuItem()
@@ -207,7 +207,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 44: all the items of a commitment saved again, then deleted, by the three-argument
+    ''' All the items of a commitment saved again, then deleted, by the three-argument
     ''' overloads, which go on after their item query has closed the connection.
     ''' </summary>
     <Fact>
@@ -225,7 +225,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 44: an import of the TEF statement that brings no new record ends without error.
+    ''' An import of the TEF statement that brings no new record ends without error.
     ''' </summary>
     <Fact>
     Public Sub ExtratoTefSemRegistrosNovosNaoFalha()
@@ -274,7 +274,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 52: two bills' payments (3096, 3097) summed into one bank entry: deleting one of them
+    ''' Two bills' payments (3096, 3097) summed into one bank entry: deleting one of them
     ''' (PagamentoDeContaBP.Excluir) is refused, and the payment stays.
     ''' </summary>
     <Fact>
@@ -291,7 +291,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 52: the card receivables job of station 3041 leaves the daily card movement of another
+    ''' The card receivables job of station 3041 leaves the daily card movement of another
     ''' station (3042) as it is.
     ''' </summary>
     <Fact>
@@ -307,7 +307,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 52: an instalment of 150.00 credited at 145.00, then the bank entry corrected to 140.00:
+    ''' An instalment of 150.00 credited at 145.00, then the bank entry corrected to 140.00:
     ''' the next run of the job brings the receivable to 140.00 received.
     ''' </summary>
     <Fact>
@@ -328,7 +328,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 54: a cheque whose CMC7 is already on receipt 3075 brought again on a new receipt (3076)
+    ''' A cheque whose CMC7 is already on receipt 3075 brought again on a new receipt (3076)
     ''' is refused, and the new receipt is not written.
     ''' </summary>
     <Fact>
@@ -357,7 +357,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 54: station 3077's card receivable of 100.00 (3.00 discount) falling due on 2024-06-10,
+    ''' Station 3077's card receivable of 100.00 (3.00 discount) falling due on 2024-06-10,
     ''' paid in two parts of 50.00 and 47.00: the reconciliation expects 97.00 that day, once.
     ''' </summary>
     <Fact>
@@ -372,7 +372,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 54: deleting receita 3078 (items under sequence 3079) takes its own item and leaves the
+    ''' Deleting receita 3078 (items under sequence 3079) takes its own item and leaves the
     ''' item of receita 3079, whose sequence (3078) is the deleted receita's number.
     ''' </summary>
     <Fact>
@@ -388,7 +388,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 54: a returned cheque's redemption (3098), whose receipt it flagged as redeemed, given
+    ''' A returned cheque's redemption (3098), whose receipt it flagged as redeemed, given
     ''' to another client (3099) and saved again (ResgateDeChequeBP.Alterar): the change is stored,
     ''' not refused as a cheque already redeemed.
     ''' </summary>
@@ -409,7 +409,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 56: a state (6603) listed by UFBP.Consultar, renamed and saved as a change: the new name
+    ''' A state (6603) listed by UFBP.Consultar, renamed and saved as a change: the new name
     ''' is stored, not refused as an outdated record.
     ''' </summary>
     <Fact>
@@ -426,7 +426,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 56: voucher 6701 with no driver and no authoriser is read (ValeBP.Obter) and listed to
+    ''' Voucher 6701 with no driver and no authoriser is read (ValeBP.Obter) and listed to
     ''' bill (ConsultarValeAFaturar) with "-" for both.
     ''' </summary>
     <Fact>
@@ -441,7 +441,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 56: of two transport vehicles (6701, 6702), the search by plate brings only its own;
+    ''' Of two transport vehicles (6701, 6702), the search by plate brings only its own;
     ''' vehicle 6703 included with its code gets that code back.
     ''' </summary>
     <Fact>
@@ -457,7 +457,7 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 56: card sale 6701 deleted alone (VendaCartaoBP.Excluir) is gone.
+    ''' Card sale 6701 deleted alone (VendaCartaoBP.Excluir) is gone.
     ''' </summary>
     <Fact>
     Public Sub ExcluirVendaCartaoApagaAVenda()

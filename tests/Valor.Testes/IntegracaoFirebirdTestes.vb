@@ -6,7 +6,7 @@ Imports FirebirdSql.Data.FirebirdClient
 Imports Xunit
 
 ''' <summary>
-''' Issue 24: the integration with the other program's Firebird database. Two NFC-e of the back office,
+''' The integration with the other program's Firebird database. Two NFC-e of the back office,
 ''' one of them sold on credit to a customer the other program knows by its own code, wait in the
 ''' Integracao queue (as the NotaSaida trigger queues them); the sync (AtualizacaoBP.Atualizar) sends
 ''' them, with a REMESSA row per record, to Debian's Firebird server on 127.0.0.1, whose database was

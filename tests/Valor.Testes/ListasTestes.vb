@@ -3,7 +3,7 @@ Imports BriviLio.Valor.Comum
 Imports Xunit
 
 ''' <summary>
-''' Issue 29: lists of the screens read back a row of their table (keys 30xx), each column they
+''' Lists of the screens read back a row of their table (keys 30xx), each column they
 ''' read coming from their DAL's SELECT: the sync flag (Ic_Sincronizado) of the consolidated stock,
 ''' the people's and products' history and the nozzle releases' log, the terminal's name of the
 ''' unloading queue, the user's name of a reminder and the counters of a fiscal printer's readings.

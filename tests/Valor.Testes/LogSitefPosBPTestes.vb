@@ -4,7 +4,7 @@ Imports BriviLio.Valor.Comum
 Imports Xunit
 
 ''' <summary>
-''' Issue 5: the log of a POS Sitef transaction, saved as the web app saves it (LogSitefPosBP.Salvar,
+''' The log of a POS Sitef transaction, saved as the web app saves it (LogSitefPosBP.Salvar,
 ''' a TransactionScope around the sequencer and the insert of LogSitefPosDALSqlServer).
 ''' </summary>
 <Collection("Banco")>

@@ -19,7 +19,7 @@ Public Class ManifestacaoNFeTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 29: under pt-BR, once an NF-e has been built in the process (a supplier's note 3101 of
+    ''' Under pt-BR, once an NF-e has been built in the process (a supplier's note 3101 of
     ''' 3,100 L at 6.25 = 19,375.00 to the station, sent to the SEFAZ stand-in), the distribution
     ''' (ManifestacaoNFeBP.DFeSefaz) keeps the summary it hands the station with the note's total.
     ''' The certificate is this machine's (Computador), a row the class takes out again.

@@ -6,7 +6,7 @@ Imports BriviLio.Valor.Comum
 Imports Xunit
 
 ''' <summary>
-''' Issue 29: a station of its own (company 3020) measures its two tanks through an EZTEC gauge
+''' A station of its own (company 3020) measures its two tanks through an EZTEC gauge
 ''' (model 2): MedidorDeTanqueBP.MedirTanque queues a message per tank and waits; the gauge's
 ''' program, on its own connection as in its own process, answers them from the EZClient
 ''' stand-in (AtenderMesangeModuloSistema), and MedirTanque stores a reading per tank.

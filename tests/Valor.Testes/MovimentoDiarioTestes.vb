@@ -4,7 +4,7 @@ Imports BriviLio.Valor.Comum
 Imports Xunit
 
 ''' <summary>
-''' Issue 15: the validation before the daily closing (FechamentoDiarioBP.MovimentoDiarioValidar, the
+''' The validation before the daily closing (FechamentoDiarioBP.MovimentoDiarioValidar, the
 ''' procedure MovimentoDiario_Validar): a shift of the day still open stops the cash closing and is
 ''' named among the closing's errors; once it is closed the day passes.
 ''' </summary>

@@ -4,7 +4,7 @@ Imports BriviLio.Valor.Comum
 Imports Xunit
 
 ''' <summary>
-''' Issue 15: the jobs that rest on the stored procedures of the schema (BriviLio.sql), run through
+''' The jobs that rest on the stored procedures of the schema (BriviLio.sql), run through
 ''' their BPs as the back-office screens build them: their modules reach the ValorWindows database
 ''' (ValorWindowns.Config, here the fixture's database).
 ''' </summary>
@@ -206,7 +206,7 @@ Public Class ProcedimentosTestes
     End Sub
 
     ''' <summary>
-    ''' Issue 52: a surplus (type 11, entered at 4.50) on a day that has no Estoque row yet takes the
+    ''' A surplus (type 11, entered at 4.50) on a day that has no Estoque row yet takes the
     ''' last purchase's cost (5.00) in the same Estoque_AtualizarEstoque run, so that day's entry cost
     ''' and average stay 5.00.
     ''' </summary>

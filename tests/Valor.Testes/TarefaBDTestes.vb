@@ -4,7 +4,7 @@ Imports BriviLio.Valor.Comum
 Imports Xunit
 
 ''' <summary>
-''' Issue 23: a task the controller queues for a station's database (TarefaBD of its BD) is run on
+''' A task the controller queues for a station's database (TarefaBD of its BD) is run on
 ''' that database by ParametroBP.ExecutaQueryTarefaBD and marked concluded. The controller's
 ''' database is the same stand-in here, reached through the Controlador's FabricaDeDados.
 ''' </summary>

@@ -18,7 +18,7 @@ Public Class BackOfficeTestes
     End Sub
 
     ''' <summary>
-    ''' Item 2: each received fuelling becomes a saved release, whose code is returned.
+    ''' Each received fuelling becomes a saved release, whose code is returned.
     ''' </summary>
     <Fact>
     Public Sub SalvarLiberacaoBicoGravaALiberacao()
@@ -38,7 +38,7 @@ Public Class BackOfficeTestes
     End Sub
 
     ''' <summary>
-    ''' Item 3: a fuelling held by a TEF transaction answers True, another one False.
+    ''' A fuelling held by a TEF transaction answers True, another one False.
     ''' </summary>
     <Fact>
     Public Sub AbastecimentoEmUmaTransacaoTEF()
@@ -50,7 +50,7 @@ Public Class BackOfficeTestes
     End Sub
 
     ''' <summary>
-    ''' Item 5: a bank's SGML statement in code page 1252 with one transaction, and the XML form
+    ''' A bank's SGML statement in code page 1252 with one transaction, and the XML form
     ''' (UTF-8) with two, are stored with their amounts and texts.
     ''' </summary>
     <Fact>
@@ -86,7 +86,7 @@ Public Class BackOfficeTestes
     End Sub
 
     ''' <summary>
-    ''' Item 7: an Itaú slip (portfolio 109) of a receivable comes out as its PDF, with the typed
+    ''' An Itaú slip (portfolio 109) of a receivable comes out as its PDF, with the typed
     ''' line worked out by the FEBRABAN rules, and as a CNAB 400 remittance file; paid, its write-off
     ''' shows in the account's list of entries as a credit (type 99).
     ''' </summary>

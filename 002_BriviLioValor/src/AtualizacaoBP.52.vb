@@ -149,7 +149,7 @@ Partial Public Class AtualizacaoBP
 
             ' The item stays text, so "0101" stays "0101", while the other four fields must be
             ' numeric.
-            ncmitemcestBO = ncmitemcestBPLocal._obter(CStr(dsCodigoNCMItem), CInt(dsCodigoNCMPosicao), CInt(dsCodigoNCMSubPosicao), CInt(dsCodigoNCMSubItem), CInt(dsCapituloCEST))
+            ncmitemcestBO = ncmitemcestBPLocal._obter(dsCodigoNCMItem, CInt(dsCodigoNCMPosicao), CInt(dsCodigoNCMSubPosicao), CInt(dsCodigoNCMSubItem), CInt(dsCapituloCEST))
             If ncmitemcestBO IsNot Nothing Then
 
                 ncmitemcestBO.IcSincronizando = True
@@ -338,7 +338,7 @@ Partial Public Class AtualizacaoBP
             Dim dsCapituloCEST As String = dsAuxChaveServidor(5)
 
             ' Only the first field stays text. The other five fields must be numeric.
-            ncmsubitemCESTBO = ncmsubitemCESTBPLocal._obter(CStr(dsCodigoNCMSubItem), CInt(dsCodigoNCMPosicao), CInt(dsCodigoNCMSubPosicao), CInt(dsCodigoNCMItem), CInt(dsCodigoNCMSubItemDeItem), CInt(dsCapituloCEST))
+            ncmsubitemCESTBO = ncmsubitemCESTBPLocal._obter(dsCodigoNCMSubItem, CInt(dsCodigoNCMPosicao), CInt(dsCodigoNCMSubPosicao), CInt(dsCodigoNCMItem), CInt(dsCodigoNCMSubItemDeItem), CInt(dsCapituloCEST))
             If ncmsubitemCESTBO IsNot Nothing Then
 
                 ncmsubitemCESTBO.IcSincronizando = True
@@ -429,7 +429,7 @@ Partial Public Class AtualizacaoBP
             Dim dsCapituloCEST As String = dsAuxChaveServidor(3)
 
             ' The first field stays text, and the CEST chapter is the fourth field.
-            ncmsubposicaoCESTBO = ncmsubposicaoCESTBPLocal._obter(CStr(dsCodigoNCMSubPosicao), CInt(dsCodigoNCMPosicao), CInt(dsCodigoNCMSubPosicaoDeSubPosicao), CInt(dsCapituloCEST))
+            ncmsubposicaoCESTBO = ncmsubposicaoCESTBPLocal._obter(dsCodigoNCMSubPosicao, CInt(dsCodigoNCMPosicao), CInt(dsCodigoNCMSubPosicaoDeSubPosicao), CInt(dsCapituloCEST))
             If ncmsubposicaoCESTBO IsNot Nothing Then
 
                 ncmsubposicaoCESTBO.IcSincronizando = True

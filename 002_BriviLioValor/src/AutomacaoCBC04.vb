@@ -261,7 +261,7 @@ Public Class AutomacaoCBC04
 
         'Checa integridade do Registro
         If (strDaAutomacao.Substring(47, 2) <> "00") Then
-            Throw New Exception("Status de integridade de memória de abastecimentos posição (47, 2) ,valor encontrado : " & strDaAutomacao.Substring(47, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New Exception("Status de integridade de memória de abastecimentos posição (47, 2) ,valor encontrado : " & strDaAutomacao.Substring(47, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         End If
 
 

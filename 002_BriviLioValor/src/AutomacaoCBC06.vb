@@ -382,7 +382,7 @@ Public Class AutomacaoCBC06
         End If
 
         If strDaAutomacao.Substring(47, 2) <> "00" Then
-            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (47, 2) ,valor encontrado : " & strDaAutomacao.Substring(47, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (47, 2) ,valor encontrado : " & strDaAutomacao.Substring(47, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         End If
 
         ChSumResult = CalcularCheck(strDaAutomacao, 1, 48)
@@ -559,7 +559,7 @@ Public Class AutomacaoCBC06
         End If
 
         If strDaAutomacao.Substring(69, 2) <> "00" Then
-            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (69, 2) ,valor encontrado : " & strDaAutomacao.Substring(69, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (69, 2) ,valor encontrado : " & strDaAutomacao.Substring(69, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         End If
 
         ChSumResult = CalcularCheck(strDaAutomacao, 1, 70)
@@ -705,7 +705,7 @@ Public Class AutomacaoCBC06
         End If
 
         If strDaAutomacao.Substring(70, 2) <> "00" Then
-            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (70, 2) ,valor encontrado : " & strDaAutomacao.Substring(70, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (70, 2) ,valor encontrado : " & strDaAutomacao.Substring(70, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         End If
 
         ChSumResult = CalcularCheck(strDaAutomacao, 1, 71)
@@ -848,7 +848,7 @@ Public Class AutomacaoCBC06
         End If
 
         If strDaAutomacao.Substring(77, 2) <> "00" Then
-            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (77, 2) ,valor encontrado : " & strDaAutomacao.Substring(77, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (77, 2) ,valor encontrado : " & strDaAutomacao.Substring(77, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         End If
 
 

@@ -329,7 +329,7 @@ Public Class AutomacaoCBC06Identifid
             Throw New FalhaComunicacaoAutomacaoException("A automação esta retornando a string vazia '(0)'")
         End If
         If strDaAutomacao.Substring(69, 2) <> "00" Then
-            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (69, 2) ,valor encontrado : " & strDaAutomacao.Substring(69, 2).ToString() & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (69, 2) ,valor encontrado : " & strDaAutomacao.Substring(69, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         End If
 
 
@@ -477,7 +477,7 @@ Public Class AutomacaoCBC06Identifid
             Throw New FalhaComunicacaoAutomacaoException("A automação esta retornando a string vazia '(0)'")
         End If
         If strDaAutomacao.Substring(70, 2) <> "00" Then
-            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (70, 2) ,valor encontrado : " & strDaAutomacao.Substring(70, 2).ToString() & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (70, 2) ,valor encontrado : " & strDaAutomacao.Substring(70, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         End If
 
         Dim strComando As String = CalcularCheck(strDaAutomacao, 1, 71)
@@ -590,7 +590,7 @@ Public Class AutomacaoCBC06Identifid
             Throw New FalhaComunicacaoAutomacaoException("A automação esta retornando a string vazia '(0)'")
         End If
         If strDaAutomacao.Substring(77, 2) <> "00" Then
-            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (77, 2) ,valor encontrado : " & strDaAutomacao.Substring(77, 2).ToString() & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (77, 2) ,valor encontrado : " & strDaAutomacao.Substring(77, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         End If
 
         Dim strComando As String = CalcularCheck(strDaAutomacao, 1, 78)

@@ -296,7 +296,7 @@ Public Class AutomacaoHorustechTWC
         ' Status "00" is required before the checksum is checked. Any other value raises and
         ' no record is returned.
         If strDaAutomacao.Substring(118, 2) <> "00" Then
-            Throw New Exception("Status de integridade de memória de abastecimentos posição (118, 2) ,valor encontrado : " & strDaAutomacao.Substring(118, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New Exception("Status de integridade de memória de abastecimentos posição (118, 2) ,valor encontrado : " & strDaAutomacao.Substring(118, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         Else
             ' The checksum covers indexes 1 to 119, which is everything between "(" and the
             ' checksum itself.

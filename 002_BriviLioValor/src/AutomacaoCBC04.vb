@@ -426,25 +426,25 @@ Public Class AutomacaoCBC04
             If (strDaAutomacao.Substring(i, 1) <> DsUltimoStatus.Substring(i, 1)) Then
 
                 ' gravar status para os 4 bicos
-                DeEnderecoLogicoBico = Hex(i + 2).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(i + 2).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = strDaAutomacao.Substring(i, 1)
 
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(i + 66).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(i + 66).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = strDaAutomacao.Substring(i, 1)
 
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(i + 130).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(i + 130).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = strDaAutomacao.Substring(i, 1)
 
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(i + 194).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(i + 194).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = strDaAutomacao.Substring(i, 1)
 
@@ -492,21 +492,21 @@ Public Class AutomacaoCBC04
 
                 ' Neste caso retorna um conjunto de 3 bicos
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 64).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 64).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status como braking
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 128).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 128).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status como braking
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 192).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 192).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
@@ -520,21 +520,21 @@ Public Class AutomacaoCBC04
 
                 ' Neste caso retorna um conjunto de 3 bicos
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 64).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 64).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status como braking
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 64).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 64).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status como braking
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 128).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 128).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
@@ -548,21 +548,21 @@ Public Class AutomacaoCBC04
 
                 ' Neste caso retorna um conjunto de 3 bicos
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 128).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 128).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status como braking
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 64).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 64).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status como braking
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 64).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 64).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
@@ -574,21 +574,21 @@ Public Class AutomacaoCBC04
 
                 ' Neste caso retorna um conjunto de 3 bicos
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 192).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 192).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status B
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 128).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 128).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status B
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 64).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 64).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 

@@ -999,19 +999,19 @@ Public Class AutomacaoCBC06
                 'bico de numero logico 68 (0x44) é a mesmo que o 26 (0x26) mas atraves de outro tanque
 
 
-                Result.DeEnderecoLogicoBico = Hex(I + 2).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(I + 2).PadLeft(2, "0")
                 Result.DeStatus = strDaAutomacao.Substring(I, 1)
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(I + 66).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(I + 66).PadLeft(2, "0")
                 Result.DeStatus = strDaAutomacao.Substring(I, 1)
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(I + 130).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(I + 130).PadLeft(2, "0")
                 Result.DeStatus = strDaAutomacao.Substring(I, 1)
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(I + 194).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(I + 194).PadLeft(2, "0")
                 Result.DeStatus = strDaAutomacao.Substring(I, 1)
                 ResultadoAtualizarStatusBico.Add(Result)
 
@@ -1050,58 +1050,58 @@ Public Class AutomacaoCBC06
             ' Example: "0A" (10) gives "4A", "8A" and "CA".
             If NoBico >= 4 And NoBico <= 35 Then
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico + &H40).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico + &H40).PadLeft(2, "0")
                 Result.DeStatus = "B"
 
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico + &H80).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico + &H80).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico + &HC0).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico + &HC0).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
             ElseIf NoBico >= 68 And NoBico <= 99 Then
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico - &H40).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico - &H40).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico + &H40).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico + &H40).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico + &H80).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico + &H80).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
             ElseIf NoBico >= 132 And NoBico <= 163 Then
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico - &H80).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico - &H80).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico - &H40).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico - &H40).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico + &H40).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico + &H40).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
             ElseIf NoBico >= 196 And NoBico <= 227 Then
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico - &HC0).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico - &HC0).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico - &H80).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico - &H80).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico - &H40).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico - &H40).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 

@@ -949,21 +949,21 @@ Public Class AutomacaoCESNAIdentifid
 
                 ' Positions 2 to 13 give a single hex digit, so PadLeft keeps every address
                 ' two characters long.
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 2).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 2).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 66).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 66).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 130).ToString().PadLeft(2, "0") 'BALCÃO A
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 130).PadLeft(2, "0") 'BALCÃO A
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 194).ToString().PadLeft(2, "0") 'BALCÃO D
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 194).PadLeft(2, "0") 'BALCÃO D
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
@@ -1007,71 +1007,71 @@ Public Class AutomacaoCESNAIdentifid
 
             If byteValor >= 4 And byteValor <= 35 Then
                 '64+4=68
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 64).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 64).PadLeft(2, "0")
                 ' Addresses 04 to 23 hex mark the three addresses 64, 128 and 192 above them:
                 ' "04" gives "44", "84" and "C4". The received address itself is not added.
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '128+4=132
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 128).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 128).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '192+4=196
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 192).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 192).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
             ElseIf byteValor >= 68 And byteValor <= 99 Then
                 '68-4=64
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 64).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 64).PadLeft(2, "0")
                 ' Addresses 44 to 63 hex mark the address 64 below and those 64 and 128 above:
                 ' "44" gives "04", "84" and "C4".
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '68+64=132
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 64).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 64).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '68+128=196
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 128).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 128).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
             ElseIf byteValor >= 132 And byteValor <= 163 Then
                 '128-64=64
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 128).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 128).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '132-128=68
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 64).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 64).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '132+64=196
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 64).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 64).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
             ElseIf byteValor >= 196 And byteValor <= 227 Then
                 '196-192=4
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 192).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 192).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '196-128=68
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 128).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 128).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '196-64=132
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 64).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 64).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
             End If

@@ -774,23 +774,23 @@ Public Class AutomacaoHorustechIdentifid
 
             If str.Substring(i, 1) <> strUltimo.Substring(i, 1) Then
 
-                obj.DeEnderecoLogicoBico = Hex((i + 1)).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex((i + 1)).PadLeft(2, "0")
                 obj.DeStatus = str.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex((i + 2)).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex((i + 2)).PadLeft(2, "0")
                 obj.DeStatus = str.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex((i + 66)).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex((i + 66)).PadLeft(2, "0")
                 obj.DeStatus = str.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex((i + 130)).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex((i + 130)).PadLeft(2, "0")
                 obj.DeStatus = str.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex((i + 194)).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex((i + 194)).PadLeft(2, "0")
                 obj.DeStatus = str.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(obj)
 
@@ -821,44 +821,44 @@ Public Class AutomacaoHorustechIdentifid
 
             If codigo >= 4 And codigo <= 35 Then
 
-                obj.DeEnderecoLogicoBico = Hex(codigo + 64).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo + 64).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo + 128).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo + 128).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo + 192).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo + 192).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
             ElseIf codigo >= 68 And codigo <= 99 Then
 
 
-                obj.DeEnderecoLogicoBico = Hex(codigo - 64).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo - 64).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo + 64).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo + 64).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo + 128).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo + 128).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
             ElseIf codigo >= 132 And codigo <= 163 Then
 
-                obj.DeEnderecoLogicoBico = Hex(codigo - 128).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo - 128).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo - 64).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo - 64).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo + 64).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo + 64).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
@@ -866,15 +866,15 @@ Public Class AutomacaoHorustechIdentifid
             ElseIf codigo >= 196 And codigo <= 227 Then
 
 
-                obj.DeEnderecoLogicoBico = Hex(codigo - 192).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo - 192).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo - 128).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo - 128).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo - 64).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo - 64).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 

@@ -419,21 +419,21 @@ Public Class AutomacaoHorustechTWC
         ' four groups that are 0x40 apart.
         For i = 2 To 33
             If strDaAutomacao.Substring(i, 1) <> DsUltimoStatus.Substring(i, 1) Then
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 2).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 2).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 66).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 66).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 130).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 130).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 194).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 194).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
@@ -467,59 +467,59 @@ Public Class AutomacaoHorustechTWC
             ' The four bands, 04-23, 44-63, 84-A3 and C4-E3, match the groups used in
             ' ConverterStringStatusEmObjeto. Addresses outside them are ignored.
             If NoBico >= 4 And NoBico <= 35 Then
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 64).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 64).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 128).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 128).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 192).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 192).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
             ElseIf NoBico >= 68 And NoBico <= 99 Then
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 64).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 64).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 64).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 64).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 128).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 128).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
             ElseIf NoBico >= 132 And NoBico <= 163 Then
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 128).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 128).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 64).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 64).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 64).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 64).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
             ElseIf NoBico >= 196 And NoBico <= 227 Then
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 192).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 192).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 128).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 128).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 64).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 64).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
             End If

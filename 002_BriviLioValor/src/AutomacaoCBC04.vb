@@ -1519,14 +1519,14 @@ Public Class AutomacaoCBC04
                 ' A CdBico of 0 means no nozzle matches the logical address. The exception carries
                 ' the address, expected counter and raw record.
                 If AbastecimentoBO.CdBico = 0 Then
-                    Throw New Exception("Não foi possivel encontrar o bico com o numero logico : " & AbastecimentoBO.DeEnderecoLogicoBico.ToString & " , Contadodor : " & NrContadorEsperadoAutomacao.ToString & " , " & StrResultado.ToString)
+                    Throw New Exception("Não foi possivel encontrar o bico com o numero logico : " & AbastecimentoBO.DeEnderecoLogicoBico.ToString & " , Contadodor : " & NrContadorEsperadoAutomacao.ToString & " , " & StrResultado)
                 End If
 
                 ' Obtem o NoTanque
                 AbastecimentoBO.NoTanque = Me.BicoBO.ObterTanqueDoBico(BDados, AbastecimentoBO.CdPessoaUsuaria, AbastecimentoBO.CdBico)
 
                 If AbastecimentoBO.NoTanque = 0 Then
-                    Throw New Exception("Não foi possivel encontrar o tanque para o bico : " & AbastecimentoBO.CdBico.ToString & " , Contadodor : " & NrContadorEsperadoAutomacao.ToString & " , " & StrResultado.ToString)
+                    Throw New Exception("Não foi possivel encontrar o tanque para o bico : " & AbastecimentoBO.CdBico.ToString & " , Contadodor : " & NrContadorEsperadoAutomacao.ToString & " , " & StrResultado)
                 End If
 
                 ' Flag 2 marks a record obtained by the counter request, flag 1 a normal read.

@@ -1949,7 +1949,7 @@ Public Class AutomacaoCBC06
 
             If BoAbastecimento.CdBico = Nothing Then
                 Throw New Exception("Não foi possivel encontrar o bico com o numero logico : " & BoAbastecimento.DeEnderecoLogicoBico.ToString & " , Contadodor : " & _
-                                     NoContadorSistema.ToString & " , " & strDaAutomacao.ToString)
+                                     NoContadorSistema.ToString & " , " & strDaAutomacao)
 
             End If
 
@@ -1960,7 +1960,7 @@ Public Class AutomacaoCBC06
             If BoAbastecimento.NoTanque = Nothing Then
 
                 Throw New Exception("Não foi possivel encontrar o tanque para o bico : " & BoAbastecimento.CdBico.ToString & _
-                                     " , Contadodor : " & NoContadorSistema.ToString & " , " & strDaAutomacao.ToString)
+                                     " , Contadodor : " & NoContadorSistema.ToString & " , " & strDaAutomacao)
             End If
 
             If FlSincronizou = True Then

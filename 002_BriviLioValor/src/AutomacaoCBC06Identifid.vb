@@ -1813,12 +1813,12 @@ Public Class AutomacaoCBC06Identifid
             objAbastecimento.CdBico = Me.BicoBO.ObterBicoPorEnderecoLogico(BDados, objAbastecimento.CdPessoaUsuaria, objAbastecimento.DeEnderecoLogicoBico)
 
             If objAbastecimento.CdBico = Nothing Then
-                Throw New System.Exception("Não foi possivel encontrar o bico com o numero logico : " & objAbastecimento.DeEnderecoLogicoBico.ToString & " , Contadodor : " & contadorApi.ToString & " , " & strDaAutomacao.ToString)
+                Throw New System.Exception("Não foi possivel encontrar o bico com o numero logico : " & objAbastecimento.DeEnderecoLogicoBico.ToString & " , Contadodor : " & contadorApi.ToString & " , " & strDaAutomacao)
             End If
 
             objAbastecimento.NoTanque = Me.BicoBO.ObterTanqueDoBico(BDados, objAbastecimento.CdPessoaUsuaria, objAbastecimento.CdBico)
             If objAbastecimento.NoTanque = Nothing Then
-                Throw New System.Exception("Não foi possivel encontrar o tanque para o bico : " & objAbastecimento.CdBico.ToString & " , Contadodor : " & contadorApi.ToString & " , " & strDaAutomacao.ToString)
+                Throw New System.Exception("Não foi possivel encontrar o tanque para o bico : " & objAbastecimento.CdBico.ToString & " , Contadodor : " & contadorApi.ToString & " , " & strDaAutomacao)
             End If
 
             ' FoiPedidoPorNumero marks a record that was fetched by counter number rather than by the plain

@@ -2230,13 +2230,13 @@ Public Class AutomacaoCESNAIdentifid
             AbastecimentoBO.CdBico = Me.BicoBO.ObterBicoPorEnderecoLogico(BDados, AbastecimentoBO.CdPessoaUsuaria, AbastecimentoBO.DeEnderecoLogicoBico)
 
             If AbastecimentoBO.CdBico = Nothing Then
-                Throw New System.Exception("Não foi possivel encontrar o bico com o numero logico : " & AbastecimentoBO.DeEnderecoLogicoBico.ToString & " , Contadodor : " & NoProximoContador.ToString & " , " & strRetorno.ToString)
+                Throw New System.Exception("Não foi possivel encontrar o bico com o numero logico : " & AbastecimentoBO.DeEnderecoLogicoBico.ToString & " , Contadodor : " & NoProximoContador.ToString & " , " & strRetorno)
             End If
 
             AbastecimentoBO.NoTanque = Me.BicoBO.ObterTanqueDoBico(BDados, AbastecimentoBO.CdPessoaUsuaria, AbastecimentoBO.CdBico)
 
             If AbastecimentoBO.NoTanque = Nothing Then
-                Throw New System.Exception("Não foi possivel encontrar o tanque para o bico : " & AbastecimentoBO.CdBico.ToString & " , Contadodor : " & NoProximoContador.ToString & " , " & strRetorno.ToString)
+                Throw New System.Exception("Não foi possivel encontrar o tanque para o bico : " & AbastecimentoBO.CdBico.ToString & " , Contadodor : " & NoProximoContador.ToString & " , " & strRetorno)
 
             End If
 

@@ -2063,13 +2063,13 @@ Public Class AutomacaoHorustechIdentifid
             abastecimento.CdBico = BicoBO().ObterBicoPorEnderecoLogico(BDados, abastecimento.CdPessoaUsuaria, abastecimento.DeEnderecoLogicoBico)
 
             If abastecimento.CdBico = Nothing Then
-                Throw New Exception("Não foi possivel encontrar o bico com o numero logico : " & abastecimento.DeEnderecoLogicoBico.ToString() & " , Contadodor : " & NoProximoAutomacaoDoFluxo.ToString() & " , " & DsRetorno.ToString())
+                Throw New Exception("Não foi possivel encontrar o bico com o numero logico : " & abastecimento.DeEnderecoLogicoBico.ToString() & " , Contadodor : " & NoProximoAutomacaoDoFluxo.ToString() & " , " & DsRetorno)
             End If
 
             abastecimento.NoTanque = BicoBO().ObterTanqueDoBico(BDados, abastecimento.CdPessoaUsuaria, abastecimento.CdBico)
 
             If abastecimento.NoTanque = Nothing Then
-                Throw New Exception("Não foi possivel encontrar o tanque para o bico : " & abastecimento.CdBico.ToString() & " , Contadodor : " & NoProximoAutomacaoDoFluxo.ToString() & " , " & DsRetorno.ToString())
+                Throw New Exception("Não foi possivel encontrar o tanque para o bico : " & abastecimento.CdBico.ToString() & " , Contadodor : " & NoProximoAutomacaoDoFluxo.ToString() & " , " & DsRetorno)
             End If
 
             ' The value 2 marks a fueling fetched by the explicit "08" request; 1 marks one read

@@ -1377,18 +1377,18 @@ Public Class AutomacaoHorustechTWC
             AbastecimentoBO.CdPessoaUsuaria = CdPessoaUsuaria
             AbastecimentoBO.CdBico = BicoBO.ObterBicoPorEnderecoLogico(BDados, AbastecimentoBO.CdPessoaUsuaria, AbastecimentoBO.DeEnderecoLogicoBico)
             If AbastecimentoBO.CdBico = Nothing Then
-                Throw New Exception("Não foi possivel encontrar o bico com o numero logico : " & AbastecimentoBO.DeEnderecoLogicoBico.ToString & " , Contadodor : " & NoContador.ToString & " , " & DsRetorno.ToString)
+                Throw New Exception("Não foi possivel encontrar o bico com o numero logico : " & AbastecimentoBO.DeEnderecoLogicoBico.ToString & " , Contadodor : " & NoContador.ToString & " , " & DsRetorno)
             End If
             AbastecimentoBO.NoTanque = BicoBO.ObterTanqueDoBico(BDados, AbastecimentoBO.CdPessoaUsuaria, AbastecimentoBO.CdBico)
             If AbastecimentoBO.NoTanque = Nothing Then
-                Throw New Exception("Não foi possivel encontrar o tanque para o bico : " & AbastecimentoBO.CdBico.ToString & " , Contadodor : " & NoContador.ToString & " , " & DsRetorno.ToString)
+                Throw New Exception("Não foi possivel encontrar o tanque para o bico : " & AbastecimentoBO.CdBico.ToString & " , Contadodor : " & NoContador.ToString & " , " & DsRetorno)
             End If
             ' All zeros and all "F" in the client RFID field both mean no loyalty client is
             ' linked.
             If AbastecimentoBO.DsIdentificadorRfidCliente <> "0000000000000000" AndAlso AbastecimentoBO.DsIdentificadorRfidCliente <> "FFFFFFFFFFFFFFFF" Then
                 AbastecimentoBO.CdClienteFidelidade = ClienteFidelidadeBO._obterClienteFidelidade(BDados, AbastecimentoBO.DsIdentificadorRfidCliente)
                 If AbastecimentoBO.CdClienteFidelidade = Nothing Then
-                    Throw New Exception("Não foi possivel encontrar o clienteFidelidade :" & AbastecimentoBO.DsIdentificadorRfidCliente.ToString & " , Contadodor : " & NoContador.ToString & " , " & DsRetorno.ToString)
+                    Throw New Exception("Não foi possivel encontrar o clienteFidelidade :" & AbastecimentoBO.DsIdentificadorRfidCliente.ToString & " , Contadodor : " & NoContador.ToString & " , " & DsRetorno)
                 End If
             End If
             ' Records obtained through the "&LC" request are tagged differently from the

@@ -608,8 +608,7 @@ Public Class AbastecimentoBP
     Friend Function _obterVlUnitTabelaNoAbastecimento(ByRef CdPessoaUsuaria As Integer, ByRef CdAbastecimento As Integer) As Decimal
 
         Dim oDAL As IAbastecimentoDAL = FabricaDeDados.FabricarAbastecimentoDAL
-        Dim VlUnitTabela As Decimal = oDAL._obterVlUnitTabelaNoAbastecimento(BDados, CdPessoaUsuaria, CdAbastecimento)
-        Return VlUnitTabela
+        Return oDAL._obterVlUnitTabelaNoAbastecimento(BDados, CdPessoaUsuaria, CdAbastecimento)
     End Function
 
     ''' <summary>

@@ -40,8 +40,7 @@ Public Class AcumuloFidelidadeAdministradoraAbastecimentoDALSqlServer
         Try
             ' The open reader is handed to the caller, who must close it; until then it keeps the
             ' connection busy for other commands on it.
-            Dim dataReader As SqlDataReader = sqlComando.ExecuteReader
-            Return dataReader
+            Return sqlComando.ExecuteReader
         Catch ex As SqlException
             ' Wrapping keeps the SqlException as the inner exception and adds the command's
             ' parameter values to the message for diagnosis.
@@ -78,8 +77,7 @@ Public Class AcumuloFidelidadeAdministradoraAbastecimentoDALSqlServer
             End With
         End If
         Try
-            Dim dataReader As SqlDataReader = sqlComando.ExecuteReader
-            Return dataReader
+            Return sqlComando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(sqlComando.MergeSqlEParametro(ex), ex)
         Catch ex As Exception

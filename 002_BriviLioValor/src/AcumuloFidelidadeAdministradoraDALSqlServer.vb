@@ -91,8 +91,7 @@ Public Class AcumuloFidelidadeAdministradoraDALSqlServer
         End If
 
         Try
-            Dim dataReader As SqlDataReader = command.ExecuteReader
-            Return dataReader
+            Return command.ExecuteReader
         Catch ex As SqlException
             ' Wraps the SqlException in ExecuteSqlException, built by
             ' ParaString.MergeSqlEParametro from the command and the error. The original error is
@@ -127,8 +126,7 @@ Public Class AcumuloFidelidadeAdministradoraDALSqlServer
         End If
 
         Try
-            Dim dataReader As SqlClient.SqlDataReader = command.ExecuteReader()
-            Return dataReader
+            Return command.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(command, ex), ex)
         Catch ex As Exception

@@ -85,8 +85,7 @@ Public Class AdministradoraCartaoDALSqlServer
         'Tenta executar instrução SQL
         Try
             'Executa comando
-            Dim leitor As SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
 
         Catch ex As SqlException
 

@@ -50,8 +50,7 @@ Public Class AdministradoraCartaoEDIDALSqlServer
             ' The reader comes back open and the caller must close it. While it is open, the same
             ' connection cannot run another command unless multiple active result sets are
             ' enabled.
-            Dim dr As SqlDataReader = comando.ExecuteReader()
-            Return dr
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             ' The SQL error is wrapped with the command text and its parameters merged in. The
             ' original exception is kept as the inner exception.
@@ -81,8 +80,7 @@ Public Class AdministradoraCartaoEDIDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = comando.ExecuteReader()
-            Return dr
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception

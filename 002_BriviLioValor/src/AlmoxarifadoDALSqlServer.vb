@@ -52,8 +52,7 @@ Public Class AlmoxarifadoDALSqlServer : Implements IAlmoxarifadoDAL
         ' The reader is returned open and the caller must close it. Until then it holds the
         ' connection.
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch e As SqlException
             ' The original SqlException is kept as the inner exception. MergeSqlEParametro
             ' gets the command so the parameters can be added to the message.
@@ -86,8 +85,7 @@ Public Class AlmoxarifadoDALSqlServer : Implements IAlmoxarifadoDAL
             End With
         End If
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch e As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmd, e), e)
         Catch e As Exception
@@ -241,8 +239,7 @@ Public Class AlmoxarifadoDALSqlServer : Implements IAlmoxarifadoDAL
         Try
             ' With no row, CType(Nothing, Integer) gives 0, so 0 is returned rather than an
             ' error. A NULL result (DBNull) cannot be converted and throws.
-            Dim id As Integer = CType(cmd.ExecuteScalar(), Integer)
-            Return id
+            Return CType(cmd.ExecuteScalar(), Integer)
         Catch e As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmd, e), e)
         Catch e As Exception
@@ -278,8 +275,7 @@ Public Class AlmoxarifadoDALSqlServer : Implements IAlmoxarifadoDAL
                 ' missing row and a real checksum of 0 all come back as 0.
                 Return Nothing
             Else
-                Dim checksum As Integer = CType(cmd.ExecuteScalar(), Integer)
-                Return checksum
+                Return CType(cmd.ExecuteScalar(), Integer)
             End If
 
         Catch e As SqlException

@@ -45,8 +45,7 @@ Public Class AndamentoFechamentoDiarioDALSqlServer
       End If
 
       Try
-         Dim rsConsulta As SqlClient.SqlDataReader = DBCmd.ExecuteReader()
-         Return rsConsulta
+         Return DBCmd.ExecuteReader()
       Catch ex As SqlException
          Throw New ExecuteSqlException(MergeSqlEParametro(DBCmd, ex), ex)
       Catch ex As Exception
@@ -79,8 +78,7 @@ Public Class AndamentoFechamentoDiarioDALSqlServer
       End If
 
       Try
-         Dim rsConsulta As SqlClient.SqlDataReader = DBCmd.ExecuteReader()
-         Return rsConsulta
+         Return DBCmd.ExecuteReader()
       Catch ex As SqlException
          Throw New ExecuteSqlException(MergeSqlEParametro(DBCmd, ex), ex)
       Catch ex As Exception
@@ -233,9 +231,7 @@ Public Class AndamentoFechamentoDiarioDALSqlServer
 
       Try
          ' CInt(Nothing) is 0, so an empty result reads as identifier 0.
-         Dim Identificador As Integer = CInt(DBCmd.ExecuteScalar)
-
-         Return Identificador
+         Return CInt(DBCmd.ExecuteScalar)
       Catch ex As SqlException
          Throw New ExecuteSqlException(MergeSqlEParametro(DBCmd, ex), ex)
       Catch ex As Exception

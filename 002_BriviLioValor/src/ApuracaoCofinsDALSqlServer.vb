@@ -48,8 +48,7 @@ Public Class ApuracaoCofinsDALSqlServer : Implements IApuracaoCofinsDAL
 		Try
 			' The open reader is handed to the caller, who must close it. While it stays open,
 			' BDados.Conexao is busy with this result set.
-			Dim dataReader As SqlClient.SqlDataReader = sqlCommand.ExecuteReader()
-			Return dataReader
+			Return sqlCommand.ExecuteReader()
 		Catch ex As SqlClient.SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(sqlCommand, ex), ex)
 		Catch ex As Exception
@@ -91,8 +90,7 @@ Public Class ApuracaoCofinsDALSqlServer : Implements IApuracaoCofinsDAL
 		End If
 
 		Try
-			Dim dataReader As SqlClient.SqlDataReader = sqlCommand.ExecuteReader()
-			Return dataReader
+			Return sqlCommand.ExecuteReader()
 		Catch ex As SqlClient.SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(sqlCommand, ex), ex)
 		Catch ex As Exception
@@ -673,7 +671,6 @@ Public Class ApuracaoCofinsDALSqlServer : Implements IApuracaoCofinsDAL
 	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
 
 		Dim aSQL As String = ApuracaoCofinsDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-		Dim sqlCommand As SqlClient.SqlCommand = New SqlClient.SqlCommand(aSQL, conexao)
-		Return sqlCommand
+		Return New SqlClient.SqlCommand(aSQL, conexao)
 	End Function
 End Class

@@ -101,8 +101,7 @@ Implements IAutomacaoBombaDAL._obter
         '
         Try
             ' Executar comando de consulta
-            Dim Reader As SqlClient.SqlDataReader = cmd.ExecuteReader()
-            Return Reader
+            Return cmd.ExecuteReader()
             '
         Catch ex As SqlClient.SqlException
             '

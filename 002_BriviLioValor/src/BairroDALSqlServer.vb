@@ -54,8 +54,7 @@ Public Class BairroDALSqlServer
             End If
 
             Try
-                Dim dr As SqlDataReader = cmd.ExecuteReader()
-                Return dr
+                Return cmd.ExecuteReader()
             Catch ex As SqlException
                 ' SQL errors are wrapped in ExecuteSqlException, with a message merged from the
                 ' command and the error. The original exception is kept as the inner exception.
@@ -80,8 +79,7 @@ Public Class BairroDALSqlServer
             End If
 
             Try
-                Dim dr As SqlDataReader = cmd.ExecuteReader()
-                Return dr
+                Return cmd.ExecuteReader()
             Catch ex As SqlException
                 Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
             Catch ex As Exception

@@ -38,8 +38,7 @@ Public Class BancoDALSqlServer
             ' The reader is returned open and is not closed here, so the caller must close it.
             ' While it is open, the connection cannot run another command unless multiple active
             ' result sets are enabled.
-            Dim _dataReader As SqlDataReader = _comando.ExecuteReader()
-            Return _dataReader
+            Return _comando.ExecuteReader()
 
         Catch excecao As SqlException
             ' SQL errors are rethrown as ExecuteSqlException, with the original SqlException kept
@@ -67,8 +66,7 @@ Public Class BancoDALSqlServer
         End If
 
         Try
-            Dim _dataReader As SqlDataReader = _comando.ExecuteReader()
-            Return _dataReader
+            Return _comando.ExecuteReader()
 
         Catch excecao As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(_comando, excecao), excecao)

@@ -52,8 +52,7 @@ Public Class BandeiraCartaoContratoEDIDALSqlServer
             ' The reader is returned open and the caller owns it. It must be closed before the
             ' connection runs another command, unless the connection allows multiple active result
             ' sets.
-            Dim dr As SqlClient.SqlDataReader = cmd.executeReader
-            Return dr
+            Return cmd.executeReader
         Catch ex As SqlException
             ' The SqlException is wrapped in ExecuteSqlException, with the command passed to
             ' MergeSqlEParametro for the message and the original kept as the inner exception.
@@ -102,8 +101,7 @@ Public Class BandeiraCartaoContratoEDIDALSqlServer
         End If
 
         Try
-            Dim dr As SqlClient.SqlDataReader = cmd.executeReader
-            Return dr
+            Return cmd.executeReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -280,8 +278,7 @@ Public Class BandeiraCartaoContratoEDIDALSqlServer
 
         Try
             ' If the query returns no row, CInt(Nothing) gives 0.
-            Dim CdBandeiraCartaoEDI As Integer = CInt(cmd.ExecuteScalar)
-            Return CdBandeiraCartaoEDI
+            Return CInt(cmd.ExecuteScalar)
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -334,8 +331,7 @@ Public Class BandeiraCartaoContratoEDIDALSqlServer
             If IsDBNull(cmd.ExecuteScalar) Then
                 Return 0
             Else
-                Dim resultado As Integer = CInt(cmd.ExecuteScalar)
-                Return resultado
+                Return CInt(cmd.ExecuteScalar)
             End If
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)

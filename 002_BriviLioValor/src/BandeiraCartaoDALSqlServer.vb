@@ -60,8 +60,7 @@ Public Class BandeiraCartaoDALSqlServer : Implements IBandeiraCartaoDAL
         End If
 
         Try
-            Dim Dr As SqlDataReader = Cmd.ExecuteReader()
-            Return Dr
+            Return Cmd.ExecuteReader()
         Catch eSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, eSql), eSql)
         Catch ex As Exception
@@ -94,8 +93,7 @@ Public Class BandeiraCartaoDALSqlServer : Implements IBandeiraCartaoDAL
         End If
 
         Try
-            Dim Dr As SqlDataReader = Cmd.ExecuteReader()
-            Return Dr
+            Return Cmd.ExecuteReader()
         Catch eSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, eSql), eSql)
         Catch ex As Exception

@@ -16,8 +16,7 @@ Public Class BicosComQuebraContinuidadeEncerrantesDALSqlServer
     Try
       ' The reader is returned open and the caller must close it. Until then it holds
       ' BDados.Conexao, so without MARS no other command can run on that connection.
-      Dim Dr As SqlClient.SqlDataReader = Comando.ExecuteReader()
-      Return Dr
+      Return Comando.ExecuteReader()
 
     Catch ex As SqlClient.SqlException
       ' The SqlException is wrapped in ExecuteSqlException, with the text from
@@ -37,8 +36,7 @@ Public Class BicosComQuebraContinuidadeEncerrantesDALSqlServer
     Dim Comando = New SqlClient.SqlCommand(SQL, BDados.Conexao)
 
     Try
-      Dim Dr As SqlClient.SqlDataReader = Comando.ExecuteReader()
-      Return Dr
+      Return Comando.ExecuteReader()
 
     Catch ex As SqlClient.SqlException
       Throw New ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(Comando, ex), ex)
@@ -253,9 +251,7 @@ Public Class BicosComQuebraContinuidadeEncerrantesDALSqlServer
 		Dim Comando As New SqlClient.SqlCommand(SQL, BDados.Conexao)
 
 		Try
-			Dim Dr As SqlClient.SqlDataReader = Comando.ExecuteReader()
-
-			Return Dr
+			Return Comando.ExecuteReader()
 
 		Catch ex As SqlClient.SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comando, ex), ex)
@@ -446,9 +442,7 @@ Public Class BicosComQuebraContinuidadeEncerrantesDALSqlServer
 		End If
 
 		Try
-			Dim Dr As SqlClient.SqlDataReader = Comando.ExecuteReader()
-
-			Return Dr
+			Return Comando.ExecuteReader()
 
 		Catch ex As SqlClient.SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comando, ex), ex)

@@ -468,8 +468,7 @@ Public Class BoletoDALSqlServer
   Dim objCommand As New SqlCommand(strSQL, CType(BDados.Conexao, SqlConnection))
   Try
    ' CInt(Nothing) is 0, so a query that returns no rows yields 0 rather than an error.
-   Dim inIdentificador As Integer = CInt(objCommand.ExecuteScalar)
-   Return inIdentificador
+   Return CInt(objCommand.ExecuteScalar)
   Catch objSQLException As SqlException
    Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(objCommand, objSQLException), objSQLException)
   Catch objException As Exception

@@ -638,9 +638,7 @@ Public Class BombaDALSqlServer
 
         sSQL = BombaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
-        Dim cmdUpdate As SqlCommand = New SqlCommand(sSQL, CType(conexao, SqlConnection))
-
-        Return cmdUpdate
+        Return New SqlCommand(sSQL, CType(conexao, SqlConnection))
     End Function
 
 #End Region

@@ -62,9 +62,7 @@ Public Class BrindeFidelidadeDALSqlServer
             ' The reader is returned open and the caller owns it; it must be closed before another
             ' command runs on the same connection unless that connection allows multiple active
             ' result sets.
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             ' The original exception is kept as the inner exception of the wrapper.
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
@@ -97,9 +95,7 @@ Public Class BrindeFidelidadeDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

@@ -21,7 +21,7 @@ Public Class AutomacaoCBC04
     Private DsUltimoStatus As String = "IIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIII"
 
     Private _boAutomacaobombaBO As AutomacaoBombaBO
-    Private _noTipoPorta As Enumerador.TipoPortaAutomacao = 0
+    Private _noTipoPorta As Enumerador.TipoPortaAutomacao = Enumerador.TipoPortaAutomacao.NaoInformado
     Private _BDados As BancoDeDados
     Private _bicoBO As BicoBO
 
@@ -42,7 +42,7 @@ Public Class AutomacaoCBC04
         Get
 
             ' Resolved once and cached. A non-zero port number means serial, zero means network.
-            If (_noTipoPorta = 0) Then
+            If (_noTipoPorta = Enumerador.TipoPortaAutomacao.NaoInformado) Then
 
                 If (Me.AutomacaoBombaBO.NoPortaAutomacao <> 0) Then
                     _noTipoPorta = Enumerador.TipoPortaAutomacao.PortaSerial

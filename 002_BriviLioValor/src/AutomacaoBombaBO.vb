@@ -927,19 +927,19 @@ Public Class AutomacaoBombaBO
         ' afterwards does not replace it, and Limpar does not clear it. An unsupported model
         ' throws on first use.
         If _hardware Is Nothing Then
-            If Me.CdModeloAutomacaoBombas = 1 Then 'CBC-04
+            If Me.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CBC04 Then 'CBC-04
                 _hardware = New AutomacaoCBC04(Me.BDados, Me)
-            ElseIf Me.CdModeloAutomacaoBombas = 4 Then 'CBC-06
+            ElseIf Me.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CBC06 Then 'CBC-06
                 _hardware = New AutomacaoCBC06(Me.BDados, Me)
-            ElseIf Me.CdModeloAutomacaoBombas = 3 Then 'CBC-06 IDENTIFID
+            ElseIf Me.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CBC06Identifid Then 'CBC-06 IDENTIFID
                 _hardware = New AutomacaoCBC06Identifid(BDados, Me)
-            ElseIf Me.CdModeloAutomacaoBombas = 6 Or Me.CdModeloAutomacaoBombas = 7 Then 'FUSION
+            ElseIf Me.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.FusionUsandoDLLSemIdentifid Or Me.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.FusionUsandoDLLComIdentifid Then 'FUSION
                 _hardware = New AutomacaoFusion(Me.BDados, Me)
-            ElseIf Me.CdModeloAutomacaoBombas = 8 Then 'Horustech
+            ElseIf Me.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.HorustechIdentifid Then 'Horustech
                 _hardware = New AutomacaoHorustechIdentifid(Me.BDados, Me)
-            ElseIf Me.CdModeloAutomacaoBombas = 10 Then 'Horustech
+            ElseIf Me.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.HorustechTWC Then 'Horustech
                 _hardware = New AutomacaoHorustechTWC(Me.BDados, Me)
-            ElseIf Me.CdModeloAutomacaoBombas = 11 Then 'CESNA
+            ElseIf Me.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CESNA Then 'CESNA
                 _hardware = New AutomacaoCESNAIdentifid(Me.BDados, Me)
             Else
                 Throw New ErroGenericoException("Não foi implementado classe de hardware para o modelo de automação: " & Me.CdModeloAutomacaoBombas.ToString)
@@ -1081,7 +1081,7 @@ Public Class AutomacaoBombaBO
         ' True only for models 3, 7, 8, 10 and 11; models 1, 4 and 6 throw here. Model 6 is
         ' refused even though ObterHardware builds the same class for 6 and 7. The same test
         ' guards every attendant card and blacklist method below.
-        If Not ((Me.CdModeloAutomacaoBombas <> 3) AndAlso (Me.CdModeloAutomacaoBombas <> 7) AndAlso (Me.CdModeloAutomacaoBombas <> 8) AndAlso (Me.CdModeloAutomacaoBombas <> 10)) OrElse Me.CdModeloAutomacaoBombas = 11 Then
+        If Not ((Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.CBC06Identifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.FusionUsandoDLLComIdentifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.HorustechIdentifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.HorustechTWC)) OrElse Me.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CESNA Then
             Return ObterHardware().IncluirIdentificadorDeFrentista(CartaoRFId)
         Else
             Throw New Exception("Este modelo de automação não tem Identificador : " & Me.CdModeloAutomacaoBombas)
@@ -1091,7 +1091,7 @@ Public Class AutomacaoBombaBO
 
 
     Friend Function _excluirIdentificadorDeFrentista(CartaoRFId As CartaoRfIdBO) As Comum.ResultadoBooleanVO
-        If Not ((Me.CdModeloAutomacaoBombas <> 3) AndAlso (Me.CdModeloAutomacaoBombas <> 7) AndAlso (Me.CdModeloAutomacaoBombas <> 8) AndAlso (Me.CdModeloAutomacaoBombas <> 10)) OrElse Me.CdModeloAutomacaoBombas = 11 Then
+        If Not ((Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.CBC06Identifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.FusionUsandoDLLComIdentifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.HorustechIdentifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.HorustechTWC)) OrElse Me.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CESNA Then
             Return ObterHardware().ExcluirIdentificadorDeFrentista(CartaoRFId)
         Else
             Throw New Exception("Este modelo de automação não tem Identificador : " & Me.CdModeloAutomacaoBombas)
@@ -1100,7 +1100,7 @@ Public Class AutomacaoBombaBO
     End Function
 
     Friend Function _limparTodosIdentificadoresDeFrentista() As Comum.ResultadoBooleanVO
-        If Not ((Me.CdModeloAutomacaoBombas <> 3) AndAlso (Me.CdModeloAutomacaoBombas <> 7) AndAlso (Me.CdModeloAutomacaoBombas <> 8) AndAlso (Me.CdModeloAutomacaoBombas <> 10)) OrElse Me.CdModeloAutomacaoBombas = 11 Then
+        If Not ((Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.CBC06Identifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.FusionUsandoDLLComIdentifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.HorustechIdentifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.HorustechTWC)) OrElse Me.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CESNA Then
             Return ObterHardware().LimparTodosIdentificadoresDeFrentista()
         Else
             Throw New Exception("Este modelo de automação não tem Identificador : " & Me.CdModeloAutomacaoBombas)
@@ -1144,7 +1144,7 @@ Public Class AutomacaoBombaBO
     End Function
 
     Friend Function _incluirIdentificadorNaListaNegra(CartaoRfIdBO As CartaoRfIdBO) As Comum.ResultadoBooleanVO
-        If Not ((Me.CdModeloAutomacaoBombas <> 3) AndAlso (Me.CdModeloAutomacaoBombas <> 7) AndAlso (Me.CdModeloAutomacaoBombas <> 8) AndAlso (Me.CdModeloAutomacaoBombas <> 10)) OrElse Me.CdModeloAutomacaoBombas = 11 Then
+        If Not ((Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.CBC06Identifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.FusionUsandoDLLComIdentifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.HorustechIdentifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.HorustechTWC)) OrElse Me.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CESNA Then
             Return ObterHardware().IncluirIdentificadorNaListaNegra(CartaoRfIdBO)
         Else
             Throw New Exception("Este modelo de automação não tem Identificador : " & Me.CdModeloAutomacaoBombas)
@@ -1152,14 +1152,14 @@ Public Class AutomacaoBombaBO
 
     End Function
     Friend Function _excluirIdentificadorDaListaNegra(CartaoRfIdBO As CartaoRfIdBO) As Comum.ResultadoBooleanVO
-        If Not ((Me.CdModeloAutomacaoBombas <> 3) AndAlso (Me.CdModeloAutomacaoBombas <> 7) AndAlso (Me.CdModeloAutomacaoBombas <> 8) AndAlso (Me.CdModeloAutomacaoBombas <> 10)) OrElse Me.CdModeloAutomacaoBombas = 11 Then
+        If Not ((Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.CBC06Identifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.FusionUsandoDLLComIdentifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.HorustechIdentifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.HorustechTWC)) OrElse Me.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CESNA Then
             Return ObterHardware().ExcluirIdentificadorDaListaNegra(CartaoRfIdBO)
         Else
             Throw New Exception("Este modelo de automação não tem Identificador : " & Me.CdModeloAutomacaoBombas)
         End If
     End Function
     Friend Function _limparListaNegra() As Comum.ResultadoBooleanVO
-        If Not ((Me.CdModeloAutomacaoBombas <> 3) AndAlso (Me.CdModeloAutomacaoBombas <> 7) AndAlso (Me.CdModeloAutomacaoBombas <> 8) AndAlso (Me.CdModeloAutomacaoBombas <> 10)) OrElse Me.CdModeloAutomacaoBombas = 11 Then
+        If Not ((Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.CBC06Identifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.FusionUsandoDLLComIdentifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.HorustechIdentifid) AndAlso (Me.CdModeloAutomacaoBombas <> Enumerador.ModeloAutomacaoBombas.HorustechTWC)) OrElse Me.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CESNA Then
             Return ObterHardware().LimparListaNegra()
         Else
             Throw New Exception("Este modelo de automação não tem Identificador : " & Me.CdModeloAutomacaoBombas)

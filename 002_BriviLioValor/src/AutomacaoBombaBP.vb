@@ -1346,7 +1346,7 @@ Public Class AutomacaoBombaBP
                     'Bloquear o bico
                     If Item.FlBloquearBico Then
                         '23/02/2018 Os planha encerrante modelo 3 ele gerar o bloqueio de acordo com as informação dela
-                        If AutomacaoBombaBO.CdModeloAutomacaoBombas = 3 OrElse AutomacaoBombaBO.CdModeloAutomacaoBombas = 7 OrElse AutomacaoBombaBO.CdModeloAutomacaoBombas = 8 Then
+                        If AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CBC06Identifid OrElse AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.FusionUsandoDLLComIdentifid OrElse AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.HorustechIdentifid Then
                             '23/02/2018 OS planha encerrante ele gera o bloqueio automaticamente junto com o amarzén
                         Else
                             If AutomacaoBombaBO.IcBloquearBicoQuandoFecharCaixa = True Then

@@ -168,7 +168,7 @@ Public Class AutomacaoCBC04
         Else
 
             ' Model 1 has no network path, so a network port type throws here.
-            If (Me.AutomacaoBombaBO.CdModeloAutomacaoBombas = 1) Then
+            If (Me.AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CBC04) Then
                 Throw New Exception("O modelo de bomba CBC-04 não comunica pela rede")
             Else
                 Return Me.EnviarComandoSocket(DsComando)

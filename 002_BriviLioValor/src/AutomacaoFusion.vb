@@ -711,7 +711,7 @@ Public Class AutomacaoFusion
 
                     ' Only automation model 7 reads the attendant tag from the payment info. The
                     ' tag stays empty for every other model.
-                    If AutomacaoBombaBO.CdModeloAutomacaoBombas = 7 Then
+                    If AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.FusionUsandoDLLComIdentifid Then
 
                         Dim DsRetornoDaInformacaoDoPagamento As String = Venda.GetPaymentInfo()
 

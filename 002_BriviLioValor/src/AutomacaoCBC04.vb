@@ -1532,10 +1532,10 @@ Public Class AutomacaoCBC04
                 ' Flag 2 marks a record obtained by the counter request, flag 1 a normal read.
                 If (BoReenviarComando) Then
                     ' Forçar a Iserção Manual de um Abastecimento
-                    AbastecimentoBO.FlTipoPedidoFeitoAutomacao = 2
+                    AbastecimentoBO.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoPorNumero
                 Else
                     ' Abastecimento Completado normalmente
-                    AbastecimentoBO.FlTipoPedidoFeitoAutomacao = 1
+                    AbastecimentoBO.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoOProximo
 
                 End If
 

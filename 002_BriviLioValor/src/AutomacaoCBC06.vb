@@ -1964,9 +1964,9 @@ Public Class AutomacaoCBC06
             End If
 
             If FlSincronizou = True Then
-                BoAbastecimento.FlTipoPedidoFeitoAutomacao = 2
+                BoAbastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoPorNumero
             Else
-                BoAbastecimento.FlTipoPedidoFeitoAutomacao = 1
+                BoAbastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoOProximo
             End If
 
         End If

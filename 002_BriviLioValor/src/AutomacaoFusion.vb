@@ -681,7 +681,7 @@ Public Class AutomacaoFusion
 
                     .CdAbastecimento = 0
 
-                    .FlTipoPedidoFeitoAutomacao = 1
+                    .FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoOProximo
 
                     .NoTipoVencimento = 0
 

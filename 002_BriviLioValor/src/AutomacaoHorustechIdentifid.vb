@@ -2075,9 +2075,9 @@ Public Class AutomacaoHorustechIdentifid
             ' The value 2 marks a fueling fetched by the explicit "08" request; 1 marks one read
             ' directly from the "02" reply.
             If icPedidoArtificial Then
-                abastecimento.FlTipoPedidoFeitoAutomacao = 2
+                abastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoPorNumero
             Else
-                abastecimento.FlTipoPedidoFeitoAutomacao = 1
+                abastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoOProximo
             End If
 
         End If

@@ -325,7 +325,7 @@ Public Class AutomacaoCBC04
 
         ' Mode 1 trusts the reported volume and recomputes the total. Any other mode derives the
         ' volume as total ÷ price to 5 places, or 0 when there is no price.
-        If (Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = 1) Then
+        If (Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao) Then
 
             oAbastecimento.QtLitros = DcQtLitros
             oAbastecimento.VlTotal = Math.Round(DcQtLitros * oAbastecimento.VlPreco, 2)

@@ -451,7 +451,7 @@ Public Class AutomacaoCBC06
             'A flag é setada para 1 usar a a quantidade lida  na bomba e calcular o valor do abastecimento
             'Para fazer este calculo deve multiplicar a quantidade lida pela preço então arredondar para 2 casas 
             'decimas
-            If AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+            If AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 ' Mode 1 keeps the pump volume and rebuilds the amount. Example: 9.09 L at 5.499
                 ' gives 49.98591, rounded to 49.99.
                 .QtLitros = QtLitros
@@ -619,7 +619,7 @@ Public Class AutomacaoCBC06
             'A flag é setada para 1 usar a a quantidade lida  na bomba e calcular o valor do abastecimento
             'Para fazer este calculo deve multiplicar a quantidade lida pela preço então arredondar para 2 casas 
             'decimas
-            If AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+            If AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = QtLitros
                 'Quando estão em modo venda inteira os dados de quantidade cheio de zeros
                 .VlTotal = Math.Round(QtLitros * .VlPreco, 2)
@@ -765,7 +765,7 @@ Public Class AutomacaoCBC06
             'A flag é setada para 1 usar a a quantidade lida  na bomba e calcular o valor do abastecimento
             'Para fazer este calculo deve multiplicar a quantidade lida pela preço então arredondar para 2 casas 
             'decimas
-            If AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+            If AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = QtLitros
                 'Quando estão em modo venda inteira os dados de quantidade cheio de zeros
                 .VlTotal = Math.Round(QtLitros * .VlPreco, 2)
@@ -910,7 +910,7 @@ Public Class AutomacaoCBC06
             'A flag é setada para 1 usar a a quantidade lida  na bomba e calcular o valor do abastecimento
             'Para fazer este calculo deve multiplicar a quantidade lida pela preço então arredondar para 2 casas 
             'decimas
-            If AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+            If AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = QtLitros
                 'Quando estão em modo venda inteira os dados de quantidade cheio de zeros
                 .VlTotal = Math.Round(QtLitros * .VlPreco, 2)

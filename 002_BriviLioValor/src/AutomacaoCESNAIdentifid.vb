@@ -480,7 +480,7 @@ Public Class AutomacaoCESNAIdentifid
             End If
 
             'Verifica se o modo do bico é pra encontrar a Qtde ou o Valor do Abastecimento
-            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 ' Mode 1 trusts the controller's quantity and recomputes the amount from it.
                 ' Any other mode derives the quantity from the amount.
                 .QtLitros = NuLitros
@@ -657,7 +657,7 @@ Public Class AutomacaoCESNAIdentifid
             End If
 
             'Verifica se o modo do bico é pra encontrar a Qtde ou o Valor do Abastecimento
-            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = NuLitros
                 .VlTotal = Decimal.Round(NuLitros * .VlPreco, 2)
 
@@ -817,7 +817,7 @@ Public Class AutomacaoCESNAIdentifid
             End If
 
             'Verifica se o modo do bico é pra encontrar a Qtde ou o Valor do Abastecimento
-            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = NuLitros
                 .VlTotal = Decimal.Round(NuLitros * .VlPreco, 2)
 

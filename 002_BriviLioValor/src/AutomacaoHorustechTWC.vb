@@ -357,7 +357,7 @@ Public Class AutomacaoHorustechTWC
                     ' In mode 1 the reported volume is trusted and the total is recomputed
                     ' from it. In any other mode the litres come from total / price. Example:
                     ' 123.45 / 4.599 gives about 26.84279.
-                    If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+                    If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                         .QtLitros = VlPreco1
                         .VlTotal = Math.Round((VlPreco1 * .VlPreco), 2)
                     Else

@@ -274,7 +274,7 @@ Public Class AutomacaoCBC04
         End If
 
         'Origem do Registro Enviada pela Bomba
-        oAbastecimento.TpOrigemRegistro = 1
+        oAbastecimento.TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao
 
         'Obtem o valor total
         If (strDaAutomacao.Substring(18, 1) = "A") Then

@@ -411,7 +411,7 @@ Public Class AutomacaoCESNAIdentifid
         End If
 
         With AbastecimentoBO
-            .TpOrigemRegistro = 1 'Registro de Abastecimento / 1 - Obtido pelo Consolidador
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao 'Registro de Abastecimento / 1 - Obtido pelo Consolidador
 
             'Pega o valor em (A) (cedula) de 6 digitos com 2 decimais
             If strDaAutomacao.Substring(18, 1) = "A" Then
@@ -596,7 +596,7 @@ Public Class AutomacaoCESNAIdentifid
         End If
 
         With AbastecimentoBO
-            .TpOrigemRegistro = 1 'Registro de Abastecimento / 1 - Obtido pelo Consolidador
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao 'Registro de Abastecimento / 1 - Obtido pelo Consolidador
 
             'Pega o valor em (A) (cedula) de 6 digitos com 2 decimais
             If strDaAutomacao.Substring(19, 1) = "A" Then
@@ -756,7 +756,7 @@ Public Class AutomacaoCESNAIdentifid
         End If
 
         With AbastecimentoBO
-            .TpOrigemRegistro = 1 'Registro de Abastecimento / 1 - Obtido pelo Consolidador
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao 'Registro de Abastecimento / 1 - Obtido pelo Consolidador
 
             'Pega o valor em (A) (cedula) de 6 digitos com 2 decimais
             If strDaAutomacao.Substring(18, 1) = "A" Then

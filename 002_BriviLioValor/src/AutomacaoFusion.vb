@@ -609,7 +609,7 @@ Public Class AutomacaoFusion
 
                     .CdPessoaUsuaria = CdPessoaUsuaria
 
-                    .TpOrigemRegistro = 1
+                    .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao
 
                     .NoContador = Venda.GetSaleID()
 

@@ -982,7 +982,7 @@ Public Class AutomacaoBombaBP
                                         Throw New Exception("O Abastecimento do contador: " & .NoContador.ToString() & " , Bico :" & .CdBico & " , Quantidade: " & .QtLitros & " , Cartão: " & .DsIdentificadorCartao & " , EncerranteFechamento: " & .NoEncerranteFechamento & " não esta com caixa aberto")
                                     End If
                                 End If
-                                If _cartaoRfid().NoTipoIdentificacao = 3 Then
+                                If _cartaoRfid().NoTipoIdentificacao = Enumerador.NoTipoIdentificacaoRfid.Afericao Then
                                     Abastecimento.IcBaixado = True
                                     Abastecimento.IcAfericao = True
                                     Abastecimento.IcBaixaAutomatica = True

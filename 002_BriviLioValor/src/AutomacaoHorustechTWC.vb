@@ -1049,11 +1049,11 @@ Public Class AutomacaoHorustechTWC
         DsComando &= "?F"
         ' NoTipoIdentificacao 1 sends "27" and 2 sends "04". Any other value throws instead of
         ' returning -1.
-        If CartaoRFId.NoTipoIdentificacao = 1 Then
+        If CartaoRFId.NoTipoIdentificacao = Enumerador.NoTipoIdentificacaoRfid.Frentista Then
 
             DsComando &= "27"
 
-        ElseIf CartaoRFId.NoTipoIdentificacao = 2 Then
+        ElseIf CartaoRFId.NoTipoIdentificacao = Enumerador.NoTipoIdentificacaoRfid.ClienteFidelidade Then
 
             DsComando &= "04"
         Else

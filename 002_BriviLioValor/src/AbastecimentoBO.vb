@@ -1872,9 +1872,9 @@ Public Class AbastecimentoBO
             .CdKardex = 0
             .DtMovimento = Me.DtTermino
             ' These three codes are the same for every record, whatever the product or tank.
-            .CdAlmoxarifado = 1
-            .CdTipoMovimentoKardex = 20
-            .CdTipoKardex = 1
+            .CdAlmoxarifado = Enumerador.SisAlmoxarifado.Estoque
+            .CdTipoMovimentoKardex = Enumerador.TipoMovimentoKardex.SaidaVenda
+            .CdTipoKardex = Enumerador.TipoKardex.ProdutoPVenda
             .CdSisTubulacao = Me.CdSisTubulacao
             .CdProduto = Me.CdProduto
             .QtUnidade = CDec(Me.QtLitros)

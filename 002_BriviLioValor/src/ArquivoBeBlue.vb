@@ -544,7 +544,7 @@ Public Class ArquivoBeBlue
                     Dim ooPayment As New Payment
                     Ordem += 1
                     ooPayment.number = Ordem
-                    If oRecebimentoBO.CdTipoRecebimento = 5 Then
+                    If oRecebimentoBO.CdTipoRecebimento = Enumerador.TipoInterno.Dinheiro Then
                         ooPayment.type = "money"
                     ElseIf oRecebimentoBO.CdTipoRecebimento = 198 Then
                         ooPayment.type = "cashback"

@@ -98,7 +98,7 @@ Public Class ArquivoCNAB240DALSqlServer
             oCmd = _consultarComandoIncluir(.Conexao)
         End With
 
-        With DirectCast(ArquivoCNAB240BO, ArquivoCNAB240BO)
+        With ArquivoCNAB240BO
             ' Zero in any integer field is written as NULL, so a real value of 0 can never be
             ' stored through this method.
             If .CdAgencia <> 0 Then
@@ -169,7 +169,7 @@ Public Class ArquivoCNAB240DALSqlServer
             oCmd = _consultarComandoAtualizar(.Conexao)
         End With
 
-        With DirectCast(ArquivoCNAB240BO, ArquivoCNAB240BO)
+        With ArquivoCNAB240BO
             ' Uses the same zero-to-NULL mapping as _incluir. Keep the two in step, because an
             ' update with a zero key sends NULL and matches nothing.
             If .CdAgencia <> 0 Then

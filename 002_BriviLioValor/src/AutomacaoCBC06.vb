@@ -302,7 +302,7 @@ Public Class AutomacaoCBC06
                             ' One Read fills a buffer of ReceiveBufferSize + 1 bytes, so unused
                             ' bytes stay zero until the trim at the end.
                             .ReadTimeout = Constante.TIMEOUTSOCKET
-                            .Read(inStream, 0, CInt(clientSocket.ReceiveBufferSize))
+                            .Read(inStream, 0, clientSocket.ReceiveBufferSize)
                             DsRetono = System.Text.Encoding.ASCII.GetString(inStream)
 
                         End If

@@ -237,7 +237,7 @@ Public Class AutomacaoHorustechTWC
                         serverStream.ReadTimeout = Constante.TIMEOUTSOCKET
                         ' One Read returns only what has arrived so far. A reply split across
                         ' packets is cut at that point.
-                        serverStream.Read(RetornoEmBytes, 0, CInt(clientSocket.ReceiveBufferSize))
+                        serverStream.Read(RetornoEmBytes, 0, clientSocket.ReceiveBufferSize)
                         DsRetorno = Encoding.ASCII.GetString(RetornoEmBytes)
                     End If
                 Else

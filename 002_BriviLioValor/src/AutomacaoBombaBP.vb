@@ -1117,12 +1117,12 @@ Public Class AutomacaoBombaBP
                     '19/02/2018
                     Dim DsNomeDoComputador As String = AutomacaoBombaBO._obterComputadorDaAutomacao(AutomacaoBombaBO)
                     If DsNomeDoComputador = String.Empty Then
-                        Throw New Exception("O nome do computador na tabela AutomacaoBomba esta vazio coloque o nome do computador que o GAB esta sendo executando que é " & My.Computer.Name.ToString())
+                        Throw New Exception("O nome do computador na tabela AutomacaoBomba esta vazio coloque o nome do computador que o GAB esta sendo executando que é " & My.Computer.Name)
                     Else
-                        If DsNomeDoComputador.ToUpper() = My.Computer.Name.ToString().ToUpper() Then
+                        If DsNomeDoComputador.ToUpper() = My.Computer.Name.ToUpper() Then
                             'ok
                         Else
-                            Throw New Exception("O nome do computador na tabela AutomacaoBomba é " & DsNomeDoComputador & " e o nome do computador que o GAB esta sendo executando  é " & My.Computer.Name.ToString() & " esta diferente")
+                            Throw New Exception("O nome do computador na tabela AutomacaoBomba é " & DsNomeDoComputador & " e o nome do computador que o GAB esta sendo executando  é " & My.Computer.Name & " esta diferente")
                         End If
                     End If
                     '22/12/2014

@@ -1119,7 +1119,7 @@ Public Class BoletoBO
 
             'Cria um cedente
             CodigoCedente = BoletaBO.CdConta.ToString & "6"
-            Dim cedente = New BoletoNet.Cedente(PessoaVO.CdCgcCpf, PessoaVO.NmPessoa, BoletaBO.CdAgencia, CodigoCedente.ToString.PadLeft(9, "0"), "6")
+            Dim cedente = New BoletoNet.Cedente(PessoaVO.CdCgcCpf, PessoaVO.NmPessoa, BoletaBO.CdAgencia, CodigoCedente.PadLeft(9, "0"), "6")
             cedente.Codigo = BoletaBO.CdConta.ToString.PadLeft(9, "0")
 
             cedente.Endereco = New BoletoNet.Endereco()

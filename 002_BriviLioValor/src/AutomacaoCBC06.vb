@@ -1506,7 +1506,7 @@ Public Class AutomacaoCBC06
         Else
 
             result.IcResultado = False
-            result.DsResultadoErro = "Não foi possivel bloquear o bico a messagem de retorno é :" & DsComandoRetorno.ToString
+            result.DsResultadoErro = "Não foi possivel bloquear o bico a messagem de retorno é :" & DsComandoRetorno
 
         End If
 

@@ -1184,7 +1184,7 @@ Public Class AutomacaoHorustechIdentifid
             'não houve uma resposta da automação
 
             Resultado.IcResultado = False
-            Resultado.DsResultadoErro = "Erro ao autorizar abastecimento do bico " & DsRetorno.ToString()
+            Resultado.DsResultadoErro = "Erro ao autorizar abastecimento do bico " & DsRetorno
         End If
 
         Return Resultado
@@ -1231,7 +1231,7 @@ Public Class AutomacaoHorustechIdentifid
         Else
             'A automação esta retornando uma string que não fo possível identificar
             Resultado.IcResultado = False
-            Resultado.DsResultadoErro = "Erro ao autorizar o abastecimento do bico " & DsRetorno.ToString()
+            Resultado.DsResultadoErro = "Erro ao autorizar o abastecimento do bico " & DsRetorno
         End If
 
         Return Resultado
@@ -1282,7 +1282,7 @@ Public Class AutomacaoHorustechIdentifid
         Else
             'A automação esta retornando uma string que não foi possível identificar
             Resultado.IcResultado = False
-            Resultado.DsResultadoErro = "Erro ao bloquear o bico " & DsRetorno.ToString()
+            Resultado.DsResultadoErro = "Erro ao bloquear o bico " & DsRetorno
         End If
 
         Return Resultado
@@ -1326,7 +1326,7 @@ Public Class AutomacaoHorustechIdentifid
             'A automação esta retornando uma string que não fo possível identificar
 
             Resultado.IcResultado = False
-            Resultado.DsResultadoErro = "Erro ao parar o bico " & DsRetorno.ToString()
+            Resultado.DsResultadoErro = "Erro ao parar o bico " & DsRetorno
         End If
 
         Return Resultado
@@ -1377,7 +1377,7 @@ Public Class AutomacaoHorustechIdentifid
             'não houve uma resposta da automação
 
             Resultado.IcResultado = False
-            Resultado.DsResultadoErro = "Erro ao liberar o bico " & DsRetorno.ToString()
+            Resultado.DsResultadoErro = "Erro ao liberar o bico " & DsRetorno
         End If
 
         Return Resultado
@@ -1428,7 +1428,7 @@ Public Class AutomacaoHorustechIdentifid
             'A automação esta retornando uma string que não foi possível identificar
 
             Resultado.IcResultado = False
-            Resultado.DsResultadoErro = "Erro ao habilita sensor de identificação " & DsRetorno.ToString()
+            Resultado.DsResultadoErro = "Erro ao habilita sensor de identificação " & DsRetorno
         End If
 
         Return Resultado
@@ -1478,7 +1478,7 @@ Public Class AutomacaoHorustechIdentifid
             'não houve uma resposta da automação
 
             Resultado.IcResultado = False
-            Resultado.DsResultadoErro = "Erro ao desabilitar sensor de identificação " & DsRetorno.ToString()
+            Resultado.DsResultadoErro = "Erro ao desabilitar sensor de identificação " & DsRetorno
         End If
 
         Return Resultado

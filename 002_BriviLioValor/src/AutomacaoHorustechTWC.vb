@@ -773,7 +773,7 @@ Public Class AutomacaoHorustechTWC
             End If
         Else
             BloquearBico.IcResultado = False
-            BloquearBico.DsResultadoErro = "Não foi possivel bloquear o bico a messagem de retorno é :" & DsRetorno.ToString
+            BloquearBico.DsResultadoErro = "Não foi possivel bloquear o bico a messagem de retorno é :" & DsRetorno
         End If
 
     End Function

@@ -94,7 +94,7 @@ ConBanBO)
           If Not DRConBan("Cd_ContaCMC7") Is DBNull.Value Then
             .CdContaCMC7 = CStr(DRConBan("Cd_ContaCMC7"))
           Else
-            .CdContaCMC7 = CStr(String.Empty)
+            .CdContaCMC7 = String.Empty
           End If
           If Not DRConBan("Cd_ContaGerencialAtivo") Is DBNull.Value Then
             .CdContaGerencialAtivo = CInt(DRConBan("Cd_ContaGerencialAtivo"))
@@ -109,17 +109,17 @@ ConBanBO)
           If Not DRConBan("Cd_Telefone") Is DBNull.Value Then
             .CdTelefone = CStr(DRConBan("Cd_Telefone"))
           Else
-            .CdTelefone = CStr(String.Empty)
+            .CdTelefone = String.Empty
           End If
           If Not DRConBan("Dv_Agencia") Is DBNull.Value Then
             .DvAgencia = CStr(DRConBan("Dv_Agencia"))
           Else
-            .DvAgencia = CStr(String.Empty)
+            .DvAgencia = String.Empty
           End If
           If Not DRConBan("Dv_Conta") Is DBNull.Value Then
             .DvConta = CStr(DRConBan("Dv_Conta"))
           Else
-            .DvConta = CStr(String.Empty)
+            .DvConta = String.Empty
           End If
           If Not DRConBan("Ic_Sincronizado") Is DBNull.Value Then
             .IcSincronizado = CBool(DRConBan("Ic_Sincronizado"))
@@ -129,12 +129,12 @@ ConBanBO)
           If Not DRConBan("Nm_Correntista") Is DBNull.Value Then
             .NmCorrentista = CStr(DRConBan("Nm_Correntista"))
           Else
-            .NmCorrentista = CStr(String.Empty)
+            .NmCorrentista = String.Empty
           End If
           If Not DRConBan("Nm_Gerente") Is DBNull.Value Then
             .NmGerente = CStr(DRConBan("Nm_Gerente"))
           Else
-            .NmGerente = CStr(String.Empty)
+            .NmGerente = String.Empty
           End If
           If Not DRConBan("Vl_LimiteChequeEsp") Is DBNull.Value Then
             .VlLimiteChequeEsp = CDec(DRConBan("Vl_LimiteChequeEsp"))
@@ -144,12 +144,12 @@ ConBanBO)
           If Not DRConBan("Nm_Banco") Is DBNull.Value Then
             .NmBanco = CStr(DRConBan("Nm_Banco"))
           Else
-            .NmBanco = CStr(String.Empty)
+            .NmBanco = String.Empty
           End If
           If Not DRConBan("Ds_Conta") Is DBNull.Value Then
             .DsConta = CStr(DRConBan("Ds_Conta"))
           Else
-            .DsConta = CStr(String.Empty)
+            .DsConta = String.Empty
           End If
           If Not DRConBan("Ic_UtilizaChequeTroco") Is DBNull.Value Then
             .IcUtilizaChequeTroco = CBool(DRConBan("Ic_UtilizaChequeTroco"))
@@ -159,12 +159,12 @@ ConBanBO)
           If Not DRConBan("Ds_ConvenioNoBanco") Is DBNull.Value Then
             .DsConvenioNoBanco = CStr(DRConBan("Ds_ConvenioNoBanco"))
           Else
-            .DsConvenioNoBanco = CStr(String.Empty)
+            .DsConvenioNoBanco = String.Empty
           End If
           If Not DRConBan("Ds_ContaCorrentista") Is DBNull.Value Then
             .DsContaCorrentista = CStr(DRConBan("Ds_ContaCorrentista"))
           Else
-            .DsContaCorrentista = CStr(String.Empty)
+            .DsContaCorrentista = String.Empty
           End If
           If Not DRConBan("Ic_UtilizaExtratoArquivoOFX") Is DBNull.Value Then
             .IcUtilizaExtratoArquivoOFX = CBool(DRConBan("Ic_UtilizaExtratoArquivoOFX"))
@@ -231,7 +231,7 @@ ConBanBO)
           If Not DRConBan("Cd_ContaCMC7") Is DBNull.Value Then
             .CdContaCMC7 = CStr(DRConBan("Cd_ContaCMC7"))
           Else
-            .CdContaCMC7 = CStr(String.Empty)
+            .CdContaCMC7 = String.Empty
           End If
           If Not DRConBan("Cd_ContaGerencialAtivo") Is DBNull.Value Then
             .CdContaGerencialAtivo = CInt(DRConBan("Cd_ContaGerencialAtivo"))
@@ -246,17 +246,17 @@ ConBanBO)
           If Not DRConBan("Cd_Telefone") Is DBNull.Value Then
             .CdTelefone = CStr(DRConBan("Cd_Telefone"))
           Else
-            .CdTelefone = CStr(String.Empty)
+            .CdTelefone = String.Empty
           End If
           If Not DRConBan("Dv_Agencia") Is DBNull.Value Then
             .DvAgencia = CStr(DRConBan("Dv_Agencia"))
           Else
-            .DvAgencia = CStr(String.Empty)
+            .DvAgencia = String.Empty
           End If
           If Not DRConBan("Dv_Conta") Is DBNull.Value Then
             .DvConta = CStr(DRConBan("Dv_Conta"))
           Else
-            .DvConta = CStr(String.Empty)
+            .DvConta = String.Empty
           End If
           If Not DRConBan("Ic_Sincronizado") Is DBNull.Value Then
             .IcSincronizado = CBool(DRConBan("Ic_Sincronizado"))
@@ -266,12 +266,12 @@ ConBanBO)
           If Not DRConBan("Nm_Correntista") Is DBNull.Value Then
             .NmCorrentista = CStr(DRConBan("Nm_Correntista"))
           Else
-            .NmCorrentista = CStr(String.Empty)
+            .NmCorrentista = String.Empty
           End If
           If Not DRConBan("Nm_Gerente") Is DBNull.Value Then
             .NmGerente = CStr(DRConBan("Nm_Gerente"))
           Else
-            .NmGerente = CStr(String.Empty)
+            .NmGerente = String.Empty
           End If
           If Not DRConBan("Vl_LimiteChequeEsp") Is DBNull.Value Then
             .VlLimiteChequeEsp = CDec(DRConBan("Vl_LimiteChequeEsp"))
@@ -281,12 +281,12 @@ ConBanBO)
           If Not DRConBan("Nm_Banco") Is DBNull.Value Then
             .NmBanco = CStr(DRConBan("Nm_Banco"))
           Else
-            .NmBanco = CStr(String.Empty)
+            .NmBanco = String.Empty
           End If
           If Not DRConBan("Ds_Conta") Is DBNull.Value Then
             .DsConta = CStr(DRConBan("Ds_Conta"))
           Else
-            .DsConta = CStr(String.Empty)
+            .DsConta = String.Empty
           End If
           If Not DRConBan("Ic_UtilizaChequeTroco") Is DBNull.Value Then
             .IcUtilizaChequeTroco = CBool(DRConBan("Ic_UtilizaChequeTroco"))
@@ -296,12 +296,12 @@ ConBanBO)
           If Not DRConBan("Ds_ConvenioNoBanco") Is DBNull.Value Then
             .DsConvenioNoBanco = CStr(DRConBan("Ds_ConvenioNoBanco"))
           Else
-            .DsConvenioNoBanco = CStr(String.Empty)
+            .DsConvenioNoBanco = String.Empty
           End If
           If Not DRConBan("Ds_ContaCorrentista") Is DBNull.Value Then
             .DsContaCorrentista = CStr(DRConBan("Ds_ContaCorrentista"))
           Else
-            .DsContaCorrentista = CStr(String.Empty)
+            .DsContaCorrentista = String.Empty
           End If
           If Not DRConBan("Ic_UtilizaExtratoArquivoOFX") Is DBNull.Value Then
             .IcUtilizaExtratoArquivoOFX = CBool(DRConBan("Ic_UtilizaExtratoArquivoOFX"))
@@ -365,7 +365,7 @@ ConBanBO)
           If Not DRConBan("Cd_ContaCMC7") Is DBNull.Value Then
             .CdContaCMC7 = CStr(DRConBan("Cd_ContaCMC7"))
           Else
-            .CdContaCMC7 = CStr(String.Empty)
+            .CdContaCMC7 = String.Empty
           End If
           If Not DRConBan("Cd_ContaGerencialAtivo") Is DBNull.Value Then
             .CdContaGerencialAtivo = CInt(DRConBan("Cd_ContaGerencialAtivo"))
@@ -380,17 +380,17 @@ ConBanBO)
           If Not DRConBan("Cd_Telefone") Is DBNull.Value Then
             .CdTelefone = CStr(DRConBan("Cd_Telefone"))
           Else
-            .CdTelefone = CStr(String.Empty)
+            .CdTelefone = String.Empty
           End If
           If Not DRConBan("Dv_Agencia") Is DBNull.Value Then
             .DvAgencia = CStr(DRConBan("Dv_Agencia"))
           Else
-            .DvAgencia = CStr(String.Empty)
+            .DvAgencia = String.Empty
           End If
           If Not DRConBan("Dv_Conta") Is DBNull.Value Then
             .DvConta = CStr(DRConBan("Dv_Conta"))
           Else
-            .DvConta = CStr(String.Empty)
+            .DvConta = String.Empty
           End If
           If Not DRConBan("Ic_Sincronizado") Is DBNull.Value Then
             .IcSincronizado = CBool(DRConBan("Ic_Sincronizado"))
@@ -400,12 +400,12 @@ ConBanBO)
           If Not DRConBan("Nm_Correntista") Is DBNull.Value Then
             .NmCorrentista = CStr(DRConBan("Nm_Correntista"))
           Else
-            .NmCorrentista = CStr(String.Empty)
+            .NmCorrentista = String.Empty
           End If
           If Not DRConBan("Nm_Gerente") Is DBNull.Value Then
             .NmGerente = CStr(DRConBan("Nm_Gerente"))
           Else
-            .NmGerente = CStr(String.Empty)
+            .NmGerente = String.Empty
           End If
           If Not DRConBan("Vl_LimiteChequeEsp") Is DBNull.Value Then
             .VlLimiteChequeEsp = CDec(DRConBan("Vl_LimiteChequeEsp"))
@@ -415,12 +415,12 @@ ConBanBO)
           If Not DRConBan("Nm_Banco") Is DBNull.Value Then
             .NmBanco = CStr(DRConBan("Nm_Banco"))
           Else
-            .NmBanco = CStr(String.Empty)
+            .NmBanco = String.Empty
           End If
           If Not DRConBan("Ds_Conta") Is DBNull.Value Then
             .DsConta = CStr(DRConBan("Ds_Conta"))
           Else
-            .DsConta = CStr(String.Empty)
+            .DsConta = String.Empty
           End If
           If Not DRConBan("Ic_UtilizaChequeTroco") Is DBNull.Value Then
             .IcUtilizaChequeTroco = CBool(DRConBan("Ic_UtilizaChequeTroco"))
@@ -430,12 +430,12 @@ ConBanBO)
           If Not DRConBan("Ds_ConvenioNoBanco") Is DBNull.Value Then
             .DsConvenioNoBanco = CStr(DRConBan("Ds_ConvenioNoBanco"))
           Else
-            .DsConvenioNoBanco = CStr(String.Empty)
+            .DsConvenioNoBanco = String.Empty
           End If
           If Not DRConBan("Ds_ContaCorrentista") Is DBNull.Value Then
             .DsContaCorrentista = CStr(DRConBan("Ds_ContaCorrentista"))
           Else
-            .DsContaCorrentista = CStr(String.Empty)
+            .DsContaCorrentista = String.Empty
           End If
           If Not DRConBan("Ic_UtilizaExtratoArquivoOFX") Is DBNull.Value Then
             .IcUtilizaExtratoArquivoOFX = CBool(DRConBan("Ic_UtilizaExtratoArquivoOFX"))
@@ -500,7 +500,7 @@ ConBanBO)
           If Not DRConBan("Cd_ContaCMC7") Is DBNull.Value Then
             .CdContaCMC7 = CStr(DRConBan("Cd_ContaCMC7"))
           Else
-            .CdContaCMC7 = CStr(String.Empty)
+            .CdContaCMC7 = String.Empty
           End If
           If Not DRConBan("Cd_ContaGerencialAtivo") Is DBNull.Value Then
             .CdContaGerencialAtivo = CInt(DRConBan("Cd_ContaGerencialAtivo"))
@@ -515,17 +515,17 @@ ConBanBO)
           If Not DRConBan("Cd_Telefone") Is DBNull.Value Then
             .CdTelefone = CStr(DRConBan("Cd_Telefone"))
           Else
-            .CdTelefone = CStr(String.Empty)
+            .CdTelefone = String.Empty
           End If
           If Not DRConBan("Dv_Agencia") Is DBNull.Value Then
             .DvAgencia = CStr(DRConBan("Dv_Agencia"))
           Else
-            .DvAgencia = CStr(String.Empty)
+            .DvAgencia = String.Empty
           End If
           If Not DRConBan("Dv_Conta") Is DBNull.Value Then
             .DvConta = CStr(DRConBan("Dv_Conta"))
           Else
-            .DvConta = CStr(String.Empty)
+            .DvConta = String.Empty
           End If
           If Not DRConBan("Ic_Sincronizado") Is DBNull.Value Then
             .IcSincronizado = CBool(DRConBan("Ic_Sincronizado"))
@@ -535,12 +535,12 @@ ConBanBO)
           If Not DRConBan("Nm_Correntista") Is DBNull.Value Then
             .NmCorrentista = CStr(DRConBan("Nm_Correntista"))
           Else
-            .NmCorrentista = CStr(String.Empty)
+            .NmCorrentista = String.Empty
           End If
           If Not DRConBan("Nm_Gerente") Is DBNull.Value Then
             .NmGerente = CStr(DRConBan("Nm_Gerente"))
           Else
-            .NmGerente = CStr(String.Empty)
+            .NmGerente = String.Empty
           End If
           If Not DRConBan("Vl_LimiteChequeEsp") Is DBNull.Value Then
             .VlLimiteChequeEsp = CDec(DRConBan("Vl_LimiteChequeEsp"))
@@ -550,12 +550,12 @@ ConBanBO)
           If Not DRConBan("Nm_Banco") Is DBNull.Value Then
             .NmBanco = CStr(DRConBan("Nm_Banco"))
           Else
-            .NmBanco = CStr(String.Empty)
+            .NmBanco = String.Empty
           End If
           If Not DRConBan("Ds_Conta") Is DBNull.Value Then
             .DsConta = CStr(DRConBan("Ds_Conta"))
           Else
-            .DsConta = CStr(String.Empty)
+            .DsConta = String.Empty
           End If
           If Not DRConBan("Ic_UtilizaChequeTroco") Is DBNull.Value Then
             .IcUtilizaChequeTroco = CBool(DRConBan("Ic_UtilizaChequeTroco"))
@@ -565,12 +565,12 @@ ConBanBO)
           If Not DRConBan("Ds_ConvenioNoBanco") Is DBNull.Value Then
             .DsConvenioNoBanco = CStr(DRConBan("Ds_ConvenioNoBanco"))
           Else
-            .DsConvenioNoBanco = CStr(String.Empty)
+            .DsConvenioNoBanco = String.Empty
           End If
           If Not DRConBan("Ds_ContaCorrentista") Is DBNull.Value Then
             .DsContaCorrentista = CStr(DRConBan("Ds_ContaCorrentista"))
           Else
-            .DsContaCorrentista = CStr(String.Empty)
+            .DsContaCorrentista = String.Empty
           End If
           If Not DRConBan("Ic_UtilizaExtratoArquivoOFX") Is DBNull.Value Then
             .IcUtilizaExtratoArquivoOFX = CBool(DRConBan("Ic_UtilizaExtratoArquivoOFX"))

@@ -31,15 +31,15 @@ Partial Public Class ClienteBP
                 With lRestricaoDeVendaBO
                     ' A DBNull column becomes 0, empty string or False, so callers cannot tell a
                     ' stored null from a stored zero or blank.
-                    If dataReader.Item("Cd_Cliente") IsNot System.DBNull.Value Then .CdCliente = CInt(dataReader.Item("Cd_Cliente")) Else .CdCliente = CInt(0)
-                    If dataReader.Item("Cd_PessoaUsuaria") IsNot System.DBNull.Value Then .CdPessoaUsuaria = CInt(dataReader.Item("Cd_PessoaUsuaria")) Else .CdPessoaUsuaria = CInt(0)
-                    If dataReader.Item("Cd_Produto") IsNot System.DBNull.Value Then .CdProduto = CInt(dataReader.Item("Cd_Produto")) Else .CdProduto = CInt(0)
-                    If dataReader.Item("Ic_Sincronizado") IsNot System.DBNull.Value Then .IcSincronizado = CBool(dataReader.Item("Ic_Sincronizado")) Else .IcSincronizado = CBool(False)
-                    If dataReader.Item("No_PermitirVenda") IsNot System.DBNull.Value Then .NoPermitirVenda = CInt(dataReader.Item("No_PermitirVenda")) Else .NoPermitirVenda = CInt(0)
-                    If dataReader.Item("Ds_PermitirVenda") IsNot System.DBNull.Value Then .DsPermitirVenda = CStr(dataReader.Item("Ds_PermitirVenda")) Else .DsPermitirVenda = CStr(String.Empty)
-                    If dataReader.Item("Nm_Cliente") IsNot System.DBNull.Value Then .NmCliente = CStr(dataReader.Item("Nm_Cliente")) Else .NmCliente = CStr(String.Empty)
-                    If dataReader.Item("Nm_Produto") IsNot System.DBNull.Value Then .NmProduto = CStr(dataReader.Item("Nm_Produto")) Else .NmProduto = CStr(String.Empty)
-                    If dataReader.Item("No_CheckSum") IsNot System.DBNull.Value Then .NoCheckSum = CInt(dataReader.Item("No_CheckSum")) Else .NoCheckSum = CInt(0)
+                    If dataReader.Item("Cd_Cliente") IsNot System.DBNull.Value Then .CdCliente = CInt(dataReader.Item("Cd_Cliente")) Else .CdCliente = 0
+                    If dataReader.Item("Cd_PessoaUsuaria") IsNot System.DBNull.Value Then .CdPessoaUsuaria = CInt(dataReader.Item("Cd_PessoaUsuaria")) Else .CdPessoaUsuaria = 0
+                    If dataReader.Item("Cd_Produto") IsNot System.DBNull.Value Then .CdProduto = CInt(dataReader.Item("Cd_Produto")) Else .CdProduto = 0
+                    If dataReader.Item("Ic_Sincronizado") IsNot System.DBNull.Value Then .IcSincronizado = CBool(dataReader.Item("Ic_Sincronizado")) Else .IcSincronizado = False
+                    If dataReader.Item("No_PermitirVenda") IsNot System.DBNull.Value Then .NoPermitirVenda = CInt(dataReader.Item("No_PermitirVenda")) Else .NoPermitirVenda = 0
+                    If dataReader.Item("Ds_PermitirVenda") IsNot System.DBNull.Value Then .DsPermitirVenda = CStr(dataReader.Item("Ds_PermitirVenda")) Else .DsPermitirVenda = String.Empty
+                    If dataReader.Item("Nm_Cliente") IsNot System.DBNull.Value Then .NmCliente = CStr(dataReader.Item("Nm_Cliente")) Else .NmCliente = String.Empty
+                    If dataReader.Item("Nm_Produto") IsNot System.DBNull.Value Then .NmProduto = CStr(dataReader.Item("Nm_Produto")) Else .NmProduto = String.Empty
+                    If dataReader.Item("No_CheckSum") IsNot System.DBNull.Value Then .NoCheckSum = CInt(dataReader.Item("No_CheckSum")) Else .NoCheckSum = 0
                 End With
                 lista.Add(lRestricaoDeVendaBO)
             End While
@@ -159,12 +159,12 @@ Partial Public Class ClienteBP
             ' returned, never Nothing.
             If dataReader.Read Then
                 With lIdentificacaoDoClienteBO
-                    If dataReader.Item("Cd_Cliente") IsNot System.DBNull.Value Then .CdCliente = CInt(dataReader.Item("Cd_Cliente")) Else .CdCliente = CInt(0)
-                    If dataReader.Item("Cd_PessoaUsuaria") IsNot System.DBNull.Value Then .CdPessoaUsuaria = CInt(dataReader.Item("Cd_PessoaUsuaria")) Else .CdPessoaUsuaria = CInt(0)
-                    If dataReader.Item("Id_CampoExtraCF") IsNot System.DBNull.Value Then .IdCampoExtraCF = CStr(dataReader.Item("Id_CampoExtraCF")) Else .IdCampoExtraCF = CStr(String.Empty)
-                    If dataReader.Item("Ic_Sincronizado") IsNot System.DBNull.Value Then .IcSincronizado = CBool(dataReader.Item("Ic_Sincronizado")) Else .IcSincronizado = CBool(False)
-                    If dataReader.Item("Nm_IdentificacaoDoCliente") IsNot System.DBNull.Value Then .NmIdentificacaoDoCliente = CStr(dataReader.Item("Nm_IdentificacaoDoCliente")) Else .NmIdentificacaoDoCliente = CStr(String.Empty)
-                    If dataReader.Item("No_CheckSum") IsNot System.DBNull.Value Then .NoCheckSum = CInt(dataReader.Item("No_CheckSum")) Else .NoCheckSum = CInt(0)
+                    If dataReader.Item("Cd_Cliente") IsNot System.DBNull.Value Then .CdCliente = CInt(dataReader.Item("Cd_Cliente")) Else .CdCliente = 0
+                    If dataReader.Item("Cd_PessoaUsuaria") IsNot System.DBNull.Value Then .CdPessoaUsuaria = CInt(dataReader.Item("Cd_PessoaUsuaria")) Else .CdPessoaUsuaria = 0
+                    If dataReader.Item("Id_CampoExtraCF") IsNot System.DBNull.Value Then .IdCampoExtraCF = CStr(dataReader.Item("Id_CampoExtraCF")) Else .IdCampoExtraCF = String.Empty
+                    If dataReader.Item("Ic_Sincronizado") IsNot System.DBNull.Value Then .IcSincronizado = CBool(dataReader.Item("Ic_Sincronizado")) Else .IcSincronizado = False
+                    If dataReader.Item("Nm_IdentificacaoDoCliente") IsNot System.DBNull.Value Then .NmIdentificacaoDoCliente = CStr(dataReader.Item("Nm_IdentificacaoDoCliente")) Else .NmIdentificacaoDoCliente = String.Empty
+                    If dataReader.Item("No_CheckSum") IsNot System.DBNull.Value Then .NoCheckSum = CInt(dataReader.Item("No_CheckSum")) Else .NoCheckSum = 0
                 End With
             End If
         Catch ex As Exception
@@ -197,12 +197,12 @@ Partial Public Class ClienteBP
             While (dataReader.Read)
                 Dim lIdentificacaoDoClienteBO As New IdentificacaoDoClienteBO(BDados)
                 With lIdentificacaoDoClienteBO
-                    If dataReader.Item("Cd_Cliente") IsNot System.DBNull.Value Then .CdCliente = CInt(dataReader.Item("Cd_Cliente")) Else .CdCliente = CInt(0)
-                    If dataReader.Item("Cd_PessoaUsuaria") IsNot System.DBNull.Value Then .CdPessoaUsuaria = CInt(dataReader.Item("Cd_PessoaUsuaria")) Else .CdPessoaUsuaria = CInt(0)
-                    If dataReader.Item("Id_CampoExtraCF") IsNot System.DBNull.Value Then .IdCampoExtraCF = CStr(dataReader.Item("Id_CampoExtraCF")) Else .IdCampoExtraCF = CStr(String.Empty)
-                    If dataReader.Item("Ic_Sincronizado") IsNot System.DBNull.Value Then .IcSincronizado = CBool(dataReader.Item("Ic_Sincronizado")) Else .IcSincronizado = CBool(False)
-                    If dataReader.Item("Nm_IdentificacaoDoCliente") IsNot System.DBNull.Value Then .NmIdentificacaoDoCliente = CStr(dataReader.Item("Nm_IdentificacaoDoCliente")) Else .NmIdentificacaoDoCliente = CStr(String.Empty)
-                    If dataReader.Item("No_CheckSum") IsNot System.DBNull.Value Then .NoCheckSum = CInt(dataReader.Item("No_CheckSum")) Else .NoCheckSum = CInt(0)
+                    If dataReader.Item("Cd_Cliente") IsNot System.DBNull.Value Then .CdCliente = CInt(dataReader.Item("Cd_Cliente")) Else .CdCliente = 0
+                    If dataReader.Item("Cd_PessoaUsuaria") IsNot System.DBNull.Value Then .CdPessoaUsuaria = CInt(dataReader.Item("Cd_PessoaUsuaria")) Else .CdPessoaUsuaria = 0
+                    If dataReader.Item("Id_CampoExtraCF") IsNot System.DBNull.Value Then .IdCampoExtraCF = CStr(dataReader.Item("Id_CampoExtraCF")) Else .IdCampoExtraCF = String.Empty
+                    If dataReader.Item("Ic_Sincronizado") IsNot System.DBNull.Value Then .IcSincronizado = CBool(dataReader.Item("Ic_Sincronizado")) Else .IcSincronizado = False
+                    If dataReader.Item("Nm_IdentificacaoDoCliente") IsNot System.DBNull.Value Then .NmIdentificacaoDoCliente = CStr(dataReader.Item("Nm_IdentificacaoDoCliente")) Else .NmIdentificacaoDoCliente = String.Empty
+                    If dataReader.Item("No_CheckSum") IsNot System.DBNull.Value Then .NoCheckSum = CInt(dataReader.Item("No_CheckSum")) Else .NoCheckSum = 0
                 End With
                 lista.Add(lIdentificacaoDoClienteBO)
             End While
@@ -347,13 +347,13 @@ Partial Public Class ClienteBP
             If dataReader.Read Then
                 Dim lUsuarioClienteBONew As New UsuarioClienteBO(BDados)
                 With lUsuarioClienteBONew
-                    If dataReader.Item("Cd_Cliente") IsNot System.DBNull.Value Then .CdCliente = CInt(dataReader.Item("Cd_Cliente")) Else .CdCliente = CInt(0)
-                    If dataReader.Item("Cd_PessoaUsuaria") IsNot System.DBNull.Value Then .CdPessoaUsuaria = CInt(dataReader.Item("Cd_PessoaUsuaria")) Else .CdPessoaUsuaria = CInt(0)
-                    If dataReader.Item("Ds_CriptoSenha") IsNot System.DBNull.Value Then .DsCriptoSenha = CStr(dataReader.Item("Ds_CriptoSenha")) Else .DsCriptoSenha = CStr(String.Empty)
-                    If dataReader.Item("Ds_Email") IsNot System.DBNull.Value Then .DsEmail = CStr(dataReader.Item("Ds_Email")) Else .DsEmail = CStr(String.Empty)
-                    If dataReader.Item("Ic_AlterarSenhaProximoAcesso") IsNot System.DBNull.Value Then .IcAlterarSenhaProximoAcesso = CBool(dataReader.Item("Ic_AlterarSenhaProximoAcesso")) Else .IcAlterarSenhaProximoAcesso = CBool(False)
-                    If dataReader.Item("No_NivelAcesso") IsNot System.DBNull.Value Then .NoNivelAcesso = CInt(dataReader.Item("No_NivelAcesso")) Else .NoNivelAcesso = CInt(0)
-                    If dataReader.Item("Ds_NivelAcesso") IsNot System.DBNull.Value Then .DsNivelAcesso = CStr(dataReader.Item("Ds_NivelAcesso")) Else .DsNivelAcesso = CStr(String.Empty)
+                    If dataReader.Item("Cd_Cliente") IsNot System.DBNull.Value Then .CdCliente = CInt(dataReader.Item("Cd_Cliente")) Else .CdCliente = 0
+                    If dataReader.Item("Cd_PessoaUsuaria") IsNot System.DBNull.Value Then .CdPessoaUsuaria = CInt(dataReader.Item("Cd_PessoaUsuaria")) Else .CdPessoaUsuaria = 0
+                    If dataReader.Item("Ds_CriptoSenha") IsNot System.DBNull.Value Then .DsCriptoSenha = CStr(dataReader.Item("Ds_CriptoSenha")) Else .DsCriptoSenha = String.Empty
+                    If dataReader.Item("Ds_Email") IsNot System.DBNull.Value Then .DsEmail = CStr(dataReader.Item("Ds_Email")) Else .DsEmail = String.Empty
+                    If dataReader.Item("Ic_AlterarSenhaProximoAcesso") IsNot System.DBNull.Value Then .IcAlterarSenhaProximoAcesso = CBool(dataReader.Item("Ic_AlterarSenhaProximoAcesso")) Else .IcAlterarSenhaProximoAcesso = False
+                    If dataReader.Item("No_NivelAcesso") IsNot System.DBNull.Value Then .NoNivelAcesso = CInt(dataReader.Item("No_NivelAcesso")) Else .NoNivelAcesso = 0
+                    If dataReader.Item("Ds_NivelAcesso") IsNot System.DBNull.Value Then .DsNivelAcesso = CStr(dataReader.Item("Ds_NivelAcesso")) Else .DsNivelAcesso = String.Empty
                 End With
                 lUsuarioClienteBO = lUsuarioClienteBONew
             End If
@@ -391,13 +391,13 @@ Partial Public Class ClienteBP
             While (dataReader.Read)
                 Dim lUsuarioClienteBO As New UsuarioClienteBO(BDados)
                 With lUsuarioClienteBO
-                    If dataReader.Item("Cd_Cliente") IsNot System.DBNull.Value Then .CdCliente = CInt(dataReader.Item("Cd_Cliente")) Else .CdCliente = CInt(0)
-                    If dataReader.Item("Cd_PessoaUsuaria") IsNot System.DBNull.Value Then .CdPessoaUsuaria = CInt(dataReader.Item("Cd_PessoaUsuaria")) Else .CdPessoaUsuaria = CInt(0)
-                    If dataReader.Item("Ds_CriptoSenha") IsNot System.DBNull.Value Then .DsCriptoSenha = CStr(dataReader.Item("Ds_CriptoSenha")) Else .DsCriptoSenha = CStr(String.Empty)
-                    If dataReader.Item("Ds_Email") IsNot System.DBNull.Value Then .DsEmail = CStr(dataReader.Item("Ds_Email")) Else .DsEmail = CStr(String.Empty)
-                    If dataReader.Item("Ic_AlterarSenhaProximoAcesso") IsNot System.DBNull.Value Then .IcAlterarSenhaProximoAcesso = CBool(dataReader.Item("Ic_AlterarSenhaProximoAcesso")) Else .IcAlterarSenhaProximoAcesso = CBool(False)
-                    If dataReader.Item("No_NivelAcesso") IsNot System.DBNull.Value Then .NoNivelAcesso = CInt(dataReader.Item("No_NivelAcesso")) Else .NoNivelAcesso = CInt(0)
-                    If dataReader.Item("Ds_NivelAcesso") IsNot System.DBNull.Value Then .DsNivelAcesso = CStr(dataReader.Item("Ds_NivelAcesso")) Else .DsNivelAcesso = CStr(String.Empty)
+                    If dataReader.Item("Cd_Cliente") IsNot System.DBNull.Value Then .CdCliente = CInt(dataReader.Item("Cd_Cliente")) Else .CdCliente = 0
+                    If dataReader.Item("Cd_PessoaUsuaria") IsNot System.DBNull.Value Then .CdPessoaUsuaria = CInt(dataReader.Item("Cd_PessoaUsuaria")) Else .CdPessoaUsuaria = 0
+                    If dataReader.Item("Ds_CriptoSenha") IsNot System.DBNull.Value Then .DsCriptoSenha = CStr(dataReader.Item("Ds_CriptoSenha")) Else .DsCriptoSenha = String.Empty
+                    If dataReader.Item("Ds_Email") IsNot System.DBNull.Value Then .DsEmail = CStr(dataReader.Item("Ds_Email")) Else .DsEmail = String.Empty
+                    If dataReader.Item("Ic_AlterarSenhaProximoAcesso") IsNot System.DBNull.Value Then .IcAlterarSenhaProximoAcesso = CBool(dataReader.Item("Ic_AlterarSenhaProximoAcesso")) Else .IcAlterarSenhaProximoAcesso = False
+                    If dataReader.Item("No_NivelAcesso") IsNot System.DBNull.Value Then .NoNivelAcesso = CInt(dataReader.Item("No_NivelAcesso")) Else .NoNivelAcesso = 0
+                    If dataReader.Item("Ds_NivelAcesso") IsNot System.DBNull.Value Then .DsNivelAcesso = CStr(dataReader.Item("Ds_NivelAcesso")) Else .DsNivelAcesso = String.Empty
                 End With
                 lista.Add(lUsuarioClienteBO)
             End While

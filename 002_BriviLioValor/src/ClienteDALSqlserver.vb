@@ -1159,7 +1159,7 @@ Public Class ClienteDALSqlServer
         Dim sql As String = ClienteDALSQL.SelectCarCobDoclienteSQL()
 
         'Cria comando
-        Dim cmd As New SqlCommand(CType(sql, String), CType(BDados.Conexao, SqlClient.SqlConnection))
+        Dim cmd As New SqlCommand(sql, CType(BDados.Conexao, SqlClient.SqlConnection))
 
         'Passando parâmetro
         If CType(CdFuncionario, Double) <> Nothing Then
@@ -1273,7 +1273,7 @@ Public Class ClienteDALSqlServer
         Dim sql As String = ClienteDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
 
         'Cria comando
-        Dim cmd As New SqlCommand(CType(sql, String), CType(BDados.Conexao, SqlClient.SqlConnection))
+        Dim cmd As New SqlCommand(sql, CType(BDados.Conexao, SqlClient.SqlConnection))
 
         Dim validado As Boolean
 
@@ -1442,7 +1442,7 @@ Public Class ClienteDALSqlServer
         Dim sql As String = ClienteDALSQL._alterarCreditoDoClienteSQL(CdPessoaUsuaria, CdCliente, NoSituacaoCredito, VlLimite)
 
         'Cria comando
-        Dim cmd As New SqlCommand(CType(sql, String), CType(BDados.Conexao, SqlClient.SqlConnection))
+        Dim cmd As New SqlCommand(sql, CType(BDados.Conexao, SqlClient.SqlConnection))
 
         'Passando parâmetro
         If CdPessoaUsuaria <> Nothing Then
@@ -1508,7 +1508,7 @@ Public Class ClienteDALSqlServer
         Dim sql As String = ClienteDALSQL._VerificarSeClientePodeReceberBrindeSQL()
 
         'Cria comando
-        Dim cmd As New SqlCommand(CType(sql, String), CType(BDados.Conexao, SqlClient.SqlConnection))
+        Dim cmd As New SqlCommand(sql, CType(BDados.Conexao, SqlClient.SqlConnection))
 
         'Passando parâmetro
         With cmd

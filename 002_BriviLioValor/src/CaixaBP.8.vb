@@ -178,7 +178,7 @@ Partial Public Class CaixaBP
                             If LogNtkPosWebBO.CARDPARCPANNumeroCartaoMascarado.IndexOf("*") <> -1 Then
                                 .NoBinCartao = LogNtkPosWebBO.CARDPARCPANNumeroCartaoMascarado.Split("*")(0)
                             Else
-                                .NoBinCartao = LogNtkPosWebBO.CARDPARCPANNumeroCartaoMascarado.ToString.Substring(0, 4)
+                                .NoBinCartao = LogNtkPosWebBO.CARDPARCPANNumeroCartaoMascarado.Substring(0, 4)
                             End If
                         End If
 
@@ -381,45 +381,45 @@ Partial Public Class CaixaBP
                     If LogSitefPosBO.CODAUTORIZACAO IsNot Nothing Then
                         .DsAutorizacao = LogSitefPosBO.CODAUTORIZACAO
                     End If
-                    .HrTransacaoHost = New DateTime(LogSitefPosBO.DATAHORASITEF.ToString().Substring(0, 4),
-                                                    LogSitefPosBO.DATAHORASITEF.ToString().Substring(4, 2),
-                                                    LogSitefPosBO.DATAHORASITEF.ToString().Substring(6, 2),
-                                                    LogSitefPosBO.DATAHORASITEF.ToString().Substring(8, 2),
-                                                    LogSitefPosBO.DATAHORASITEF.ToString().Substring(10, 2),
-                                                    LogSitefPosBO.DATAHORASITEF.ToString().Substring(12, 2))
+                    .HrTransacaoHost = New DateTime(LogSitefPosBO.DATAHORASITEF.Substring(0, 4),
+                                                    LogSitefPosBO.DATAHORASITEF.Substring(4, 2),
+                                                    LogSitefPosBO.DATAHORASITEF.Substring(6, 2),
+                                                    LogSitefPosBO.DATAHORASITEF.Substring(8, 2),
+                                                    LogSitefPosBO.DATAHORASITEF.Substring(10, 2),
+                                                    LogSitefPosBO.DATAHORASITEF.Substring(12, 2))
                     ' If the terminal reports a year earlier than the current one, the year is
                     ' replaced with the current year. Month, day and time are kept. DtTransacao
                     ' below follows the same rule.
                     If .HrTransacaoHost.Year < Date.Now.Year Then
-                        .HrTransacaoHost = New DateTime(Date.Now.Year, LogSitefPosBO.DATAHORASITEF.ToString().Substring(4, 2),
-                                                   LogSitefPosBO.DATAHORASITEF.ToString().Substring(6, 2),
-                                                   LogSitefPosBO.DATAHORASITEF.ToString().Substring(8, 2),
-                                                   LogSitefPosBO.DATAHORASITEF.ToString().Substring(10, 2),
-                                                   LogSitefPosBO.DATAHORASITEF.ToString().Substring(12, 2))
+                        .HrTransacaoHost = New DateTime(Date.Now.Year, LogSitefPosBO.DATAHORASITEF.Substring(4, 2),
+                                                   LogSitefPosBO.DATAHORASITEF.Substring(6, 2),
+                                                   LogSitefPosBO.DATAHORASITEF.Substring(8, 2),
+                                                   LogSitefPosBO.DATAHORASITEF.Substring(10, 2),
+                                                   LogSitefPosBO.DATAHORASITEF.Substring(12, 2))
                     End If
 
                     .HrTransacaoLocal = Date.Now
                     .NoTipoParcelamento = LogSitefPosBO.NUMPARC
                     .QtParcelas = LogSitefPosBO.NUMPARC
-                    .DtTransacao = New DateTime(LogSitefPosBO.DATAHORASITEF.ToString().Substring(0, 4),
-                                                LogSitefPosBO.DATAHORASITEF.ToString().Substring(4, 2),
-                                                LogSitefPosBO.DATAHORASITEF.ToString().Substring(6, 2),
-                                                LogSitefPosBO.DATAHORASITEF.ToString().Substring(8, 2),
-                                                LogSitefPosBO.DATAHORASITEF.ToString().Substring(10, 2),
-                                                LogSitefPosBO.DATAHORASITEF.ToString().Substring(12, 2))
+                    .DtTransacao = New DateTime(LogSitefPosBO.DATAHORASITEF.Substring(0, 4),
+                                                LogSitefPosBO.DATAHORASITEF.Substring(4, 2),
+                                                LogSitefPosBO.DATAHORASITEF.Substring(6, 2),
+                                                LogSitefPosBO.DATAHORASITEF.Substring(8, 2),
+                                                LogSitefPosBO.DATAHORASITEF.Substring(10, 2),
+                                                LogSitefPosBO.DATAHORASITEF.Substring(12, 2))
                     If .DtTransacao.Year < Date.Now.Year Then
-                        .DtTransacao = New DateTime(Date.Now.Year, LogSitefPosBO.DATAHORASITEF.ToString().Substring(4, 2),
-                               LogSitefPosBO.DATAHORASITEF.ToString().Substring(6, 2),
-                               LogSitefPosBO.DATAHORASITEF.ToString().Substring(8, 2),
-                               LogSitefPosBO.DATAHORASITEF.ToString().Substring(10, 2),
-                               LogSitefPosBO.DATAHORASITEF.ToString().Substring(12, 2))
+                        .DtTransacao = New DateTime(Date.Now.Year, LogSitefPosBO.DATAHORASITEF.Substring(4, 2),
+                               LogSitefPosBO.DATAHORASITEF.Substring(6, 2),
+                               LogSitefPosBO.DATAHORASITEF.Substring(8, 2),
+                               LogSitefPosBO.DATAHORASITEF.Substring(10, 2),
+                               LogSitefPosBO.DATAHORASITEF.Substring(12, 2))
                     End If
 
                     If LogSitefPosBO.PANCARTAOMASCARADO IsNot Nothing Then
                         If LogSitefPosBO.PANCARTAOMASCARADO.IndexOf("*") <> -1 Then
                             .NoBinCartao = LogSitefPosBO.PANCARTAOMASCARADO.Split("*")(0)
                         Else
-                            .NoBinCartao = LogSitefPosBO.PANCARTAOMASCARADO.ToString.Substring(0, 4)
+                            .NoBinCartao = LogSitefPosBO.PANCARTAOMASCARADO.Substring(0, 4)
                         End If
                     End If
                     .VlTransacao = Math.Round(LogSitefPosBO.VALOR / 100, 2)

@@ -76,13 +76,13 @@ Partial Public Class CaixaBP
                 If LogSitefPosBO.CODAUTORIZACAO IsNot Nothing Then .DsAutorizacao = LogSitefPosBO.CODAUTORIZACAO
 
                 ' Hora deste lançamento (Data vem como 'yyyyMMddHHmmss')
-                .HrTransacaoHost = New DateTime(LogSitefPosBO.DATAHORASITEF.ToString().Substring(0, 4), LogSitefPosBO.DATAHORASITEF.ToString().Substring(4, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(6, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(8, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(10, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(12, 2))
+                .HrTransacaoHost = New DateTime(LogSitefPosBO.DATAHORASITEF.Substring(0, 4), LogSitefPosBO.DATAHORASITEF.Substring(4, 2), LogSitefPosBO.DATAHORASITEF.Substring(6, 2), LogSitefPosBO.DATAHORASITEF.Substring(8, 2), LogSitefPosBO.DATAHORASITEF.Substring(10, 2), LogSitefPosBO.DATAHORASITEF.Substring(12, 2))
                 ' DATAHORASITEF must have at least 14 characters, or Substring throws.
                 ' Characters 0-3 are the year, 4-5 the month, 6-7 the day, 8-9 the hour, 10-11
                 ' the minute and 12-13 the second. If the parsed year is earlier than the
                 ' current year, the current year is used with the same month, day and time. A
                 ' February 29 moved into a non-leap year makes the DateTime constructor throw.
-                If .HrTransacaoHost.Year < DateAndTime.Now.Year Then .HrTransacaoHost = New DateTime(DateAndTime.Now.Year, LogSitefPosBO.DATAHORASITEF.ToString().Substring(4, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(6, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(8, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(10, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(12, 2))
+                If .HrTransacaoHost.Year < DateAndTime.Now.Year Then .HrTransacaoHost = New DateTime(DateAndTime.Now.Year, LogSitefPosBO.DATAHORASITEF.Substring(4, 2), LogSitefPosBO.DATAHORASITEF.Substring(6, 2), LogSitefPosBO.DATAHORASITEF.Substring(8, 2), LogSitefPosBO.DATAHORASITEF.Substring(10, 2), LogSitefPosBO.DATAHORASITEF.Substring(12, 2))
 
                 ' This records the local clock at the time of the update, separate from the
                 ' host time above.
@@ -91,10 +91,10 @@ Partial Public Class CaixaBP
                 ' NUMPARC fills both the installment type and the installment count.
                 .QtParcelas = LogSitefPosBO.NUMPARC
                 ' Hora que o TEF Server fez a troca de mensagens
-                .DtTransacao = New DateTime(LogSitefPosBO.DATAHORASITEF.ToString().Substring(0, 4), LogSitefPosBO.DATAHORASITEF.ToString().Substring(4, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(6, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(8, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(10, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(12, 2))
+                .DtTransacao = New DateTime(LogSitefPosBO.DATAHORASITEF.Substring(0, 4), LogSitefPosBO.DATAHORASITEF.Substring(4, 2), LogSitefPosBO.DATAHORASITEF.Substring(6, 2), LogSitefPosBO.DATAHORASITEF.Substring(8, 2), LogSitefPosBO.DATAHORASITEF.Substring(10, 2), LogSitefPosBO.DATAHORASITEF.Substring(12, 2))
                 ' This is the same parse and year adjustment as the host time, so DtTransacao
                 ' and HrTransacaoHost always hold the same value.
-                If .DtTransacao.Year < DateAndTime.Now.Year Then .DtTransacao = New DateTime(DateAndTime.Now.Year, LogSitefPosBO.DATAHORASITEF.ToString().Substring(4, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(6, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(8, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(10, 2), LogSitefPosBO.DATAHORASITEF.ToString().Substring(12, 2))
+                If .DtTransacao.Year < DateAndTime.Now.Year Then .DtTransacao = New DateTime(DateAndTime.Now.Year, LogSitefPosBO.DATAHORASITEF.Substring(4, 2), LogSitefPosBO.DATAHORASITEF.Substring(6, 2), LogSitefPosBO.DATAHORASITEF.Substring(8, 2), LogSitefPosBO.DATAHORASITEF.Substring(10, 2), LogSitefPosBO.DATAHORASITEF.Substring(12, 2))
                 If LogSitefPosBO.PANCARTAOMASCARADO IsNot Nothing Then
                     ' When the masked card number contains "*", everything before the first
                     ' "*" is kept. For example, "123456******7890" gives "123456".
@@ -104,7 +104,7 @@ Partial Public Class CaixaBP
                         ' Without a "*", the first four characters are taken, and a shorter
                         ' value makes Substring throw. When the masked number is Nothing,
                         ' NoBinCartao keeps its stored value.
-                        .NoBinCartao = LogSitefPosBO.PANCARTAOMASCARADO.ToString().Substring(0, 4)
+                        .NoBinCartao = LogSitefPosBO.PANCARTAOMASCARADO.Substring(0, 4)
                     End If
 
                 End If

@@ -209,6 +209,6 @@ Public Class CESTBO
         Dim _icErro As Boolean = False
         ' While synchronizing, no validation runs.
         If Me.IcSincronizando Then Exit Sub
-        If _icErro Then Throw New ErroValidacaoException(String.Format("Erro na validação da {0}", Me.CdCEST.ToString), Nothing, Erros)
+        If _icErro Then Throw New ErroValidacaoException(String.Format("Erro na validação da {0}", Me.CdCEST), Nothing, Erros)
     End Sub
 End Class

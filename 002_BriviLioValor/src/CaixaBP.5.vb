@@ -270,7 +270,7 @@ Partial Public Class CaixaBP
                 If IcVerificarGabAntesFecharCaixa Then
                     Dim sdImpedemFechamentoDoCAixaEInicioDeTurno As String = _impedemFechamentoDoCaixaEInicioDeTurno(CaixaBO.CdPessoaUsuaria, CaixaBO.CdCaixa)
                     If sdImpedemFechamentoDoCAixaEInicioDeTurno <> String.Empty Then
-                        Throw New System.Exception("Erro que impede o fechamento do caixa: " + sdImpedemFechamentoDoCAixaEInicioDeTurno.ToString)
+                        Throw New System.Exception("Erro que impede o fechamento do caixa: " + sdImpedemFechamentoDoCAixaEInicioDeTurno)
                     End If
                 End If
             End If

@@ -461,7 +461,7 @@ Public Class ControleDeSincronizacaoBO
 
 
         If icDispararException Then
-            Throw New ErroValidacaoException(String.Format("Erro na validação da {0}", NmTabela.ToString), Nothing, listaDeException)
+            Throw New ErroValidacaoException(String.Format("Erro na validação da {0}", NmTabela), Nothing, listaDeException)
         End If
 
     End Sub

@@ -741,7 +741,7 @@ Public Class CupomFiscalBP
                 If Dr.DsResumoVendas <> String.Empty Then
                     ' AppendLine ends every summary, the last one included, with
                     ' Environment.NewLine.
-                    StbResumoDeVendas.AppendLine(Dr.DsResumoVendas.ToString())
+                    StbResumoDeVendas.AppendLine(Dr.DsResumoVendas)
                 End If
                 ' Handlers run synchronously on this thread, inside the loop and with the
                 ' connection open. A slow handler slows the export, and one that throws aborts it

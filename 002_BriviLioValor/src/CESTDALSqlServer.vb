@@ -36,8 +36,7 @@ Public Class CESTDALSqlServer
         End If
 
         Try
-            Dim resultado As SqlDataReader = comando.ExecuteReader()
-            Return resultado
+            Return comando.ExecuteReader()
         Catch nex As SqlException
             ' Wrapping the error keeps the failing command text and its parameters with the
             ' SqlException, which stays as the inner exception.
@@ -64,8 +63,7 @@ Public Class CESTDALSqlServer
         End If
 
         Try
-            Dim resultado As SqlDataReader = comando.ExecuteReader()
-            Return resultado
+            Return comando.ExecuteReader()
         Catch nex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, nex), nex)
         Catch ex As Exception
@@ -214,8 +212,7 @@ Public Class CESTDALSqlServer
         Try
             ' When the query returns no row, CType turns Nothing into 0, so the caller gets 0
             ' rather than an exception.
-            Dim id As Integer = CType(comando.ExecuteScalar(), Integer)
-            Return id
+            Return CType(comando.ExecuteScalar(), Integer)
         Catch nex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, nex), nex)
         Catch ex As Exception

@@ -34,8 +34,7 @@ Public Class CFOPDALSqlServer
         End If
 
         Try
-            Dim drTemp As SqlDataReader = cmdTemp.ExecuteReader()
-            Return drTemp
+            Return cmdTemp.ExecuteReader()
         Catch ex As SqlException
             ' SqlException is wrapped in ExecuteSqlException with the original kept as the inner
             ' exception. Every method in this class follows the same pattern.
@@ -60,8 +59,7 @@ Public Class CFOPDALSqlServer
         End If
 
         Try
-            Dim drTemp As SqlDataReader = cmdTemp.ExecuteReader()
-            Return drTemp
+            Return cmdTemp.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdTemp, ex), ex)
         Catch ex As Exception

@@ -103,8 +103,7 @@ Function _consultar(ByRef BDados As BancoDeDados,Optional CdFornecedor As Intege
    End If
    ' The reader is returned still open. Closing it here would leave the caller nothing to read.
    Try
-       Dim dr As SqlClient.SqlDataReader = comando.ExecuteReader
-       Return dr
+       Return comando.ExecuteReader
    Catch ex As SqlClient.SqlException
        ' SQL errors are wrapped with the command, and the original exception is kept as the inner
        ' exception.
@@ -148,8 +147,7 @@ Function _obter(ByRef BDados As BancoDeDados,ByRef CdFornecedor As Integer,ByRef
        End With
    End If
    Try
-       Dim dr As SqlClient.SqlDataReader = comando.ExecuteReader
-       Return dr
+       Return comando.ExecuteReader
    Catch ex As SqlClient.SqlException
        Throw  New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex) , ex)
    Catch ex As Exception

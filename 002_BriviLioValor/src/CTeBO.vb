@@ -2995,8 +2995,7 @@ End Sub
     If Me._verificaVersaoDoArquvivo(System.AppDomain.CurrentDomain.BaseDirectory + "ArquivosPAF-ECF.txt") Then
       Throw New Exception("A versão do ArquivosPAF-ECF.txt esta diferente do sistema da Nota Fiscal, entre em contato com suporte técnico")
     End If
-    Dim Md5 As String = "MD-5: " & MD5DeArquivo.GerarMD5DoAquivo(System.AppDomain.CurrentDomain.BaseDirectory + "ArquivosPAF-ECF.txt")
-    Return Md5
+    Return "MD-5: " & MD5DeArquivo.GerarMD5DoAquivo(System.AppDomain.CurrentDomain.BaseDirectory + "ArquivosPAF-ECF.txt")
   End Function
 
   ''' <summary>

@@ -1131,15 +1131,13 @@ Public Class ConsultaChequeBP
     Private Function _clienteBP() As ClienteBP
         ' Built on this BP's BancoDeDados, so the customer lookup uses the connection the
         ' caller already opened. IncluirConsultaCheque opens it before the checks run.
-        Dim clienteBP As ClienteBP = New ClienteBP(Me.BDados, Me.usuarioVO)
-        Return clienteBP
+        Return New ClienteBP(Me.BDados, Me.usuarioVO)
     End Function
 
     Private Function _recebimentoBP() As RecebimentoBP
         ' Same shared connection as _clienteBP, so the accumulated total is read on the
         ' connection already opened by the caller.
-        Dim recebimentoBP As RecebimentoBP = New RecebimentoBP(Me.BDados, Me.usuarioVO)
-        Return recebimentoBP
+        Return New RecebimentoBP(Me.BDados, Me.usuarioVO)
     End Function
 
     ''' <summary>

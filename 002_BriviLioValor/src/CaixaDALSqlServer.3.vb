@@ -135,8 +135,7 @@ Partial Public Class CaixaDALSqlServer
 
 
         Try
-            Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(cmd.MergeSqlEParametro(ex), ex)
         Catch ex As Exception
@@ -165,8 +164,7 @@ Partial Public Class CaixaDALSqlServer
         End With
 
         Try
-            Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(cmd.MergeSqlEParametro(ex), ex)
         Catch ex As Exception
@@ -199,8 +197,7 @@ Partial Public Class CaixaDALSqlServer
         End With
 
         Try
-            Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(cmd.MergeSqlEParametro(ex), ex)
         Catch ex As Exception
@@ -236,8 +233,7 @@ Partial Public Class CaixaDALSqlServer
         End With
 
         Try
-            Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(cmd.MergeSqlEParametro(ex), ex)
         Catch ex As Exception
@@ -381,8 +377,7 @@ Partial Public Class CaixaDALSqlServer
         Try
             cmd.CommandTimeout = 300
 
-            Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(cmd.MergeSqlEParametro(ex), ex)
         Catch ex As Exception
@@ -518,8 +513,7 @@ Partial Public Class CaixaDALSqlServer
         End With
 
         Try
-            Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(cmd.MergeSqlEParametro(ex), ex)
         Catch ex As Exception

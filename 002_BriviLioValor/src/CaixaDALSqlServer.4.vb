@@ -302,8 +302,7 @@ Partial Public Class CaixaDALSqlServer
             ' The caller owns the returned reader and must close it. While it is open,
             ' BDados.Conexao cannot run another command unless the connection allows multiple
             ' active result sets.
-            Dim DtReader As System.Data.SqlClient.SqlDataReader = Command.ExecuteReader
-            Return DtReader
+            Return Command.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(Command, ex), ex)
         Catch ex As Exception
@@ -330,8 +329,7 @@ Partial Public Class CaixaDALSqlServer
         Try
             ' Same ownership rule as above: the caller closes the reader before reusing the
             ' connection.
-            Dim DtReader As System.Data.SqlClient.SqlDataReader = Command.ExecuteReader
-            Return DtReader
+            Return Command.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(Command, ex), ex)
         Catch ex As Exception
@@ -356,8 +354,7 @@ Partial Public Class CaixaDALSqlServer
         End With
 
         Try
-            Dim DtReader As System.Data.SqlClient.SqlDataReader = Command.ExecuteReader
-            Return DtReader
+            Return Command.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(Command, ex), ex)
         Catch ex As Exception
@@ -383,8 +380,7 @@ Partial Public Class CaixaDALSqlServer
         End With
 
         Try
-            Dim DtReader As System.Data.SqlClient.SqlDataReader = Command.ExecuteReader
-            Return DtReader
+            Return Command.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(Command, ex), ex)
         Catch ex As Exception
@@ -443,8 +439,7 @@ Partial Public Class CaixaDALSqlServer
         End With
 
         Try
-            Dim DtReader As System.Data.SqlClient.SqlDataReader = Command.ExecuteReader
-            Return DtReader
+            Return Command.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(Command, ex), ex)
         Catch ex As Exception
@@ -475,8 +470,7 @@ Partial Public Class CaixaDALSqlServer
         End With
 
         Try
-            Dim DtReader As System.Data.SqlClient.SqlDataReader = Command.ExecuteReader
-            Return DtReader
+            Return Command.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(Command, ex), ex)
         Catch ex As Exception

@@ -24,8 +24,7 @@ Public Class CaixaVendaDALFirebird
         End If
 
         Try
-            Dim resultado As FbDataReader = comando.ExecuteReader()
-            Return resultado
+            Return comando.ExecuteReader()
         Catch exc As FbException
             ' Wraps the error with the SQL text and its parameter values, so the log shows exactly
             ' what was sent.

@@ -127,8 +127,7 @@ Public Class CartaFreteDALSqlServer
             ' The open reader is returned to the caller, who owns it and must close it. While
             ' it is open, the same connection cannot run another command unless multiple
             ' active result sets are enabled.
-            Dim reader As SqlClient.SqlDataReader = comando.ExecuteReader()
-            Return reader
+            Return comando.ExecuteReader()
         Catch ex As SqlClient.SqlException
             ' The wrapper carries the command text merged with the parameter values, so a
             ' failing statement can be read with its inputs. Any other exception is rethrown
@@ -161,8 +160,7 @@ Public Class CartaFreteDALSqlServer
         End If
 
         Try
-            Dim reader As SqlClient.SqlDataReader = comando.ExecuteReader()
-            Return reader
+            Return comando.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -1014,8 +1012,7 @@ Public Class CartaFreteDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlClient.SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -1039,8 +1036,7 @@ Public Class CartaFreteDALSqlServer
         Dim comando As SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand(sql, DirectCast(BDados.Conexao, Data.SqlClient.SqlConnection))
 
         Try
-            Dim leitor As SqlClient.SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -1233,8 +1229,7 @@ Public Class CartaFreteDALSqlServer
     ''' </summary>
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim sql As String = CartaFreteDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim comando As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand(sql, DirectCast(conexao, Data.SqlClient.SqlConnection))
-        Return comando
+        Return New System.Data.SqlClient.SqlCommand(sql, DirectCast(conexao, Data.SqlClient.SqlConnection))
     End Function
 
 #End Region

@@ -26,8 +26,7 @@ Public Class CartaoDALFirebird
         End With
 
         Try
-            Dim leitor As FirebirdSql.Data.FirebirdClient.FbDataReader = comando.ExecuteReader
-            Return leitor
+            Return comando.ExecuteReader
         Catch ex As FirebirdSql.Data.FirebirdClient.FbException
             ' Wraps the failure in ExecuteSqlException, with a message built from the command and
             ' the error. The original exception stays as the inner exception.

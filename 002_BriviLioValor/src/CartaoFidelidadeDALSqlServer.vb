@@ -59,8 +59,7 @@ Public Class CartaoFidelidadeDALSqlServer
         Try
             ' The reader is returned open and the caller must close it. Without MARS, the
             ' connection rejects other commands while this reader is open.
-            Dim leitor As SqlDataReader = comando.ExecuteReader
-            Return leitor
+            Return comando.ExecuteReader
         Catch e As SqlException
             ' The SqlException is wrapped with a message built from the command and the error, and
             ' it is kept as the inner exception. Other exceptions are rethrown.
@@ -98,8 +97,7 @@ Public Class CartaoFidelidadeDALSqlServer
         End If
         
         Try
-            Dim leitor As SqlDataReader = comando.ExecuteReader
-            Return leitor
+            Return comando.ExecuteReader
         Catch e As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, e), _
                 e)

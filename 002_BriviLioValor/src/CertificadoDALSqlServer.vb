@@ -39,8 +39,7 @@ Public Class CertificadoDALSqlServer
         Try
             ' The reader is returned still open. The caller must read it and close it before the
             ' connection can run another command.
-            Dim Dr As SqlClient.SqlDataReader = Cmd.ExecuteReader()
-            Return Dr
+            Return Cmd.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, ex), ex)
         Catch ex As Exception
@@ -73,8 +72,7 @@ Public Class CertificadoDALSqlServer
         End If
 
         Try
-            Dim Dr As SqlClient.SqlDataReader = Cmd.ExecuteReader()
-            Return Dr
+            Return Cmd.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, ex), ex)
         Catch ex As Exception
@@ -116,8 +114,7 @@ Public Class CertificadoDALSqlServer
         End If
 
         Try
-            Dim Dr As SqlClient.SqlDataReader = Cmd.ExecuteReader()
-            Return Dr
+            Return Cmd.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, ex), ex)
         Catch ex As Exception

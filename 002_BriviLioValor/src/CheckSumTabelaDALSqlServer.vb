@@ -343,8 +343,7 @@ Public Class CheckSumTabelaDALSqlServer
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim strSQL As String = CheckSumTabelaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
-        Dim COMANDO As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, conexao)
-        Return COMANDO
+        Return New SqlClient.SqlCommand(strSQL, conexao)
     End Function
 
 #End Region

@@ -93,8 +93,7 @@ Public Class ChequeEmDepositoCCBancariaDALSqlServer
             ' The reader is returned open and the caller owns it. Without multiple active
             ' result sets, the connection cannot run another command until the reader is
             ' closed.
-            Dim Drd As SqlClient.SqlDataReader = cmm.ExecuteReader()
-            Return Drd
+            Return cmm.ExecuteReader()
         Catch ex As SqlException
             ' The SqlException is wrapped in ExecuteSqlException with text built from the
             ' command and the error, and the original is kept as the inner exception.
@@ -127,8 +126,7 @@ Public Class ChequeEmDepositoCCBancariaDALSqlServer
         End If
 
         Try
-            Dim Drd As SqlClient.SqlDataReader = cmm.ExecuteReader()
-            Return Drd
+            Return cmm.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmm, ex), ex)
         Catch ex As Exception

@@ -64,8 +64,7 @@ Public Class ChequeTrocoDALSqlServer
       ' The reader is returned open and the caller owns it. It has to be closed before another
       ' command runs on the same connection, unless that connection allows multiple active result
       ' sets.
-      Dim leitor As SqlDataReader = comando.ExecuteReader()
-      Return leitor
+      Return comando.ExecuteReader()
     Catch ex As SqlException
       ' SQL errors are rethrown as ExecuteSqlException, built from the command and the original
       ' exception, which stays as InnerException. Any other exception propagates.
@@ -96,8 +95,7 @@ Public Class ChequeTrocoDALSqlServer
     End If
 
     Try
-      Dim leitor As SqlDataReader = comando.ExecuteReader()
-      Return leitor
+      Return comando.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
     Catch ex As Exception
@@ -497,8 +495,7 @@ Public Class ChequeTrocoDALSqlServer
     End If
 
     Try
-      Dim leitor As SqlDataReader = comando.ExecuteReader()
-      Return leitor
+      Return comando.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
     Catch ex As Exception
@@ -524,8 +521,7 @@ Public Class ChequeTrocoDALSqlServer
     End If
 
     Try
-      Dim leitor As SqlDataReader = comando.ExecuteReader()
-      Return leitor
+      Return comando.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
     Catch ex As Exception
@@ -782,8 +778,7 @@ Public Class ChequeTrocoDALSqlServer
     End With
 
     Try
-      Dim leitor As SqlDataReader = comando.ExecuteReader()
-      Return leitor
+      Return comando.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
     Catch ex As Exception
@@ -808,8 +803,7 @@ Public Class ChequeTrocoDALSqlServer
     End With
 
     Try
-      Dim leitor As SqlDataReader = comando.ExecuteReader()
-      Return leitor
+      Return comando.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
     Catch ex As Exception
@@ -831,8 +825,7 @@ Public Class ChequeTrocoDALSqlServer
     End With
 
     Try
-      Dim leitor As SqlDataReader = comando.ExecuteReader()
-      Return leitor
+      Return comando.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
     Catch ex As Exception

@@ -51,8 +51,7 @@ Public Class ColetaDeSangriaDALSqlServer
         ' then the connection cannot run another command unless it allows multiple active
         ' result sets.
         Try
-            Dim dataReader As SqlClient.SqlDataReader = oCmd.ExecuteReader
-            Return dataReader
+            Return oCmd.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(oCmd, ex), ex)
         Catch ex As Exception
@@ -83,8 +82,7 @@ Public Class ColetaDeSangriaDALSqlServer
         End If
 
         Try
-            Dim dataReader As SqlClient.SqlDataReader = oCmd.ExecuteReader
-            Return dataReader
+            Return oCmd.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(oCmd, ex), ex)
         Catch ex As Exception
@@ -487,8 +485,7 @@ Public Class ColetaDeSangriaDALSqlServer
     End Function
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim sql As String = _selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim oCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(sql, conexao)
-        Return oCmd
+        Return New SqlClient.SqlCommand(sql, conexao)
     End Function
 
 End Class

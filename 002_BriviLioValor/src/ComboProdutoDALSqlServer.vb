@@ -126,8 +126,7 @@ Public Class ComboProdutoDALSqlServer
         ' The reader is returned open. The caller owns it and must close it before running another
         ' command on this connection.
         Try
-            Dim DReader As SqlDataReader = Comando.ExecuteReader
-            Return DReader
+            Return Comando.ExecuteReader
 
         Catch excecaoSQL As SqlException
             ' The SQL error is wrapped with the command's parameters merged into the message, and
@@ -160,8 +159,7 @@ Public Class ComboProdutoDALSqlServer
         End If
 
         Try
-            Dim DReader As SqlDataReader = Comando.ExecuteReader
-            Return DReader
+            Return Comando.ExecuteReader
 
         Catch excecaoSQL As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, excecaoSQL), excecaoSQL)
@@ -353,8 +351,7 @@ Public Class ComboProdutoDALSqlServer
         Dim Comando As New SqlCommand(StrSQLSelectIdentificador, CType(BDados.Conexao, SqlConnection))
 
         Try
-            Dim IntChaveInserida As Int32 = CType(Comando.ExecuteScalar, Int32)
-            Return IntChaveInserida
+            Return CType(Comando.ExecuteScalar, Int32)
 
         Catch excecaoSQL As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, excecaoSQL), excecaoSQL)

@@ -40,8 +40,7 @@ Public Class ConPagDALSqlServer : Implements IConPagDAL
             ' The reader is returned still open, and the caller owns it. It has to be closed
             ' before this connection can run another command, since a SqlConnection without MARS
             ' allows only one open reader.
-            Dim DReader As SqlDataReader = SQLCmdSelect.ExecuteReader()
-            Return DReader
+            Return SQLCmdSelect.ExecuteReader()
         Catch excSql As SqlException
             ' A SqlException is rethrown as ExecuteSqlException, built with the command and
             ' keeping the original as its inner exception. Every other exception goes back to the
@@ -71,8 +70,7 @@ Public Class ConPagDALSqlServer : Implements IConPagDAL
              SQLCmdSelect.Parameters("@CdPessoaUsuaria").Value = CdPessoaUsuaria
         End If
         Try
-            Dim DReader As SqlDataReader = SQLCmdSelect.ExecuteReader()
-            Return DReader
+            Return SQLCmdSelect.ExecuteReader()
         Catch excSql As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(SQLCmdSelect, excSql), excSql)
         Catch exc As Exception

@@ -47,8 +47,7 @@ Public Class ConciliacaoOFXDALSqlServer
         Try
             ' The open reader is returned to the caller, who must close it. Until then the
             ' connection stays busy with this result.
-            Dim _resultado As SqlDataReader = _command.ExecuteReader
-            Return _resultado
+            Return _command.ExecuteReader
         Catch ex As SqlException
             ' The SQL text and the parameter values go into the wrapped exception so the failing
             ' statement can be reproduced. The original SqlException stays as the inner exception.
@@ -76,8 +75,7 @@ Public Class ConciliacaoOFXDALSqlServer
         End If
 
         Try
-            Dim _resultado As SqlDataReader = _command.ExecuteReader
-            Return _resultado
+            Return _command.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(_command, ex), ex)
         Catch ex As Exception
@@ -221,8 +219,7 @@ Public Class ConciliacaoOFXDALSqlServer
         Try
             ' An empty result converts from Nothing to 0, so 0 can come back without any
             ' identifier being read.
-            Dim r As Integer = _command.ExecuteScalar
-            Return r
+            Return _command.ExecuteScalar
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(_command, ex), ex)
         Catch ex As Exception
@@ -253,8 +250,7 @@ Public Class ConciliacaoOFXDALSqlServer
             ' A NULL checksum is reported as 0. With no row at all, the second ExecuteScalar
             ' returns Nothing, which converts to 0 as well, so 0 covers both cases.
             If IsDBNull(_command.ExecuteScalar) Then Return 0
-            Dim _resultado As Integer = _command.ExecuteScalar
-            Return _resultado
+            Return _command.ExecuteScalar
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(_command, ex), ex)
         Catch ex As Exception

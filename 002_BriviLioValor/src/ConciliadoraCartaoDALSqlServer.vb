@@ -29,8 +29,7 @@ Public Class ConciliadoraCartaoDALSqlServer
         End If
 
         Try
-            Dim Dr As SqlClient.SqlDataReader = cmd.ExecuteReader
-            Return Dr
+            Return cmd.ExecuteReader
         Catch ex As SqlClient.SqlException
             ' Wrapping the error puts the failing SQL and its parameter values into the exception
             ' message.
@@ -57,8 +56,7 @@ Public Class ConciliadoraCartaoDALSqlServer
         End If
 
         Try
-            Dim Dr As SqlClient.SqlDataReader = cmd.ExecuteReader
-            Return Dr
+            Return cmd.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

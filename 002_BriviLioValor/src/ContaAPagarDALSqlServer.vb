@@ -168,8 +168,7 @@ Public Class ContaAPagarDALSqlServer
 		End If
 
 		Try
-			Dim oDataReader As SqlDataReader = command.ExecuteReader()
-			Return oDataReader
+			Return command.ExecuteReader()
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(command, ex), ex)
 		Catch ex As Exception

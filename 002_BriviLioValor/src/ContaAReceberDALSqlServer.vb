@@ -254,8 +254,7 @@ Public Class ContaAReceberDALSqlServer
         Try
             ' The reader is returned open on the caller's connection. The caller owns it and must
             ' close it; closing the reader does not close the connection.
-            Dim reader As SqlDataReader = cmd.ExecuteReader()
-            Return reader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -285,8 +284,7 @@ Public Class ContaAReceberDALSqlServer
             End With
         End If
         Try
-            Dim reader As SqlDataReader = cmd.ExecuteReader()
-            Return reader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -671,8 +669,7 @@ Public Class ContaAReceberDALSqlServer
         End If
 
         Try
-            Dim reader As SqlDataReader = cmd.ExecuteReader()
-            Return reader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

@@ -601,8 +601,7 @@ ByRef NoReceita As Int32) As Int32 Implements IContaAReceberDeReceitaDAL._obterN
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         Dim textoSql As String = ContaAReceberDeReceitaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim comando As SqlClient.SqlCommand = New SqlClient.SqlCommand(textoSql, conexao)
-        Return comando
+        Return New SqlClient.SqlCommand(textoSql, conexao)
 
     End Function
 #End Region

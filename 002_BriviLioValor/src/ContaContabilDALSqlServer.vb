@@ -93,8 +93,7 @@ Public Class ContaContabilDALSqlServer
             ' The reader is returned open and the caller owns it. Unless the connection allows
             ' multiple active result sets, it must be closed before the connection runs
             ' another command.
-            Dim dr As SqlDataReader = Comando.ExecuteReader()
-            Return dr
+            Return Comando.ExecuteReader()
         Catch ex As SqlException
             ' A SqlException is rethrown as ExecuteSqlException, with a message built from the
             ' failing command and the error, and with the original kept as the inner
@@ -132,8 +131,7 @@ Public Class ContaContabilDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = Comando.ExecuteReader()
-            Return dr
+            Return Comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception

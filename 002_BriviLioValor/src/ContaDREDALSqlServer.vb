@@ -28,8 +28,7 @@ Public Class ContaDREDALSqlServer
         If CdPessoaUsuaria <> 0 Then comando.Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int).Value = CdPessoaUsuaria
 
         Try
-            Dim reader As SqlDataReader = comando.ExecuteReader()
-            Return reader
+            Return comando.ExecuteReader()
         Catch __ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, __ex), __ex)
         Catch ex As Exception
@@ -49,8 +48,7 @@ Public Class ContaDREDALSqlServer
         If CdPessoaUsuaria <> 0 Then comando.Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int).Value = CdPessoaUsuaria
 
         Try
-            Dim reader As SqlDataReader = comando.ExecuteReader()
-            Return reader
+            Return comando.ExecuteReader()
         Catch __ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, __ex), __ex)
         Catch ex As Exception
@@ -167,8 +165,7 @@ Public Class ContaDREDALSqlServer
         Dim __sql As String = ContaDREDALSQL._consultarSQLSelectIdentificador()
         Dim comando As New SqlCommand(__sql, BDados.Conexao)
         Try
-            Dim identificador As Integer = comando.ExecuteScalar
-            Return identificador
+            Return comando.ExecuteScalar
         Catch __ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, __ex), __ex)
         Catch ex As Exception

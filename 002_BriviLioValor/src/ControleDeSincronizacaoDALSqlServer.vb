@@ -467,8 +467,7 @@ Public Class ControleDeSincronizacaoDALSqlServer
 
         Dim SQL As String = ControleDeSincronizacaoDALSQL._selectUpDateCheckSumDeRegistroPAFSQL
 
-        Dim Cmd As SqlCommand = New SqlCommand(SQL, conexao)
-        Return Cmd
+        Return New SqlCommand(SQL, conexao)
 
     End Function
 
@@ -478,8 +477,7 @@ Public Class ControleDeSincronizacaoDALSqlServer
 
         Dim SQL As String = ControleDeSincronizacaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
-        Dim Cmd As SqlCommand = New SqlCommand(SQL, conexao)
-        Return Cmd
+        Return New SqlCommand(SQL, conexao)
     End Function
 
 #End Region

@@ -68,8 +68,7 @@ Public Class CorrecaoCteDALSqlServer
         Try
             ' The open reader goes back to the caller, who must close it. Until then it holds
             ' BDados.Conexao.
-            Dim Reader As SqlDataReader = Comando.ExecuteReader()
-            Return Reader
+            Return Comando.ExecuteReader()
         Catch e As SqlException
             ' SQL errors are rethrown with the command text and parameters merged into the
             ' message. The original exception is kept as the inner exception.
@@ -108,8 +107,7 @@ Public Class CorrecaoCteDALSqlServer
         End If
 
         Try
-            Dim Reader As SqlDataReader = Comando.ExecuteReader()
-            Return Reader
+            Return Comando.ExecuteReader()
         Catch e As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comando, e), e)
         Catch ex As Exception

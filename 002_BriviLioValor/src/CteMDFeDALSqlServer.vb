@@ -69,8 +69,7 @@ Public Class CteMDFeDALSqlServer
         ' before another command runs on that connection, or SqlClient rejects the second
         ' command.
         Try
-            Dim drCteMDFe As SqlDataReader = cmd.ExecuteReader
-            Return drCteMDFe
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             ' The new exception carries the SQL and the parameter values next to the original
             ' error, to help trace a failing statement.
@@ -129,8 +128,7 @@ Public Class CteMDFeDALSqlServer
         End If
 
         Try
-            Dim drCteMDFe As SqlDataReader = cmd.ExecuteReader
-            Return drCteMDFe
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -339,8 +337,7 @@ Public Class CteMDFeDALSqlServer
         Try
             ' The scalar is converted to Integer on assignment. An empty result (Nothing)
             ' becomes 0.
-            Dim res As Integer = cmd.ExecuteScalar
-            Return res
+            Return cmd.ExecuteScalar
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

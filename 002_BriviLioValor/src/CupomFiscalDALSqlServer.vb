@@ -84,8 +84,7 @@ Public Class CupomFiscalDALSqlServer
         ' and parameter values with the server error. The original exception stays as the inner
         ' exception. Any other exception is passed up as it is.
         Try
-            Dim teste As Data.Common.DbDataReader = cmd.ExecuteReader
-            Return teste
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -134,8 +133,7 @@ Public Class CupomFiscalDALSqlServer
         End If
 
         Try
-            Dim leitor As Data.Common.DbDataReader = cmd.ExecuteReader
-            Return leitor
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -186,8 +184,7 @@ Public Class CupomFiscalDALSqlServer
         End If
 
         Try
-            Dim leitor As Data.Common.DbDataReader = cmd.ExecuteReader
-            Return leitor
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -235,8 +232,7 @@ Public Class CupomFiscalDALSqlServer
         End If
 
         Try
-            Dim leitor As Data.Common.DbDataReader = cmd.ExecuteReader
-            Return leitor
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -302,8 +298,7 @@ Public Class CupomFiscalDALSqlServer
         End If
 
         Try
-            Dim leitor As Data.Common.DbDataReader = cmd.ExecuteReader
-            Return leitor
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -352,8 +347,7 @@ Public Class CupomFiscalDALSqlServer
         End If
 
         Try
-            Dim leitor As Data.Common.DbDataReader = cmd.ExecuteReader
-            Return leitor
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -386,8 +380,7 @@ Public Class CupomFiscalDALSqlServer
 
 
         Try
-            Dim leitor As Data.Common.DbDataReader = cmd.ExecuteReader
-            Return leitor
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -430,8 +423,7 @@ Public Class CupomFiscalDALSqlServer
         End If
 
         Try
-            Dim leitor As Data.Common.DbDataReader = cmd.ExecuteReader
-            Return leitor
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -474,8 +466,7 @@ Public Class CupomFiscalDALSqlServer
         End If
 
         Try
-            Dim leitor As Data.Common.DbDataReader = cmd.ExecuteReader
-            Return leitor
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -518,8 +509,7 @@ Public Class CupomFiscalDALSqlServer
         End If
 
         Try
-            Dim leitor As Data.Common.DbDataReader = cmd.ExecuteReader
-            Return leitor
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -562,8 +552,7 @@ Public Class CupomFiscalDALSqlServer
         End If
 
         Try
-            Dim leitor As Data.Common.DbDataReader = cmd.ExecuteReader
-            Return leitor
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -602,8 +591,7 @@ Public Class CupomFiscalDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlDataReader = cmd.ExecuteReader
-            Return leitor
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -640,8 +628,7 @@ Public Class CupomFiscalDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlDataReader = cmd.ExecuteReader
-            Return leitor
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -679,8 +666,7 @@ Public Class CupomFiscalDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlDataReader = cmd.ExecuteReader
-            Return leitor
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -1933,8 +1919,7 @@ Public Class CupomFiscalDALSqlServer
         End If
 
         Try
-            Dim leitor As Data.Common.DbDataReader = cmd.ExecuteReader
-            Return leitor
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

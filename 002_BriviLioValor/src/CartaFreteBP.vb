@@ -16,27 +16,27 @@ Public Class CartaFreteBP
 
     Public Sub New(ByRef NoModuloSistema As Enumerador.ModuloSistema, ByRef UsuarioVO As Comum.UsuarioVO)
         Select Case NoModuloSistema
-            Case 1
+            Case Enumerador.ModuloSistema.ValorWindowns
                 _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.Valor_Motorista)
-            Case 2
+            Case Enumerador.ModuloSistema.ValorFrotaWindows
                 _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.Valor_Comercial)
-            Case 3
+            Case Enumerador.ModuloSistema.ValorSincronizadorLocal
                 _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.Valor_Financeiro)
-            Case 4
+            Case Enumerador.ModuloSistema.ValorSincronizadorServidor
                 _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.ValorPos)
-            Case 5
+            Case Enumerador.ModuloSistema.ValorPDVeGAB
                 _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.ValorAdm)
-            Case 11
+            Case Enumerador.ModuloSistema.ValorDispMovel
                 _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.Valor_Comum)
-            Case 12
+            Case Enumerador.ModuloSistema.ValorFidelidade
                 _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.CTe)
-            Case 16
+            Case Enumerador.ModuloSistema.ValorPosSitef
                 _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.SAT)
-            Case 17
+            Case Enumerador.ModuloSistema.ValorGerencial5
                 _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.ValorWebAdm)
-            Case 18
+            Case Enumerador.ModuloSistema.ValorPDV5
                 _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.Valor_Controlador)
-            Case 19
+            Case Enumerador.ModuloSistema.ValorGAB5
                 _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.BriviLio_Balcao)
             Case Enumerador.ModuloSistema.CONTAS
                 _BDados = New BriviLio.Valor.Comum.BancoDeDados(Enumerador.ModuloSistema.CONTAS)

@@ -1663,7 +1663,7 @@ Public Class CaixaBO
         ' models. When per-nozzle release responsibility is enabled, the employee must have an
         ' RFID card before the cashier can be saved.
         If Contexto.NoInterface = 1 AndAlso CDbl(Contexto.NoModuloSistema) = 18 Then
-            If (Contexto.AutomacaoBombaBO.CdModeloAutomacaoBombas = 3 OrElse Contexto.AutomacaoBombaBO.CdModeloAutomacaoBombas = 8) OrElse Contexto.AutomacaoBombaBO.CdModeloAutomacaoBombas = 11 Then
+            If (Contexto.AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CBC06Identifid OrElse Contexto.AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.HorustechIdentifid) OrElse Contexto.AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CESNA Then
                 If Contexto.EmpresaUsuariaBO._existeControleResponsabilidadePorDesbloqueioDeBico() Then
                     Dim cartaoRfId As New CartaoRfIdBO(BDados)
                     If Not cartaoRfId._existeCartaoRfIdParaOFuncionario(CdPessoaUsuaria, CdFuncionario) Then

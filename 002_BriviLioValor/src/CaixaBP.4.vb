@@ -709,7 +709,7 @@ Partial Public Class CaixaBP
                 ' other combination opens the shift without touching the automation.
                 If Contexto.NoInterface = 1 Then
                     If Contexto.AutomacaoBombaBO IsNot Nothing Then
-                        If Contexto.AutomacaoBombaBO.CdModeloAutomacaoBombas = 3 Then
+                        If Contexto.AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CBC06Identifid Then
                             If Contexto.EmpresaUsuariaBO._existeControleResponsabilidadePorDesbloqueioDeBico Then
                                 _incluirensagemModuloSistema(_inserirCartaoRfIdNaAutomacao(CaixaBO.CdPessoaUsuaria, CaixaBO.CdFuncionario))
                             End If

@@ -586,7 +586,7 @@ Partial Public Class CaixaBP
                 If (Contexto.NoInterface = 1) Then
                     If (Contexto.AutomacaoBombaBO IsNot Nothing) Then
                         If (Contexto.AutomacaoBombaBO.IcExcluirCartaoFechamentoCaixa) Then
-                            If (Contexto.AutomacaoBombaBO.CdModeloAutomacaoBombas = 3) Then
+                            If (Contexto.AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CBC06Identifid) Then
                                 ' The RFID card is removed on leaving status 1 only if the
                                 ' employee has no other open register. It is added back when
                                 ' the register returns to 1. Both cases need interface 1,

@@ -1301,7 +1301,7 @@ Public Class CartaFreteBO
                 IcViolaRegrasDeValidacao = True
             End If
             ' The client's NoSituacaoCredito must be exactly 2; any other value adds an error.
-            If Not _obterCliente(False).NoSituacaoCredito = 2 Then
+            If Not _obterCliente(False).NoSituacaoCredito = Comum.Enumerador.SituacaoCredito.Liberado Then
                 Validacao.Add(New ExceptionValidacaoVO("CdCliente", "O Crédito desse cliente não está liberado na cartaFrete 'Cadastro Cliente'"))
                 IcViolaRegrasDeValidacao = True
             End If

@@ -352,7 +352,7 @@ Partial Public Class ClienteBP
                 If Not DsResultado = "" Then DsResultado = DsResultado + ", "
                 DsResultado = DsResultado + "A situação atual do credito do cliente é a Definir"
                 Return False
-            ElseIf .NoSituacaoCredito = 3 Then   ''bloqueado
+            ElseIf .NoSituacaoCredito = Enumerador.SituacaoCredito.Bloqueado Then   ''bloqueado
                 If Not DsResultado = "" Then DsResultado = DsResultado + ", "
                 DsResultado = DsResultado + "A situação atual do credito do cliente é a bloqueado"
                 Return False
@@ -469,7 +469,7 @@ Partial Public Class ClienteBP
                 If Not DsResultado = "" Then DsResultado = DsResultado + ", "
                 DsResultado = DsResultado + "A situação atual do credito do cliente é a Definir"
                 Return False
-            ElseIf .NoSituacaoCredito = 3 Then   ''bloqueado
+            ElseIf .NoSituacaoCredito = Enumerador.SituacaoCredito.Bloqueado Then   ''bloqueado
                 If Not DsResultado = "" Then DsResultado = DsResultado + ", "
                 DsResultado = DsResultado + "A situação atual do credito do cliente é a bloqueado"
                 Return False

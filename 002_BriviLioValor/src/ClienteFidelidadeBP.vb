@@ -1266,7 +1266,7 @@ Public Class ClienteFidelidadeBP
                 .DsEMail = ClienteFidelidadeBO.DsEmail
                 .CdGrupoCliente = ClienteFidelidadeBO.CdGrupoCliente
                 .NoTipoEnvioNF = 1
-                .NoSituacaoCredito = 3
+                .NoSituacaoCredito = Enumerador.SituacaoCredito.Bloqueado
                 .NoTipoPagamento = 1
                 .CdUF = ClienteFidelidadeBO.CdUF
                 .CdCidade = ClienteFidelidadeBO.CdCidade

@@ -1329,7 +1329,7 @@ Public Class ConsultaChequeBP
                     icChequeliberado = False
                     Return mensagem
                 End If
-            ElseIf ClienteBO.NoSituacaoCredito <> 2 Then
+            ElseIf ClienteBO.NoSituacaoCredito <> Enumerador.SituacaoCredito.Liberado Then
                 mensagem = "CLIENTE NÃO ESTÁ COM CRÉDITO LIBERADO"
                 icChequeliberado = False
                 Return mensagem
@@ -1413,7 +1413,7 @@ Public Class ConsultaChequeBP
         If ClienteBO IsNot Nothing Then
             ' Unlike the issuer check, there is no company setting for status 1 here: anything
             ' other than 2 is refused.
-            If ClienteBO.NoSituacaoCredito <> 2 Then
+            If ClienteBO.NoSituacaoCredito <> Enumerador.SituacaoCredito.Liberado Then
                 mensagem = "CLIENTE NÃO ESTÁ COM CRÉDITO LIBERADO"
                 icChequeliberado = False
                 Return mensagem

@@ -435,7 +435,7 @@ Partial Public Class ClienteBP
                 End If
                 ' Sale type 12 only changes the situation text. Both branches set
                 ' NoSituacaoCredito to 2.
-                If CdTipoVenda = 12 Then
+                If CdTipoVenda = Enumerador.TipoVenda.AcreditoComPlaca Then
                     .DsSituacaoCredito = "INCLUSÃO AUTOMÁTICA P/EMISSÃO DE VENDA ACREDITO COM PLACA"
                     .NoSituacaoCredito = 2
                 Else

@@ -395,7 +395,7 @@ Partial Public Class CaixaBP
                     .DtLanPrevisto = recebimentoTransf.DtRecebimento
                     .VlLancamento = recebimentoTransf.VlRecebimento
                     .IdLancamento = recebimentoTransf.NmIdDocumentoRec
-                    If recebimentoTransf.TpDocDebito = 10 Then
+                    If recebimentoTransf.TpDocDebito = Enumerador.TipoDocumentoDebito.RecebimentoDeConta Then
                         .DsHistorico = "RECEBIMENTO CONTA:" & CStr(recebimentoTransf.CdContaAReceber)
                         ' A VB string compared with Nothing is treated as empty, so an empty
                         ' name is skipped as well as a null one.

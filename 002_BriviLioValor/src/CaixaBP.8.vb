@@ -98,7 +98,7 @@ Partial Public Class CaixaBP
                 With RecebimentoBO
                     .CdPessoaUsuaria = CdPessoaUsuaria
                     .NoRecebimento = Constantes.vazio_Zero
-                    .TpDocDebito = 20
+                    .TpDocDebito = Enumerador.TipoDocumentoDebito.RecebimentoDeVenda
                     If NmTipoRecebimento = "DINHEIRO" Then
                         .CdTipoRecebimento = CdTipoRecebimento
                     Else
@@ -327,7 +327,7 @@ Partial Public Class CaixaBP
             With RecebimentoBO
                 .CdPessoaUsuaria = CdPessoaUsuaria
                 .NoRecebimento = NoRecebimento
-                .TpDocDebito = 20
+                .TpDocDebito = Enumerador.TipoDocumentoDebito.RecebimentoDeVenda
                 ' Cash and cashback keep the caller's receipt type. Every other type gets the
                 ' generic TEF type.
                 If NmTipoRecebimento = "DINHEIRO" OrElse NmTipoRecebimento = "CASHBACK BEBLUE" Then

@@ -26,7 +26,7 @@ Partial Public Class CaixaBP
 
                 ' The document type is always forced to 20 and the receipt type to the generic
                 ' TEF type 5, whatever the receipt held before.
-                .TpDocDebito = 20 'Cartão de crédito
+                .TpDocDebito = Enumerador.TipoDocumentoDebito.RecebimentoDeVenda 'Cartão de crédito
                 .CdTipoRecebimento = Me._TipoRecebimentoBP._obterTipoRecebimentoGenericoTEF(TransacaoTEF.CdPessoaUsuaria, 5)
                 ' DsAutorizacao is assigned again below with CODAUTORIZACAO, so that is the
                 ' value saved. NSUHOST is kept on the TEF record as NoTransacao.

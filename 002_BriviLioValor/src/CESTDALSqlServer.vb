@@ -246,7 +246,7 @@ Public Class CESTDALSqlServer
                 resultado = CInt(comando.ExecuteScalar())
             End If
 
-            Return CInt(resultado)
+            Return resultado
 
         Catch nex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, nex), nex)

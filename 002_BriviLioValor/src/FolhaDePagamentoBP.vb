@@ -74,15 +74,15 @@ Public Class FolhaDePagamentoBP
             Do While drResultado.Read()
                 Dim FolhaDePagamento As New FolhaDePagamentoBO(Me.BDados)
                 With FolhaDePagamento
-                    If Not drResultado.Item("Cd_FolhaDePagamento") Is System.DBNull.Value Then .CdFolhaDePagamento = CType(drResultado.Item("Cd_FolhaDePagamento"), System.Int32) Else .CdFolhaDePagamento = CType(0, System.Int32)
-                    If Not drResultado.Item("Cd_PessoaUsuaria") Is System.DBNull.Value Then .CdPessoaUsuaria = CType(drResultado.Item("Cd_PessoaUsuaria"), System.Int32) Else .CdPessoaUsuaria = CType(0, System.Int32)
-                    If Not drResultado.Item("Ds_FolhaDePagamento") Is System.DBNull.Value Then .DsFolhaDePagamento = CType(drResultado.Item("Ds_FolhaDePagamento"), System.String) Else .DsFolhaDePagamento = CType(String.Empty, System.String)
-                    If Not drResultado.Item("Ic_Concluido") Is System.DBNull.Value Then .IcConcluido = CType(drResultado.Item("Ic_Concluido"), System.Boolean) Else .IcConcluido = CType(False, System.Boolean)
-                    If Not drResultado.Item("Ic_Sincronizado") Is System.DBNull.Value Then .IcSincronizado = CType(drResultado.Item("Ic_Sincronizado"), System.Boolean) Else .IcSincronizado = CType(False, System.Boolean)
-                    If Not drResultado.Item("No_AnoReferencia") Is System.DBNull.Value Then .NoAnoReferencia = CType(drResultado.Item("No_AnoReferencia"), System.Int32) Else .NoAnoReferencia = CType(0, System.Int32)
-                    If Not drResultado.Item("No_Despesa") Is System.DBNull.Value Then .NoDespesa = CType(drResultado.Item("No_Despesa"), System.Int32) Else .NoDespesa = CType(0, System.Int32)
-                    If Not drResultado.Item("No_MesReferencia") Is System.DBNull.Value Then .NoMesReferencia = CType(drResultado.Item("No_MesReferencia"), System.Int32) Else .NoMesReferencia = CType(0, System.Int32)
-                    If Not drResultado.Item("No_CheckSum") Is System.DBNull.Value Then .NoCheckSum = CType(drResultado.Item("No_CheckSum"), System.Int32) Else .NoCheckSum = CType(0, System.Int32)
+                    If Not drResultado.Item("Cd_FolhaDePagamento") Is System.DBNull.Value Then .CdFolhaDePagamento = CType(drResultado.Item("Cd_FolhaDePagamento"), System.Int32) Else .CdFolhaDePagamento = 0
+                    If Not drResultado.Item("Cd_PessoaUsuaria") Is System.DBNull.Value Then .CdPessoaUsuaria = CType(drResultado.Item("Cd_PessoaUsuaria"), System.Int32) Else .CdPessoaUsuaria = 0
+                    If Not drResultado.Item("Ds_FolhaDePagamento") Is System.DBNull.Value Then .DsFolhaDePagamento = CType(drResultado.Item("Ds_FolhaDePagamento"), System.String) Else .DsFolhaDePagamento = String.Empty
+                    If Not drResultado.Item("Ic_Concluido") Is System.DBNull.Value Then .IcConcluido = CType(drResultado.Item("Ic_Concluido"), System.Boolean) Else .IcConcluido = False
+                    If Not drResultado.Item("Ic_Sincronizado") Is System.DBNull.Value Then .IcSincronizado = CType(drResultado.Item("Ic_Sincronizado"), System.Boolean) Else .IcSincronizado = False
+                    If Not drResultado.Item("No_AnoReferencia") Is System.DBNull.Value Then .NoAnoReferencia = CType(drResultado.Item("No_AnoReferencia"), System.Int32) Else .NoAnoReferencia = 0
+                    If Not drResultado.Item("No_Despesa") Is System.DBNull.Value Then .NoDespesa = CType(drResultado.Item("No_Despesa"), System.Int32) Else .NoDespesa = 0
+                    If Not drResultado.Item("No_MesReferencia") Is System.DBNull.Value Then .NoMesReferencia = CType(drResultado.Item("No_MesReferencia"), System.Int32) Else .NoMesReferencia = 0
+                    If Not drResultado.Item("No_CheckSum") Is System.DBNull.Value Then .NoCheckSum = CType(drResultado.Item("No_CheckSum"), System.Int32) Else .NoCheckSum = 0
                 End With
                 FolhaDePagamentoCOLL.Add(FolhaDePagamento)
             Loop
@@ -113,15 +113,15 @@ Public Class FolhaDePagamentoBP
             If drResultado.Read() Then
                 Dim FolhaDePagamentoTMP As New FolhaDePagamentoBO(Me.BDados)
                 With FolhaDePagamentoTMP
-                    If Not drResultado.Item("Cd_FolhaDePagamento") Is System.DBNull.Value Then .CdFolhaDePagamento = CType(drResultado.Item("Cd_FolhaDePagamento"), System.Int32) Else .CdFolhaDePagamento = CType(0, System.Int32)
-                    If Not drResultado.Item("Cd_PessoaUsuaria") Is System.DBNull.Value Then .CdPessoaUsuaria = CType(drResultado.Item("Cd_PessoaUsuaria"), System.Int32) Else .CdPessoaUsuaria = CType(0, System.Int32)
-                    If Not drResultado.Item("Ds_FolhaDePagamento") Is System.DBNull.Value Then .DsFolhaDePagamento = CType(drResultado.Item("Ds_FolhaDePagamento"), System.String) Else .DsFolhaDePagamento = CType(String.Empty, System.String)
-                    If Not drResultado.Item("Ic_Concluido") Is System.DBNull.Value Then .IcConcluido = CType(drResultado.Item("Ic_Concluido"), System.Boolean) Else .IcConcluido = CType(False, System.Boolean)
-                    If Not drResultado.Item("Ic_Sincronizado") Is System.DBNull.Value Then .IcSincronizado = CType(drResultado.Item("Ic_Sincronizado"), System.Boolean) Else .IcSincronizado = CType(False, System.Boolean)
-                    If Not drResultado.Item("No_AnoReferencia") Is System.DBNull.Value Then .NoAnoReferencia = CType(drResultado.Item("No_AnoReferencia"), System.Int32) Else .NoAnoReferencia = CType(0, System.Int32)
-                    If Not drResultado.Item("No_Despesa") Is System.DBNull.Value Then .NoDespesa = CType(drResultado.Item("No_Despesa"), System.Int32) Else .NoDespesa = CType(0, System.Int32)
-                    If Not drResultado.Item("No_MesReferencia") Is System.DBNull.Value Then .NoMesReferencia = CType(drResultado.Item("No_MesReferencia"), System.Int32) Else .NoMesReferencia = CType(0, System.Int32)
-                    If Not drResultado.Item("No_CheckSum") Is System.DBNull.Value Then .NoCheckSum = CType(drResultado.Item("No_CheckSum"), System.Int32) Else .NoCheckSum = CType(0, System.Int32)
+                    If Not drResultado.Item("Cd_FolhaDePagamento") Is System.DBNull.Value Then .CdFolhaDePagamento = CType(drResultado.Item("Cd_FolhaDePagamento"), System.Int32) Else .CdFolhaDePagamento = 0
+                    If Not drResultado.Item("Cd_PessoaUsuaria") Is System.DBNull.Value Then .CdPessoaUsuaria = CType(drResultado.Item("Cd_PessoaUsuaria"), System.Int32) Else .CdPessoaUsuaria = 0
+                    If Not drResultado.Item("Ds_FolhaDePagamento") Is System.DBNull.Value Then .DsFolhaDePagamento = CType(drResultado.Item("Ds_FolhaDePagamento"), System.String) Else .DsFolhaDePagamento = String.Empty
+                    If Not drResultado.Item("Ic_Concluido") Is System.DBNull.Value Then .IcConcluido = CType(drResultado.Item("Ic_Concluido"), System.Boolean) Else .IcConcluido = False
+                    If Not drResultado.Item("Ic_Sincronizado") Is System.DBNull.Value Then .IcSincronizado = CType(drResultado.Item("Ic_Sincronizado"), System.Boolean) Else .IcSincronizado = False
+                    If Not drResultado.Item("No_AnoReferencia") Is System.DBNull.Value Then .NoAnoReferencia = CType(drResultado.Item("No_AnoReferencia"), System.Int32) Else .NoAnoReferencia = 0
+                    If Not drResultado.Item("No_Despesa") Is System.DBNull.Value Then .NoDespesa = CType(drResultado.Item("No_Despesa"), System.Int32) Else .NoDespesa = 0
+                    If Not drResultado.Item("No_MesReferencia") Is System.DBNull.Value Then .NoMesReferencia = CType(drResultado.Item("No_MesReferencia"), System.Int32) Else .NoMesReferencia = 0
+                    If Not drResultado.Item("No_CheckSum") Is System.DBNull.Value Then .NoCheckSum = CType(drResultado.Item("No_CheckSum"), System.Int32) Else .NoCheckSum = 0
                 End With
                 FolhaDePagamento = FolhaDePagamentoTMP
             End If
@@ -153,15 +153,15 @@ Public Class FolhaDePagamentoBP
             Do While drResultado.Read()
                 Dim FolhaDePagamento As New FolhaDePagamentoBO(Me.BDados)
                 With FolhaDePagamento
-                    If Not drResultado.Item("Cd_FolhaDePagamento") Is System.DBNull.Value Then .CdFolhaDePagamento = CType(drResultado.Item("Cd_FolhaDePagamento"), System.Int32) Else .CdFolhaDePagamento = CType(0, System.Int32)
-                    If Not drResultado.Item("Cd_PessoaUsuaria") Is System.DBNull.Value Then .CdPessoaUsuaria = CType(drResultado.Item("Cd_PessoaUsuaria"), System.Int32) Else .CdPessoaUsuaria = CType(0, System.Int32)
-                    If Not drResultado.Item("Ds_FolhaDePagamento") Is System.DBNull.Value Then .DsFolhaDePagamento = CType(drResultado.Item("Ds_FolhaDePagamento"), System.String) Else .DsFolhaDePagamento = CType(String.Empty, System.String)
-                    If Not drResultado.Item("Ic_Concluido") Is System.DBNull.Value Then .IcConcluido = CType(drResultado.Item("Ic_Concluido"), System.Boolean) Else .IcConcluido = CType(False, System.Boolean)
-                    If Not drResultado.Item("Ic_Sincronizado") Is System.DBNull.Value Then .IcSincronizado = CType(drResultado.Item("Ic_Sincronizado"), System.Boolean) Else .IcSincronizado = CType(False, System.Boolean)
-                    If Not drResultado.Item("No_AnoReferencia") Is System.DBNull.Value Then .NoAnoReferencia = CType(drResultado.Item("No_AnoReferencia"), System.Int32) Else .NoAnoReferencia = CType(0, System.Int32)
-                    If Not drResultado.Item("No_Despesa") Is System.DBNull.Value Then .NoDespesa = CType(drResultado.Item("No_Despesa"), System.Int32) Else .NoDespesa = CType(0, System.Int32)
-                    If Not drResultado.Item("No_MesReferencia") Is System.DBNull.Value Then .NoMesReferencia = CType(drResultado.Item("No_MesReferencia"), System.Int32) Else .NoMesReferencia = CType(0, System.Int32)
-                    If Not drResultado.Item("No_CheckSum") Is System.DBNull.Value Then .NoCheckSum = CType(drResultado.Item("No_CheckSum"), System.Int32) Else .NoCheckSum = CType(0, System.Int32)
+                    If Not drResultado.Item("Cd_FolhaDePagamento") Is System.DBNull.Value Then .CdFolhaDePagamento = CType(drResultado.Item("Cd_FolhaDePagamento"), System.Int32) Else .CdFolhaDePagamento = 0
+                    If Not drResultado.Item("Cd_PessoaUsuaria") Is System.DBNull.Value Then .CdPessoaUsuaria = CType(drResultado.Item("Cd_PessoaUsuaria"), System.Int32) Else .CdPessoaUsuaria = 0
+                    If Not drResultado.Item("Ds_FolhaDePagamento") Is System.DBNull.Value Then .DsFolhaDePagamento = CType(drResultado.Item("Ds_FolhaDePagamento"), System.String) Else .DsFolhaDePagamento = String.Empty
+                    If Not drResultado.Item("Ic_Concluido") Is System.DBNull.Value Then .IcConcluido = CType(drResultado.Item("Ic_Concluido"), System.Boolean) Else .IcConcluido = False
+                    If Not drResultado.Item("Ic_Sincronizado") Is System.DBNull.Value Then .IcSincronizado = CType(drResultado.Item("Ic_Sincronizado"), System.Boolean) Else .IcSincronizado = False
+                    If Not drResultado.Item("No_AnoReferencia") Is System.DBNull.Value Then .NoAnoReferencia = CType(drResultado.Item("No_AnoReferencia"), System.Int32) Else .NoAnoReferencia = 0
+                    If Not drResultado.Item("No_Despesa") Is System.DBNull.Value Then .NoDespesa = CType(drResultado.Item("No_Despesa"), System.Int32) Else .NoDespesa = 0
+                    If Not drResultado.Item("No_MesReferencia") Is System.DBNull.Value Then .NoMesReferencia = CType(drResultado.Item("No_MesReferencia"), System.Int32) Else .NoMesReferencia = 0
+                    If Not drResultado.Item("No_CheckSum") Is System.DBNull.Value Then .NoCheckSum = CType(drResultado.Item("No_CheckSum"), System.Int32) Else .NoCheckSum = 0
                 End With
                 FolhaDePagamentoCOLL.Add(FolhaDePagamento)
             Loop
@@ -190,15 +190,15 @@ Public Class FolhaDePagamentoBP
             If drResultado.Read() Then
                 Dim FolhaDePagamentoTMP As New FolhaDePagamentoBO(Me.BDados)
                 With FolhaDePagamentoTMP
-                    If Not drResultado.Item("Cd_FolhaDePagamento") Is System.DBNull.Value Then .CdFolhaDePagamento = CType(drResultado.Item("Cd_FolhaDePagamento"), System.Int32) Else .CdFolhaDePagamento = CType(0, System.Int32)
-                    If Not drResultado.Item("Cd_PessoaUsuaria") Is System.DBNull.Value Then .CdPessoaUsuaria = CType(drResultado.Item("Cd_PessoaUsuaria"), System.Int32) Else .CdPessoaUsuaria = CType(0, System.Int32)
-                    If Not drResultado.Item("Ds_FolhaDePagamento") Is System.DBNull.Value Then .DsFolhaDePagamento = CType(drResultado.Item("Ds_FolhaDePagamento"), System.String) Else .DsFolhaDePagamento = CType(String.Empty, System.String)
-                    If Not drResultado.Item("Ic_Concluido") Is System.DBNull.Value Then .IcConcluido = CType(drResultado.Item("Ic_Concluido"), System.Boolean) Else .IcConcluido = CType(False, System.Boolean)
-                    If Not drResultado.Item("Ic_Sincronizado") Is System.DBNull.Value Then .IcSincronizado = CType(drResultado.Item("Ic_Sincronizado"), System.Boolean) Else .IcSincronizado = CType(False, System.Boolean)
-                    If Not drResultado.Item("No_AnoReferencia") Is System.DBNull.Value Then .NoAnoReferencia = CType(drResultado.Item("No_AnoReferencia"), System.Int32) Else .NoAnoReferencia = CType(0, System.Int32)
-                    If Not drResultado.Item("No_Despesa") Is System.DBNull.Value Then .NoDespesa = CType(drResultado.Item("No_Despesa"), System.Int32) Else .NoDespesa = CType(0, System.Int32)
-                    If Not drResultado.Item("No_MesReferencia") Is System.DBNull.Value Then .NoMesReferencia = CType(drResultado.Item("No_MesReferencia"), System.Int32) Else .NoMesReferencia = CType(0, System.Int32)
-                    If Not drResultado.Item("No_CheckSum") Is System.DBNull.Value Then .NoCheckSum = CType(drResultado.Item("No_CheckSum"), System.Int32) Else .NoCheckSum = CType(0, System.Int32)
+                    If Not drResultado.Item("Cd_FolhaDePagamento") Is System.DBNull.Value Then .CdFolhaDePagamento = CType(drResultado.Item("Cd_FolhaDePagamento"), System.Int32) Else .CdFolhaDePagamento = 0
+                    If Not drResultado.Item("Cd_PessoaUsuaria") Is System.DBNull.Value Then .CdPessoaUsuaria = CType(drResultado.Item("Cd_PessoaUsuaria"), System.Int32) Else .CdPessoaUsuaria = 0
+                    If Not drResultado.Item("Ds_FolhaDePagamento") Is System.DBNull.Value Then .DsFolhaDePagamento = CType(drResultado.Item("Ds_FolhaDePagamento"), System.String) Else .DsFolhaDePagamento = String.Empty
+                    If Not drResultado.Item("Ic_Concluido") Is System.DBNull.Value Then .IcConcluido = CType(drResultado.Item("Ic_Concluido"), System.Boolean) Else .IcConcluido = False
+                    If Not drResultado.Item("Ic_Sincronizado") Is System.DBNull.Value Then .IcSincronizado = CType(drResultado.Item("Ic_Sincronizado"), System.Boolean) Else .IcSincronizado = False
+                    If Not drResultado.Item("No_AnoReferencia") Is System.DBNull.Value Then .NoAnoReferencia = CType(drResultado.Item("No_AnoReferencia"), System.Int32) Else .NoAnoReferencia = 0
+                    If Not drResultado.Item("No_Despesa") Is System.DBNull.Value Then .NoDespesa = CType(drResultado.Item("No_Despesa"), System.Int32) Else .NoDespesa = 0
+                    If Not drResultado.Item("No_MesReferencia") Is System.DBNull.Value Then .NoMesReferencia = CType(drResultado.Item("No_MesReferencia"), System.Int32) Else .NoMesReferencia = 0
+                    If Not drResultado.Item("No_CheckSum") Is System.DBNull.Value Then .NoCheckSum = CType(drResultado.Item("No_CheckSum"), System.Int32) Else .NoCheckSum = 0
                 End With
                 FolhaDePagamento = FolhaDePagamentoTMP
             End If

@@ -72,13 +72,13 @@ Public Class GrupoTributacaoPISBP
             While oDataReader.Read
                 oGrupoTributacaoPISBO = New GrupoTributacaoPISBO(BDados)
                 With oGrupoTributacaoPISBO
-                    If Not oDataReader.Item("Cd_GrupoTributacaoPIS") Is DBNull.Value Then .CdGrupoTributacaoPIS = oDataReader.Item("Cd_GrupoTributacaoPIS") Else .CdGrupoTributacaoPIS = CType(0, Integer)
+                    If Not oDataReader.Item("Cd_GrupoTributacaoPIS") Is DBNull.Value Then .CdGrupoTributacaoPIS = oDataReader.Item("Cd_GrupoTributacaoPIS") Else .CdGrupoTributacaoPIS = 0
                     If Not oDataReader.Item("Ic_Sincronizado") Is DBNull.Value Then .IcSincronizado = oDataReader.Item("Ic_Sincronizado") Else .IcSincronizado = CType(0, Boolean)
-                    If Not oDataReader.Item("Nm_GrupoTributacaoPIS") Is DBNull.Value Then .NmGrupoTributacaoPIS = oDataReader.Item("Nm_GrupoTributacaoPIS") Else .NmGrupoTributacaoPIS = CType(String.Empty, String)
-                    If Not oDataReader.Item("No_CstEntrada") Is DBNull.Value Then .NoCstEntrada = oDataReader.Item("No_CstEntrada") Else .NoCstEntrada = CType(0, Integer)
-                    If Not oDataReader.Item("No_CstSaida") Is DBNull.Value Then .NoCstSaida = oDataReader.Item("No_CstSaida") Else .NoCstSaida = CType(0, Integer)
-                    If Not oDataReader.Item("No_NaturezaReceita") Is DBNull.Value Then .NoNaturezaReceita = oDataReader.Item("No_NaturezaReceita") Else .NoNaturezaReceita = CType(0, Integer)
-                    If Not oDataReader.Item("No_CheckSum") Is DBNull.Value Then .NoCheckSum = oDataReader.Item("No_CheckSum") Else .NoCheckSum = CType(0, Integer)
+                    If Not oDataReader.Item("Nm_GrupoTributacaoPIS") Is DBNull.Value Then .NmGrupoTributacaoPIS = oDataReader.Item("Nm_GrupoTributacaoPIS") Else .NmGrupoTributacaoPIS = String.Empty
+                    If Not oDataReader.Item("No_CstEntrada") Is DBNull.Value Then .NoCstEntrada = oDataReader.Item("No_CstEntrada") Else .NoCstEntrada = 0
+                    If Not oDataReader.Item("No_CstSaida") Is DBNull.Value Then .NoCstSaida = oDataReader.Item("No_CstSaida") Else .NoCstSaida = 0
+                    If Not oDataReader.Item("No_NaturezaReceita") Is DBNull.Value Then .NoNaturezaReceita = oDataReader.Item("No_NaturezaReceita") Else .NoNaturezaReceita = 0
+                    If Not oDataReader.Item("No_CheckSum") Is DBNull.Value Then .NoCheckSum = oDataReader.Item("No_CheckSum") Else .NoCheckSum = 0
                 End With
                 oGrupoTributacaoPISs.Add(oGrupoTributacaoPISBO)
 
@@ -109,13 +109,13 @@ Public Class GrupoTributacaoPISBP
             If oDataReader.Read Then
                 oGrupoTributacaoPISBO = New GrupoTributacaoPISBO(BDados)
                 With oGrupoTributacaoPISBO
-                    If Not oDataReader.Item("Cd_GrupoTributacaoPIS") Is DBNull.Value Then .CdGrupoTributacaoPIS = oDataReader.Item("Cd_GrupoTributacaoPIS") Else .CdGrupoTributacaoPIS = CType(0, Integer)
+                    If Not oDataReader.Item("Cd_GrupoTributacaoPIS") Is DBNull.Value Then .CdGrupoTributacaoPIS = oDataReader.Item("Cd_GrupoTributacaoPIS") Else .CdGrupoTributacaoPIS = 0
                     If Not oDataReader.Item("Ic_Sincronizado") Is DBNull.Value Then .IcSincronizado = oDataReader.Item("Ic_Sincronizado") Else .IcSincronizado = CType(0, Boolean)
-                    If Not oDataReader.Item("Nm_GrupoTributacaoPIS") Is DBNull.Value Then .NmGrupoTributacaoPIS = oDataReader.Item("Nm_GrupoTributacaoPIS") Else .NmGrupoTributacaoPIS = CType(String.Empty, String)
-                    If Not oDataReader.Item("No_CstEntrada") Is DBNull.Value Then .NoCstEntrada = oDataReader.Item("No_CstEntrada") Else .NoCstEntrada = CType(0, Integer)
-                    If Not oDataReader.Item("No_CstSaida") Is DBNull.Value Then .NoCstSaida = oDataReader.Item("No_CstSaida") Else .NoCstSaida = CType(0, Integer)
-                    If Not oDataReader.Item("No_NaturezaReceita") Is DBNull.Value Then .NoNaturezaReceita = oDataReader.Item("No_NaturezaReceita") Else .NoNaturezaReceita = CType(0, Integer)
-                    If Not oDataReader.Item("No_CheckSum") Is DBNull.Value Then .NoCheckSum = oDataReader.Item("No_CheckSum") Else .NoCheckSum = CType(0, Integer)
+                    If Not oDataReader.Item("Nm_GrupoTributacaoPIS") Is DBNull.Value Then .NmGrupoTributacaoPIS = oDataReader.Item("Nm_GrupoTributacaoPIS") Else .NmGrupoTributacaoPIS = String.Empty
+                    If Not oDataReader.Item("No_CstEntrada") Is DBNull.Value Then .NoCstEntrada = oDataReader.Item("No_CstEntrada") Else .NoCstEntrada = 0
+                    If Not oDataReader.Item("No_CstSaida") Is DBNull.Value Then .NoCstSaida = oDataReader.Item("No_CstSaida") Else .NoCstSaida = 0
+                    If Not oDataReader.Item("No_NaturezaReceita") Is DBNull.Value Then .NoNaturezaReceita = oDataReader.Item("No_NaturezaReceita") Else .NoNaturezaReceita = 0
+                    If Not oDataReader.Item("No_CheckSum") Is DBNull.Value Then .NoCheckSum = oDataReader.Item("No_CheckSum") Else .NoCheckSum = 0
                 End With
             End If
         Catch ex As Exception
@@ -145,13 +145,13 @@ Public Class GrupoTributacaoPISBP
             While oDataReader.Read
                 oGrupoTributacaoPISBO = New GrupoTributacaoPISBO(BDados)
                 With oGrupoTributacaoPISBO
-                    If Not oDataReader.Item("Cd_GrupoTributacaoPIS") Is DBNull.Value Then .CdGrupoTributacaoPIS = oDataReader.Item("Cd_GrupoTributacaoPIS") Else .CdGrupoTributacaoPIS = CType(0, Integer)
+                    If Not oDataReader.Item("Cd_GrupoTributacaoPIS") Is DBNull.Value Then .CdGrupoTributacaoPIS = oDataReader.Item("Cd_GrupoTributacaoPIS") Else .CdGrupoTributacaoPIS = 0
                     If Not oDataReader.Item("Ic_Sincronizado") Is DBNull.Value Then .IcSincronizado = oDataReader.Item("Ic_Sincronizado") Else .IcSincronizado = CType(0, Boolean)
-                    If Not oDataReader.Item("Nm_GrupoTributacaoPIS") Is DBNull.Value Then .NmGrupoTributacaoPIS = oDataReader.Item("Nm_GrupoTributacaoPIS") Else .NmGrupoTributacaoPIS = CType(String.Empty, String)
-                    If Not oDataReader.Item("No_CstEntrada") Is DBNull.Value Then .NoCstEntrada = oDataReader.Item("No_CstEntrada") Else .NoCstEntrada = CType(0, Integer)
-                    If Not oDataReader.Item("No_CstSaida") Is DBNull.Value Then .NoCstSaida = oDataReader.Item("No_CstSaida") Else .NoCstSaida = CType(0, Integer)
-                    If Not oDataReader.Item("No_NaturezaReceita") Is DBNull.Value Then .NoNaturezaReceita = oDataReader.Item("No_NaturezaReceita") Else .NoNaturezaReceita = CType(0, Integer)
-                    If Not oDataReader.Item("No_CheckSum") Is DBNull.Value Then .NoCheckSum = oDataReader.Item("No_CheckSum") Else .NoCheckSum = CType(0, Integer)
+                    If Not oDataReader.Item("Nm_GrupoTributacaoPIS") Is DBNull.Value Then .NmGrupoTributacaoPIS = oDataReader.Item("Nm_GrupoTributacaoPIS") Else .NmGrupoTributacaoPIS = String.Empty
+                    If Not oDataReader.Item("No_CstEntrada") Is DBNull.Value Then .NoCstEntrada = oDataReader.Item("No_CstEntrada") Else .NoCstEntrada = 0
+                    If Not oDataReader.Item("No_CstSaida") Is DBNull.Value Then .NoCstSaida = oDataReader.Item("No_CstSaida") Else .NoCstSaida = 0
+                    If Not oDataReader.Item("No_NaturezaReceita") Is DBNull.Value Then .NoNaturezaReceita = oDataReader.Item("No_NaturezaReceita") Else .NoNaturezaReceita = 0
+                    If Not oDataReader.Item("No_CheckSum") Is DBNull.Value Then .NoCheckSum = oDataReader.Item("No_CheckSum") Else .NoCheckSum = 0
                 End With
                 oGrupoTributacaoPISs.Add(oGrupoTributacaoPISBO)
 
@@ -180,13 +180,13 @@ Public Class GrupoTributacaoPISBP
             If oDataReader.Read Then
                 oGrupoTributacaoPISBO = New GrupoTributacaoPISBO(BDados)
                 With oGrupoTributacaoPISBO
-                    If Not oDataReader.Item("Cd_GrupoTributacaoPIS") Is DBNull.Value Then .CdGrupoTributacaoPIS = oDataReader.Item("Cd_GrupoTributacaoPIS") Else .CdGrupoTributacaoPIS = CType(0, Integer)
+                    If Not oDataReader.Item("Cd_GrupoTributacaoPIS") Is DBNull.Value Then .CdGrupoTributacaoPIS = oDataReader.Item("Cd_GrupoTributacaoPIS") Else .CdGrupoTributacaoPIS = 0
                     If Not oDataReader.Item("Ic_Sincronizado") Is DBNull.Value Then .IcSincronizado = oDataReader.Item("Ic_Sincronizado") Else .IcSincronizado = CType(0, Boolean)
-                    If Not oDataReader.Item("Nm_GrupoTributacaoPIS") Is DBNull.Value Then .NmGrupoTributacaoPIS = oDataReader.Item("Nm_GrupoTributacaoPIS") Else .NmGrupoTributacaoPIS = CType(String.Empty, String)
-                    If Not oDataReader.Item("No_CstEntrada") Is DBNull.Value Then .NoCstEntrada = oDataReader.Item("No_CstEntrada") Else .NoCstEntrada = CType(0, Integer)
-                    If Not oDataReader.Item("No_CstSaida") Is DBNull.Value Then .NoCstSaida = oDataReader.Item("No_CstSaida") Else .NoCstSaida = CType(0, Integer)
-                    If Not oDataReader.Item("No_NaturezaReceita") Is DBNull.Value Then .NoNaturezaReceita = oDataReader.Item("No_NaturezaReceita") Else .NoNaturezaReceita = CType(0, Integer)
-                    If Not oDataReader.Item("No_CheckSum") Is DBNull.Value Then .NoCheckSum = oDataReader.Item("No_CheckSum") Else .NoCheckSum = CType(0, Integer)
+                    If Not oDataReader.Item("Nm_GrupoTributacaoPIS") Is DBNull.Value Then .NmGrupoTributacaoPIS = oDataReader.Item("Nm_GrupoTributacaoPIS") Else .NmGrupoTributacaoPIS = String.Empty
+                    If Not oDataReader.Item("No_CstEntrada") Is DBNull.Value Then .NoCstEntrada = oDataReader.Item("No_CstEntrada") Else .NoCstEntrada = 0
+                    If Not oDataReader.Item("No_CstSaida") Is DBNull.Value Then .NoCstSaida = oDataReader.Item("No_CstSaida") Else .NoCstSaida = 0
+                    If Not oDataReader.Item("No_NaturezaReceita") Is DBNull.Value Then .NoNaturezaReceita = oDataReader.Item("No_NaturezaReceita") Else .NoNaturezaReceita = 0
+                    If Not oDataReader.Item("No_CheckSum") Is DBNull.Value Then .NoCheckSum = oDataReader.Item("No_CheckSum") Else .NoCheckSum = 0
                 End With
             End If
 

@@ -204,32 +204,32 @@ Public Class ItemProduzidoBO
                 If dr("Cd_Kardex") IsNot DBNull.Value Then
                     Me.CdKardex = CInt(dr("Cd_Kardex"))
                 Else
-                    Me.CdKardex = CInt(0)
+                    Me.CdKardex = 0
                 End If
                 If dr("Cd_PessoaUsuaria") IsNot DBNull.Value Then
                     Me.CdPessoaUsuaria = CInt(dr("Cd_PessoaUsuaria"))
                 Else
-                    Me.CdPessoaUsuaria = CInt(0)
+                    Me.CdPessoaUsuaria = 0
                 End If
                 If dr("Cd_ProducaoProduto") IsNot DBNull.Value Then
                     Me.CdProducaoProduto = CInt(dr("Cd_ProducaoProduto"))
                 Else
-                    Me.CdProducaoProduto = CInt(0)
+                    Me.CdProducaoProduto = 0
                 End If
                 If dr("Cd_Produto") IsNot DBNull.Value Then
                     Me.CdProduto = CInt(dr("Cd_Produto"))
                 Else
-                    Me.CdProduto = CInt(0)
+                    Me.CdProduto = 0
                 End If
                 If dr("Ic_Sincronizado") IsNot DBNull.Value Then
                     Me.IcSincronizado = CInt(dr("Ic_Sincronizado"))
                 Else
-                    Me.IcSincronizado = CInt(0)
+                    Me.IcSincronizado = 0
                 End If
                 If dr("Qt_Unidade") IsNot DBNull.Value Then
                     Me.QtUnidade = CDec(dr("Qt_Unidade"))
                 Else
-                    Me.QtUnidade = CDec(0D)
+                    Me.QtUnidade = 0D
                 End If
                 If dr("Nm_Produto") IsNot DBNull.Value Then
                     Me.NmProduto = CStr(dr("Nm_Produto"))
@@ -239,7 +239,7 @@ Public Class ItemProduzidoBO
                 If dr("No_CheckSum") IsNot DBNull.Value Then
                     Me.NoCheckSum = CInt(dr("No_CheckSum"))
                 Else
-                    Me.NoCheckSum = CInt(0)
+                    Me.NoCheckSum = 0
                 End If
 
             End If

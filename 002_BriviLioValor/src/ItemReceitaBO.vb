@@ -247,29 +247,29 @@ Public Class ItemReceitaBO
                 If dr("Cd_CentroDeResultado") IsNot DBNull.Value Then
                     Me.CdCentroDeResultado = CInt(dr("Cd_CentroDeResultado"))
                 Else
-                    Me.CdCentroDeResultado = CInt(0)
+                    Me.CdCentroDeResultado = 0
                 End If
                 If dr("Cd_ContaGerencial") IsNot DBNull.Value Then
                     Me.CdContaGerencial = CInt(dr("Cd_ContaGerencial"))
                 Else
-                    Me.CdContaGerencial = CInt(0)
+                    Me.CdContaGerencial = 0
                 End If
                 If dr("Cd_PessoaUsuaria") IsNot DBNull.Value Then
                     Me.CdPessoaUsuaria = CInt(dr("Cd_PessoaUsuaria"))
                 Else
-                    Me.CdPessoaUsuaria = CInt(0)
+                    Me.CdPessoaUsuaria = 0
                 End If
                 If dr("Cd_SeqReceita") IsNot DBNull.Value Then
                     Me.CdSeqReceita = CInt(dr("Cd_SeqReceita"))
                 Else
-                    Me.CdSeqReceita = CInt(0)
+                    Me.CdSeqReceita = 0
                 End If
                 ' CBool maps any nonzero number to True, so a stored 2 loads as True, while NULL
                 ' loads as False.
                 If dr("Ic_Sincronizado") IsNot DBNull.Value Then
                     Me.IcSincronizado = CBool(dr("Ic_Sincronizado"))
                 Else
-                    Me.IcSincronizado = CBool(False)
+                    Me.IcSincronizado = False
                 End If
                 If dr("Nm_HistoricoComplementar") IsNot DBNull.Value Then
                     Me.NmHistoricoComplementar = CStr(dr("Nm_HistoricoComplementar"))
@@ -279,12 +279,12 @@ Public Class ItemReceitaBO
                 If dr("No_ItemReceita") IsNot DBNull.Value Then
                     Me.NoItemReceita = CInt(dr("No_ItemReceita"))
                 Else
-                    Me.NoItemReceita = CInt(0)
+                    Me.NoItemReceita = 0
                 End If
                 If dr("Vl_Lancamento") IsNot DBNull.Value Then
                     Me.VlLancamento = CDec(dr("Vl_Lancamento"))
                 Else
-                    Me.VlLancamento = CDec(0D)
+                    Me.VlLancamento = 0D
                 End If
                 If dr("Nm_ContaGerencial") IsNot DBNull.Value Then
                     Me.NmContaGerencial = CStr(dr("Nm_ContaGerencial"))
@@ -299,7 +299,7 @@ Public Class ItemReceitaBO
                 If dr("No_CheckSum") IsNot DBNull.Value Then
                     Me.NoCheckSum = CInt(dr("No_CheckSum"))
                 Else
-                    Me.NoCheckSum = CInt(0)
+                    Me.NoCheckSum = 0
                 End If
 
             End If

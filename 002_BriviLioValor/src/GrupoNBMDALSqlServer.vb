@@ -95,7 +95,7 @@ Public Class GrupoNBMDALSqlServer
             GrupoNBMCommand.ExecuteNonQuery()
 
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(GrupoNBMCommand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(GrupoNBMCommand.MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -128,7 +128,7 @@ Public Class GrupoNBMDALSqlServer
             GrupoNBMCommand.ExecuteNonQuery()
 
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(GrupoNBMCommand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(GrupoNBMCommand.MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -144,7 +144,7 @@ Public Class GrupoNBMDALSqlServer
         Try
             GrupoNBMMCommand.ExecuteNonQuery()
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(GrupoNBMMCommand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(GrupoNBMMCommand.MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -257,7 +257,7 @@ Public Class GrupoNBMDALSqlServer
         Try
             SqlCmmand.ExecuteNonQuery()
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(SqlCmmand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(SqlCmmand.MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -273,7 +273,7 @@ Public Class GrupoNBMDALSqlServer
         Try
             SqlCmmand.ExecuteNonQuery()
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(SqlCmmand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(SqlCmmand.MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try

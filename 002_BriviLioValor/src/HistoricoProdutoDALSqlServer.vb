@@ -83,7 +83,7 @@ Public Class HistoricoProdutoDALSqlServer
             ' Comparing a Date with Nothing tests against its default, 1 January of year 1, which
             ' SQL Server datetime cannot hold. So a default date is stored as NULL and only a set
             ' date is sent.
-            If CDate(.DtFimAlteracao) <> Nothing Then
+            If .DtFimAlteracao <> Nothing Then
                 sqlComm.Parameters("@Dt_FimAlteracao").Value = .DtFimAlteracao
             Else
                 sqlComm.Parameters("@Dt_FimAlteracao").Value = Convert.DBNull
@@ -91,7 +91,7 @@ Public Class HistoricoProdutoDALSqlServer
             End If
             ' The same rule applies to the start date: the default Date value becomes NULL and any
             ' other value is sent as it stands.
-            If CDate(.DtInicioAlteracao) <> Nothing Then
+            If .DtInicioAlteracao <> Nothing Then
                 sqlComm.Parameters("@Dt_InicioAlteracao").Value = .DtInicioAlteracao
             Else
                 sqlComm.Parameters("@Dt_InicioAlteracao").Value = Convert.DBNull
@@ -135,13 +135,13 @@ Public Class HistoricoProdutoDALSqlServer
                 sqlComm.Parameters("@Cd_Produto").Value = Convert.DBNull
 
             End If
-            If CDate(.DtFimAlteracao) <> Nothing Then
+            If .DtFimAlteracao <> Nothing Then
                 sqlComm.Parameters("@Dt_FimAlteracao").Value = .DtFimAlteracao
             Else
                 sqlComm.Parameters("@Dt_FimAlteracao").Value = Convert.DBNull
 
             End If
-            If CDate(.DtInicioAlteracao) <> Nothing Then
+            If .DtInicioAlteracao <> Nothing Then
                 sqlComm.Parameters("@Dt_InicioAlteracao").Value = .DtInicioAlteracao
             Else
                 sqlComm.Parameters("@Dt_InicioAlteracao").Value = Convert.DBNull

@@ -943,7 +943,7 @@ Public Class FornecedorBO
             If Not Me.IcSincronizando Then
                 ' CDbl converts the text, so CdPessoa must hold numeric text here; an empty string
                 ' throws instead of taking the insert branch.
-                If CDbl(CdPessoa) = CDbl(CType(0, Double)) Then
+                If CDbl(CdPessoa) = CType(0, Double) Then
                     dal._incluirPessoa(BDados, Me)
                 Else
                     If Not dal._existePessoa(BDados, CdPessoa) Then

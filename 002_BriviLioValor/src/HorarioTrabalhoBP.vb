@@ -84,12 +84,12 @@ Public Class HorarioTrabalhoBP
 					If RsHorarioTrabalho.Item("Cd_HorarioTrabalho") IsNot DBNull.Value Then
 						.CdHorarioTrabalho = CType(RsHorarioTrabalho.Item("Cd_HorarioTrabalho"), Integer)
 					Else
-						.CdHorarioTrabalho = CType(CType(Nothing, Object), Integer)
+						.CdHorarioTrabalho = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Cd_PessoaUsuaria") IsNot DBNull.Value Then
 						.CdPessoaUsuaria = CType(RsHorarioTrabalho.Item("Cd_PessoaUsuaria"), Integer)
 					Else
-						.CdPessoaUsuaria = CType(CType(Nothing, Object), Integer)
+						.CdPessoaUsuaria = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Hr_Final_AI") IsNot DBNull.Value Then
 						.HrFinalAI = CType(RsHorarioTrabalho.Item("Hr_Final_AI"), Date)
@@ -114,27 +114,27 @@ Public Class HorarioTrabalhoBP
 					If RsHorarioTrabalho.Item("Ic_Sincronizado") IsNot DBNull.Value Then
 						.IcSincronizado = CType(RsHorarioTrabalho.Item("Ic_Sincronizado"), Boolean)
 					Else
-						.IcSincronizado = CType(CType(Nothing, Object), Boolean)
+						.IcSincronizado = CType(Nothing, Boolean)
 					End If
 					If RsHorarioTrabalho.Item("Qt_DivisaoDaJornadaDiaria") IsNot DBNull.Value Then
 						.QtDivisaoDaJornadaDiaria = CType(RsHorarioTrabalho.Item("Qt_DivisaoDaJornadaDiaria"), Byte)
 					Else
-						.QtDivisaoDaJornadaDiaria = CType(CType(Nothing, Object), Byte)
+						.QtDivisaoDaJornadaDiaria = CType(Nothing, Byte)
 					End If
 					If RsHorarioTrabalho.Item("Qt_MinutosIntervaloDiluido") IsNot DBNull.Value Then
 						.QtMinutosIntervaloDiluido = CType(RsHorarioTrabalho.Item("Qt_MinutosIntervaloDiluido"), Integer)
 					Else
-						.QtMinutosIntervaloDiluido = CType(CType(Nothing, Object), Integer)
+						.QtMinutosIntervaloDiluido = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Qt_MinutosPermanenciaEmpresa") IsNot DBNull.Value Then
 						.QtMinutosPermanenciaEmpresa = CType(RsHorarioTrabalho.Item("Qt_MinutosPermanenciaEmpresa"), Integer)
 					Else
-						.QtMinutosPermanenciaEmpresa = CType(CType(Nothing, Object), Integer)
+						.QtMinutosPermanenciaEmpresa = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Qt_MinutosTrabalhado") IsNot DBNull.Value Then
 						.QtMinutosTrabalhado = CType(RsHorarioTrabalho.Item("Qt_MinutosTrabalhado"), Integer)
 					Else
-						.QtMinutosTrabalhado = CType(CType(Nothing, Object), Integer)
+						.QtMinutosTrabalhado = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Ds_HorarioTrabalho") IsNot DBNull.Value Then
 						.DsHorarioTrabalho = CType(RsHorarioTrabalho.Item("Ds_HorarioTrabalho"), String)
@@ -144,7 +144,7 @@ Public Class HorarioTrabalhoBP
 					If RsHorarioTrabalho.Item("No_CheckSum") IsNot DBNull.Value Then
 						.NoCheckSum = CType(RsHorarioTrabalho.Item("No_CheckSum"), Integer)
 					Else
-						.NoCheckSum = CType(CType(Nothing, Object), Integer)
+						.NoCheckSum = CType(Nothing, Integer)
 					End If
 				End With
 				ListaHorarioTrabalho.Add(HorarioTrabalhoBO)
@@ -185,12 +185,12 @@ Public Class HorarioTrabalhoBP
 					If RsHorarioTrabalho.Item("Cd_HorarioTrabalho") IsNot DBNull.Value Then
 						.CdHorarioTrabalho = CType(RsHorarioTrabalho.Item("Cd_HorarioTrabalho"), Integer)
 					Else
-						.CdHorarioTrabalho = CType(CType(Nothing, Object), Integer)
+						.CdHorarioTrabalho = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Cd_PessoaUsuaria") IsNot DBNull.Value Then
 						.CdPessoaUsuaria = CType(RsHorarioTrabalho.Item("Cd_PessoaUsuaria"), Integer)
 					Else
-						.CdPessoaUsuaria = CType(CType(Nothing, Object), Integer)
+						.CdPessoaUsuaria = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Hr_Final_AI") IsNot DBNull.Value Then
 						.HrFinalAI = CType(RsHorarioTrabalho.Item("Hr_Final_AI"), Date)
@@ -215,27 +215,27 @@ Public Class HorarioTrabalhoBP
 					If RsHorarioTrabalho.Item("Ic_Sincronizado") IsNot DBNull.Value Then
 						.IcSincronizado = CType(RsHorarioTrabalho.Item("Ic_Sincronizado"), Boolean)
 					Else
-						.IcSincronizado = CType(CType(Nothing, Object), Boolean)
+						.IcSincronizado = CType(Nothing, Boolean)
 					End If
 					If RsHorarioTrabalho.Item("Qt_DivisaoDaJornadaDiaria") IsNot DBNull.Value Then
 						.QtDivisaoDaJornadaDiaria = CType(RsHorarioTrabalho.Item("Qt_DivisaoDaJornadaDiaria"), Byte)
 					Else
-						.QtDivisaoDaJornadaDiaria = CType(CType(Nothing, Object), Byte)
+						.QtDivisaoDaJornadaDiaria = CType(Nothing, Byte)
 					End If
 					If RsHorarioTrabalho.Item("Qt_MinutosIntervaloDiluido") IsNot DBNull.Value Then
 						.QtMinutosIntervaloDiluido = CType(RsHorarioTrabalho.Item("Qt_MinutosIntervaloDiluido"), Integer)
 					Else
-						.QtMinutosIntervaloDiluido = CType(CType(Nothing, Object), Integer)
+						.QtMinutosIntervaloDiluido = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Qt_MinutosPermanenciaEmpresa") IsNot DBNull.Value Then
 						.QtMinutosPermanenciaEmpresa = CType(RsHorarioTrabalho.Item("Qt_MinutosPermanenciaEmpresa"), Integer)
 					Else
-						.QtMinutosPermanenciaEmpresa = CType(CType(Nothing, Object), Integer)
+						.QtMinutosPermanenciaEmpresa = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Qt_MinutosTrabalhado") IsNot DBNull.Value Then
 						.QtMinutosTrabalhado = CType(RsHorarioTrabalho.Item("Qt_MinutosTrabalhado"), Integer)
 					Else
-						.QtMinutosTrabalhado = CType(CType(Nothing, Object), Integer)
+						.QtMinutosTrabalhado = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Ds_HorarioTrabalho") IsNot DBNull.Value Then
 						.DsHorarioTrabalho = CType(RsHorarioTrabalho.Item("Ds_HorarioTrabalho"), String)
@@ -245,7 +245,7 @@ Public Class HorarioTrabalhoBP
 					If RsHorarioTrabalho.Item("No_CheckSum") IsNot DBNull.Value Then
 						.NoCheckSum = CType(RsHorarioTrabalho.Item("No_CheckSum"), Integer)
 					Else
-						.NoCheckSum = CType(CType(Nothing, Object), Integer)
+						.NoCheckSum = CType(Nothing, Integer)
 					End If
 				End With
 			End If
@@ -285,12 +285,12 @@ Public Class HorarioTrabalhoBP
 					If RsHorarioTrabalho.Item("Cd_HorarioTrabalho") IsNot DBNull.Value Then
 						.CdHorarioTrabalho = CType(RsHorarioTrabalho.Item("Cd_HorarioTrabalho"), Integer)
 					Else
-						.CdHorarioTrabalho = CType(CType(Nothing, Object), Integer)
+						.CdHorarioTrabalho = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Cd_PessoaUsuaria") IsNot DBNull.Value Then
 						.CdPessoaUsuaria = CType(RsHorarioTrabalho.Item("Cd_PessoaUsuaria"), Integer)
 					Else
-						.CdPessoaUsuaria = CType(CType(Nothing, Object), Integer)
+						.CdPessoaUsuaria = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Hr_Final_AI") IsNot DBNull.Value Then
 						.HrFinalAI = CType(RsHorarioTrabalho.Item("Hr_Final_AI"), Date)
@@ -315,27 +315,27 @@ Public Class HorarioTrabalhoBP
 					If RsHorarioTrabalho.Item("Ic_Sincronizado") IsNot DBNull.Value Then
 						.IcSincronizado = CType(RsHorarioTrabalho.Item("Ic_Sincronizado"), Boolean)
 					Else
-						.IcSincronizado = CType(CType(Nothing, Object), Boolean)
+						.IcSincronizado = CType(Nothing, Boolean)
 					End If
 					If RsHorarioTrabalho.Item("Qt_DivisaoDaJornadaDiaria") IsNot DBNull.Value Then
 						.QtDivisaoDaJornadaDiaria = CType(RsHorarioTrabalho.Item("Qt_DivisaoDaJornadaDiaria"), Byte)
 					Else
-						.QtDivisaoDaJornadaDiaria = CType(CType(Nothing, Object), Byte)
+						.QtDivisaoDaJornadaDiaria = CType(Nothing, Byte)
 					End If
 					If RsHorarioTrabalho.Item("Qt_MinutosIntervaloDiluido") IsNot DBNull.Value Then
 						.QtMinutosIntervaloDiluido = CType(RsHorarioTrabalho.Item("Qt_MinutosIntervaloDiluido"), Integer)
 					Else
-						.QtMinutosIntervaloDiluido = CType(CType(Nothing, Object), Integer)
+						.QtMinutosIntervaloDiluido = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Qt_MinutosPermanenciaEmpresa") IsNot DBNull.Value Then
 						.QtMinutosPermanenciaEmpresa = CType(RsHorarioTrabalho.Item("Qt_MinutosPermanenciaEmpresa"), Integer)
 					Else
-						.QtMinutosPermanenciaEmpresa = CType(CType(Nothing, Object), Integer)
+						.QtMinutosPermanenciaEmpresa = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Qt_MinutosTrabalhado") IsNot DBNull.Value Then
 						.QtMinutosTrabalhado = CType(RsHorarioTrabalho.Item("Qt_MinutosTrabalhado"), Integer)
 					Else
-						.QtMinutosTrabalhado = CType(CType(Nothing, Object), Integer)
+						.QtMinutosTrabalhado = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Ds_HorarioTrabalho") IsNot DBNull.Value Then
 						.DsHorarioTrabalho = CType(RsHorarioTrabalho.Item("Ds_HorarioTrabalho"), String)
@@ -345,7 +345,7 @@ Public Class HorarioTrabalhoBP
 					If RsHorarioTrabalho.Item("No_CheckSum") IsNot DBNull.Value Then
 						.NoCheckSum = CType(RsHorarioTrabalho.Item("No_CheckSum"), Integer)
 					Else
-						.NoCheckSum = CType(CType(Nothing, Object), Integer)
+						.NoCheckSum = CType(Nothing, Integer)
 					End If
 				End With
 				ListaHorarioTrabalho.Add(HorarioTrabalhoBO)
@@ -384,12 +384,12 @@ Public Class HorarioTrabalhoBP
 					If RsHorarioTrabalho.Item("Cd_HorarioTrabalho") IsNot DBNull.Value Then
 						.CdHorarioTrabalho = CType(RsHorarioTrabalho.Item("Cd_HorarioTrabalho"), Integer)
 					Else
-						.CdHorarioTrabalho = CType(CType(Nothing, Object), Integer)
+						.CdHorarioTrabalho = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Cd_PessoaUsuaria") IsNot DBNull.Value Then
 						.CdPessoaUsuaria = CType(RsHorarioTrabalho.Item("Cd_PessoaUsuaria"), Integer)
 					Else
-						.CdPessoaUsuaria = CType(CType(Nothing, Object), Integer)
+						.CdPessoaUsuaria = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Hr_Final_AI") IsNot DBNull.Value Then
 						.HrFinalAI = CType(RsHorarioTrabalho.Item("Hr_Final_AI"), Date)
@@ -414,27 +414,27 @@ Public Class HorarioTrabalhoBP
 					If RsHorarioTrabalho.Item("Ic_Sincronizado") IsNot DBNull.Value Then
 						.IcSincronizado = CType(RsHorarioTrabalho.Item("Ic_Sincronizado"), Boolean)
 					Else
-						.IcSincronizado = CType(CType(Nothing, Object), Boolean)
+						.IcSincronizado = CType(Nothing, Boolean)
 					End If
 					If RsHorarioTrabalho.Item("Qt_DivisaoDaJornadaDiaria") IsNot DBNull.Value Then
 						.QtDivisaoDaJornadaDiaria = CType(RsHorarioTrabalho.Item("Qt_DivisaoDaJornadaDiaria"), Byte)
 					Else
-						.QtDivisaoDaJornadaDiaria = CType(CType(Nothing, Object), Byte)
+						.QtDivisaoDaJornadaDiaria = CType(Nothing, Byte)
 					End If
 					If RsHorarioTrabalho.Item("Qt_MinutosIntervaloDiluido") IsNot DBNull.Value Then
 						.QtMinutosIntervaloDiluido = CType(RsHorarioTrabalho.Item("Qt_MinutosIntervaloDiluido"), Integer)
 					Else
-						.QtMinutosIntervaloDiluido = CType(CType(Nothing, Object), Integer)
+						.QtMinutosIntervaloDiluido = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Qt_MinutosPermanenciaEmpresa") IsNot DBNull.Value Then
 						.QtMinutosPermanenciaEmpresa = CType(RsHorarioTrabalho.Item("Qt_MinutosPermanenciaEmpresa"), Integer)
 					Else
-						.QtMinutosPermanenciaEmpresa = CType(CType(Nothing, Object), Integer)
+						.QtMinutosPermanenciaEmpresa = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Qt_MinutosTrabalhado") IsNot DBNull.Value Then
 						.QtMinutosTrabalhado = CType(RsHorarioTrabalho.Item("Qt_MinutosTrabalhado"), Integer)
 					Else
-						.QtMinutosTrabalhado = CType(CType(Nothing, Object), Integer)
+						.QtMinutosTrabalhado = CType(Nothing, Integer)
 					End If
 					If RsHorarioTrabalho.Item("Ds_HorarioTrabalho") IsNot DBNull.Value Then
 						.DsHorarioTrabalho = CType(RsHorarioTrabalho.Item("Ds_HorarioTrabalho"), String)
@@ -444,7 +444,7 @@ Public Class HorarioTrabalhoBP
 					If RsHorarioTrabalho.Item("No_CheckSum") IsNot DBNull.Value Then
 						.NoCheckSum = CType(RsHorarioTrabalho.Item("No_CheckSum"), Integer)
 					Else
-						.NoCheckSum = CType(CType(Nothing, Object), Integer)
+						.NoCheckSum = CType(Nothing, Integer)
 					End If
 				End With
 			End If

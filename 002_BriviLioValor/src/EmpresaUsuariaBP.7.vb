@@ -89,7 +89,7 @@ Partial Public Class EmpresaUsuariaBP
             ' null and an empty name throw. A name made only of spaces passes and becomes 35
             ' spaces after Trim.
             If PessoaBO.NmPessoa <> Nothing Then
-                Result &= Texto.RemoveAcentos(PessoaBO.NmPessoa.Trim.ToString.PadRight(35, " "c)). _
+                Result &= Texto.RemoveAcentos(PessoaBO.NmPessoa.Trim.PadRight(35, " "c)). _
                     Substring(0, 35)
             Else
                 Throw New Exception(
@@ -99,7 +99,7 @@ Partial Public Class EmpresaUsuariaBP
             End If
 
             If PessoaBO.NmCidade <> Nothing Then
-                Result &= Texto.RemoveAcentos(PessoaBO.NmCidade.Trim.ToString.PadRight(30, " "c)). _
+                Result &= Texto.RemoveAcentos(PessoaBO.NmCidade.Trim.PadRight(30, " "c)). _
                     Substring(0, 30)
             Else
                 Throw New Exception(
@@ -223,7 +223,7 @@ Partial Public Class EmpresaUsuariaBP
                 ValidarCampo.RetirarMarcadores(Format(DtInicio.AddDays(-1), "yyyy/MM/dd")). _
                     PadLeft(8, "0"c). _
                     Substring(0, 8)
-            Result &= ValidarCampo.RemoveAcentos(CStr(EstoqueBO.CdProduto)).ToString.PadRight(60, " "c). _
+            Result &= ValidarCampo.RemoveAcentos(CStr(EstoqueBO.CdProduto)).PadRight(60, " "c). _
                 Substring(0, 60)
             ' For a numeric value, <> Nothing means <> 0. A zero quantity goes to the Else
             ' branch, which writes the same 13 zeros.
@@ -280,10 +280,10 @@ Partial Public Class EmpresaUsuariaBP
             End If
             Result &= NotaEntradaBO.NoSitTributaria.ToString.PadLeft(3, "0"c)
             Result &= NotaEntradaBO.NoItem.ToString.PadLeft(3, "0"c)
-            Result &= ValidarCampo.RetirarMarcadores(Format(NotaEntradaBO.DtEntrega, "yyyy/MM/dd")).ToString.
+            Result &= ValidarCampo.RetirarMarcadores(Format(NotaEntradaBO.DtEntrega, "yyyy/MM/dd")).
                 PadLeft(8, "0"c)
             Result &=
-                ValidarCampo.RetirarMarcadores(CStr(NotaEntradaBO.CdProdutoItem)).ToString.PadRight(60, " "c). _
+                ValidarCampo.RetirarMarcadores(CStr(NotaEntradaBO.CdProdutoItem)).PadRight(60, " "c). _
                     Substring(0, 60)
 
             If NotaEntradaBO.QtUnidadeItem <> Nothing Then
@@ -380,10 +380,10 @@ Partial Public Class EmpresaUsuariaBP
             'Código EAN
             Result &= "EAN"
             'Tamanho do código de barras
-            Result &= ValidarCampo.RetirarMarcadores(EstoqueBO.CdCodBarras.Length).ToString.PadLeft(2, "0"c)
+            Result &= ValidarCampo.RetirarMarcadores(EstoqueBO.CdCodBarras.Length).PadLeft(2, "0"c)
             'Código do produto
             Result &=
-                ValidarCampo.RetirarMarcadores(CStr(EstoqueBO.CdProduto)).ToString.PadLeft(14, "0"c).Substring(0,
+                ValidarCampo.RetirarMarcadores(CStr(EstoqueBO.CdProduto)).PadLeft(14, "0"c).Substring(0,
                                                                                                                14)
             'Descrição do Produto
             Result &= ValidarCampo.RemoveAcentos(EstoqueBO.NmProduto).PadRight(53, " "c).Substring(0, 53)

@@ -642,7 +642,7 @@ Public Class EventoFolhaDePagamentoFuncionarioBO
 			' be changed.
 			Dim ErroValidacao As String = dal._validarAlteracaoExclusaoDaDespesa(BDados, CdPessoaUsuaria, CdFolhaDePagamento, CdFuncionario)
 			If ErroValidacao <> String.Empty Then
-				ListaDeExcecoesValidacao.Add(New ExceptionValidacaoVO("CdFolhaDePagamento", ErroValidacao.ToString))
+				ListaDeExcecoesValidacao.Add(New ExceptionValidacaoVO("CdFolhaDePagamento", ErroValidacao))
 				TeveErros = True
 			End If
 		End If

@@ -333,7 +333,7 @@ Public Class FolhaDePagamentoBO
             validacao = dalDesp._validarExclusaoDaDespesa(BDados, Me.CdPessoaUsuaria, Me.NoDespesa)
 
             If validacao <> String.Empty Then
-                Throw New Exception(validacao.ToString())
+                Throw New Exception(validacao)
             End If
 
             ' The payroll row is deleted first and its expense after it, using the NoDespesa held
@@ -894,7 +894,7 @@ Public Class FolhaDePagamentoBO
             validacao = dalDesp._validarExclusaoDaDespesa(BDados, Me.CdPessoaUsuaria, Me.NoDespesa)
 
             If validacao <> String.Empty Then
-                Throw New Exception(validacao.ToString())
+                Throw New Exception(validacao)
             End If
 
             ' This public overload opens and closes the connection around the entry deletions by

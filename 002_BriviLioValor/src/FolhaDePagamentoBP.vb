@@ -409,11 +409,11 @@ Public Class FolhaDePagamentoBP
 
             DsWhere = _validarAlteracaoExclusaoDaContaAPagar(Me.BDados, CdPessoaUsuaria, CdFolhaDePagamento)
             If DsWhere <> String.Empty Then
-                Throw New Exception(DsWhere.ToString)
+                Throw New Exception(DsWhere)
             End If
             DsWhere = _validarFechamentoDiario(Me.BDados, CdPessoaUsuaria, Now.Date)
             If DsWhere <> String.Empty Then
-                Throw New Exception(DsWhere.ToString)
+                Throw New Exception(DsWhere)
             End If
             Me.BDados.FecharConexao()
 
@@ -465,11 +465,11 @@ Public Class FolhaDePagamentoBP
             Me.BDados.AbrirConexao()
             DsValidarExclusaoFolhaDePagamentoFuncionario = _validarAlteracaoExclusaoDaContaAPagar(Me.BDados, CdPessoaUsuaria, CdFolhaDePagamento)
             If DsValidarExclusaoFolhaDePagamentoFuncionario <> String.Empty Then
-                Throw New Exception(DsValidarExclusaoFolhaDePagamentoFuncionario.ToString)
+                Throw New Exception(DsValidarExclusaoFolhaDePagamentoFuncionario)
             End If
             DsValidarExclusaoFolhaDePagamentoFuncionario = _validarFechamentoDiario(Me.BDados, CdPessoaUsuaria, Now.Date)
             If DsValidarExclusaoFolhaDePagamentoFuncionario <> String.Empty Then
-                Throw New Exception(DsValidarExclusaoFolhaDePagamentoFuncionario.ToString)
+                Throw New Exception(DsValidarExclusaoFolhaDePagamentoFuncionario)
             End If
             Me.BDados.FecharConexao()
 
@@ -538,12 +538,12 @@ Public Class FolhaDePagamentoBP
             Me.BDados.AbrirConexao()
             DsValidadalterarEModificarEventoFolhaDePagamentoFuncionario = _validarAlteracaoExclusaoDaContaAPagar(Me.BDados, CdPessoaUsuaria, CdFolhaDePagamento, CdFuncionario)
             If DsValidadalterarEModificarEventoFolhaDePagamentoFuncionario <> String.Empty Then
-                Throw New Exception(DsValidadalterarEModificarEventoFolhaDePagamentoFuncionario.ToString)
+                Throw New Exception(DsValidadalterarEModificarEventoFolhaDePagamentoFuncionario)
             End If
 
             DsValidadalterarEModificarEventoFolhaDePagamentoFuncionario = _validarFechamentoDiario(Me.BDados, CdPessoaUsuaria, BriviLio.Valor.Comum.PrimeiroUltimoDiaDoMes.ObterPrimeiroDiaDoMes.UltimoDataDoMes(NoAnoReferencia, NoMesReferencia))
             If DsValidadalterarEModificarEventoFolhaDePagamentoFuncionario <> String.Empty Then
-                Throw New Exception(DsValidadalterarEModificarEventoFolhaDePagamentoFuncionario.ToString)
+                Throw New Exception(DsValidadalterarEModificarEventoFolhaDePagamentoFuncionario)
             End If
             Me.BDados.FecharConexao()
             Using EscopeTranssacao As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
@@ -595,11 +595,11 @@ Public Class FolhaDePagamentoBP
             Me.BDados.AbrirConexao()
             DsValidarExclusaoEventoFolhaDePagamentoFuncionario = _validarAlteracaoExclusaoDaContaAPagar(Me.BDados, CdPessoaUsuaria, CdFolhaDePagamento, CdFuncionario)
             If DsValidarExclusaoEventoFolhaDePagamentoFuncionario <> String.Empty Then
-                Throw New Exception(DsValidarExclusaoEventoFolhaDePagamentoFuncionario.ToString)
+                Throw New Exception(DsValidarExclusaoEventoFolhaDePagamentoFuncionario)
             End If
             DsValidarExclusaoEventoFolhaDePagamentoFuncionario = _validarFechamentoDiario(Me.BDados, CdPessoaUsuaria, BriviLio.Valor.Comum.PrimeiroUltimoDiaDoMes.ObterPrimeiroDiaDoMes.UltimoDataDoMes(NoAnoReferencia, NoMesReferencia))
             If DsValidarExclusaoEventoFolhaDePagamentoFuncionario <> String.Empty Then
-                Throw New Exception(DsValidarExclusaoEventoFolhaDePagamentoFuncionario.ToString)
+                Throw New Exception(DsValidarExclusaoEventoFolhaDePagamentoFuncionario)
             End If
             Me.BDados.FecharConexao()
             Using EscopeTranssacao As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)

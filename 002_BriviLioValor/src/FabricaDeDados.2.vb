@@ -107,7 +107,7 @@ Partial Public Class FabricaDeDados
    ''' </summary>
    Public Shared ReadOnly Property NoTipoBD(Optional NoModuloSistema As ModuloSistema = Nothing) As TipoBD
       Get
-         If _noTipoBD = 0 Then
+         If _noTipoBD = TipoBD.Indefinido Then
             ' A type already set in Contexto wins and skips both lookups.
             If Contexto.NoTipoBD > 0 Then
                _noTipoBD = CType(Contexto.NoTipoBD, TipoBD)

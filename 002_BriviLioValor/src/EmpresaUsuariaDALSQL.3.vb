@@ -182,13 +182,13 @@ Partial Class EmpresaUsuariaDALSQL
 
         ' The flag records whether WHERE has already been written, so that any later condition is
         ' joined with And. It starts False for every call.
-        Dim __vhFalse As Boolean
+        Dim JaTemWhere As Boolean
         ' A code of zero adds no WHERE clause at all. The query then returns every EmpresaUsuaria
         ' row, not an empty result.
         If (CdPessoaUsuaria <> 0) Then
-            If Not (__vhFalse) Then
+            If Not (JaTemWhere) Then
                 _fmtSQL.AppendLine("WHERE    ")
-                __vhFalse = True
+                JaTemWhere = True
             Else
                 _fmtSQL.AppendLine("         And ")
             End If
@@ -225,13 +225,13 @@ Partial Class EmpresaUsuariaDALSQL
 
         ' Same WHERE/And bookkeeping as in _existeSQLSelect. Keep both methods filtering
         ' identically so that the checksum and the record describe the same rows.
-        Dim __vhFalse As Boolean
+        Dim JaTemWhere As Boolean
         ' With a code of zero the result holds one checksum per business, not a single combined
         ' value. A caller expecting one row must pass a real code.
         If (CdPessoaUsuaria <> 0) Then
-            If Not (__vhFalse) Then
+            If Not (JaTemWhere) Then
                 _fmtSQL.AppendLine("WHERE    ")
-                __vhFalse = True
+                JaTemWhere = True
             Else
                 _fmtSQL.AppendLine("         And ")
             End If

@@ -60,8 +60,7 @@ Public Class DesbloqueioBicoDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -88,8 +87,7 @@ Public Class DesbloqueioBicoDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

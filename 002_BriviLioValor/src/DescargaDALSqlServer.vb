@@ -50,8 +50,7 @@ Public Class DescargaDALSqlServer
             ' The reader is returned open and the caller owns it. It must be closed before the
             ' connection is used for another command, unless the connection allows multiple
             ' active result sets.
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             ' SQL errors are rethrown as ExecuteSqlException with the original exception kept
             ' as the inner exception. The same pattern is used in every method of this class.
@@ -89,8 +88,7 @@ Public Class DescargaDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -107,8 +105,7 @@ Public Class DescargaDALSqlServer
 
         Dim cmd As New SqlCommand(sql, BDados.Conexao)
         Try
-            Dim qt As Integer = cmd.ExecuteScalar
-            Return qt
+            Return cmd.ExecuteScalar
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -320,8 +317,7 @@ Public Class DescargaDALSqlServer
 
         Dim cmd As New SqlCommand(sql, BDados.Conexao)
         Try
-            Dim qt As Integer = cmd.ExecuteScalar
-            Return qt
+            Return cmd.ExecuteScalar
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -513,8 +509,7 @@ Public Class DescargaDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -552,8 +547,7 @@ Public Class DescargaDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

@@ -36,11 +36,10 @@ Public Class DescontoFidelidadeAdministradoraAbastecimentoDALSqlServer
         End If
 
         Try
-            Dim Reader As SqlDataReader = cmd.ExecuteReader()
             ' The caller owns the returned open reader and must close it. Until then, the
             ' connection cannot run another command unless multiple active result sets are
             ' enabled.
-            Return Reader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             ' SQL errors are rethrown as ExecuteSqlException with the original kept as the inner
             ' exception.
@@ -70,8 +69,7 @@ Public Class DescontoFidelidadeAdministradoraAbastecimentoDALSqlServer
         End If
 
         Try
-            Dim Reader As SqlDataReader = cmd.ExecuteReader()
-            Return Reader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

@@ -118,8 +118,7 @@ Public Class DescontoFidelidadeAdministradoraDALSqlServer
             ' The reader is returned open and the command is not disposed, so the caller owns
             ' closing the reader. Until it is closed, the connection cannot run another
             ' command unless multiple active result sets are enabled on it.
-            Dim drt As DbDataReader = cmd.ExecuteReader()
-            Return drt
+            Return cmd.ExecuteReader()
         Catch err As SqlException
             ' Only SqlException is wrapped, with a message built from the command and the
             ' error. Anything else is rethrown with Throw ex, which restarts the stack trace
@@ -157,8 +156,7 @@ Public Class DescontoFidelidadeAdministradoraDALSqlServer
         End If
 
         Try
-            Dim Drt As DbDataReader = Cmd.ExecuteReader()
-            Return Drt
+            Return Cmd.ExecuteReader()
         Catch Err As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, Err), Err)
         Catch ex As Exception
@@ -625,8 +623,7 @@ Public Class DescontoFidelidadeAdministradoraDALSqlServer
         End If
 
         Try
-            Dim drt As DbDataReader = cmd.ExecuteReader()
-            Return drt
+            Return cmd.ExecuteReader()
         Catch err As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, err), err)
         Catch ex As Exception

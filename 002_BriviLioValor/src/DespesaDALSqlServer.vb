@@ -726,9 +726,7 @@ Public Class DespesaDALSqlServer
 
         strSQL = DespesaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
-        Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, conexao)
-
-        Return cmd
+        Return New SqlClient.SqlCommand(strSQL, conexao)
     End Function
 
 End Class

@@ -36,8 +36,7 @@ Public Class DivergenciaCaixaDALSqlServer
         ' The caller owns the open reader and must close it. Until then it occupies the connection
         ' for other commands.
         Try
-            Dim reader As SqlDataReader = cmd.ExecuteReader()
-            Return reader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             ' SQL errors are rethrown as ExecuteSqlException, built from the command and the
             ' SqlException, which is passed along as well.
@@ -70,8 +69,7 @@ Public Class DivergenciaCaixaDALSqlServer
             End With
         End If
         Try
-            Dim reader As SqlDataReader = cmd.ExecuteReader()
-            Return reader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

@@ -64,11 +64,9 @@ Public Class EAN13DALSqlServer
         Try
 
             '   SQL-Command......................:
-            Dim _rdr As SqlClient.SqlDataReader = _Cmd.ExecuteReader
-
             ' The reader is handed back still open and still holding the connection. The caller
             ' owns it and must close it before running another command on that connection.
-            Return _rdr
+            Return _Cmd.ExecuteReader
 
         Catch sqlEx As SqlClient.SqlException
             ' An SQL error is rethrown as ExecuteSqlException, built from the command and the
@@ -139,9 +137,7 @@ Public Class EAN13DALSqlServer
         Try
 
             '   SQL-Command......................:
-            Dim _rdr As SqlClient.SqlDataReader = _Cmd.ExecuteReader
-
-            Return _rdr
+            Return _Cmd.ExecuteReader
 
         Catch sqlEx As SqlClient.SqlException
             Throw New ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(_Cmd, sqlEx), sqlEx)

@@ -52,8 +52,7 @@ Public Class ECFDALSqlServer
         ' and the error, keeping the SqlException as the inner exception. Every method in this
         ' class handles errors the same way.
         Try
-            Dim leitor As SqlDataReader = Comando.ExecuteReader()
-            Return leitor
+            Return Comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
@@ -85,8 +84,7 @@ Public Class ECFDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlDataReader = Comando.ExecuteReader()
-            Return leitor
+            Return Comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
@@ -859,8 +857,7 @@ Public Class ECFDALSqlServer
         Try
             ' When the query returns no row, Nothing converts to 0, so the caller gets 0 rather
             ' than an exception.
-            Dim leitor As Integer = Comando.ExecuteScalar()
-            Return leitor
+            Return Comando.ExecuteScalar()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception

@@ -54,8 +54,7 @@ Public Class ECFRegistro60AnaliticoDALSqlServer
         End If
 
         Try
-            Dim SQLDataReader As SQLClient.SqlDataReader = Cmd.ExecuteReader()
-            Return SQLDataReader
+            Return Cmd.ExecuteReader()
         Catch ex As SQLClient.SqlException
             ' SQL errors are rewrapped as ExecuteSqlException built from the command and the
             ' error. The original error is kept as the inner exception.
@@ -106,8 +105,7 @@ Public Class ECFRegistro60AnaliticoDALSqlServer
         End If
 
         Try
-            Dim SQLDataReader As SQLClient.SqlDataReader = Cmd.ExecuteReader()
-            Return SQLDataReader
+            Return Cmd.ExecuteReader()
         Catch ex As SQLClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Cmd, ex), ex)
         Catch ex As Exception

@@ -1088,9 +1088,7 @@ Public Class ECFRegistro60MestreDALSqlServer
         '   Cria o comando para exercutar o checkSum da tabela
         '
         Dim sql As String = ECFRegistro60MestreDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim cm As SqlCommand = New SqlCommand(sql, DirectCast(conexao, SqlConnection))
-
-        Return cm
+        Return New SqlCommand(sql, DirectCast(conexao, SqlConnection))
 
     End Function
 

@@ -691,17 +691,13 @@ Public Class EmpenhoBP
     Friend Function _consultarIdentificadorItemEmpenho(ByVal CdPessoaUsuaria As Integer, ByVal IdEmpenho As String, ByVal CdCliente As Integer) As Integer
         Dim IItemEmpenho As IItemEmpenhoDAL = FabricaDeDados.FabricarItemEmpenhoDAL()
 
-        Dim Identificador As Integer = IItemEmpenho._consultarIdentificador(Me.BDados, CdPessoaUsuaria, IdEmpenho, CdCliente)
-
-        Return Identificador
+        Return IItemEmpenho._consultarIdentificador(Me.BDados, CdPessoaUsuaria, IdEmpenho, CdCliente)
     End Function
 
     Friend Function _consultarQtEmpenhoPendenteProduto(ByVal CdPessoaUsuaria As Integer, ByVal CdCliente As Integer, ByVal CdProduto As Integer, ByVal IdEmpenho As String) As Decimal
         Dim IItemEmpenho As IItemEmpenhoDAL = FabricaDeDados.FabricarItemEmpenhoDAL()
 
-        Dim QtItem As Decimal = IItemEmpenho._consultarQtEmpenhoPendenteProduto(Me.BDados, CdPessoaUsuaria, CdCliente, CdProduto, IdEmpenho)
-
-        Return QtItem
+        Return IItemEmpenho._consultarQtEmpenhoPendenteProduto(Me.BDados, CdPessoaUsuaria, CdCliente, CdProduto, IdEmpenho)
     End Function
 
 End Class

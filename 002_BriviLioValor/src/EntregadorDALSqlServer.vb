@@ -58,11 +58,9 @@ Public Class EntregadorDALSqlServer
 
         Try
             'Criando o Recordset que receberá o retorno da consulta
-            Dim RsConsultar As SqlDataReader = Consultas.ExecuteReader
-
             ' The reader is returned open on the caller's connection, and the caller must close
             ' it. Without MARS the connection accepts no other command while the reader is open.
-            Return RsConsultar
+            Return Consultas.ExecuteReader
         Catch Ex As SqlException
             ' Only SqlException is wrapped. The new message carries the command text and its
             ' parameter values from MergeSqlEParametro, and the original stays as the inner
@@ -102,11 +100,9 @@ Public Class EntregadorDALSqlServer
 
         Try
             'Criando o Recordset que receberá o retorno da consulta
-            Dim RsConsultar As SqlDataReader = Consultas.ExecuteReader
-
             ' Same ownership as _Consultar: the open reader must be closed by the caller before
             ' the connection runs anything else.
-            Return RsConsultar
+            Return Consultas.ExecuteReader
         Catch Ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Consultas, Ex), Ex)
         Catch Ex As Exception
@@ -357,9 +353,7 @@ Public Class EntregadorDALSqlServer
 
         Try
             'Criando o Recordset que receberá o retorno da consulta
-            Dim RsConsultar As SqlDataReader = Consultas.ExecuteReader
-
-            Return RsConsultar
+            Return Consultas.ExecuteReader
         Catch Ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Consultas, Ex), Ex)
         Catch Ex As Exception
@@ -389,9 +383,7 @@ Public Class EntregadorDALSqlServer
 
         Try
             'Criando o Recordset que receberá o retorno da consulta
-            Dim RsConsultar As SqlDataReader = Consultas.ExecuteReader
-
-            Return RsConsultar
+            Return Consultas.ExecuteReader
         Catch Ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Consultas, Ex), Ex)
         Catch Ex As Exception

@@ -41,8 +41,7 @@ Public Class EstoqueAlmoxarifadoDALSqlServer
             ' The reader is returned open and the caller owns it. The caller must close it
             ' before running another command on the same connection, unless that connection
             ' allows multiple active result sets.
-            Dim dr As SqlDataReader = comando.ExecuteReader()
-            Return dr
+            Return comando.ExecuteReader()
 
         Catch SqlEx As SqlException
             ' SQL errors are rethrown as ExecuteSqlException with the original as the inner
@@ -79,8 +78,7 @@ Public Class EstoqueAlmoxarifadoDALSqlServer
         If Not (DtMovimento = Nothing) Then comando.Parameters.Add("@DtMovimento", SqlDbType.DateTime).Value = DtMovimento
 
         Try
-            Dim dr As SqlDataReader = comando.ExecuteReader()
-            Return dr
+            Return comando.ExecuteReader()
 
         Catch SqlEx As SqlException
             Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(comando, SqlEx), SqlEx)

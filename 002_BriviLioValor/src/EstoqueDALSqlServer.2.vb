@@ -47,8 +47,7 @@ Partial Public Class EstoqueDALSqlServer
         Try
             ' The caller owns the returned reader and must close it. Until then the connection
             ' can't run another command unless multiple active result sets are enabled.
-            Dim dr As SqlDataReader = sc.ExecuteReader()
-            Return dr
+            Return sc.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(sc, ex), ex)
         Catch ex As Exception
@@ -95,8 +94,7 @@ Partial Public Class EstoqueDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = sc.ExecuteReader()
-            Return dr
+            Return sc.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(sc, ex), ex)
         Catch ex As Exception

@@ -90,8 +90,7 @@ Partial Public Class EstoqueDALSqlServer
         Try
             ' The caller owns the returned reader and must close it. Until then the connection
             ' can't run another command unless multiple active result sets are enabled.
-            Dim dr As SqlDataReader = sc.ExecuteReader()
-            Return dr
+            Return sc.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(sc, ex), ex)
         Catch ex As Exception
@@ -123,8 +122,7 @@ Partial Public Class EstoqueDALSqlServer
 
         Try
             ' The returned reader follows the same ownership rule as in _registro88STES.
-            Dim dr As SqlDataReader = sc.ExecuteReader()
-            Return dr
+            Return sc.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(sc, ex), ex)
         Catch ex As Exception
@@ -155,8 +153,7 @@ Partial Public Class EstoqueDALSqlServer
         End With
 
         Try
-            Dim dr As SqlDataReader = sc.ExecuteReader()
-            Return dr
+            Return sc.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(sc, ex), ex)
         Catch ex As Exception

@@ -46,9 +46,7 @@ Public Class EstoqueFisicoCombustivelPAFDALSqlServer
         Try
             ' The reader is returned open and the caller must close it. Without MARS, the
             ' connection cannot run another command until then.
-            Dim objDtr As SqlClient.SqlDataReader = objCMD.ExecuteReader()
-
-            Return objDtr
+            Return objCMD.ExecuteReader()
         Catch ex As SqlClient.SqlException
             ' The wrapper keeps the SqlException as its inner exception and adds a message built
             ' from the command and the exception.
@@ -86,9 +84,7 @@ Public Class EstoqueFisicoCombustivelPAFDALSqlServer
         End If
 
         Try
-            Dim objDtr As SqlClient.SqlDataReader = objCMD.ExecuteReader()
-
-            Return objDtr
+            Return objCMD.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(objCMD, ex), ex)
 

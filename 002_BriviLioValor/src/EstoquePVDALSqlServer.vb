@@ -70,9 +70,7 @@ Public Class EstoquePVDALSqlServer
         Try
             ' The open reader is returned to the caller, who must close it. Neither the reader
             ' nor the command is disposed here, and the connection belongs to BDados.
-            Dim drDados As SqlDataReader = cmdSQL.ExecuteReader
-
-            Return drDados
+            Return cmdSQL.ExecuteReader
         Catch myex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdSQL, myex), myex)
         Catch ex As System.Exception
@@ -124,9 +122,7 @@ Public Class EstoquePVDALSqlServer
         End If
 
         Try
-            Dim drDados As SqlDataReader = cmdSQL.ExecuteReader
-
-            Return drDados
+            Return cmdSQL.ExecuteReader
         Catch myex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdSQL, myex), myex)
         Catch ex As System.Exception
@@ -424,9 +420,7 @@ Public Class EstoquePVDALSqlServer
 
         Try
             ' CInt of an empty result (Nothing) yields 0.
-            Dim liRetorno As Integer = CInt(cmdSQL.ExecuteScalar)
-
-            Return liRetorno
+            Return CInt(cmdSQL.ExecuteScalar)
         Catch myex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdSQL, myex), myex)
         Catch ex As System.Exception

@@ -824,10 +824,8 @@ Public Class EventoFolhaDePagamentoFuncionarioDALSqlServer
         'obter sql para o updat
         Dim sql = EventoFolhaDePagamentoFuncionarioDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         'obter um comando para processar a sql
-        Dim comando = New SqlClient.SqlCommand(sql, CType(conexao, SqlClient.SqlConnection))
-
         'retornar o comando
-        Return comando
+        Return New SqlClient.SqlCommand(sql, CType(conexao, SqlClient.SqlConnection))
     End Function
 
 #End Region

@@ -101,8 +101,7 @@ Public Class EventoNFeDALSqlServer
             ' The open reader goes to the caller, who must close it. Until then it holds the
             ' connection, and SqlClient runs no other command on that connection unless
             ' multiple active result sets are enabled.
-            Dim reader As SqlClient.SqlDataReader = Cmd.ExecuteReader()
-            Return reader
+            Return Cmd.ExecuteReader()
         Catch ex As SqlClient.SqlException
             ' SQL errors are rethrown as ExecuteSqlException, built from the command and the
             ' original SqlException. Callers can then catch one type for every command in this
@@ -142,8 +141,7 @@ Public Class EventoNFeDALSqlServer
 
         Try
 
-            Dim reader As SqlClient.SqlDataReader = Cmd.ExecuteReader()
-            Return reader
+            Return Cmd.ExecuteReader()
 
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Valor.Comum.Conversor.ParaString.MergeSqlEParametro(Cmd, ex), ex)

@@ -45,8 +45,7 @@ End If
 Try
 ' The reader is handed to the caller, who must close it. No CommandBehavior is
 ' given, so closing the reader leaves BDados.Conexao open.
-Dim DBLeitor As SqlDataReader = DBComando.ExecuteReader()
-Return DBLeitor
+Return DBComando.ExecuteReader()
 Catch ex As SqlException
 ' SQL errors are wrapped together with the command text and its parameter values,
 ' merged by MergeSqlEParametro. Other exceptions pass through as they are.
@@ -99,8 +98,7 @@ End With
 End If
 
 Try
-Dim DBLeitor As SqlDataReader = DBComando.ExecuteReader()
-Return DBLeitor
+Return DBComando.ExecuteReader()
 Catch ex As SqlException
 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(DBComando,ex), ex)
 Catch ex As Exception
@@ -137,8 +135,7 @@ If(IdResumoEletronicoCartaoEDI)
 End If
 
 Try
-Dim DBLeitor As SqlDataReader = DBComando.ExecuteReader()
-Return DBLeitor
+Return DBComando.ExecuteReader()
 Catch ex As SqlException
 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(DBComando,ex), ex)
 Catch ex As Exception
@@ -460,8 +457,7 @@ Dim DBComando As New SqlCommand(consultarSQL, BDados.Conexao)
 
 Try
 ' An empty result gives Nothing, which converts to 0.
-Dim DBId As Integer = DBComando.ExecuteScalar()
-Return DBId
+Return DBComando.ExecuteScalar()
 Catch ex As SqlException
 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(DBComando,ex), ex)
 Catch ex As Exception
@@ -527,8 +523,7 @@ Dim consultarSQL As String =ExtratoEletronicoCartaoEDIDALSQL._consultarSQLSelect
 Dim DBComando As New SqlCommand(consultarSQL, BDados.Conexao)
 
 Try
-Dim DBId As Integer = DBComando.ExecuteScalar()
-Return DBId
+Return DBComando.ExecuteScalar()
 Catch ex As SqlException
 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(DBComando,ex), ex)
 Catch ex As Exception

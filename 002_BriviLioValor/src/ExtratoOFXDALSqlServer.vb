@@ -71,8 +71,7 @@ Public Class ExtratoOFXDALSqlServer
     Try
       ' The reader is returned open on the shared connection. The caller must close it before
       ' that connection can run another command.
-      Dim Resultado As SqlDataReader = Comando.ExecuteReader
-      Return Resultado
+      Return Comando.ExecuteReader
     Catch exSql As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, exSql), exSql)
     Catch ex As Exception
@@ -100,8 +99,7 @@ Public Class ExtratoOFXDALSqlServer
       End With
     End If
     Try
-      Dim Resultado As SqlDataReader = Comando.ExecuteReader
-      Return Resultado
+      Return Comando.ExecuteReader
     Catch exSql As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, exSql), exSql)
     Catch ex As Exception
@@ -356,8 +354,7 @@ Public Class ExtratoOFXDALSqlServer
     Dim Comando As New SqlClient.SqlCommand(sqlStr, BDados.Conexao)
     Try
       ' When no row is returned, Nothing converts to 0.
-      Dim NoRet As Integer = Comando.ExecuteScalar
-      Return NoRet
+      Return Comando.ExecuteScalar
     Catch exSql As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, exSql), exSql)
     Catch ex As Exception
@@ -387,8 +384,7 @@ Public Class ExtratoOFXDALSqlServer
       If (IsDBNull(Comando.ExecuteScalar)) Then
         Return 0
       End If
-      Dim NoRet As Integer = Comando.ExecuteScalar
-      Return NoRet
+      Return Comando.ExecuteScalar
     Catch exSql As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, exSql), exSql)
     Catch ex As Exception
@@ -439,8 +435,7 @@ Public Class ExtratoOFXDALSqlServer
       End With
     End If
     Try
-      Dim Resultado As SqlDataReader = Comando.ExecuteReader
-      Return Resultado
+      Return Comando.ExecuteReader
     Catch exSql As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, exSql), exSql)
     Catch ex As Exception

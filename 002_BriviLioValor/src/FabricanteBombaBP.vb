@@ -272,8 +272,7 @@ Public Class FabricanteBombaBP
             End If
 
             FabricanteBomba.DefinirBDados(BDados)
-            Dim CdFabricanteBomba = FabricanteBomba._incluir()
-            Return CdFabricanteBomba
+            Return FabricanteBomba._incluir()
         Catch oErro As Exception
             Throw oErro
         Finally

@@ -37,8 +37,7 @@ Implements IFaturamentoCartoesDAL
         End If
 
         Try
-            Dim dr As SqlDataReader = comando.ExecuteReader()
-            Return dr
+            Return comando.ExecuteReader()
 
         Catch ex As SqlException
             ' The SqlException is wrapped with the failing command and kept as the inner
@@ -80,8 +79,7 @@ Implements IFaturamentoCartoesDAL
         End If
 
         Try
-            Dim dr As SqlDataReader = comando.ExecuteReader()
-            Return dr
+            Return comando.ExecuteReader()
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
@@ -531,8 +529,7 @@ Implements IFaturamentoCartoesDAL
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim strSQL As String
         strSQL = FaturamentoCartoesDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim comando As SqlCommand = New SqlCommand(strSQL, conexao)
-        Return comando
+        Return New SqlCommand(strSQL, conexao)
     End Function
 #End Region
 

@@ -42,8 +42,7 @@ Public Class FecDiarioDALSqlServer
 
         Try
             ' The connection must already be open; ExecuteReader does not open it.
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             ' SqlExceptions are wrapped with the command text and parameter values for diagnosis;
             ' any other exception is rethrown.
@@ -82,8 +81,7 @@ Public Class FecDiarioDALSqlServer
 
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch oex As Exception
@@ -691,14 +689,12 @@ Public Class FecDiarioDALSqlServer
     ''' </summary>
     Private Function _obterComandoCheckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim consulta As String = FecDiarioDALSQL._selectUpDateCheckSumDeRegistroPAFSQL
-        Dim cmd As SqlCommand = New SqlCommand(consulta, conexao)
-        Return cmd
+        Return New SqlCommand(consulta, conexao)
     End Function
 
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim consulta As String = FecDiarioDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim cmd As SqlCommand = New SqlCommand(consulta, conexao)
-        Return cmd
+        Return New SqlCommand(consulta, conexao)
     End Function
 
 

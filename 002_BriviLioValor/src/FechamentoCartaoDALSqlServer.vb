@@ -51,8 +51,7 @@ Public Class FechamentoCartaoDALSqlServer
             ' The reader is returned open on BDados.Conexao and the caller must close it. With
             ' SqlClient the same connection cannot run another command while the reader stays
             ' open, unless multiple active result sets are enabled.
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             ' A SqlException is wrapped in ExecuteSqlException with a text built from the
             ' command and the error, keeping the original as the inner exception; any other
@@ -83,8 +82,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -383,8 +381,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -410,8 +407,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -440,8 +436,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -463,8 +458,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -488,8 +482,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -517,8 +510,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -558,8 +550,7 @@ Public Class FechamentoCartaoDALSqlServer
         End If
 
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -644,8 +635,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -790,8 +780,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception

@@ -30,8 +30,7 @@ Public Class FeriadoDALSqlServer
         Try
             ' The caller owns the returned reader and must close it. Until then, the connection
             ' cannot run another command unless multiple active result sets are enabled.
-            Dim rs As SqlDataReader = sqlCmd.ExecuteReader()
-            Return rs
+            Return sqlCmd.ExecuteReader()
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(sqlCmd, ex), ex)
@@ -58,8 +57,7 @@ Public Class FeriadoDALSqlServer
         End With
 
         Try
-            Dim rs As SqlDataReader = sqlCmd.ExecuteReader()
-            Return rs
+            Return sqlCmd.ExecuteReader()
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(sqlCmd, ex), ex)
@@ -433,9 +431,7 @@ Public Class FeriadoDALSqlServer
 
         Dim strSQL As String = FeriadoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
-        Dim sqlComCon As SqlCommand = New SqlCommand(strSQL, conexao)
-
-        Return sqlComCon
+        Return New SqlCommand(strSQL, conexao)
 
     End Function
 

@@ -73,8 +73,7 @@ Public Class FolhaDePagamentoFuncionarioDALSqlServer
             ' The reader is returned open and the caller owns it. It must be closed before
             ' another command runs on the same connection, unless that connection allows
             ' multiple active result sets.
-            Dim drDados As SqlDataReader = ComandoSQL.ExecuteReader
-            Return drDados
+            Return ComandoSQL.ExecuteReader
         Catch exSQL As SqlException
             ' SQL errors are wrapped in ExecuteSqlException with a message merged from the
             ' command and the error, and the original is kept as the inner exception.
@@ -110,8 +109,7 @@ Public Class FolhaDePagamentoFuncionarioDALSqlServer
             End With
         End If
         Try
-            Dim drDados As SqlDataReader = ComandoSQL.ExecuteReader
-            Return drDados
+            Return ComandoSQL.ExecuteReader
         Catch exSQL As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(ComandoSQL, exSQL), exSQL)
         Catch ex As Exception

@@ -191,8 +191,7 @@ Public Class FonteIncidenciaImpostoDALSqlServer
         Dim sqlCmd As New SqlCommand(sSql, CType(BDados.Conexao, SqlConnection))
         Try
             ' With no row, ExecuteScalar returns Nothing, which converts to 0 here.
-            Dim idEncontrado As Integer = sqlCmd.ExecuteScalar
-            Return idEncontrado
+            Return sqlCmd.ExecuteScalar
         Catch sqlEx As SqlException
             Throw New ExecuteSqlException(sqlCmd.MergeSqlEParametro(sqlEx), sqlEx)
         Catch ex As Exception

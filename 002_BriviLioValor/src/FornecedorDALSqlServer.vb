@@ -350,9 +350,7 @@ Public Class FornecedorDALSqlServer
 
         Try
             ' If the query returns no row, CInt(Nothing) gives 0.
-            Dim ic As Int32 = CInt(cmdSelect.ExecuteScalar)
-
-            Return ic
+            Return CInt(cmdSelect.ExecuteScalar)
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdSelect, ex), ex)
 

@@ -115,8 +115,7 @@ Public Class FuncaoDALSqlServer
     Try
       ' The open reader goes to the caller, who must close it. Until then the connection stays
       ' busy with this reader.
-      Dim dr As Data.SqlClient.SqlDataReader = cmm.ExecuteReader()
-      Return dr
+      Return cmm.ExecuteReader()
     Catch ex As System.Data.SqlClient.SqlException
       ' SQL errors are rethrown as ExecuteSqlException, with the original kept as the inner
       ' exception.
@@ -146,8 +145,7 @@ Public Class FuncaoDALSqlServer
     End If
 
     Try
-      Dim dr As Data.SqlClient.SqlDataReader = cmm.ExecuteReader()
-      Return dr
+      Return cmm.ExecuteReader()
     Catch ex As System.Data.SqlClient.SqlException
       Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmm, ex), ex)
     Catch erro As System.Exception

@@ -1971,9 +1971,7 @@ Public Class FuncionarioDALSqlServer
 		Dim _Sql As String = FuncionarioDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 		' No parameters are added, so the text from _selectUpDateCheckSumDeTabelaPAFSQL must not
 		' reference any.
-		Dim _Comando As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand(_Sql, conexao)
-
-		Return _Comando
+		Return New System.Data.SqlClient.SqlCommand(_Sql, conexao)
 
 	End Function
 

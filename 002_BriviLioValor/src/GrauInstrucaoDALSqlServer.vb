@@ -33,8 +33,7 @@ Public Class GrauInstrucaoDALSqlServer
             ' The open reader is handed to the caller, who must close it. While it stays open,
             ' the connection cannot run another command unless the connection string enables
             ' multiple active result sets.
-            Dim drGrauInstrucao As SqlClient.SqlDataReader = cmdSelect.ExecuteReader
-            Return drGrauInstrucao
+            Return cmdSelect.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmdSelect, ex), ex)
         Catch ex As Exception
@@ -58,8 +57,7 @@ Public Class GrauInstrucaoDALSqlServer
             End With
         End If
         Try
-            Dim drGrauInstrucao As SqlClient.SqlDataReader = cmdSelect.ExecuteReader
-            Return drGrauInstrucao
+            Return cmdSelect.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmdSelect, ex), ex)
         Catch ex As Exception
@@ -400,8 +398,7 @@ Public Class GrauInstrucaoDALSqlServer
 #Region "Atualizar Check Sum de Tabela PAF"
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSqlComando As String = GrauInstrucaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim cmdComando As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSqlComando, conexao)
-        Return cmdComando
+        Return New SqlClient.SqlCommand(strSqlComando, conexao)
     End Function
 #End Region
 

@@ -442,9 +442,7 @@ Public Class GrupoContaDREDALSqlServer
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim SQL As String = GrupoContaDREDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim cmd As SqlCommand = New SqlCommand(SQL, conexao)
-
-        Return cmd
+        Return New SqlCommand(SQL, conexao)
     End Function
 
 End Class

@@ -306,9 +306,7 @@ Partial Public Class GrupoNBMBO
 
     Private Function _consultarIdentificadorGrupoNBM(ByRef dal As IGrupoNBMDAL) As Integer
 
-        Dim CDigo As Integer = dal._consultarIdentificador(BDados)
-
-        Return CDigo
+        Return dal._consultarIdentificador(BDados)
 
     End Function
 

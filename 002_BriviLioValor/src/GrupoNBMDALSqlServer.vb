@@ -29,8 +29,7 @@ Public Class GrupoNBMDALSqlServer
             End With
         End If
         Try
-            Dim dtrGrupoNBM As SqlDataReader = cmdGrupoNBM.ExecuteReader()
-            Return dtrGrupoNBM
+            Return cmdGrupoNBM.ExecuteReader()
         Catch Excecao As SqlException
             Throw New ExecuteSqlException(CType(cmdGrupoNBM, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
@@ -53,8 +52,7 @@ Public Class GrupoNBMDALSqlServer
             End With
         End If
         Try
-            Dim dtrGrupoNBM As SqlDataReader = cmdGrupoNBM.ExecuteReader()
-            Return dtrGrupoNBM
+            Return cmdGrupoNBM.ExecuteReader()
         Catch Excecao As SqlException
             Throw New ExecuteSqlException(CType(cmdGrupoNBM, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception

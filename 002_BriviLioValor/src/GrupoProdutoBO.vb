@@ -404,9 +404,7 @@ Partial Public Class GrupoProdutoBO
 
 	Private Function _consultarIdentificadorGrupoProduto(ByRef dal As IGrupoProdutoDAL) As Integer
 
-		Dim CDigo As Integer = dal._consultarIdentificador(BDados)
-
-		Return CDigo
+		Return dal._consultarIdentificador(BDados)
 
 	End Function
 

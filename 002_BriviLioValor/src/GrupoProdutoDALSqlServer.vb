@@ -39,8 +39,7 @@ Public Class GrupoProdutoDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             ' The SqlException is wrapped with the command text and parameters merged in, and the
             ' original is kept as the inner exception.
@@ -68,8 +67,7 @@ Public Class GrupoProdutoDALSqlServer
 		End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch excecao As Exception
@@ -422,9 +420,7 @@ Public Class GrupoProdutoDALSqlServer
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim sql As String = GrupoProdutoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim cmd As SqlCommand = New SqlCommand(sql, conexao)
-
-        Return cmd
+        Return New SqlCommand(sql, conexao)
     End Function
 
 

@@ -300,9 +300,7 @@ Partial Public Class GrupoProdutoTefBO
 
     Private Function _consultarIdentificadorGrupoProdutoTef(ByRef dal As IGrupoProdutoTefDAL) As Integer
 
-        Dim CDigo As Integer = dal._consultarIdentificador(BDados)
-
-        Return CDigo
+        Return dal._consultarIdentificador(BDados)
 
     End Function
 

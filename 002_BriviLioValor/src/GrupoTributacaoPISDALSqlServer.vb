@@ -30,8 +30,7 @@ Public Class GrupoTributacaoPISDALSqlServer
             ' The reader is returned still open and the caller owns it. The connection stays busy
             ' until the caller closes it, so close it before issuing another command on the same
             ' connection.
-            Dim ds As SqlDataReader = comando.ExecuteReader
-            Return ds
+            Return comando.ExecuteReader
         Catch ex As SqlException
             ' SQL Server errors are wrapped together with the command text and parameter values.
             ' Any other exception propagates unchanged.
@@ -56,8 +55,7 @@ Public Class GrupoTributacaoPISDALSqlServer
         End If
 
         Try
-            Dim ds As SqlDataReader = comando.ExecuteReader
-            Return ds
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception

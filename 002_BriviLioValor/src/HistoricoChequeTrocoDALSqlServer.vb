@@ -87,9 +87,7 @@ Public Class HistoricoChequeTrocoDALSqlServer
     Try
       ' The open reader goes back to the caller, who owns it and must close it. Until it is
       ' closed, this connection cannot run another command unless MARS is enabled.
-      Dim dr As SqlClient.SqlDataReader = comm.ExecuteReader
-
-      Return dr
+      Return comm.ExecuteReader
 
     Catch ex As SqlClient.SqlException
       ' SQL errors are rethrown as ExecuteSqlException, with a message built from the command
@@ -138,9 +136,7 @@ Public Class HistoricoChequeTrocoDALSqlServer
     End If
 
     Try
-      Dim dr As SqlClient.SqlDataReader = comm.ExecuteReader
-
-      Return dr
+      Return comm.ExecuteReader
 
     Catch ex As SqlClient.SqlException
       Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(comm, ex), ex)
@@ -628,9 +624,7 @@ Public Class HistoricoChequeTrocoDALSqlServer
       End If
 
       Try
-          Dim dr As SqlClient.SqlDataReader = comm.ExecuteReader
-
-          Return dr
+          Return comm.ExecuteReader
 
       Catch ex As SqlClient.SqlException
           Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(comm, ex), ex)
@@ -746,9 +740,7 @@ Public Class HistoricoChequeTrocoDALSqlServer
 
       Dim sql As String = HistoricoChequeTrocoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
       '** Acerto temporário de conexão 
-      Dim cmd As SQLClient.sqlCommand = New SQLClient.sqlCommand(sql, conexao)
-
-      Return cmd
+      Return New SQLClient.sqlCommand(sql, conexao)
 
   End Function
 

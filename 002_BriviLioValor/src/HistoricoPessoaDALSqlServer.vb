@@ -20,8 +20,7 @@ Public Class HistoricoPessoaDALSqlServer
 			' The reader is returned still open and belongs to the caller, who must close it.
 			' Without multiple active result sets, SQL Server allows only one open reader per
 			' connection, so other commands on BDados.Conexao fail until it is closed.
-			Dim leitor As SqlDataReader = Comando.ExecuteReader()
-			Return leitor
+			Return Comando.ExecuteReader()
 		Catch e As SqlException
 			' A SQL Server error is rewrapped with a message built from the command and its
 			' parameters, and the original is kept as the inner exception. All other
@@ -38,8 +37,7 @@ Public Class HistoricoPessoaDALSqlServer
 		Try
 			' As in _consultar, the caller must close this reader before running another
 			' command on the same connection.
-			Dim leitor As SqlDataReader = Comando.ExecuteReader()
-			Return leitor
+			Return Comando.ExecuteReader()
 		Catch e As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, e), e)
 		Catch x As System.Exception

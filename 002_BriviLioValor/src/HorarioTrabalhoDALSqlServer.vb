@@ -34,8 +34,7 @@ Public Class HorarioTrabalhoDALSqlServer
             End With
         End If
         Try
-            Dim myLeitor As SqlDataReader = myComando.ExecuteReader
-            Return myLeitor
+            Return myComando.ExecuteReader
         Catch myException As SqlException
             ' The wrapped exception carries the command and its parameter values to help
             ' diagnosis. Other exceptions propagate as they are.
@@ -64,8 +63,7 @@ Public Class HorarioTrabalhoDALSqlServer
             End With
         End If
         Try
-            Dim myLeitor As SqlDataReader = myComando.ExecuteReader
-            Return myLeitor
+            Return myComando.ExecuteReader
         Catch myException As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(myComando, myException), myException)
         Catch myException As Exception
@@ -319,8 +317,7 @@ Public Class HorarioTrabalhoDALSqlServer
             If IsDBNull(myComando.ExecuteScalar) Then
                 Return 0
             End If
-            Dim myResultado As Integer = myComando.ExecuteScalar
-            Return myResultado
+            Return myComando.ExecuteScalar
         Catch myException As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(myComando, myException), myException)
         Catch myException As Exception

@@ -44,10 +44,9 @@ Public Class IdentificacaoDoClienteDALSqlServer
       End With
     End If
     Try
-      Dim sqlRegistro As SqlDataReader = sqlComando.ExecuteReader()
       ' The reader stays open on the shared connection and the caller must close it. Without MARS,
       ' no other command can run on that connection until then.
-      Return sqlRegistro
+      Return sqlComando.ExecuteReader()
     Catch Ex As SqlException
       ' The message merges the command's parameters with the SQL error, and the original exception
       ' is kept as the inner exception.
@@ -88,8 +87,7 @@ Public Class IdentificacaoDoClienteDALSqlServer
       End With
     End If
     Try
-      Dim sqlRegistro As SqlDataReader = sqlComando.ExecuteReader()
-      Return sqlRegistro
+      Return sqlComando.ExecuteReader()
     Catch Ex As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(sqlComando, Ex), Ex)
     Catch Ex As Exception

@@ -72,8 +72,7 @@ Public Class ImportacaoXMLDALSqlServer
         Try
             ' The caller owns the open reader and must close it. The connection cannot run another
             ' command until it is closed, unless multiple active result sets are enabled.
-            Dim DR As SqlDataReader = comm.ExecuteReader
-            Return DR
+            Return comm.ExecuteReader
 
         Catch SqlErr As SqlException
             ' SqlException is wrapped with the command text and parameter values, so the failing
@@ -106,8 +105,7 @@ Public Class ImportacaoXMLDALSqlServer
         End If
 
         Try
-            Dim DR As SqlDataReader = comm.ExecuteReader
-            Return DR
+            Return comm.ExecuteReader
 
         Catch SqlErr As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comm, SqlErr), SqlErr)
@@ -329,8 +327,7 @@ Public Class ImportacaoXMLDALSqlServer
         Try
             ' The result is converted to Integer, so the query must return a number even for an
             ' empty table, because DBNull cannot be converted.
-            Dim valor As Integer = comm.ExecuteScalar()
-            Return valor
+            Return comm.ExecuteScalar()
 
         Catch SqlErr As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comm, SqlErr), SqlErr)

@@ -35,8 +35,7 @@ Public Class ImpostoDALSqlServer
             ' The reader is returned still open, and the caller owns it. It must be closed before
             ' another command runs on this connection, unless the connection allows multiple
             ' active result sets.
-            Dim Dr As SqlDataReader = comando.ExecuteReader
-            Return Dr
+            Return comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             ' The SQL error is wrapped with the command text and parameter values merged into the
             ' message. The original exception is kept as the inner exception.
@@ -69,8 +68,7 @@ Public Class ImpostoDALSqlServer
             End With
         End If
         Try
-            Dim Dr As SqlDataReader = comando.ExecuteReader
-            Return Dr
+            Return comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw (New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex))
         Catch ex As Exception

@@ -38,8 +38,7 @@ Public Class ImpostoFecombustiveisDALSqlServer
             ' The reader is returned open and the command is not disposed. The caller must
             ' close the reader before running anything else on BDados.Conexao, which must
             ' already be open.
-            Dim dtr As SqlDataReader = Cmd.ExecuteReader
-            Return dtr
+            Return Cmd.ExecuteReader
 
         Catch ex As SqlException
             ' Only SqlException is wrapped, with the command and the original exception passed
@@ -74,8 +73,7 @@ Public Class ImpostoFecombustiveisDALSqlServer
         End If
 
         Try
-            Dim dtr As SqlDataReader = Cmd.ExecuteReader
-            Return dtr
+            Return Cmd.ExecuteReader
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(Cmd, ex), ex)

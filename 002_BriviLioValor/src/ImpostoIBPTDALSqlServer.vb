@@ -59,8 +59,7 @@ Public Class ImpostoIBPTDALSqlServer
             ' The open reader is handed to the caller, who owns it and must close it. SqlClient
             ' allows only one open reader per connection unless multiple active result sets are
             ' enabled.
-            Dim r = cmd.ExecuteReader()
-            Return r
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             ' The SqlException is kept as the inner exception. MergeSqlEParametro builds the
             ' message from the command and the error.
@@ -114,8 +113,7 @@ Public Class ImpostoIBPTDALSqlServer
         End If
 
         Try
-            Dim r = cmd.ExecuteReader()
-            Return r
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(cmd.MergeSqlEParametro(ex), ex)
         Catch ex As Exception
@@ -356,8 +354,7 @@ Public Class ImpostoIBPTDALSqlServer
         Dim sql = ImpostoIBPTDALSQL._consultarSQLSelectIdentificador()
         Dim cmd As New SqlCommand(sql, BDados.Conexao)
         Try
-            Dim r = cmd.ExecuteScalar()
-            Return r
+            Return cmd.ExecuteScalar()
         Catch ex As SqlException
             Throw New ExecuteSqlException(cmd.MergeSqlEParametro(ex), ex)
         Catch ex As Exception

@@ -53,8 +53,7 @@ Public Class InventarioDeEstoqueDALSqlServer
 		Try
 			' The caller owns the open reader and must close it. Until then the connection stays
 			' busy with it.
-			Dim Reader As SqlClient.SqlDataReader = Comando.ExecuteReader()
-			Return Reader
+			Return Comando.ExecuteReader()
 		Catch ex As System.Data.SqlClient.SqlException
 			' A SQL failure is rethrown with the SQL text and parameter values merged in, so the
 			' message shows what was sent.
@@ -85,8 +84,7 @@ Public Class InventarioDeEstoqueDALSqlServer
 		End If
 
 		Try
-			Dim Reader As SqlClient.SqlDataReader = Comando.ExecuteReader()
-			Return Reader
+			Return Comando.ExecuteReader()
 		Catch ex As System.Data.SqlClient.SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comando,ex),ex)
 		Catch ex As Exception

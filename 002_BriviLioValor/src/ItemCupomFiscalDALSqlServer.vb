@@ -65,8 +65,7 @@ Public Class ItemCupomFiscalDALSqlServer
 			' The reader is returned open and the command is not disposed. The caller owns the
 			' reader and must close it before running another command on the same connection,
 			' unless that connection allows multiple active result sets.
-			Dim leitor As SqlDataReader = comando.ExecuteReader()
-			Return leitor
+			Return comando.ExecuteReader()
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
 		Catch ex As Exception
@@ -121,8 +120,7 @@ Public Class ItemCupomFiscalDALSqlServer
 		End If
 
 		Try
-			Dim leitor As SqlDataReader = comando.ExecuteReader()
-			Return leitor
+			Return comando.ExecuteReader()
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
 		Catch ex As Exception

@@ -47,8 +47,7 @@ Public Class ItemDespesaDALSqlServer
 
             ' The caller owns the open reader and must close it. Unless the connection allows
             ' several open readers, no other command can run on BDados.Conexao until it is closed.
-            Dim retorno As SqlDataReader = command.ExecuteReader
-            Return retorno
+            Return command.ExecuteReader
 
 
         Catch sqlEx As SqlException
@@ -95,8 +94,7 @@ Public Class ItemDespesaDALSqlServer
         Try
 
             ' This reader must be closed by the caller before the connection runs another command.
-            Dim retorno As SqlDataReader = command.ExecuteReader
-            Return retorno
+            Return command.ExecuteReader
 
 
         Catch sqlEx As SqlException
@@ -308,8 +306,7 @@ Public Class ItemDespesaDALSqlServer
         Dim command As New SqlClient.SqlCommand(sSQL, BDados.Conexao)
 
         Try
-            Dim retorno As Integer = command.ExecuteScalar
-            Return retorno
+            Return command.ExecuteScalar
 
         Catch sqlEx As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(command, sqlEx), sqlEx)

@@ -72,8 +72,7 @@ Public Class ItemNotaSaidaDALSqlServer
             ' The reader is returned open, so the caller owns it and must close it. Until then the
             ' connection cannot run another command unless multiple active result sets are enabled
             ' on it.
-            Dim leitor = cmd.ExecuteReader()
-            Return leitor
+            Return cmd.ExecuteReader()
 
         Catch ex As SqlClient.SqlException
 
@@ -155,8 +154,7 @@ Public Class ItemNotaSaidaDALSqlServer
 
             ' Same ownership rule as in _consultar: the caller closes the reader, and the
             ' connection stays busy until it does.
-            Dim leitor = cmd.ExecuteReader()
-            Return leitor
+            Return cmd.ExecuteReader()
 
         Catch ex As SqlClient.SqlException
 
@@ -211,8 +209,7 @@ Public Class ItemNotaSaidaDALSqlServer
 
         Try
 
-            Dim leitor = cmd.ExecuteReader()
-            Return leitor
+            Return cmd.ExecuteReader()
 
         Catch ex As SqlClient.SqlException
 
@@ -275,8 +272,7 @@ Public Class ItemNotaSaidaDALSqlServer
 
         Try
 
-            Dim leitor = cmd.ExecuteReader()
-            Return leitor
+            Return cmd.ExecuteReader()
 
         Catch ex As SqlClient.SqlException
 
@@ -327,8 +323,7 @@ Public Class ItemNotaSaidaDALSqlServer
 
         Try
 
-            Dim leitor = cmd.ExecuteReader()
-            Return leitor
+            Return cmd.ExecuteReader()
 
         Catch ex As SqlClient.SqlException
 
@@ -1301,9 +1296,7 @@ Public Class ItemNotaSaidaDALSqlServer
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim sql = ItemNotaSaidaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim cmd As DbCommand = New SqlClient.SqlCommand(sql, conexao)
-
-        Return cmd
+        Return New SqlClient.SqlCommand(sql, conexao)
 
     End Function
 
@@ -1537,8 +1530,7 @@ Public Class ItemNotaSaidaDALSqlServer
 
         Try
 
-            Dim leitor = cmd.ExecuteReader()
-            Return leitor
+            Return cmd.ExecuteReader()
 
         Catch ex As SqlClient.SqlException
 
@@ -1843,8 +1835,7 @@ Public Class ItemNotaSaidaDALSqlServer
 
         Try
 
-            Dim leitor = cmd.ExecuteReader()
-            Return leitor
+            Return cmd.ExecuteReader()
 
         Catch ex As SqlClient.SqlException
 
@@ -1883,8 +1874,7 @@ Public Class ItemNotaSaidaDALSqlServer
 
         Try
 
-            Dim leitor = cmd.ExecuteReader()
-            Return leitor
+            Return cmd.ExecuteReader()
 
         Catch ex As SqlClient.SqlException
 
@@ -1923,8 +1913,7 @@ Public Class ItemNotaSaidaDALSqlServer
 
         Try
 
-            Dim leitor = cmd.ExecuteReader()
-            Return leitor
+            Return cmd.ExecuteReader()
 
         Catch ex As SqlClient.SqlException
 

@@ -38,8 +38,7 @@ Public Class ItemTransfEmbalagemDALSqlServer
         End If
 
         Try
-            Dim DRItemTransfEmbalagem As SqlDataReader = SQLCmd.ExecuteReader()
-            Return DRItemTransfEmbalagem
+            Return SQLCmd.ExecuteReader()
         Catch ex As SqlException
             ' Wraps the SQL error with command details from ParaString.MergeSqlEParametro and
             ' keeps the original as the inner exception.
@@ -75,8 +74,7 @@ Public Class ItemTransfEmbalagemDALSqlServer
         End If
 
         Try
-            Dim DRItemTransfEmbalagem As SqlDataReader = SQLCmd.ExecuteReader()
-            Return DRItemTransfEmbalagem
+            Return SQLCmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(SQLCmd, ex), ex)
         Catch ex As Exception
@@ -315,8 +313,7 @@ Public Class ItemTransfEmbalagemDALSqlServer
         Dim SQLCmd As New SqlCommand(SQL, CType(BDados.Conexao, SqlConnection))
         Try
             ' The scalar is converted to Integer implicitly by VB.
-            Dim MAXIdentificador As Integer = SQLCmd.ExecuteScalar()
-            Return MAXIdentificador
+            Return SQLCmd.ExecuteScalar()
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(SQLCmd, ex), ex)

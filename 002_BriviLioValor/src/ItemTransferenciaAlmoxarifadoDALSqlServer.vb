@@ -121,8 +121,7 @@ Public Class ItemTransferenciaAlmoxarifadoDALSqlServer
         End If
 
         Try
-            Dim DbReader As SqlDataReader = Command.ExecuteReader()
-            Return DbReader
+            Return Command.ExecuteReader()
         Catch ex As SqlException
             ' The SqlException is wrapped so the caller sees which statement and values failed.
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Command, ex), ex)
@@ -162,8 +161,7 @@ Public Class ItemTransferenciaAlmoxarifadoDALSqlServer
         End If
 
         Try
-            Dim DbReader As SqlDataReader = Command.ExecuteReader()
-            Return DbReader
+            Return Command.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Command, ex), ex)
         Catch error1 As Exception

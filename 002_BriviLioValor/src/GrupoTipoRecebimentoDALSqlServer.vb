@@ -164,12 +164,12 @@ Public Class GrupoTipoRecebimentoDALSqlServer
             End With
         End If
         Try
-            Dim Temp As String
+            Dim Resultado As String
             ' No row makes ExecuteScalar return Nothing, and CStr keeps it Nothing. In Visual
             ' Basic, Nothing compares equal to String.Empty, so a missing row yields False,
             ' the same as an empty string.
-            Temp = CStr(Com.ExecuteScalar)
-            If Temp <> String.Empty Then
+            Resultado = CStr(Com.ExecuteScalar)
+            If Resultado <> String.Empty Then
                 Return True
             Else
                 Return False

@@ -189,7 +189,7 @@ Public Class GrupoContaDREDALSqlServer
     End Sub
 
     Private Function _existe(ByRef BDados As BancoDeDados, ByRef CdGrupoContaDRE As Integer, ByRef CdPessoaUsuaria As Integer) As Boolean Implements IGrupoContaDREDAL._existe
-        Dim Dummy As String
+        Dim Resultado As String
         Dim SQL As String = GrupoContaDREDALSQL._existeSQLSelect(CdGrupoContaDRE, CdPessoaUsuaria)
         Dim cmd As SqlCommand = New SqlCommand(SQL, BDados.Conexao)
 
@@ -209,8 +209,8 @@ Public Class GrupoContaDREDALSqlServer
         Try
             ' With no row, ExecuteScalar gives Nothing. VB string comparison treats Nothing as
             ' equal to String.Empty, so that case returns False.
-            Dummy = cmd.ExecuteScalar
-            If Dummy <> String.Empty Then
+            Resultado = cmd.ExecuteScalar
+            If Resultado <> String.Empty Then
                 Return True
             Else
                 Return False
@@ -244,7 +244,7 @@ Public Class GrupoContaDREDALSqlServer
     ''' A NULL scalar, meaning no row or a NULL checksum, is reported as 0.
     ''' </summary>
     Private Function _obterNoCheckSum(ByRef BDados As BancoDeDados, ByRef CdGrupoContaDRE As Integer, ByRef CdPessoaUsuaria As Integer) As Integer Implements IGrupoContaDREDAL._obterNoCheckSum
-        Dim Dummy As Integer
+        Dim NoCheckSum As Integer
 
         Dim SQL As String = GrupoContaDREDALSQL._obterNoCheckSumSQLSelect(CdGrupoContaDRE, CdPessoaUsuaria)
 
@@ -266,9 +266,9 @@ Public Class GrupoContaDREDALSqlServer
 
         Try
             If IsDBNull(cmd.ExecuteScalar) Then
-                Dummy = 0
+                NoCheckSum = 0
             Else
-                Dummy = cmd.ExecuteScalar
+                NoCheckSum = cmd.ExecuteScalar
             End If
         Catch Excpt As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, Excpt), Excpt)
@@ -276,7 +276,7 @@ Public Class GrupoContaDREDALSqlServer
             Throw Excpt
         End Try
 
-        Return Dummy
+        Return NoCheckSum
     End Function
 
     ''' <summary>

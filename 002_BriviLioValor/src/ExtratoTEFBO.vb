@@ -653,12 +653,12 @@ Public Class ExtratoTEFBO
     ''' </summary>
     ''' <returns>True se os dados do objeto forem diferentes dos do banco, False caso contrário</returns>
     Friend Function _registroFoiAlterado() As Boolean
-        Dim tmp As ExtratoTEFBO = Me._clonarObjeto
+        Dim objClone As ExtratoTEFBO = Me._clonarObjeto
         ' The reload runs on a clone so that reading the database row does not overwrite the
         ' unsaved values held in Me. If no row matches, the clone keeps the copied values,
         ' compares equal, and no update is written.
-        tmp._consultar()
-        Return Not Me._objetoEIgual(tmp)
+        objClone._consultar()
+        Return Not Me._objetoEIgual(objClone)
     End Function
 
     ''' <summary>

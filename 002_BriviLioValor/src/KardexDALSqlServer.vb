@@ -1257,9 +1257,7 @@ Public Class KardexDALSqlServer : Implements IKardexDAL
     ''' </summary>
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
         Dim _SQL As String = KardexDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim cmd As SqlCommand = New SqlCommand(_SQL, conexao)
-
-        Return cmd
+        Return New SqlCommand(_SQL, conexao)
     End Function
 
 #End Region

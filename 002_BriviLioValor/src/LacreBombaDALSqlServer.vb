@@ -48,8 +48,7 @@ Public Class LacreBombaDALSqlServer
             ' The reader is returned open. The caller owns it and must close it before running
             ' another command on the same connection, unless multiple active result sets are
             ' enabled.
-            Dim drConsulta As SqlDataReader = cmd.ExecuteReader()
-            Return drConsulta
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -87,8 +86,7 @@ Public Class LacreBombaDALSqlServer
         End If
         Try
             ' Returned open, with the same ownership as in _consultar.
-            Dim drObter As SqlDataReader = cmd.ExecuteReader()
-            Return drObter
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

@@ -42,8 +42,7 @@ Public Class LacresMDFeDALSqlServer
         Try
             ' The caller owns the open reader and must close it. Until then, the connection cannot
             ' run another command unless multiple active result sets are enabled.
-            Dim Dados As Data.Common.DbDataReader = Cmd.ExecuteReader
-            Return Dados
+            Return Cmd.ExecuteReader
         Catch ex As SqlException
             ' The wrapped exception carries the SQL text and parameter values for diagnosis, and
             ' keeps the original SqlException as its inner exception.
@@ -82,8 +81,7 @@ Public Class LacresMDFeDALSqlServer
             End With
         End If
         Try
-            Dim Dados As Data.Common.DbDataReader = Cmd.ExecuteReader
-            Return Dados
+            Return Cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, ex), ex)
         Catch ex As Exception
@@ -266,8 +264,7 @@ Public Class LacresMDFeDALSqlServer
 
         Try
             ' When the query returns no row, the Nothing result converts to 0.
-            Dim Dados As Integer = Cmd.ExecuteScalar()
-            Return Dados
+            Return CInt(Cmd.ExecuteScalar())
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, ex), ex)
         Catch ex As Exception

@@ -74,8 +74,7 @@ Public Class LanBancoHorasDALSqlServer
             ' The open reader is handed to the caller, who must close it. While it is open,
             ' the connection cannot run another command unless it allows multiple active
             ' result sets.
-            Dim DR As SqlDataReader = comando.ExecuteReader()
-            Return DR
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             ' The command and the error go to ParaString.MergeSqlEParametro, and its result
             ' becomes the ExecuteSqlException text. The original SqlException is kept as the
@@ -136,8 +135,7 @@ Public Class LanBancoHorasDALSqlServer
         Try
             ' Same ownership as in _consultar: the caller closes the returned reader before
             ' using the connection for anything else.
-            Dim DR As SqlDataReader = comando.ExecuteReader()
-            Return DR
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             Dim strTextoSql As String = ParaString.MergeSqlEParametro(comando, ex)
             Throw New ExecuteSqlException(strTextoSql, ex)
@@ -417,8 +415,7 @@ Public Class LanBancoHorasDALSqlServer
         Try
             ' A missing row (Nothing) converts to 0. Any other result is converted to Int32
             ' and returned as the query gives it; nothing is added here.
-            Dim numRegistros As Int32 = comando.ExecuteScalar()
-            Return numRegistros
+            Return CInt(comando.ExecuteScalar())
         Catch ex As SqlException
             Dim strTextoSql As String = ParaString.MergeSqlEParametro(comando, ex)
             Throw New ExecuteSqlException(strTextoSql, ex)
@@ -480,8 +477,7 @@ Public Class LanBancoHorasDALSqlServer
             If IsDBNull(comando.ExecuteScalar) Then
                 Return 0
             End If
-            Dim no_checksum As Int32 = comando.ExecuteScalar()
-            Return no_checksum
+            Return CInt(comando.ExecuteScalar())
         Catch ex As SqlException
             Dim strTextoSql As String = ParaString.MergeSqlEParametro(comando, ex)
             Throw New ExecuteSqlException(strTextoSql, ex)

@@ -51,8 +51,7 @@ Public Class LanCCPessoaDALSqlServer
     Try
       ' The caller owns the returned reader. It must be closed before the same connection runs
       ' another command.
-      Dim reader As SqlDataReader = cmd.ExecuteReader()
-      Return reader
+      Return cmd.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
     Catch ex As Exception
@@ -79,8 +78,7 @@ Public Class LanCCPessoaDALSqlServer
       End With
     End If
     Try
-      Dim reader As SqlDataReader = cmd.ExecuteReader()
-      Return reader
+      Return cmd.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
     Catch ex As Exception
@@ -334,8 +332,7 @@ Public Class LanCCPessoaDALSqlServer
       End With
     End If
     Try
-      Dim reader As SqlDataReader = cmd.ExecuteReader()
-      Return reader
+      Return cmd.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
     Catch ex As Exception

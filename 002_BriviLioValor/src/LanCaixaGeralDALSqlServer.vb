@@ -401,8 +401,7 @@ Public Class LanCaixaGeralDALSqlServer
         Dim cmd As New SqlCommand(strSQL, BDados.Conexao)
 
         Try
-            Dim intReader As Integer = cmd.ExecuteScalar
-            Return intReader
+            Return CInt(cmd.ExecuteScalar)
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -870,8 +869,7 @@ Public Class LanCaixaGeralDALSqlServer
         End If
 
         Try
-            Dim dtrReader As SqlDataReader = cmd.ExecuteReader
-            Return dtrReader
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -907,8 +905,7 @@ Public Class LanCaixaGeralDALSqlServer
         End If
 
         Try
-            Dim dtrReader As SqlDataReader = cmd.ExecuteReader
-            Return dtrReader
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -939,8 +936,7 @@ Public Class LanCaixaGeralDALSqlServer
         End If
 
         Try
-            Dim dtrReader As SqlDataReader = cmd.ExecuteReader
-            Return dtrReader
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -986,8 +982,7 @@ Public Class LanCaixaGeralDALSqlServer
         Dim cmd As New SqlCommand(strSQL, BDados.Conexao)
 
         Try
-            Dim dtrReader As SqlDataReader = cmd.ExecuteReader
-            Return dtrReader
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

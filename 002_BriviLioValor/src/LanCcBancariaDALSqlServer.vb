@@ -32,8 +32,7 @@ Public Class LanCcBancariaDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -59,8 +58,7 @@ Public Class LanCcBancariaDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -306,8 +304,7 @@ Public Class LanCcBancariaDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -333,8 +330,7 @@ Public Class LanCcBancariaDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -430,8 +426,7 @@ Public Class LanCcBancariaDALSqlServer
         End With
 
         Try
-            Dim leitor As SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -581,9 +576,7 @@ Public Class LanCcBancariaDALSqlServer
     ''' <param name="conexao">A conexão a que o comando deve pertencer. </param>
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSQL As String = LanCcBancariaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim comando As SqlCommand = New SqlCommand(strSQL, conexao)
-
-        Return comando
+        Return New SqlCommand(strSQL, conexao)
     End Function
 
 #End Region

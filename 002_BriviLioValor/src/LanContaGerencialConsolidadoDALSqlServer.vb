@@ -63,8 +63,7 @@ Public Class LanContaGerencialConsolidadoDALSqlServer
 		End If
 
 		Try
-			Dim consultarDataReader As SqlDataReader = consultarComando.ExecuteReader()
-			Return consultarDataReader
+			Return consultarComando.ExecuteReader()
 		Catch erroSql As SqlException
 			' The SqlException is wrapped in an ExecuteSqlException whose message
 			' MergeSqlEParametro builds from the command and the error. The original exception
@@ -117,8 +116,7 @@ Public Class LanContaGerencialConsolidadoDALSqlServer
 		End If
 
 		Try
-			Dim consultarDataReader As SqlDataReader = consultarComando.ExecuteReader()
-			Return consultarDataReader
+			Return consultarComando.ExecuteReader()
 		Catch erroSql As SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(consultarComando, erroSql), erroSql)
 		Catch ex As Exception

@@ -135,9 +135,7 @@ Public Class LanContaGerencialDALSqlServer
 	''' </summary>
 	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 		Dim sql As String = LanContaGerencialDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-		Dim cmd = New SqlCommand(sql, conexao)
-
-		Return cmd
+		Return New SqlCommand(sql, conexao)
 	End Function
 
 	''' <summary>

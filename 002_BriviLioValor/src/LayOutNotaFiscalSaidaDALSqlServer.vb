@@ -29,8 +29,7 @@ Public Class LayOutNotaFiscalSaidaDALSqlServer
         Try
             ' If the query fails, the reader is never created and the SqlCommand stays referenced
             ' by the exception.
-            Dim layoutNotaFiscalSaidaReader As SqlDataReader = cmd.ExecuteReader()
-            Return layoutNotaFiscalSaidaReader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -54,8 +53,7 @@ Public Class LayOutNotaFiscalSaidaDALSqlServer
         End If
 
         Try
-            Dim layoutNotaFiscalSaidaReader As SqlDataReader = cmd.ExecuteReader()
-            Return layoutNotaFiscalSaidaReader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

@@ -33,8 +33,7 @@ Public Class LembreteDALSqlServer
         Try
             ' The open reader is handed to the caller, who owns it and must close it. Until then,
             ' the connection cannot run another command unless MARS is enabled.
-            Dim reader As SqlClient.SqlDataReader = dbComando.ExecuteReader
-            Return reader
+            Return dbComando.ExecuteReader
         Catch exc As SqlClient.SqlException
             ' SQL errors are wrapped in ExecuteSqlException, and the SqlException is kept as the
             ' inner exception.
@@ -66,8 +65,7 @@ Public Class LembreteDALSqlServer
             End With
         End If
         Try
-            Dim reader As SqlClient.SqlDataReader = dbComando.ExecuteReader
-            Return reader
+            Return dbComando.ExecuteReader
         Catch exc As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(dbComando, exc), exc)
         Catch ex As Exception

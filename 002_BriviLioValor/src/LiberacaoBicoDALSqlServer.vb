@@ -93,9 +93,7 @@ Public Class LiberacaoBicoDALSqlServer
         Try
             ' The open reader is handed to the caller, who owns it and must close it. Without
             ' MARS, no other command can run on this connection while the reader is open.
-            Dim dtr As SqlDataReader = cmd.ExecuteReader()
-
-            Return dtr
+            Return cmd.ExecuteReader()
         Catch exSQL As SqlException
             ' The SQL error is wrapped together with the command text and parameter values for
             ' diagnosis, and the original exception is kept as the inner exception.
@@ -134,9 +132,7 @@ Public Class LiberacaoBicoDALSqlServer
             End With
         End If
         Try
-            Dim dtr As SqlDataReader = cmd.ExecuteReader()
-
-            Return dtr
+            Return cmd.ExecuteReader()
         Catch exSQL As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, exSQL), exSQL)
         Catch ex As Exception

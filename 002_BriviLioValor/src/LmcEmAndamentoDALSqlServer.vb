@@ -40,8 +40,7 @@ Partial Public Class LmcEmAndamentoDALSqlServer
 		Try
 			' The reader is returned open. The caller must close it before the connection runs
 			' another command.
-			Dim Reader As SqlDataReader = Consulta.ExecuteReader
-			Return Reader
+			Return Consulta.ExecuteReader
 		Catch Excecao As SqlException
 			' Wraps the error with the SQL text and its parameter values so the failing query can
 			' be seen.
@@ -84,8 +83,7 @@ Partial Public Class LmcEmAndamentoDALSqlServer
 
 		' Executa consulta
 		Try
-			Dim Reader As SqlDataReader = Consulta.ExecuteReader
-			Return Reader
+			Return Consulta.ExecuteReader
 		Catch Excecao As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Consulta, Excecao), Excecao)
 		Catch Excecao As Exception

@@ -41,9 +41,7 @@ Public Class LogFechamentoDiarioDALSqlServer
             ' The reader is returned open and the caller owns it. While it is open, the
             ' connection cannot run another command unless multiple active result sets are
             ' enabled.
-            Dim dreLeitor As SqlDataReader = objComando.ExecuteReader
-
-            Return dreLeitor
+            Return objComando.ExecuteReader
 
         Catch oExcecao As SqlException
 
@@ -83,9 +81,7 @@ Public Class LogFechamentoDiarioDALSqlServer
             End With
         End If
         Try
-            Dim dreLeitor As SqlDataReader = objComando.ExecuteReader
-
-            Return dreLeitor
+            Return objComando.ExecuteReader
 
         Catch oExcecao As SqlException
 

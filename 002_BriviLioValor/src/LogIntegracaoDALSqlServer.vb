@@ -17,8 +17,7 @@ Public Class LogIntegracaoDALSqlServer
             End With
         End If
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch SqlEx As SqlException
             ' Keeps the SqlException as the inner exception of ExecuteSqlException.
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, SqlEx), SqlEx)
@@ -36,8 +35,7 @@ Public Class LogIntegracaoDALSqlServer
             End With
         End If
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch SqlEx As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, SqlEx), SqlEx)
         Catch Ex As Exception

@@ -43,8 +43,7 @@ Public Class LogLiberacaoBicoDALSqlServer
 
             ' The open reader is returned to the caller, who must close it. A SqlConnection
             ' without MARS accepts no other command while it is open.
-            Dim reader As SqlDataReader = cmd.ExecuteReader
-            Return reader
+            Return cmd.ExecuteReader
 
         Catch ex As SqlException
             ' The SqlException is wrapped in ExecuteSqlException built from the failing command,
@@ -82,8 +81,7 @@ Public Class LogLiberacaoBicoDALSqlServer
 
         Try
 
-            Dim reader As SqlDataReader = cmd.ExecuteReader
-            Return reader
+            Return cmd.ExecuteReader
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)

@@ -52,8 +52,7 @@ Public Class LogNtkConvencionalDALSqlServer : Implements ILogNtkConvencionalDAL
         Try
             ' ExecuteReader uses the default behaviour, so closing the reader leaves the
             ' connection open. The connection's lifetime stays with BancoDeDados.
-            Dim reader As SqlDataReader = cmm.ExecuteReader
-            Return reader
+            Return cmm.ExecuteReader
         Catch ex As SqlException
             ' SqlException is wrapped in ExecuteSqlException with the original kept as the
             ' inner exception, and the message is built from the command and the error.
@@ -98,8 +97,7 @@ Public Class LogNtkConvencionalDALSqlServer : Implements ILogNtkConvencionalDAL
         End If
 
         Try
-            Dim reader As SqlDataReader = cmm.ExecuteReader
-            Return reader
+            Return cmm.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(mensagem:=Conversor.ParaString.MergeSqlEParametro(cmm, ex), innerException:=ex)
         Catch ex As Exception
@@ -1109,8 +1107,7 @@ Public Class LogNtkConvencionalDALSqlServer : Implements ILogNtkConvencionalDAL
                 ' When no row matches, ExecuteScalar gives Nothing, which is not DBNull, so
                 ' control comes here and Nothing converts to 0. A missing record, a NULL
                 ' checksum and a stored checksum of 0 all come back as 0.
-                Dim NoCheckSum As Integer = cmm.ExecuteScalar
-                Return NoCheckSum
+                Return CInt(cmm.ExecuteScalar)
             End If
 
         Catch ex As SqlException

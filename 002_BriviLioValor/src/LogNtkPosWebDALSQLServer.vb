@@ -59,8 +59,7 @@ Public Class LogNtkPosWebDALSqlServer
             ' connection is busy with this result set, and unless it allows multiple active result
             ' sets no other command can run on it. No CommandBehavior is given, so closing the
             ' reader leaves the connection open.
-            Dim __DataReader As SqlClient.SqlDataReader = __SqlCommand.ExecuteReader()
-            Return __DataReader
+            Return __SqlCommand.ExecuteReader()
         Catch __SQLException As SqlClient.SqlException
             ' SqlException is replaced by ExecuteSqlException, which carries the command text with
             ' its parameter values merged in and keeps the original as inner exception.
@@ -105,8 +104,7 @@ Public Class LogNtkPosWebDALSqlServer
         Try
             ' As in _consultar, the caller owns the returned reader and must close it before the
             ' connection can serve another command.
-            Dim __DataReader As SqlClient.SqlDataReader = __SqlCommand.ExecuteReader()
-            Return __DataReader
+            Return __SqlCommand.ExecuteReader()
         Catch __SQLException As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(__SqlCommand, __SQLException), __SQLException)
         Catch __Exception As Exception

@@ -46,8 +46,7 @@ Public Class LogSiTefConvencionalDALSqlServer
 			' The reader is returned open and the caller owns it: it must be closed after use.
 			' Without MARS, no other command can run on BDados.Conexao while it stays open. No
 			' CommandBehavior is passed, so closing the reader leaves the connection open.
-			Dim dtr As SqlDataReader = cmm.ExecuteReader
-			Return dtr
+			Return cmm.ExecuteReader
 		Catch ex As SqlException
 			' SQL Server errors are wrapped in ExecuteSqlException. Its message is built by
 			' MergeSqlEParametro from the command and the error, and the original SqlException is
@@ -85,8 +84,7 @@ Public Class LogSiTefConvencionalDALSqlServer
 		End If
 	   
 		Try
-			Dim dtr As SqlDataReader = cmm.ExecuteReader
-			Return dtr
+			Return cmm.ExecuteReader
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmm, ex), ex)
 		Catch ex As Exception

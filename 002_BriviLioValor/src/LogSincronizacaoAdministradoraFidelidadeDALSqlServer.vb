@@ -26,8 +26,7 @@ Public Class LogSincronizacaoAdministradoraFidelidadeDALSqlServer
         Try
             ' The reader is returned still open, so the caller must close it. Without that, the
             ' connection cannot run another command.
-            Dim Dr As SqlClient.SqlDataReader = Comando.ExecuteReader
-            Return Dr
+            Return Comando.ExecuteReader
         Catch e As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException( _
                 Conversor.ParaString.MergeSqlEParametro(Comando, e), e)
@@ -53,8 +52,7 @@ Public Class LogSincronizacaoAdministradoraFidelidadeDALSqlServer
             End With
         End If
         Try
-            Dim Dr As SqlClient.SqlDataReader = Comando.ExecuteReader
-            Return Dr
+            Return Comando.ExecuteReader
         Catch e As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException( _
                 Conversor.ParaString.MergeSqlEParametro(Comando, e), e)
@@ -207,9 +205,7 @@ Public Class LogSincronizacaoAdministradoraFidelidadeDALSqlServer
         Dim Comando As SqlClient.SqlCommand = _
             New SqlClient.SqlCommand(SQL, BDados.Conexao)
         Try
-            Dim Identificador As Integer = Comando.ExecuteScalar
-
-            Return Identificador
+            Return CInt(Comando.ExecuteScalar)
         Catch e As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException( _
                 Conversor.ParaString.MergeSqlEParametro(Comando, e), e)

@@ -631,8 +631,7 @@ Public Class LogSincronizacaoDALSqlServer
         cSQL = LogSincronizacaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
 
-        Dim Cmd As SqlCommand = New SqlCommand(cSQL, conexao)
-        Return Cmd
+        Return New SqlCommand(cSQL, conexao)
     End Function
 #End Region
 

@@ -47,8 +47,7 @@ Public Class LogSitefPosDALSqlServer
             ' The reader is returned open and the command is not disposed. The caller owns the
             ' reader and must close it. Until then the connection cannot run another command
             ' unless MARS is enabled.
-            Dim DataReader As SqlDataReader = cmd.ExecuteReader()
-            Return DataReader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             ' The failing command goes to MergeSqlEParametro so the wrapped error carries the
             ' statement. The SqlException stays reachable as InnerException.
@@ -85,8 +84,7 @@ Public Class LogSitefPosDALSqlServer
 
         Try 'tenta consultar
             ' The open reader passes to the caller, who must close it.
-            Dim DataReader As SqlDataReader = cmd.ExecuteReader()
-            Return DataReader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -619,8 +617,7 @@ Public Class LogSitefPosDALSqlServer
 
         Dim cmd As New SqlCommand(SQLString, DirectCast(BDados.Conexao, SqlConnection))
         Try
-            Dim Retorno As Integer = cmd.ExecuteScalar()
-            Return Retorno
+            Return CInt(cmd.ExecuteScalar())
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
@@ -740,8 +737,7 @@ Public Class LogSitefPosDALSqlServer
         End If
 
         Try 'tenta consultar
-            Dim DataReader As SqlDataReader = cmd.ExecuteReader()
-            Return DataReader
+            Return cmd.ExecuteReader()
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)

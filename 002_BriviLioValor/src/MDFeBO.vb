@@ -3343,9 +3343,7 @@ Public Class MDFeBO
         Return bl
     End Function
     Friend Function _verificarStatusDoMDFeNoSefaz(ByVal IcContingencia As Boolean, ByVal DsChave As String) As String
-        Dim str As String = String.Empty
-
-        Return str
+        Return String.Empty
     End Function
 #End Region
 

@@ -36,8 +36,7 @@ Public Class MFDAliquotasDALSqlServer
 		Try
 			' The reader is returned open; the caller must close it before the connection runs
 			' another command.
-			Dim dr As SqlDataReader = cmd.ExecuteReader()
-			Return dr
+			Return cmd.ExecuteReader()
 		Catch ex As SqlException
 			' The SqlException is wrapped in ExecuteSqlException built from the command and
 			' the error, with the original kept as the inner exception.
@@ -66,8 +65,7 @@ Public Class MFDAliquotasDALSqlServer
 		End If 
 		
 		Try
-			Dim dr As SqlDataReader = cmd.ExecuteReader()
-			Return dr
+			Return cmd.ExecuteReader()
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
 		Catch ex As Exception

@@ -29,8 +29,7 @@ Public Class MFDIdentidadeECFDALSqlServer
         Try
             ' The reader is returned open on the caller's connection, so the caller must close it
             ' before running another command on that connection.
-            Dim Result As SqlDataReader = cmm.ExecuteReader
-            Return Result
+            Return cmm.ExecuteReader
         Catch ex As SqlException
             ' The command text and its parameter values are merged into the message, so the
             ' failing statement can be seen in the error.
@@ -55,8 +54,7 @@ Public Class MFDIdentidadeECFDALSqlServer
 
         Try
             ' The open reader belongs to the caller, as in _consultar.
-            Dim Result As SqlDataReader = cmm.ExecuteReader
-            Return Result
+            Return cmm.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException( _
             ParaString.MergeSqlEParametro(cmm, ex), _
@@ -207,9 +205,7 @@ Public Class MFDIdentidadeECFDALSqlServer
 
         Try
             ' With no row, ExecuteScalar gives Nothing, which converts to 0.
-            Dim Retorno As Integer = cmm.ExecuteScalar()
-
-            Return Retorno
+            Return CInt(cmm.ExecuteScalar())
         Catch ex As SqlException
             Throw New ExecuteSqlException( _
             ParaString.MergeSqlEParametro(cmm, ex), _

@@ -27,9 +27,7 @@ Public Class MFDItensCadastradosDALSqlServer
         Try
             ' The open reader is handed to the caller, who must close it. Until then the reader
             ' keeps the connection busy.
-            Dim reader As SqlDataReader = selectCommand.ExecuteReader()
-
-            Return reader
+            Return selectCommand.ExecuteReader()
         Catch ex As SqlException
             ' SQL errors are rethrown with the command text and its parameter values merged in,
             ' and the original exception is kept as the inner exception.
@@ -54,8 +52,7 @@ Public Class MFDItensCadastradosDALSqlServer
         End If
 
         Try
-            Dim reader As SqlDataReader = selectCommand.ExecuteReader()
-            Return reader
+            Return selectCommand.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(selectCommand, ex), ex)
         Catch ex As Exception

@@ -51,8 +51,7 @@ Public Class MFDItensPorCupomDALSqlServer
         ' another command runs on the same connection, unless that connection allows multiple
         ' active result sets.
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             ' SQL Server errors are rethrown as ExecuteSqlException, with text built from the
             ' command and the error, so the failing statement and its values reach the log. The
@@ -81,8 +80,7 @@ Public Class MFDItensPorCupomDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -114,8 +112,7 @@ Public Class MFDItensPorCupomDALSqlServer
 
         Try
 
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)

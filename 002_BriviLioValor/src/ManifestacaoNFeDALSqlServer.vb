@@ -592,8 +592,7 @@ Public Class ManifestacaoNFeDALSqlServer
         End If
 
         Try
-            Dim reader As Integer = command.ExecuteScalar
-            Return reader
+            Return CInt(command.ExecuteScalar)
         Catch ex As SqlClient.SqlException
             Throw New Valor.ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(command, ex), ex)
         Catch ex As Exception
@@ -617,8 +616,7 @@ Public Class ManifestacaoNFeDALSqlServer
         End If
 
         Try
-            Dim reader As Integer = command.ExecuteScalar
-            Return reader
+            Return CInt(command.ExecuteScalar)
         Catch ex As SqlClient.SqlException
             Throw New Valor.ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(command, ex), ex)
         Catch ex As Exception
@@ -633,8 +631,7 @@ Public Class ManifestacaoNFeDALSqlServer
         Dim strSQL As String = ManifestacaoNFeDALSQL.ObterMenorNsuParaSavalNoBancoSQL
         Dim command As New System.Data.SqlClient.SqlCommand(strSQL, BDados.Conexao)
         Try
-            Dim reader As Integer = command.ExecuteScalar
-            Return reader
+            Return CInt(command.ExecuteScalar)
         Catch ex As SqlClient.SqlException
             Throw New Valor.ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(command, ex), ex)
         Catch ex As Exception

@@ -44,9 +44,7 @@ Public Class MedidorDeTanqueDALSqlServer
             ' The reader is returned open and is not closed here. The caller owns it and must
             ' close it before running another command on the same connection, unless that
             ' connection allows multiple active result sets.
-            Dim resultSelect As SqlDataReader = cmdSQL.ExecuteReader()
-
-            Return resultSelect
+            Return cmdSQL.ExecuteReader()
 
         Catch e As SqlException
             ' The SqlException is kept as the inner exception of ExecuteSqlException, and the
@@ -86,9 +84,7 @@ Public Class MedidorDeTanqueDALSqlServer
 
         '3) Executar o Command
         Try
-            Dim resultSelect As SqlDataReader = cmdSQL.ExecuteReader()
-
-            Return resultSelect
+            Return cmdSQL.ExecuteReader()
 
         Catch e As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdSQL, e), e)

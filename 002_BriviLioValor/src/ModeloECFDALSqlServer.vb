@@ -36,8 +36,7 @@ Public Class ModeloECFDALSqlServer
         End If
 
         Try
-            Dim vDR As SqlDataReader = vComando.ExecuteReader
-            Return vDR
+            Return vComando.ExecuteReader
         Catch ex As SqlException
             ' SQL errors are wrapped together with the command's parameters so the failing
             ' values are kept in the message.
@@ -67,8 +66,7 @@ Public Class ModeloECFDALSqlServer
         End If
 
         Try
-            Dim vDR As SqlDataReader = vComando.ExecuteReader
-            Return vDR
+            Return vComando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(vComando, ex), ex)
         Catch ex As Exception

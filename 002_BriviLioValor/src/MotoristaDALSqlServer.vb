@@ -44,8 +44,7 @@ Public Class MotoristaDALSqlServer
 			' The caller owns the returned reader and must close it; while it is open, the same
 			' connection cannot run another command unless multiple active result sets are
 			' enabled.
-			Dim oDR As SqlDataReader = oCmd.ExecuteReader
-			Return oDR
+			Return oCmd.ExecuteReader
 		Catch ex As SqlException
 			' SqlException must be caught before Exception; it is wrapped together with the
 			' command's parameters so the failing values appear in the error.
@@ -72,8 +71,7 @@ Public Class MotoristaDALSqlServer
 		End If
 
 		Try
-			Dim oDR As SqlDataReader = oCmd.ExecuteReader
-			Return oDR
+			Return oCmd.ExecuteReader
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(MergeSqlEParametro(oCmd, ex), ex)
 		Catch ex As Exception
@@ -259,8 +257,7 @@ Public Class MotoristaDALSqlServer
 		End If
 
 		Try
-			Dim oDR As SqlDataReader = oCmd.ExecuteReader
-			Return oDR
+			Return oCmd.ExecuteReader
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(MergeSqlEParametro(oCmd, ex), ex)
 		Catch ex As Exception

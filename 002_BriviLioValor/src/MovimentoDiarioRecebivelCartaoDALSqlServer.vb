@@ -51,8 +51,7 @@ Public Class MovimentoDiarioRecebivelCartaoDALSqlServer
 		Try
 			' The open reader is returned to the caller, who must close it. While it is open, the
 			' connection cannot run another command unless MARS is enabled.
-			Dim dataReader As SqlClient.SqlDataReader = sqlCommand.ExecuteReader
-			Return dataReader
+			Return sqlCommand.ExecuteReader
 		Catch ex As System.Data.SqlClient.SqlException
 			' SQL Server errors are rethrown as ExecuteSqlException, built from the command and
 			' the error, with the original kept as the inner exception. Other exceptions pass
@@ -96,8 +95,7 @@ Public Class MovimentoDiarioRecebivelCartaoDALSqlServer
 			End With
 		End If
 		Try
-			Dim dataReader As SqlClient.SqlDataReader = sqlCommand.ExecuteReader
-			Return dataReader
+			Return sqlCommand.ExecuteReader
 		Catch ex As System.Data.SqlClient.SqlException
 			Throw New ExecuteSqlException(MergeSqlEParametro(sqlCommand, ex), ex)
 		Catch ex As Exception

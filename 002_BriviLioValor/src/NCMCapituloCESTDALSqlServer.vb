@@ -39,8 +39,7 @@ Public Class NCMCapituloCESTDALSqlServer
         Try
             ' The open reader is returned to the caller, who must close it. Until then it holds
             ' the connection, and other commands on that connection wait on it.
-            Dim drNCMCapituloCEST As SqlDataReader = comando.ExecuteReader()
-            Return drNCMCapituloCEST
+            Return comando.ExecuteReader()
         Catch excecao As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, excecao), excecao)
         Catch excecao As Exception
@@ -68,8 +67,7 @@ Public Class NCMCapituloCESTDALSqlServer
 
 
         Try
-            Dim drNCMCapituloCEST As SqlDataReader = comando.ExecuteReader()
-            Return drNCMCapituloCEST
+            Return comando.ExecuteReader()
         Catch excecao As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, excecao), excecao)
         Catch excecao As Exception

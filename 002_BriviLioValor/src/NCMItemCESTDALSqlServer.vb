@@ -65,8 +65,7 @@ Public Class NCMItemCESTDALSqlServer
             ' The open reader is returned to the caller, who must close it. While it is open, the
             ' connection cannot run another command unless multiple active result sets are
             ' enabled.
-            Dim rdr As SqlDataReader = cmm.ExecuteReader
-            Return rdr
+            Return cmm.ExecuteReader
         Catch exc As SqlException
             ' Wraps the error with the command text and parameter values merged into the message,
             ' and keeps the original SqlException as the inner exception.
@@ -121,8 +120,7 @@ Public Class NCMItemCESTDALSqlServer
         End If
 
         Try
-            Dim rdr As SqlDataReader = cmm.ExecuteReader
-            Return rdr
+            Return cmm.ExecuteReader
         Catch exc As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmm, exc), exc)
         Catch excG As Exception
@@ -267,8 +265,7 @@ Public Class NCMItemCESTDALSqlServer
         Dim cmm As New SqlCommand(textoSQL, CType(BDados.Conexao, SqlConnection))
 
         Try
-            Dim ret As Integer = CType(cmm.ExecuteScalar, Integer)
-            Return ret
+            Return CType(cmm.ExecuteScalar, Integer)
         Catch exc As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmm, exc), exc)
         Catch excG As Exception

@@ -417,9 +417,7 @@ Public Class NCMPosicaoBP
 
             NCMPosicao.DefinirBDados(Me.BDados)
 
-            Dim Retorno As Integer = NCMPosicao._incluir()
-
-            Return Retorno
+            Return NCMPosicao._incluir()
         Catch ex As Exception
             Throw ex
         Finally

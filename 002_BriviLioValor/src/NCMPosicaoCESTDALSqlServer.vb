@@ -54,8 +54,7 @@ Public Class NCMPosicaoCESTDALSqlServer
             ' The caller owns the returned reader and must close it. No CommandBehavior is passed,
             ' so closing the reader leaves the connection open, and the connection cannot run
             ' another command until the reader is closed.
-            Dim Dr As sqlClient.SqlDataReader = cmm.ExecuteReader
-            Return Dr
+            Return cmm.ExecuteReader
         Catch ex As sqlClient.SqlException
             ' SQL errors are wrapped with the command text and parameter values merged in, so the
             ' failing statement can be seen in the message.
@@ -98,8 +97,7 @@ Public Class NCMPosicaoCESTDALSqlServer
 		End If
 
 		Try
-            Dim Dr As sqlClient.SqlDataReader = cmm.ExecuteReader
-            Return Dr
+            Return cmm.ExecuteReader
         Catch ex As sqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmm, ex), ex)
         Catch ex As Exception

@@ -431,9 +431,7 @@ Public Class NCMPosicaoDALSqlServer
         Dim vSql As String
 
         vSql = NCMPosicaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim vCommand As SqlCommand = New SqlCommand(vSql, conexao)
-
-        Return vCommand
+        Return New SqlCommand(vSql, conexao)
 
     End Function
 

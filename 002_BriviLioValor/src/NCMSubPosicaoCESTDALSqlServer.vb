@@ -45,10 +45,7 @@ Public Class NCMSubPosicaoCESTDALSqlServer
             ' The reader is returned still open on the caller's connection. The caller must
             ' close it before running another command on that connection, unless multiple
             ' active result sets are enabled.
-            Dim MyReader As SqlDataReader = cmdSQLServer.ExecuteReader()
-
-
-            Return MyReader
+            Return cmdSQLServer.ExecuteReader()
         Catch ex As SqlException
 
             ' SQL errors are wrapped in a message built from the command and the error, with
@@ -87,10 +84,7 @@ Public Class NCMSubPosicaoCESTDALSqlServer
             End With
         End If
         Try
-            Dim MyReader As SqlDataReader = cmdSQLServer.ExecuteReader()
-
-
-            Return MyReader
+            Return cmdSQLServer.ExecuteReader()
         Catch ex As SqlException
 
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmdSQLServer, ex), ex)
@@ -538,9 +532,7 @@ Public Class NCMSubPosicaoCESTDALSqlServer
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim consultaSQL = NCMSubPosicaoCESTDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim cmdAtualizar As SqlCommand = New SqlCommand(consultaSQL, conexao)
-
-        Return cmdAtualizar
+        Return New SqlCommand(consultaSQL, conexao)
     End Function
 
 End Class

@@ -577,9 +577,7 @@ Public Class NCMSubPosicaoDALSqlServer
 
         Dim COMANDO_SQL As String = NCMSubPosicaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
-        Dim cmd As SqlCommand = New SqlCommand(COMANDO_SQL, conexao)
-
-        Return cmd
+        Return New SqlCommand(COMANDO_SQL, conexao)
     End Function
 
 #End Region

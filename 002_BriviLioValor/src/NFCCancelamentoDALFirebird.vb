@@ -32,8 +32,7 @@ Public Class NFCCancelamentoDALFirebird
 
 
         Try
-            Dim r As FbDataReader = Command.ExecuteReader()
-            Return r
+            Return Command.ExecuteReader()
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Command, ex), ex)
         Catch ex As Exception

@@ -35,8 +35,7 @@ Public Class NFCDALFirebird
         Try
             ' The reader is returned before any row is read, so errors raised while the caller
             ' reads are not wrapped here.
-            Dim dataReader As FbDataReader = FBComando.ExecuteReader()
-            Return dataReader
+            Return FBComando.ExecuteReader()
         Catch sqlE As FbException
             ' The exception message is merged with the command's parameter values, and the
             ' original is kept as the inner exception.

@@ -70,8 +70,7 @@ Public Class NFeCTeDALSqlServer
 		Try
 			' The reader is returned open, and the caller must close it before the connection can
 			' run another command.
-			Dim DDR As SqlDataReader = Cmd.ExecuteReader()
-			Return DDR
+			Return Cmd.ExecuteReader()
 		Catch ex As SqlException
 			' The SqlException is kept as the inner exception, so the server error number and
 			' message are still available.
@@ -123,8 +122,7 @@ Public Class NFeCTeDALSqlServer
 		End If
 
 		Try
-			Dim DDR As SqlDataReader = Cmd.ExecuteReader()
-			Return DDR
+			Return Cmd.ExecuteReader()
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, ex), ex)
 		Catch ex As Exception

@@ -49,8 +49,7 @@ Public Class NaturezaProdutoDALSqlServer
             ' The open reader is returned to the caller, who owns it and must close it. While it
             ' stays open, the connection cannot run another command unless multiple active result
             ' sets are enabled.
-            Dim dbrDadosConsulta As SqlDataReader = objSqlCmd.ExecuteReader()
-            Return dbrDadosConsulta
+            Return objSqlCmd.ExecuteReader()
         Catch ex As SqlException
             ' A SqlException is wrapped in ExecuteSqlException along with the command, and the
             ' original is kept as the inner exception. Every method in this class follows this
@@ -74,8 +73,7 @@ Public Class NaturezaProdutoDALSqlServer
         End If
 
         Try
-            Dim dbrDadosConsulta As SqlDataReader = objSqlCmd.ExecuteReader()
-            Return dbrDadosConsulta
+            Return objSqlCmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(objSqlCmd, ex), ex)
         Catch ex As Exception

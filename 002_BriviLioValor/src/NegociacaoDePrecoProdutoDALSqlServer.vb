@@ -53,8 +53,7 @@ Public Class NegociacaoDePrecoProdutoDALSqlServer
 		End If
 
 		Try
-			Dim dr As SqlDataReader = sqlComm.ExecuteReader()
-			Return dr
+			Return sqlComm.ExecuteReader()
 		Catch ex As SqlException
 			' SQL errors are wrapped in ExecuteSqlException with a message built from the
 			' command and the original exception, which stays as the inner exception. Other
@@ -93,8 +92,7 @@ Public Class NegociacaoDePrecoProdutoDALSqlServer
 		End If
 
 		Try
-			Dim dr As SqlDataReader = sqlComm.ExecuteReader()
-			Return dr
+			Return sqlComm.ExecuteReader()
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(sqlComm, ex), ex)
 		Catch ex As Exception

@@ -167,8 +167,7 @@ Partial Public Class NotaSaidaDALSqlServer
             .Parameters.Add("@NoNota", SqlDbType.Int)
             .Parameters("@NoNota").Value = NoNota
             Try
-                Dim dtrLeitor As SqlClient.SqlDataReader = .ExecuteReader
-                Return dtrLeitor
+                Return .ExecuteReader
             Catch SqlEx As System.Data.SqlClient.SqlException
                 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(CType(oComando, IDbCommand), SqlEx), SqlEx)
             Catch ex As Exception
@@ -184,8 +183,7 @@ Partial Public Class NotaSaidaDALSqlServer
             .Parameters.Add("@NoNota", SqlDbType.Int)
             .Parameters("@NoNota").Value = NoNota
             Try
-                Dim dtrLeitor As SqlClient.SqlDataReader = .ExecuteReader
-                Return dtrLeitor
+                Return .ExecuteReader
             Catch SqlEx As System.Data.SqlClient.SqlException
                 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(CType(oComando, IDbCommand), SqlEx), SqlEx)
             Catch ex As Exception
@@ -208,8 +206,7 @@ Partial Public Class NotaSaidaDALSqlServer
                 .Parameters("@NoNota").Value = NoNota
             End If
             Try
-                Dim dtrLeitor As SqlClient.SqlDataReader = .ExecuteReader
-                Return dtrLeitor
+                Return .ExecuteReader
             Catch SqlEx As System.Data.SqlClient.SqlException
                 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(CType(oComando, IDbCommand), SqlEx), SqlEx)
             Catch ex As Exception
@@ -466,9 +463,7 @@ Partial Public Class NotaSaidaDALSqlServer
             .Parameters("@NoNota").Value = NoNota
 
             Try
-                Dim dtrLeitor As System.Data.SqlClient.SqlDataReader = .ExecuteReader
-
-                Return dtrLeitor
+                Return .ExecuteReader
             Catch SqlEx As System.Data.SqlClient.SqlException
                 Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(CType(oComando, IDbCommand), SqlEx), SqlEx)
             Catch ex As Exception

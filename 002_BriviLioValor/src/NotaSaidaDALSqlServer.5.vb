@@ -352,8 +352,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End With
 
         Try
-            Dim dr As DbDataReader = comando.ExecuteReader
-            Return dr
+            Return comando.ExecuteReader
         Catch erroSql As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, erroSql), erroSql)
         Catch Ex As Exception
@@ -388,8 +387,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End With
 
         Try
-            Dim dr As DbDataReader = comando.ExecuteReader
-            Return dr
+            Return comando.ExecuteReader
         Catch erroSql As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, erroSql), erroSql)
         Catch Ex As Exception
@@ -424,8 +422,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End With
 
         Try
-            Dim dr As DbDataReader = comando.ExecuteReader
-            Return dr
+            Return comando.ExecuteReader
         Catch erroSql As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, erroSql), erroSql)
         Catch Ex As Exception

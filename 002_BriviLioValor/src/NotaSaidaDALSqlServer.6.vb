@@ -218,8 +218,7 @@ Partial Public Class NotaSaidaDALSqlServer
             ' The reader keeps the connection busy until the caller closes it. Another command on
             ' BDados.Conexao fails while it is open unless the connection allows multiple active
             ' result sets.
-            Dim drConsulta As SqlClient.SqlDataReader = cmd.ExecuteReader()
-            Return drConsulta
+            Return cmd.ExecuteReader()
         Catch e As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, e), e)
         Catch ex As Exception
@@ -257,8 +256,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End If
 
         Try
-            Dim drConsulta As SqlClient.SqlDataReader = cmd.ExecuteReader()
-            Return drConsulta
+            Return cmd.ExecuteReader()
         Catch e As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, e), e)
         Catch ex As Exception
@@ -309,8 +307,7 @@ Partial Public Class NotaSaidaDALSqlServer
 
 
         Try
-            Dim drConsulta As SqlClient.SqlDataReader = cmd.ExecuteReader()
-            Return drConsulta
+            Return cmd.ExecuteReader()
         Catch e As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, e), e)
         Catch ex As Exception
@@ -336,8 +333,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End If
 
         Try
-            Dim drConsulta As SqlClient.SqlDataReader = cmd.ExecuteReader()
-            Return drConsulta
+            Return cmd.ExecuteReader()
         Catch e As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, e), e)
         Catch ex As Exception

@@ -359,8 +359,7 @@ Partial Public Class NotaSaidaDALSqlServer
         Try
             ' The reader is returned open, so the caller owns it and must close it. While it stays
             ' open, BDados.Conexao is busy with this result set.
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
 
         Catch ex As SqlException
             ' SqlClient errors are wrapped in ExecuteSqlException with the SQL text and parameter

@@ -57,8 +57,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End If
 
         Try
-            Dim dr As DbDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
 
         Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
@@ -200,8 +199,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End If
 
         Try
-            Dim dr As DbDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
 
         Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
@@ -241,8 +239,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End If
 
         Try
-            Dim dr As DbDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
 
         Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
@@ -283,8 +280,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End If
 
         Try
-            Dim dr As DbDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
 
         Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
@@ -325,8 +321,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End If
 
         Try
-            Dim dr As DbDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
 
         Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
@@ -366,8 +361,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End If
 
         Try
-            Dim dr As DbDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
 
         Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
@@ -401,8 +395,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End If
 
         Try
-            Dim dr As DbDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
 
         Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
@@ -436,8 +429,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End If
 
         Try
-            Dim dr As DbDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
 
         Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
@@ -477,8 +469,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End If
 
         Try
-            Dim dr As DbDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
 
         Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
@@ -518,8 +509,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End If
 
         Try
-            Dim dr As DbDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
 
         Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
@@ -559,8 +549,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End If
 
         Try
-            Dim dr As DbDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
 
         Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)
@@ -617,8 +606,7 @@ Partial Public Class NotaSaidaDALSqlServer
         End If
 
         Try
-            Dim dr As DbDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
 
         Catch exSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, exSql), exSql)

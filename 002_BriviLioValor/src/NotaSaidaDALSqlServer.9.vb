@@ -86,8 +86,7 @@ Partial Public Class NotaSaidaDALSqlServer
             ' The reader is returned open and the command is never disposed. The caller owns the
             ' reader and must close it. Until then the connection cannot run another command
             ' unless it allows multiple active result sets.
-            Dim myReader As SqlDataReader = Comando.ExecuteReader()
-            Return myReader
+            Return Comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
@@ -186,8 +185,7 @@ Partial Public Class NotaSaidaDALSqlServer
         Try
             ' As with the card sales reader, the caller must close the returned reader before
             ' reusing the connection.
-            Dim myReader As SqlDataReader = Comando.ExecuteReader()
-            Return myReader
+            Return Comando.ExecuteReader()
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)

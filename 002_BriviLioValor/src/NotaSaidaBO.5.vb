@@ -89,7 +89,7 @@ Partial Public Class NotaSaidaBO
                     If Not reader("Ic_Sincronizado") Is System.DBNull.Value Then
                         .IcSincronizado = reader("Ic_Sincronizado")
                     Else
-                        .IcSincronizado = CBool(False)
+                        .IcSincronizado = False
                     End If
 
                     If Not reader("No_ChecksumPAF") Is System.DBNull.Value Then

@@ -98,7 +98,7 @@ Public Class NCMCapituloCESTBP
                     ' DBNull columns map to defaults: an empty string, 0, False and 0.
                     If Not iDBDataReader.Item("Cd_CEST") Is DBNull.Value Then .CdCEST = CType(iDBDataReader.Item("Cd_CEST"), String) Else .CdCEST = String.Empty
                     If Not iDBDataReader.Item("Cd_NCMCapitulo") Is DBNull.Value Then .CdNCMCapitulo = CType(iDBDataReader.Item("Cd_NCMCapitulo"), Integer) Else .CdNCMCapitulo = 0
-                    If Not iDBDataReader.Item("Ic_Sincronizado") Is DBNull.Value Then .IcSincronizado = CType(iDBDataReader.Item("Ic_Sincronizado"), Boolean) Else .IcSincronizado = CType(False, Boolean)
+                    If Not iDBDataReader.Item("Ic_Sincronizado") Is DBNull.Value Then .IcSincronizado = CType(iDBDataReader.Item("Ic_Sincronizado"), Boolean) Else .IcSincronizado = False
                     If Not iDBDataReader.Item("No_CheckSum") Is DBNull.Value Then .NoCheckSum = CType(iDBDataReader.Item("No_CheckSum"), Integer) Else .NoCheckSum = 0
                 End With
                 iListBONCMCapituloCEST.Add(iBONCMCapituloCEST)
@@ -140,7 +140,7 @@ Public Class NCMCapituloCESTBP
                 With iNovoNCMCapituloCESTBO
                     If Not iDBDataReader.Item("Cd_CEST") Is DBNull.Value Then .CdCEST = CType(iDBDataReader.Item("Cd_CEST"), String) Else .CdCEST = String.Empty
                     If Not iDBDataReader.Item("Cd_NCMCapitulo") Is DBNull.Value Then .CdNCMCapitulo = CType(iDBDataReader.Item("Cd_NCMCapitulo"), Integer) Else .CdNCMCapitulo = 0
-                    If Not iDBDataReader.Item("Ic_Sincronizado") Is DBNull.Value Then .IcSincronizado = CType(iDBDataReader.Item("Ic_Sincronizado"), Boolean) Else .IcSincronizado = CType(False, Boolean)
+                    If Not iDBDataReader.Item("Ic_Sincronizado") Is DBNull.Value Then .IcSincronizado = CType(iDBDataReader.Item("Ic_Sincronizado"), Boolean) Else .IcSincronizado = False
                     If Not iDBDataReader.Item("No_CheckSum") Is DBNull.Value Then .NoCheckSum = CType(iDBDataReader.Item("No_CheckSum"), Integer) Else .NoCheckSum = 0
                 End With
                 iBONCMCapituloCEST = iNovoNCMCapituloCESTBO
@@ -179,7 +179,7 @@ Public Class NCMCapituloCESTBP
                 With iBONCMCapituloCEST
                     If Not iDBDataReader.Item("Cd_CEST") Is DBNull.Value Then .CdCEST = CType(iDBDataReader.Item("Cd_CEST"), String) Else .CdCEST = String.Empty
                     If Not iDBDataReader.Item("Cd_NCMCapitulo") Is DBNull.Value Then .CdNCMCapitulo = CType(iDBDataReader.Item("Cd_NCMCapitulo"), Integer) Else .CdNCMCapitulo = 0
-                    If Not iDBDataReader.Item("Ic_Sincronizado") Is DBNull.Value Then .IcSincronizado = CType(iDBDataReader.Item("Ic_Sincronizado"), Boolean) Else .IcSincronizado = CType(False, Boolean)
+                    If Not iDBDataReader.Item("Ic_Sincronizado") Is DBNull.Value Then .IcSincronizado = CType(iDBDataReader.Item("Ic_Sincronizado"), Boolean) Else .IcSincronizado = False
                     If Not iDBDataReader.Item("No_CheckSum") Is DBNull.Value Then .NoCheckSum = CType(iDBDataReader.Item("No_CheckSum"), Integer) Else .NoCheckSum = 0
                 End With
                 iListBONCMCapituloCEST.Add(iBONCMCapituloCEST)
@@ -219,7 +219,7 @@ Public Class NCMCapituloCESTBP
                 With iNovoNCMCapituloCESTBO
                     If Not iDBDataReader.Item("Cd_CEST") Is DBNull.Value Then .CdCEST = CType(iDBDataReader.Item("Cd_CEST"), String) Else .CdCEST = String.Empty
                     If Not iDBDataReader.Item("Cd_NCMCapitulo") Is DBNull.Value Then .CdNCMCapitulo = CType(iDBDataReader.Item("Cd_NCMCapitulo"), Integer) Else .CdNCMCapitulo = 0
-                    If Not iDBDataReader.Item("Ic_Sincronizado") Is DBNull.Value Then .IcSincronizado = CType(iDBDataReader.Item("Ic_Sincronizado"), Boolean) Else .IcSincronizado = CType(False, Boolean)
+                    If Not iDBDataReader.Item("Ic_Sincronizado") Is DBNull.Value Then .IcSincronizado = CType(iDBDataReader.Item("Ic_Sincronizado"), Boolean) Else .IcSincronizado = False
                     If Not iDBDataReader.Item("No_CheckSum") Is DBNull.Value Then .NoCheckSum = CType(iDBDataReader.Item("No_CheckSum"), Integer) Else .NoCheckSum = 0
                 End With
                 iBONCMCapituloCEST = iNovoNCMCapituloCESTBO

@@ -410,14 +410,14 @@ Partial Public Class LmcDALSqlServer
             cmd.Parameters.Add("@Ds_DataAberturaExtenso", SqlDbType.VarChar)
             ' The date text is cut to 60 characters but not right-trimmed, unlike the other text
             ' fields.
-            cmd.Parameters.Item("@Ds_DataAberturaExtenso").Value = Mid(CStr(DsDataAberturaExtenso), 1, 60)
+            cmd.Parameters.Item("@Ds_DataAberturaExtenso").Value = Mid(DsDataAberturaExtenso, 1, 60)
         Else
             cmd.Parameters.Add("@Ds_DataAberturaExtenso", SqlDbType.VarChar).Value = Convert.DBNull
         End If
 
         If DsDataFechamentoExtenso <> Nothing Then
             cmd.Parameters.Add("@Ds_DataFechamentoExtenso", SqlDbType.VarChar)
-            cmd.Parameters.Item("@Ds_DataFechamentoExtenso").Value = Mid(CStr(DsDataFechamentoExtenso), 1, 60)
+            cmd.Parameters.Item("@Ds_DataFechamentoExtenso").Value = Mid(DsDataFechamentoExtenso, 1, 60)
         Else
             cmd.Parameters.Add("@Ds_DataFechamentoExtenso", SqlDbType.VarChar).Value = Convert.DBNull
         End If

@@ -519,7 +519,7 @@ Public Class MedidorDeTanqueBO
                         Dim bytesFrom(clientSocket.ReceiveBufferSize) As Byte
 
                         serverStream.ReadTimeout = TIMEOUTSOCKET
-                        Dim bytesLidos As Integer = serverStream.Read(bytesFrom, 0, CInt(clientSocket.ReceiveBufferSize))
+                        Dim bytesLidos As Integer = serverStream.Read(bytesFrom, 0, clientSocket.ReceiveBufferSize)
 
                         Threading.Thread.Sleep(700)
 

@@ -2081,8 +2081,8 @@ Public Class NotaEntradaBO
 		If DtEntrega = Date.MinValue Then
 			listaExcecoes.Add(New ExceptionValidacaoVO("DtEntrega", "É obrigatório informar a data de entrega na NotaDeEntra"))
 			lancaException = True
-		ElseIf CDate(DtEntrega) < CDate(DtEmissao) Then
-			If Mid(Me._obterPessoa.CdCgcCpf, 1, 11) = "33.453.598/" AndAlso (CDate(DtEmissao) >= CDate("01/03/2020") AndAlso Not CDate(DtEmissao) > CDate("31/03/2020")) Then
+		ElseIf DtEntrega < DtEmissao Then
+			If Mid(Me._obterPessoa.CdCgcCpf, 1, 11) = "33.453.598/" AndAlso (DtEmissao >= CDate("01/03/2020") AndAlso Not DtEmissao > CDate("31/03/2020")) Then
 
 			Else
 				listaExcecoes.Add(New ExceptionValidacaoVO("DtEntrega", "A data de entrega não pode ser anterior que a data de emissão na NotaDeEntra"))
@@ -2133,7 +2133,7 @@ Public Class NotaEntradaBO
 		' of these checks.
 		If Len(DsChaveNfe) = 44 Then
 			If DtEmissao <> Date.MinValue Then
-				If Format(CDate(DtEmissao), "yyMM") <> Mid(DsChaveNfe, 3, 4) Then
+				If Format(DtEmissao, "yyMM") <> Mid(DsChaveNfe, 3, 4) Then
 					listaExcecoes.Add(New ExceptionValidacaoVO("DtEmissao", " Ano e mês inválido, os valores informado está diferente do obtido na chave na NotaDeEntra"))
 					lancaException = True
 				End If

@@ -274,14 +274,14 @@ Partial Public Class NotaSaidaBO
         If IcEnviarEmailDoFormulario = True Then
             Try
 
-                GerarEMail.EMail.EnviarEMailPeloGenerico(Constante.SERVIDORSMTP, Constante.PORTA, CStr(Constante.SSL), Constante.USUARIO, Constante.SENHA, CStr(Constante.EMAILREMETENTE), EMail, Assunto, anexos, Corpo.ToString())
+                GerarEMail.EMail.EnviarEMailPeloGenerico(Constante.SERVIDORSMTP, Constante.PORTA, Constante.SSL, Constante.USUARIO, Constante.SENHA, Constante.EMAILREMETENTE, EMail, Assunto, anexos, Corpo.ToString())
             Catch e As Exception
                 LogErros.Escrever(My.Application.Log, e, TraceEventType.Error, Contexto.IdClienteBD)
                 Throw e
             End Try
         Else
             Try
-                GerarEMail.EMail.EnviarEMailPeloGenerico(Constante.SERVIDORSMTP, Constante.PORTA, CStr(Constante.SSL), Constante.USUARIO, Constante.SENHA, CStr(Constante.EMAILREMETENTE), EMail, Assunto, anexos, Corpo.ToString())
+                GerarEMail.EMail.EnviarEMailPeloGenerico(Constante.SERVIDORSMTP, Constante.PORTA, Constante.SSL, Constante.USUARIO, Constante.SENHA, Constante.EMAILREMETENTE, EMail, Assunto, anexos, Corpo.ToString())
             Catch e As Exception
                 LogErros.Escrever(My.Application.Log, e, TraceEventType.Error, Contexto.IdClienteBD)
             End Try

@@ -502,7 +502,7 @@ Partial Public Class NotaSaidaBP
                                 ' The quantity is passed as a double, together with a flag for
                                 ' whether it is a whole number. Example: 1.5 gives False and 2
                                 ' gives True.
-                                InterfaceGunnebo.GATECASH_VendeItemEx(CInt(.NoItem), CStr(.CdProduto), RTrim(_ItemNotaSaidaBO.ObterProdutoBO(False).NmProduto), CDbl(.QtUnidade), CDbl(.VlUnitVenda), CDbl(_ItemNotaSaidaBO.QtUnidade) Mod 1 = 0, False)
+                                InterfaceGunnebo.GATECASH_VendeItemEx(.NoItem, CStr(.CdProduto), RTrim(_ItemNotaSaidaBO.ObterProdutoBO(False).NmProduto), CDbl(.QtUnidade), CDbl(.VlUnitVenda), CDbl(_ItemNotaSaidaBO.QtUnidade) Mod 1 = 0, False)
                                 ' A difference of at least 0.01 between table price and sale
                                 ' price is reported as a signed value, table minus sale.
                                 ' Example: 5.99 against 5.79 reports 0.20, and smaller gaps

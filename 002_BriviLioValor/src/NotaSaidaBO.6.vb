@@ -569,7 +569,7 @@ Partial Public Class NotaSaidaBO
                 If Not cEANANP = 0 Then
                     If cEANANP.ToString.Length = 9 Then
 
-                        .cProdANP = CType(cEANANP, Integer)
+                        .cProdANP = cEANANP
 
                         .descANP = item.ObterProdutoBO(False).NmProdutoANP
 

@@ -328,7 +328,7 @@ Public Class NCMCapituloCESTBP
             NCMCapituloCEST.DefinirBDados(Me.BDados)
             ' The result of _incluir is converted with CType, which throws if it cannot be
             ' converted to Int32.
-            Return CType(NCMCapituloCEST._incluir(), Int32)
+            Return NCMCapituloCEST._incluir()
         Catch erro As Exception
             Throw erro
         Finally

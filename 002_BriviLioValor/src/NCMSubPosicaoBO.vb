@@ -207,7 +207,7 @@ Public Class NCMSubPosicaoBO
             ElseIf Me.NoEdicaoObjeto = Enumerador.TipoEdicao.Alterar Then
                 Me._alterar()
             Else
-                If CType(FabricaDeDados.FabricarNCMSubPosicaoDAL(), INCMSubPosicaoDAL)._existe(Me.BDados, Me.CdNCMCapitulo, Me.CdNCMPosicao, Me.CdNCMSubPosicao) Then
+                If FabricaDeDados.FabricarNCMSubPosicaoDAL()._existe(Me.BDados, Me.CdNCMCapitulo, Me.CdNCMPosicao, Me.CdNCMSubPosicao) Then
                     Me._alterar()
                 Else
                     Me._incluir()

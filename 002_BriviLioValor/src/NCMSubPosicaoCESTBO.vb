@@ -226,7 +226,7 @@ Public Class NCMSubPosicaoCESTBO
             ElseIf Me.NoEdicaoObjeto = Enumerador.TipoEdicao.Alterar Then
                 Me._alterar()
             Else
-                If CType(FabricaDeDados.FabricarNCMSubPosicaoCESTDAL(), INCMSubPosicaoCESTDAL)._existe(Me.BDados, Me.CdCEST, Me.CdNCMCapitulo, Me.CdNCMPosicao, Me.CdNCMSubPosicao) Then
+                If FabricaDeDados.FabricarNCMSubPosicaoCESTDAL()._existe(Me.BDados, Me.CdCEST, Me.CdNCMCapitulo, Me.CdNCMPosicao, Me.CdNCMSubPosicao) Then
                     Me._alterar()
                 Else
                     Me._incluir()

@@ -535,9 +535,9 @@ Public Class LanCaixaGeralBO
     ''' </summary>
     Friend Sub _salvar()
         Try
-            If Me.NoEdicaoObjeto = 1 Then '' Inserção
+            If Me.NoEdicaoObjeto = Enumerador.TipoEdicao.Inclusao Then '' Inserção
                 Me._incluir()
-            ElseIf Me.NoEdicaoObjeto = 2 Then '' Alteração
+            ElseIf Me.NoEdicaoObjeto = Enumerador.TipoEdicao.Alteracao Then '' Alteração
                 Me._alterar()
             Else
                 ' In this branch NoEdicaoObjeto is not 2, so the update skips the checksum
@@ -693,7 +693,7 @@ Public Class LanCaixaGeralBO
         ' Only explicit update mode compares checksums. For example, if the entry was loaded
         ' with NoCheckSum 17 and the stored value is now 18, the update is rejected until the
         ' entry is loaded again.
-        If (NoEdicaoObjeto = 2) Then
+        If (NoEdicaoObjeto = Enumerador.TipoEdicao.Alteracao) Then
             Dim NoCheckSumAtual As Int32 = LanCaixaGeralDAL._obterNoCheckSum(Me.BDados, Me.CdPessoaUsuaria, Me.NoLancamentoCaixaGeral)
             If Not NoCheckSumAtual = Me.NoCheckSum Then
                 ListaExceptionValidacaoVO.Add(New ExceptionValidacaoVO("NoLancamentoCaixaGeral", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))

@@ -133,7 +133,7 @@ Partial Public Class NotaEntradaBP
                     .CdTipoNF = CType(oNota, NotaFiscalVO).CdTipoNF
                     .NoNota = CType(oNota, NotaFiscalVO).NoNota
                     ._consultar()
-                    .NoStatusNFe = 3 ' Denegada 
+                    .NoStatusNFe = Enumerador.StatusNFE.Denegada ' Denegada 
                     ._alterar()
                 End With
                 Threading.Thread.Sleep(1000)

@@ -260,7 +260,7 @@ Partial Public Class NotaSaidaBP
                         ._consultar()
                         ' The status 3 and the cleared receivable are written only by
                         ' _alterar, after the unlinking steps below have run.
-                        .NoStatusNFe = 3
+                        .NoStatusNFe = Comum.Enumerador.StatusNFE.Denegada
                         .CdContaAReceber = 0
                         ._desvincularNotaFaturadas(.CdPessoa, .CdTipoNF, .NoNota)
                         ._desvincularCupomFiscal(.NoNota)

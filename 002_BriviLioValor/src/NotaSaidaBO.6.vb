@@ -341,9 +341,9 @@ Partial Public Class NotaSaidaBO
         NFCapa.EmissorInscricaoEstadual = _pessoaUsuaria.CdIEstRg.Replace(".", "").Replace("-", "")
         ' Tax option 2 or 3 maps to regime 3 and option 1 maps to regime 1; any other value
         ' throws.
-        If Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = 2 OrElse Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = 3 Then
+        If Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = Comum.Enumerador.NoOpcaoTributacaoReceitaFederal.SimplesNacionalExcesso OrElse Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = Comum.Enumerador.NoOpcaoTributacaoReceitaFederal.Normal Then
             NFCapa.EmissorRegimeTributario = 3
-        ElseIf Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = 1 Then
+        ElseIf Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = Comum.Enumerador.NoOpcaoTributacaoReceitaFederal.SimplesNacional Then
             NFCapa.EmissorRegimeTributario = 1
         Else
             Throw New Exception("A tributaçao que está na tabela EmpresaUsuaria no campo OpcaoTributacaoReceitaFederal é :" & Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal.ToString() & " esse número e invalido.")

@@ -3004,7 +3004,7 @@ Public Class NotaEntradaBO
 							Comum.LogErrosEmTxt.Escrever(Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS, "LogErroHospedadoXmlNfe", ex.Message, ex, Contexto.IdClienteBD)
 						End Try
 						MyProc.SalvarNotaSaidaBancoLocal(BDados.Conexao, CdPessoaUsuaria, CdTipoNF, NoNota)
-						If Me.NoStatusNFe = 0 Then
+						If Me.NoStatusNFe = Enumerador.StatusNFE.Indefinido Then
 							Me.NoStatusNFe = Enumerador.StatusNFE.NFeAutorizada
 						End If
 						_atualizarAndamentoDaNotaDeEntrada(CdPessoaUsuaria, NoNota, " ", tRetConsSitNFe.protNFe.infProt.chNFe, tRetConsSitNFe.protNFe.infProt.nProt, "", Me.NoStatusNFe)
@@ -3061,7 +3061,7 @@ Public Class NotaEntradaBO
 			.NaturezaOpercao = ValidarCampo.RemoveAcentos(DsOperacao.Trim), .DataEmissao = DtEmissao, .DataSaidaEntrada = DtEntrega,
 			.modFrete = NoTipoFrete, .DsInformacaoAdicional = NmObservacao,
 			.EmissorCNPJ = ValidarCampo.RetirarMarcadores(Emitente.CdCgcCpf), .EmissorRazaoSocial = Emitente.NmPessoa.Trim, .EmissorNomeFantasia = Emitente.NmFantasia,
-			.EmissorInscricaoEstadual = ValidarCampo.RetirarMarcadores(Emitente.CdIEstRg), .EmissorRegimeTributario = If(Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = 1, 1, 3),
+			.EmissorInscricaoEstadual = ValidarCampo.RetirarMarcadores(Emitente.CdIEstRg), .EmissorRegimeTributario = If(Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = Enumerador.NoOpcaoTributacaoReceitaFederal.SimplesNacional, 1, 3),
 			.EmissorLogradouro = Emitente.NmLogradouro, .EmissorNumLogradouro = Emitente.NoImovel, .EmissorBairro = Emitente.NmBairro,
 			.EmissorCodigoCidade = Emitente._obterCidade.CdCidadeIBGE, .EmissorCidade = Emitente.NmCidade, .EmissorUF = UFEmitente.DsSiglaUF.Trim, .EmissorCEP = ValidarCampo.RetirarMarcadores(Emitente.CdEp),
 			.DestCNPJ = ValidarCampo.RetirarMarcadores(Fornecedor.CdCgcCpf), .DestRazaoSocial = Fornecedor.NmPessoa,

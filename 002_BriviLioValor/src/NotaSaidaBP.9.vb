@@ -285,7 +285,7 @@ Partial Public Class NotaSaidaBP
                     .NoAndamentoEntrega = NoAndamentoEntrega
                     ' The value 1 keeps the note in the state the item check accepts, which is
                     ' 0 or 1 according to its message.
-                    .NoAndamentoVenda = 1
+                    .NoAndamentoVenda = Enumerador.NoAndamentoVenda.Vendendo
 
                     .CdCfop = " "
 

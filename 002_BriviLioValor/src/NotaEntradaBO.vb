@@ -2105,14 +2105,14 @@ Public Class NotaEntradaBO
 			lancaException = True
 		End If
 		' Type 3 always needs an access key, even when the note is not yet concluded.
-		If CdTipoNF = 3 Then
+		If CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoTerceiro Then
 			If DsChaveNfe = String.Empty Then
 				listaExcecoes.Add(New ExceptionValidacaoVO("DsChaveNfe", "Obrigatório DsChaveNfe na NotaDeEntra"))
 				lancaException = True
 			End If
 		End If
 		' For every type except 103, a note number is required and may not be negative.
-		If CdTipoNF <> 103 Then
+		If CdTipoNF <> Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
 			If NoNota = 0 And NoEntrada = 0 Then
 				listaExcecoes.Add(New ExceptionValidacaoVO("CdTipoNF", "Obrigatório informar o número da nota na NotaDeEntra"))
 				lancaException = True
@@ -2225,7 +2225,7 @@ Public Class NotaEntradaBO
 			' optional, but when given it must have 44 digits, a valid check digit and the
 			' supplier's document. From the cut-off on, it is mandatory except for type 103.
 			' Every other type must have no key at all.
-			If CdTipoNF = 3 OrElse CdTipoNF = 103 Then
+			If CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoTerceiro OrElse CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
 				If DtEmissao < "01/04/2012" Then
 					If DsChaveNfe <> "" Then
 						If Len(DsChaveNfe) <> 44 Then
@@ -2242,7 +2242,7 @@ Public Class NotaEntradaBO
 						End If
 					End If
 				Else
-					If CdTipoNF <> 103 Then
+					If CdTipoNF <> Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
 						'A validação da chave deve ser feita para o tipo de nota 55 , exceto quando for devolução
 						If DsChaveNfe = "" Then
 							listaExcecoes.Add(New ExceptionValidacaoVO("DsChaveNfe", "É obrigatório informar a chave da Nf na NotaEntrada"))
@@ -2280,7 +2280,7 @@ Public Class NotaEntradaBO
 			' When there are purchase amounts under operation code 10, or code 98 as a
 			' fallback, a valid carrier is required for every type except 255.
 			If vlCompraDeConsumo > 0 Then
-				If CdTipoNF <> 255 Then
+				If CdTipoNF <> Comum.Enumerador.TipoNF.Servico Then
 					If CdForFrete = 0 Then
 						listaExcecoes.Add(New ExceptionValidacaoVO("VlAcrescimoGeral", "É obrigatório informar o código do transportador na NotaEntrada"))
 						lancaException = True
@@ -2918,7 +2918,7 @@ Public Class NotaEntradaBO
 			End If
 			' A note number of -1 on type 103 means the number is taken from the
 			' output-invoice sequence for this user and type.
-			If NoNota = -1 AndAlso CdTipoNF = 103 Then
+			If NoNota = -1 AndAlso CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
 				NoNota = _consultarIdentificadorNotaSaida(dal, CdPessoaUsuaria, CdTipoNF)
 			End If
 			_validar()
@@ -2973,7 +2973,7 @@ Public Class NotaEntradaBO
 		End If
 		Dim cTCONSSITNFe As New BriviLio.ValorNFe.XML.TConsSitNFe(DsChave)
 		Dim tRetConsSitNFe As BriviLio.ValorNFe.XML.TRetConsSitNFe = cTCONSSITNFe.Consultar(PessoaUsuaria._obterCidade._obterUF.CdUfIBGE, TipoAmbiente,
-																						 False, Contexto.CertificadoBO.DsCertificado, Me.CdTipoNF = 104)
+																						 False, Contexto.CertificadoBO.DsCertificado, Me.CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria)
 
 		Dim MyProc As BriviLio.ValorNFe.XML.TNfeProc
 		Dim nfe As BriviLio.ValorNFe.XML.TNFe = Nothing
@@ -3188,7 +3188,7 @@ Public Class NotaEntradaBO
 
 		'Inutilizar SEFAZ
 		Dim TInutNFe As New BriviLio.ValorNFe.XML.TInutNFe(PessoaUsuaria._obterCidade._obterUF.CdUfIBGE, PessoaUsuaria.CdCgcCpf.Replace(".", "").Replace("/", "").Replace("-", ""), TipoNFBO.DsModeloNF, CInt(TipoNFBO.CdSubSerie), TipoAmbiente, Contexto.CertificadoBO.DsCertificado, Me.NoNota, Me.NoNota, Me.DsJustificativa)
-		Dim RetInutNFe As BriviLio.ValorNFe.XML.TRetInutNFe = TInutNFe.Enviar(PessoaUsuaria._obterCidade._obterUF.CdUfIBGE, TipoAmbiente, False, Contexto.CertificadoBO.DsCertificado, Contexto.CertificadoBO.NoVersaoTLS, Me.CdTipoNF = 104)
+		Dim RetInutNFe As BriviLio.ValorNFe.XML.TRetInutNFe = TInutNFe.Enviar(PessoaUsuaria._obterCidade._obterUF.CdUfIBGE, TipoAmbiente, False, Contexto.CertificadoBO.DsCertificado, Contexto.CertificadoBO.NoVersaoTLS, Me.CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria)
 		' Status 102 records the protocol and returns True. The range sent starts and ends at
 		' this one note number.
 		If RetInutNFe.infInut.cStat = 102 Then
@@ -3248,7 +3248,7 @@ Public Class NotaEntradaBO
 		Dim TEnvEvento As BriviLio.ValorNFe.XML.TEnvEvento
 		TEnvEvento = New BriviLio.ValorNFe.XML.TEnvEvento(PessoaUsuaria.CdCgcCpf.Replace(".", "").Replace("/", "").Replace("-", ""), MyProc, Me.DsJustificativa, PessoaUsuaria._obterCidade._obterUF.CdUfIBGE, Contexto.CertificadoBO.DsCertificado, False, "")
 		Dim RetEnvEvento As BriviLio.ValorNFe.XML.TRetEnvEvento = TEnvEvento.Enviar(PessoaUsuaria._obterCidade._obterUF.CdUfIBGE, TipoAmbiente, False, Contexto.CertificadoBO.DsCertificado,
-																				  Contexto.CertificadoBO.NoVersaoTLS, CdTipoNF = 104)
+																				  Contexto.CertificadoBO.NoVersaoTLS, CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria)
 
 		' The batch status is checked first, then the status of the first event. Status 135 or
 		' a duplicate-event reply both mark the note as cancelled and return True.

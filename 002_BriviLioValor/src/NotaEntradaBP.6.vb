@@ -23,7 +23,7 @@ Partial Public Class NotaEntradaBP
                 BDados.AbrirConexao()
 
                 'Antes de alterar verificar se o total, a base de cálculo, o icms e a base de cálculo do icms ST estão corretos, e se estão então reescrever.
-                If NotaEntradaBO.CdTipoNF = 103 Then
+                If NotaEntradaBO.CdTipoNF = Enumerador.TipoNF.NFeEmissaoPropria Then
                     ' Only invoice type 103 has its header taxes and totals overwritten from the
                     ' recalculated item values. For other types, or when the recalculated product
                     ' total is zero or less, the header keeps the values it came with.

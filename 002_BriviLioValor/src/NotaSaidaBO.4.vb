@@ -98,7 +98,7 @@ Partial Public Class NotaSaidaBO
 
             ' Only for CdTipoNF 104 is an unset CdCaixa restored from the stored invoice. Other
             ' types keep whatever CdCaixa holds.
-            If CdCaixa = 0 AndAlso CdTipoNF = 104 Then
+            If CdCaixa = 0 AndAlso CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
                 CdCaixa = DAL._obterCaixaDaNota(BDados, CdPessoaUsuaria, CdTipoNF, NoNota)
             End If
 

@@ -453,12 +453,12 @@ Partial Public Class NotaSaidaBO
         If Contexto.EmpresaUsuariaBO._obterPessoa(False).CdUF = 14 Then
             ' The limit is strict: a total exactly equal to the constant passes with no customer,
             ' and one cent more requires CdPessoa.
-            If Me.CdTipoNF = 104 AndAlso Me.VlTotal > Constante.VlMinimoParaNaoIdentificarClienteNFCeEmMinasGerais AndAlso Me.CdPessoa = 0 Then
+            If Me.CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropria AndAlso Me.VlTotal > Constante.VlMinimoParaNaoIdentificarClienteNFCeEmMinasGerais AndAlso Me.CdPessoa = 0 Then
                 erroValidacaoVOList.Add(New ExceptionValidacaoVO("NoNota", "É obrigatório informar o Cliente se o total da venda for maior que R$ " & Constante.VlMinimoParaNaoIdentificarClienteNFCeEmMinasGerais))
                 existeErro = True
             End If
         Else
-            If Me.CdTipoNF = 104 AndAlso Me.VlTotal > Constante.VlMinimoParaNaoIdentificarClienteNFCeOutrosEstados AndAlso Me.CdPessoa = 0 Then
+            If Me.CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropria AndAlso Me.VlTotal > Constante.VlMinimoParaNaoIdentificarClienteNFCeOutrosEstados AndAlso Me.CdPessoa = 0 Then
                 erroValidacaoVOList.Add(New ExceptionValidacaoVO("NoNota", "É obrigatório informar o Cliente se o total da venda for maior que R$ " & Constante.VlMinimoParaNaoIdentificarClienteNFCeOutrosEstados))
                 existeErro = True
             End If
@@ -477,7 +477,7 @@ Partial Public Class NotaSaidaBO
             End If
         End If
 
-        If Me.CdTipoNF = 104 AndAlso Me.CdCaixa = 0 Then
+        If Me.CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropria AndAlso Me.CdCaixa = 0 Then
             erroValidacaoVOList.Add(New ExceptionValidacaoVO("NoNota", "Na NotaSaida quando for do tipo Nfce o caixa não pode ser zero"))
             existeErro = True
         End If
@@ -500,7 +500,7 @@ Partial Public Class NotaSaidaBO
         ' Runs only when CdCaixa is above zero, so a zero cash register is reported once by the
         ' check above and not again here. XML imports and invoices being edited at the cash
         ' register skip this check.
-        If Me.CdTipoNF = 104 AndAlso Me.CdCaixa > 0 AndAlso Not Me.IcImportacaoXML AndAlso Not Me.IcEstaSendoEditadoNoCaixa Then
+        If Me.CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropria AndAlso Me.CdCaixa > 0 AndAlso Not Me.IcImportacaoXML AndAlso Not Me.IcEstaSendoEditadoNoCaixa Then
             Dim CaixaBO As New CaixaBO(BDados)
 
             With CaixaBO

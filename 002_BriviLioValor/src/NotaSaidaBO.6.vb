@@ -83,7 +83,7 @@ Partial Public Class NotaSaidaBO
             _ufCliente = _cidadeCliente._obterUF(False)
             If _ufCliente Is Nothing Then Throw New Exception("Não foi possivel obter a UF na Nota de Saida")
             UfDest = _pessoaCliente.DsSiglaUF
-        ElseIf CdTipoNF <> 104 AndAlso CdPessoa = 0 Then
+        ElseIf CdTipoNF <> Comum.Enumerador.TipoNF.NFCeEmissaoPropria AndAlso CdPessoa = 0 Then
             Throw New Exception("É obrigatório informar o destinatario")
         End If
 
@@ -761,7 +761,7 @@ Partial Public Class NotaSaidaBO
             ' An installment is generated only for tipo 103 with a non-zero total. nDup is the
             ' receivable code when present, otherwise the note number; operation 92 sends no due
             ' date.
-            If Me.VlTotal <> 0 AndAlso Me.CdTipoNF = 103 Then    'Gera duplicata quando há valor e o tipo da nota é 103
+            If Me.VlTotal <> 0 AndAlso Me.CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then    'Gera duplicata quando há valor e o tipo da nota é 103
                 NFCapa.Fatura = New Model.NFCobranca
 
                 NFCapa.Fatura.Duplicatas = New List(Of Model.dup)

@@ -69,7 +69,7 @@ Partial Public Class NotaSaidaBO
         End With
         Dim Ret As ValorNFe.XML.TRetEnviNFe
         Try
-            Ret = Envio.Enviar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, IcContingencia, Contexto.CertificadoBO.DsCertificado, Contexto.CertificadoBO.NoVersaoTLS, NoNota, CdTipoNF = 104)
+            Ret = Envio.Enviar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, IcContingencia, Contexto.CertificadoBO.DsCertificado, Contexto.CertificadoBO.NoVersaoTLS, NoNota, CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria)
         Catch ex As Exception
             Throw ex
         End Try
@@ -91,7 +91,7 @@ TratarRetorno:
                     End If
                     Dim ConsLote As New ValorNFe.XML.TConsReciNFe(infRec.nRec)
 
-                    Dim oRetLote As ValorNFe.XML.TRetConsReciNFe = ConsLote.Consultar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, IcContingencia, Contexto.CertificadoBO.DsCertificado, CdTipoNF = 104)
+                    Dim oRetLote As ValorNFe.XML.TRetConsReciNFe = ConsLote.Consultar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, IcContingencia, Contexto.CertificadoBO.DsCertificado, CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria)
 
                     If oRetLote.cStat = "104" Then
                         If Not oRetLote.protNFe Is Nothing Then
@@ -138,7 +138,7 @@ TratarRetorno:
                         _consultar()
                         ' The customer is e-mailed only when a person is set and CdTipoNF is 103.
                         If CdPessoa > 0 Then
-                            If CdTipoNF = 103 Then
+                            If CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
                                 _enviarEmail(False, "")
                             End If
                         End If
@@ -158,7 +158,7 @@ TratarRetorno:
                                                        CType(Ret.Item, ValorNFe.XML.TProtNFe).infProt.nProt, StatusNFE.Autorizado, -1, Date.MinValue, True, "")
                         _consultar()
                         If CdPessoa > 0 Then
-                            If CdTipoNF = 103 Then
+                            If CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
                                 _enviarEmail(False, "")
                             End If
                         End If
@@ -168,7 +168,7 @@ TratarRetorno:
                         ' The key from the return carries an "NFe" prefix. The situation query
                         ' needs the bare key.
                         Dim conSefaz As New ValorNFe.XML.TConsSitNFe(CType(Ret.Item, ValorNFe.XML.TProtNFe).infProt.chNFe.Replace("NFe", ""))
-                        Dim oRetCons As ValorNFe.XML.TRetConsSitNFe = conSefaz.Consultar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, IcContingencia, Contexto.CertificadoBO.DsCertificado, CdTipoNF = 104)
+                        Dim oRetCons As ValorNFe.XML.TRetConsSitNFe = conSefaz.Consultar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, IcContingencia, Contexto.CertificadoBO.DsCertificado, CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria)
 
                         If Not oRetCons.protNFe Is Nothing Then
 
@@ -206,7 +206,7 @@ TratarRetorno:
                                     _atualizarAndamentoNotaDeSaida(Contexto.CdPessoaUsuaria, CdTipoNF, NoNota, " ", False, 3, oRetCons.protNFe.infProt.chNFe, oRetCons.protNFe.infProt.nProt, StatusNFE.Autorizado, -1, Date.MinValue, True, "")
                                     _consultar()
                                     If CdPessoa > 0 Then
-                                        If CdTipoNF = 103 Then
+                                        If CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
                                             _enviarEmail(False, "")
                                         End If
                                     End If
@@ -242,7 +242,7 @@ TratarRetorno:
                                                                    StatusNFE.Autorizado, -1, Date.MinValue, True, "")
                                     _consultar()
                                     If CdPessoa > 0 Then
-                                        If CdTipoNF = 103 Then
+                                        If CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
                                             _enviarEmail(False, "")
                                         End If
                                     End If
@@ -298,7 +298,7 @@ TratarRetorno:
                         ' the query.
                         Dim ConsLote As New ValorNFe.XML.TConsReciNFe(infRec.nRec)
 
-                        Dim oRetLote As ValorNFe.XML.TRetConsReciNFe = ConsLote.Consultar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, IcContingencia, Contexto.CertificadoBO.DsCertificado, CdTipoNF = 104)
+                        Dim oRetLote As ValorNFe.XML.TRetConsReciNFe = ConsLote.Consultar(CType(oCliente._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), Tipo, IcContingencia, Contexto.CertificadoBO.DsCertificado, CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria)
 
                         If oRetLote.cStat = "104" Then
                             If Not oRetLote.protNFe Is Nothing Then

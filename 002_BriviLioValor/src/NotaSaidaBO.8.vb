@@ -37,7 +37,7 @@ Partial Public Class NotaSaidaBO
 
         Dim CConsSitNfe As New ValorNFe.XML.TConsSitNFe(DsChave)
 
-        Dim RetConsSitNFe As ValorNFe.XML.TRetConsSitNFe = CConsSitNfe.Consultar(pessoa._obterCidade(False)._obterUF(False).CdUfIBGE, TipoAmb, False, Contexto.CertificadoBO.DsCertificado, Me.CdTipoNF = 104)
+        Dim RetConsSitNFe As ValorNFe.XML.TRetConsSitNFe = CConsSitNfe.Consultar(pessoa._obterCidade(False)._obterUF(False).CdUfIBGE, TipoAmb, False, Contexto.CertificadoBO.DsCertificado, Me.CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria)
 
         Dim ConsultarArrayNfe As String()
         Dim TNFe As ValorNFe.XML.TNFe = Nothing
@@ -137,13 +137,13 @@ Partial Public Class NotaSaidaBO
                                    ByVal NmObservacao As String) As Boolean
 
         Dim IcImprimiuDanfe As Boolean = False
-        If CdTipoNF = 103 Then
+        If CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
 
             Dim danfe As New ValorNFe.PDF.DANFe()
             danfe.GetDANFe(Me.BDados.Conexao, Me.DsChaveNfe, IcNotaDeEntrada)
             IcImprimiuDanfe = True
 
-        ElseIf CdTipoNF = 104 Then
+        ElseIf CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
             Dim danfce As New ValorNFe.PDF.DANFENFCe()
             danfce.GetDANFCe(Me.BDados.Conexao, Me.DsChaveNfe, IcNotaDeEntrada, IcNFCeOffLine, _
                              NmCliente, NmClienteVeiculo, NmMotorista, NoRequisicao, _
@@ -183,13 +183,13 @@ Partial Public Class NotaSaidaBO
                                    ByVal NmObservacao As String) As Boolean
 
         Dim IcImprimiuDanfe As Boolean = False
-        If CdTipoNF = 103 Then
+        If CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
 
             Dim danfe As New ValorNFe.PDF.DANFe()
             danfe.GetDANFe(Me.BDados.Conexao, Me.DsChaveNfe, IcNotaDeEntrada)
             IcImprimiuDanfe = True
 
-        ElseIf CdTipoNF = 104 Then
+        ElseIf CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
             Dim danfce As New ValorNFe.PDF.DANFENFCe()
             danfce.GetDANFCe(Me.BDados.Conexao, Me.DsChaveNfe, IcNotaDeEntrada, IcNFCeOffLine, _
                              NmCliente, NmClienteVeiculo, NmMotorista, NoRequisicao, _
@@ -259,7 +259,7 @@ Partial Public Class NotaSaidaBO
         ' Punctuation is stripped from the tax id, e.g. "12.345.678/0001-90" becomes
         ' "12345678000190". DsSerie must parse as an integer, or Int32.Parse throws.
         Dim TInutNfe As New ValorNFe.XML.TInutNFe(CType(pessoa._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), pessoa.CdCgcCpf.Replace(".", "").Replace("/", "").Replace("-", ""), tipoNfe.DsModeloNF, Int32.Parse(tipoNfe.DsSerie), TipoAmb, Contexto.CertificadoBO.DsCertificado, Me.NoNota, Me.NoNota, Me.DsJustificativa)
-        Dim RetTInutNFe As ValorNFe.XML.TRetInutNFe = TInutNfe.Enviar(CType(pessoa._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), TipoAmb, False, Contexto.CertificadoBO.DsCertificado, Contexto.CertificadoBO.NoVersaoTLS, Me.CdTipoNF = 104)
+        Dim RetTInutNFe As ValorNFe.XML.TRetInutNFe = TInutNfe.Enviar(CType(pessoa._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), TipoAmb, False, Contexto.CertificadoBO.DsCertificado, Contexto.CertificadoBO.NoVersaoTLS, Me.CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria)
         ' The void is recorded before any unlinking. From this point, failures in later steps
         ' never undo it.
         If RetTInutNFe.infInut.cStat = 102 Then
@@ -291,7 +291,7 @@ Partial Public Class NotaSaidaBO
             End Try
             Try
                 ' Fuel-supply/kardex links and receipts are removed only for model 104 notes.
-                If CdTipoNF = 104 Then
+                If CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
                     _desvincularAbastecimentoEKardexDoItemNotaSaida(CdTipoNF, NoNota)
                 End If
             Catch ex As Exception
@@ -300,7 +300,7 @@ Partial Public Class NotaSaidaBO
                                                 ex.Message, ex, Contexto.IdClienteBD)
             End Try
             Try
-                If CdTipoNF = 104 Then
+                If CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
                     _excluirRecebimentoDeNFCeCancelada(CdTipoNF, NoNota)
                 End If
             Catch ex As Exception
@@ -365,7 +365,7 @@ Partial Public Class NotaSaidaBO
             NoSerie = tipoNfe.CdSubSerie
         End If
         Dim TInutNfe As New ValorNFe.XML.TInutNFe(CType(pessoa._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), pessoa.CdCgcCpf.Replace(".", "").Replace("/", "").Replace("-", ""), tipoNfe.DsModeloNF, NoSerie, TipoAmb, Contexto.CertificadoBO.DsCertificado, NoNotaInicial, NoNotaFinal, Me.DsJustificativa)
-        Dim RetTInutNFe As ValorNFe.XML.TRetInutNFe = TInutNfe.Enviar(CType(pessoa._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), TipoAmb, False, Contexto.CertificadoBO.DsCertificado, Contexto.CertificadoBO.NoVersaoTLS, Me.CdTipoNF = 104)
+        Dim RetTInutNFe As ValorNFe.XML.TRetInutNFe = TInutNfe.Enviar(CType(pessoa._obterCidade(False)._obterUF(False).CdUfIBGE, ValorNFe.TipoUF), TipoAmb, False, Contexto.CertificadoBO.DsCertificado, Contexto.CertificadoBO.NoVersaoTLS, Me.CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria)
         If RetTInutNFe.infInut.cStat = 102 AndAlso IcNotaExisteNoSistema = True Then
             ' One status record per number in the range, e.g. 10 to 12 writes three records with
             ' the same protocol.
@@ -397,7 +397,7 @@ Partial Public Class NotaSaidaBO
                                                 ex.Message, ex, Contexto.IdClienteBD)
                 End Try
                 Try
-                    If CdTipoNF = 104 Then
+                    If CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
                         _desvincularAbastecimentoEKardexDoItemNotaSaida(CdTipoNF, PnInicial)
                     End If
                 Catch ex As Exception
@@ -406,7 +406,7 @@ Partial Public Class NotaSaidaBO
                                                 ex.Message, ex, Contexto.IdClienteBD)
                 End Try
                 Try
-                    If CdTipoNF = 104 Then
+                    If CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
                         _excluirRecebimentoDeNFCeCancelada(CdTipoNF, PnInicial)
                     End If
                 Catch ex As Exception

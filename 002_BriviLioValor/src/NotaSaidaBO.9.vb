@@ -51,7 +51,7 @@ Partial Public Class NotaSaidaBO
         ' note key is given and 0 when it is empty.
         envEvento = New XML.TEnvEvento(Empresa.CdCgcCpf.Replace(".", "").Replace("/", "").Replace("-", ""), ret, Me.DsJustificativa, Empresa._obterCidade(False)._obterUF(False).CdUfIBGE, Contexto.CertificadoBO.DsCertificado, If(Me.DsChaveDaNotaSubstituta = String.Empty, 0, 1), Me.DsChaveDaNotaSubstituta)
         ' The last argument is True only for type 104 (NFC-e).
-        retEnvEvento = envEvento.Enviar(Empresa._obterCidade(False)._obterUF(False).CdUfIBGE, Ambiente, False, Contexto.CertificadoBO.DsCertificado, Contexto.CertificadoBO.NoVersaoTLS, Me.CdTipoNF = 104)
+        retEnvEvento = envEvento.Enviar(Empresa._obterCidade(False)._obterUF(False).CdUfIBGE, Ambiente, False, Contexto.CertificadoBO.DsCertificado, Contexto.CertificadoBO.NoVersaoTLS, Me.CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria)
 
         ' The note counts as cancelled only when the batch status is 128 and the first event's
         ' status is 135. Any other pair records the returned reason and code and returns False.
@@ -82,7 +82,7 @@ Partial Public Class NotaSaidaBO
 
                 Try
                     'Se for NFCe excluir o Abastecimento e a movimentação de Kardex
-                    If Me.CdTipoNF = 104 Then
+                    If Me.CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
                         Me._desvincularAbastecimentoEKardexDoItemNotaSaida(Me.CdTipoNF, Me.NoNota)
                     End If
                 Catch ex As Exception
@@ -91,7 +91,7 @@ Partial Public Class NotaSaidaBO
 
                 Try
                     'Se for NFCe excluir o recebimento caso a nota faturada ja tenha sido liquidada
-                    If Me.CdTipoNF = 104 Then
+                    If Me.CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
                         Me._excluirRecebimentoDeNFCeCancelada(Me.CdTipoNF, Me.NoNota)
                     End If
                 Catch ex As Exception
@@ -145,7 +145,7 @@ Partial Public Class NotaSaidaBO
 
 
             'Se for NFCe excluir o Abastecimento e a movimentação de Kardex
-            If Me.CdTipoNF = 104 Then
+            If Me.CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
                 Me._desvincularAbastecimentoEKardexDoItemNotaSaida(Me.CdTipoNF, Me.NoNota)
             End If
         Catch ex As Exception
@@ -154,7 +154,7 @@ Partial Public Class NotaSaidaBO
         Try
 
             'Se for NFCe excluir o recebimento caso a nota faturada ja tenha sido liquidada
-            If Me.CdTipoNF = 104 Then
+            If Me.CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
                 Me._excluirRecebimentoDeNFCeCancelada(Me.CdTipoNF, Me.NoNota)
             End If
         Catch ex As Exception
@@ -222,14 +222,14 @@ Partial Public Class NotaSaidaBO
 
             ValorNFe.XML.TNfeProc.BaixarXml(Me.BDados.Conexao, Me.CdPessoaUsuaria, Me.CdTipoNF, Me.DsChaveNfe, Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlDeContingencia\" & Me.DsChaveNfe & ".xml")
 
-            If Me.CdTipoNF = 103 Then
+            If Me.CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
 
                 If Not System.IO.File.Exists(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\Danfe\" & Me.DsChaveNfe & "-Nfe.pdf") Then
                     Dim DANFe As New ValorNFe.PDF.DANFe
                     DANFe.GetDANFe(BDados.Conexao, Me.DsChaveNfe, False)
                 End If
 
-            ElseIf Me.CdTipoNF = 104 Then
+            ElseIf Me.CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
 
 
                 If Not System.IO.File.Exists(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\Danfe\" & Me.DsChaveNfe & "-Nfce.pdf") Then
@@ -243,10 +243,10 @@ Partial Public Class NotaSaidaBO
             End If
         Else
             Dim RetNfce As ValorNFe.XML.TNfeProc = ValorNFe.XML.TNfeProc.LerArqvuivo(Constante.CAMIMHO_ARQUIVOS_COMUNS & "\XmlDeContingencia\" & Me.DsChaveNfe & ".xml")
-            If Me.CdTipoNF = 103 Then
+            If Me.CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
                 Dim DANFe As New ValorNFe.PDF.DANFe
                 DANFe.GetDANFe(RetNfce.NFe, RetNfce.protNFe, False)
-            ElseIf Me.CdTipoNF = 104 Then
+            ElseIf Me.CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
                 Dim DANFCe As New ValorNFe.PDF.DANFENFCe
                 DANFCe.GerarDANFCe(RetNfce.NFe, RetNfce.protNFe, False, Me.NmPessoa, Me.NmClienteVeiculo, Me.NmMotorista, Me.NoRequisicao, Me.CdTipoVenda, Me.NmPessoaCaixa, Me.CdVeiculo, Me.NoKm, Me.NmObservacao)
             Else
@@ -254,7 +254,7 @@ Partial Public Class NotaSaidaBO
             End If
         End If
 
-        If Me.CdTipoNF = 103 Then
+        If Me.CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
             If Me.CdContaAReceber > 0 Then
                 ' The billing PDF is attached only for an NF-e that has a receivable. Its path
                 ' comes from the receivable number: for example, 57 gives "\Faturamento\57.pdf".

@@ -17,12 +17,12 @@ Partial Public Class NotaSaidaBP
       With lNotaSaida
         .NoNota = NoNota
         .CdPessoaUsuaria = CdPessoaUsuaria
-        .CdTipoNF = 104
+        .CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropria
         ._consultar()
 
         ' The register check runs only when the loaded note has type 104. It runs before _alterar,
         ' so a register that is not open leaves the note unchanged.
-        If .CdTipoNF = 104 Then
+        If .CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropria Then
           If Not _ObterSituacaoDoCaixaDaNotaSaida(.CdPessoaUsuaria, .CdTipoNF, .NoNota) = Enumerador.TipoCaixa.Aberto Then
             Throw New Exception("Não é permitido enviar a nota com a situação do caixa diferente de aberto código caixa : " & .CdCaixa.ToString)
           End If

@@ -236,7 +236,7 @@ Partial Public Class NotaSaidaBP
 
                     ' Only CdTipoNF 104 asks whether this computer should issue online or offline.
                     ' Every other type always takes the online send.
-                    If .CdTipoNF = 104 Then
+                    If .CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropria Then
                         If .CdTipoVenda >= 21 Then
                             ._corrigirErroRecebimentoTEFQueEstaComo197()
                         End If

@@ -550,7 +550,7 @@ Partial Public Class NotaSaidaBP
                 _excluirItemNotaSaida(CdPessoaUsuaria, CdTipoNF, NoNota, NoItem)
                 ' Receipts are dropped on single-item removal only for note type 104. The
                 ' product-based and remove-all paths drop them for every type.
-                If CdTipoNF = 104 Then
+                If CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
                     _excluirRecebimentoDeNFCeAlteradaOuExcluida(CdPessoaUsuaria, CdTipoNF, NoNota)
                 End If
                 ' The default 0 skips this step, and only a positive code sends that fueling back

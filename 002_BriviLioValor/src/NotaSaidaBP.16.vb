@@ -133,7 +133,7 @@ Partial Public Class NotaSaidaBP
                 ' CFOP, any other state the interstate one; type 104 always takes the in-state
                 ' CFOP here.
                 If Contexto.EmpresaUsuariaBO._obterPessoa().CdUF = ItemNotaSaidaBO.CdUFCliente Then
-                    If .CdTipoNF = 104 Then 'Esta nota fiscal somente gera pagamento, não uma venda
+                    If .CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then 'Esta nota fiscal somente gera pagamento, não uma venda
                         .CdCfopItem = ItemNotaSaidaBO.ObterProdutoBO()._obterNaturezaProduto().CdCFOPVendaEstadual
                         .CdCompCFOP = ItemNotaSaidaBO.ObterProdutoBO()._obterNaturezaProduto().CdCFOPVendaEstadual
                     Else

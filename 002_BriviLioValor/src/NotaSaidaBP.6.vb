@@ -404,7 +404,7 @@ Partial Public Class NotaSaidaBP
 
                     ' Only type 104 goes through the checks and the online/offline choice;
                     ' every other type is sent directly.
-                    If notasaidabo.CdTipoNF = 104 Then
+                    If notasaidabo.CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
 
                         ' Sending type 104 is refused when the connection string names either
                         ' of these two instances.

@@ -142,7 +142,7 @@ Partial Public Class NotaSaidaBP
                     .CdTipoNF = CType(_Item, NotaFiscalVO).CdTipoNF
                     .NoNota = CType(_Item, NotaFiscalVO).NoNota
                     ._consultar()
-                    If .CdTipoNF = 104 Then
+                    If .CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
                         ' Only a cash-register situation of 1 lets a type 104 note continue.
                         If Not _obterSituacaoDoCaixaDaNotaSaida(.CdPessoaUsuaria, .CdTipoNF, .NoNota) = 1 Then
                             Throw New Exception("Não é permitido inutilizar a nota com a situação do caixa diferente de aberto código caixa : " & .CdCaixa.ToString)
@@ -366,7 +366,7 @@ Partial Public Class NotaSaidaBP
                     .CdTipoNF = CType(_Item, NotaFiscalVO).CdTipoNF
                     .NoNota = CType(_Item, NotaFiscalVO).NoNota
                     ._consultar()
-                    If .CdTipoNF = 104 Then
+                    If .CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
                         ' Only a cash-register situation of 1 lets a type 104 note continue.
                         If Not _obterSituacaoDoCaixaDaNotaSaida(.CdPessoaUsuaria, .CdTipoNF, .NoNota) = 1 Then
                             Throw New Exception("Não é permitido inutilizar a nota com a situação do caixa diferente de aberto código caixa : " & .CdCaixa.ToString)
@@ -471,7 +471,7 @@ Partial Public Class NotaSaidaBP
                         RaiseEvent ProcessandoNotaDeSaida()
 
                         With ItemNotaSaidaBO
-                            If .CdTipoNF = 104 Then
+                            If .CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
 
                                 ' Type 104 sends are refused for these two fixed connection
                                 ' strings. The exception is logged per note, so every such

@@ -52,7 +52,7 @@ Partial Public Class NotaSaidaBP
 						RaiseEvent Andamento(IndiceAtualProcessado, NotasFiscaisDeSaida.Count)
 						RaiseEvent ProcessandoNotaDeSaida()
 
-						If NotaDeSaida.CdTipoNF = 104 Then
+						If NotaDeSaida.CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropria Then
 							' This throws inside the per-note Try, so on these hosted
 							' instances every note logs the same error and none is sent.
 							If Contexto.DsInstanciaBancoDeDados = "DATA SOURCE=203.0.113.10,1500" OrElse Contexto.DsInstanciaBancoDeDados = "DATA SOURCE=203.0.113.11,1500" Then
@@ -157,7 +157,7 @@ Partial Public Class NotaSaidaBP
 						RaiseEvent Andamento(IndiceAtualProcessado, NotasFiscaisDeSaida.Count)
 						RaiseEvent ProcessandoNotaDeSaida()
 
-						If NotaDeSaida.CdTipoNF = 104 Then
+						If NotaDeSaida.CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropria Then
 							If Contexto.DsInstanciaBancoDeDados = "DATA SOURCE=203.0.113.10,1500" OrElse Contexto.DsInstanciaBancoDeDados = "DATA SOURCE=203.0.113.11,1500" Then
 								Throw New Exception("Não é permitido enviar NFCe pelo Banco Hospedado")
 							End If
@@ -288,11 +288,11 @@ Partial Public Class NotaSaidaBP
 
 					' This generates the PDF under \Danfe\ that is printed below.
 					._imprimirDanfe(.CdTipoNF, False, False, .NmPessoa, .NmClienteVeiculo, .NmMotorista, .NoRequisicao, .CdTipoVenda, .NmPessoaCaixa, .CdVeiculo, .NoKm, .NmObservacao)
-					If .CdTipoNF = 103 Then
+					If .CdTipoNF = Enumerador.TipoNF.NFeEmissaoPropria Then
 						' PrintPDF reports failure only through its return value, so a failed
 						' print does not stop the loop.
 						PrintPDF(PrinterName, "A4", BriviLio.Valor.Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS + "\Danfe\" + .DsChaveNfe + "-Nfe.pdf", 1)
-					ElseIf .CdTipoNF = 104 Then
+					ElseIf .CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropria Then
 						PrintPDF(PrinterName, "A4", BriviLio.Valor.Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS + "\Danfe\" + .DsChaveNfe + "-Nfce.pdf", 1)
 					End If
 				End With
@@ -339,11 +339,11 @@ Partial Public Class NotaSaidaBP
 					End If
 
 					._imprimirDanfe(.CdTipoNF, False, False, .NmPessoa, .NmClienteVeiculo, .NmMotorista, .NoRequisicao, .CdTipoVenda, .NmPessoaCaixa, .CdVeiculo, .NoKm, .NmObservacao)
-					If .CdTipoNF = 103 Then
+					If .CdTipoNF = Enumerador.TipoNF.NFeEmissaoPropria Then
 						' Process.Start opens the file in whatever program is associated with
 						' PDF files.
 						Process.Start(BriviLio.Valor.Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS + "\Danfe\" + .DsChaveNfe + "-Nfe.pdf")
-					ElseIf .CdTipoNF = 104 Then
+					ElseIf .CdTipoNF = Enumerador.TipoNF.NFCeEmissaoPropria Then
 						Process.Start(BriviLio.Valor.Comum.Constante.CAMIMHO_ARQUIVOS_COMUNS + "\Danfe\" + .DsChaveNfe + "-Nfce.pdf")
 					End If
 				End With

@@ -70,9 +70,9 @@ Partial Class NotaSaidaDALSQL
         Sql.AppendLine("        End As DsObservacao")
         Sql.AppendLine("FROM    NotaSaida")
 
-        If CdTipoNF = 103 Then
+        If CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
             Sql.Append("WHERE       Cd_TipoNF = @CdTipoNF")
-        ElseIf CdTipoNF = 104 Then
+        ElseIf CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
             Sql.Append("WHERE       Cd_TipoNF = @CdTipoNF")
         End If
 
@@ -83,7 +83,7 @@ Partial Class NotaSaidaDALSQL
         Sql.AppendLine("")
 
         ' The plate, KM and Nm_IdCliente lines are added only for type 103.
-        If CdTipoNF = 103 Then
+        If CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
             Sql.AppendLine("SELECT 'PLACA:' + LTrim(RTrim(IsNull(NotaSaida.Cd_Veiculo,''))) As DsObservacao")
             Sql.AppendLine("FROM   NotaSaida")
             Sql.Append("WHERE       Cd_TipoNF = @CdTipoNF")
@@ -110,9 +110,9 @@ Partial Class NotaSaidaDALSQL
             Sql.AppendLine("SELECT LTrim(RTrim(NotaSaida.Nm_IdCliente)) As DsObservacao")
             Sql.AppendLine("FROM   NotaSaida")
 
-            If CdTipoNF = 103 Then
+            If CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
                 Sql.Append("WHERE       Cd_TipoNF = @CdTipoNF")
-            ElseIf CdTipoNF = 104 Then
+            ElseIf CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
                 Sql.Append("WHERE       Cd_TipoNF = @CdTipoNF")
             End If
 
@@ -131,9 +131,9 @@ Partial Class NotaSaidaDALSQL
         Sql.AppendLine("SELECT  LTrim(RTrim(NotaSaida.Nm_Observacao)) As DsObservacao")
         Sql.AppendLine("FROM    NotaSaida")
 
-        If CdTipoNF = 103 Then
+        If CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
             Sql.Append("WHERE       Cd_TipoNF = @CdTipoNF")
-        ElseIf CdTipoNF = 104 Then
+        ElseIf CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
             Sql.Append("WHERE       Cd_TipoNF = @CdTipoNF")
         End If
 
@@ -152,9 +152,9 @@ Partial Class NotaSaidaDALSQL
         Sql.AppendLine("FROM    Pessoa")
         Sql.AppendLine("        INNER JOIN NotaSaida On NotaSaida.Cd_Pessoa = Pessoa.Cd_Pessoa")
 
-        If CdTipoNF = 103 Then
+        If CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
             Sql.Append("WHERE       Cd_TipoNF = @CdTipoNF")
-        ElseIf CdTipoNF = 104 Then
+        ElseIf CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
             Sql.Append("WHERE       Cd_TipoNF = @CdTipoNF")
         End If
 

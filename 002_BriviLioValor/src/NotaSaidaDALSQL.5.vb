@@ -340,7 +340,7 @@ Partial Friend Class NotaSaidaDALSQL
         ' Only types 104 and 103 build a query; any other CdTipoNF returns an empty string.
         Dim SQL As New StringBuilder
 
-        If CdTipoNF = 104 Then
+        If CdTipoNF = Comum.Enumerador.TipoNF.NFCeEmissaoPropria Then
 
             ' For type 104, a credit sale (Cd_TipoVenda 11 to 19) reports its whole net total as
             ' one row with No_FormaPagamentoNfe 5. UNION ALL then adds every receipt linked to the
@@ -386,7 +386,7 @@ Partial Friend Class NotaSaidaDALSQL
             SQL.AppendLine("                And RecebimentoNotaSaida.Cd_TipoNF = @CdTipoNF")
             SQL.AppendLine("")
 
-        ElseIf CdTipoNF = 103 Then
+        ElseIf CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then
 
             SQL.AppendLine("")
             SQL.AppendLine("-- Venda acertada, NÃO encontrou recebimento para o tipo de NFE- CdTipoNF - 103")

@@ -1118,8 +1118,8 @@ Public Class LanCaixaGeralDALSqlServer
     ''' </summary>
     Private Function _obterComandoCheckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
 
-        Dim strSKL As String = LanCaixaGeralDALSQL._selectUpDateCheckSumDeRegistroPAFSQL()
-        Dim cmd As New SqlCommand(strSKL, conexao)
+        Dim strSQL As String = LanCaixaGeralDALSQL._selectUpDateCheckSumDeRegistroPAFSQL()
+        Dim cmd As New SqlCommand(strSQL, conexao)
 
         cmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
         cmd.Parameters.Add("@No_LancamentoCaixaGeral", SqlDbType.Int, 10, "No_LancamentoCaixaGeral")
@@ -1132,8 +1132,8 @@ Public Class LanCaixaGeralDALSqlServer
     ''' </summary>
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
 
-        Dim strSKL As String = LanCaixaGeralDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim cmd As New SqlCommand(strSKL, conexao)
+        Dim strSQL As String = LanCaixaGeralDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
+        Dim cmd As New SqlCommand(strSQL, conexao)
 
         Return cmd
     End Function

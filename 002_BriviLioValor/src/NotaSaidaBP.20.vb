@@ -686,9 +686,9 @@ Partial Public Class NotaSaidaBP
 
         Dim cliente As New WSCACliente.WSCAClienteClient
 
-        Dim tet As String
+        Dim xmlResposta As String
         Try
-            tet = cliente.XmlVendaCliente(ParametroConciliadoraCartaoBO.DsEmpresaNaConciliadora,
+            xmlResposta = cliente.XmlVendaCliente(ParametroConciliadoraCartaoBO.DsEmpresaNaConciliadora,
                                                     ParametroConciliadoraCartaoBO.DsSenhaNaConciliadora, body)
             cliente.Close()
         Catch
@@ -698,7 +698,7 @@ Partial Public Class NotaSaidaBP
 
         ' The reply is saved before it is checked, so Retorno.xml stays on disk for the error
         ' message to point to. Each call overwrites it.
-        Texto.GravaLinhaArquivoTexto(CAMIMHO_ARQUIVOS_COMUNS & "\VendaConciflex\Retorno.xml", tet)
+        Texto.GravaLinhaArquivoTexto(CAMIMHO_ARQUIVOS_COMUNS & "\VendaConciflex\Retorno.xml", xmlResposta)
 
         Return validarXmlDeRetorno()
 

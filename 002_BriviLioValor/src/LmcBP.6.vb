@@ -497,7 +497,7 @@ Partial Public Class LmcBP
                             .CdAlmoxarifado = 1
                             .CdSisTubulacao = SisTubulacaoBOForEach.CdSisTubulacao
                             .DtMovimento = LmcEmAndamentoBO.DtLmc
-                            .CdTipoMovimentoKardex = 11
+                            .CdTipoMovimentoKardex = Enumerador.TipoMovimentoKardex.Sobra
                             .QtUnidade = LmcEmAndamentoBO.QtDiferenca
                             .VlUnitario = 0
                             .CdTipoKardex = Enumerador.TipoKardex.ProdutoPVenda
@@ -518,7 +518,7 @@ Partial Public Class LmcBP
                             .CdAlmoxarifado = 1
                             .CdSisTubulacao = SisTubulacaoBOForEach.CdSisTubulacao
                             .DtMovimento = LmcEmAndamentoBO.DtLmc
-                            .CdTipoMovimentoKardex = 21
+                            .CdTipoMovimentoKardex = Enumerador.TipoMovimentoKardex.Perda
                             .QtUnidade = LmcEmAndamentoBO.QtDiferenca * -1
                             .VlUnitario = 0
                             .CdTipoKardex = Enumerador.TipoKardex.ProdutoPVenda

@@ -141,10 +141,10 @@ Partial Public Class LmcBP
                     .CdAlmoxarifado = 1 'ALMOXARIFADO PDV
                     .CdSisTubulacao = SisTubulacao.CdSisTubulacao
                     .DtMovimento = LmcEmAndamentoBO.DtLmc
-                    .CdTipoMovimentoKardex = 11 'SOBRA
+                    .CdTipoMovimentoKardex = Enumerador.TipoMovimentoKardex.Sobra 'SOBRA
                     .QtUnidade = LmcEmAndamentoBO.QtDiferenca
                     .VlUnitario = 0
-                    .CdTipoKardex = 1 'PRODUTOS/SERVICOS
+                    .CdTipoKardex = Enumerador.TipoKardex.ProdutoPVenda 'PRODUTOS/SERVICOS
                     .[_incluir]()
                 End With
             ElseIf (LmcEmAndamentoBO.QtDiferenca < 0) Then
@@ -155,10 +155,10 @@ Partial Public Class LmcBP
                     .CdAlmoxarifado = 1 'ALMOXARIFADO PDV
                     .CdSisTubulacao = SisTubulacao.CdSisTubulacao
                     .DtMovimento = LmcEmAndamentoBO.DtLmc
-                    .CdTipoMovimentoKardex = 21 'PERDA
+                    .CdTipoMovimentoKardex = Enumerador.TipoMovimentoKardex.Perda 'PERDA
                     .QtUnidade = LmcEmAndamentoBO.QtDiferenca * -1
                     .VlUnitario = 0
-                    .CdTipoKardex = 1 'PRODUTOS/SERVICOS
+                    .CdTipoKardex = Enumerador.TipoKardex.ProdutoPVenda 'PRODUTOS/SERVICOS
                     .[_incluir]()
                 End With
             End If

@@ -250,10 +250,10 @@ Partial Public Class LmcBP
                             .CdAlmoxarifado = 1
                             .CdSisTubulacao = _Itens.CdSisTubulacao
                             .DtMovimento = LmcBO.DtLmc
-                            .CdTipoMovimentoKardex = 11 'lmc ajuste sobra
+                            .CdTipoMovimentoKardex = Enumerador.TipoMovimentoKardex.Sobra 'lmc ajuste sobra
                             .QtUnidade = _tmpDiferencaTotal
                             .VlUnitario = 0
-                            .CdTipoKardex = 1
+                            .CdTipoKardex = Enumerador.TipoKardex.ProdutoPVenda
                             ._incluir()
                         End With
 
@@ -264,10 +264,10 @@ Partial Public Class LmcBP
                             .CdAlmoxarifado = 1
                             .CdSisTubulacao = _Itens.CdSisTubulacao
                             .DtMovimento = LmcBO.DtLmc
-                            .CdTipoMovimentoKardex = 21 'lmc ajuste perda
+                            .CdTipoMovimentoKardex = Enumerador.TipoMovimentoKardex.Perda 'lmc ajuste perda
                             .QtUnidade = _tmpDiferencaTotal * -1
                             .VlUnitario = 0
-                            .CdTipoKardex = 1
+                            .CdTipoKardex = Enumerador.TipoKardex.ProdutoPVenda
                             ._incluir()
                         End With
                     End If

@@ -1054,7 +1054,7 @@ Public Class PagamentoBP
 				' wide.
 				detalhe = detalhe & CStr(BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmPessoa.Trim.ToString.PadRight(30, CChar(" ")))).Substring(0, 30)
 			Else
-				Throw New Exception("O Nome da empresa de código : " & CStr(PessoaBONaoFuncionaria.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("O Nome da empresa de código : " & PessoaBONaoFuncionaria.CdPessoa.ToString & " está em branco")
 			End If
 			detalhe = detalhe & "SICOOB".PadRight(30, CChar(" "))
 			detalhe = detalhe & New String(" ").PadRight(10, CChar(" "))
@@ -1109,13 +1109,13 @@ Public Class PagamentoBP
 			If Not PessoaBONaoFuncionaria.NmPessoa = Nothing Then
 				detalhe = detalhe & CStr(BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmPessoa.Trim.ToString.PadRight(30, CChar(" ")))).Substring(0, 30)
 			Else
-				Throw New Exception("O Nome do funcionário de código : " & CStr(PessoaBONaoFuncionaria.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("O Nome do funcionário de código : " & PessoaBONaoFuncionaria.CdPessoa.ToString & " está em branco")
 			End If
 			detalhe = detalhe & New String(" ").PadLeft(40, CChar(" "))
 			If Not PessoaBONaoFuncionaria.NmLogradouro = Nothing Then
 				detalhe = detalhe & CStr(BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmLogradouro.Trim.PadRight(30, CChar(" ")))).Substring(0, 30)
 			Else
-				Throw New Exception("O Logradouro do funcionário de código : " & CStr(PessoaBONaoFuncionaria.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("O Logradouro do funcionário de código : " & PessoaBONaoFuncionaria.CdPessoa.ToString & " está em branco")
 			End If
 			' PadLeft does not truncate, so a house number longer than five digits widens the
 			' line.
@@ -1130,20 +1130,20 @@ Public Class PagamentoBP
 			If Not PessoaBONaoFuncionaria.NmCidade = Nothing Then
 				detalhe = detalhe & CStr(BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmCidade.Trim.PadRight(20, CChar(" ")))).Substring(0, 20)
 			Else
-				Throw New Exception("O Cidade do funcionário de código : " & CStr(PessoaBONaoFuncionaria.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("O Cidade do funcionário de código : " & PessoaBONaoFuncionaria.CdPessoa.ToString & " está em branco")
 			End If
 			If Not PessoaBONaoFuncionaria.CdEp = Nothing Then
 				' Only the first five digits of the CEP go in this field. The following three
 				' positions are written as the fixed "000".
 				detalhe = detalhe & ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdEp).ToString.PadLeft(5, "0").Substring(0, 5)
 			Else
-				Throw New Exception("O CEP do funcionário de código : " & CStr(PessoaBONaoFuncionaria.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("O CEP do funcionário de código : " & PessoaBONaoFuncionaria.CdPessoa.ToString & " está em branco")
 			End If
 			detalhe = detalhe & "000"
 			If Not PessoaBONaoFuncionaria.DsSiglaUF = Nothing Then
 				detalhe = detalhe & PessoaBONaoFuncionaria.DsSiglaUF.ToString.PadLeft(2, CChar(" "))
 			Else
-				Throw New Exception("O UF do funcionário de código : " & CStr(PessoaBONaoFuncionaria.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("O UF do funcionário de código : " & PessoaBONaoFuncionaria.CdPessoa.ToString & " está em branco")
 			End If
 			detalhe = detalhe & LoteArquivoCNAB240BO.NoIndicativoFormaDebito.ToString.PadLeft(2, "0")
 			detalhe = detalhe & New String(" ").PadLeft(6, CChar(" "))
@@ -1178,31 +1178,31 @@ Public Class PagamentoBP
 			If RegistroLoteArquivoCNAB240BO.CdBanco <> 0 Then
 				detalhe = detalhe & RegistroLoteArquivoCNAB240BO.CdBanco.ToString.PadLeft(3, "0")
 			Else
-				Throw New Exception("O Banco do funcionário de código : " & CStr(RegistroLoteArquivoCNAB240BO.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("O Banco do funcionário de código : " & RegistroLoteArquivoCNAB240BO.CdPessoa.ToString & " está em branco")
 			End If
 			detalhe = detalhe & RegistroLoteArquivoCNAB240BO.CdAgencia.ToString.PadLeft(5, "0")
 			detalhe = detalhe & RegistroLoteArquivoCNAB240BO.DvAgencia.ToString.Substring(0, 1)
 			If RegistroLoteArquivoCNAB240BO.CdConta <> 0 Then
 				detalhe = detalhe & RegistroLoteArquivoCNAB240BO.CdConta.ToString.PadLeft(12, "0")
 			Else
-				Throw New Exception("O Conta do funcionário de código : " & CStr(RegistroLoteArquivoCNAB240BO.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("O Conta do funcionário de código : " & RegistroLoteArquivoCNAB240BO.CdPessoa.ToString & " está em branco")
 			End If
 			' A blank check digit is rejected. The same digit fills both
 			' one-character positions that follow the account number.
 			If Not String.IsNullOrEmpty(RegistroLoteArquivoCNAB240BO.DvConta) Then
 				detalhe = detalhe & RegistroLoteArquivoCNAB240BO.DvConta.Substring(0, 1)
 			Else
-				Throw New Exception("O Digito da conta do funcionário de código : " & CStr(RegistroLoteArquivoCNAB240BO.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("O Digito da conta do funcionário de código : " & RegistroLoteArquivoCNAB240BO.CdPessoa.ToString & " está em branco")
 			End If
 			If Not String.IsNullOrEmpty(RegistroLoteArquivoCNAB240BO.DvConta) Then
 				detalhe = detalhe & RegistroLoteArquivoCNAB240BO.DvConta.Substring(0, 1)
 			Else
-				Throw New Exception("O Digito da conta do funcionário de código : " & CStr(RegistroLoteArquivoCNAB240BO.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("O Digito da conta do funcionário de código : " & RegistroLoteArquivoCNAB240BO.CdPessoa.ToString & " está em branco")
 			End If
 			If Not PagamentoBO.NmPessoa = Nothing Then
 				detalhe = detalhe & PagamentoBO.NmPessoa.PadRight(30, CChar(" ")).Substring(0, 30)
 			Else
-				Throw New Exception("O nome do funcionário de código : " & CStr(RegistroLoteArquivoCNAB240BO.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("O nome do funcionário de código : " & RegistroLoteArquivoCNAB240BO.CdPessoa.ToString & " está em branco")
 			End If
 			detalhe = detalhe & PagamentoBO.NoContasAPagar.ToString.PadLeft(20, "0")
 			detalhe = detalhe & ValidarCampo.RetirarMarcadores(Format(RegistroLoteArquivoCNAB240BO.DtPagamento, "dd/MM/yyyy"))
@@ -1261,7 +1261,7 @@ Public Class PagamentoBP
 			If Not PessoaBONaoFuncionaria.NmLogradouro = Nothing Then
 				Detalhe = Detalhe & BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmLogradouro).PadRight(30, CChar(" ")).Substring(0, 30)
 			Else
-				Throw New Exception("O logradouro do funcionário de código : " & CStr(RegistroLoteArquivoCNAB240BO.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("O logradouro do funcionário de código : " & RegistroLoteArquivoCNAB240BO.CdPessoa.ToString & " está em branco")
 			End If
 			Detalhe = Detalhe & PessoaBONaoFuncionaria.NoImovel.ToString.PadLeft(5, CChar("0"))
 			If Not PessoaBONaoFuncionaria.DsComplemento = Nothing Then
@@ -1272,23 +1272,23 @@ Public Class PagamentoBP
 			If Not PessoaBONaoFuncionaria.NmBairro = Nothing Then
 				Detalhe = Detalhe & BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmBairro.PadRight(15, CChar(" "))).Substring(0, 15)
 			Else
-				Throw New Exception("O bairro do funcionário de código : " & CStr(RegistroLoteArquivoCNAB240BO.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("O bairro do funcionário de código : " & RegistroLoteArquivoCNAB240BO.CdPessoa.ToString & " está em branco")
 			End If
 			If Not PessoaBONaoFuncionaria.NmCidade = Nothing Then
 				Detalhe = Detalhe & BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmCidade.PadRight(20, CChar(" "))).Substring(0, 20)
 			Else
-				Throw New Exception("A cidade do funcionário de código : " & CStr(RegistroLoteArquivoCNAB240BO.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("A cidade do funcionário de código : " & RegistroLoteArquivoCNAB240BO.CdPessoa.ToString & " está em branco")
 			End If
 			If Not PessoaBONaoFuncionaria.CdEp = Nothing Then
 				Detalhe = Detalhe & ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdEp).PadLeft(5, "0").Substring(0, 5)
 			Else
-				Throw New Exception("O CEP do funcionário de código : " & CStr(RegistroLoteArquivoCNAB240BO.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("O CEP do funcionário de código : " & RegistroLoteArquivoCNAB240BO.CdPessoa.ToString & " está em branco")
 			End If
 			Detalhe = Detalhe & "000"
 			If Not PessoaBONaoFuncionaria.DsSiglaUF = Nothing Then
 				Detalhe = Detalhe & PessoaBONaoFuncionaria.DsSiglaUF.PadRight(2, CChar(" "))
 			Else
-				Throw New Exception("A UF do funcionário de código : " & CStr(RegistroLoteArquivoCNAB240BO.CdPessoa.ToString) & " está em branco")
+				Throw New Exception("A UF do funcionário de código : " & RegistroLoteArquivoCNAB240BO.CdPessoa.ToString & " está em branco")
 			End If
 			Detalhe = Detalhe & ValidarCampo.RetirarMarcadores(Format(PagamentoBO.DtPagamento, "dd/MM/yyyy"))
 			Detalhe = Detalhe & (Replace(Replace(Math.Abs(Math.Round(PagamentoBO.VlPagamento, 2)), ".", ""), ",", "")).ToString.PadLeft(15, "0").Substring(0, 15)

@@ -1052,7 +1052,7 @@ Public Class PagamentoBP
 				' The name is padded to 30 characters before Substring. This means a short name is
 				' filled with spaces and a long name is cut, so the field is always exactly 30
 				' wide.
-				detalhe = detalhe & CStr(BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmPessoa.Trim.ToString.PadRight(30, CChar(" ")))).Substring(0, 30)
+				detalhe = detalhe & BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmPessoa.Trim.ToString.PadRight(30, CChar(" "))).Substring(0, 30)
 			Else
 				Throw New Exception("O Nome da empresa de código : " & PessoaBONaoFuncionaria.CdPessoa.ToString & " está em branco")
 			End If
@@ -1107,13 +1107,13 @@ Public Class PagamentoBP
 			detalhe = detalhe & PagamentoBO.DvConta.ToString.PadLeft(1, "0")
 			detalhe = detalhe & PagamentoBO.DvConta.ToString.PadLeft(1, "0")
 			If Not PessoaBONaoFuncionaria.NmPessoa = Nothing Then
-				detalhe = detalhe & CStr(BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmPessoa.Trim.ToString.PadRight(30, CChar(" ")))).Substring(0, 30)
+				detalhe = detalhe & BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmPessoa.Trim.ToString.PadRight(30, CChar(" "))).Substring(0, 30)
 			Else
 				Throw New Exception("O Nome do funcionário de código : " & PessoaBONaoFuncionaria.CdPessoa.ToString & " está em branco")
 			End If
 			detalhe = detalhe & New String(" ").PadLeft(40, CChar(" "))
 			If Not PessoaBONaoFuncionaria.NmLogradouro = Nothing Then
-				detalhe = detalhe & CStr(BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmLogradouro.Trim.PadRight(30, CChar(" ")))).Substring(0, 30)
+				detalhe = detalhe & BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmLogradouro.Trim.PadRight(30, CChar(" "))).Substring(0, 30)
 			Else
 				Throw New Exception("O Logradouro do funcionário de código : " & PessoaBONaoFuncionaria.CdPessoa.ToString & " está em branco")
 			End If
@@ -1123,12 +1123,12 @@ Public Class PagamentoBP
 			' The complement is the only optional address field. When it is missing, 15 spaces are
 			' written, while a missing street, city, CEP or UF throws.
 			If Not PessoaBONaoFuncionaria.DsComplemento = Nothing Then
-				detalhe = detalhe & CStr(BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.DsComplemento.Trim.PadRight(15, CChar(" ")))).Substring(0, 15)
+				detalhe = detalhe & BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.DsComplemento.Trim.PadRight(15, CChar(" "))).Substring(0, 15)
 			Else
 				detalhe = detalhe & New String(" ").PadRight(15, CChar(" "))
 			End If
 			If Not PessoaBONaoFuncionaria.NmCidade = Nothing Then
-				detalhe = detalhe & CStr(BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmCidade.Trim.PadRight(20, CChar(" ")))).Substring(0, 20)
+				detalhe = detalhe & BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmCidade.Trim.PadRight(20, CChar(" "))).Substring(0, 20)
 			Else
 				Throw New Exception("O Cidade do funcionário de código : " & PessoaBONaoFuncionaria.CdPessoa.ToString & " está em branco")
 			End If

@@ -1040,7 +1040,7 @@ Public Class PagamentoBP
 			' are removed and "2" otherwise.
 			detalhe = detalhe & If(ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdCgcCpf).Length = 11, "1", "2")
 			detalhe = detalhe & ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdCgcCpf).PadLeft(14, "0")
-			detalhe = detalhe & PagamentoBO.DsConvenioNoBanco.ToString.PadRight(20, CChar(" "))
+			detalhe = detalhe & PagamentoBO.DsConvenioNoBanco.PadRight(20, CChar(" "))
 			detalhe = detalhe & PagamentoBO.CdAgencia.ToString.PadLeft(5, "0")
 			detalhe = detalhe & PagamentoBO.DvAgencia.ToString.PadLeft(1, "0")
 			detalhe = detalhe & PagamentoBO.CdConta.ToString.PadLeft(12, "0")
@@ -1052,7 +1052,7 @@ Public Class PagamentoBP
 				' The name is padded to 30 characters before Substring. This means a short name is
 				' filled with spaces and a long name is cut, so the field is always exactly 30
 				' wide.
-				detalhe = detalhe & BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmPessoa.Trim.ToString.PadRight(30, CChar(" "))).Substring(0, 30)
+				detalhe = detalhe & BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmPessoa.Trim.PadRight(30, CChar(" "))).Substring(0, 30)
 			Else
 				Throw New Exception("O Nome da empresa de código : " & PessoaBONaoFuncionaria.CdPessoa.ToString & " está em branco")
 			End If
@@ -1100,14 +1100,14 @@ Public Class PagamentoBP
 			detalhe = detalhe & New String(" ").PadLeft(1, CChar(" "))
 			detalhe = detalhe & If(ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdCgcCpf).Length = 11, "1", "2")
 			detalhe = detalhe & ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdCgcCpf).PadLeft(14, "0")
-			detalhe = detalhe & PagamentoBO.DsConvenioNoBanco.ToString.PadRight(20, CChar(" "))
+			detalhe = detalhe & PagamentoBO.DsConvenioNoBanco.PadRight(20, CChar(" "))
 			detalhe = detalhe & PagamentoBO.CdAgencia.ToString.PadLeft(5, "0")
 			detalhe = detalhe & PagamentoBO.DvAgencia.ToString.PadLeft(1, "0")
 			detalhe = detalhe & PagamentoBO.CdConta.ToString.PadLeft(12, "0")
 			detalhe = detalhe & PagamentoBO.DvConta.ToString.PadLeft(1, "0")
 			detalhe = detalhe & PagamentoBO.DvConta.ToString.PadLeft(1, "0")
 			If Not PessoaBONaoFuncionaria.NmPessoa = Nothing Then
-				detalhe = detalhe & BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmPessoa.Trim.ToString.PadRight(30, CChar(" "))).Substring(0, 30)
+				detalhe = detalhe & BriviLio.Valor.Comum.Texto.RemoveAcentos(PessoaBONaoFuncionaria.NmPessoa.Trim.PadRight(30, CChar(" "))).Substring(0, 30)
 			Else
 				Throw New Exception("O Nome do funcionário de código : " & PessoaBONaoFuncionaria.CdPessoa.ToString & " está em branco")
 			End If
@@ -1135,13 +1135,13 @@ Public Class PagamentoBP
 			If Not PessoaBONaoFuncionaria.CdEp = Nothing Then
 				' Only the first five digits of the CEP go in this field. The following three
 				' positions are written as the fixed "000".
-				detalhe = detalhe & ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdEp).ToString.PadLeft(5, "0").Substring(0, 5)
+				detalhe = detalhe & ValidarCampo.RetirarMarcadores(PessoaBONaoFuncionaria.CdEp).PadLeft(5, "0").Substring(0, 5)
 			Else
 				Throw New Exception("O CEP do funcionário de código : " & PessoaBONaoFuncionaria.CdPessoa.ToString & " está em branco")
 			End If
 			detalhe = detalhe & "000"
 			If Not PessoaBONaoFuncionaria.DsSiglaUF = Nothing Then
-				detalhe = detalhe & PessoaBONaoFuncionaria.DsSiglaUF.ToString.PadLeft(2, CChar(" "))
+				detalhe = detalhe & PessoaBONaoFuncionaria.DsSiglaUF.PadLeft(2, CChar(" "))
 			Else
 				Throw New Exception("O UF do funcionário de código : " & PessoaBONaoFuncionaria.CdPessoa.ToString & " está em branco")
 			End If

@@ -106,27 +106,27 @@ Public Class ProdutoTransferenciaBP
                     If Not DReader.Item("Cd_PessoaUsuaria") Is System.DBNull.Value Then
                         .CdPessoaUsuaria = CType(DReader.Item("Cd_PessoaUsuaria"), Int32)
                     Else
-                        .CdPessoaUsuaria = CType(0, Int32)
+                        .CdPessoaUsuaria = 0
                     End If
                     If Not DReader.Item("Cd_ProdutoBaixa") Is System.DBNull.Value Then
                         .CdProdutoBaixa = CType(DReader.Item("Cd_ProdutoBaixa"), Int32)
                     Else
-                        .CdProdutoBaixa = CType(0, Int32)
+                        .CdProdutoBaixa = 0
                     End If
                     If Not DReader.Item("Cd_ProdutoEntrada") Is System.DBNull.Value Then
                         .CdProdutoEntrada = CType(DReader.Item("Cd_ProdutoEntrada"), Int32)
                     Else
-                        .CdProdutoEntrada = CType(0, Int32)
+                        .CdProdutoEntrada = 0
                     End If
                     If Not DReader.Item("Ic_Sincronizado") Is System.DBNull.Value Then
                         .IcSincronizado = CType(DReader.Item("Ic_Sincronizado"), Boolean)
                     Else
-                        .IcSincronizado = CType(False, Boolean)
+                        .IcSincronizado = False
                     End If
                     If Not DReader.Item("Ic_TransferenciaAutomatica") Is System.DBNull.Value Then
                         .IcTransferenciaAutomatica = CType(DReader.Item("Ic_TransferenciaAutomatica"), Boolean)
                     Else
-                        .IcTransferenciaAutomatica = CType(False, Boolean)
+                        .IcTransferenciaAutomatica = False
                     End If
                     If Not DReader.Item("Qt_FatorMultiplicacao") Is System.DBNull.Value Then
                         .QtFatorMultiplicacao = CType(DReader.Item("Qt_FatorMultiplicacao"), Decimal)
@@ -136,7 +136,7 @@ Public Class ProdutoTransferenciaBP
                     If Not DReader.Item("No_CheckSum") Is System.DBNull.Value Then
                         .NoCheckSum = CType(DReader.Item("No_CheckSum"), Int32)
                     Else
-                        .NoCheckSum = CType(0, Int32)
+                        .NoCheckSum = 0
                     End If
                 End With
                 ProdutoTransferenciaBOs.Add(ProdutoTransferenciaBO)
@@ -160,7 +160,7 @@ Public Class ProdutoTransferenciaBP
     End Function
 
     Public Function Obter(ByRef CdPessoaUsuaria As System.Int32, ByRef CdProdutoBaixa As System.Int32, ByRef CdProdutoEntrada As System.Int32) As ProdutoTransferenciaBO
-        If CdPessoaUsuaria = 0 And CdProdutoBaixa = 0 And CdProdutoEntrada = CType(0, Int32) Then Throw New Exception("Erro na consulta da ProdutoTransferencia, não foi informado o código para pesquisa")
+        If CdPessoaUsuaria = 0 And CdProdutoBaixa = 0 And CdProdutoEntrada = 0 Then Throw New Exception("Erro na consulta da ProdutoTransferencia, não foi informado o código para pesquisa")
 
         Dim SQLDAL As IProdutoTransferenciaDAL = FabricaDeDados.FabricarProdutoTransferenciaDAL
         Dim DReader As DbDataReader
@@ -183,27 +183,27 @@ Public Class ProdutoTransferenciaBP
                     If Not DReader.Item("Cd_PessoaUsuaria") Is System.DBNull.Value Then
                         .CdPessoaUsuaria = CType(DReader.Item("Cd_PessoaUsuaria"), Int32)
                     Else
-                        .CdPessoaUsuaria = CType(0, Int32)
+                        .CdPessoaUsuaria = 0
                     End If
                     If Not DReader.Item("Cd_ProdutoBaixa") Is System.DBNull.Value Then
                         .CdProdutoBaixa = CType(DReader.Item("Cd_ProdutoBaixa"), Int32)
                     Else
-                        .CdProdutoBaixa = CType(0, Int32)
+                        .CdProdutoBaixa = 0
                     End If
                     If Not DReader.Item("Cd_ProdutoEntrada") Is System.DBNull.Value Then
                         .CdProdutoEntrada = CType(DReader.Item("Cd_ProdutoEntrada"), Int32)
                     Else
-                        .CdProdutoEntrada = CType(0, Int32)
+                        .CdProdutoEntrada = 0
                     End If
                     If Not DReader.Item("Ic_Sincronizado") Is System.DBNull.Value Then
                         .IcSincronizado = CType(DReader.Item("Ic_Sincronizado"), Boolean)
                     Else
-                        .IcSincronizado = CType(False, Boolean)
+                        .IcSincronizado = False
                     End If
                     If Not DReader.Item("Ic_TransferenciaAutomatica") Is System.DBNull.Value Then
                         .IcTransferenciaAutomatica = CType(DReader.Item("Ic_TransferenciaAutomatica"), Boolean)
                     Else
-                        .IcTransferenciaAutomatica = CType(False, Boolean)
+                        .IcTransferenciaAutomatica = False
                     End If
                     If Not DReader.Item("Qt_FatorMultiplicacao") Is System.DBNull.Value Then
                         .QtFatorMultiplicacao = CType(DReader.Item("Qt_FatorMultiplicacao"), Decimal)
@@ -213,7 +213,7 @@ Public Class ProdutoTransferenciaBP
                     If Not DReader.Item("No_CheckSum") Is System.DBNull.Value Then
                         .NoCheckSum = CType(DReader.Item("No_CheckSum"), Int32)
                     Else
-                        .NoCheckSum = CType(0, Int32)
+                        .NoCheckSum = 0
                     End If
                 End With
 
@@ -259,27 +259,27 @@ Public Class ProdutoTransferenciaBP
                     If Not DReader.Item("Cd_PessoaUsuaria") Is System.DBNull.Value Then
                         .CdPessoaUsuaria = CType(DReader.Item("Cd_PessoaUsuaria"), Int32)
                     Else
-                        .CdPessoaUsuaria = CType(0, Int32)
+                        .CdPessoaUsuaria = 0
                     End If
                     If Not DReader.Item("Cd_ProdutoBaixa") Is System.DBNull.Value Then
                         .CdProdutoBaixa = CType(DReader.Item("Cd_ProdutoBaixa"), Int32)
                     Else
-                        .CdProdutoBaixa = CType(0, Int32)
+                        .CdProdutoBaixa = 0
                     End If
                     If Not DReader.Item("Cd_ProdutoEntrada") Is System.DBNull.Value Then
                         .CdProdutoEntrada = CType(DReader.Item("Cd_ProdutoEntrada"), Int32)
                     Else
-                        .CdProdutoEntrada = CType(0, Int32)
+                        .CdProdutoEntrada = 0
                     End If
                     If Not DReader.Item("Ic_Sincronizado") Is System.DBNull.Value Then
                         .IcSincronizado = CType(DReader.Item("Ic_Sincronizado"), Boolean)
                     Else
-                        .IcSincronizado = CType(False, Boolean)
+                        .IcSincronizado = False
                     End If
                     If Not DReader.Item("Ic_TransferenciaAutomatica") Is System.DBNull.Value Then
                         .IcTransferenciaAutomatica = CType(DReader.Item("Ic_TransferenciaAutomatica"), Boolean)
                     Else
-                        .IcTransferenciaAutomatica = CType(False, Boolean)
+                        .IcTransferenciaAutomatica = False
                     End If
                     If Not DReader.Item("Qt_FatorMultiplicacao") Is System.DBNull.Value Then
                         .QtFatorMultiplicacao = CType(DReader.Item("Qt_FatorMultiplicacao"), Decimal)
@@ -289,7 +289,7 @@ Public Class ProdutoTransferenciaBP
                     If Not DReader.Item("No_CheckSum") Is System.DBNull.Value Then
                         .NoCheckSum = CType(DReader.Item("No_CheckSum"), Int32)
                     Else
-                        .NoCheckSum = CType(0, Int32)
+                        .NoCheckSum = 0
                     End If
                 End With
                 ProdutoTransferenciaBOs.Add(ProdutoTransferenciaBO)
@@ -312,7 +312,7 @@ Public Class ProdutoTransferenciaBP
     End Function
 
     Friend Function _obter(ByRef CdPessoaUsuaria As System.Int32, ByRef CdProdutoBaixa As System.Int32, ByRef CdProdutoEntrada As System.Int32) As ProdutoTransferenciaBO
-        If CdPessoaUsuaria = 0 And CdProdutoBaixa = 0 And CdProdutoEntrada = CType(0, Int32) Then Throw New Exception("Erro na consulta da ProdutoTransferencia, não foi informado o código para pesquisa")
+        If CdPessoaUsuaria = 0 And CdProdutoBaixa = 0 And CdProdutoEntrada = 0 Then Throw New Exception("Erro na consulta da ProdutoTransferencia, não foi informado o código para pesquisa")
 
         Dim SQLDAL As IProdutoTransferenciaDAL = FabricaDeDados.FabricarProdutoTransferenciaDAL
         Dim DReader As DbDataReader
@@ -334,27 +334,27 @@ Public Class ProdutoTransferenciaBP
                     If Not DReader.Item("Cd_PessoaUsuaria") Is System.DBNull.Value Then
                         .CdPessoaUsuaria = CType(DReader.Item("Cd_PessoaUsuaria"), Int32)
                     Else
-                        .CdPessoaUsuaria = CType(0, Int32)
+                        .CdPessoaUsuaria = 0
                     End If
                     If Not DReader.Item("Cd_ProdutoBaixa") Is System.DBNull.Value Then
                         .CdProdutoBaixa = CType(DReader.Item("Cd_ProdutoBaixa"), Int32)
                     Else
-                        .CdProdutoBaixa = CType(0, Int32)
+                        .CdProdutoBaixa = 0
                     End If
                     If Not DReader.Item("Cd_ProdutoEntrada") Is System.DBNull.Value Then
                         .CdProdutoEntrada = CType(DReader.Item("Cd_ProdutoEntrada"), Int32)
                     Else
-                        .CdProdutoEntrada = CType(0, Int32)
+                        .CdProdutoEntrada = 0
                     End If
                     If Not DReader.Item("Ic_Sincronizado") Is System.DBNull.Value Then
                         .IcSincronizado = CType(DReader.Item("Ic_Sincronizado"), Boolean)
                     Else
-                        .IcSincronizado = CType(False, Boolean)
+                        .IcSincronizado = False
                     End If
                     If Not DReader.Item("Ic_TransferenciaAutomatica") Is System.DBNull.Value Then
                         .IcTransferenciaAutomatica = CType(DReader.Item("Ic_TransferenciaAutomatica"), Boolean)
                     Else
-                        .IcTransferenciaAutomatica = CType(False, Boolean)
+                        .IcTransferenciaAutomatica = False
                     End If
                     If Not DReader.Item("Qt_FatorMultiplicacao") Is System.DBNull.Value Then
                         .QtFatorMultiplicacao = CType(DReader.Item("Qt_FatorMultiplicacao"), Decimal)
@@ -364,7 +364,7 @@ Public Class ProdutoTransferenciaBP
                     If Not DReader.Item("No_CheckSum") Is System.DBNull.Value Then
                         .NoCheckSum = CType(DReader.Item("No_CheckSum"), Int32)
                     Else
-                        .NoCheckSum = CType(0, Int32)
+                        .NoCheckSum = 0
                     End If
                 End With
 

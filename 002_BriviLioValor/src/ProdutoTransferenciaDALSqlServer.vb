@@ -452,7 +452,7 @@ Public Class ProdutoTransferenciaDALSqlServer
 		Try
 			' True only when the validation query returns 0. Any other count leaves the result
 			' False.
-			If cmd.ExecuteScalar = CInt(0) Then
+			If cmd.ExecuteScalar = 0 Then
 				ret = True
 			End If
 			Return ret
@@ -501,7 +501,7 @@ Public Class ProdutoTransferenciaDALSqlServer
 
 		Try
 			' As with the table check, True only when the scalar equals 0.
-			If cmd.ExecuteScalar = CInt(0) Then
+			If cmd.ExecuteScalar = 0 Then
 				ret = True
 			End If
 			Return ret

@@ -116,7 +116,7 @@ Public Class RelFinanceiro1BP
                     If dr.Item("Vl_Soma1") IsNot DBNull.Value Then
                         .VlSoma1 = CDec(dr.Item("Vl_Soma1"))
                     Else
-                        .VlSoma1 = CDec(Decimal.Zero)
+                        .VlSoma1 = Decimal.Zero
                     End If
 
 
@@ -188,7 +188,7 @@ Public Class RelFinanceiro1BP
                     If dr.Item("Vl_Soma1") IsNot DBNull.Value Then
                         .VlSoma1 = CDec(dr.Item("Vl_Soma1"))
                     Else
-                        .VlSoma1 = CDec(Decimal.Zero)
+                        .VlSoma1 = Decimal.Zero
                     End If
 
 
@@ -252,7 +252,7 @@ Public Class RelFinanceiro1BP
                     If dr.Item("Vl_Soma1") IsNot DBNull.Value Then
                         .VlSoma1 = CDec(dr.Item("Vl_Soma1"))
                     Else
-                        .VlSoma1 = CDec(Decimal.Zero)
+                        .VlSoma1 = Decimal.Zero
                     End If
 
 
@@ -315,7 +315,7 @@ Public Class RelFinanceiro1BP
                     If dr.Item("Vl_Soma1") IsNot DBNull.Value Then
                         .VlSoma1 = CDec(dr.Item("Vl_Soma1"))
                     Else
-                        .VlSoma1 = CDec(Decimal.Zero)
+                        .VlSoma1 = Decimal.Zero
                     End If
 
 

@@ -523,7 +523,7 @@ Public Class ResgateDeChequeBO
         If Me.NoEdicaoObjeto = Enumerador.TipoEdicao.Alteracao Then
             Dim numeroCheckSum As Integer = DalResgateDeCheque._obterNoCheckSum(BDados, Me.CdResgateDeCheque, Me.CdPessoaUsuaria)
 
-            If CInt(numeroCheckSum) <> CInt(Me.NoCheckSum) Then
+            If numeroCheckSum <> Me.NoCheckSum Then
                 lstErros.Add(New ExceptionValidacaoVO("CdResgateDeCheque", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
                 existeErro = True
             End If

@@ -89,7 +89,7 @@ Friend Class ResgateProgramaFidelidadeDALSQL
             SQL.AppendLine("ContaFidelidade.Cd_ClienteFidelidade=@CdClienteFidelidade")
         End If
         ' The date range applies only when both bounds are set. Between includes both ends.
-        If CDate(HrResgateProgramaFidelidadeInicial) <> Nothing And CDate(HrResgateProgramaFidelidadeFinal) <> Nothing Then
+        If HrResgateProgramaFidelidadeInicial <> Nothing And HrResgateProgramaFidelidadeFinal <> Nothing Then
             If Not MontaWhere Then
                 SQL.AppendLine("WHERE    ")
                 MontaWhere = True

@@ -90,7 +90,7 @@ Public Class ParametroTerminalTEFDALSqlServer : Implements IParametroTerminalTEF
             comando = Me._consultarComandoIncluir(.Conexao)
         End With
 
-        With CType(ParametroTerminalTEFBO, ParametroTerminalTEFBO)
+        With ParametroTerminalTEFBO
 
             ' An Integer compared with Nothing is compared with 0, so a user code of 0 is written
             ' as NULL rather than 0.
@@ -227,7 +227,7 @@ Public Class ParametroTerminalTEFDALSqlServer : Implements IParametroTerminalTEF
             comando = Me._consultarComandoAtualizar(.Conexao)
         End With
 
-        With CType(ParametroTerminalTEFBO, ParametroTerminalTEFBO)
+        With ParametroTerminalTEFBO
 
             If .CdPessoaUsuaria <> Nothing Then
                 comando.Parameters("@Cd_PessoaUsuaria").Value = .CdPessoaUsuaria

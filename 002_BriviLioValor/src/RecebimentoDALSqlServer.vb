@@ -165,7 +165,7 @@ Public Class RecebimentoDALSqlServer
         ' connection unless multiple active result sets are enabled. This applies to every method
         ' here that returns a DbDataReader.
         Try
-            Return CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            Return _comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             ' SQL errors are wrapped in ExecuteSqlException, whose message comes from
             ' ParaString.MergeSqlEParametro applied to the command and the error. The SqlException
@@ -200,7 +200,7 @@ Public Class RecebimentoDALSqlServer
         End If
 
         Try
-            Return CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            Return _comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception
@@ -979,7 +979,7 @@ Public Class RecebimentoDALSqlServer
             End With
         End If
         Try
-            Return CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            Return _comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception
@@ -1003,7 +1003,7 @@ Public Class RecebimentoDALSqlServer
             End With
         End If
         Try
-            Return CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            Return _comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception
@@ -1029,7 +1029,7 @@ Public Class RecebimentoDALSqlServer
         End With
 
         Try
-            Return CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            Return _comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception
@@ -1134,7 +1134,7 @@ Public Class RecebimentoDALSqlServer
 
         Try
             Dim _reader As SqlClient.SqlDataReader
-            _reader = CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            _reader = _comando.ExecuteReader
             Return _reader
 
         Catch ex As SqlClient.SqlException
@@ -1168,7 +1168,7 @@ Public Class RecebimentoDALSqlServer
         End If
 
         Try
-            Return CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            Return _comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception
@@ -1193,7 +1193,7 @@ Public Class RecebimentoDALSqlServer
         End If
 
         Try
-            Return CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            Return _comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception
@@ -1224,7 +1224,7 @@ Public Class RecebimentoDALSqlServer
         End If
 
         Try
-            Return CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            Return _comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception
@@ -1251,7 +1251,7 @@ Public Class RecebimentoDALSqlServer
         End If
 
         Try
-            Return CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            Return _comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception
@@ -1278,7 +1278,7 @@ Public Class RecebimentoDALSqlServer
         End If
 
         Try
-            Return CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            Return _comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception
@@ -1363,7 +1363,7 @@ Public Class RecebimentoDALSqlServer
         End With
 
         Try
-            Return CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            Return _comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception
@@ -1397,7 +1397,7 @@ Public Class RecebimentoDALSqlServer
 
         Try
             Dim _reader As SqlClient.SqlDataReader
-            _reader = CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            _reader = _comando.ExecuteReader
             Return _reader
 
         Catch ex As SqlClient.SqlException
@@ -1472,7 +1472,7 @@ Public Class RecebimentoDALSqlServer
         End If
 
         Try
-            Return CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            Return _comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception
@@ -1696,7 +1696,7 @@ Public Class RecebimentoDALSqlServer
         Dim _comando As New SqlClient.SqlCommand(_sql, BDados.Conexao)
 
         Try
-            Return CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            Return _comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception
@@ -1713,7 +1713,7 @@ Public Class RecebimentoDALSqlServer
         Dim _comando As New SqlClient.SqlCommand(_sql, BDados.Conexao)
 
         Try
-            Return CType(_comando.ExecuteReader, SqlClient.SqlDataReader)
+            Return _comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception

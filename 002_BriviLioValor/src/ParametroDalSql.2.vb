@@ -34,7 +34,7 @@ Partial Friend Class ParametroDALSQL
             End If
         Next
 
-        Return sRetorno.ToString
+        Return sRetorno
 
     End Function
 
@@ -61,7 +61,7 @@ Partial Friend Class ParametroDALSQL
             End If
         Next
 
-        Return sRetorno.ToString
+        Return sRetorno
 
     End Function
 #End Region

@@ -21,7 +21,7 @@ Public Class ProdutoFornecedorDALSqlServer
                                                       Optional CdProduto As Integer = 0, _
                                                       Optional CdProdutoFornecedor As String = "") As Common.DbDataReader Implements IProdutoFornecedorDAL._consultar
         Dim sql As String = ProdutoFornecedorDALSQL._consultarSQLSelect(CdFornecedor, CdOperacao, CdPessoaUsuaria, CdProduto, CdProdutoFornecedor)
-        Dim comando As New SqlClient.SqlCommand(sql.ToString, BDados.Conexao)
+        Dim comando As New SqlClient.SqlCommand(sql, BDados.Conexao)
 
         ' Nothing compares as 0 for an Integer, so a zero code counts as not given and its
         ' parameter is left out. The same values go to the SQL builder above, so the builder and
@@ -80,7 +80,7 @@ Public Class ProdutoFornecedorDALSqlServer
     Private Function _obter(ByRef BDados As BancoDeDados, ByRef CdFornecedor As Integer, ByRef CdPessoaUsuaria As Integer, _
                                                   ByRef CdProdutoFornecedor As String) As Common.DbDataReader Implements IProdutoFornecedorDAL._obter
         Dim sql As String = ProdutoFornecedorDALSQL._obterSQLSelect(CdFornecedor, CdPessoaUsuaria, CdProdutoFornecedor)
-        Dim comando As New SqlClient.SqlCommand(sql.ToString, BDados.Conexao)
+        Dim comando As New SqlClient.SqlCommand(sql, BDados.Conexao)
 
         If CdFornecedor <> Nothing Then
             With comando
@@ -243,7 +243,7 @@ Public Class ProdutoFornecedorDALSqlServer
     Private Function _existe(ByRef BDados As BancoDeDados, ByRef CdFornecedor As Integer, ByRef CdPessoaUsuaria As Integer, _
                                                    ByRef CdProdutoFornecedor As String) As Boolean Implements IProdutoFornecedorDAL._existe
         Dim sql As String = ProdutoFornecedorDALSQL._existeSQLSelect(CdFornecedor, CdPessoaUsuaria, CdProdutoFornecedor)
-        Dim comando As New SqlClient.SqlCommand(sql.ToString, BDados.Conexao)
+        Dim comando As New SqlClient.SqlCommand(sql, BDados.Conexao)
 
         If CdFornecedor <> Nothing Then
             With comando
@@ -302,7 +302,7 @@ Public Class ProdutoFornecedorDALSqlServer
                               ByRef CdProdutoFornecedor As String) As Integer Implements IProdutoFornecedorDAL._obterNoCheckSum
 
         Dim sql As String = ProdutoFornecedorDALSQL._obterNoCheckSumSQLSelect(CdFornecedor, CdPessoaUsuaria, CdProdutoFornecedor)
-        Dim comando As New SqlClient.SqlCommand(sql.ToString, BDados.Conexao)
+        Dim comando As New SqlClient.SqlCommand(sql, BDados.Conexao)
 
         If CdFornecedor <> Nothing Then
             With comando
@@ -386,7 +386,7 @@ Public Class ProdutoFornecedorDALSqlServer
 
     Private Function _validarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) As Boolean Implements IProdutoFornecedorDAL._validarCheckSumDeTabelaPAF
         Dim sql As String = ProdutoFornecedorDALSQL._selectValidarCheckSumDeTabelaPAFSQL()
-        Dim comando As New SqlClient.SqlCommand(sql.ToString, BDados.Conexao)
+        Dim comando As New SqlClient.SqlCommand(sql, BDados.Conexao)
         Dim resultado As Boolean = False
 
         Try
@@ -404,7 +404,7 @@ Public Class ProdutoFornecedorDALSqlServer
 
     Private Function _validarCheckSumDeRegistroPAF(ByRef BDados As BancoDeDados, ByRef ProdutoFornecedorBO As ProdutoFornecedorBO) As Boolean Implements IProdutoFornecedorDAL._validarCheckSumDeRegistroPAF
         Dim sql As String = ProdutoFornecedorDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
-        Dim comando As New SqlClient.SqlCommand(sql.ToString, BDados.Conexao)
+        Dim comando As New SqlClient.SqlCommand(sql, BDados.Conexao)
         Dim resultado As Boolean
         With ProdutoFornecedorBO
             ' Zero keys and an empty code are sent as DBNull, as the checksum update does.

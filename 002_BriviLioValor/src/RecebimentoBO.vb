@@ -2006,7 +2006,7 @@ Public Class RecebimentoBO
 		Dim msgErro As String = dal._validarExclusaoDoRecebimento(BDados, Me.CdPessoaUsuaria, Me.NoRecebimento)
 
 		If msgErro <> String.Empty Then
-			Throw New Exception(msgErro.ToString)
+			Throw New Exception(msgErro)
 		End If
 
 	End Sub

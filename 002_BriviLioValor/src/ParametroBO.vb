@@ -538,9 +538,9 @@ Public Class ParametroBO
     Friend Sub _salvar()
         Try
             ' 1 always inserts and 2 always alters, without checking whether a row already exists.
-            If NoEdicaoObjeto = 1 Then
+            If NoEdicaoObjeto = Enumerador.TipoEdicao.Inclusao Then
                 _incluir()
-            ElseIf NoEdicaoObjeto = 2 Then
+            ElseIf NoEdicaoObjeto = Enumerador.TipoEdicao.Alteracao Then
                 _alterar()
             Else
                 ' For any other edit type, whether a row exists decides between alteration and
@@ -720,7 +720,7 @@ Public Class ParametroBO
         End If
 
         'se for uma alteração
-        If NoEdicaoObjeto = 2 Then
+        If NoEdicaoObjeto = Enumerador.TipoEdicao.Alteracao Then
             'Verifica se o CheckSum é o mesmo do banco
             If dal._obterNoCheckSum(BDados) <> Me.NoCheckSum Then
                 _listaExceptionValidacoes.Add(New ExceptionValidacaoVO("CdParamentro", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))

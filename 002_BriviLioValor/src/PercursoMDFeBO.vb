@@ -267,9 +267,9 @@ Public Class PercursoMDFeBO
         Try
             ' Mode 1 always inserts and mode 2 always updates. Any other mode asks the database
             ' whether the key exists.
-            If (NoEdicaoObjeto = 1) Then
+            If (NoEdicaoObjeto = Enumerador.TipoEdicao.Inclusao) Then
                 _incluir()
-            ElseIf (NoEdicaoObjeto = 2) Then
+            ElseIf (NoEdicaoObjeto = Enumerador.TipoEdicao.Alteracao) Then
                 _alterar()
             Else
                 Dim dal As IPercursoMDFeDal
@@ -369,7 +369,7 @@ Public Class PercursoMDFeBO
         If (IcSincronizando) Then
             Return
         End If
-		If (Me.NoEdicaoObjeto = 2) Then
+		If (Me.NoEdicaoObjeto = Enumerador.TipoEdicao.Alteracao) Then
 			' Optimistic check. For example, if this object was loaded with checksum 17 and the
 			' stored value is now 18, the record was changed elsewhere and the update is refused.
 			Dim noCheckSumBanco As Integer = dal._obterNoCheckSum(BDados, CdCidade, CdPessoaUsuaria, NoMDFe)

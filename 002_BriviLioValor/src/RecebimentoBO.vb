@@ -1603,7 +1603,7 @@ Public Class RecebimentoBO
 
 		' The checksum read from the database must equal the one loaded with this object. A
 		' record changed by someone else since loading is rejected.
-		If NoEdicaoObjeto = 2 Then
+		If NoEdicaoObjeto = Enumerador.TipoEdicao.Alteracao Then
 			If dalRecebimento._obterNoCheckSum(BDados, CdPessoaUsuaria, NoRecebimento) <> NoCheckSum Then
 				LisExceptionValidacaoVO.Add(New ExceptionValidacaoVO("NoRecebimento", "Esta alteração não é permitido pois o registro esta desatualizado no Recebimento 'Obtenha uma nova pesquisa antes de alteralo'"))
 				IcTemErro = True
@@ -1662,7 +1662,7 @@ Public Class RecebimentoBO
 			' Only on the machine with this name is the closing date read from
 			' FechamentoDiarioBO. Every other machine uses the company's last closing date.
 			If Date.Parse(Me.DtLancamento) <= Date.Parse(FechamentoDiarioBO.DtFechamentoGerencial) Then
-				If NoEdicaoObjeto = 2 Then
+				If NoEdicaoObjeto = Enumerador.TipoEdicao.Alteracao Then
 					If Not _podeAceitarAsAlteracoesAposFechamentoDiario() Then
 						LisExceptionValidacaoVO.Add(New ExceptionValidacaoVO("DtRecebimento", "O movimento desse dia foi fechado, operação não permitida."))
 						IcTemErro = True
@@ -1679,7 +1679,7 @@ Public Class RecebimentoBO
 			' only if the value and payment type are unchanged. Any other mode is rejected
 			' outright.
 			If Date.Parse(Me.DtLancamento) <= Date.Parse(Contexto.EmpresaUsuariaBO.DtUltimoFechamento) Then
-				If NoEdicaoObjeto = 2 Then
+				If NoEdicaoObjeto = Enumerador.TipoEdicao.Alteracao Then
 					If Not _podeAceitarAsAlteracoesAposFechamentoDiario() Then
 						LisExceptionValidacaoVO.Add(New ExceptionValidacaoVO("DtRecebimento", "O movimento desse dia foi fechado, operação não permitida."))
 						IcTemErro = True

@@ -34,8 +34,7 @@ Public Class PagamentoDALSqlServer
 			' The reader is returned open and the caller must close it; until then, this
 			' connection cannot run another command unless multiple active result sets are
 			' enabled.
-			Dim rs As SqlDataReader = cmd.ExecuteReader()
-			Return rs
+			Return cmd.ExecuteReader()
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)
 		Catch ex As Exception
@@ -68,8 +67,7 @@ Public Class PagamentoDALSqlServer
 			End With
 		End If
 		Try
-			Dim rs As SqlDataReader = cmd.ExecuteReader()
-			Return rs
+			Return cmd.ExecuteReader()
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)
 		Catch ex As Exception
@@ -96,8 +94,7 @@ Public Class PagamentoDALSqlServer
 			End With
 		End If
 		Try
-			Dim rs As SqlDataReader = cmd.ExecuteReader()
-			Return rs
+			Return cmd.ExecuteReader()
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)
 		Catch ex As Exception
@@ -112,8 +109,7 @@ Public Class PagamentoDALSqlServer
 		' No parameters are bound here; the three values reach the query only through the SQL
 		' text returned by the builder.
 		Try
-			Dim rs As SqlDataReader = cmd.ExecuteReader
-			Return rs
+			Return cmd.ExecuteReader
 		Catch ex As SqlClient.SqlException
 			Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)
 		Catch ex As Exception
@@ -523,8 +519,7 @@ Public Class PagamentoDALSqlServer
 		' As with expenses, the keys reach the query only through the built SQL text, with no
 		' bound parameters.
 		Try
-			Dim rs As SqlDataReader = cmd.ExecuteReader
-			Return rs
+			Return cmd.ExecuteReader
 		Catch ex As SqlClient.SqlException
 			Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)
 		Catch ex As Exception

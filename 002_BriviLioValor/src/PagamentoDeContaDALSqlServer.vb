@@ -57,8 +57,7 @@ Public Class PagamentoDeContaDALSqlServer
         Try
             ' The open reader goes back to the caller, who must close it. Until then the
             ' connection cannot run another command unless MARS is enabled.
-            Dim resultReader As SqlDataReader = cmd.ExecuteReader
-            Return resultReader
+            Return cmd.ExecuteReader
         Catch ti As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ti), ti)
         Catch ex As Exception
@@ -96,8 +95,7 @@ Public Class PagamentoDeContaDALSqlServer
         End If
 
         Try
-            Dim resultReader As SqlDataReader = cmd.ExecuteReader
-            Return resultReader
+            Return cmd.ExecuteReader
         Catch ti As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ti), ti)
         Catch ex As Exception
@@ -515,8 +513,7 @@ Public Class PagamentoDeContaDALSqlServer
         End If
 
         Try
-            Dim resultReader As SqlDataReader = cmd.ExecuteReader
-            Return resultReader
+            Return cmd.ExecuteReader
         Catch ti As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ti), ti)
         Catch ex As Exception

@@ -42,8 +42,7 @@ Public Class PagamentoDeDespesaDALSqlServer
         ' The open reader is returned to the caller, who must close it. Until then the connection
         ' stays busy for other commands unless it allows multiple active result sets.
         Try
-            Dim drdPadrao As SqlDataReader = cmdSQL.ExecuteReader
-            Return drdPadrao
+            Return cmdSQL.ExecuteReader
         Catch sqlExcecao As SqlException
             ' The wrapped exception message combines the SQL text and the parameter values, and
             ' the original SqlException is kept as the inner exception.
@@ -83,8 +82,7 @@ Public Class PagamentoDeDespesaDALSqlServer
         End If
 
         Try
-            Dim drdPadrao As SqlDataReader = cmdSQL.ExecuteReader
-            Return drdPadrao
+            Return cmdSQL.ExecuteReader
         Catch sqlExcecao As SqlException
             Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(cmdSQL, sqlExcecao), sqlExcecao)
         Catch excecao As Exception

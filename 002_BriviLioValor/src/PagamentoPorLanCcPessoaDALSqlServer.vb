@@ -107,9 +107,8 @@ Public Class PagamentoPorLanCcPessoaDALSqlServer
 
         Dim stSql As String = PagamentoPorLanCcPessoaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
-        Dim cmd As DbCommand = New SqlCommand(stSql, conexao)
 
-        Return cmd
+        Return New SqlCommand(stSql, conexao)
 
     End Function
 
@@ -178,8 +177,7 @@ Public Class PagamentoPorLanCcPessoaDALSqlServer
         ' SQL errors are wrapped in ExecuteSqlException with a message built from the command
         ' and the error; the original exception is kept as the inner exception.
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch bde As SqlClient.SqlException
             Throw New ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(cmd, bde), bde)
         Catch ex As Exception
@@ -239,8 +237,7 @@ Public Class PagamentoPorLanCcPessoaDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch bde As SqlClient.SqlException
             Throw New ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(cmd, bde), bde)
         Catch ex As Exception

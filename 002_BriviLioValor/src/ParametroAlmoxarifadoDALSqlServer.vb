@@ -76,8 +76,7 @@ Public Class ParametroAlmoxarifadoDALSqlServer
         ' The reader is returned open and is not closed here. The caller owns it and must
         ' close it before reusing the connection for another reader.
         Try
-            Dim drdParametroAlmoxarifado As SqlClient.SqlDataReader = cmdSelect.ExecuteReader()
-            Return drdParametroAlmoxarifado
+            Return cmdSelect.ExecuteReader()
         Catch exSql As SqlClient.SqlException
             ' SQL errors are rewrapped with the statement text and its parameter values merged
             ' in, keeping the original SqlException as the inner exception.
@@ -103,8 +102,7 @@ Public Class ParametroAlmoxarifadoDALSqlServer
         End If
 
         Try
-            Dim drdParametroAlmoxarifado As SqlClient.SqlDataReader = cmdSelect.ExecuteReader()
-            Return drdParametroAlmoxarifado
+            Return cmdSelect.ExecuteReader()
         Catch exSql As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdSelect, exSql), exSql)
         Catch ex As Exception

@@ -23,8 +23,7 @@ Public Class ParametroConciliadoraCartaoDALSqlServer
             End With
         End If
         Try
-            Dim ocnt_LeitorBD As SqlClient.SqlDataReader = var_Comando.ExecuteReader
-            Return ocnt_LeitorBD
+            Return var_Comando.ExecuteReader
         Catch ex As SqlException
             ' The original SqlException is kept as the inner exception of ExecuteSqlException.
             Throw New ExecuteSqlException(var_Comando.MergeSqlEParametro(ex), ex)
@@ -44,8 +43,7 @@ Public Class ParametroConciliadoraCartaoDALSqlServer
             End With
         End If
         Try
-            Dim ocnt_LeitorBD As SqlClient.SqlDataReader = var_Comando.ExecuteReader
-            Return ocnt_LeitorBD
+            Return var_Comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(var_Comando.MergeSqlEParametro(ex), ex)
         Catch ex As Exception

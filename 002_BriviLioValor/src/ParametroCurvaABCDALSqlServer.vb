@@ -73,8 +73,7 @@ Public Class ParametroCurvaABCDALSqlServer
     ''' </summary>
     Private Function _obterComandotualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String = ParametroCurvaABCDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim cmdUpdate = New SqlCommand(SQL, conexao)
-        Return cmdUpdate
+        Return New SqlCommand(SQL, conexao)
     End Function
 
 #End Region

@@ -378,9 +378,8 @@ Partial Public Class ParametroDALSqlServer : Implements IParametroDAL
     ''' </summary>
     Private Function _consultarComandoExcluir(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         Dim Sql As String = ParametroDALSQL._consultarSQLDelete()
-        Dim Cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(Sql, CType(conexao, SqlClient.SqlConnection))
 
-        Return Cmd
+        Return New SqlClient.SqlCommand(Sql, CType(conexao, SqlClient.SqlConnection))
     End Function
 
     ''' <summary>
@@ -403,8 +402,7 @@ Partial Public Class ParametroDALSqlServer : Implements IParametroDAL
     ''' </summary>
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         Dim Sql As String = ParametroDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim Cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(Sql, CType(conexao, SqlClient.SqlConnection))
-        Return Cmd
+        Return New SqlClient.SqlCommand(Sql, CType(conexao, SqlClient.SqlConnection))
     End Function
 
 End Class

@@ -64,8 +64,7 @@ Public Class ParametroEmpresaUsuariaDALSqlServer
             ' The reader is returned open, and the caller must close it. Without MARS an
             ' SqlConnection allows only one open reader, so another command on BDados fails until
             ' this reader is closed.
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch excecao As System.Data.SqlClient.SqlException
             ' The SQL text and parameter values are merged into the message so the failing
             ' statement can be seen, and the SqlException is kept as the inner exception.
@@ -87,8 +86,7 @@ Public Class ParametroEmpresaUsuariaDALSqlServer
             End With
         End If
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch excecao As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, excecao), excecao)
         Catch excecao As Exception

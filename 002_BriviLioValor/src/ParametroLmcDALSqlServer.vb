@@ -46,9 +46,8 @@ Public Class ParametroLmcDALSqlServer
             ' The reader is returned open. The caller owns it and must close it. Until then
             ' the connection is busy, and other commands on it fail unless the connection
             ' allows multiple active result sets.
-            Dim dr As Data.SqlClient.SqlDataReader = cmd.ExecuteReader
 
-            Return dr
+            Return cmd.ExecuteReader
 
         Catch ex As SqlException
             ' SQL errors are wrapped in ExecuteSqlException, and the original is kept as the
@@ -89,9 +88,8 @@ Public Class ParametroLmcDALSqlServer
 
         Try
 
-            Dim dr As Data.SqlClient.SqlDataReader = cmd.ExecuteReader
 
-            Return dr
+            Return cmd.ExecuteReader
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
@@ -566,9 +564,8 @@ Public Class ParametroLmcDALSqlServer
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         Dim sql As String = ParametroLmcDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim cmd As Data.Common.DbCommand = New SqlClient.SqlCommand(sql, conexao)
 
-        Return cmd
+        Return New SqlClient.SqlCommand(sql, conexao)
 
     End Function
 

@@ -51,8 +51,7 @@ Public Class ParametroPortalClienteDALSqlServer
         End If
 
         Try
-            Dim result As SqlDataReader = cmd.ExecuteReader()
-            Return result
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -73,8 +72,7 @@ Public Class ParametroPortalClienteDALSqlServer
         End If
 
         Try
-            Dim result As SqlDataReader = cmd.ExecuteReader()
-            Return result
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

@@ -69,8 +69,7 @@ Public Class ParametroRecebimentoTEFDALSqlServer
             ' The open reader is handed to the caller, who must close it. Until it is closed,
             ' other commands on the same connection fail unless the connection allows multiple
             ' active result sets.
-            Dim daReader As SqlDataReader = comandoSQL.ExecuteReader()
-            Return daReader
+            Return comandoSQL.ExecuteReader()
 
         Catch ex As SqlException
             ' The SqlException stays as the inner exception. The message comes from
@@ -126,9 +125,8 @@ Public Class ParametroRecebimentoTEFDALSqlServer
         End If
 
         Try
-            Dim daReader = comandoSQL.ExecuteReader()
 
-            Return daReader
+            Return comandoSQL.ExecuteReader()
         Catch ex As SqlException
             Dim sqlException = New ExecuteSqlException(MergeSqlEParametro(comandoSQL, ex), ex)
             Throw sqlException

@@ -37,8 +37,7 @@ Public Class ParametroSpedPisCofinsDALSqlServer
         Try
             ' The caller owns the open reader and has to close it. While it is open, the
             ' connection cannot run another command unless MARS is enabled.
-            Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlClient.SqlException
             ' The new exception keeps the SqlException as its inner exception and adds text
             ' that merges the command with its parameters. Any other exception is rethrown.
@@ -73,8 +72,7 @@ Public Class ParametroSpedPisCofinsDALSqlServer
         Try
             ' The caller owns the open reader and has to close it before the connection runs
             ' another command, unless MARS is enabled.
-            Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -406,8 +404,7 @@ Public Class ParametroSpedPisCofinsDALSqlServer
         Try
             ' With no rows ExecuteScalar gives Nothing, which converts to 0 here, so 0 is also
             ' the result for an empty table.
-            Dim valor As Integer = cmd.ExecuteScalar
-            Return valor
+            Return CInt(cmd.ExecuteScalar)
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -444,8 +441,7 @@ Public Class ParametroSpedPisCofinsDALSqlServer
             If IsDBNull(cmd.ExecuteScalar) Then
                 Return 0
             Else
-                Dim valor As Int32 = cmd.ExecuteScalar
-                Return valor
+                Return CInt(cmd.ExecuteScalar)
             End If
 
         Catch ex As SqlClient.SqlException

@@ -105,8 +105,7 @@ Public Class ParcelaFechamentoCartaoBandeiraDALSqlServer
         ' SqlClient, no other command can run on that connection while the reader is open unless
         ' MARS is enabled.
         Try
-            Dim dr As SqlDataReader = _cmdconsultar.ExecuteReader
-            Return dr
+            Return _cmdconsultar.ExecuteReader
         Catch ex As SqlException
             ' Database errors are rethrown as ExecuteSqlException, with a message built from this
             ' command and the error. The SqlException is kept as the inner exception.
@@ -162,8 +161,7 @@ Public Class ParcelaFechamentoCartaoBandeiraDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = _cmdobter.ExecuteReader
-            Return dr
+            Return _cmdobter.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(_cmdobter, ex), ex)
         Catch ex As Exception
@@ -554,8 +552,7 @@ Public Class ParcelaFechamentoCartaoBandeiraDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = _cmdconsultarParcelaFechamentoCartaoBandeira.ExecuteReader
-            Return dr
+            Return _cmdconsultarParcelaFechamentoCartaoBandeira.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(_cmdconsultarParcelaFechamentoCartaoBandeira, ex), ex)
         Catch ex As Exception
@@ -601,8 +598,7 @@ Public Class ParcelaFechamentoCartaoBandeiraDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = _cmdconsultarParcelaFechamentoCartaoBandeiraParaExclusao.ExecuteReader
-            Return dr
+            Return _cmdconsultarParcelaFechamentoCartaoBandeiraParaExclusao.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(_cmdconsultarParcelaFechamentoCartaoBandeiraParaExclusao, ex), ex)
         Catch ex As Exception

@@ -48,8 +48,7 @@ Public Class PonVenDALSqlServer
 
         ' Executa e retorna o DataReader
         Try
-            Dim drReader As SqlDataReader = cmmSelect.ExecuteReader()
-            Return drReader
+            Return cmmSelect.ExecuteReader()
             ' ********************************************************************************************************************
         Catch eSqlException As SqlException
             ' The SQL error is rethrown as ExecuteSqlException, with the command and its parameter
@@ -90,8 +89,7 @@ Public Class PonVenDALSqlServer
 
         ' Executa e retorna o DataReader
         Try
-            Dim drReader As SqlDataReader = cmmSelect.ExecuteReader()
-            Return drReader
+            Return cmmSelect.ExecuteReader()
             ' ********************************************************************************************************************
         Catch eSqlException As SqlException
             Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(cmmSelect, eSqlException), eSqlException)

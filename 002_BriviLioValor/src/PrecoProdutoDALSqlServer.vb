@@ -275,9 +275,8 @@ Public Class PrecoProdutoDALSqlServer
 
         Try
             ' The scalar is converted implicitly to Integer. An empty result (Nothing) becomes 0.
-            Dim Identificador As Integer = comm.ExecuteScalar()
 
-            Return Identificador
+            Return CInt(comm.ExecuteScalar())
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comm, ex), ex)

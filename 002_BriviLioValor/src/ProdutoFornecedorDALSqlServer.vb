@@ -102,8 +102,7 @@ Public Class ProdutoFornecedorDALSqlServer
         End If
 
         Try
-            Dim result As SqlClient.SqlDataReader = comando.ExecuteReader()
-            Return result
+            Return comando.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception

@@ -101,9 +101,8 @@ Public Class ProdutoProgramaFidelidadeAdministradoraDALSqlServer
         End If
 
         Try
-            Dim Reader As SqlDataReader = Comando.ExecuteReader
 
-            Return Reader
+            Return Comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception

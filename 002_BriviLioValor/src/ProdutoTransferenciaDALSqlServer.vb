@@ -48,8 +48,7 @@ Public Class ProdutoTransferenciaDALSqlServer
 		Try
 			' The open reader is returned to the caller, who must close it before running
 			' another command on this connection. The connection must stay open until then.
-			Dim retorno As SqlDataReader = cmd.ExecuteReader()
-			Return retorno
+			Return cmd.ExecuteReader()
 		Catch excecaoSQL As SqlException
 			' SQL errors are rethrown with the command text and parameter values merged into
 			' the message, and the original exception is kept as the inner one.
@@ -92,8 +91,7 @@ Public Class ProdutoTransferenciaDALSqlServer
 		End If
 
 		Try
-			Dim retorno As SqlDataReader = cmd.ExecuteReader()
-			Return retorno
+			Return cmd.ExecuteReader()
 		Catch excecaoSQL As SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, excecaoSQL), excecaoSQL)
 		Catch excecao As Exception
@@ -320,8 +318,7 @@ Public Class ProdutoTransferenciaDALSqlServer
 
 		Dim cmd As New SqlCommand(sqlComando, CType(BDados.Conexao, SqlConnection))
 		Try
-			Dim retorno As Integer = CInt(cmd.ExecuteScalar())
-			Return retorno
+			Return CInt(cmd.ExecuteScalar())
 		Catch excecao As SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, excecao), excecao)
 		Catch excecao As Exception

@@ -107,8 +107,7 @@ Public Class ProgramaFidelidadeAdministradoraDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = Comm.ExecuteReader()
-            Return dr
+            Return Comm.ExecuteReader()
         Catch ex As System.Data.SqlClient.SqlException
             ' A SqlException is wrapped in ExecuteSqlException, whose text merges the command and
             ' the error, with the original kept as inner exception. Any other exception
@@ -149,8 +148,7 @@ Public Class ProgramaFidelidadeAdministradoraDALSqlServer
             End With
         End If
         Try
-            Dim dr As SqlDataReader = Comm.ExecuteReader()
-            Return dr
+            Return Comm.ExecuteReader()
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comm, ex), ex)
         Catch ex As System.Exception

@@ -669,9 +669,8 @@ Public Class PromocaoDALSqlServer
     ''' </summary>
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim query As String = _selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim cmd As SqlClient.SqlCommand = New SqlCommand(query, conexao)
 
-        Return cmd
+        Return New SqlCommand(query, conexao)
 
     End Function
 

@@ -112,8 +112,7 @@ Public Class RecebimentoCupomDALSqlServer
         End If
 
         Try
-            Dim reader As SqlDataReader = cmd.ExecuteReader()
-            Return reader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

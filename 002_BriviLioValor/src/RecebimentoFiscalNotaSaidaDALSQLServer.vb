@@ -62,8 +62,7 @@ Public Class RecebimentoFiscalNotaSaidaDALSqlServer
     ' The reader is handed back open on BDados.Conexao, so the caller must close it. While it is
     ' open, no other command can use that connection.
     Try
-      Dim dr As SqlClient.SqlDataReader = Comando.ExecuteReader()
-      Return dr
+      Return Comando.ExecuteReader()
     Catch myexp As SqlException
       ' SQL Server errors are wrapped together with the command's parameter values, so the failing
       ' call can be traced back to its arguments.
@@ -126,8 +125,7 @@ Public Class RecebimentoFiscalNotaSaidaDALSqlServer
     End If
 
     Try
-      Dim dr As SqlClient.SqlDataReader = Comando.ExecuteReader()
-      Return dr
+      Return Comando.ExecuteReader()
     Catch myexp As SqlException
       Throw New ExecuteSqlException(MergeSqlEParametro(Comando, myexp), myexp)
     Catch myexp As Exception
@@ -374,8 +372,7 @@ Public Class RecebimentoFiscalNotaSaidaDALSqlServer
     Try
       ' The scalar Object is converted to Integer implicitly here. If no row comes back, Nothing
       ' converts to 0.
-      Dim id As Integer = Comando.ExecuteScalar()
-      Return id
+      Return CInt(Comando.ExecuteScalar())
     Catch myexp As SqlException
       Throw New ExecuteSqlException(MergeSqlEParametro(Comando, myexp), myexp)
     Catch myexp As Exception

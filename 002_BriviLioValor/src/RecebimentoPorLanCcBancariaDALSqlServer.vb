@@ -57,9 +57,8 @@ Public Class RecebimentoPorLanCcBancariaDALSqlServer
         Try
             ' The open reader is returned to the caller, who must close it before the
             ' connection can run another command.
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
 
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             ' Wraps the SQL error with the command text and parameter values so the failing
             ' statement can be traced.
@@ -112,9 +111,8 @@ Public Class RecebimentoPorLanCcBancariaDALSqlServer
 
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
 
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

@@ -421,8 +421,7 @@ Public Class RecebivelCartaoBO
         ' True means the stored row differs from this object, so _alterar writes only when
         ' something changed. If no row is found, the clone keeps the copied values and this
         ' returns False.
-        Dim _IsEquals As Boolean = Not Me._objetoEIgual(_copia)
-        Return _IsEquals
+        Return Not Me._objetoEIgual(_copia)
     End Function
 
     Friend Function _clonarObjeto() As RecebivelCartaoBO

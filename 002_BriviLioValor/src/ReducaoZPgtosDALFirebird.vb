@@ -73,8 +73,7 @@ Public Class ReducaoZPgtosDALFirebird
             End If
         End With
         Try
-            Dim dsDados As FbDataReader = Command.ExecuteReader
-            Return dsDados
+            Return Command.ExecuteReader
         Catch ex As FbException
             Throw New Valor.ExecuteSqlException(ParaString.MergeSqlEParametro(Command, ex), ex)
         Catch ex As Exception

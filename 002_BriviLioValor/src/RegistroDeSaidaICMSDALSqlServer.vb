@@ -77,8 +77,7 @@ Public Class RegistroDeSaidaICMSDALSqlServer
             ' The reader is returned open, and the caller owns it and must close it. Until it is
             ' closed, the connection cannot run another command unless multiple active result sets
             ' are enabled.
-            Dim _leitor As Data.SqlClient.SqlDataReader = _comando.ExecuteReader()
-            Return _leitor
+            Return _comando.ExecuteReader()
         Catch ex As Data.SqlClient.SqlException
             ' SQL failures are rewrapped with the command text and parameter values merged into
             ' the message, and the original is kept as the inner exception. Other exceptions are
@@ -145,8 +144,7 @@ Public Class RegistroDeSaidaICMSDALSqlServer
             End With
         End If
         Try
-            Dim _leitor As Data.SqlClient.SqlDataReader = _comando.ExecuteReader()
-            Return _leitor
+            Return _comando.ExecuteReader()
         Catch ex As Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception

@@ -27,8 +27,7 @@ Public Class RegistroE2DALSqlServer
         End If
 
         Try
-            Dim r As SqlDataReader = cm.ExecuteReader()
-            Return r
+            Return cm.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cm, ex), ex)
         Catch ex As Exception
@@ -56,8 +55,7 @@ Public Class RegistroE2DALSqlServer
         End If
 
         Try
-            Dim r As SqlDataReader = cm.ExecuteReader()
-            Return r
+            Return cm.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cm, ex), ex)
         Catch ex As Exception
@@ -243,8 +241,7 @@ Public Class RegistroE2DALSqlServer
         Dim cm As New SqlCommand(Sql, BDados.Conexao)
 
         Try
-            Dim r As Integer = cm.ExecuteScalar
-            Return r
+            Return CInt(cm.ExecuteScalar)
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cm, ex), ex)
         Catch ex As Exception
@@ -275,8 +272,7 @@ Public Class RegistroE2DALSqlServer
             If IsDBNull(cm.ExecuteScalar) Then
                 Return 0
             End If
-            Dim r As Integer = cm.ExecuteScalar
-            Return r
+            Return CInt(cm.ExecuteScalar)
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cm, ex), ex)
         Catch ex As Exception

@@ -26,8 +26,7 @@ Public Class RegistroE3DALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = DbCom.ExecuteReader()
-            Return dr
+            Return DbCom.ExecuteReader()
         Catch sqlE As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(DbCom, sqlE), sqlE)
         Catch E As Exception
@@ -62,8 +61,7 @@ Public Class RegistroE3DALSqlServer
 
 
         Try
-            Dim dr As SqlDataReader = DbCom.ExecuteReader()
-            Return dr
+            Return DbCom.ExecuteReader()
         Catch sqlE As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(DbCom, sqlE), sqlE)
         Catch E As Exception
@@ -373,9 +371,8 @@ Public Class RegistroE3DALSqlServer
 
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strFuncaoSQL = RegistroE3DALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim DBCom As SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand(strFuncaoSQL, conexao)
 
-        Return DBCom
+        Return New System.Data.SqlClient.SqlCommand(strFuncaoSQL, conexao)
     End Function
 
 End Class

@@ -26,8 +26,7 @@ Public Class RegistroExcluidoDALSqlServer
 
             ' The open reader goes to the caller, who must read and close it. Until then the
             ' connection stays busy with it.
-            Dim _drrLeitor As SqlClient.SqlDataReader = _cmmComando.ExecuteReader()
-            Return _drrLeitor
+            Return _cmmComando.ExecuteReader()
 
         Catch ex As SqlClient.SqlException
             ' SQL errors are rethrown as ExecuteSqlException, built from the command and the
@@ -48,8 +47,7 @@ Public Class RegistroExcluidoDALSqlServer
 
         Try
             ' As with _consultar, the caller owns the returned reader and must close it.
-            Dim _drrLeitor As SqlClient.SqlDataReader = _cmmComando.ExecuteReader()
-            Return _drrLeitor
+            Return _cmmComando.ExecuteReader()
 
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(_cmmComando, ex), ex)
@@ -204,8 +202,7 @@ Public Class RegistroExcluidoDALSqlServer
         Try
 
             ' When there is no row, CInt(Nothing) gives 0. A DBNull result throws.
-            Dim _intRetorno As Integer = CInt(_cmmComando.ExecuteScalar())
-            Return _intRetorno
+            Return CInt(_cmmComando.ExecuteScalar())
 
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(_cmmComando, ex), ex)
@@ -223,8 +220,7 @@ Public Class RegistroExcluidoDALSqlServer
         Try
             ' A NULL scalar is reported as checksum 0 rather than raising a cast error.
             If IsDBNull(_cmmComando.ExecuteScalar()) Then Return 0
-            Dim _intNoCheckSum As Integer = CInt(_cmmComando.ExecuteScalar())
-            Return _intNoCheckSum
+            Return CInt(_cmmComando.ExecuteScalar())
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(_cmmComando, ex), ex)
         Catch ex As Exception

@@ -96,8 +96,7 @@ Public Class RegraProgramaFidelidadeDALSqlServer
         ' and SqlClient allows only one open reader per connection unless multiple active result
         ' sets are enabled.
         Try
-            Dim leitor As SqlDataReader = comando.ExecuteReader
-            Return leitor
+            Return comando.ExecuteReader
         Catch ex As SqlException
             ' The SQL error is wrapped in ExecuteSqlException with a message built from the
             ' command and the error by ParaString.MergeSqlEParametro. The original SqlException is
@@ -144,11 +143,10 @@ Public Class RegraProgramaFidelidadeDALSqlServer
             '-------------------------------------------------------------------------------------
             ' Executa o comando SQL
             '-------------------------------------------------------------------------------------
-            Dim leitor As SqlDataReader = comando.ExecuteReader
             '-------------------------------------------------------------------------------------
             ' Retorna o objeto DataReader
             '-------------------------------------------------------------------------------------
-            Return leitor
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception

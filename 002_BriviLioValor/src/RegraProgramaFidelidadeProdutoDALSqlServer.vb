@@ -72,8 +72,7 @@ Public Class RegraProgramaFidelidadeProdutoDALSqlServer
 			' The reader is returned open and the caller owns it. It must be closed before this
 			' connection runs another command, unless the connection allows multiple active result
 			' sets.
-			Dim sqlrdr As SqlDataReader = sqlcmd.ExecuteReader()
-			Return sqlrdr
+			Return sqlcmd.ExecuteReader()
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(MergeSqlEParametro(sqlcmd, ex), ex)
 		Catch ex As Exception
@@ -113,8 +112,7 @@ Public Class RegraProgramaFidelidadeProdutoDALSqlServer
 		End If
 
 		Try
-			Dim sqlrdr As SqlDataReader = sqlcmd.ExecuteReader()
-			Return sqlrdr
+			Return sqlcmd.ExecuteReader()
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(MergeSqlEParametro(sqlcmd, ex), ex)
 		Catch ex As Exception

@@ -716,8 +716,7 @@ Public Class RelatorioDALSqlServer
     ''' </summary>
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim sql As String = RelatorioDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(sql, conexao)
-        Return cmd
+        Return New SqlClient.SqlCommand(sql, conexao)
     End Function
 
 #End Region    'Comandos

@@ -42,8 +42,7 @@ Public Class RelatorioFavoritoDALSqlServer
     End If
 
     Try
-      Dim reader As SqlClient.SqlDataReader = SQLComando.ExecuteReader()
-      Return reader
+      Return SQLComando.ExecuteReader()
     Catch ex As SqlClient.SqlException
       Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(SQLComando, ex), ex)
     Catch ex As Exception
@@ -81,8 +80,7 @@ Public Class RelatorioFavoritoDALSqlServer
     End If
 
     Try
-      Dim reader As SqlClient.SqlDataReader = SQLComando.ExecuteReader()
-      Return reader
+      Return SQLComando.ExecuteReader()
     Catch ex As SqlClient.SqlException
       Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(SQLComando, ex), ex)
     Catch ex As Exception

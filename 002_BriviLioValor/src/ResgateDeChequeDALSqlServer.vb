@@ -59,8 +59,7 @@ Public Class ResgateDeChequeDALSqlServer
             ' The reader is returned open, and the caller must close it. While it is open, no
             ' other command can run on this connection unless the connection allows multiple
             ' active result sets.
-            Dim dr As System.Data.SqlClient.SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlClient.SqlException
             ' The SqlException is wrapped together with the command's parameters, and the original
             ' is kept as the inner exception.
@@ -89,8 +88,7 @@ Public Class ResgateDeChequeDALSqlServer
 
         ' Consulta
         Try
-            Dim dr As System.Data.SqlClient.SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

@@ -76,9 +76,8 @@ Public Class ResgateProgramaFidelidadeDALSqlServer
 		' that connection runs another command.
 		Try
 			'Executando
-			Dim oRetorno As SqlDataReader = Cmd.ExecuteReader()
 
-			Return oRetorno
+			Return Cmd.ExecuteReader()
 
 		Catch eSql As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, eSql), eSql)
@@ -107,9 +106,8 @@ Public Class ResgateProgramaFidelidadeDALSqlServer
 
 		Try
 			'Executando
-			Dim oRetorno As SqlDataReader = Cmd.ExecuteReader()
 
-			Return oRetorno
+			Return Cmd.ExecuteReader()
 
 		Catch eSql As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, eSql), eSql)

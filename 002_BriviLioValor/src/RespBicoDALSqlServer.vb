@@ -52,8 +52,7 @@ Public Class RespBicoDALSqlServer : Implements IRespBicoDAL
             ' The reader is left open on BDados.Conexao and the caller must close it. Until
             ' then the connection cannot run another command unless multiple active result
             ' sets are enabled.
-            Dim dataReader As SqlDataReader = cmd.ExecuteReader
-            Return dataReader
+            Return cmd.ExecuteReader
         Catch sqlErr As SqlException
             ' Only SqlException is wrapped, with the command and the error passed to
             ' MergeSqlEParametro. Any other exception is rethrown.
@@ -102,8 +101,7 @@ Public Class RespBicoDALSqlServer : Implements IRespBicoDAL
         End If
 
         Try
-            Dim dataReader As SqlDataReader = cmd.ExecuteReader
-            Return dataReader
+            Return cmd.ExecuteReader
         Catch sqlErr As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmd, sqlErr), sqlErr)
         Catch ex As Exception

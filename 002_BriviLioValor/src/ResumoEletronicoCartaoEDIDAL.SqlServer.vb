@@ -605,8 +605,7 @@ Public Class ResumoEletronicoCartaoEDIDALSqlServer
             ' The reader is returned open and the caller owns closing it. While it is open, the
             ' connection cannot run another command unless multiple active result sets are
             ' enabled.
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -638,8 +637,7 @@ Public Class ResumoEletronicoCartaoEDIDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

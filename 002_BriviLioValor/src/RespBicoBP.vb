@@ -855,10 +855,10 @@ End Property
                               ' bracket is False, so Not gives True. For model 5 the bracket is
                               ' True, Not gives False and 5 = 11 is False, so the nozzle is
                               ' freed directly instead.
-                              If Not (AutomacaoBO.CdModeloAutomacaoBombas <> 3 AndAlso
-                                AutomacaoBO.CdModeloAutomacaoBombas <> 8 AndAlso
-                                AutomacaoBO.CdModeloAutomacaoBombas <> 10) OrElse
-                                AutomacaoBO.CdModeloAutomacaoBombas = 11 Then
+                              If Not (AutomacaoBO.CdModeloAutomacaoBombas <> Comum.Enumerador.ModeloAutomacaoBombas.CBC06Identifid AndAlso
+                                AutomacaoBO.CdModeloAutomacaoBombas <> Comum.Enumerador.ModeloAutomacaoBombas.HorustechIdentifid AndAlso
+                                AutomacaoBO.CdModeloAutomacaoBombas <> Comum.Enumerador.ModeloAutomacaoBombas.HorustechTWC) OrElse
+                                AutomacaoBO.CdModeloAutomacaoBombas = Comum.Enumerador.ModeloAutomacaoBombas.CESNA Then
                                   resultado.IcRecadastrarCartoesComCaixaAberto = True
                                   'Deve-se solicitar para parar o bico
                                   icExcluirCartoes = True
@@ -899,7 +899,7 @@ End Property
               If icExcluirCartoes = True Then
                   ' Models 3, 8 and 11 reload cards straight into the automation. Model 10 only
                   ' queues blacklist tasks.
-                  If AutomacaoBO.CdModeloAutomacaoBombas <> 10 Then
+                  If AutomacaoBO.CdModeloAutomacaoBombas <> Comum.Enumerador.ModeloAutomacaoBombas.HorustechTWC Then
                       RaiseEvent AndamentoSistema("Excluindo todos cartões da automação")
                       ' All attendant identifiers are wiped first, so afterwards the automation
                       ' holds only the cards reloaded below.
@@ -938,7 +938,7 @@ End Property
                               End If
                           End With
                       Next
-                  ElseIf AutomacaoBO.CdModeloAutomacaoBombas = 10 Then
+                  ElseIf AutomacaoBO.CdModeloAutomacaoBombas = Comum.Enumerador.ModeloAutomacaoBombas.HorustechTWC Then
                       ' Each card gets a blacklist-inclusion task, and nothing is sent to the
                       ' automation directly here.
                       listaCartoesBO = cartaoRFIDBP._consultarCartoesQueSeraoIncluidosNaListaNegra(CdPessoaUsuaria)

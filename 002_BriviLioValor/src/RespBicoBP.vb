@@ -927,7 +927,7 @@ End Property
                                   ' goes on to the next card.
                                   If .NoPosicaoRegistro <> -1 Then
                                       RaiseEvent AndamentoSistema("Concluído inclusão cartão : " & .DsIdentificadorCartao & " ; Posição : " & .NoPosicaoRegistro)
-                                      .NoTipoIdentificacao = 1
+                                      .NoTipoIdentificacao = Comum.Enumerador.NoTipoIdentificacaoRfid.Frentista
                                       ._alterar()
                                   Else
                                       RaiseEvent AndamentoSistema(resultadoVO.DsResultadoErro)

@@ -808,7 +808,7 @@ Public Class ProdutoEmInventarioDeEstoqueBP
                             ._excluir()
 
                         Else
-                            .CdTipoMovimentoKardex = If(ProdutoInventarioDeEstoqueBO.QtDiferenca < 0, 21, 11)
+                            .CdTipoMovimentoKardex = If(ProdutoInventarioDeEstoqueBO.QtDiferenca < 0, Comum.Enumerador.TipoMovimentoKardex.Perda, Comum.Enumerador.TipoMovimentoKardex.Sobra)
                             .DtMovimento = Now.Date
                             .IcSincronizado = False
                             .QtUnidade = If(ProdutoInventarioDeEstoqueBO.QtDiferenca < 0, ProdutoInventarioDeEstoqueBO.QtDiferenca * -1, ProdutoInventarioDeEstoqueBO.QtDiferenca)
@@ -829,9 +829,9 @@ Public Class ProdutoEmInventarioDeEstoqueBP
                             .Limpar()
                             .CdPessoaUsuaria = ProdutoInventarioDeEstoqueBO.CdPessoaUsuaria
                             .CdProduto = ProdutoInventarioDeEstoqueBO.CdProduto
-                            .CdAlmoxarifado = 1
-                            .CdTipoKardex = 1
-                            .CdTipoMovimentoKardex = If(ProdutoInventarioDeEstoqueBO.QtDiferenca < 0, 21, 11)
+                            .CdAlmoxarifado = Comum.Enumerador.SisAlmoxarifado.Estoque
+                            .CdTipoKardex = Comum.Enumerador.TipoKardex.ProdutoPVenda
+                            .CdTipoMovimentoKardex = If(ProdutoInventarioDeEstoqueBO.QtDiferenca < 0, Comum.Enumerador.TipoMovimentoKardex.Perda, Comum.Enumerador.TipoMovimentoKardex.Sobra)
                             .DtMovimento = Now.Date
                             .IcSincronizado = False
                             .QtUnidade = If(ProdutoInventarioDeEstoqueBO.QtDiferenca < 0, ProdutoInventarioDeEstoqueBO.QtDiferenca * -1, ProdutoInventarioDeEstoqueBO.QtDiferenca)

@@ -1022,7 +1022,7 @@ Public Class ReceitaBP
                             ' Situation and observation are set only on insert, so an alteration
                             ' keeps the stored ones. For example, NoReceita 42 gives "RECEITA:
                             ' 42".
-                            .NoSituacaoPagamento = 1
+                            .NoSituacaoPagamento = Enumerador.SituacaoPagamento.Pendente
                             .DsObservacao = "RECEITA: " & ContaAReceberDeReceitaBO.NoReceita
                             CdContaAReceber = ._incluir()
                         End If

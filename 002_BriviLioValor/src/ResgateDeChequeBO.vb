@@ -589,7 +589,7 @@ Public Class ResgateDeChequeBO
             .CdConta = Me.CdCMC7Rec.Substring(24, 7)
             .NmIdDocumento = Me.CdCMC7Rec.Substring(12, 6)
             .DtEmissao = Me.DtRecebimento
-            .NoSituacaoPagamento = 1
+            .NoSituacaoPagamento = Enumerador.SituacaoPagamento.Pendente
             .DtVencimento = Me.DtRecebimento
             .QtDiasPro = 0
             .DtVencPro = Me.DtRecebimento

@@ -70,7 +70,7 @@ Public Class SincronizacaoAdministradoraFidelidadeDALSqlServer
         As SincronizacaoAdministradoraFidelidadeBO) Implements ISincronizacaoAdministradoraFidelidadeDAL._incluir
         Dim cmd As DbCommand
         cmd = _consultarComandoIncluir(BDados.Conexao)
-        With DirectCast(SincronizacaoAdministradoraFidelidadeBO, SincronizacaoAdministradoraFidelidadeBO)
+        With SincronizacaoAdministradoraFidelidadeBO
 
             ' A missing key is stored as an empty string, not as NULL.
             If (.DsChave IsNot Nothing) Then
@@ -118,7 +118,7 @@ Public Class SincronizacaoAdministradoraFidelidadeDALSqlServer
         As SincronizacaoAdministradoraFidelidadeBO) Implements ISincronizacaoAdministradoraFidelidadeDAL._alterar
         Dim cmd As DbCommand
         cmd = _consultarComandoAtualizar(BDados.Conexao)
-        With DirectCast(SincronizacaoAdministradoraFidelidadeBO, SincronizacaoAdministradoraFidelidadeBO)
+        With SincronizacaoAdministradoraFidelidadeBO
 
             ' The mapping matches _incluir: Nothing strings become empty strings, while a
             ' default time and a zero id become NULL.

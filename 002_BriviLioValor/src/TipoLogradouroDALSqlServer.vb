@@ -306,7 +306,7 @@ Public Class TipoLogradouroDALSqlServer
          If IsDBNull(DbComando.ExecuteScalar) Then
             Return (0)
          Else
-            Return DirectCast(CInt(DbComando.ExecuteScalar), Integer)
+            Return CInt(DbComando.ExecuteScalar)
          End If
 
       Catch ex As SqlException

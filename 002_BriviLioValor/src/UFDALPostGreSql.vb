@@ -113,38 +113,38 @@ Public Class UFDALPostGreSql
             If .CdUF <> 0 Then                                                                                                                                                      '* Tratamento para campos Nullable
                 ' Each parameter is looked up by name, so these names must match the ones declared
                 ' in _consultarComandoIncluir.
-                cmd.Parameters("@Cd_UF").Value = CType(.CdUF, Int32)
+                cmd.Parameters("@Cd_UF").Value = .CdUF
             Else
                 cmd.Parameters("@Cd_UF").Value = Convert.DBNull
             End If
 
             If Not IsDBNull(.CdUfIBGE) Then                                                                                                                                         '* Tratamento para campos Nullable
-                cmd.Parameters("@Cd_UfIBGE").Value = CType(.CdUfIBGE, Int32)
+                cmd.Parameters("@Cd_UfIBGE").Value = .CdUfIBGE
             Else
                 cmd.Parameters("@Cd_UfIBGE").Value = Convert.DBNull
             End If
 
             ' Only Nothing becomes NULL. An empty string is sent as an empty value.
             If .DsPerfilPAF IsNot Nothing Then                                                                                                                                            '* Tratamento para campos Nullable
-                cmd.Parameters("@Ds_PerfilPAF").Value = CType(.DsPerfilPAF, String)
+                cmd.Parameters("@Ds_PerfilPAF").Value = .DsPerfilPAF
             Else
                 cmd.Parameters("@Ds_PerfilPAF").Value = Convert.DBNull
             End If
 
             If .DsSiglaUF IsNot Nothing Then                                                                                                                                            '* Tratamento para campos Nullable
-                cmd.Parameters("@Ds_SiglaUF").Value = CType(.DsSiglaUF, String)
+                cmd.Parameters("@Ds_SiglaUF").Value = .DsSiglaUF
             Else
                 cmd.Parameters("@Ds_SiglaUF").Value = Convert.DBNull
             End If
 
             If Not IsDBNull(.IcSincronizado) Then                                                                                                                                   '* Tratamento para campos Nullable
-                cmd.Parameters("@Ic_Sincronizado").Value = CType(.IcSincronizado, Boolean)
+                cmd.Parameters("@Ic_Sincronizado").Value = .IcSincronizado
             Else
                 cmd.Parameters("@Ic_Sincronizado").Value = Convert.DBNull
             End If
 
             If .NmUF IsNot Nothing Then                                                                                                                                            '* Tratamento para campos Nullable
-                cmd.Parameters("@Nm_UF").Value = CType(.NmUF, String)
+                cmd.Parameters("@Nm_UF").Value = .NmUF
             Else
                 cmd.Parameters("@Nm_UF").Value = Convert.DBNull
             End If
@@ -173,37 +173,37 @@ Public Class UFDALPostGreSql
             ' The rules are the same as in _incluir: code 0 and Nothing strings are sent as NULL.
             ' Names must match _consultarComandoAtualizar.
             If .CdUF <> 0 Then                                                                                                                                                      '* Tratamento para campos Nullable
-                cmd.Parameters("@Cd_UF").Value = CType(.CdUF, Int32)
+                cmd.Parameters("@Cd_UF").Value = .CdUF
             Else
                 cmd.Parameters("@Cd_UF").Value = Convert.DBNull
             End If
 
             If Not IsDBNull(.CdUfIBGE) Then                                                                                                                                         '* Tratamento para campos Nullable
-                cmd.Parameters("@Cd_UfIBGE").Value = CType(.CdUfIBGE, Int32)
+                cmd.Parameters("@Cd_UfIBGE").Value = .CdUfIBGE
             Else
                 cmd.Parameters("@Cd_UfIBGE").Value = Convert.DBNull
             End If
 
             If .DsPerfilPAF IsNot Nothing Then                                                                                                                                            '* Tratamento para campos Nullable
-                cmd.Parameters("@Ds_PerfilPAF").Value = CType(.DsPerfilPAF, String)
+                cmd.Parameters("@Ds_PerfilPAF").Value = .DsPerfilPAF
             Else
                 cmd.Parameters("@Ds_PerfilPAF").Value = Convert.DBNull
             End If
 
             If .DsSiglaUF IsNot Nothing Then                                                                                                                                            '* Tratamento para campos Nullable
-                cmd.Parameters("@Ds_SiglaUF").Value = CType(.DsSiglaUF, String)
+                cmd.Parameters("@Ds_SiglaUF").Value = .DsSiglaUF
             Else
                 cmd.Parameters("@Ds_SiglaUF").Value = Convert.DBNull
             End If
 
             If Not IsDBNull(.IcSincronizado) Then                                                                                                                                   '* Tratamento para campos Nullable
-                cmd.Parameters("@Ic_Sincronizado").Value = CType(.IcSincronizado, Boolean)
+                cmd.Parameters("@Ic_Sincronizado").Value = .IcSincronizado
             Else
                 cmd.Parameters("@Ic_Sincronizado").Value = Convert.DBNull
             End If
 
             If .NmUF IsNot Nothing Then                                                                                                                                            '* Tratamento para campos Nullable
-                cmd.Parameters("@Nm_UF").Value = CType(.NmUF, String)
+                cmd.Parameters("@Nm_UF").Value = .NmUF
             Else
                 cmd.Parameters("@Nm_UF").Value = Convert.DBNull
             End If
@@ -341,7 +341,7 @@ Public Class UFDALPostGreSql
         With UFBO
             ' Code 0 is sent as NULL.
             If .CdUF <> 0 Then                                                                                                                                                      '* Tratamento para campos Nullable
-                cmd.Parameters("@Cd_UF").Value = CType(.CdUF, Int32)
+                cmd.Parameters("@Cd_UF").Value = .CdUF
             Else
                 cmd.Parameters("@Cd_UF").Value = Convert.DBNull
             End If
@@ -419,7 +419,7 @@ Public Class UFDALPostGreSql
 
         With UFBO
             If .CdUF <> 0 Then                                                                                                                                                      '* Tratamento para campos Nullable
-                cmd.Parameters("@Cd_UF").Value = CType(.CdUF, Int32)
+                cmd.Parameters("@Cd_UF").Value = .CdUF
             Else
                 cmd.Parameters("@Cd_UF").Value = Convert.DBNull
             End If

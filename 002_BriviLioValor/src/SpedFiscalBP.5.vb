@@ -311,7 +311,7 @@ Partial Public Class SpedFiscalBP
                 If item.DsChaveNfe <> Nothing Then
                     sLinhaRegistroC100 = sLinhaRegistroC100 & Mid(Trim(item.DsChaveNfe), 23, 3).ToString & "|"
                 Else
-                    sLinhaRegistroC100 = sLinhaRegistroC100 & Trim(CStr(item.DsSerie)).ToString & "|"
+                    sLinhaRegistroC100 = sLinhaRegistroC100 & Trim(item.DsSerie).ToString & "|"
                 End If
                 sLinhaRegistroC100 = sLinhaRegistroC100 & NoNotaFiscalLog & "|"
 
@@ -324,13 +324,13 @@ Partial Public Class SpedFiscalBP
 
                 ' Dates are written day, month, four-digit year with no separators.
                 If item.NoSituacao = 0 OrElse item.NoSituacao = 8 Then
-                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(CType(item.DtEmissao, Date), "ddMMyyyy").ToString & "|"
+                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.DtEmissao, "ddMMyyyy").ToString & "|"
                 Else
                     sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                 End If
 
                 If item.NoSituacao = 0 OrElse item.NoSituacao = 8 Then
-                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(CType(item.DtEntradaOuSaida, Date), "ddMMyyyy").ToString & "|"
+                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.DtEntradaOuSaida, "ddMMyyyy").ToString & "|"
                 Else
                     sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                 End If

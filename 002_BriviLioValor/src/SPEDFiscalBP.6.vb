@@ -56,7 +56,7 @@ Partial Public Class SpedFiscalBP
                         Descricao = Descricao & _registro("NUM_DOC") & "|"
                         ' The date is written as day, month and four-digit year with no
                         ' separators.
-                        Descricao = Descricao & Format(_registro("DT_DOC"), "ddMMyyyy").ToString & "|"
+                        Descricao = Descricao & Format(_registro("DT_DOC"), "ddMMyyyy") & "|"
                         Descricao = Descricao & _registro("CHV_DOCe") & "|"
                         QtLinhasBlocoC += 1
                         QtRegistroC113 += 1
@@ -215,7 +215,7 @@ Partial Public Class SpedFiscalBP
                     ' Installments are numbered 1, 2, 3 in row order; the number is not read
                     ' from the database.
                     Descricao = Descricao & CStr(contRegF141) & "|"
-                    Descricao = Descricao & Format(_registro("DT_VCTO"), "ddMMyyyy").ToString & "|"
+                    Descricao = Descricao & Format(_registro("DT_VCTO"), "ddMMyyyy") & "|"
                     Descricao = Descricao & Format(_registro("VL_PARC"), "########0.00") & "|"
                     QtLinhasBlocoC += 1
                     QtRegistroC141 += 1
@@ -388,7 +388,7 @@ Partial Public Class SpedFiscalBP
                     Descricao = Descricao & "|"
 
                     '   Quantidade do item. Informar a quantidade de mercadorias ou de serviços, de acordo com a unidade de medida registrada no inventário (campo 07 do Registro 0200).
-                    Descricao = Descricao & Format(RegistroC170.QtUnidade, "####0.00000").ToString & "|"
+                    Descricao = Descricao & Format(RegistroC170.QtUnidade, "####0.00000") & "|"
 
                     '   Unidade do item (Campo 02 do registro 0190)
                     Descricao = Descricao & RegistroC170.CdUnidade.ToString & "|"
@@ -397,12 +397,12 @@ Partial Public Class SpedFiscalBP
                     If NoOperacao = 0 Then
                         ' For NoOperacao 0 the item total is written without subtracting the
                         ' discount.
-                        Descricao = Descricao & Format(RegistroC170.VlTotalProduto, "########0.00").ToString & "|"
+                        Descricao = Descricao & Format(RegistroC170.VlTotalProduto, "########0.00") & "|"
                     Else
                         ' For any other NoOperacao the discount is subtracted, so a total of
                         ' 100.00 with 5.00 off is written as 95.00. The discount field after
                         ' this is always 0.00.
-                        Descricao = Descricao & Format(RegistroC170.VlTotalProduto - RegistroC170.VlDescontoItem, "########0.00").ToString & "|"
+                        Descricao = Descricao & Format(RegistroC170.VlTotalProduto - RegistroC170.VlDescontoItem, "########0.00") & "|"
                     End If
 
                     '   ValorDesconto Valor do desconto comercial, refletindo no valor total do documento fiscal.
@@ -483,18 +483,18 @@ Partial Public Class SpedFiscalBP
                     '   ICMS OPERAÇÃO
                     If NoOperacao = 0 Then
                         '   Valor da base de cálculo do ICMS.
-                        Descricao = Descricao & Format(RegistroC170.VlBaseCalculoIcms, "########0.00").ToString & "|"
+                        Descricao = Descricao & Format(RegistroC170.VlBaseCalculoIcms, "########0.00") & "|"
                         '   Alíquota do ICMS.
-                        Descricao = Descricao & Format(RegistroC170.TxIcms, "##0.00").ToString & "|"
+                        Descricao = Descricao & Format(RegistroC170.TxIcms, "##0.00") & "|"
                         '   Valor do ICMS creditado/debitado
-                        Descricao = Descricao & Format(RegistroC170.VlIcms, "########0.00").ToString & "|"
+                        Descricao = Descricao & Format(RegistroC170.VlIcms, "########0.00") & "|"
                     Else
                         ' Same grouping as above. When NoOperacao is not 0, the ICMS base,
                         ' rate and value are each written or left empty by this one condition.
                         If (NoSituacao = 0) Or (NoSituacao = 8) And
                                                 Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped Then
                             '   Valor da base de cálculo do ICMS.
-                            Descricao = Descricao & Format(RegistroC170.VlBaseCalculoIcms, "########0.00").ToString & "|"
+                            Descricao = Descricao & Format(RegistroC170.VlBaseCalculoIcms, "########0.00") & "|"
                         Else
                             Descricao = Descricao & "|"
                         End If
@@ -504,7 +504,7 @@ Partial Public Class SpedFiscalBP
                         If (NoSituacao = 0) Or (NoSituacao = 8) And
                                                 Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped Then
                             '   Alíquota do ICMS.
-                            Descricao = Descricao & Format(RegistroC170.TxIcms, "##0.00").ToString & "|"
+                            Descricao = Descricao & Format(RegistroC170.TxIcms, "##0.00") & "|"
                         Else
                             Descricao = Descricao & "|"
                         End If
@@ -514,7 +514,7 @@ Partial Public Class SpedFiscalBP
                         If (NoSituacao = 0) Or (NoSituacao = 8) And
                                                 Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped Then
                             '   Valor do ICMS creditado/debitado
-                            Descricao = Descricao & Format(RegistroC170.VlIcms, "########0.00").ToString & "|"
+                            Descricao = Descricao & Format(RegistroC170.VlIcms, "########0.00") & "|"
                         Else
                             Descricao = Descricao & "|"
                         End If
@@ -541,32 +541,32 @@ Partial Public Class SpedFiscalBP
                     Descricao = Descricao & "|"
 
                     '   Código de Situação Tributária referente ao PIS.
-                    Descricao = Descricao & Format(Val(RegistroC170.NoCstPisCofins), "00").ToString.PadRight(2, "0"c) & "|"
+                    Descricao = Descricao & Format(Val(RegistroC170.NoCstPisCofins), "00").PadRight(2, "0"c) & "|"
 
                     '   Valor da base de cálculo do PIS.
-                    Descricao = Descricao & Format(RegistroC170.VlBCPis, "########0.00").ToString & "|"
+                    Descricao = Descricao & Format(RegistroC170.VlBCPis, "########0.00") & "|"
                     '   Alíquota do PIS (em percentual).
-                    Descricao = Descricao & Format(Contexto.EmpresaUsuariaBO.TxPis, "########0.00").ToString & "|"
+                    Descricao = Descricao & Format(Contexto.EmpresaUsuariaBO.TxPis, "########0.00") & "|"
                     '   Quantidade - base de cálculo do PIS
                     Descricao = Descricao & "|"
                     '   Alíquota do PIS (em reais) 
                     Descricao = Descricao & "|"
                     '   Valor do PIS
-                    Descricao = Descricao & Format(RegistroC170.VlPis, "########0.00").ToString & "|"
+                    Descricao = Descricao & Format(RegistroC170.VlPis, "########0.00") & "|"
 
                     '   Código de Situação Tributária referente ao COFINS.
-                    Descricao = Descricao & Format(Val(RegistroC170.NoCstPisCofins), "00").ToString.PadRight(2, "0"c) & "|"
+                    Descricao = Descricao & Format(Val(RegistroC170.NoCstPisCofins), "00").PadRight(2, "0"c) & "|"
 
                     '   Valor da base de cálculo da COFINS.
-                    Descricao = Descricao & Format(RegistroC170.VlBCCofins, "########0.00").ToString & "|"
+                    Descricao = Descricao & Format(RegistroC170.VlBCCofins, "########0.00") & "|"
                     '   Alíquota do COFINS (em percentual).
-                    Descricao = Descricao & Format(Contexto.EmpresaUsuariaBO.TxCofins, "########0.00").ToString & "|"
+                    Descricao = Descricao & Format(Contexto.EmpresaUsuariaBO.TxCofins, "########0.00") & "|"
                     '   Quantidade - base de cálculo da COFINS
                     Descricao = Descricao & "|"
                     '   Alíquota de COFINS em reais
                     Descricao = Descricao & "|"
                     '   Valor da COFINS
-                    Descricao = Descricao & Format(RegistroC170.VlCofins, "########0.00").ToString & "|"
+                    Descricao = Descricao & Format(RegistroC170.VlCofins, "########0.00") & "|"
 
                     ' This field after the COFINS value is always empty.
                     Descricao = Descricao & "|"
@@ -663,7 +663,7 @@ Partial Public Class SpedFiscalBP
                     Descricao = Descricao & "C171|"
                     Descricao = Descricao & RegistroC171.NoTanque.ToString & "|"
                     ' The unloaded quantity is written with three decimals.
-                    Descricao = Descricao & Format(RegistroC171.QtUnidadeDescarga, "######0.000").ToString & "|"
+                    Descricao = Descricao & Format(RegistroC171.QtUnidadeDescarga, "######0.000") & "|"
 
                     ConteudoArquivoStringBuilder.AppendLine(Descricao)
                     QtLinhasBlocoC += 1

@@ -491,7 +491,7 @@ Public Class SintegraBP
             End If
 
             '   37 41	a ou n(05)      Número
-            linha = linha + (Format(PessoaEmitenteBO.NoImovel, "").ToString.PadLeft(5, "0"))
+            linha = linha + (Format(PessoaEmitenteBO.NoImovel, "").PadLeft(5, "0"))
 
             ' Nothing gives 22 spaces. Values under 22 characters are trimmed, then padded;
             ' longer ones are cut to 22.
@@ -1083,7 +1083,7 @@ Public Class SintegraBP
                         ' left-filled with zeros.
                         linha = linha + Mid(Format(NotasFiscaisDataReader.Item("NoNota"), ""), Len(Format(NotasFiscaisDataReader.Item("NoNota"), "")) - 5, 6)
                     Else
-                        linha = linha + Format(NotasFiscaisDataReader.Item("NoNota"), "").ToString.PadLeft(6, "0")
+                        linha = linha + Format(NotasFiscaisDataReader.Item("NoNota"), "").PadLeft(6, "0")
                     End If
 
                     ' 55         4               Código Fiscal de Operações e Prestações (CFOP)
@@ -1777,7 +1777,7 @@ Public Class SintegraBP
                 If NotasFiscaisDataReader("NoSerie") Is System.DBNull.Value OrElse NotasFiscaisDataReader("NoSerie") = String.Empty Then
                     linha += " ".PadRight(20, " ")
                 Else
-                    linha += Format(NotasFiscaisDataReader("NoSerie"), "").ToString.PadRight(20, " ")
+                    linha += Format(NotasFiscaisDataReader("NoSerie"), "").PadRight(20, " ")
                 End If
                 ' 33         3               Número de Ordem sequencial dado pela ECF ao equipamento 
                 linha += NoImpressora.ToString.PadLeft(3, "0")
@@ -1785,7 +1785,7 @@ Public Class SintegraBP
                 ' The document model is fixed as 2D.
                 linha += "2D"
                 linha += NotasFiscaisDataReader("NoCupomFiscalInicial").ToString.PadLeft(6, "0")
-                linha += Format(NotasFiscaisDataReader("NoCupomFiscalFinal"), "").ToString.PadLeft(6, "0")
+                linha += Format(NotasFiscaisDataReader("NoCupomFiscalFinal"), "").PadLeft(6, "0")
 
                 linha += NotasFiscaisDataReader("QtContReducoes").ToString.PadLeft(6, "0")
 
@@ -1990,7 +1990,7 @@ Public Class SintegraBP
                         If NotasFiscaisDataReader("NoSerie") Is System.DBNull.Value OrElse NotasFiscaisDataReader("NoSerie") = System.String.Empty Then
                             linha += " ".ToString.PadRight(20, " ")
                         Else
-                            linha += Format(NotasFiscaisDataReader("NoSerie"), "").ToString.PadRight(20, " ")
+                            linha += Format(NotasFiscaisDataReader("NoSerie"), "").PadRight(20, " ")
                         End If
 
                         linha = linha + alTSintegraX.ToString.PadRight(4, " ")
@@ -2047,7 +2047,7 @@ Public Class SintegraBP
                     linha += Format(NotasFiscaisDataReader("NoSerie"), "").PadRight(20, " ")
                 End If
 
-                linha += Format(NotasFiscaisDataReader("CdProduto"), "").ToString.PadRight(14, " ")
+                linha += Format(NotasFiscaisDataReader("CdProduto"), "").PadRight(14, " ")
 
                 ' Quantity is times 1000 in 13 digits, so 2.5 gives 0000000002500.
                 linha = linha + Format(NotasFiscaisDataReader("QtTotal") * 1000, "0000000000000")
@@ -2142,7 +2142,7 @@ Public Class SintegraBP
 
                 linha += Format(NotasFiscaisDataReader("NoItem"), "000")
 
-                linha += Format(NotasFiscaisDataReader("CdProduto"), "").ToString.PadRight(14, " ")
+                linha += Format(NotasFiscaisDataReader("CdProduto"), "").PadRight(14, " ")
 
                 ' Item value is quantity times unit price, in cents: 2 at 4.50 gives
                 ' 0000000000900.
@@ -2215,7 +2215,7 @@ Public Class SintegraBP
                 linha += "R"
                 linha += Format(NotasFiscaisDataReader("DtMovimento"), "MMyyyy")
 
-                linha += Format(NotasFiscaisDataReader("CdProduto"), "").ToString.PadRight(14, " ")
+                linha += Format(NotasFiscaisDataReader("CdProduto"), "").PadRight(14, " ")
 
                 linha = linha + Format(NotasFiscaisDataReader("QtTotal") * 1000, "0000000000000")
 

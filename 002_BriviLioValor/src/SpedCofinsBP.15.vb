@@ -65,7 +65,7 @@ Partial Public Class SpedCofinsBP
                 If M400.NoCstSaida <> 5 And M400.NoCstSaida <> 49 Then
                     DsLinha = String.Empty
                     DsLinha += "|M400|" '01 a 03
-                    DsLinha += Format(Val(M400.NoCstSaida), "00").ToString.PadRight(2, "0"c) & "|" '04
+                    DsLinha += Format(Val(M400.NoCstSaida), "00").PadRight(2, "0"c) & "|" '04
                     ' This format gives at least one integer digit and two decimals, with no
                     ' thousands separator. For example, 0.5 gives "0.50".
                     DsLinha += Format(M400.VlTotal, "########0.00") & "|" '06 VLTOTAL

@@ -270,7 +270,7 @@ Partial Public Class SpedCofinsBP
                     LinhaComSeparador &= "|M800|"
 
                     ' Single-digit codes are padded to two digits, so 6 becomes "06".
-                    LinhaComSeparador &= Format(Val(objRegistroM800SaidaVO.NoCstSaida), "00").ToString.PadRight(2, "0"c) & "|"
+                    LinhaComSeparador &= Format(Val(objRegistroM800SaidaVO.NoCstSaida), "00").PadRight(2, "0"c) & "|"
 
                     LinhaComSeparador &= Format(objRegistroM800SaidaVO.VlTotal, "########0.00") & "|"
 

@@ -308,7 +308,7 @@ Partial Public Class SpedCofinsBP
                     Conteudo = Conteudo & ITen.DsModeloNF.ToString().PadLeft(2, "0"c) & "|"
                     ' Format already gives at least two digits, for example 8 becomes "08", so
                     ' PadRight only matters for an empty result.
-                    Conteudo = Conteudo & Format(ITen.NoSituacao, "00").ToString().PadRight(2, "0"c) & "|"
+                    Conteudo = Conteudo & Format(ITen.NoSituacao, "00").PadRight(2, "0"c) & "|"
                     If ITen.NoSituacao = 0 OrElse ITen.NoSituacao = 8 Then
                         Conteudo = Conteudo & Trim(ITen.DsSerie) & "|"
                     Else

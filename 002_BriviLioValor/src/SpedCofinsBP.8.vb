@@ -98,7 +98,7 @@ Partial Public Class SpedCofinsBP
                     'Nota de entrada 
                     If RegistroC170Cofins.NoSitTributaria = "000" Then
                         If RegistroC170Cofins.NoTipoEntrada = 0 Then 'Revenda
-                            ConteudoArquivoString &= Format(RegistroC170Cofins.NoSitTributaria, "000").ToString & "|"
+                            ConteudoArquivoString &= Format(RegistroC170Cofins.NoSitTributaria, "000") & "|"
                         Else
                             ConteudoArquivoString &= "090" & "|"
                         End If
@@ -108,14 +108,14 @@ Partial Public Class SpedCofinsBP
                         RegistroC170Cofins.NoSitTributaria = "070" Then
                         ConteudoArquivoString &= "090" & "|"
                     Else
-                        ConteudoArquivoString &= Format(RegistroC170Cofins.NoSitTributaria, "000").ToString & "|"
+                        ConteudoArquivoString &= Format(RegistroC170Cofins.NoSitTributaria, "000") & "|"
                     End If
                 Else
                     ' For notes that are not entries, the tax situation, the CFOP below and the
                     ' ICMS values below are filled only when NoSituacao is 0. Otherwise each field
                     ' is left empty.
                     If NoSituacao = 0 Then
-                        ConteudoArquivoString &= Format(RegistroC170Cofins.NoSitTributaria, "000").ToString & "|"
+                        ConteudoArquivoString &= Format(RegistroC170Cofins.NoSitTributaria, "000") & "|"
                     Else
                         ConteudoArquivoString &= "|"
                     End If

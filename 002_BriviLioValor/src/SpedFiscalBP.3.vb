@@ -597,7 +597,7 @@ Partial Public Class SpedFiscalBP
                 ' The rate's decimal separator comes from the current culture, e.g. 17.5 gives
                 ' "17,50" under pt-BR, while the zero case is always written with a comma.
                 If Produto.TxIcms > 0 Then
-                    mConteudoLinha += Format(Produto.TxIcms, "##0.00").ToString + "|"    'Alíquota de ICMS
+                    mConteudoLinha += Format(Produto.TxIcms, "##0.00") + "|"    'Alíquota de ICMS
                 Else
                     mConteudoLinha += "0,00|"    'Alíquota de ICMS
                 End If
@@ -610,10 +610,10 @@ Partial Public Class SpedFiscalBP
                     ' A CEST that is all zeros, including the "0000000" default for a missing or
                     ' blank value, leaves the field empty. Any other value is padded to seven
                     ' digits, e.g. "123456" becomes "0123456".
-                    If Not (CdCEST.PadLeft(7, "0").ToString.Trim <> "0000000" AndAlso CdCEST <> 0) OrElse CdCEST = Nothing Then
+                    If Not (CdCEST.PadLeft(7, "0").Trim <> "0000000" AndAlso CdCEST <> 0) OrElse CdCEST = Nothing Then
                         mConteudoLinha += "|"   'COD CEST
                     Else
-                        mConteudoLinha += CdCEST.PadLeft(7, "0").ToString + "|"   'COD CEST
+                        mConteudoLinha += CdCEST.PadLeft(7, "0") + "|"   'COD CEST
                     End If
 
                 End If
@@ -666,8 +666,8 @@ Partial Public Class SpedFiscalBP
                 mConteudoLinha += "|"
                 mConteudoLinha += "0205|"
                 mConteudoLinha &= reader("NmProduto") & "|"                                             'Descrição
-                mConteudoLinha += Format(reader("DtInicioAlteracao"), "ddMMyyyy").ToString + "|"        'Data inicio da vigencia do produto
-                mConteudoLinha += Format(reader("DtFimAlteracao"), "ddMMyyyy").ToString + "|"           'Data fim da vigencia do produto
+                mConteudoLinha += Format(reader("DtInicioAlteracao"), "ddMMyyyy") + "|"        'Data inicio da vigencia do produto
+                mConteudoLinha += Format(reader("DtFimAlteracao"), "ddMMyyyy") + "|"           'Data fim da vigencia do produto
                 mConteudoLinha += CdProduto.ToString + "|"                                       'Codigo do produto
 
                 QtLinhasBloco0 += 1

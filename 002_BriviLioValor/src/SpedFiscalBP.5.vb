@@ -294,7 +294,7 @@ Partial Public Class SpedFiscalBP
 
                 Dim DsModeloNF As String
                 If item.DsModeloNF Is DBNull.Value Then
-                    DsModeloNF = Format("", "00").ToString.PadLeft(2, "0") & "|"
+                    DsModeloNF = Format("", "00").PadLeft(2, "0") & "|"
                     sLinhaRegistroC100 = sLinhaRegistroC100 & DsModeloNF
                 Else
                     ' Pads the model to two characters: "1" becomes "01", while "55" and "1A" stay
@@ -304,14 +304,14 @@ Partial Public Class SpedFiscalBP
                 End If
 
                 ' Two digits: status 2 becomes "02" and status 8 becomes "08".
-                sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.NoSituacao, "00").ToString.PadRight(2, "0") & "|"
+                sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.NoSituacao, "00").PadRight(2, "0") & "|"
                 ' Comparing a string with Nothing in VB treats Nothing as empty, so an empty key
                 ' also falls to DsSerie. With a key, the series is taken from characters 23 to 25
                 ' of the trimmed key, since Mid is 1-based.
                 If item.DsChaveNfe <> Nothing Then
-                    sLinhaRegistroC100 = sLinhaRegistroC100 & Mid(Trim(item.DsChaveNfe), 23, 3).ToString & "|"
+                    sLinhaRegistroC100 = sLinhaRegistroC100 & Mid(Trim(item.DsChaveNfe), 23, 3) & "|"
                 Else
-                    sLinhaRegistroC100 = sLinhaRegistroC100 & Trim(item.DsSerie).ToString & "|"
+                    sLinhaRegistroC100 = sLinhaRegistroC100 & Trim(item.DsSerie) & "|"
                 End If
                 sLinhaRegistroC100 = sLinhaRegistroC100 & NoNotaFiscalLog & "|"
 
@@ -324,13 +324,13 @@ Partial Public Class SpedFiscalBP
 
                 ' Dates are written day, month, four-digit year with no separators.
                 If item.NoSituacao = 0 OrElse item.NoSituacao = 8 Then
-                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.DtEmissao, "ddMMyyyy").ToString & "|"
+                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.DtEmissao, "ddMMyyyy") & "|"
                 Else
                     sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                 End If
 
                 If item.NoSituacao = 0 OrElse item.NoSituacao = 8 Then
-                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.DtEntradaOuSaida, "ddMMyyyy").ToString & "|"
+                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.DtEntradaOuSaida, "ddMMyyyy") & "|"
                 Else
                     sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                 End If
@@ -370,14 +370,14 @@ Partial Public Class SpedFiscalBP
                         'Tratativa do deduzido. Caso seja nota de entrada, não é para deduzir o desconto.
                         sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                     Else
-                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlDesconto, "########0.00").ToString & "|"
+                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlDesconto, "########0.00") & "|"
                     End If
                 Else
                     sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                 End If
 
                 If item.NoSituacao = 0 OrElse (item.NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped) Then
-                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlAbatimento, "########0.00").ToString & "|"
+                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlAbatimento, "########0.00") & "|"
                 Else
                     sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                 End If
@@ -386,9 +386,9 @@ Partial Public Class SpedFiscalBP
                 ' VlMercadoria.
                 If item.NoSituacao = 0 OrElse (item.NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped) Then
                     If NoTipoSped = NoTipoSped And item.NoOperacao.ToString = 0 Then
-                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlNotaFiscal, "########0.00").ToString & "|"
+                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlNotaFiscal, "########0.00") & "|"
                     Else
-                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlMercadoria, "########0.00").ToString & "|"
+                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlMercadoria, "########0.00") & "|"
                     End If
                 Else
                     sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
@@ -401,19 +401,19 @@ Partial Public Class SpedFiscalBP
                 End If
 
                 If item.NoSituacao = 0 OrElse (item.NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped) Then
-                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlFrete, "########0.00").ToString & "|"
+                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlFrete, "########0.00") & "|"
                 Else
                     sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                 End If
 
                 If item.NoSituacao = 0 OrElse (item.NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped) Then
-                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlSeguro, "########0.00").ToString & "|"
+                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlSeguro, "########0.00") & "|"
                 Else
                     sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                 End If
 
                 If item.NoSituacao = 0 OrElse (item.NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped) Then
-                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlOutrasDespesas, "########0.00").ToString & "|"
+                    sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlOutrasDespesas, "########0.00") & "|"
                 Else
                     sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                 End If
@@ -432,7 +432,7 @@ Partial Public Class SpedFiscalBP
                 ' fixed 0,00, as do the next two fields.
                 If Not item.DsModeloNF = "65" Then
                     If item.NoSituacao = 0 OrElse (item.NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped) Then
-                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(0, "########0.00").ToString & "|"
+                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(0, "########0.00") & "|"
                     Else
                         sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                     End If
@@ -442,7 +442,7 @@ Partial Public Class SpedFiscalBP
 
                 If Not item.DsModeloNF = "65" Then
                     If item.NoSituacao = 0 OrElse (item.NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped) Then
-                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(0, "########0.00").ToString & "|"
+                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(0, "########0.00") & "|"
                     Else
                         sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                     End If
@@ -452,7 +452,7 @@ Partial Public Class SpedFiscalBP
 
                 If Not item.DsModeloNF = "65" Then
                     If item.NoSituacao = 0 OrElse (item.NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped) Then
-                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(0, "########0.00").ToString & "|"
+                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(0, "########0.00") & "|"
                     Else
                         sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                     End If
@@ -469,7 +469,7 @@ Partial Public Class SpedFiscalBP
                 Else
 
                     If item.VlPis > 0 AndAlso (item.NoSituacao = 0 OrElse (item.NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped)) Then
-                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlPis, "########0.00").ToString & "|"
+                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlPis, "########0.00") & "|"
                     Else
                         ' The Format calls use the current culture's decimal separator. This
                         ' literal "0,00" matches them only when that separator is a comma.
@@ -481,7 +481,7 @@ Partial Public Class SpedFiscalBP
                     sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                 Else
                     If item.VlCofins > 0 AndAlso (item.NoSituacao = 0 OrElse (item.NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped)) Then
-                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlCofins, "########0.00").ToString & "|"
+                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlCofins, "########0.00") & "|"
                     Else
                         sLinhaRegistroC100 = sLinhaRegistroC100 & "0,00|"
                     End If
@@ -491,7 +491,7 @@ Partial Public Class SpedFiscalBP
                 ' nonzero.
                 If Not item.DsModeloNF = "65" Then
                     If item.NoSituacao = 0 OrElse (item.NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped) Then
-                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlPisST, "########0.00").ToString & "|"
+                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlPisST, "########0.00") & "|"
                     Else
                         sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                     End If
@@ -501,7 +501,7 @@ Partial Public Class SpedFiscalBP
 
                 If Not item.DsModeloNF = "65" Then
                     If item.NoSituacao = 0 OrElse (item.NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped) Then
-                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlCofinsST, "########0.00").ToString & "|"
+                        sLinhaRegistroC100 = sLinhaRegistroC100 & Format(item.VlCofinsST, "########0.00") & "|"
                     Else
                         sLinhaRegistroC100 = sLinhaRegistroC100 & "|"
                     End If

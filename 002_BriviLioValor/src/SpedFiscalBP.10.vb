@@ -41,9 +41,9 @@ Partial Public Class SpedFiscalBP
                 ' Quantities use three decimals and values use two, with at least one integer
                 ' digit and no thousands separator. The decimal separator comes from the
                 ' current culture.
-                LinhaArquivo &= Format(drRegistroSpedC425("SomaDeQtUnidade"), "########0.000").ToString() & "|"
+                LinhaArquivo &= Format(drRegistroSpedC425("SomaDeQtUnidade"), "########0.000") & "|"
                 LinhaArquivo &= drRegistroSpedC425("CdUnidade").ToString() & "|"
-                LinhaArquivo &= Format(drRegistroSpedC425("VlVenda"), "########0.00").ToString() & "|"
+                LinhaArquivo &= Format(drRegistroSpedC425("VlVenda"), "########0.00") & "|"
                 ' The contribution is the taxed sale times the company rate divided by 100,
                 ' rounded to 2 places. For example, 200.00 at 1.65 gives 3.30. Math.Round
                 ' defaults to banker's rounding, so a midpoint such as 2.465 becomes 2.46.
@@ -143,14 +143,14 @@ Partial Public Class SpedFiscalBP
                 LinhaArquivo &= RegistroSpedC460VO.NoCupomFiscal.ToString() & "|"
                 ' The date is written as eight digits, day, month and year, with no
                 ' separators.
-                LinhaArquivo &= Format(RegistroSpedC460VO.DtEmissao, "ddMMyyyy").ToString() & "|"
-                LinhaArquivo &= Format(RegistroSpedC460VO.VlVenda, "########0.00").ToString() & "|"
-                LinhaArquivo &= Format(Math.Round((RegistroSpedC460VO.VlVendaTributadaPorPis * Contexto.EmpresaUsuariaBO.TxPis) / 100, 2), "########0.00").ToString() & "|" ' VALOR COM BASE NA PORCENTAGEM DO IMPOSTO (PIS)
-                LinhaArquivo &= Format(Math.Round((RegistroSpedC460VO.VlVendaTributadaPorCofins * Contexto.EmpresaUsuariaBO.TxCofins) / 100, 2), "########0.00").ToString() & "|" ' VALOR COM BASE NA PORCENTAGEM DO IMPOSTO (COFINS)
+                LinhaArquivo &= Format(RegistroSpedC460VO.DtEmissao, "ddMMyyyy") & "|"
+                LinhaArquivo &= Format(RegistroSpedC460VO.VlVenda, "########0.00") & "|"
+                LinhaArquivo &= Format(Math.Round((RegistroSpedC460VO.VlVendaTributadaPorPis * Contexto.EmpresaUsuariaBO.TxPis) / 100, 2), "########0.00") & "|" ' VALOR COM BASE NA PORCENTAGEM DO IMPOSTO (PIS)
+                LinhaArquivo &= Format(Math.Round((RegistroSpedC460VO.VlVendaTributadaPorCofins * Contexto.EmpresaUsuariaBO.TxCofins) / 100, 2), "########0.00") & "|" ' VALOR COM BASE NA PORCENTAGEM DO IMPOSTO (COFINS)
                 LinhaArquivo &= ValidarCampo.RetirarMarcadores(RegistroSpedC460VO.CdCgcCpf).ToString() & "|"
                 ' Mid is 1-based and keeps at most 60 characters. The trim runs after the cut,
                 ' so the field may end up shorter than 60.
-                LinhaArquivo &= Trim(Mid(RegistroSpedC460VO.NmPessoa, 1, 60)).ToString() & "|"
+                LinhaArquivo &= Trim(Mid(RegistroSpedC460VO.NmPessoa, 1, 60)) & "|"
 
                 QtLinhasBlocoC += 1
                 QtRegistroC460 += 1
@@ -190,18 +190,18 @@ Partial Public Class SpedFiscalBP
                 LinhaArquivo &= "|"
                 LinhaArquivo &= "C470|"
                 LinhaArquivo &= drRegistroSpedC470("CdProduto").ToString() & "|"
-                LinhaArquivo &= Format(drRegistroSpedC470("QtUnidadeECF"), "########0.000").ToString() & "|" ' Qtde total dos produtos
+                LinhaArquivo &= Format(drRegistroSpedC470("QtUnidadeECF"), "########0.000") & "|" ' Qtde total dos produtos
                 ' This adds an empty field between the quantity and the unit.
                 LinhaArquivo &= "|"
                 LinhaArquivo &= drRegistroSpedC470("CdUnidade").ToString() & "|"
-                LinhaArquivo &= Format(drRegistroSpedC470("VlTotal"), "########0.00").ToString() & "|" ' Valor total dos produtos
+                LinhaArquivo &= Format(drRegistroSpedC470("VlTotal"), "########0.00") & "|" ' Valor total dos produtos
                 LinhaArquivo &= drRegistroSpedC470("NoSitTributaria").ToString() & "|"
                 LinhaArquivo &= drRegistroSpedC470("CdCfop").ToString() & "|"
                 ' The rate is written with two decimals and at most three integer digits shown
                 ' by the pattern.
-                LinhaArquivo &= Format(drRegistroSpedC470("TxIcms"), "##0.00").ToString() & "|" ' seria para trazer a última aliquota so produto
-                LinhaArquivo &= Format(drRegistroSpedC470("VlPis"), "########0.00").ToString() & "|"
-                LinhaArquivo &= Format(drRegistroSpedC470("VlCofins"), "########0.00").ToString() & "|"
+                LinhaArquivo &= Format(drRegistroSpedC470("TxIcms"), "##0.00") & "|" ' seria para trazer a última aliquota so produto
+                LinhaArquivo &= Format(drRegistroSpedC470("VlPis"), "########0.00") & "|"
+                LinhaArquivo &= Format(drRegistroSpedC470("VlCofins"), "########0.00") & "|"
 
                 QtLinhasBlocoC += 1
                 QtRegistroC470 += 1
@@ -329,31 +329,31 @@ Partial Public Class SpedFiscalBP
                 LinhaArquivo &= RegistroSpedC490VO.NoSitTributaria.ToString.PadLeft(3, "0"c) & "|"
                 LinhaArquivo &= RegistroSpedC490VO.CdCfop.ToString() & "|"
                 If VlTxIcms > 0 Then
-                    LinhaArquivo &= Format(VlTxIcms, "##0.00").ToString() & "|"
+                    LinhaArquivo &= Format(VlTxIcms, "##0.00") & "|"
                     If nroItem = QtdRodape Then
-                        LinhaArquivo &= Format(Math.Round(VlTotalDestinadoARodape, 2), "########0.00").ToString() & "|" ' soma total dos itens de agrupamento por C490.VlIcms
+                        LinhaArquivo &= Format(Math.Round(VlTotalDestinadoARodape, 2), "########0.00") & "|" ' soma total dos itens de agrupamento por C490.VlIcms
                     Else
                         ' The same rounded amount that is written here is subtracted from the
                         ' remainder, so the remainder stays in step with what was printed. For
                         ' example, 12.50 times 3 items gives 37.50.
-                        LinhaArquivo &= Format(Math.Round(RegistroSpedC490VO.VlVenda * QtItensPorZeroITemM, 2), "########0.00").ToString() & "|" ' soma base de cálculo do item
+                        LinhaArquivo &= Format(Math.Round(RegistroSpedC490VO.VlVenda * QtItensPorZeroITemM, 2), "########0.00") & "|" ' soma base de cálculo do item
                         VlTotalDestinadoARodape -= Math.Round(RegistroSpedC490VO.VlVenda * QtItensPorZeroITemM, 2)
                     End If
                     ' The ICMS base is scaled by the same item count as the sale value.
-                    LinhaArquivo &= Format(Math.Round(RegistroSpedC490VO.VlBaseCalculoIcms * QtItensPorZeroITemM, 2), "########0.00").ToString() & "|"
-                    LinhaArquivo &= Format(RegistroSpedC490VO.VlIcms, "########0.00").ToString() & "|" '  soma total do valor de ICMS
+                    LinhaArquivo &= Format(Math.Round(RegistroSpedC490VO.VlBaseCalculoIcms * QtItensPorZeroITemM, 2), "########0.00") & "|"
+                    LinhaArquivo &= Format(RegistroSpedC490VO.VlIcms, "########0.00") & "|" '  soma total do valor de ICMS
                 Else
                     ' A zero rate is written as a bare "0", not in the "##0.00" format used
                     ' for positive rates.
                     LinhaArquivo &= "0|"
                     If nroItem = QtdRodape Then
-                        LinhaArquivo &= Format(Math.Round(VlTotalDestinadoARodape, 2), "########0.00").ToString() & "|" ' soma total dos itens de agrupamento por C490.VlIcms
+                        LinhaArquivo &= Format(Math.Round(VlTotalDestinadoARodape, 2), "########0.00") & "|" ' soma total dos itens de agrupamento por C490.VlIcms
                     Else
-                        LinhaArquivo &= Format(Math.Round(RegistroSpedC490VO.VlVenda, 2), "########0.00").ToString() & "|" ' Basendo diretamente pois não entendi como poderia dividir o VlTotalVenda
+                        LinhaArquivo &= Format(Math.Round(RegistroSpedC490VO.VlVenda, 2), "########0.00") & "|" ' Basendo diretamente pois não entendi como poderia dividir o VlTotalVenda
                         VlTotalDestinadoARodape -= RegistroSpedC490VO.VlVenda
                     End If
-                    LinhaArquivo &= Format(RegistroSpedC490VO.VlBaseCalculoIcms, "########0.00").ToString() & "|" '   conforme códico exemplo, enviado por email
-                    LinhaArquivo &= Format(RegistroSpedC490VO.VlIcms, "########0.00").ToString() & "|" '   conforme códico exemplo, enviado por email
+                    LinhaArquivo &= Format(RegistroSpedC490VO.VlBaseCalculoIcms, "########0.00") & "|" '   conforme códico exemplo, enviado por email
+                    LinhaArquivo &= Format(RegistroSpedC490VO.VlIcms, "########0.00") & "|" '   conforme códico exemplo, enviado por email
                 End If
                 ' This closes the line with a trailing empty field after the ICMS value.
                 LinhaArquivo &= "|"

@@ -123,31 +123,31 @@ Partial Public Class SpedFiscalBP
                 LinhaDoc &= oRegistroC185VO.DsMotivoRestComp & "|"
                 ' Quantities and unit values use six decimals and at least one integer digit. For
                 ' example, 2.5 becomes "2.500000" with the culture's decimal separator.
-                LinhaDoc &= Format(oRegistroC185VO.QtItem, "######0.000000").ToString & "|"
+                LinhaDoc &= Format(oRegistroC185VO.QtItem, "######0.000000") & "|"
                 LinhaDoc &= oRegistroC185VO.DsUnidadeMedida & "|"
 
-                LinhaDoc &= Format(oRegistroC185VO.VlUnitario, "######0.000000").ToString & "|"
+                LinhaDoc &= Format(oRegistroC185VO.VlUnitario, "######0.000000") & "|"
 
-                LinhaDoc &= Format(oRegistroC185VO.VlUnitSeICMSNormal, "######0.000000").ToString & "|"
+                LinhaDoc &= Format(oRegistroC185VO.VlUnitSeICMSNormal, "######0.000000") & "|"
 
                 ' This field is always written empty. Removing this separator shifts every
                 ' following C185 column one place to the left.
                 LinhaDoc &= "|"
-                LinhaDoc &= Format(oRegistroC185VO.VlUnitMedioSeICMSNormal, "######0.000000").ToString & "|"
-                LinhaDoc &= Format(oRegistroC185VO.VlUnitMedioICMSST, "######0.000000").ToString & "|"
-                LinhaDoc &= Format(oRegistroC185VO.VlUnitFCPICMSST, "######0.000000").ToString & "|"
+                LinhaDoc &= Format(oRegistroC185VO.VlUnitMedioSeICMSNormal, "######0.000000") & "|"
+                LinhaDoc &= Format(oRegistroC185VO.VlUnitMedioICMSST, "######0.000000") & "|"
+                LinhaDoc &= Format(oRegistroC185VO.VlUnitFCPICMSST, "######0.000000") & "|"
 
                 ' The two restitution values are written only for reason code MG100, and the two
                 ' complement values below only for MG300. Other codes still get an empty field for
                 ' each, so every C185 line has the same number of columns.
                 If oRegistroC185VO.DsMotivoRestComp = "MG100" Then
-                    LinhaDoc &= Format(oRegistroC185VO.VlUnitICMSSTRestitRessarcido, "######0.000000").ToString & "|"
+                    LinhaDoc &= Format(oRegistroC185VO.VlUnitICMSSTRestitRessarcido, "######0.000000") & "|"
                 Else
                     LinhaDoc &= "|"
                 End If
 
                 If oRegistroC185VO.DsMotivoRestComp = "MG100" Then
-                    LinhaDoc &= Format(oRegistroC185VO.VlUnitFCPST, "######0.000000").ToString & "|"
+                    LinhaDoc &= Format(oRegistroC185VO.VlUnitFCPST, "######0.000000") & "|"
                 Else
                     LinhaDoc &= "|"
                 End If
@@ -157,7 +157,7 @@ Partial Public Class SpedFiscalBP
                     ' comma separator. A positive value goes through Format, which uses the
                     ' current culture's decimal separator.
                     If oRegistroC185VO.VlUnitICMSSTComplemento > 0 Then
-                        LinhaDoc &= Format(oRegistroC185VO.VlUnitICMSSTComplemento, "######0.000000").ToString & "|"
+                        LinhaDoc &= Format(oRegistroC185VO.VlUnitICMSSTComplemento, "######0.000000") & "|"
                     Else
                         LinhaDoc = LinhaDoc & "0,000000|"
                     End If
@@ -301,33 +301,33 @@ Partial Public Class SpedFiscalBP
                 LinhaDoc &= oRegistroC185VO.DsCSTICMS & "|"
                 LinhaDoc &= CStr(oRegistroC185VO.CdCFOP) & "|"
                 LinhaDoc &= oRegistroC185VO.DsMotivoRestComp & "|"
-                LinhaDoc &= Format(oRegistroC185VO.QtItem, "######0.000000").ToString & "|"
+                LinhaDoc &= Format(oRegistroC185VO.QtItem, "######0.000000") & "|"
                 LinhaDoc &= oRegistroC185VO.DsUnidadeMedida & "|"
 
-                LinhaDoc &= Format(oRegistroC185VO.VlUnitario, "######0.000000").ToString & "|"
+                LinhaDoc &= Format(oRegistroC185VO.VlUnitario, "######0.000000") & "|"
 
-                LinhaDoc &= Format(oRegistroC185VO.VlUnitSeICMSNormal, "######0.000000").ToString & "|"
+                LinhaDoc &= Format(oRegistroC185VO.VlUnitSeICMSNormal, "######0.000000") & "|"
 
                 LinhaDoc &= "|"
-                LinhaDoc &= Format(oRegistroC185VO.VlUnitMedioSeICMSNormal, "######0.000000").ToString & "|"
-                LinhaDoc &= Format(oRegistroC185VO.VlUnitMedioICMSST, "######0.000000").ToString & "|"
-                LinhaDoc &= Format(oRegistroC185VO.VlUnitFCPICMSST, "######0.000000").ToString & "|"
+                LinhaDoc &= Format(oRegistroC185VO.VlUnitMedioSeICMSNormal, "######0.000000") & "|"
+                LinhaDoc &= Format(oRegistroC185VO.VlUnitMedioICMSST, "######0.000000") & "|"
+                LinhaDoc &= Format(oRegistroC185VO.VlUnitFCPICMSST, "######0.000000") & "|"
 
                 If oRegistroC185VO.DsMotivoRestComp = "MG100" Then
-                    LinhaDoc &= Format(oRegistroC185VO.VlUnitICMSSTRestitRessarcido, "######0.000000").ToString & "|"
+                    LinhaDoc &= Format(oRegistroC185VO.VlUnitICMSSTRestitRessarcido, "######0.000000") & "|"
                 Else
                     LinhaDoc &= "|"
                 End If
 
                 If oRegistroC185VO.DsMotivoRestComp = "MG100" Then
-                    LinhaDoc &= Format(oRegistroC185VO.VlUnitFCPST, "######0.000000").ToString & "|"
+                    LinhaDoc &= Format(oRegistroC185VO.VlUnitFCPST, "######0.000000") & "|"
                 Else
                     LinhaDoc &= "|"
                 End If
 
                 If oRegistroC185VO.DsMotivoRestComp = "MG300" Then
                     If oRegistroC185VO.VlUnitICMSSTComplemento > 0 Then
-                        LinhaDoc &= Format(oRegistroC185VO.VlUnitICMSSTComplemento, "######0.000000").ToString & "|"
+                        LinhaDoc &= Format(oRegistroC185VO.VlUnitICMSSTComplemento, "######0.000000") & "|"
                     Else
                         LinhaDoc = LinhaDoc & "0,000000|"
                     End If
@@ -434,26 +434,26 @@ Partial Public Class SpedFiscalBP
                 ' The ICMS rate keeps two decimals, so 18 becomes "18.00" with the culture's
                 ' decimal separator. Amounts below use the same two decimals with no thousands
                 ' grouping.
-                LinhaDoc &= Format(oRegistroC190VO.TxIcms, "##0.00").ToString & "|"
+                LinhaDoc &= Format(oRegistroC190VO.TxIcms, "##0.00") & "|"
 
                 ' Total, base and ICMS amounts are written only when NoSituacao is 0, or 8 with
                 ' the company export flag set; any other situation writes 0 in all three columns.
                 ' The three conditions must stay identical. VB Or/And do not short-circuit, so the
                 ' flag is read on every row.
                 If NoSituacao = 0 Or (NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped) Then
-                    LinhaDoc &= Format(oRegistroC190VO.VlTotal, "########0.00").ToString & "|"
+                    LinhaDoc &= Format(oRegistroC190VO.VlTotal, "########0.00") & "|"
                 Else
                     LinhaDoc &= Format(0, "########0.00") & "|"
                 End If
                 If NoSituacao = 0 Or (NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped) Then
-                    LinhaDoc &= Format(oRegistroC190VO.VlBaseCalculoIcms, "########0.00").ToString & "|"
+                    LinhaDoc &= Format(oRegistroC190VO.VlBaseCalculoIcms, "########0.00") & "|"
                 Else
                     LinhaDoc &= Format(0, "########0.00") & "|"
                 End If
                 If NoSituacao = 0 Or (NoSituacao = 8 And Contexto.EmpresaUsuariaBO.IcExportarItemNfeModelo55DeFaturamentoParaSped) Then
-                    LinhaDoc &= Format(oRegistroC190VO.VlIcms, "########0.00").ToString & "|"
+                    LinhaDoc &= Format(oRegistroC190VO.VlIcms, "########0.00") & "|"
                 Else
-                    LinhaDoc &= Format(0, "########0.00").ToString & "|"
+                    LinhaDoc &= Format(0, "########0.00") & "|"
                 End If
 
                 ' Four amount columns that are always zero, then an empty last field. The C190

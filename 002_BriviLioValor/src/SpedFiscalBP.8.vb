@@ -81,11 +81,11 @@ Partial Public Class SpedFiscalBP
                     ' "########0.00" always gives at least one integer digit and exactly two
                     ' decimals. For example, 1234.5 becomes "1234.50" and 0 becomes "0.00". The
                     ' decimal separator follows the current culture.
-                    linha &= Format(registroC197.VlBaseCalculoDiferencaAliquotaICMS, "########0.00").ToString & "|"
+                    linha &= Format(registroC197.VlBaseCalculoDiferencaAliquotaICMS, "########0.00") & "|"
                     ' Rates use "##0.00", so 18 becomes "18.00".
-                    linha &= Format(registroC197.TxDiferencaAliquotaIcms, "##0.00").ToString & "|"
-                    linha &= Format(registroC197.VlDiferencaICMS, "########0.00").ToString & "|"
-                    linha &= Format(registroC197.VlOutrasDiferencaAliquota, "########0.00").ToString & "|"
+                    linha &= Format(registroC197.TxDiferencaAliquotaIcms, "##0.00") & "|"
+                    linha &= Format(registroC197.VlDiferencaICMS, "########0.00") & "|"
+                    linha &= Format(registroC197.VlOutrasDiferencaAliquota, "########0.00") & "|"
                     ' Every appended line bumps both the block total and the per-register count,
                     ' and the block total must match the lines written.
                     QtLinhasBlocoC += 1
@@ -129,12 +129,12 @@ Partial Public Class SpedFiscalBP
                     ' Format pads a numeric model to two digits, so 2 becomes "02". PadRight fills
                     ' with '0' on the right only when the result is still shorter than two
                     ' characters.
-                    linha &= Format(DrSpedFiscal("DsModeloNF"), "00").ToString.PadRight(2, Chr(48)) & "|"
+                    linha &= Format(DrSpedFiscal("DsModeloNF"), "00").PadRight(2, Chr(48)) & "|"
 
                     ' A null series or subseries still writes its delimiter, so the field count
                     ' stays fixed.
                     If Not IsDBNull(DrSpedFiscal("DsSerie")) Then
-                        linha &= Trim(DrSpedFiscal("DsSerie")).ToString & "|"
+                        linha &= Trim(DrSpedFiscal("DsSerie")) & "|"
                     Else
                         linha &= "|"
                     End If
@@ -148,8 +148,8 @@ Partial Public Class SpedFiscalBP
                     linha &= DrSpedFiscal("NoNotaInicial").ToString & "|"
                     linha &= DrSpedFiscal("NoNotaFinal").ToString & "|"
                     ' The date is written as day, month and four-digit year with no separators.
-                    linha &= Format(DrSpedFiscal("DtEmissao"), "ddMMyyyy").ToString & "|"
-                    linha &= Format(DrSpedFiscal("VlTotalLiquido"), "########0.00").ToString & "|"
+                    linha &= Format(DrSpedFiscal("DtEmissao"), "ddMMyyyy") & "|"
+                    linha &= Format(DrSpedFiscal("VlTotalLiquido"), "########0.00") & "|"
                     ' These two value fields are always written as "0.00".
                     linha &= Format(0, "########0.00") & "|"
                     linha &= Format(0, "########0.00") & "|"
@@ -236,11 +236,11 @@ Partial Public Class SpedFiscalBP
 
                     linha &= DrSpedFiscal("NoSitTributaria").ToString & "|"
                     linha &= DrSpedFiscal("CdCfopItem").ToString & "|"
-                    linha &= Format(DrSpedFiscal("TxIcms"), "##0.00").ToString & "|"
-                    linha &= Format(DrSpedFiscal("VlTotalItem"), "########0.00").ToString & "|"
-                    linha &= Format(DrSpedFiscal("VlBaseCalculoIcms"), "########0.00").ToString & "|"
-                    linha &= Format(DrSpedFiscal("VlIcms"), "########0.00").ToString & "|"
-                    linha &= Format(DrSpedFiscal("VlReducaoBaseCalculo"), "########0.00").ToString & "|"
+                    linha &= Format(DrSpedFiscal("TxIcms"), "##0.00") & "|"
+                    linha &= Format(DrSpedFiscal("VlTotalItem"), "########0.00") & "|"
+                    linha &= Format(DrSpedFiscal("VlBaseCalculoIcms"), "########0.00") & "|"
+                    linha &= Format(DrSpedFiscal("VlIcms"), "########0.00") & "|"
+                    linha &= Format(DrSpedFiscal("VlReducaoBaseCalculo"), "########0.00") & "|"
                     ' A trailing empty field ends the C320 line.
                     linha &= "|"
 
@@ -294,15 +294,15 @@ Partial Public Class SpedFiscalBP
                     linha &= "C321|"
                     linha &= DrSpedFiscal("CdProduto").ToString & "|"
                     ' Quantity keeps three decimals, so 2 becomes "2.000".
-                    linha &= Format(DrSpedFiscal("QtUnidade"), "##0.000").ToString & "|"
+                    linha &= Format(DrSpedFiscal("QtUnidade"), "##0.000") & "|"
                     linha &= DrSpedFiscal("CdUnidade").ToString & "|"
-                    linha &= Format(DrSpedFiscal("VlTotalItem"), "########0.00").ToString & "|"
+                    linha &= Format(DrSpedFiscal("VlTotalItem"), "########0.00") & "|"
                     ' This value field is always written as zero.
-                    linha &= Format(0, "########0.00").ToString & "|"
-                    linha &= Format(DrSpedFiscal("VlBaseCalculoIcms"), "########0.00").ToString & "|"
-                    linha &= Format(DrSpedFiscal("VlIcms"), "########0.00").ToString & "|"
-                    linha &= Format(DrSpedFiscal("VlPis"), "########0.00").ToString & "|"
-                    linha &= Format(DrSpedFiscal("VlCofins"), "########0.00").ToString & "|"
+                    linha &= Format(0, "########0.00") & "|"
+                    linha &= Format(DrSpedFiscal("VlBaseCalculoIcms"), "########0.00") & "|"
+                    linha &= Format(DrSpedFiscal("VlIcms"), "########0.00") & "|"
+                    linha &= Format(DrSpedFiscal("VlPis"), "########0.00") & "|"
+                    linha &= Format(DrSpedFiscal("VlCofins"), "########0.00") & "|"
 
                     QtLinhasBlocoC += 1
                     QtRegistroC321 += 1
@@ -374,8 +374,8 @@ Partial Public Class SpedFiscalBP
                     linha &= "C400|"
                     ' The model field is always the fixed value "2D".
                     linha &= "2D|"
-                    linha &= Trim(registroc400.DsModeloECF).ToString & "|"
-                    linha &= Trim(registroc400.NoSerie).ToString & "|"
+                    linha &= Trim(registroc400.DsModeloECF) & "|"
+                    linha &= Trim(registroc400.NoSerie) & "|"
                     linha &= registroc400.NoImpressora.ToString & "|"
 
                     ConteudoArquivoStringBuilder.AppendLine(linha)
@@ -460,12 +460,12 @@ Partial Public Class SpedFiscalBP
 
                     linha &= "|"
                     linha &= "C405|"
-                    linha &= Format(registroc405.DtMovimento, "ddMMyyyy").ToString & "|"
+                    linha &= Format(registroc405.DtMovimento, "ddMMyyyy") & "|"
                     linha &= registroc405.NoContadorReinicioDeOperacao.ToString & "|"
                     linha &= registroc405.QtContReducoes.ToString & "|"
                     linha &= registroc405.QtContOperacoes.ToString & "|"
-                    linha &= Format(registroc405.VlGTotalFinal, "########0.00").ToString & "|"
-                    linha &= Format(registroc405.VlVendaBruta, "########0.00").ToString & "|"
+                    linha &= Format(registroc405.VlGTotalFinal, "########0.00") & "|"
+                    linha &= Format(registroc405.VlVendaBruta, "########0.00") & "|"
 
                     ConteudoArquivoStringBuilder.AppendLine(linha)
 

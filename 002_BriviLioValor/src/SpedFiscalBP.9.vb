@@ -418,13 +418,13 @@ Partial Public Class SpedFiscalBP
                     ' Example: slot 01, type 0, rate 18 gives "01T1800". Rate 7 gives "01T0700".
                     ' The "0000" format pads but never truncates, so a rate of 100 or more yields
                     ' five or more digits. A null type or rate read as 0 gives "T" and "0000".
-                    lLinha = lLinha & ("01" & IIf(RegC420VO.TpT01 = 0, "T", "S") & Format(RegC420VO.AlT01 * 100, "0000").ToString() & "|")
+                    lLinha = lLinha & ("01" & IIf(RegC420VO.TpT01 = 0, "T", "S") & Format(RegC420VO.AlT01 * 100, "0000") & "|")
                     ' "########0.00" always keeps at least one integer digit and exactly two
                     ' decimals, rounding any further ones. Example: 1234.5 gives "1234.50" and 0.5
                     ' gives "0.50". VB Format takes the decimal separator from the current
                     ' culture, so the same value can be written with a comma or a dot depending on
                     ' the thread culture.
-                    lLinha = lLinha & Format(RegC420VO.VlT01, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & Format(RegC420VO.VlT01, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "01|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "01|" 'Cód Conta de Contabilidade Analítica
                     ' A finished rate line reads, for example, "|C420|01T1800|1234.50|01|01|". It
@@ -448,8 +448,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "02" + (IIf(RegC420VO.TpT02 = 0, "T", "S").ToString) + Format(RegC420VO.AlT02 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT02, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "02" + (IIf(RegC420VO.TpT02 = 0, "T", "S").ToString) + Format(RegC420VO.AlT02 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT02, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "02|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "02|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -464,8 +464,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "03" + (IIf(RegC420VO.TpT03 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT03 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT03, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "03" + (IIf(RegC420VO.TpT03 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT03 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT03, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "03|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "03|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -480,8 +480,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "04" + (IIf(RegC420VO.TpT04 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT04 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT04, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "04" + (IIf(RegC420VO.TpT04 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT04 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT04, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "04|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "04|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -496,8 +496,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "05" + (IIf(RegC420VO.TpT05 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT05 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT05, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "05" + (IIf(RegC420VO.TpT05 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT05 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT05, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "05|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "05|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -512,8 +512,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "06" + (IIf(RegC420VO.TpT06 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT06 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT06, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "06" + (IIf(RegC420VO.TpT06 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT06 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT06, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "06|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "06|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -528,8 +528,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "07" + (IIf(RegC420VO.TpT07 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT07 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT07, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "07" + (IIf(RegC420VO.TpT07 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT07 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT07, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "07|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "07|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -544,8 +544,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "08" + (IIf(RegC420VO.TpT08 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT08 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT08, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "08" + (IIf(RegC420VO.TpT08 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT08 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT08, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "08|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "08|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -560,8 +560,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "09" + (IIf(RegC420VO.TpT09 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT09 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT09, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "09" + (IIf(RegC420VO.TpT09 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT09 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT09, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "09|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "09|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -576,8 +576,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "10" + (IIf(RegC420VO.TpT10 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT10 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT10, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "10" + (IIf(RegC420VO.TpT10 = 0, "T", "S").ToString()) + Format(RegC420VO.AlT10 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT10, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "10|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "10|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -592,8 +592,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "11" & IIf(RegC420VO.TpT11 = 0, "T", "S").ToString() + Format(RegC420VO.AlT11 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT11, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "11" & IIf(RegC420VO.TpT11 = 0, "T", "S").ToString() + Format(RegC420VO.AlT11 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT11, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "11|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "11|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -608,8 +608,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "12" & IIf(RegC420VO.TpT12 = 0, "T", "S").ToString() + Format(RegC420VO.AlT12 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT12, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "12" & IIf(RegC420VO.TpT12 = 0, "T", "S").ToString() + Format(RegC420VO.AlT12 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT12, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "12|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "12|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -624,8 +624,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "13" & IIf(RegC420VO.TpT13 = 0, "T", "S").ToString() + Format(RegC420VO.AlT13 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT13, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "13" & IIf(RegC420VO.TpT13 = 0, "T", "S").ToString() + Format(RegC420VO.AlT13 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT13, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "13|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "13|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -640,8 +640,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "14" & IIf(RegC420VO.TpT14 = 0, "T", "S").ToString() + Format(RegC420VO.AlT14 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT14, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "14" & IIf(RegC420VO.TpT14 = 0, "T", "S").ToString() + Format(RegC420VO.AlT14 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT14, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "14|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "14|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -656,8 +656,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "15" & IIf(RegC420VO.TpT15 = 0, "T", "S").ToString() + Format(RegC420VO.AlT15 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT15, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "15" & IIf(RegC420VO.TpT15 = 0, "T", "S").ToString() + Format(RegC420VO.AlT15 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT15, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "15|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "15|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -672,8 +672,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "16" & IIf(RegC420VO.TpT16 = 0, "T", "S").ToString() + Format(RegC420VO.AlT16 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT16, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "16" & IIf(RegC420VO.TpT16 = 0, "T", "S").ToString() + Format(RegC420VO.AlT16 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT16, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "16|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "16|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -688,8 +688,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "17" & IIf(RegC420VO.TpT17 = 0, "T", "S").ToString() + Format(RegC420VO.AlT17 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT17, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "17" & IIf(RegC420VO.TpT17 = 0, "T", "S").ToString() + Format(RegC420VO.AlT17 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT17, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "17|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "17|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -704,8 +704,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "18" & IIf(RegC420VO.TpT18 = 0, "T", "S").ToString() + Format(RegC420VO.AlT18 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT18, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "18" & IIf(RegC420VO.TpT18 = 0, "T", "S").ToString() + Format(RegC420VO.AlT18 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT18, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "18|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "18|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -720,8 +720,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "19" & IIf(RegC420VO.TpT19 = 0, "T", "S").ToString() + Format(RegC420VO.AlT19 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT19, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "19" & IIf(RegC420VO.TpT19 = 0, "T", "S").ToString() + Format(RegC420VO.AlT19 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT19, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "19|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "19|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -736,8 +736,8 @@ Partial Public Class SpedFiscalBP
                     lLinha = String.Empty
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
-                    lLinha = lLinha & "20" & IIf(RegC420VO.TpT20 = 0, "T", "S").ToString() + Format(RegC420VO.AlT20 * 100, "0000").ToString() & "|"
-                    lLinha = lLinha & Format(RegC420VO.VlT20, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & "20" & IIf(RegC420VO.TpT20 = 0, "T", "S").ToString() + Format(RegC420VO.AlT20 * 100, "0000") & "|"
+                    lLinha = lLinha & Format(RegC420VO.VlT20, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "20|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "20|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -754,7 +754,7 @@ Partial Public Class SpedFiscalBP
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
                     lLinha = lLinha & "F1|"
-                    lLinha = lLinha & Format(RegC420VO.VlSubTribICMS, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & Format(RegC420VO.VlSubTribICMS, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -772,7 +772,7 @@ Partial Public Class SpedFiscalBP
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
                     lLinha = lLinha & "I1|"
-                    lLinha = lLinha & Format(RegC420VO.VlIsentasICMS, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & Format(RegC420VO.VlIsentasICMS, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -787,7 +787,7 @@ Partial Public Class SpedFiscalBP
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
                     lLinha = lLinha & "N1|"
-                    lLinha = lLinha & Format(RegC420VO.VlNaoIncidenciaICMS, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & Format(RegC420VO.VlNaoIncidenciaICMS, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -804,7 +804,7 @@ Partial Public Class SpedFiscalBP
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
                     lLinha = lLinha & "FS1|"
-                    lLinha = lLinha & Format(RegC420VO.VlSubTribISS, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & Format(RegC420VO.VlSubTribISS, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -816,7 +816,7 @@ Partial Public Class SpedFiscalBP
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
                     lLinha = lLinha & "Is1|"
-                    lLinha = lLinha & Format(RegC420VO.VlIsentasISS, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & Format(RegC420VO.VlIsentasISS, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -828,7 +828,7 @@ Partial Public Class SpedFiscalBP
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
                     lLinha = lLinha & "NS1|"
-                    lLinha = lLinha & Format(RegC420VO.VlNaoIncidenciaISS, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & Format(RegC420VO.VlNaoIncidenciaISS, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -841,7 +841,7 @@ Partial Public Class SpedFiscalBP
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
                     lLinha = lLinha & "DT|"
-                    lLinha = lLinha & Format(RegC420VO.VlDescontosICMS, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & Format(RegC420VO.VlDescontosICMS, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)
@@ -861,9 +861,9 @@ Partial Public Class SpedFiscalBP
                     ' DS and DT are independent. A row can produce DT, DS, both, or neither.
                     lLinha = lLinha & "DS|"
                     If RegC420VO.VlDescontosISS > 0 Then
-                        lLinha = lLinha & Format(RegC420VO.VlDescontosISS, "########0.00").ToString() & "|" 'Valor Acumulado
+                        lLinha = lLinha & Format(RegC420VO.VlDescontosISS, "########0.00") & "|" 'Valor Acumulado
                     Else
-                        lLinha = lLinha & Format(RegC420VO.VlDescontos - RegC420VO.VlDescontosICMS, "########0.00").ToString() & "|" 'Valor Acumulado
+                        lLinha = lLinha & Format(RegC420VO.VlDescontos - RegC420VO.VlDescontosICMS, "########0.00") & "|" 'Valor Acumulado
                     End If
                     lLinha = lLinha & "|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "|" 'Cód Conta de Contabilidade Analítica
@@ -885,9 +885,9 @@ Partial Public Class SpedFiscalBP
                     ' When VlCancelamentosICMS is positive it takes precedence, even if ICMS plus
                     ' ISS does not add up to VlCancelamentos.
                     If RegC420VO.VlCancelamentosICMS > 0 Then
-                        lLinha = lLinha & Format(RegC420VO.VlCancelamentosICMS, "########0.00").ToString() & "|" 'Valor Acumulado
+                        lLinha = lLinha & Format(RegC420VO.VlCancelamentosICMS, "########0.00") & "|" 'Valor Acumulado
                     Else
-                        lLinha = lLinha & Format(RegC420VO.VlCancelamentos - RegC420VO.VlCancelamentosISS, "########0.00").ToString() & "|" 'Valor Acumulado
+                        lLinha = lLinha & Format(RegC420VO.VlCancelamentos - RegC420VO.VlCancelamentosISS, "########0.00") & "|" 'Valor Acumulado
                     End If
                     lLinha = lLinha & "|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "|" 'Cód Conta de Contabilidade Analítica
@@ -902,7 +902,7 @@ Partial Public Class SpedFiscalBP
                     lLinha = lLinha & "|"
                     lLinha = lLinha & "C420|"
                     lLinha = lLinha & "Can-S|"
-                    lLinha = lLinha & Format(RegC420VO.VlCancelamentosISS, "########0.00").ToString() & "|" 'Valor Acumulado
+                    lLinha = lLinha & Format(RegC420VO.VlCancelamentosISS, "########0.00") & "|" 'Valor Acumulado
                     lLinha = lLinha & "|" 'Nº do Totalizador Parcial
                     lLinha = lLinha & "|" 'Cód Conta de Contabilidade Analítica
                     ConteudoArquivoStringBuilder.AppendLine(lLinha)

@@ -192,61 +192,61 @@ Partial Public Class SpedFiscalBP
 
                 Linha += "01|"
                 Linha += item.NoNota & "|"
-                Linha += Format(item.DtEmissao, "ddMMyyyy").ToString & "|"
-                Linha += Format(item.DtSaida, "ddMMyyyy").ToString & "|"
+                Linha += Format(item.DtEmissao, "ddMMyyyy") & "|"
+                Linha += Format(item.DtSaida, "ddMMyyyy") & "|"
                 ' The format "########0.00" has no thousands separator: 1234.5 becomes "1234.50".
                 ' The decimal separator comes from the current culture.
-                Linha += Format(item.VlTotal, "########0.00").ToString & "|"
+                Linha += Format(item.VlTotal, "########0.00") & "|"
 
                 ' From here on, a value of zero or below leaves its field empty instead of writing
                 ' 0.00. VlTotal above and VlTotalConsumido below are always written, even as
                 ' "0.00".
                 If item.VlDesconto > 0 Then
-                    Linha += Format(item.VlDesconto, "########0.00").ToString & "|"
+                    Linha += Format(item.VlDesconto, "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
 
-                Linha += Format(item.VlTotalConsumido, "########0.00").ToString & "|"
+                Linha += Format(item.VlTotalConsumido, "########0.00") & "|"
 
                 If item.VlNaoTributado > 0 Then
-                    Linha += Format(item.VlNaoTributado, "########0.00").ToString & "|"
+                    Linha += Format(item.VlNaoTributado, "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
 
                 If item.VlCobradoNomeTerceiros > 0 Then
-                    Linha += Format(item.VlCobradoNomeTerceiros, "########0.00").ToString & "|"
+                    Linha += Format(item.VlCobradoNomeTerceiros, "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
 
                 If item.VlOutrasDespesas > 0 Then
-                    Linha += Format(item.VlOutrasDespesas, "########0.00").ToString & "|"
+                    Linha += Format(item.VlOutrasDespesas, "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
 
                 If item.VlBasCalIcms > 0 Then
-                    Linha += Format(item.VlBasCalIcms, "########0.00").ToString & "|"
+                    Linha += Format(item.VlBasCalIcms, "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
 
                 If item.VlIcms > 0 Then
-                    Linha += Format(item.VlIcms, "########0.00").ToString & "|"
+                    Linha += Format(item.VlIcms, "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
 
                 If item.VlBasCalIcmsST > 0 Then
-                    Linha += Format(item.VlBasCalIcmsST, "########0.00").ToString & "|"
+                    Linha += Format(item.VlBasCalIcmsST, "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
 
                 If item.VlIcmsST > 0 Then
-                    Linha += Format(item.VlIcmsST, "########0.00").ToString & "|"
+                    Linha += Format(item.VlIcmsST, "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
@@ -255,13 +255,13 @@ Partial Public Class SpedFiscalBP
                 Linha += "|"
 
                 If item.VlPis > 0 Then
-                    Linha += Format(item.VlPis, "########0.00").ToString & "|"
+                    Linha += Format(item.VlPis, "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
 
                 If item.VlCofins > 0 Then
-                    Linha += Format(item.VlCofins, "########0.00").ToString & "|"
+                    Linha += Format(item.VlCofins, "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
@@ -319,43 +319,43 @@ Partial Public Class SpedFiscalBP
                 If dr("TxIcms") > 0 Then
                     ' The rate uses a two-decimal format, so 18 becomes "18.00" and 7.5 becomes
                     ' "7.50".
-                    Linha += Format(dr("TxIcms"), "##0.00").ToString() & "|"
+                    Linha += Format(dr("TxIcms"), "##0.00") & "|"
                 Else
                     Linha += "|"
                 End If
 
                 If dr("VlSomaDeTotalItem") > 0 Then
-                    Linha += Format(dr("VlSomaDeTotalItem"), "########0.00").ToString & "|"
+                    Linha += Format(dr("VlSomaDeTotalItem"), "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
 
                 If dr("VlBaseCalculo") > 0 Then
-                    Linha += Format(dr("VlBaseCalculo"), "########0.00").ToString & "|"
+                    Linha += Format(dr("VlBaseCalculo"), "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
 
                 If dr("VlIcms") > 0 Then
-                    Linha += Format(dr("VlIcms"), "########0.00").ToString & "|"
+                    Linha += Format(dr("VlIcms"), "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
 
                 If dr("VlBaseCalculoImcsSt") > 0 Then
-                    Linha += Format(dr("VlBaseCalculoImcsSt"), "########0.00").ToString & "|"
+                    Linha += Format(dr("VlBaseCalculoImcsSt"), "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
 
                 If dr("VlIcmsST") > 0 Then
-                    Linha += Format(dr("VlIcmsST"), "########0.00").ToString & "|"
+                    Linha += Format(dr("VlIcmsST"), "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
 
                 If dr("VlReducaoBaseCalculo") > 0 Then
-                    Linha += Format(dr("VlReducaoBaseCalculo"), "########0.00").ToString & "|"
+                    Linha += Format(dr("VlReducaoBaseCalculo"), "########0.00") & "|"
                 Else
                     Linha += "|"
                 End If
@@ -586,14 +586,14 @@ Partial Public Class SpedFiscalBP
                 Linha += "0|"
                 Linha += "1|"
                 Linha += item.CdFornecedor.ToString & "|"
-                Linha += Format(item.CdModelo, "00").ToString & "|"
+                Linha += Format(item.CdModelo, "00") & "|"
                 Linha += "00|"
 
                 ' VB treats Nothing and an empty string as equal here, so an empty key also falls
                 ' back to DsSerie. With a key, the series is taken from characters 23 to 25
                 ' (1-based Mid) of the key.
                 If item.DsChaveCte <> Nothing Then
-                    Linha += Mid(item.DsChaveCte, 23, 3).ToString & "|"
+                    Linha += Mid(item.DsChaveCte, 23, 3) & "|"
                 Else
                     Linha += item.DsSerie.ToString & "|"
                 End If
@@ -615,21 +615,21 @@ Partial Public Class SpedFiscalBP
                 End If
 
                 ' The same emission date is written to both consecutive date fields.
-                Linha += Format(item.DtEmissaoCtrc, "ddMMyyyy").ToString & "|"
-                Linha += Format(item.DtEmissaoCtrc, "ddMMyyyy").ToString & "|"
+                Linha += Format(item.DtEmissaoCtrc, "ddMMyyyy") & "|"
+                Linha += Format(item.DtEmissaoCtrc, "ddMMyyyy") & "|"
                 Linha += "|"
                 Linha += "|"
-                Linha += Format(item.VlFrete, "########0.00").ToString & "|"
+                Linha += Format(item.VlFrete, "########0.00") & "|"
                 ' This field is always written as "0.00", whatever the data holds.
-                Linha += Format(0, "########0.00").ToString & "|"
+                Linha += Format(0, "########0.00") & "|"
                 Linha += item.NoPagadorFrete.ToString & "|"
                 ' VlFrete is written a second time, in addition to its earlier field.
-                Linha += Format(item.VlFrete, "########0.00").ToString & "|"
-                Linha += Format(item.VlBaseCalculoIcms, "########0.00").ToString & "|"
-                Linha += Format(item.VlIcms, "########0.00").ToString & "|"
+                Linha += Format(item.VlFrete, "########0.00") & "|"
+                Linha += Format(item.VlBaseCalculoIcms, "########0.00") & "|"
+                Linha += Format(item.VlIcms, "########0.00") & "|"
                 ' The exempt and other values are summed into one field: 10.00 plus 5.50 gives
                 ' "15.50".
-                Linha += Format(item.VlIsenta + item.VlOutras, "########0.00").ToString & "|"
+                Linha += Format(item.VlIsenta + item.VlOutras, "########0.00") & "|"
                 Linha += "|"
                 Linha += "|"
 
@@ -637,8 +637,8 @@ Partial Public Class SpedFiscalBP
                 ' literal cutoff. For earlier periods the line ends after the two empty fields
                 ' above. The literal is converted to a Date under the current culture.
                 If Not DtInicio < "01/01/2018" Then
-                    Linha += Format(item.CdCidadeRemetente, "0000000").ToString & "|"
-                    Linha += Format(item.CdCidadeDestinatario, "0000000").ToString & "|"
+                    Linha += Format(item.CdCidadeRemetente, "0000000") & "|"
+                    Linha += Format(item.CdCidadeDestinatario, "0000000") & "|"
                 End If
 
                 ' D100 is counted before its line is appended. The D190 lines that follow are

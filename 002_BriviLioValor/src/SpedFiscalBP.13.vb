@@ -36,17 +36,17 @@ Partial Public Class SpedFiscalBP
                 CONTEUDO &= drNotas("CdCfop").ToString & "|" '|CFOP|
                 ' A rate of zero or less leaves ALIQ_ICMS empty instead of writing "0.00".
                 If drNotas("TxIcms") > 0 Then '|ALIQ_ICMS|
-                    CONTEUDO &= Format(drNotas("TxIcms"), "##0.00").ToString & "|"
+                    CONTEUDO &= Format(drNotas("TxIcms"), "##0.00") & "|"
                 Else
                     CONTEUDO &= "|"
                 End If
                 ' The "########0.00" mask keeps at least one integer digit and exactly two
                 ' decimals, with the separator taken from the current culture. Under pt-BR,
                 ' 1234.5 becomes "1234,50" and 0 becomes "0,00".
-                CONTEUDO &= Format(drNotas("VlFrete"), "########0.00").ToString & "|" '|VL_OPR|
-                CONTEUDO &= Format(drNotas("VlBaseCalculoIcms"), "########0.00").ToString & "|" '|VL_BC_ICMS|
-                CONTEUDO &= Format(drNotas("VlIcms"), "########0.00").ToString & "|" '|VL_ICMS|
-                CONTEUDO &= Format(0, "########0.00").ToString & "|" '|VL_RED_BC|
+                CONTEUDO &= Format(drNotas("VlFrete"), "########0.00") & "|" '|VL_OPR|
+                CONTEUDO &= Format(drNotas("VlBaseCalculoIcms"), "########0.00") & "|" '|VL_BC_ICMS|
+                CONTEUDO &= Format(drNotas("VlIcms"), "########0.00") & "|" '|VL_ICMS|
+                CONTEUDO &= Format(0, "########0.00") & "|" '|VL_RED_BC|
                 CONTEUDO &= "|" '|COD_OBS|
                 ConteudoArquivoStringBuilder.AppendLine(CONTEUDO)
                 QtLinhasBlocoD += 1
@@ -211,51 +211,51 @@ Partial Public Class SpedFiscalBP
                     CONTEUDO &= voRegistroD500.CdSubSerie.ToString & "|"
                 End If
                 CONTEUDO &= voRegistroD500.NoNota.ToString & "|" '|NUM_DOC|
-                CONTEUDO &= Format(voRegistroD500.DtEmissao, "ddMMyyyy").ToString & "|" '|DT_DOC|
-                CONTEUDO &= Format(voRegistroD500.DtSaida, "ddMMyyyy").ToString & "|" '|DT_A_P|
-                CONTEUDO &= Format(voRegistroD500.VlTotal, "########0.00").ToString & "|" '|VL_DOC|
+                CONTEUDO &= Format(voRegistroD500.DtEmissao, "ddMMyyyy") & "|" '|DT_DOC|
+                CONTEUDO &= Format(voRegistroD500.DtSaida, "ddMMyyyy") & "|" '|DT_A_P|
+                CONTEUDO &= Format(voRegistroD500.VlTotal, "########0.00") & "|" '|VL_DOC|
                 ' In D500 every optional amount is written only when it is greater than zero.
                 ' Zero or negative values leave the field empty, unlike D190 and D590, which
                 ' always print their amounts.
                 If voRegistroD500.VlDesconto > 0 Then '|VL_DESC|
-                    CONTEUDO &= Format(voRegistroD500.VlDesconto, "########0.00").ToString & "|"
+                    CONTEUDO &= Format(voRegistroD500.VlDesconto, "########0.00") & "|"
                 Else
                     CONTEUDO &= "|"
                 End If
-                CONTEUDO &= Format(voRegistroD500.VlTotalConsumido, "########0.00").ToString & "|" '|VL_SERV|
+                CONTEUDO &= Format(voRegistroD500.VlTotalConsumido, "########0.00") & "|" '|VL_SERV|
                 If voRegistroD500.VlNaoTributado > 0 Then '|VL_SERV_NT|
-                    CONTEUDO &= Format(voRegistroD500.VlNaoTributado, "########0.00").ToString & "|"
+                    CONTEUDO &= Format(voRegistroD500.VlNaoTributado, "########0.00") & "|"
                 Else
                     CONTEUDO &= "|"
                 End If
                 If voRegistroD500.VlCobradoNomeTerceiros > 0 Then '|VL_TERC|
-                    CONTEUDO &= Format(voRegistroD500.VlCobradoNomeTerceiros, "########0.00").ToString & "|"
+                    CONTEUDO &= Format(voRegistroD500.VlCobradoNomeTerceiros, "########0.00") & "|"
                 Else
                     CONTEUDO &= "|"
                 End If
                 If voRegistroD500.VlOutrasDespesas > 0 Then '|VL_DA|
-                    CONTEUDO &= Format(voRegistroD500.VlOutrasDespesas, "########0.00").ToString & "|"
+                    CONTEUDO &= Format(voRegistroD500.VlOutrasDespesas, "########0.00") & "|"
                 Else
                     CONTEUDO &= "|"
                 End If
                 If voRegistroD500.VlBasCalIcms > 0 Then '|VL_BC_ICMS|
-                    CONTEUDO &= Format(voRegistroD500.VlBasCalIcms, "########0.00").ToString & "|"
+                    CONTEUDO &= Format(voRegistroD500.VlBasCalIcms, "########0.00") & "|"
                 Else
                     CONTEUDO &= "|"
                 End If
                 If voRegistroD500.VlIcms > 0 Then '|VL_ICMS|
-                    CONTEUDO &= Format(voRegistroD500.VlIcms, "########0.00").ToString & "|"
+                    CONTEUDO &= Format(voRegistroD500.VlIcms, "########0.00") & "|"
                 Else
                     CONTEUDO &= "|"
                 End If
                 CONTEUDO &= "|" '|COD_INF|
                 If voRegistroD500.VlPis > 0 Then '|VL_PIS|
-                    CONTEUDO &= Format(voRegistroD500.VlPis, "########0.00").ToString & "|"
+                    CONTEUDO &= Format(voRegistroD500.VlPis, "########0.00") & "|"
                 Else
                     CONTEUDO &= "|"
                 End If
                 If voRegistroD500.VlCofins > 0 Then '|VL_COFINS|
-                    CONTEUDO &= Format(voRegistroD500.VlCofins, "########0.00").ToString & "|"
+                    CONTEUDO &= Format(voRegistroD500.VlCofins, "########0.00") & "|"
                 Else
                     CONTEUDO &= "|"
                 End If
@@ -295,16 +295,16 @@ Partial Public Class SpedFiscalBP
                 CONTEUDO &= drNotas("CdCfopItem").ToString & "|" '|CFOP|
                 ' As in D190, a rate of zero or less leaves ALIQ_ICMS empty.
                 If drNotas("TxIcms") > 0 Then '|ALIQ_ICMS|
-                    CONTEUDO &= Format(drNotas("TxIcms"), "##0.00").ToString & "|"
+                    CONTEUDO &= Format(drNotas("TxIcms"), "##0.00") & "|"
                 Else
                     CONTEUDO &= "|"
                 End If
-                CONTEUDO &= Format(drNotas("VlSomaDeTotalItem"), "########0.00").ToString & "|" '|VL_OPR|
-                CONTEUDO &= Format(drNotas("VlBaseCalculo"), "########0.00").ToString & "|" '|VL_BC|
-                CONTEUDO &= Format(drNotas("VlIcms"), "########0.00").ToString & "|" '|VL_ICMS|
-                CONTEUDO &= Format(drNotas("VlBaseCalculoImcsSt"), "########0.00").ToString & "|" '|VL_BC_ICMS_ST|
-                CONTEUDO &= Format(drNotas("VlIcmsST"), "########0.00").ToString & "|" '|VL_ICMS_ST|
-                CONTEUDO &= Format(drNotas("VlReducaoBaseCalculo"), "########0.00").ToString & "|" '|VL_RED_BC|
+                CONTEUDO &= Format(drNotas("VlSomaDeTotalItem"), "########0.00") & "|" '|VL_OPR|
+                CONTEUDO &= Format(drNotas("VlBaseCalculo"), "########0.00") & "|" '|VL_BC|
+                CONTEUDO &= Format(drNotas("VlIcms"), "########0.00") & "|" '|VL_ICMS|
+                CONTEUDO &= Format(drNotas("VlBaseCalculoImcsSt"), "########0.00") & "|" '|VL_BC_ICMS_ST|
+                CONTEUDO &= Format(drNotas("VlIcmsST"), "########0.00") & "|" '|VL_ICMS_ST|
+                CONTEUDO &= Format(drNotas("VlReducaoBaseCalculo"), "########0.00") & "|" '|VL_RED_BC|
                 CONTEUDO &= "|" '|COD_OBS|
                 QtLinhasBlocoD += 1
                 QtRegistroD590 += 1
@@ -363,8 +363,8 @@ Partial Public Class SpedFiscalBP
         Dim CONTEUDO As String = String.Empty
         CONTEUDO &= "|"
         CONTEUDO &= "E100|" '|REG|
-        CONTEUDO &= Format(DtInicio, "ddMMyyyy").ToString & "|" '|DT_INI|
-        CONTEUDO &= Format(DtFinal, "ddMMyyyy").ToString & "|" '|DT_FIN|
+        CONTEUDO &= Format(DtInicio, "ddMMyyyy") & "|" '|DT_INI|
+        CONTEUDO &= Format(DtFinal, "ddMMyyyy") & "|" '|DT_FIN|
         ConteudoArquivoStringBuilder.AppendLine(CONTEUDO)
         QtLinhasBlocoE += 1
         QtRegistroE100 += 1
@@ -391,25 +391,25 @@ Partial Public Class SpedFiscalBP
                 ' This field uses a shorter mask than the rest, but "#" places never cut
                 ' digits, so the output has the same form.
                 CONTEUDO &= Format(drIcms("VlDebitoICMS"), "#####0.00") & "|" '|VL_TOT_DEBITOS|
-                CONTEUDO &= Format(drIcms("VlDebitoEspecialICMS"), "########0.00").ToString & "|" '|VL_AJ_DEBITOS|
-                CONTEUDO &= Format(drIcms("VlAjusteDebito2ICMS"), "########0.00").ToString & "|" '|VL_TOT_AJ_DEBITOS|
-                CONTEUDO &= Format(drIcms("VlEstornoCreditoICMS"), "########0.00").ToString & "|" '|VL_ESTR_CREDITOS|
-                CONTEUDO &= Format(drIcms("VlTotalCreditoICMS"), "########0.00").ToString & "|" '|VL_TOT_CREDITOS|
-                CONTEUDO &= Format(drIcms("VlAjusteCreditoICMS"), "########0.00").ToString & "|" '|VL_AJ_CREDITOS|
-                CONTEUDO &= Format(drIcms("VlAjusteCredito2ICMS"), "########0.00").ToString & "|" '|VL_TOT_AJ_CREDITOS|
-                CONTEUDO &= Format(drIcms("VlEstornoDebitoICMS"), "########0.00").ToString & "|" '|VL_ESTR_DEBITOS|
-                CONTEUDO &= Format(drIcms("VlSaldoICMSMesAnterior"), "########0.00").ToString & "|" '|VL_SLD_CREDOR_ANT|
+                CONTEUDO &= Format(drIcms("VlDebitoEspecialICMS"), "########0.00") & "|" '|VL_AJ_DEBITOS|
+                CONTEUDO &= Format(drIcms("VlAjusteDebito2ICMS"), "########0.00") & "|" '|VL_TOT_AJ_DEBITOS|
+                CONTEUDO &= Format(drIcms("VlEstornoCreditoICMS"), "########0.00") & "|" '|VL_ESTR_CREDITOS|
+                CONTEUDO &= Format(drIcms("VlTotalCreditoICMS"), "########0.00") & "|" '|VL_TOT_CREDITOS|
+                CONTEUDO &= Format(drIcms("VlAjusteCreditoICMS"), "########0.00") & "|" '|VL_AJ_CREDITOS|
+                CONTEUDO &= Format(drIcms("VlAjusteCredito2ICMS"), "########0.00") & "|" '|VL_TOT_AJ_CREDITOS|
+                CONTEUDO &= Format(drIcms("VlEstornoDebitoICMS"), "########0.00") & "|" '|VL_ESTR_DEBITOS|
+                CONTEUDO &= Format(drIcms("VlSaldoICMSMesAnterior"), "########0.00") & "|" '|VL_SLD_CREDOR_ANT|
                 ' A negative balance is written as its absolute value, and zero or positive
                 ' balances write "0.00". For example, -1500.25 becomes "1500.25".
                 If drIcms("VlSaldoICMS") < 0 Then '|VL_SLD_APURADO|
-                    CONTEUDO &= Format(drIcms("VlSaldoICMS") * (-1), "########0.00").ToString & "|"
+                    CONTEUDO &= Format(drIcms("VlSaldoICMS") * (-1), "########0.00") & "|"
                 Else
                     CONTEUDO &= Format(0, "########0.00") & "|"
                 End If
-                CONTEUDO &= Format(drIcms("VlDeducoesICMS"), "########0.00").ToString & "|" '|NUM_DEBITOS|
-                CONTEUDO &= Format(drIcms("VlARecolherICMS"), "########0.00").ToString & "|" '|VL_ICMS_RECOLHER|
-                CONTEUDO &= Format(drIcms("VlSaldoICMSATransportar"), "########0.00").ToString & "|" '|VL_SLD_CREDOR_TRANSPORTAR|
-                CONTEUDO &= Format(drIcms("VlAjusteDebitoICMS"), "########0.00").ToString & "|" '|DEB_ESP|
+                CONTEUDO &= Format(drIcms("VlDeducoesICMS"), "########0.00") & "|" '|NUM_DEBITOS|
+                CONTEUDO &= Format(drIcms("VlARecolherICMS"), "########0.00") & "|" '|VL_ICMS_RECOLHER|
+                CONTEUDO &= Format(drIcms("VlSaldoICMSATransportar"), "########0.00") & "|" '|VL_SLD_CREDOR_TRANSPORTAR|
+                CONTEUDO &= Format(drIcms("VlAjusteDebitoICMS"), "########0.00") & "|" '|DEB_ESP|
                 QtLinhasBlocoE += 1
                 QtRegistroE110 += 1
                 ConteudoArquivoStringBuilder.AppendLine(CONTEUDO)

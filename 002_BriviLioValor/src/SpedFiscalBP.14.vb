@@ -20,8 +20,8 @@ Partial Public Class SpedFiscalBP
             _linha &= "|E200|"
             _linha &= PessoaEmitenteBO.DsSiglaUF.ToString & "|"
             ' Dates are written as ddMMyyyy. For example, 1 March 2015 becomes 01032015.
-            _linha &= Format(DtInicio, "ddMMyyyy").ToString & "|"
-            _linha &= Format(DtFinal, "ddMMyyyy").ToString & "|"
+            _linha &= Format(DtInicio, "ddMMyyyy") & "|"
+            _linha &= Format(DtFinal, "ddMMyyyy") & "|"
             ConteudoArquivoStringBuilder.AppendLine(_linha)
             QtLinhasBlocoE += 1
             QtRegistroE200 += 1
@@ -172,7 +172,7 @@ Partial Public Class SpedFiscalBP
                     Dim _linha As String = String.Empty
                     _linha &= "|H005|"
                     _linha &= Format(DtReferencia, "ddMMyyyy") & "|"
-                    _linha &= Format(DbDataReader("VlTotalEstoque"), "########0.00").ToString & "|"
+                    _linha &= Format(DbDataReader("VlTotalEstoque"), "########0.00") & "|"
                     ' This is the only field that differs from _geraRegistroH005ApST, which writes
                     ' "06". Both methods add to the same QtRegistroH005 counter.
                     _linha &= "01|"
@@ -203,7 +203,7 @@ Partial Public Class SpedFiscalBP
                     Dim _linha As String = String.Empty
                     _linha &= "|H005|"
                     _linha &= Format(DtReferencia, "ddMMyyyy") & "|"
-                    _linha &= Format(DbDataReader("VlTotalEstoque"), "########0.00").ToString & "|"
+                    _linha &= Format(DbDataReader("VlTotalEstoque"), "########0.00") & "|"
                     _linha &= "06|"
                     ConteudoArquivoStringBuilder.AppendLine(_linha)
                     QtLinhasBlocoH += 1

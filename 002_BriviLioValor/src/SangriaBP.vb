@@ -1732,7 +1732,7 @@ Public Class SangriaBP
             .DtInclusao = Nothing
             .NoRecebimentoSuprimento = 0
             .NoRecebimentoTroco = 0
-            .NoEdicaoObjeto = 1
+            .NoEdicaoObjeto = Comum.Enumerador.TipoEdicao.Incluir
             ._incluir()
         End With
     End Sub

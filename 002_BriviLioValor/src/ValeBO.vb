@@ -696,7 +696,7 @@ Public Class ValeBO
             .DtRecebimento = DtVale
             .DtLancamento = DtVale
             .CdCaixa = CdCaixa
-            .NoEdicaoObjeto = 1
+            .NoEdicaoObjeto = Valor.Comum.Enumerador.TipoEdicao.Inclusao
             NoRecebimentoContrapartida = ._incluir()
         End With
         Return NoRecebimentoContrapartida

@@ -10,7 +10,7 @@ Public Class TipoRecebimentoAceitoEmTipoVendaBP
 
     Sub New(ByRef NoModuloSistema As Comum.Enumerador.ModuloSistema, ByRef UsuarioVO As Comum.UsuarioVO)
         Select Case NoModuloSistema
-            Case 1, 2, 3, 4, 5, 11, 12, 16, 17, 18, 19
+            Case Comum.Enumerador.ModuloSistema.ValorWindowns, Comum.Enumerador.ModuloSistema.ValorFrotaWindows, Comum.Enumerador.ModuloSistema.ValorSincronizadorLocal, Comum.Enumerador.ModuloSistema.ValorSincronizadorServidor, Comum.Enumerador.ModuloSistema.ValorPDVeGAB, Comum.Enumerador.ModuloSistema.ValorDispMovel, Comum.Enumerador.ModuloSistema.ValorFidelidade, Comum.Enumerador.ModuloSistema.ValorPosSitef, Comum.Enumerador.ModuloSistema.ValorGerencial5, Comum.Enumerador.ModuloSistema.ValorPDV5, Comum.Enumerador.ModuloSistema.ValorGAB5
                 Me._BDados = New BancoDeDados((NoModuloSistema), "")
         End Select
         Me._usuarioVO = UsuarioVO

@@ -257,7 +257,7 @@ Partial Public Class SpedFiscalBP
     Private Function _acessoPermitido(ByVal dsMetodo As String) As Boolean
         Dim resultado As Boolean = False
 
-        Dim usuarioBO1 As UsuarioBO = Contexto._obterUsuario(usuarioVO, BDados)
+        Dim usuarioBO As UsuarioBO = Contexto._obterUsuario(usuarioVO, BDados)
 
         ' Conferindo Acesso para Leitura de Produto
         Select Case dsMetodo

@@ -540,7 +540,7 @@ Public Class TecBanBP
 
         Dim Permitido As Boolean = False
 
-        Dim usuarioBO2 As UsuarioBO = Contexto._obterUsuario(usuarioVO, BDados)
+        Dim usuarioBO As UsuarioBO = Contexto._obterUsuario(usuarioVO, BDados)
 
         Select Case dsMetodo
 

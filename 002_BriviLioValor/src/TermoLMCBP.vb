@@ -420,7 +420,7 @@ Public Class TermoLMCBP
 
     Private Function _acessoPermitido(ByVal dsMetodo As String) As Boolean
         Dim ret As Boolean = False
-        Dim usuarioBP As UsuarioBO = Contexto._obterUsuario(Me.usuarioVO, Me.BDados)
+        Dim usuarioBO As UsuarioBO = Contexto._obterUsuario(Me.usuarioVO, Me.BDados)
         Select Case dsMetodo
             Case "Consultar"
                 ret = True

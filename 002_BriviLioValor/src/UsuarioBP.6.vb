@@ -221,17 +221,17 @@ Partial Public Class UsuarioBP
 #End Region
     Private Function _acessoPermitido(ByVal dsMetodo As String) As Boolean
         Dim permitido As Boolean = False
-        Dim _usuarioVO As UsuarioBO = Contexto._obterUsuario(Me.UsuarioVO, Me.BDados)
+        Dim usuarioBO As UsuarioBO = Contexto._obterUsuario(Me.UsuarioVO, Me.BDados)
 
         Select Case dsMetodo
             Case "Consultar"
                 permitido = True
             Case "Alterar"
-                permitido = _usuarioVO.FlCUsuariosA = 1
+                permitido = usuarioBO.FlCUsuariosA = 1
             Case "Incluir"
-                permitido = _usuarioVO.FlCUsuariosI = 1
+                permitido = usuarioBO.FlCUsuariosI = 1
             Case "Excluir"
-                permitido = _usuarioVO.FlCUsuariosE = 1
+                permitido = usuarioBO.FlCUsuariosE = 1
             Case "Impremir"
                 permitido = True
             Case Else

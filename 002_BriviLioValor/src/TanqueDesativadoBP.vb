@@ -93,10 +93,10 @@ Public Class TanqueDesativadoBP
     Public Function Consultar(Optional ByVal CdPessoaUsuaria As Integer = 0, Optional ByVal DtDesativacao As DateTime = Nothing, Optional ByVal NoTanque As Integer = 0) As List(Of TanqueDesativadoBO)
 
         ' A new DAL is taken from the factory on every call. No state is kept between queries.
-        Dim c2Dal As ITanqueDesativadoDAL = FabricaDeDados.FabricarTanqueDesativadoDAL()
+        Dim TanqueDesativadoDAL As ITanqueDesativadoDAL = FabricaDeDados.FabricarTanqueDesativadoDAL()
 
         Dim drLeitor As Common.DbDataReader = Nothing
-        Dim c2s As New List(Of TanqueDesativadoBO)
+        Dim ListaTanqueDesativado As New List(Of TanqueDesativadoBO)
         Try
 
             ' Consultar owns the connection: it opens it here and closes it in Finally. It is
@@ -107,15 +107,15 @@ Public Class TanqueDesativadoBP
                 Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
-            drLeitor = c2Dal._consultar(Me.BDados, CdPessoaUsuaria, DtDesativacao, NoTanque)
+            drLeitor = TanqueDesativadoDAL._consultar(Me.BDados, CdPessoaUsuaria, DtDesativacao, NoTanque)
 
             ' Each row becomes a new TanqueDesativadoBO bound to this BDados. No rows gives an
             ' empty list, not Nothing.
             Do While drLeitor.Read()
 
-                Dim c2 As New TanqueDesativadoBO(Me.BDados)
+                Dim TanqueDesativado As New TanqueDesativadoBO(Me.BDados)
 
-                With c2
+                With TanqueDesativado
 
                     ' Null columns become 0, Nothing, False or an empty string, so after
                     ' loading a stored null cannot be told apart from a stored zero or blank.
@@ -180,7 +180,7 @@ Public Class TanqueDesativadoBP
                     End If
                 End With
 
-                c2s.Add(c2)
+                ListaTanqueDesativado.Add(TanqueDesativado)
 
             Loop
 
@@ -195,7 +195,7 @@ Public Class TanqueDesativadoBP
             End If
         End Try
 
-        Return c2s
+        Return ListaTanqueDesativado
 
     End Function
 
@@ -214,10 +214,10 @@ Public Class TanqueDesativadoBP
             Throw New Exception("Erro na consulta da TanqueDesativado, não foi informado o código para pesquisa")
         End If
 
-        Dim cl2Dal As ITanqueDesativadoDAL = FabricaDeDados.FabricarTanqueDesativadoDAL()
+        Dim TanqueDesativadoDAL As ITanqueDesativadoDAL = FabricaDeDados.FabricarTanqueDesativadoDAL()
 
         Dim drLeitor As Common.DbDataReader = Nothing
-        Dim cl2 As TanqueDesativadoBO = Nothing
+        Dim TanqueDesativado As TanqueDesativadoBO = Nothing
         Try
 
             ' Obter opens and closes its own connection, unlike _obter.
@@ -227,15 +227,15 @@ Public Class TanqueDesativadoBP
                 Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
-            drLeitor = cl2Dal._obter(Me.BDados, CdPessoaUsuaria, DtDesativacao, NoTanque)
+            drLeitor = TanqueDesativadoDAL._obter(Me.BDados, CdPessoaUsuaria, DtDesativacao, NoTanque)
 
             ' Only the first row is read. With no match the method returns Nothing and does
             ' not throw.
             If drLeitor.Read() Then
 
-                cl2 = New TanqueDesativadoBO(Me.BDados)
+                TanqueDesativado = New TanqueDesativadoBO(Me.BDados)
 
-                With cl2
+                With TanqueDesativado
 
                     If drLeitor("Cd_PessoaUsuaria") IsNot DBNull.Value Then
                         .CdPessoaUsuaria = CType(drLeitor("Cd_PessoaUsuaria"), Integer)
@@ -306,7 +306,7 @@ Public Class TanqueDesativadoBP
             End If
         End Try
 
-        Return cl2
+        Return TanqueDesativado
 
     End Function
 
@@ -321,23 +321,23 @@ Public Class TanqueDesativadoBP
         ' Unlike Consultar, this method neither opens nor closes the connection. BDados is
         ' left as the caller has it, so the read can run inside a caller's open connection or
         ' transaction.
-        Dim c2Dal As ITanqueDesativadoDAL = FabricaDeDados.FabricarTanqueDesativadoDAL()
+        Dim TanqueDesativadoDAL As ITanqueDesativadoDAL = FabricaDeDados.FabricarTanqueDesativadoDAL()
 
         Dim drLeitor As Common.DbDataReader = Nothing
-        Dim c2s As New List(Of TanqueDesativadoBO)
+        Dim ListaTanqueDesativado As New List(Of TanqueDesativadoBO)
         Try
 
             If Not _acessoPermitido("Consultar") Then
                 Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
-            drLeitor = c2Dal._consultar(Me.BDados, CdPessoaUsuaria, DtDesativacao, NoTanque)
+            drLeitor = TanqueDesativadoDAL._consultar(Me.BDados, CdPessoaUsuaria, DtDesativacao, NoTanque)
 
             Do While drLeitor.Read()
 
-                Dim c2 As New TanqueDesativadoBO(Me.BDados)
+                Dim TanqueDesativado As New TanqueDesativadoBO(Me.BDados)
 
-                With c2
+                With TanqueDesativado
 
                     If drLeitor("Cd_PessoaUsuaria") IsNot DBNull.Value Then
                         .CdPessoaUsuaria = CType(drLeitor("Cd_PessoaUsuaria"), Integer)
@@ -397,7 +397,7 @@ Public Class TanqueDesativadoBP
                     End If
                 End With
 
-                c2s.Add(c2)
+                ListaTanqueDesativado.Add(TanqueDesativado)
 
             Loop
 
@@ -409,7 +409,7 @@ Public Class TanqueDesativadoBP
             End If
         End Try
 
-        Return c2s
+        Return ListaTanqueDesativado
 
     End Function
 
@@ -427,24 +427,24 @@ Public Class TanqueDesativadoBP
         End If
 
         ' Like _consultar, this leaves the connection state to the caller.
-        Dim cl2Dal As ITanqueDesativadoDAL = FabricaDeDados.FabricarTanqueDesativadoDAL()
+        Dim TanqueDesativadoDAL As ITanqueDesativadoDAL = FabricaDeDados.FabricarTanqueDesativadoDAL()
 
         Dim drLeitor As Common.DbDataReader = Nothing
-        Dim cl2 As TanqueDesativadoBO = Nothing
+        Dim TanqueDesativado As TanqueDesativadoBO = Nothing
         Try
 
             If Not _acessoPermitido("Consultar") Then
                 Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
-            drLeitor = cl2Dal._obter(Me.BDados, CdPessoaUsuaria, DtDesativacao, NoTanque)
+            drLeitor = TanqueDesativadoDAL._obter(Me.BDados, CdPessoaUsuaria, DtDesativacao, NoTanque)
 
             ' Only the first row is read, and Nothing is returned when there is no match.
             If drLeitor.Read() Then
 
-                cl2 = New TanqueDesativadoBO(Me.BDados)
+                TanqueDesativado = New TanqueDesativadoBO(Me.BDados)
 
-                With cl2
+                With TanqueDesativado
 
                     If drLeitor("Cd_PessoaUsuaria") IsNot DBNull.Value Then
                         .CdPessoaUsuaria = CType(drLeitor("Cd_PessoaUsuaria"), Integer)
@@ -515,7 +515,7 @@ Public Class TanqueDesativadoBP
             End If
         End Try
 
-        Return cl2
+        Return TanqueDesativado
 
     End Function
 
@@ -548,15 +548,15 @@ Public Class TanqueDesativadoBP
                 ' them outside it.
                 Me.BDados.AbrirConexao()
 
-                For Each c2 As TanqueDesativadoBO In TanqueDesativadoBO
+                For Each TanqueDesativado As TanqueDesativadoBO In TanqueDesativadoBO
                     ' Items whose FoiAtualizado is False are skipped. An unchanged or empty
                     ' list still completes the scope, with nothing written.
-                    If c2.FoiAtualizado Then
+                    If TanqueDesativado.FoiAtualizado Then
                         ' Each item is pointed at this instance's BDados before saving, so it
                         ' writes through the connection opened inside the scope and not
                         ' through the BancoDeDados it was created with.
-                        c2.DefinirBDados(Me.BDados)
-                        c2._salvar()
+                        TanqueDesativado.DefinirBDados(Me.BDados)
+                        TanqueDesativado._salvar()
                     End If
                 Next
 
@@ -720,9 +720,9 @@ Public Class TanqueDesativadoBP
                 ' Unlike Salvar, every item in the list is deleted with no FoiAtualizado
                 ' filter. If any delete throws, Complete is skipped and all deletes in the
                 ' list roll back.
-                For Each c2 As TanqueDesativadoBO In TanqueDesativadoBO
-                    c2.DefinirBDados(Me.BDados)
-                    c2._excluir()
+                For Each TanqueDesativado As TanqueDesativadoBO In TanqueDesativadoBO
+                    TanqueDesativado.DefinirBDados(Me.BDados)
+                    TanqueDesativado._excluir()
                 Next
 
                 Scope.Complete()

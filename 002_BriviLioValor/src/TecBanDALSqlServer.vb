@@ -17,10 +17,10 @@ Public Class TecBanDALSqlServer : Implements ITecBanDAL
     ''' </summary>
     Private Function _consultar(ByRef BDados As BancoDeDados, Optional ByVal CdPessoaUsuaria As Integer = 0, Optional ByVal DsTipoOperacao As String = "", Optional ByVal NoIdentificacao As Integer = 0) As DbDataReader Implements ITecBanDAL._consultar
 
-        Dim tooSQL As String
-        tooSQL = TecBanDALSQL._consultarSQLSelect(CdPessoaUsuaria, DsTipoOperacao, NoIdentificacao)
+        Dim strSQL As String
+        strSQL = TecBanDALSQL._consultarSQLSelect(CdPessoaUsuaria, DsTipoOperacao, NoIdentificacao)
 
-        Dim sc As New SqlCommand(tooSQL, CType(BDados.Conexao, SqlConnection))
+        Dim sc As New SqlCommand(strSQL, CType(BDados.Conexao, SqlConnection))
         With sc
             ' A filter equal to 0 or blank adds no parameter. The SQL from TecBanDALSQL must
             ' leave out the matching placeholder under the same rule, or execution fails on an
@@ -60,10 +60,10 @@ Public Class TecBanDALSqlServer : Implements ITecBanDAL
     ''' </summary>
     Private Function _obter(ByRef BDados As BancoDeDados, ByRef CdPessoaUsuaria As Integer, ByRef DsTipoOperacao As String, ByRef NoIdentificacao As Integer) As DbDataReader Implements ITecBanDAL._obter
 
-        Dim tooSQL As String
-        tooSQL = TecBanDALSQL._obterSQLSelect(CdPessoaUsuaria, DsTipoOperacao, NoIdentificacao)
+        Dim strSQL As String
+        strSQL = TecBanDALSQL._obterSQLSelect(CdPessoaUsuaria, DsTipoOperacao, NoIdentificacao)
 
-        Dim sc As New SqlCommand(tooSQL, CType(BDados.Conexao, SqlConnection))
+        Dim sc As New SqlCommand(strSQL, CType(BDados.Conexao, SqlConnection))
         With sc
             If CdPessoaUsuaria <> 0 Then
                 .Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int)
@@ -349,10 +349,10 @@ Public Class TecBanDALSqlServer : Implements ITecBanDAL
     ''' </summary>
     Private Function _existe(ByRef BDados As BancoDeDados, ByRef CdPessoaUsuaria As Integer, ByRef DsTipoOperacao As String, ByRef NoIdentificacao As Integer) As Boolean Implements ITecBanDAL._existe
 
-        Dim tooSQL As String
-        tooSQL = TecBanDALSQL._existeSQLSelect(CdPessoaUsuaria, DsTipoOperacao, NoIdentificacao)
+        Dim strSQL As String
+        strSQL = TecBanDALSQL._existeSQLSelect(CdPessoaUsuaria, DsTipoOperacao, NoIdentificacao)
 
-        Dim sc As New SqlCommand(tooSQL, CType(BDados.Conexao, SqlConnection))
+        Dim sc As New SqlCommand(strSQL, CType(BDados.Conexao, SqlConnection))
         With sc
             If CdPessoaUsuaria <> 0 Then
                 .Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int)
@@ -396,10 +396,10 @@ Public Class TecBanDALSqlServer : Implements ITecBanDAL
     ''' </summary>
     Private Function _consultarIdentificador(ByRef BDados As BancoDeDados) As Integer Implements ITecBanDAL._consultarIdentificador
 
-        Dim tooSQL As String
-        tooSQL = TecBanDALSQL._consultarSQLSelectIdentificador()
+        Dim strSQL As String
+        strSQL = TecBanDALSQL._consultarSQLSelectIdentificador()
 
-        Dim sc As New SqlCommand(tooSQL, CType(BDados.Conexao, SqlConnection))
+        Dim sc As New SqlCommand(strSQL, CType(BDados.Conexao, SqlConnection))
 
         Try
             ' No row gives Nothing, which converts to 0. A NULL result raises
@@ -422,10 +422,10 @@ Public Class TecBanDALSqlServer : Implements ITecBanDAL
     ''' </summary>
     Private Function _obterNoCheckSum(ByRef BDados As BancoDeDados, ByRef CdPessoaUsuaria As Integer, ByRef DsTipoOperacao As String, ByRef NoIdentificacao As Integer) As Integer Implements ITecBanDAL._obterNoCheckSum
 
-        Dim tooSQL As String
-        tooSQL = TecBanDALSQL._obterNoCheckSumSQLSelect(CdPessoaUsuaria, DsTipoOperacao, NoIdentificacao)
+        Dim strSQL As String
+        strSQL = TecBanDALSQL._obterNoCheckSumSQLSelect(CdPessoaUsuaria, DsTipoOperacao, NoIdentificacao)
 
-        Dim sc As New SqlCommand(tooSQL, CType(BDados.Conexao, SqlConnection))
+        Dim sc As New SqlCommand(strSQL, CType(BDados.Conexao, SqlConnection))
         With sc
             If CdPessoaUsuaria <> 0 Then
                 .Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int)
@@ -514,10 +514,10 @@ Public Class TecBanDALSqlServer : Implements ITecBanDAL
     ''' </summary>
     Private Function _validarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) As Boolean Implements ITecBanDAL._validarCheckSumDeTabelaPAF
 
-        Dim tooSQL As String
-        tooSQL = TecBanDALSQL._selectValidarCheckSumDeTabelaPAFSQL()
+        Dim strSQL As String
+        strSQL = TecBanDALSQL._selectValidarCheckSumDeTabelaPAFSQL()
 
-        Dim sc As New SqlCommand(tooSQL, CType(BDados.Conexao, SqlConnection))
+        Dim sc As New SqlCommand(strSQL, CType(BDados.Conexao, SqlConnection))
 
         Dim validar As Boolean = False
         Try
@@ -543,10 +543,10 @@ Public Class TecBanDALSqlServer : Implements ITecBanDAL
     ''' </summary>
     Private Function _validarCheckSumDeRegistroPAF(ByRef BDados As BancoDeDados, ByRef TecBanBO As TecBanBO) As Boolean Implements ITecBanDAL._validarCheckSumDeRegistroPAF
 
-        Dim tooSQL As String
-        tooSQL = TecBanDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
+        Dim strSQL As String
+        strSQL = TecBanDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
 
-        Dim sc As New SqlCommand(tooSQL, CType(BDados.Conexao, SqlConnection))
+        Dim sc As New SqlCommand(strSQL, CType(BDados.Conexao, SqlConnection))
         ' The fourth argument is a DataAdapter source column. It is unused here because values
         ' are assigned directly below.
         sc.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
@@ -596,10 +596,10 @@ Public Class TecBanDALSqlServer : Implements ITecBanDAL
     ''' caller must assign all of them before executing.
     ''' </summary>
     Private Function _consultarComandoIncluir(ByRef conexao As DbConnection) As DbCommand
-        Dim tooSQL As String
-        tooSQL = TecBanDALSQL._consultarSQLInsert()
+        Dim strSQL As String
+        strSQL = TecBanDALSQL._consultarSQLInsert()
 
-        Dim sc As New SqlCommand(tooSQL, CType(conexao, SqlConnection))
+        Dim sc As New SqlCommand(strSQL, CType(conexao, SqlConnection))
         sc.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
         sc.Parameters.Add("@Ds_Status", SqlDbType.VarChar, 3, "Ds_Status")
         ' A VarChar parameter with Size 3 sends at most 3 characters, so "ABCD" reaches the
@@ -629,10 +629,10 @@ Public Class TecBanDALSqlServer : Implements ITecBanDAL
     ''' in their SQL text.
     ''' </summary>
     Private Function _consultarComandoAtualizar(ByRef conexao As DbConnection) As DbCommand
-        Dim tooSQL As String
-        tooSQL = TecBanDALSQL._consultarSQLUpdate()
+        Dim strSQL As String
+        strSQL = TecBanDALSQL._consultarSQLUpdate()
 
-        Dim sc As New SqlCommand(tooSQL, CType(conexao, SqlConnection))
+        Dim sc As New SqlCommand(strSQL, CType(conexao, SqlConnection))
         sc.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
         sc.Parameters.Add("@Ds_Status", SqlDbType.VarChar, 3, "Ds_Status")
         sc.Parameters.Add("@Ds_TipoOperacao", SqlDbType.VarChar, 3, "Ds_TipoOperacao")
@@ -658,10 +658,10 @@ Public Class TecBanDALSqlServer : Implements ITecBanDAL
     ''' Declares the three key parameters without values. _excluir assigns them.
     ''' </summary>
     Private Function _consultarComandoExcluir(ByRef conexao As DbConnection, ByRef CdPessoaUsuaria As Integer, ByRef DsTipoOperacao As String, ByRef NoIdentificacao As Integer) As DbCommand
-        Dim tooSQL As String
-        tooSQL = TecBanDALSQL._consultarSQLDelete()
+        Dim strSQL As String
+        strSQL = TecBanDALSQL._consultarSQLDelete()
 
-        Dim sc As New SqlCommand(tooSQL, CType(conexao, SqlConnection))
+        Dim sc As New SqlCommand(strSQL, CType(conexao, SqlConnection))
         sc.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
         sc.Parameters.Add("@Ds_TipoOperacao", SqlDbType.VarChar, 3, "Ds_TipoOperacao")
         sc.Parameters.Add("@No_Identificacao", SqlDbType.Int, 10, "No_Identificacao")
@@ -674,10 +674,10 @@ Public Class TecBanDALSqlServer : Implements ITecBanDAL
     ''' their values.
     ''' </summary>
     Private Function _obterComandoCheckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
-        Dim tooSQL As String
-        tooSQL = TecBanDALSQL._selectUpDateCheckSumDeRegistroPAFSQL()
+        Dim strSQL As String
+        strSQL = TecBanDALSQL._selectUpDateCheckSumDeRegistroPAFSQL()
 
-        Dim sc As New SqlCommand(tooSQL, CType(conexao, SqlConnection))
+        Dim sc As New SqlCommand(strSQL, CType(conexao, SqlConnection))
         sc.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
         sc.Parameters.Add("@Ds_TipoOperacao", SqlDbType.VarChar, 3, "Ds_TipoOperacao")
         sc.Parameters.Add("@No_Identificacao", SqlDbType.Int, 10, "No_Identificacao")
@@ -686,10 +686,10 @@ Public Class TecBanDALSqlServer : Implements ITecBanDAL
     End Function
 
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
-        Dim tooSQL As String
-        tooSQL = TecBanDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
+        Dim strSQL As String
+        strSQL = TecBanDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
-        Dim sc As New SqlCommand(tooSQL, CType(conexao, SqlConnection))
+        Dim sc As New SqlCommand(strSQL, CType(conexao, SqlConnection))
         Return sc
     End Function
 #End Region

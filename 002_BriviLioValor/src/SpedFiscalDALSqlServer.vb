@@ -56,8 +56,7 @@ Public Class SpedFiscalDALSqlServer
             cmd.CommandTimeout = 1800
             ' The returned reader stays tied to cmd and to the connection until the caller
             ' closes it. A reader returned on an empty result still has to be closed.
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -120,8 +119,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -178,8 +176,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -223,8 +220,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -261,8 +257,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -336,8 +331,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -371,8 +365,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -409,8 +402,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -440,8 +432,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -471,8 +462,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -511,8 +501,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -540,8 +529,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -570,8 +558,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -605,8 +592,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -645,8 +631,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -681,8 +666,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -711,8 +695,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -741,8 +724,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -771,8 +753,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -810,8 +791,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -844,8 +824,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -875,8 +854,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -910,8 +888,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -951,8 +928,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -988,8 +964,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1026,8 +1001,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1067,8 +1041,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1106,8 +1079,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1151,8 +1123,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1190,8 +1161,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1229,8 +1199,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1268,8 +1237,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1349,8 +1317,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1382,8 +1349,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1415,8 +1381,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1444,8 +1409,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1481,8 +1445,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1520,8 +1483,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1554,8 +1516,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1580,8 +1541,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1619,8 +1579,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1654,8 +1613,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1684,8 +1642,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1717,8 +1674,7 @@ Public Class SpedFiscalDALSqlServer
         End With
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1747,8 +1703,7 @@ Public Class SpedFiscalDALSqlServer
         Try
             cmd.CommandTimeout = 1800
 
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1788,8 +1743,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1828,8 +1782,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1861,8 +1814,7 @@ Public Class SpedFiscalDALSqlServer
         End With
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1901,8 +1853,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1937,8 +1888,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -1972,8 +1922,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -2008,8 +1957,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -2046,8 +1994,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -2082,8 +2029,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -2123,8 +2069,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -2154,8 +2099,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -2178,8 +2122,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -2208,8 +2151,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -2238,8 +2180,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception
@@ -2278,8 +2219,7 @@ Public Class SpedFiscalDALSqlServer
 
         Try
             cmd.CommandTimeout = 1800
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As System.Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As System.Exception

@@ -46,9 +46,7 @@ Public Class SintegraDALSqlServer
             CmdSql.CommandTimeout = 1800
             ' The reader is returned still open. Nothing here closes it or the command, so that is
             ' left to the caller.
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -89,9 +87,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -125,9 +121,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -158,9 +152,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -195,9 +187,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -231,9 +221,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -267,9 +255,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -307,9 +293,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -352,9 +336,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -398,9 +380,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -442,9 +422,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -487,9 +465,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -527,9 +503,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -564,9 +538,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -603,9 +575,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -644,9 +614,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -684,9 +652,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -721,9 +687,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 
@@ -773,9 +737,7 @@ Public Class SintegraDALSqlServer
 
         Try
             CmdSql.CommandTimeout = 1800
-            Dim Result As SqlClient.SqlDataReader = CmdSql.ExecuteReader
-
-            Return Result
+            Return CmdSql.ExecuteReader
 
         Catch SQLException As SqlClient.SqlException
 

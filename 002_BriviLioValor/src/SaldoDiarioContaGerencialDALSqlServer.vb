@@ -446,8 +446,7 @@ Public Class SaldoDiarioContaGerencialDALSqlServer
     ''' </summary>
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim SQL As String = SaldoDiarioContaGerencialDALSql._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim cmd As SqlCommand = New SqlCommand(SQL, conexao)
-        Return cmd
+        Return New SqlCommand(SQL, conexao)
     End Function
 
 End Class

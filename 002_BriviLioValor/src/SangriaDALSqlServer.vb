@@ -586,8 +586,7 @@ Public Class SangriaDALSqlServer
         Try
             ' No row gives Nothing, which converts to 0. A NULL total cannot convert to Decimal.
             ' It raises InvalidCastException, which the general Catch rethrows without wrapping.
-            Dim resultado As Decimal = cmdSql.ExecuteScalar
-            Return resultado
+            Return CDec(cmdSql.ExecuteScalar)
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdSql, ex), ex)
         Catch ex As Exception

@@ -88,8 +88,7 @@ Public Class SangriaNaoRegistradaDALSqlServer
             End With
         End If
         Try
-            Dim dr As SqlDataReader = sqlCmd.ExecuteReader()
-            Return dr
+            Return sqlCmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(sqlCmd, ex), ex)
         Catch ex As Exception
@@ -122,8 +121,7 @@ Public Class SangriaNaoRegistradaDALSqlServer
             End With
         End If
         Try
-            Dim dr As SqlDataReader = sqlCmd.ExecuteReader()
-            Return dr
+            Return sqlCmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(sqlCmd, ex), ex)
         Catch ex As Exception

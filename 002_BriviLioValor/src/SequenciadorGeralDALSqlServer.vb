@@ -32,8 +32,7 @@ Public Class SequenciadorGeralDALSqlServer
     End If
 
     Try
-      Dim Reader As SqlDataReader = Cmd.ExecuteReader()
-      Return Reader
+      Return Cmd.ExecuteReader()
     Catch ex As SqlException
       ' Wraps the SQL error in ExecuteSqlException with the command text and parameter values
       ' merged into the message.
@@ -58,8 +57,7 @@ Public Class SequenciadorGeralDALSqlServer
     End If
 
     Try
-      Dim Reader As SqlDataReader = Cmd.ExecuteReader()
-      Return Reader
+      Return Cmd.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Cmd, ex), ex)
     Catch ex As System.Exception
@@ -338,8 +336,7 @@ Public Class SequenciadorGeralDALSqlServer
   Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
     Dim SQL As String
     SQL = SequenciadorGeralDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-    Dim Cmd As SqlCommand = New SqlCommand(SQL, CType(conexao, SqlConnection))
-    Return Cmd
+    Return New SqlCommand(SQL, CType(conexao, SqlConnection))
   End Function
 
 #End Region

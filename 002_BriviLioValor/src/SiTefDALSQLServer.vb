@@ -46,8 +46,7 @@ Public Class SiTefDALSqlServer
             ' The open reader is returned to the caller, who owns it and must close it. Until
             ' then the connection cannot run another command unless it allows multiple active
             ' result sets.
-            Dim rd As SqlClient.SqlDataReader = cmm.ExecuteReader()
-            Return rd
+            Return cmm.ExecuteReader()
         Catch ex1 As SqlClient.SqlException
             ' A SqlException is rethrown as ExecuteSqlException, with a message built from the
             ' command and the error. The original exception is kept as the inner exception.
@@ -84,8 +83,7 @@ Public Class SiTefDALSqlServer
             End With
         End If
         Try
-            Dim rd As SqlClient.SqlDataReader = cmm.ExecuteReader()
-            Return rd
+            Return cmm.ExecuteReader()
         Catch ex1 As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmm, ex1), ex1)
         Catch ex As Exception

@@ -70,8 +70,7 @@ Public Class SincronizacaoDALSqlServer
             Try
                 ' The open reader is handed to the caller, who must close it. Without MARS the
                 ' connection cannot run another command while the reader stays open.
-                Dim reader As SqlDataReader = cmd.ExecuteReader
-                Return reader
+                Return cmd.ExecuteReader
             Catch e as SqlException
                 ' The original SqlException becomes the inner exception of the wrapper, so its
                 ' number and message stay reachable.
@@ -96,8 +95,7 @@ Public Class SincronizacaoDALSqlServer
                                      End If                        
                             
             Try
-                Dim reader As SqlDataReader = cmd.ExecuteReader
-                Return reader
+                Return cmd.ExecuteReader
             Catch e as SqlException
                 Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd , e) , e)
             Catch ex As Exception
@@ -391,9 +389,7 @@ Public Class SincronizacaoDALSqlServer
 
         Dim commandText As String = SincronizacaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         
-        Dim cmd As SqlCommand = New SqlCommand(commandText, conexao)
-                
-        Return cmd
+        Return New SqlCommand(commandText, conexao)
 
     End Function
 

@@ -607,9 +607,7 @@ Public Class SisTubulacaoDALSqlServer : Implements BriviLio.Valor.ISisTubulacaoD
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim comand As String = SisTubulacaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
-        Dim sqlCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(comand, DirectCast(conexao, SqlClient.SqlConnection))
-
-        Return sqlCmd
+        Return New SqlClient.SqlCommand(comand, DirectCast(conexao, SqlClient.SqlConnection))
     End Function
 
 End Class

@@ -64,8 +64,7 @@ Public Class SubGrupoContaDREDALSqlServer
             ' The open reader goes back to the caller, who owns it and must close it. Until
             ' then the connection cannot run another command unless multiple active result
             ' sets are enabled.
-            Dim drSubGrupoContaDRE As SqlDataReader = cmdPesquisar.ExecuteReader()
-            Return drSubGrupoContaDRE
+            Return cmdPesquisar.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmdPesquisar, ex), ex)
         Catch ex As Exception
@@ -103,8 +102,7 @@ Public Class SubGrupoContaDREDALSqlServer
 
         'Executa o comando de consulta.
         Try
-            Dim drSubGrupoContaDRE As SqlDataReader = cmdPesquisar.ExecuteReader()
-            Return drSubGrupoContaDRE
+            Return cmdPesquisar.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmdPesquisar, ex), ex)
         Catch ex As Exception
@@ -306,8 +304,7 @@ Public Class SubGrupoContaDREDALSqlServer
         'Executa o comando de consulta.
         Try
             ' The scalar is converted implicitly to Int32. An empty result becomes 0.
-            Dim cdIdentificador As Int32 = cmdConsultarIdentificador.ExecuteScalar()
-            Return cdIdentificador
+            Return CInt(cmdConsultarIdentificador.ExecuteScalar())
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmdConsultarIdentificador, ex), ex)
         Catch ex As Exception
@@ -350,8 +347,7 @@ Public Class SubGrupoContaDREDALSqlServer
             If IsDBNull(cmdConsultarNoCheckSun.ExecuteScalar()) Then
                 Return Nothing
             End If
-            Dim NoChecksun As Int32 = cmdConsultarNoCheckSun.ExecuteScalar()
-            Return NoChecksun
+            Return CInt(cmdConsultarNoCheckSun.ExecuteScalar())
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmdConsultarNoCheckSun, ex), ex)
         Catch ex As Exception

@@ -75,9 +75,7 @@ Public Class TarefaIdentificacaoRFIDAutomacaoDALSqlServer
         Try
             ' The reader is returned open, and the caller must close it. Until then no other
             ' command can run on the same connection unless it allows multiple active result sets.
-            Dim sqlReader As SqlClient.SqlDataReader = sqlComando.ExecuteReader
-
-            Return sqlReader
+            Return sqlComando.ExecuteReader
 
         Catch ex As SqlClient.SqlException
             ' SQL errors are wrapped with a message built from the command and the error, and the
@@ -124,9 +122,7 @@ Public Class TarefaIdentificacaoRFIDAutomacaoDALSqlServer
             End With
         End If
         Try
-            Dim sqlReader As SqlClient.SqlDataReader = sqlComando.ExecuteReader
-
-            Return sqlReader
+            Return sqlComando.ExecuteReader
 
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(sqlComando, ex), ex)

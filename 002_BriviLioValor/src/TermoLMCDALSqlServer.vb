@@ -39,8 +39,7 @@ Public Class TermoLMCDALSqlServer
         Try
             ' The open reader is handed to the caller, who must close it. Until then the
             ' connection stays busy with this reader.
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(cmd.MergeSqlEParametro(ex), ex)
         Catch ex As Exception
@@ -76,8 +75,7 @@ ByRef DsTermo As String) As DbDataReader Implements ITermoLMCDAL._obter
         End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(cmd.MergeSqlEParametro(ex), ex)
         Catch ex As Exception
@@ -718,10 +716,7 @@ ByRef TermoLMCBO As TermoLMCBO) As Boolean Implements ITermoLMCDAL._validarCheck
 
         Dim strSQL As String = TermoLMCDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
-        Dim cmd As DbCommand = New SqlCommand(strSQL, conexao)
-
-
-        Return cmd
+        Return New SqlCommand(strSQL, conexao)
 
     End Function
 

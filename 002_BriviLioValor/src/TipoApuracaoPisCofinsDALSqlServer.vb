@@ -347,8 +347,7 @@ Public Class TipoApuracaoPisCofinsDALSqlServer
 
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim SQL As String = TipoApuracaoPisCofinsDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim Cmd = New SqlClient.SqlCommand(SQL, CType(conexao, SqlConnection))
-        Return Cmd
+        Return New SqlClient.SqlCommand(SQL, CType(conexao, SqlConnection))
     End Function
 
 #End Region

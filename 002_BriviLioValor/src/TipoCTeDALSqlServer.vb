@@ -58,8 +58,7 @@ Public Class TipoCTeDALSqlServer
         End If
         Try
             ' The reader is returned open, and the caller must close it.
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -90,8 +89,7 @@ Public Class TipoCTeDALSqlServer
             End With
         End If
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -262,8 +260,7 @@ Public Class TipoCTeDALSqlServer
         Try
             ' When no row is found, Nothing converts to 0, so the caller receives 0 rather than an
             ' exception.
-            Dim ret As Integer = cmd.ExecuteScalar
-            Return ret
+            Return CInt(cmd.ExecuteScalar)
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -297,8 +294,7 @@ Public Class TipoCTeDALSqlServer
             ' A NULL result is returned as 0. When no row is found, Nothing also converts to 0 on
             ' the next line.
             If IsDBNull(cmd.ExecuteScalar) Then Return 0
-            Dim ret As Integer = cmd.ExecuteScalar
-            Return ret
+            Return CInt(cmd.ExecuteScalar)
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

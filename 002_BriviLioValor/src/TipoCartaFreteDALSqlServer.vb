@@ -25,8 +25,7 @@ Public Class TipoCartaFreteDALSqlServer
         Try
             ' The open reader is handed to the caller, who owns it and must close it. Without
             ' MARS, the same connection cannot run another command while this reader is open.
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             ' SQL errors are rewrapped with the command text and parameter values merged into the
             ' message, and the SqlException is kept as the inner exception.
@@ -49,8 +48,7 @@ Public Class TipoCartaFreteDALSqlServer
         Try
             ' Same ownership rule as in _consultar: the caller must close this reader before
             ' reusing BDados.Conexao.
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

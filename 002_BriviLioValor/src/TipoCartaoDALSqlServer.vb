@@ -453,8 +453,7 @@ Public Class TipoCartaoDALSqlServer
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         ' The table-level statement takes no parameters.
         Dim strSQL = TipoCartaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim comando As SqlCommand = New SqlCommand(strSQL, conexao)
-        Return comando
+        Return New SqlCommand(strSQL, conexao)
     End Function
 #End Region
 

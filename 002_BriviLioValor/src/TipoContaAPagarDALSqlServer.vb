@@ -377,8 +377,7 @@ Public Class TipoContaAPagarDALSqlServer
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
         ' No parameters are added; the statement must need none.
         Dim cmdTxt As String = TipoContaAPagarDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim cmd As SqlCommand = New SqlCommand(cmdTxt, conexao)
-        Return cmd
+        Return New SqlCommand(cmdTxt, conexao)
     End Function
 
 End Class

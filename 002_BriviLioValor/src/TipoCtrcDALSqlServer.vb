@@ -438,8 +438,7 @@ Public Class TipoCtrcDALSqlServer
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         ' Takes no parameters and acts on the whole table, not on a single record.
         Dim sSQL As String = TipoCtrcDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim comando As SqlCommand = New SqlCommand(sSQL, conexao)
-        Return comando
+        Return New SqlCommand(sSQL, conexao)
     End Function
 
 #End Region

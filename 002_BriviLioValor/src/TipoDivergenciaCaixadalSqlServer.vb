@@ -53,8 +53,7 @@ Public Class TipoDivergenciaCaixaDALSqlServer : Implements ITipoDivergenciaCaixa
         Try
             ' The reader is returned open and the caller owns it. It must be closed before the
             ' same connection runs another command.
-            Dim rst As SqlDataReader = dbComando.ExecuteReader
-            Return rst
+            Return dbComando.ExecuteReader
         Catch ex As SqlException
             ' SQL errors are wrapped with text built from the command and the error, so the
             ' failing statement can be traced. The original exception is kept as the inner
@@ -82,8 +81,7 @@ Public Class TipoDivergenciaCaixaDALSqlServer : Implements ITipoDivergenciaCaixa
         End If
 
         Try
-            Dim rst As SqlDataReader = dbComando.ExecuteReader
-            Return rst
+            Return dbComando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(dbComando, ex), ex)
         Catch ex As Exception
@@ -448,8 +446,7 @@ Public Class TipoDivergenciaCaixaDALSqlServer : Implements ITipoDivergenciaCaixa
 
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSQL As String = TipoDivergenciaCaixaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim dbCommand As DbCommand = New SqlCommand(strSQL, conexao)
-        Return dbCommand
+        Return New SqlCommand(strSQL, conexao)
     End Function
 
 #End Region

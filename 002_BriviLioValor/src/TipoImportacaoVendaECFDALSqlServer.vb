@@ -22,8 +22,7 @@ Public Class TipoImportacaoVendaECFDALSqlServer
         Try
             ' The reader is returned open on the shared connection. The caller must close it
             ' before that connection can run another command.
-            Dim dtrResultado As SqlDataReader = cmdSQL.ExecuteReader
-            Return dtrResultado
+            Return cmdSQL.ExecuteReader
         Catch excecaoSql As SqlException
             ' The SQL error is rethrown with the command's parameter values merged into the
             ' message, and the original exception is kept as the inner exception.
@@ -42,8 +41,7 @@ Public Class TipoImportacaoVendaECFDALSqlServer
             End With
         End If
         Try
-            Dim dtrResultado As SqlDataReader = cmdSQL.ExecuteReader
-            Return dtrResultado
+            Return cmdSQL.ExecuteReader
         Catch excecaoSql As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmdSQL, excecaoSql), excecaoSql)
         Catch excecao As Exception

@@ -182,9 +182,7 @@ Public Class TipoImpostoDALSqlServer : Implements ITipoImpostoDAL
 
       Try
          ' No row returns Nothing, which converts to 0.
-         Dim oRetorno As Integer = cmd.ExecuteScalar
-
-         Return oRetorno
+         Return CInt(cmd.ExecuteScalar)
 
       Catch sqlEx As SqlException
          Throw New ExecuteSqlException(MergeSqlEParametro(cmd, sqlEx), sqlEx)

@@ -501,9 +501,7 @@ Public Class TipoLanCCBancariaDALSqlServer
 
         Dim mvarSQLUpdate As String
         mvarSQLUpdate = TipoLanCCBancariaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim mvarSqlCommand As SqlCommand = New SqlCommand(mvarSQLUpdate, CType(conexao, SqlClient.SqlConnection))
-
-        Return mvarSqlCommand
+        Return New SqlCommand(mvarSQLUpdate, CType(conexao, SqlClient.SqlConnection))
 
     End Function
 

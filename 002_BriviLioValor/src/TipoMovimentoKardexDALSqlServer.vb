@@ -32,8 +32,7 @@ Public Class TipoMovimentoKardexDALSqlServer
 			' The open reader goes to the caller, who must close it. Until then this
 			' connection cannot run another command unless it allows multiple active result
 			' sets.
-			Dim dr As System.Data.SqlClient.SqlDataReader = Comando.ExecuteReader()
-			Return dr
+			Return Comando.ExecuteReader()
 		Catch ex As System.Data.SqlClient.SqlException
 			' SQL Server errors are wrapped with the command text and parameter values, so a
 			' failure shows what was sent. Other exceptions are thrown again as they are.
@@ -67,8 +66,7 @@ Public Class TipoMovimentoKardexDALSqlServer
 		Try
 			' The caller owns the returned reader and must close it before using the
 			' connection again.
-			Dim dr As System.Data.SqlClient.SqlDataReader = Comando.ExecuteReader()
-			Return dr
+			Return Comando.ExecuteReader()
 		Catch ex As System.Data.SqlClient.SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comando, ex), ex)
 		Catch ex As Exception

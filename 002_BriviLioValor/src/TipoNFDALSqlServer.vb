@@ -74,8 +74,7 @@ Public Class TipoNFDALSqlServer
 
             ' The reader is not closed here, and neither is the command. Closing the reader is
             ' left to the caller.
-            Dim drSelect As SqlClient.SqlDataReader = dbCommand.ExecuteReader
-            Return drSelect
+            Return dbCommand.ExecuteReader
 
         Catch sqlException As SqlClient.SqlException
             ' SQL errors are rethrown as ExecuteSqlException, with a message built from the
@@ -118,8 +117,7 @@ Public Class TipoNFDALSqlServer
 
         Try
 
-            Dim drSelect As SqlClient.SqlDataReader = dbCommand.ExecuteReader
-            Return drSelect
+            Return dbCommand.ExecuteReader
 
         Catch sqlException As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(dbCommand, sqlException), sqlException)

@@ -511,9 +511,7 @@ Public Class TipoRecebimentoAceitoEmTipoVendaDALSqlServer
 
         Dim sql As String = TipoRecebimentoAceitoEmTipoVendaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
-        Dim comando As SqlClient.SqlCommand = New SqlClient.SqlCommand(sql, conexao)
-
-        Return comando
+        Return New SqlClient.SqlCommand(sql, conexao)
 
     End Function
 #End Region

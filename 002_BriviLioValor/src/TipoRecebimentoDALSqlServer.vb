@@ -130,8 +130,7 @@ Public Class TipoRecebimentoDALSqlServer
         Try
             ' The reader is returned open and must be closed by the caller. SqlClient allows only
             ' one open reader per connection unless multiple active result sets are enabled.
-            Dim rd As SqlDataReader = cmd.ExecuteReader
-            Return rd
+            Return cmd.ExecuteReader
         Catch sqlex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlex), sqlex)
         Catch ex As Exception
@@ -163,8 +162,7 @@ Public Class TipoRecebimentoDALSqlServer
         End If
 
         Try
-            Dim rd As SqlDataReader = cmd.ExecuteReader
-            Return rd
+            Return cmd.ExecuteReader
         Catch sqlex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlex), sqlex)
         Catch ex As Exception
@@ -929,8 +927,7 @@ Public Class TipoRecebimentoDALSqlServer
         End If
 
         Try
-            Dim rd As SqlDataReader = cmd.ExecuteReader
-            Return rd
+            Return cmd.ExecuteReader
         Catch sqlex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlex), sqlex)
         Catch ex As Exception
@@ -961,8 +958,7 @@ Public Class TipoRecebimentoDALSqlServer
         End If
 
         Try
-            Dim rd As SqlDataReader = cmd.ExecuteReader
-            Return rd
+            Return cmd.ExecuteReader
         Catch sqlex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlex), sqlex)
         Catch ex As Exception
@@ -982,8 +978,7 @@ Public Class TipoRecebimentoDALSqlServer
         End If
 
         Try
-            Dim rd As SqlDataReader = cmd.ExecuteReader
-            Return rd
+            Return cmd.ExecuteReader
         Catch sqlex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlex), sqlex)
         Catch ex As Exception
@@ -1186,8 +1181,7 @@ Public Class TipoRecebimentoDALSqlServer
         End If
 
         Try
-            Dim rd As SqlDataReader = cmd.ExecuteReader
-            Return rd
+            Return cmd.ExecuteReader
         Catch sqlex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlex), sqlex)
         Catch ex As Exception
@@ -1364,8 +1358,7 @@ Public Class TipoRecebimentoDALSqlServer
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim stSQL As String
         stSQL = TipoRecebimentoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim cmd As System.Data.Common.DbCommand = New SqlCommand(stSQL, DirectCast(conexao, SqlClient.SqlConnection))
-        Return cmd
+        Return New SqlCommand(stSQL, DirectCast(conexao, SqlClient.SqlConnection))
     End Function
 
 

@@ -26,8 +26,7 @@ Public Class TipoRecebimentoIntegracaoDALSqlServer
         Try
             ' The reader is returned still open. The caller must close it, and without MARS the
             ' connection can run no other command until then.
-            Dim dr As SqlClient.SqlDataReader = comando.ExecuteReader
-            Return dr
+            Return comando.ExecuteReader
 
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(comando.MergeSqlEParametro(ex), ex)
@@ -53,8 +52,7 @@ Public Class TipoRecebimentoIntegracaoDALSqlServer
         End If
 
         Try
-            Dim dr As SqlClient.SqlDataReader = comando.ExecuteReader
-            Return dr
+            Return comando.ExecuteReader
 
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(comando.MergeSqlEParametro(ex), ex)

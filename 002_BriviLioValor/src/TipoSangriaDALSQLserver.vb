@@ -56,8 +56,7 @@ Public Class TipoSangriaDALSqlServer
             ' The reader is returned still open on BDados.Conexao. The caller owns it and must
             ' close it before running another command on that connection, unless that connection
             ' allows multiple active result sets.
-            Dim TipoSangriaDataReader As SqlDataReader = comando.ExecuteReader
-            Return TipoSangriaDataReader
+            Return comando.ExecuteReader
         Catch exc As SqlException
             ' The SqlException is wrapped so that the message also carries the command's parameter
             ' values. The original exception is kept as the inner exception.
@@ -86,8 +85,7 @@ Public Class TipoSangriaDALSqlServer
             End With
         End If
         Try
-            Dim TipoSangriaDataReader As SqlDataReader = comando.ExecuteReader
-            Return TipoSangriaDataReader
+            Return comando.ExecuteReader
         Catch exc As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, exc), exc)
         Catch exc As Exception

@@ -391,9 +391,7 @@ Public Class TituloEPatenteDALSqlServer
 
     Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim strSQLComando As String = TituloEPatenteDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim Cmd = New SqlClient.SqlCommand(strSQLComando, conexao)
-
-        Return Cmd
+        Return New SqlClient.SqlCommand(strSQLComando, conexao)
     End Function
 
 #End Region

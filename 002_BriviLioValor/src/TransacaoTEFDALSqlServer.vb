@@ -66,8 +66,7 @@ Public Class TransacaoTEFDALSqlServer
             ' The caller owns the open reader and must close it. Until it is closed, the shared
             ' connection cannot run another command unless multiple active result sets are
             ' enabled.
-            Dim resultado As SqlClient.SqlDataReader = comando.ExecuteReader
-            Return resultado
+            Return comando.ExecuteReader
         Catch ex As Data.SqlClient.SqlException
             ' The wrapped exception carries the command and the SQL error together for diagnosis.
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
@@ -100,8 +99,7 @@ Public Class TransacaoTEFDALSqlServer
         End If
 
         Try
-            Dim resultado As SqlClient.SqlDataReader = comando.ExecuteReader
-            Return resultado
+            Return comando.ExecuteReader
         Catch ex As Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -135,8 +133,7 @@ Public Class TransacaoTEFDALSqlServer
         End If
 
         Try
-            Dim resultado As SqlClient.SqlDataReader = comando.ExecuteReader
-            Return resultado
+            Return comando.ExecuteReader
         Catch ex As Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -663,8 +660,7 @@ Public Class TransacaoTEFDALSqlServer
         Try
             ' A missing row converts Nothing to 0. The returned number is used as the next
             ' transaction number by _incluirTransacaoTEF.
-            Dim resultado As Integer = comando.ExecuteScalar
-            Return resultado
+            Return CInt(comando.ExecuteScalar)
         Catch ex As Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -1040,8 +1036,7 @@ Public Class TransacaoTEFDALSqlServer
         End With
 
         Try
-            Dim Resultado As SqlClient.SqlDataReader = comando.ExecuteReader
-            Return Resultado
+            Return comando.ExecuteReader
         Catch Ex As Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, Ex), Ex)
         Catch ex As Exception

@@ -82,8 +82,7 @@ Public Class TransferenciaAlmoxarifadoDALSqlServer
             ' The reader is returned open and the caller owns it: it must be closed before
             ' another reader can run on the same connection. ExecuteReader needs
             ' BDados.Conexao to be open already.
-            Dim drr As SqlDataReader = cmm.ExecuteReader
-            Return drr
+            Return cmm.ExecuteReader
         Catch ex As SqlException
             ' SQL Server errors are rethrown with the command text and its parameter values
             ' merged into the message, with the original exception kept as the inner
@@ -115,8 +114,7 @@ Public Class TransferenciaAlmoxarifadoDALSqlServer
             End With
         End If
         Try
-            Dim drr As SqlDataReader = cmm.ExecuteReader
-            Return drr
+            Return cmm.ExecuteReader
         Catch ex As SqlException
             Throw New BriviLio.Valor.ExecuteSqlException(ParaString.MergeSqlEParametro(cmm, ex), ex)
         Catch ex As Exception

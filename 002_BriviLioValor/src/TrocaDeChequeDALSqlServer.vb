@@ -280,8 +280,7 @@ Implements ITrocaDeChequeDAL
         Dim comando As New SqlCommand(sql, CType(BDados.Conexao, SqlConnection))
 
         Try
-            Dim resultado As Integer = CType(comando.ExecuteScalar(), Integer)
-            Return resultado
+            Return CType(comando.ExecuteScalar(), Integer)
         Catch e As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, e), e)
         Catch ex As Exception

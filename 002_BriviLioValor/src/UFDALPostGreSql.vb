@@ -519,9 +519,7 @@ Public Class UFDALPostGreSql
 
         Dim strSQL As String = UFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
-        Dim cmd As NpgsqlCommand = New NpgsqlCommand(strSQL, CType(conexao, NpgsqlConnection))
-
-        Return cmd
+        Return New NpgsqlCommand(strSQL, CType(conexao, NpgsqlConnection))
 
     End Function
 

@@ -53,9 +53,7 @@ Public Class ValeDALSqlServer
         Try
             ' The open reader keeps the connection busy until the caller closes it. Without MARS,
             ' no other command can run on this connection until then.
-            Dim data As SqlDataReader = cmdConsultar.ExecuteReader()
-
-            Return data
+            Return cmdConsultar.ExecuteReader()
 
 
         Catch ex As SqlException
@@ -93,9 +91,7 @@ Public Class ValeDALSqlServer
             End With
         End If
         Try
-            Dim data As SqlDataReader = cmdObter.ExecuteReader()
-
-            Return data
+            Return cmdObter.ExecuteReader()
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdObter, ex), ex)
@@ -411,9 +407,7 @@ Public Class ValeDALSqlServer
         Dim cmdIdentificador As New SqlCommand(sql, CType(BDados.Conexao, SqlConnection))
 
         Try
-            Dim data As Integer = CType(cmdIdentificador.ExecuteScalar(), Integer)
-
-            Return data
+            Return CType(cmdIdentificador.ExecuteScalar(), Integer)
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdIdentificador, ex), ex)
@@ -452,9 +446,7 @@ Public Class ValeDALSqlServer
             If IsDBNull(cmdConsultar.ExecuteScalar()) Then
                 Return 0
             Else
-                Dim data As Integer = CType(cmdConsultar.ExecuteScalar(), Integer)
-
-                Return data
+                Return CType(cmdConsultar.ExecuteScalar(), Integer)
             End If
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdConsultar, ex), ex)

@@ -604,8 +604,7 @@ Public Class VeiculoBO
     ''' </summary>
     Friend Function _existe() As Boolean
         Dim VeiculoDAL As IVeiculoDAL = FabricaDeDados.FabricarVeiculoDAL()
-        Dim icExisteVeiculo As Boolean = VeiculoDAL._existe(Me.BDados, CdPessoaUsuaria, CdVeiculo)
-        Return icExisteVeiculo
+        Return VeiculoDAL._existe(Me.BDados, CdPessoaUsuaria, CdVeiculo)
     End Function
 
 End Class

@@ -63,8 +63,7 @@ Public Class VeiculoDALSqlServer
         Try
             ' The reader is returned open. The caller owns it and must close it before the
             ' connection can run another command.
-            Dim resultado As SqlDataReader = dbCommand.ExecuteReader()
-            Return resultado
+            Return dbCommand.ExecuteReader()
         Catch ex As SqlException
             ' SQL errors are rethrown as ExecuteSqlException. Its message combines the command and
             ' its parameter values with the server error, and the original is kept as the inner
@@ -97,8 +96,7 @@ Public Class VeiculoDALSqlServer
         End If
 
         Try
-            Dim resultado As SqlDataReader = dbCommand.ExecuteReader()
-            Return resultado
+            Return dbCommand.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(dbCommand, ex), ex)
         Catch ex As Exception
@@ -413,9 +411,7 @@ Public Class VeiculoDALSqlServer
         Dim dbCommand As New SqlCommand(strSqlSelect, BDados.Conexao)
 
         Try
-            Dim resultado As Integer = dbCommand.ExecuteScalar()
-
-            Return resultado
+            Return CInt(dbCommand.ExecuteScalar())
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(dbCommand, ex), ex)
         Catch ex As Exception

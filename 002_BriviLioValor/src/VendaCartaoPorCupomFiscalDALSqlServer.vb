@@ -75,8 +75,7 @@ Public Class VendaCartaoPorCupomFiscalDALSqlServer
 		End If
 
 		Try
-			Dim returnValue As SqlDataReader = cmd.ExecuteReader
-			Return returnValue
+			Return cmd.ExecuteReader
 		Catch ex As SqlException
 			' SQL errors are wrapped in ExecuteSqlException, built from the command and the error
 			' and keeping the original as the inner exception. Other exceptions are rethrown
@@ -143,8 +142,7 @@ Public Class VendaCartaoPorCupomFiscalDALSqlServer
 		End If
 
 		Try
-			Dim returnValue As SqlDataReader = cmd.ExecuteReader
-			Return returnValue
+			Return cmd.ExecuteReader
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
 		Catch ex As Exception
@@ -739,10 +737,7 @@ Public Class VendaCartaoPorCupomFiscalDALSqlServer
 	''' </summary>
 	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
 		Dim Sql As String = VendaCartaoPorCupomFiscalDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-		Dim cmd As SqlCommand = New SqlCommand(Sql, conexao)
-
-
-		Return cmd
+		Return New SqlCommand(Sql, conexao)
 	End Function
 
 #End Region

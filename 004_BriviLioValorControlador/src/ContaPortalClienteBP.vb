@@ -50,12 +50,12 @@ Public Class ContaPortalClienteBP
           If DbDataReader("IdContaPortalCliente") IsNot DBNull.Value Then
             .IdContaPortalCliente = DbDataReader("IdContaPortalCliente")
           Else
-             .IdContaPortalCliente = CType(0, Integer)
+             .IdContaPortalCliente = 0
           End If
           If DbDataReader("CdClienteNoPosto") IsNot DBNull.Value Then
             .CdClienteNoPosto = DbDataReader("CdClienteNoPosto")
           Else
-             .CdClienteNoPosto = CType(0, Integer)
+             .CdClienteNoPosto = 0
           End If
           If DbDataReader("DsContaPortalCliente") IsNot DBNull.Value Then
             .DsContaPortalCliente = DbDataReader("DsContaPortalCliente")
@@ -65,17 +65,17 @@ Public Class ContaPortalClienteBP
           If DbDataReader("IdConexao") IsNot DBNull.Value Then
             .IdConexao = DbDataReader("IdConexao")
           Else
-             .IdConexao = CType(0, Integer)
+             .IdConexao = 0
           End If
           If DbDataReader("CdPessoaUsuaria") IsNot DBNull.Value Then
             .CdPessoaUsuaria = DbDataReader("CdPessoaUsuaria")
           Else
-             .CdPessoaUsuaria = CType(0, Integer)
+             .CdPessoaUsuaria = 0
           End If
           If DbDataReader("No_CheckSum") IsNot DBNull.Value Then
             .NoCheckSum = DbDataReader("No_CheckSum")
           Else
-             .NoCheckSum = CType(0, Integer)
+             .NoCheckSum = 0
           End If
         End With
         lista.Add(ContaPortalClienteBO)
@@ -110,12 +110,12 @@ Public Class ContaPortalClienteBP
           If DbDataReader("IdContaPortalCliente") IsNot DBNull.Value Then
             .IdContaPortalCliente = DbDataReader("IdContaPortalCliente")
           Else
-             .IdContaPortalCliente = CType(0, Integer)
+             .IdContaPortalCliente = 0
           End If
           If DbDataReader("CdClienteNoPosto") IsNot DBNull.Value Then
             .CdClienteNoPosto = DbDataReader("CdClienteNoPosto")
           Else
-             .CdClienteNoPosto = CType(0, Integer)
+             .CdClienteNoPosto = 0
           End If
           If DbDataReader("DsContaPortalCliente") IsNot DBNull.Value Then
             .DsContaPortalCliente = DbDataReader("DsContaPortalCliente")
@@ -125,17 +125,17 @@ Public Class ContaPortalClienteBP
           If DbDataReader("IdConexao") IsNot DBNull.Value Then
             .IdConexao = DbDataReader("IdConexao")
           Else
-             .IdConexao = CType(0, Integer)
+             .IdConexao = 0
           End If
           If DbDataReader("CdPessoaUsuaria") IsNot DBNull.Value Then
             .CdPessoaUsuaria = DbDataReader("CdPessoaUsuaria")
           Else
-             .CdPessoaUsuaria = CType(0, Integer)
+             .CdPessoaUsuaria = 0
           End If
           If DbDataReader("No_CheckSum") IsNot DBNull.Value Then
             .NoCheckSum = DbDataReader("No_CheckSum")
           Else
-             .NoCheckSum = CType(0, Integer)
+             .NoCheckSum = 0
           End If
         End With
       End If
@@ -165,12 +165,12 @@ Public Class ContaPortalClienteBP
           If DbDataReader("IdContaPortalCliente") IsNot DBNull.Value Then
             .IdContaPortalCliente = DbDataReader("IdContaPortalCliente")
           Else
-             .IdContaPortalCliente = CType(0, Integer)
+             .IdContaPortalCliente = 0
           End If
           If DbDataReader("CdClienteNoPosto") IsNot DBNull.Value Then
             .CdClienteNoPosto = DbDataReader("CdClienteNoPosto")
           Else
-             .CdClienteNoPosto = CType(0, Integer)
+             .CdClienteNoPosto = 0
           End If
           If DbDataReader("DsContaPortalCliente") IsNot DBNull.Value Then
             .DsContaPortalCliente = DbDataReader("DsContaPortalCliente")
@@ -180,17 +180,17 @@ Public Class ContaPortalClienteBP
           If DbDataReader("IdConexao") IsNot DBNull.Value Then
             .IdConexao = DbDataReader("IdConexao")
           Else
-             .IdConexao = CType(0, Integer)
+             .IdConexao = 0
           End If
           If DbDataReader("CdPessoaUsuaria") IsNot DBNull.Value Then
             .CdPessoaUsuaria = DbDataReader("CdPessoaUsuaria")
           Else
-             .CdPessoaUsuaria = CType(0, Integer)
+             .CdPessoaUsuaria = 0
           End If
           If DbDataReader("No_CheckSum") IsNot DBNull.Value Then
             .NoCheckSum = DbDataReader("No_CheckSum")
           Else
-             .NoCheckSum = CType(0, Integer)
+             .NoCheckSum = 0
           End If
         End With
         lista.Add(ContaPortalClienteBO)
@@ -223,12 +223,12 @@ Public Class ContaPortalClienteBP
           If DbDataReader("IdContaPortalCliente") IsNot DBNull.Value Then
             .IdContaPortalCliente = DbDataReader("IdContaPortalCliente")
           Else
-             .IdContaPortalCliente = CType(0, Integer)
+             .IdContaPortalCliente = 0
           End If
           If DbDataReader("CdClienteNoPosto") IsNot DBNull.Value Then
             .CdClienteNoPosto = DbDataReader("CdClienteNoPosto")
           Else
-             .CdClienteNoPosto = CType(0, Integer)
+             .CdClienteNoPosto = 0
           End If
           If DbDataReader("DsContaPortalCliente") IsNot DBNull.Value Then
             .DsContaPortalCliente = DbDataReader("DsContaPortalCliente")
@@ -238,17 +238,17 @@ Public Class ContaPortalClienteBP
           If DbDataReader("IdConexao") IsNot DBNull.Value Then
             .IdConexao = DbDataReader("IdConexao")
           Else
-             .IdConexao = CType(0, Integer)
+             .IdConexao = 0
           End If
           If DbDataReader("CdPessoaUsuaria") IsNot DBNull.Value Then
             .CdPessoaUsuaria = DbDataReader("CdPessoaUsuaria")
           Else
-             .CdPessoaUsuaria = CType(0, Integer)
+             .CdPessoaUsuaria = 0
           End If
           If DbDataReader("No_CheckSum") IsNot DBNull.Value Then
             .NoCheckSum = DbDataReader("No_CheckSum")
           Else
-             .NoCheckSum = CType(0, Integer)
+             .NoCheckSum = 0
           End If
         End With
       End If

@@ -126,7 +126,7 @@ Public Class MonitoramentoDALSqlServer
             ' Date, Nothing is its default value, which is below the earliest value SQL Server
             ' datetime accepts.
             If (Not .DtUltimaExecucaoGAB = Nothing) Then
-                Cmd.Parameters("@DtUltimaExecucaoGAB").Value = CType(.DtUltimaExecucaoGAB, System.DateTime)
+                Cmd.Parameters("@DtUltimaExecucaoGAB").Value = .DtUltimaExecucaoGAB
             Else
                 Cmd.Parameters("@DtUltimaExecucaoGAB").Value = DBNull.Value
             End If
@@ -202,7 +202,7 @@ Public Class MonitoramentoDALSqlServer
             ' Same mapping as in incluir: properties equal to Nothing, including an IdCliente
             ' of 0, are sent to the update as NULL.
             If (Not .DtUltimaExecucaoGAB = Nothing) Then
-                Cmd.Parameters("@DtUltimaExecucaoGAB").Value = CType(.DtUltimaExecucaoGAB, System.DateTime)
+                Cmd.Parameters("@DtUltimaExecucaoGAB").Value = .DtUltimaExecucaoGAB
             Else
                 Cmd.Parameters("@DtUltimaExecucaoGAB").Value = DBNull.Value
             End If

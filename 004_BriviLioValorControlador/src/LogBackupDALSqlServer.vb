@@ -134,7 +134,7 @@ Public Class LogBackupDALSqlServer
         ArquivoGravacao = New IO.StreamWriter(DsCaminhoArquivo, True) 'True para append dos dados no fim do arquivo
 
         'escreve as linhas do arquivo texto
-        ArquivoGravacao.WriteLine(ArquivoTXT.ToString)
+        ArquivoGravacao.WriteLine(ArquivoTXT)
 
         'libera a memória 
         ArquivoGravacao.Flush()

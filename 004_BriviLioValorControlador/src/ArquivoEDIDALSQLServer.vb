@@ -76,8 +76,7 @@ Public Class ArquivoEDIDALSqlServer
 		Try
 			' The open reader goes back to the caller, who must close it. The connection stays
 			' busy until then.
-			Dim dataReader As SqlDataReader = cmd.ExecuteReader()
-			Return dataReader
+			Return cmd.ExecuteReader()
 		Catch sqlEx As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlEx), sqlEx)
 		Catch Ex As Exception
@@ -92,8 +91,7 @@ Public Class ArquivoEDIDALSqlServer
 		Dim strSQL As String = ArquivoEDIDALSQL._obterSQLSelect()
 		Dim cmd As New SqlCommand(strSQL, BDados.Conexao)
 		Try
-			Dim dataReader As SqlDataReader = cmd.ExecuteReader()
-			Return dataReader
+			Return cmd.ExecuteReader()
 		Catch sqlEx As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlEx), sqlEx)
 		Catch Ex As Exception
@@ -551,8 +549,7 @@ Public Class ArquivoEDIDALSqlServer
 			cmd.Parameters("@IdArquivoEDI").Value = .IdArquivoEDI
 		End With
 		Try
-			Dim intRetorno As Integer = cmd.ExecuteNonQuery()
-			Return intRetorno
+			Return cmd.ExecuteNonQuery()
 		Catch sqlEx As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlEx), sqlEx)
 		Catch Ex As Exception
@@ -610,8 +607,7 @@ Public Class ArquivoEDIDALSqlServer
 			.Parameters("@IdResumoEletronicoCartaoEDI").Value = IdResumoEletronicoCartaoEDI
 		End With
 		Try
-			Dim dataReader As SqlDataReader = comando.ExecuteReader()
-			Return dataReader
+			Return comando.ExecuteReader()
 		Catch sqlEx As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, sqlEx), sqlEx)
 		Catch Ex As Exception
@@ -635,8 +631,7 @@ Public Class ArquivoEDIDALSqlServer
 			.Parameters("@IdResumoEletronicoCartaoEDI").Value = IdResumoEletronicoCartaoEDI
 		End With
 		Try
-			Dim dataReader As SqlDataReader = comando.ExecuteReader()
-			Return dataReader
+			Return comando.ExecuteReader()
 		Catch sqlEx As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, sqlEx), sqlEx)
 		Catch Ex As Exception
@@ -659,8 +654,7 @@ Public Class ArquivoEDIDALSqlServer
 			.Parameters("@IdResumoEletronicoCartaoEDI").Value = IdResumoEletronicoCartaoEDI
 		End With
 		Try
-			Dim dataReader As SqlDataReader = comando.ExecuteReader()
-			Return dataReader
+			Return comando.ExecuteReader()
 		Catch sqlEx As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, sqlEx), sqlEx)
 		Catch Ex As Exception
@@ -692,8 +686,7 @@ Public Class ArquivoEDIDALSqlServer
 			.Parameters("@IdResumoDeVenda").Value = IdResumoDeVenda
 		End With
 		Try
-			Dim dataReader As SqlDataReader = comando.ExecuteReader()
-			Return dataReader
+			Return comando.ExecuteReader()
 		Catch sqlEx As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, sqlEx), sqlEx)
 		Catch Ex As Exception

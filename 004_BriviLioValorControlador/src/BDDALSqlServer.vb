@@ -41,8 +41,7 @@ Public Class BDDALSqlServer
 		Try
 			' The reader is returned open. The caller must close it, and the connection must
 			' stay open until it has.
-			Dim dados As SqlDataReader = cmd.ExecuteReader
-			Return dados
+			Return cmd.ExecuteReader
 		Catch ex As SqlException
 			' The failing command's parameter values are merged into the message, and the
 			' SqlException is kept as the inner exception.
@@ -64,8 +63,7 @@ Public Class BDDALSqlServer
 		End If
 
 		Try
-			Dim dados As SqlDataReader = cmd.ExecuteReader
-			Return dados
+			Return cmd.ExecuteReader
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)
 		Catch ex As Exception
@@ -281,8 +279,7 @@ Public Class BDDALSqlServer
 		Try
 			' With no row, ExecuteScalar gives Nothing and CType turns it into 0 instead of
 			' failing.
-			Dim IdIdentificador As Integer = CType(cmd.ExecuteScalar(), Integer)
-			Return IdIdentificador
+			Return CType(cmd.ExecuteScalar(), Integer)
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)
 		Catch ex As Exception
@@ -311,8 +308,7 @@ Public Class BDDALSqlServer
 			If IsDBNull(cmd.ExecuteScalar) Then
 				Return 0
 			End If
-			Dim NoCheckSum As Integer = CType(cmd.ExecuteScalar, Integer)
-			Return NoCheckSum
+			Return CType(cmd.ExecuteScalar, Integer)
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)
 		Catch ex As Exception
@@ -329,8 +325,7 @@ Public Class BDDALSqlServer
 		Dim cmd As New SqlCommand(sql, CType(BDados.Conexao, SqlConnection))
 
 		Try
-			Dim dados As SqlDataReader = cmd.ExecuteReader
-			Return dados
+			Return cmd.ExecuteReader
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)
 		Catch ex As Exception

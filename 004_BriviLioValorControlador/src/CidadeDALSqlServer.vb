@@ -40,8 +40,7 @@ Public Class CidadeDALSqlServer
         Try
             ' The reader is returned open on the shared connection, and the caller must close it
             ' before running another command on that connection.
-            Dim reader As SqlDataReader = comando.ExecuteReader()
-            Return reader
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             ' MergeSqlEParametro adds the command and its parameters to the message. The original
             ' exception is kept as the inner exception.
@@ -71,8 +70,7 @@ Public Class CidadeDALSqlServer
 
         Try
             ' --- Executa o comando sql
-            Dim reader As SqlDataReader = comando.ExecuteReader()
-            Return reader
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception

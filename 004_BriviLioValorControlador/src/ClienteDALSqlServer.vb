@@ -56,8 +56,7 @@ Public Class ClienteDALSqlServer
 		Try
 			' The reader is not closed here, because disposing it would hand the caller a dead
 			' reader.
-			Dim leitor As System.Data.SqlClient.SqlDataReader = comando.ExecuteReader()
-			Return leitor
+			Return comando.ExecuteReader()
 		Catch ex As System.Data.SqlClient.SqlException
 			' Wraps the driver error with the SQL text and parameter values, so the failing
 			' statement shows up in the log.
@@ -78,8 +77,7 @@ Public Class ClienteDALSqlServer
 		End If
 		' Tenta consultar
 		Try
-			Dim leitor As System.Data.SqlClient.SqlDataReader = comando.ExecuteReader()
-			Return leitor
+			Return comando.ExecuteReader()
 		Catch ex As System.Data.SqlClient.SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
 		Catch ex As Exception

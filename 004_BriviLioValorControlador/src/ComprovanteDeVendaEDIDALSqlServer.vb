@@ -87,8 +87,7 @@ Public Class ComprovanteDeVendaEDIDALSqlServer
 		' The reader is returned still open and holds the connection until it is closed. The
 		' caller owns closing it.
 		Try
-			Dim folha As SqlDataReader = Cmd.ExecuteReader
-			Return folha
+			Return Cmd.ExecuteReader
 		Catch sqle As SqlClient.SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, sqle), sqle)
 		Catch ex As Exception
@@ -108,8 +107,7 @@ Public Class ComprovanteDeVendaEDIDALSqlServer
 		Dim Cmd As New SqlClient.SqlCommand(SQL, BDados.Conexao)
 
 		Try
-			Dim folha As SqlDataReader = Cmd.ExecuteReader
-			Return folha
+			Return Cmd.ExecuteReader
 		Catch sqle As SqlClient.SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, sqle), sqle)
 		Catch ex As Exception
@@ -441,8 +439,7 @@ Public Class ComprovanteDeVendaEDIDALSqlServer
 		Dim Cmd As New SqlClient.SqlCommand(SQL, BDados.Conexao)
 
 		Try
-			Dim folha As Integer = CType(Cmd.ExecuteScalar, Int32)
-			Return folha
+			Return CType(Cmd.ExecuteScalar, Int32)
 		Catch sqle As SqlClient.SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, sqle), sqle)
 		Catch ex As Exception

@@ -138,8 +138,7 @@ Public Class ConexaoDALSqlServer
 		Try
 			' The reader is returned open and belongs to the caller, who must close it. Until
 			' then the connection stays busy with this result.
-			Dim Dr As SqlDataReader = Cmd.ExecuteReader
-			Return Dr
+			Return Cmd.ExecuteReader
 		Catch ex As SqlException
 			' SQL errors are wrapped together with the command so the message can show the
 			' statement. The original exception is kept as the inner exception.
@@ -164,8 +163,7 @@ Public Class ConexaoDALSqlServer
 		End If
 
 		Try
-			Dim Dr As SqlDataReader = Cmd.ExecuteReader
-			Return Dr
+			Return Cmd.ExecuteReader
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(Cmd, ex), ex)
 		Catch ex As Exception
@@ -188,8 +186,7 @@ Public Class ConexaoDALSqlServer
 			End With
 		End If
 		Try
-			Dim Dr As SqlDataReader = Cmd.ExecuteReader
-			Return Dr
+			Return Cmd.ExecuteReader
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(Cmd, ex), ex)
 		Catch ex As Exception
@@ -545,8 +542,7 @@ Public Class ConexaoDALSqlServer
 		End If
 		Try
 
-			Dim Dr As SqlDataReader = Cmd.ExecuteReader
-			Return Dr
+			Return Cmd.ExecuteReader
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(Cmd, ex), ex)
 		Catch ex As Exception

@@ -48,8 +48,7 @@ Public Class ParametroTEFDALSqlServer
         Try
             ' The reader stays open on the caller's connection; the caller must close it
             ' before running another command on that connection.
-            Dim Dados As SqlDataReader = Consulta.ExecuteReader()
-            Return Dados
+            Return Consulta.ExecuteReader()
         Catch ex As SqlException
             ' The SQL error is wrapped with the command text and parameter values, with the
             ' original kept as the inner exception.
@@ -85,8 +84,7 @@ Public Class ParametroTEFDALSqlServer
 
 
         Try
-            Dim Dados As SqlDataReader = Consulta.ExecuteReader()
-            Return Dados
+            Return Consulta.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Consulta, ex), ex)
         Catch ex As Exception

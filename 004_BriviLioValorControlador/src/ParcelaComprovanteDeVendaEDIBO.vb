@@ -459,8 +459,7 @@ Public Class ParcelaComprovanteDeVendaEDIBO
 #Region "Métodos Privados"
 
     Private Function _consultarIdentificadorParcelaComprovanteDeVendaEDI(ByRef dal As IParcelaComprovanteDeVendaEDIDAL) As Integer
-        Dim valor As Integer = dal._consultarIdentificador(BDados)
-        Return valor
+        Return dal._consultarIdentificador(BDados)
     End Function
 
     Private Sub _validar()

@@ -71,8 +71,7 @@ Public Class ParcelaComprovanteDeVendaEDIDALSqlServer
         ' connection runs another command, unless the connection allows multiple active result
         ' sets.
         Try
-            Dim _dr As SqlDataReader = _comando.ExecuteReader()
-            Return _dr
+            Return _comando.ExecuteReader()
 
         Catch _ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, _ex), _ex)
@@ -89,8 +88,7 @@ Public Class ParcelaComprovanteDeVendaEDIDALSqlServer
         Dim _comando As New SqlCommand(_sql, BDados.Conexao)
 
         Try
-            Dim _dr As SqlDataReader = _comando.ExecuteReader()
-            Return _dr
+            Return _comando.ExecuteReader()
 
         Catch _ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(_comando, _ex), _ex)
@@ -398,8 +396,6 @@ Public Class ParcelaComprovanteDeVendaEDIDALSqlServer
     Private Function _consultarComandoExcluir(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim _sql As String = ParcelaComprovanteDeVendaEDIDALSQL._consultarSQLDelete()
 
-        Dim _comando As SqlCommand = New SqlCommand(_sql, conexao)
-
-        Return _comando
+        Return New SqlCommand(_sql, conexao)
     End Function
 End Class

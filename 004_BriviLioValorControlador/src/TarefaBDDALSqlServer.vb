@@ -139,9 +139,7 @@ Public Class TarefaBDDALSqlServer
 		Try
 			' The reader is returned still open and tied to BDados.Conexao. The caller must close
 			' it before running another command on that connection.
-			Dim reader As SqlClient.SqlDataReader = cmd.ExecuteReader()
-
-			Return reader
+			Return cmd.ExecuteReader()
 
 		Catch ex As SqlClient.SqlException
 			Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
@@ -164,9 +162,7 @@ Public Class TarefaBDDALSqlServer
     End If
 
     Try
-      Dim reader As SqlClient.SqlDataReader = cmd.ExecuteReader()
-
-      Return reader
+      Return cmd.ExecuteReader()
 
     Catch ex As SqlClient.SqlException
       Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)

@@ -31,9 +31,7 @@ Public Class TipoAjusteEDIDALSqlServer
         End If
 
         Try
-            Dim leitorDeDados As SqlDataReader = cmdSelect.ExecuteReader()
-
-            Return leitorDeDados
+            Return cmdSelect.ExecuteReader()
         Catch ex As SqlException
             ' The wrapper carries the statement and its parameter values, so the failing call
             ' can be reproduced. Any other exception is rethrown by the bare Throw with its
@@ -70,9 +68,7 @@ Public Class TipoAjusteEDIDALSqlServer
         End If
 
         Try
-            Dim leitorDeDados As SqlDataReader = cmdSelect.ExecuteReader()
-
-            Return leitorDeDados
+            Return cmdSelect.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmdSelect, ex), ex)
         Catch ex As Exception

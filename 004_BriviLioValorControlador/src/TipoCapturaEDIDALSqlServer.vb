@@ -33,9 +33,7 @@ Public Class TipoCapturaEDIDALSqlServer
         End If
 
         Try
-            Dim leitorDeDados As SqlDataReader = cmdSelect.ExecuteReader()
-
-            Return leitorDeDados
+            Return cmdSelect.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmdSelect, ex), ex)
         Catch ex As Exception
@@ -54,9 +52,7 @@ Public Class TipoCapturaEDIDALSqlServer
         Dim cmdSelect As New SqlCommand(strSql, BDados.Conexao)
 
         Try
-            Dim leitorDeDados As SqlDataReader = cmdSelect.ExecuteReader()
-
-            Return leitorDeDados
+            Return cmdSelect.ExecuteReader()
         Catch ex As SqlException
             ' The wrapper includes the statement text, so the failing call can be identified.
             ' Other exceptions are rethrown unchanged.

@@ -30,8 +30,7 @@ Public Class UsuarioClienteDALSqlServer
         End If
 
         Try
-			Dim dr As SqlDataReader = Comando.ExecuteReader()
-			Return dr
+			Return Comando.ExecuteReader()
 		Catch ex As SqlClient.SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
 		Catch ex As Exception
@@ -56,8 +55,7 @@ Public Class UsuarioClienteDALSqlServer
         End If
 
         Try
-			Dim dr As SqlDataReader = Comando.ExecuteReader()
-			Return dr
+			Return Comando.ExecuteReader()
 		Catch ex As SqlClient.SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
 		Catch ex As Exception

@@ -46,8 +46,7 @@ Public Class UsuarioDALSqlServer
         End If
 
 		Try
-			Dim dr As SqlDataReader = Comando.ExecuteReader()
-			Return dr
+			Return Comando.ExecuteReader()
 		Catch ex As SqlClient.SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
 		Catch ex As Exception
@@ -78,8 +77,7 @@ Public Class UsuarioDALSqlServer
         End If
 
 		Try
-			Dim dr As SqlDataReader = Comando.ExecuteReader()
-			Return dr
+			Return Comando.ExecuteReader()
 		Catch ex As SqlClient.SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
 		Catch ex As Exception

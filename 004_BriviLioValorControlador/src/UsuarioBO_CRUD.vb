@@ -148,8 +148,7 @@ Dim usuarioConsultado As UsuarioBO = _clonarObjeto()
 usuarioConsultado._consultar()
 
 'Compara os objeto com o consultado.
-Dim ocorreuAlteracoes As Boolean = Not _objetoEIgual(usuarioConsultado)
-Return ocorreuAlteracoes
+Return Not _objetoEIgual(usuarioConsultado)
 End Function
 ''' <summary>
 ''' Realiza o clone do Objeto Atual

@@ -326,8 +326,7 @@ Friend Function _registroFoiAlterado() As Boolean
    usuarioClienteConsultado._consultar()
 
    'Compara os objeto com o consultado.
-   Dim ocorreuAlteracoes As Boolean = Not _objetoEIgual(usuarioClienteConsultado)
-   Return ocorreuAlteracoes
+   Return Not _objetoEIgual(usuarioClienteConsultado)
 End Function
 ''' <summary>
 ''' Realiza o clone do Objeto Atual

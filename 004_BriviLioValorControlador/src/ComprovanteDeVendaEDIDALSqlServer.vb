@@ -412,11 +412,11 @@ Public Class ComprovanteDeVendaEDIDALSqlServer
 		Dim Cmd As New SqlClient.SqlCommand(SQL, BDados.Conexao)
 
 		Try
-			Dim folha As String = CType(Cmd.ExecuteScalar, String)
+			Dim resultado As String = CType(Cmd.ExecuteScalar, String)
 
 			' With no rows, ExecuteScalar gives Nothing. In Visual Basic, Nothing compares equal
 			' to String.Empty, so an empty result also returns False.
-			If folha <> String.Empty Then Return True
+			If resultado <> String.Empty Then Return True
 
 			Return False
 		Catch sqle As SqlClient.SqlException
@@ -459,10 +459,10 @@ Public Class ComprovanteDeVendaEDIDALSqlServer
 		Dim Cmd As New SqlClient.SqlCommand(SQL, BDados.Conexao)
 
 		Try
-			Dim folha As Object = CType(Cmd.ExecuteScalar, Object)
+			Dim resultado As Object = CType(Cmd.ExecuteScalar, Object)
 
 			' The first execution only decides between NULL and a value.
-			If IsDBNull(folha) Then Return 0
+			If IsDBNull(resultado) Then Return 0
 
 			' The query runs a second time here, and the value returned comes from this run, not
 			' the first.

@@ -46,11 +46,11 @@ Friend Class AdministradoraCartaoEDIDALSQL
         ' Tracks whether WHERE has been written yet. The first filter gets WHERE and each
         ' later one gets And. For example, id 5 with name "AB%" gives WHERE, the id test, And,
         ' then the Like test.
-        Dim numeroCondicao As Boolean
+        Dim bWhere As Boolean
         If (IdAdministradoraCartao <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
@@ -60,9 +60,9 @@ Friend Class AdministradoraCartaoEDIDALSQL
         ' bound, so the caller must give upper-case text and add any wildcards. Without % in
         ' the value, Like matches the whole name only.
         If (NmAdministradoraCartao.Trim <> "") Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
@@ -97,11 +97,11 @@ Friend Class AdministradoraCartaoEDIDALSQL
         ' settings row. Settings that point to a missing layout are dropped.
         sql.AppendLine("       INNER JOIN LeiauteImportacaoEDI With (NoLock) ON LeiauteImportacaoEDI.IdAdministradoraCartao = ParametroEDI.IdAdministradoraCartao")
         sql.AppendLine("                                         AND ParametroEDI.NoLeiauteImportacaoEDI = LeiauteImportacaoEDI.NoLeiauteImportacaoEDI ")
-        Dim numeroCondicao As Boolean
+        Dim bWhere As Boolean
         If (IdAdministradoraCartao <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
@@ -213,11 +213,11 @@ Friend Class AdministradoraCartaoEDIDALSQL
         sql.AppendLine("       AdministradoraCartaoEDI.NmAdministradoraCartao,")
         sql.AppendLine("       AdministradoraCartaoEDI.DsDominioEmail")
         sql.AppendLine("FROM   AdministradoraCartaoEDI")
-        Dim numeroCondicao As Boolean
+        Dim bWhere As Boolean
         If (IdAdministradoraCartao <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If

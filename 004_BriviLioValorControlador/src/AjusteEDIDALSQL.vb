@@ -60,56 +60,56 @@ Friend Class AjusteEDIDALSQL
         sql.AppendLine("FROM   AjusteEDI With (NoLock)")
         ' The first nonzero filter is written after WHERE and each later one after And. For
         ' example, file 7 and type 2 give WHERE, the file test, And, then the type test.
-        Dim numeroCondicao As Boolean
+        Dim bWhere As Boolean
         If (IdAdministradoraCartao <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdAdministradoraCartao=@IdAdministradoraCartao")
         End If
         If (IdAjusteEDI <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdAjusteEDI=@IdAjusteEDI")
         End If
         If (IdArquivoEDI <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdArquivoEDI=@IdArquivoEDI")
         End If
         If (IdResumoDeVenda <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdResumoDeVenda=@IdResumoDeVenda")
         End If
         If (IdTipoAjusteEDI <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdTipoAjusteEDI=@IdTipoAjusteEDI")
         End If
         If (NoEstabelecimento <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
@@ -151,56 +151,56 @@ Friend Class AjusteEDIDALSQL
         sql.AppendLine("       AjusteEDI.VlAjusteEDI,")
         sql.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
         sql.AppendLine("FROM   AjusteEDI With (NoLock)")
-        Dim numeroCondicao As Boolean
+        Dim bWhere As Boolean
         If (IdAdministradoraCartao <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdAdministradoraCartao=@IdAdministradoraCartao")
         End If
         If (IdAjusteEDI <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdAjusteEDI=@IdAjusteEDI")
         End If
         If (IdArquivoEDI <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdArquivoEDI=@IdArquivoEDI")
         End If
         If (IdResumoDeVenda <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdResumoDeVenda=@IdResumoDeVenda")
         End If
         If (IdTipoAjusteEDI <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdTipoAjusteEDI=@IdTipoAjusteEDI")
         End If
         If (NoEstabelecimento <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
@@ -241,56 +241,56 @@ Friend Class AjusteEDIDALSQL
         sql.AppendLine("       AjusteEDI.NoTipoAjusteEDI,")
         sql.AppendLine("       AjusteEDI.VlAjusteEDI")
         sql.AppendLine("FROM   AjusteEDI With (NoLock)")
-        Dim numeroCondicao As Boolean
+        Dim bWhere As Boolean
         If (IdAdministradoraCartao <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdAdministradoraCartao=@IdAdministradoraCartao")
         End If
         If (IdAjusteEDI <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdAjusteEDI=@IdAjusteEDI")
         End If
         If (IdArquivoEDI <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdArquivoEDI=@IdArquivoEDI")
         End If
         If (IdResumoDeVenda <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdResumoDeVenda=@IdResumoDeVenda")
         End If
         If (IdTipoAjusteEDI <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdTipoAjusteEDI=@IdTipoAjusteEDI")
         End If
         If (NoEstabelecimento <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
@@ -317,56 +317,56 @@ Friend Class AjusteEDIDALSQL
         sql.AppendLine("SELECT ")
         sql.AppendLine("       BINARY_CHECKSUM(*) As No_CheckSum")
         sql.AppendLine("FROM   AjusteEDI With (NoLock)")
-        Dim numeroCondicao As Boolean
+        Dim bWhere As Boolean
         If (IdAdministradoraCartao <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdAdministradoraCartao=@IdAdministradoraCartao")
         End If
         If (IdAjusteEDI <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdAjusteEDI=@IdAjusteEDI")
         End If
         If (IdArquivoEDI <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdArquivoEDI=@IdArquivoEDI")
         End If
         If (IdResumoDeVenda <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdResumoDeVenda=@IdResumoDeVenda")
         End If
         If (IdTipoAjusteEDI <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If
             sql.AppendLine("AjusteEDI.IdTipoAjusteEDI=@IdTipoAjusteEDI")
         End If
         If (NoEstabelecimento <> 0) Then
-            If (Not (numeroCondicao)) Then
+            If (Not (bWhere)) Then
                 sql.AppendLine("WHERE    ")
-                numeroCondicao = True
+                bWhere = True
             Else
                 sql.AppendLine("         And ")
             End If

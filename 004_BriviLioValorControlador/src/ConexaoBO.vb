@@ -896,9 +896,9 @@ Public Class ConexaoBO
       lista.Add(New ExceptionValidacaoVO("NoTipoConexao", "Obrigatório"))
       erroEncontrado = True
     Else
-      If NoTipoConexao = 1 Then ' Dispositivo
+      If NoTipoConexao = Enumerador.NoTipoConexao.Dispositivo Then ' Dispositivo
         If IdDispositivo = 0 Then lista.Add(New ExceptionValidacaoVO("IdDispositivo", "Obrigatório")) : erroEncontrado = True
-      ElseIf NoTipoConexao = 2 Then 'Usuário externo
+      ElseIf NoTipoConexao = Enumerador.NoTipoConexao.UsuarioExterno Then 'Usuário externo
         If IdUsuarioExterno = 0 Then lista.Add(New ExceptionValidacaoVO("NmEstanciaBD", "Obrigatório")) : erroEncontrado = True
       End If
     End If

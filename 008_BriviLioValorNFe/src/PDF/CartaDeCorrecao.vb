@@ -124,8 +124,8 @@ Namespace PDF
                 ' Border width in points for every outlined cell in this letter.
                 Dim Grosso As Single = 0.5D
 
-                Dim Tabelona As New iTextSharp.text.pdf.PdfPTable(4)
-                With Tabelona
+                Dim Cab As New iTextSharp.text.pdf.PdfPTable(4)
+                With Cab
                     .WidthPercentage = 100
                     ' Relative widths. The text column gets 308 / 737, about 42% of the page. The
                     ' 19-wide columns on either side carry the frame edges.
@@ -170,8 +170,8 @@ Namespace PDF
 
                 End With
 
-                Dim CameBaixada As New iTextSharp.text.pdf.PdfPTable(1)
-                With CameBaixada
+                Dim Corpo1 As New iTextSharp.text.pdf.PdfPTable(1)
+                With Corpo1
                     .WidthPercentage = 100
                     .AddCell(Celula(Environment.NewLine & "À " & _Dados.NomedoCliente, 10, 0, 0, "Times New Roman", 1, iTextSharp.text.BaseColor.BLACK))
                     .AddCell(Celula(Environment.NewLine & "Prezados(s) Senhores(s)", 10, 0, 0, "Times New Roman", 0, iTextSharp.text.BaseColor.BLACK))
@@ -180,8 +180,8 @@ Namespace PDF
                     .AddCell(Celula(Environment.NewLine & Environment.NewLine & "Em face do que determina a legislação fiscal vigente, vimos pela presente comunicar-lhe(s) que a Nota Fiscal em referência contém a(as) irregularidade(s) que abaixo apontamos, cuja correção solicitamos seja providenciada imediatamente.", 10, 0, 0, "Times New Roman", 0, iTextSharp.text.BaseColor.BLACK))
                 End With
 
-                Dim Tabeloaaaa As New iTextSharp.text.pdf.PdfPTable(1)
-                With Tabeloaaaa
+                Dim Corpo2 As New iTextSharp.text.pdf.PdfPTable(1)
+                With Corpo2
                     .WidthPercentage = 100
                     .DefaultCell.Padding = 100
                     ' A single column always spans the full table width, so 791 has no effect on
@@ -192,15 +192,15 @@ Namespace PDF
                     .AddCell(Celula("EVENTO: " & DsCorrecao, 9, Grosso, 1, "Times New Roman", 0, iTextSharp.text.BaseColor.BLACK))
                 End With
 
-                Dim CrumCascudo As New iTextSharp.text.pdf.PdfPTable(1)
-                With CrumCascudo
+                Dim Rodape1 As New iTextSharp.text.pdf.PdfPTable(1)
+                With Rodape1
                     .WidthPercentage = 100
                     .AddCell(Celula("Para evitar qualquer sanção fiscal, solicitamos acusar o recebimento desta na cópia que a acompanha, devendo a via de V. S.(as) ficar arquivada juntamente com a Nota Fiscal em questão.", 10, 0, 3, "Times New Roman", 0, iTextSharp.text.BaseColor.BLACK))
                     .AddCell(Celula(Environment.NewLine & "Sem outro motivo para o momento, subscrevemo-nos.", 10, 0, 3, "Times New Roman", 0, iTextSharp.text.BaseColor.BLACK))
                 End With
 
-                Dim CasqueiraDeAssinatura As New iTextSharp.text.pdf.PdfPTable(2)
-                With CasqueiraDeAssinatura
+                Dim Rodape2 As New iTextSharp.text.pdf.PdfPTable(2)
+                With Rodape2
                     .WidthPercentage = 100
                     .DefaultCell.Padding = 100
                     ' Two equal columns, 50% each. The left one holds the recipient's
@@ -251,15 +251,15 @@ Namespace PDF
                 ' All tables are built before Open. Content can only be added between Open and
                 ' Close, in the order it should appear on the page.
                 Doc.Open()
-                Doc.Add(Tabelona)
-                Doc.Add(CameBaixada)
+                Doc.Add(Cab)
+                Doc.Add(Corpo1)
                 Doc.Add(QuebraLinha())
                 Doc.Add(QuebraLinha())
-                Doc.Add(Tabeloaaaa)
+                Doc.Add(Corpo2)
                 Doc.Add(QuebraLinha())
-                Doc.Add(CrumCascudo)
+                Doc.Add(Rodape1)
                 Doc.Add(QuebraLinha())
-                Doc.Add(CasqueiraDeAssinatura)
+                Doc.Add(Rodape2)
 
             Catch ex As Exception
                 Throw ex

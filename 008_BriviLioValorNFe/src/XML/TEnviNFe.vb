@@ -42,11 +42,11 @@ Namespace XML
                 ' itself. A failure before this point is timed from the start of the method.
                 inicio = Now
 
-                Dim xmlazuly As System.Xml.XmlNode = Webservice.nfeAutorizacaoLote(xmlDoc)
+                Dim RetornoXML As System.Xml.XmlNode = Webservice.nfeAutorizacaoLote(xmlDoc)
                 If DateDiff(DateInterval.Minute, inicio, Now) >= 1 Then Throw New Exception("O serviço da Sefaz não esta respondendo 'O sistema vai entrar em contingência'")
 
                 Dim Retorno As New TRetEnviNFe
-                Retorno = Util.Deserializar(Retorno, xmlazuly.OuterXml)
+                Retorno = Util.Deserializar(Retorno, RetornoXML.OuterXml)
 
                 Return Retorno
             Catch ex As Exception

@@ -906,12 +906,12 @@ Namespace XML
                     End If
                 ElseIf Item(i).COFINSCST = "3" Then
                     If Item(i).COFINSqBCProd IsNot Nothing And Item(i).COFINSvAliqProd IsNot Nothing And Item(i).COFINSvCOFINS IsNot Nothing Then
-                        Dim Pis3 As New TNFeInfNFeDetImpostoCOFINSCOFINSQtde()
-                        Pis3.CST = TNFeInfNFeDetImpostoCOFINSCOFINSQtdeCST.Item03
-                        Pis3.qBCProd = Item(i).COFINSqBCProd.Value.ToString("#0.0000;(#0.0000)")
-                        Pis3.vAliqProd = Item(i).COFINSvAliqProd.Value.ToString("#0.00;(#0.00)")
-                        Pis3.vCOFINS = Item(i).COFINSvCOFINS.Value.ToString("#0.00;(#0.00)")
-                        Det(i).imposto.COFINS.Item = Pis3
+                        Dim Cofins3 As New TNFeInfNFeDetImpostoCOFINSCOFINSQtde()
+                        Cofins3.CST = TNFeInfNFeDetImpostoCOFINSCOFINSQtdeCST.Item03
+                        Cofins3.qBCProd = Item(i).COFINSqBCProd.Value.ToString("#0.0000;(#0.0000)")
+                        Cofins3.vAliqProd = Item(i).COFINSvAliqProd.Value.ToString("#0.00;(#0.00)")
+                        Cofins3.vCOFINS = Item(i).COFINSvCOFINS.Value.ToString("#0.00;(#0.00)")
+                        Det(i).imposto.COFINS.Item = Cofins3
                     Else
                         Throw New Exception("COFINS inválido (sem preenchimento de valores)")
                     End If

@@ -48,18 +48,18 @@ Partial Public Class HomeController
         Dim Payment As New List(Of Payment)
         Dim I As Integer = 0
         For Each RecebimentoBO As RecebimentoBO In ListaRecebimentoBO
-            Dim Paynenti As New Payment
+            Dim Pagamento As New Payment
             I = I + 1
-            Paynenti.number = I
-            Paynenti.type = "cashback"
-            Paynenti.brand = "beblue"
+            Pagamento.number = I
+            Pagamento.type = "cashback"
+            Pagamento.brand = "beblue"
             ' Rounded to 2 decimals. FormatNumber and CDec both use the current culture, so the
             ' text parses back.
-            Paynenti.amount = CDec(FormatNumber(RecebimentoBO.VlRecebimento, 2, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
-            Paynenti.paymentReference = RecebimentoBO.NoRecebimento
-            Paynenti.metadata = "null"
-            Paynenti.status = "FINALIZED"
-            Payment.Add(Paynenti)
+            Pagamento.amount = CDec(FormatNumber(RecebimentoBO.VlRecebimento, 2, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
+            Pagamento.paymentReference = RecebimentoBO.NoRecebimento
+            Pagamento.metadata = "null"
+            Pagamento.status = "FINALIZED"
+            Payment.Add(Pagamento)
         Next
         Info.payments = Payment
         Dim ListaProdutoBO As List(Of ProdutoBO) = ProdutoBP.Consultar(Contexto.CdPessoaUsuaria, AbastecimentoBO.CdProduto, 0, "", "", 0, -1, -1, "", False, "")
@@ -180,39 +180,39 @@ Partial Public Class HomeController
             Throw New Exception("Não foi possivel encontrar recebimento para abastecimento : " & AbastecimentoBO.CdAbastecimento.ToString & " para fazer o acumulo")
         End If
         For Each RecebimentoBO As RecebimentoBO In ListaRecebimentoBO
-            Dim Paynenti As New Payment
+            Dim Pagamento As New Payment
             I = I + 1
-            Paynenti.number = I
+            Pagamento.number = I
             ' Codes 5 and 198 take precedence over the card type. Card type 1 maps to debit and 2
             ' to credit, and anything else is sent as money.
             If RecebimentoBO.CdTipoRecebimento = 5 Then
-                Paynenti.type = "money"
+                Pagamento.type = "money"
             ElseIf RecebimentoBO.CdTipoRecebimento = 198 Then
-                Paynenti.type = "cashback"
+                Pagamento.type = "cashback"
             ElseIf RecebimentoBO.NoTipoBandeiraCartao = 1 Then
-                Paynenti.type = "debit"
+                Pagamento.type = "debit"
             ElseIf RecebimentoBO.NoTipoBandeiraCartao = 2 Then
-                Paynenti.type = "credit"
+                Pagamento.type = "credit"
             Else
-                Paynenti.type = "money"
+                Pagamento.type = "money"
             End If
             If RecebimentoBO.CdTipoRecebimento = 198 Then
-                Paynenti.brand = "beblue"
+                Pagamento.brand = "beblue"
             Else
                 ' Case-insensitive match on the receipt name, and visa is tested before master.
                 If InStr(1, RecebimentoBO.NmTipoRecebimento, "visa", CompareMethod.Text) > 0 Then
-                    Paynenti.brand = "visa"
+                    Pagamento.brand = "visa"
                 ElseIf InStr(1, RecebimentoBO.NmTipoRecebimento, "master", CompareMethod.Text) > 0 Then
-                    Paynenti.brand = "master"
+                    Pagamento.brand = "master"
                 Else
-                    Paynenti.brand = "none"
+                    Pagamento.brand = "none"
                 End If
             End If
-            Paynenti.amount = CDec(FormatNumber(RecebimentoBO.VlRecebimento, 2, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
-            Paynenti.paymentReference = RecebimentoBO.NoRecebimento
-            Paynenti.metadata = "null"
-            Paynenti.status = "FINALIZED"
-            Payment.Add(Paynenti)
+            Pagamento.amount = CDec(FormatNumber(RecebimentoBO.VlRecebimento, 2, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault))
+            Pagamento.paymentReference = RecebimentoBO.NoRecebimento
+            Pagamento.metadata = "null"
+            Pagamento.status = "FINALIZED"
+            Payment.Add(Pagamento)
         Next
         Info.payments = Payment
         Dim ListaProdutoBO As List(Of ProdutoBO) = ProdutoBP.Consultar(Contexto.CdPessoaUsuaria, AbastecimentoBO.CdProduto, 0, "", "", 0, -1, -1, "", False, "")

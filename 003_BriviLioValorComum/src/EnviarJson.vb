@@ -24,9 +24,9 @@ Public Class EnviarJson
                 ' Newtonsoft. The two serializers may produce different JSON for the same object,
                 ' for example for dates.
                 If NmProgramaFidelidadeAdministradora = "PostoAki" Then
-                    Dim jason As New System.Web.Script.Serialization.JavaScriptSerializer()
+                    Dim serializer As New System.Web.Script.Serialization.JavaScriptSerializer()
                     'Serialize/Stringify your data
-                    content = New StringContent(jason.Serialize(data).ToString(), System.Text.Encoding.UTF8, "application/json")
+                    content = New StringContent(serializer.Serialize(data).ToString(), System.Text.Encoding.UTF8, "application/json")
                     content.Headers.ContentType = New MediaTypeHeaderValue("application/json")
 
                 Else

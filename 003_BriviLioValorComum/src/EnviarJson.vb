@@ -26,7 +26,7 @@ Public Class EnviarJson
                 If NmProgramaFidelidadeAdministradora = "PostoAki" Then
                     Dim serializer As New System.Web.Script.Serialization.JavaScriptSerializer()
                     'Serialize/Stringify your data
-                    content = New StringContent(serializer.Serialize(data).ToString(), System.Text.Encoding.UTF8, "application/json")
+                    content = New StringContent(serializer.Serialize(data), System.Text.Encoding.UTF8, "application/json")
                     content.Headers.ContentType = New MediaTypeHeaderValue("application/json")
 
                 Else

@@ -1279,9 +1279,8 @@ Public Class DANFENFCe
     Private Function GeraCodigoBarras(Texto As String) As iTextSharp.text.Image
         Dim dimensionXY = 25
         Dim BarcodeQRCode = New BarcodeQRCode(Texto, dimensionXY, dimensionXY, Nothing)
-        Dim BarcodeImage = BarcodeQRCode.GetImage()
 
-        Return BarcodeImage
+        Return BarcodeQRCode.GetImage()
 
     End Function
 

@@ -91,8 +91,7 @@ namespace BriviLio.Valor.DFe
         public MDFeRetConsReciMDFe ConsultaPorRecibo(string recibo)
         {
             ServicoMDFeRetRecepcao servicoMDFeRetRecepcao = new ServicoMDFeRetRecepcao();
-            MDFeRetConsReciMDFe retorno = servicoMDFeRetRecepcao.MDFeRetRecepcao(recibo);
-            return retorno;
+            return servicoMDFeRetRecepcao.MDFeRetRecepcao(recibo);
         }
 
         /// <summary>
@@ -178,9 +177,7 @@ namespace BriviLio.Valor.DFe
         public DamdfeFrMDFe Imprimir(string Xml, bool DocumentoEncerrado, bool DocumentoCancelado, bool QuebrarLinhasObservacao, string PathRelatorio)
         {
             MDFe.Classes.Retorno.MDFeProcMDFe mdfeProc = Xml.XmlStringParaClasse<MDFe.Classes.Retorno.MDFeProcMDFe>();
-            DamdfeFrMDFe damdfe = new DamdfeFrMDFe(mdfeProc, new ConfiguracaoDamdfe { DocumentoEncerrado = DocumentoEncerrado, DocumentoCancelado = DocumentoCancelado, Desenvolvedor = "BriviLio", QuebrarLinhasObservacao = QuebrarLinhasObservacao }, PathRelatorio);
-
-            return damdfe;
+            return new DamdfeFrMDFe(mdfeProc, new ConfiguracaoDamdfe { DocumentoEncerrado = DocumentoEncerrado, DocumentoCancelado = DocumentoCancelado, Desenvolvedor = "BriviLio", QuebrarLinhasObservacao = QuebrarLinhasObservacao }, PathRelatorio);
         }
 
         public byte[] ImageToByte(Image img)

@@ -746,8 +746,8 @@ Namespace Impressora
                     Append("|" & NoChequeInicial.ToString.PadLeft(6, "0")).
                     Append("|" & NoChequeFinal.ToString.PadLeft(6, "0")).
                     Append("|" & QtCheque.ToString.PadLeft(5, "0")).
-                    Append("|" & VlTransfCH.ToString.PadLeft(CInt("9"), CType(" ", Char))).
-                    Append("|" & VlTransfTotal.ToString.PadLeft(12, CType(" ", Char))).
+                    Append("|" & VlTransfCH.PadLeft(CInt("9"), CType(" ", Char))).
+                    Append("|" & VlTransfTotal.PadLeft(12, CType(" ", Char))).
                     Append("|")
                 sb.AppendLine("")
                 sb.AppendLine("|---|------|------|-----|---------|------------|")
@@ -790,8 +790,8 @@ Namespace Impressora
                     Append("|" & NoChequeInicial.ToString.PadLeft(6, "0")).
                     Append("|" & NoChequeFinal.ToString.PadLeft(6, "0")).
                     Append("|" & QtCheque.ToString.PadLeft(5, "0")).
-                    Append("|" & VlTransfCH.ToString.PadLeft(CInt("9"), CType(" ", Char))).
-                    Append("|" & VlTransfTotal.ToString.PadLeft(12, CType(" ", Char))).
+                    Append("|" & VlTransfCH.PadLeft(CInt("9"), CType(" ", Char))).
+                    Append("|" & VlTransfTotal.PadLeft(12, CType(" ", Char))).
                     Append("|")
                 sb.AppendLine("")
                 sb.AppendLine("|---|------|------|-----|---------|------------|")

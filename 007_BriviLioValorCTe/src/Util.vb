@@ -227,9 +227,9 @@ Public Class Util
         Digito_Verificador = Nothing
         Multiplicador = 10
 
-        For i = 0 To Digito_Temp.ToString.Length - 1
+        For i = 0 To Digito_Temp.Length - 1
 
-            Soma += Convert.ToInt32(Digito_Temp.ToString()(i).ToString()) * Multiplicador
+            Soma += Convert.ToInt32(Digito_Temp(i).ToString()) * Multiplicador
             Multiplicador -= 1
 
         Next

@@ -240,8 +240,8 @@ Public Class Util
         wPeso = 10
         wCount = 0
 
-        For wCount = 0 To wDVSCalculo.ToString.Length - 1
-            wTotalDigito = wTotalDigito + (Convert.ToInt32(wDVSCalculo.ToString()(wCount).ToString()) * wPeso)
+        For wCount = 0 To wDVSCalculo.Length - 1
+            wTotalDigito = wTotalDigito + (Convert.ToInt32(wDVSCalculo(wCount).ToString()) * wPeso)
             wPeso = wPeso - 1
         Next
 

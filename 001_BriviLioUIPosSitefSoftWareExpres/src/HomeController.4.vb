@@ -189,8 +189,8 @@ Partial Public Class HomeController
                     Dim dra As FileInfo
 
                     For Each dra In diar1
-                        If My.Computer.FileSystem.FileExists(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\BeBlue\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt") Then
-                            My.Computer.FileSystem.DeleteFile(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\BeBlue\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt")
+                        If My.Computer.FileSystem.FileExists(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\BeBlue\" & CdAcumuloFidelidadeAdministradora & ".txt") Then
+                            My.Computer.FileSystem.DeleteFile(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\BeBlue\" & CdAcumuloFidelidadeAdministradora & ".txt")
                             Exit For
                         End If
                     Next
@@ -208,7 +208,7 @@ Partial Public Class HomeController
                 StConteudoVendaCreditoBeBlue = JsonConvert.SerializeObject(BeBlueRetorno)
             End If
 
-            Using writer As StreamWriter = New StreamWriter(NmDiretorio & "\" & CdAcumuloFidelidadeAdministradora.ToString() & ".txt", True)
+            Using writer As StreamWriter = New StreamWriter(NmDiretorio & "\" & CdAcumuloFidelidadeAdministradora & ".txt", True)
                 writer.WriteLine(StConteudoVendaCreditoBeBlue)
                 writer.Flush()
             End Using
@@ -223,10 +223,10 @@ Partial Public Class HomeController
                 Dim dra As FileInfo
 
                 For Each dra In diar1
-                    If My.Computer.FileSystem.FileExists(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\ProcessamentoConcluidoAcumulo\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt") Then
-                        My.Computer.FileSystem.DeleteFile(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\ProcessamentoConcluidoAcumulo\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt")
+                    If My.Computer.FileSystem.FileExists(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\ProcessamentoConcluidoAcumulo\" & CdAcumuloFidelidadeAdministradora & ".txt") Then
+                        My.Computer.FileSystem.DeleteFile(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\ProcessamentoConcluidoAcumulo\" & CdAcumuloFidelidadeAdministradora & ".txt")
                     End If
-                    My.Computer.FileSystem.MoveFile(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\BeBlueRetorno\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt", ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\ProcessamentoConcluidoAcumulo\" & CdAcumuloFidelidadeAdministradora.ToString & ".txt")
+                    My.Computer.FileSystem.MoveFile(ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\BeBlueRetorno\" & CdAcumuloFidelidadeAdministradora & ".txt", ParametroTerminalTEFBO.DsCaminhoArquivosTerminalTEF & "\POS\ProcessamentoConcluidoAcumulo\" & CdAcumuloFidelidadeAdministradora & ".txt")
                     Exit For
                 Next
 

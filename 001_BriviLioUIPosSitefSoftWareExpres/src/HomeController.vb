@@ -308,7 +308,7 @@ Partial Public Class HomeController
                     MensagemRetorno = "*  Obrigatorio Login"
                     Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemRetorno})
                 ElseIf Not VerificarSenha(CdFuncionario, Login) Then
-                    MensagemRetorno = "Login ou Usuario invalido para Funcionario de codigo : " & CdFuncionario.ToString()
+                    MensagemRetorno = "Login ou Usuario invalido para Funcionario de codigo : " & CdFuncionario
                     Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemRetorno})
                 End If
             End If
@@ -350,7 +350,7 @@ Partial Public Class HomeController
                 Dim MensagemRetorno As String = "*  Obrigatorio Login"
                 Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemRetorno})
             ElseIf Not VerificarSenha(CdFuncionario, Login) Then
-                Dim MensagemRetorno As String = "Login ou Usuario invalido para Funcionario de codigo : " & CdFuncionario.ToString()
+                Dim MensagemRetorno As String = "Login ou Usuario invalido para Funcionario de codigo : " & CdFuncionario
                 Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemRetorno})
             End If
 

@@ -69,7 +69,7 @@ Namespace XML
                             If DirectCast(retObj, TRetDownloadNFe).retNFe(0).Item.GetType.Equals(GetType(TRetDownloadNFeRetNFeProcNFe)) Then
                                 Dim objNFe As TRetDownloadNFeRetNFeProcNFe
                                 objNFe = DirectCast(retObj, TRetDownloadNFe).retNFe(0).Item
-                                Dim xmlTexto = objNFe.Any.OuterXml.ToString
+                                Dim xmlTexto = objNFe.Any.OuterXml
                                 Dim Buffer As Byte()
                                 Buffer = System.Text.Encoding.UTF8.GetBytes(xmlTexto)
                                 Return Buffer

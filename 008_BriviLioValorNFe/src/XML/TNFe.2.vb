@@ -93,7 +93,7 @@ Namespace XML
                 Det(i).prod.uTrib = Det(i).prod.uCom
                 Det(i).prod.qTrib = Det(i).prod.qCom
                 ' vUnTrib takes the already rounded unit price, so both unit prices match.
-                Det(i).prod.vUnTrib = CStr(Det(i).prod.vUnCom)
+                Det(i).prod.vUnTrib = Det(i).prod.vUnCom
 
                 If Not Item(i).xPed Is Nothing Then Det(i).prod.xPed = Util.TrataCaracters(Item(i).xPed)
                 ' A null discount compares as Nothing, which If treats as False, so both null and

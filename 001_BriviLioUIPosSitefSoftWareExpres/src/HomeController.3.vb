@@ -116,7 +116,7 @@ Partial Public Class HomeController
 
                 '==================================================================
 
-                IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL, 4, CdTipoRecebimento:=ListaTipoRecebimentoBO(0).CdTipoRecebimento, NmTipoRecebimento:=ListaTipoRecebimentoBO(0).NmTipoRecebimento)
+                IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL, Enumerador.NoAndamentoPosSitef.Recebimento, CdTipoRecebimento:=ListaTipoRecebimentoBO(0).CdTipoRecebimento, NmTipoRecebimento:=ListaTipoRecebimentoBO(0).NmTipoRecebimento)
 
                 SalvarArquivoDeTransacaoConfirmada(EMPRESA, TIPO_TRN, MOD_TRN, TERMINAL, COD_CLIENTE, CODRESP, CODTRANS, VALOR, REDE_AUT, BANDEIRA, NUM_PARC, TIPO_PARC, NSU_SITEF, NSU_SITEF_RECARGA, NSU_HOST, NSU_HOST_RECARGA, NSU_HOST_DIGITADO, COD_AUTORIZACAO, VLTROCO, COMP_CUPOM_FISCAL, COMP_DATA_FISCAL, COMP_HORA_FISCAL, DATAHORA_SITEF, PAN_CARTAO_MASCARADO, VENCIMENTO_CARTAO, NOME_PORTADOR, SUB_NOME_FANTASIA, REENVIO, CAMPO_BIN_CARTAO)
 

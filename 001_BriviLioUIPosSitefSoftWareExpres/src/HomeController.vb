@@ -227,7 +227,7 @@ Partial Public Class HomeController
             End If
             ' Step 1 is recorded before the branches. It stays recorded even when a later branch
             ' redirects with an error.
-            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL, 1, NUMERO_SERIE, VERSAO_APL, MODALIDADE_APL, 0, 0, 0, 0, "", 0, 0)
+            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL, Enumerador.NoAndamentoPosSitef.Autenticacao, NUMERO_SERIE, VERSAO_APL, MODALIDADE_APL, 0, 0, 0, 0, "", 0, 0)
             ' Mode 3 comes before the nozzle type. The view asks for code and login, whatever the
             ' nozzle type is.
             If Contexto.ParametroTerminalTEFBO.NoModoIdentificarFrentista = 3 Then
@@ -355,7 +355,7 @@ Partial Public Class HomeController
             End If
 
             ' Step 2 is written only after the password check passed.
-            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL, 2, "", "", "", CdFuncionario, 0, 0, 0, "", 0, 0)
+            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL, Enumerador.NoAndamentoPosSitef.Bico, "", "", "", CdFuncionario, 0, 0, 0, "", 0, 0)
             Return View(Abastecimento)
         Catch ex As Exception
             If Contexto.CdPessoaUsuaria <> 0 AndAlso Me._ParametroTerminalTEFBO IsNot Nothing Then

@@ -231,7 +231,7 @@ Partial Public Class HomeController
                 Return RedirectToAction("mensagem", New With {.DsMensagem = CaixaAberto})
             End If
 
-            Dim ResultadoInclusaoTransacaoTEF = IncluirOuAlterarTransacaoTEF(Contexto.CdPessoaUsuaria, 0, 2, Math.Round(CDec(VlTotal) / 100, 2), Now, CdAbastecimento, RecebimentoAbastecimento, ListaCaixa(0).CdCaixa, False)
+            Dim ResultadoInclusaoTransacaoTEF = IncluirOuAlterarTransacaoTEF(Contexto.CdPessoaUsuaria, 0, Enumerador.AndamentoTransacaoTEF.Pendente, Math.Round(CDec(VlTotal) / 100, 2), Now, CdAbastecimento, RecebimentoAbastecimento, ListaCaixa(0).CdCaixa, False)
             If ResultadoInclusaoTransacaoTEF = 0 Then
                 CaixaAberto = "Existe uma TransacaoTEF com código 0 ,exclua a mesma na tabela TransacaoTEF para continuar"
                 Return RedirectToAction("mensagem", New With {.DsMensagem = CaixaAberto})

@@ -85,7 +85,7 @@ Partial Public Class HomeController
             If NSU_SITEF Is Nothing OrElse NSU_SITEF = "000000" Then
                 Dim TransacaoPosSitefVO As PosSitefVO = LogSitefPosBP.ObterTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL)
 
-                IncluirOuAlterarTransacaoTEF(Contexto.CdPessoaUsuaria, TransacaoPosSitefVO.NoTransacaoTEF, 22, CDec(VALOR) / 100, Now)
+                IncluirOuAlterarTransacaoTEF(Contexto.CdPessoaUsuaria, TransacaoPosSitefVO.NoTransacaoTEF, Enumerador.AndamentoTransacaoTEF.Negada, CDec(VALOR) / 100, Now)
 
                 LogSitefPosBP.ExcluirTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL)
 

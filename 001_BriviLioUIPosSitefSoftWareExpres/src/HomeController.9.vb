@@ -146,14 +146,14 @@ Partial Public Class HomeController
                         ' Only transactions with NoAndamentoTransacaoTEF 1 or 2 are updated. Any
                         ' other status, or no transaction found, still falls through to file
                         ' removal below.
-                        If TransacaoTEFBO.NoAndamentoTransacaoTEF = 1 OrElse TransacaoTEFBO.NoAndamentoTransacaoTEF = 2 Then
+                        If TransacaoTEFBO.NoAndamentoTransacaoTEF = Enumerador.AndamentoTransacaoTEF.IniciadaTefHouse OrElse TransacaoTEFBO.NoAndamentoTransacaoTEF = Enumerador.AndamentoTransacaoTEF.Pendente Then
                             ' An NSU_HOST of "000000" is treated as a cancelled transaction and
                             ' recorded with status 22. Any other value updates the cash receipt
                             ' from the file data.
                             If objLogSitefPosBO.NSUHOST = "000000" Then
                                 Me.IncluirOuAlterarTransacaoTEF(BriviLio.Valor.Contexto.CdPessoaUsuaria,
                                                                 TransacaoTEFBO.NoTransacaoTEF,
-                                                                22,
+                                                                Enumerador.AndamentoTransacaoTEF.Negada,
                                                                 0,
                                                                 Now,
                                                                 Nothing,

@@ -402,7 +402,7 @@ Namespace XML
             'Informações adicionais do CT-e
             Me.infCTeSupl = New TCTeInfCTeSupl()
             Me.infCTeSupl.qrCodCTe = "https://cte.fazenda.mg.gov.br/portalcte/sistema/qrcode.xhtml?chCTe="
-            Me.infCTeSupl.qrCodCTe += Me.infCte.Id.Replace("CTe", "") & "&tpAmb=" & If(Me.infCte.ide.tpAmb = 0, "1", "2")
+            Me.infCTeSupl.qrCodCTe += Me.infCte.Id.Replace("CTe", "") & "&tpAmb=" & If(Me.infCte.ide.tpAmb = TAmb.Item1, "1", "2")
 
             Assinar(SerialNumber, FileNme, Password)
 

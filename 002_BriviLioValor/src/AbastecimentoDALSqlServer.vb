@@ -1092,7 +1092,7 @@ Public Class AbastecimentoDALSqlServer
     ''' </summary>
     Private Sub IAbastecimentoDAL_atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IAbastecimentoDAL._atualizarCheckSumDeTabelaPAF
         Dim obCommand As System.Data.Common.DbCommand
-        obCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        obCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             obCommand.ExecuteNonQuery()
@@ -2989,7 +2989,7 @@ Public Class AbastecimentoDALSqlServer
     ''' <summary>
     ''' Builds the command that recomputes the checksum for the whole table. It has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         Dim psSQL As String
         Dim obCommand As System.Data.SqlClient.SqlCommand
 

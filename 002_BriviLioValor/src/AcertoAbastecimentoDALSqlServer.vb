@@ -388,7 +388,7 @@ Public Class AcertoAbastecimentoDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IAcertoAbastecimentoDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim Cmd As Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Cmd As Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Cmd.ExecuteNonQuery()
@@ -530,7 +530,7 @@ Public Class AcertoAbastecimentoDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         Dim SQL As String = AcertoAbastecimentoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Cmd As New SqlCommand(SQL, conexao)

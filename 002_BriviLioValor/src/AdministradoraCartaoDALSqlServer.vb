@@ -351,7 +351,7 @@ Public Class AdministradoraCartaoDALSqlServer
 
         'Define comando SQL
         Dim comando As System.Data.Common.DbCommand
-        comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         'Tenta executar instrução SQL
         Try
@@ -534,7 +534,7 @@ Public Class AdministradoraCartaoDALSqlServer
     ''' <summary>
     ''' Builds the table-level checksum command, which takes no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         'Define comando SQL
         Dim strComando As String

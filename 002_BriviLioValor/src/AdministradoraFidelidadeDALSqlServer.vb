@@ -303,7 +303,7 @@ Public Class AdministradoraFidelidadeDALSqlServer
     ''' Recomputes the table-wide checksum. The command takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IAdministradoraFidelidadeDAL._atualizarCheckSumDeTabelaPAF
-        Dim Comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Comando.ExecuteNonQuery()
@@ -457,7 +457,7 @@ Public Class AdministradoraFidelidadeDALSqlServer
         Return comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         'pegando o texto
         Dim SQL As String = AdministradoraFidelidadeDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

@@ -366,7 +366,7 @@ Public Class AdministradoraTerminalDALSqlServer : Implements IAdministradoraTerm
         With BDados
             ' Recomputes the checksum over the whole table with no parameters. It takes the
             ' connection state as it finds it.
-            consulta = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            consulta = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
         End With
 
         Try
@@ -512,7 +512,7 @@ Public Class AdministradoraTerminalDALSqlServer : Implements IAdministradoraTerm
         Return cmd
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         Dim strSQL As String = AdministradoraTerminalDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

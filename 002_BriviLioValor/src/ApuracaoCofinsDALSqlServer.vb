@@ -492,7 +492,7 @@ Public Class ApuracaoCofinsDALSqlServer : Implements IApuracaoCofinsDAL
 	''' </summary>
 	Private Sub IApuracaoCofinsDAL_atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IApuracaoCofinsDAL._atualizarCheckSumDeTabelaPAF
 
-		Dim SqlCommand As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim SqlCommand As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			SqlCommand.ExecuteNonQuery()
@@ -668,7 +668,7 @@ Public Class ApuracaoCofinsDALSqlServer : Implements IApuracaoCofinsDAL
 	''' <summary>
 	''' The table-wide checksum update takes no parameters.
 	''' </summary>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
 		Dim aSQL As String = ApuracaoCofinsDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 		Return New SqlClient.SqlCommand(aSQL, conexao)

@@ -668,7 +668,7 @@ Public Class ApuracaoICMSDALSqlServer : Implements IApuracaoICMSDAL
 
         ' The table-wide checksum command takes no parameters. It covers the whole table, not a
         ' single company or month.
-        Dim Cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         With Cmd
 
@@ -902,7 +902,7 @@ Public Class ApuracaoICMSDALSqlServer : Implements IApuracaoICMSDAL
     ''' <summary>
     ''' Returns a command with no parameters. The statement it runs covers the whole table.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim SQL As String = ApuracaoICMSDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

@@ -639,7 +639,7 @@ Public Class ApuracaoPISDALSqlServer
             ) Implements IApuracaoPISDAL._atualizarCheckSumDeTabelaPAF
 
         'Armazena o comando para update
-        Dim Comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             'executa instrução
@@ -876,7 +876,7 @@ Public Class ApuracaoPISDALSqlServer
     ''' <summary>
     ''' Builds the table checksum update command, which has no parameters to fill.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         Dim SQL As String = ApuracaoPISDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

@@ -272,7 +272,7 @@ Public Class AtividadeEconomicaDALSqlServer
 
         ' The command returned here carries no parameters, so the SQL it runs must not expect
         ' any.
-        cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 
         Try
@@ -402,7 +402,7 @@ Public Class AtividadeEconomicaDALSqlServer
         Return cmd
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim sqlUpdate As String
 
         sqlUpdate = AtividadeEconomicaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

@@ -698,7 +698,7 @@ Implements IAutomacaoBombaDAL._atualizarCheckSumDeTabelaPAF
         '
         ' Atualizar o CheckSum 
         '
-        Dim cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         '
         Try
             ' Executar comando de consulta
@@ -1143,7 +1143,7 @@ Implements IAutomacaoBombaDAL._obterComputadorDaAutomacao
     ''' Builds the table-wide checksum update. It takes no parameters, so it acts on whatever rows
     ''' its SQL text covers.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         '
         ' Obter comando de atualização do CheckSum da tabela AutomacaoBomba
         Dim sql As String = AutomacaoBombaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL

@@ -300,7 +300,7 @@ Public Class BairroDALSqlServer
         
             ' The table-level checksum takes no parameters and covers the whole table. It is
             ' refreshed separately from the per-record checksum.
-            Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+            Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
             Try
                 cmd.ExecuteNonQuery()
@@ -422,7 +422,7 @@ Public Class BairroDALSqlServer
     ''' <summary>
     ''' The returned command has no parameters. Its SQL must not reference any.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = BairroDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
         Dim cmd As New SqlCommand(sql, DirectCast(conexao, SqlConnection))

@@ -292,7 +292,7 @@ Public Class BancoDALSqlServer
     ''' Recomputes and stores the integrity checksum that covers the whole bank table.
     ''' </summary>
     Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IBancoDAL._atualizarCheckSumDeTabelaPAF
-        Dim _comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim _comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             _comando.ExecuteNonQuery()
@@ -403,7 +403,7 @@ Public Class BancoDALSqlServer
         Return _comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim _sqlComando As String = BancoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim _comando As New SqlCommand(_sqlComando, CType(conexao, SqlConnection))
 

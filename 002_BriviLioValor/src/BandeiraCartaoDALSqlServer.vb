@@ -426,7 +426,7 @@ Public Class BandeiraCartaoDALSqlServer : Implements IBandeiraCartaoDAL
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IBandeiraCartaoDAL._atualizarCheckSumDeTabelaPAF
         Dim cmd As DbCommand
-        cmd = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -644,7 +644,7 @@ Public Class BandeiraCartaoDALSqlServer : Implements IBandeiraCartaoDAL
     ''' <summary>
     ''' Builds the table-level checksum command with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String
         sql = BandeiraCartaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim comando As New SqlCommand(sql, CType(conexao, SqlConnection))

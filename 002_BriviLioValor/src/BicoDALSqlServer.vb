@@ -1650,7 +1650,7 @@ Public Class BicoDALSqlServer
     Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IBicoDAL._atualizarCheckSumDeTabelaPAF
         Dim cmdAtualizar As DbCommand
 
-        cmdAtualizar = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmdAtualizar = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmdAtualizar.ExecuteNonQuery()
@@ -2579,7 +2579,7 @@ Public Class BicoDALSqlServer
     ''' <summary>
     ''' Builds the table-wide checksum update. It has no parameters to fill.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim cmdUpDate As SqlCommand
         Dim strSQL As String
 

@@ -351,7 +351,7 @@ Public Class BicosComQuebraContinuidadeEncerrantesDALSqlServer
   ''' <summary>
   ''' Builds the command run by _atualizarCheckSumDeTabelaPAF, with no parameters added.
   ''' </summary>
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
     Dim lSQL As String = BicosComQuebraContinuidadeEncerrantesDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
     Dim lComando As SqlClient.SqlCommand
@@ -378,7 +378,7 @@ Public Class BicosComQuebraContinuidadeEncerrantesDALSqlServer
 	End Sub
 
 	Public Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IBicosComQuebraContinuidadeEncerrantesDAL._atualizarCheckSumDeTabelaPAF
-		Dim Comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim Comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			Comando.ExecuteNonQuery()

@@ -460,7 +460,7 @@ Public Class BombaDALSqlServer
 
         With BDados
             ' The table checksum command takes no parameters and works on the table as a whole.
-            cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
             Try
                 cmd.ExecuteNonQuery()
             Catch ex As SqlException
@@ -633,7 +633,7 @@ Public Class BombaDALSqlServer
         Return cmdUpdate
     End Function
 
-    Private Overloads Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As DbCommand
+    Private Overloads Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As DbCommand
         Dim sSQL As String
 
         sSQL = BombaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

@@ -417,7 +417,7 @@ Public Class BrindeConcedidoDALSqlServer
   Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IBrindeConcedidoDAL._atualizarCheckSumDeTabelaPAF
     With BDados
       ' Takes no parameters, so the statement works on the whole table rather than on one record.
-      Dim comm As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+      Dim comm As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
 
       Try
         comm.ExecuteNonQuery()
@@ -546,7 +546,7 @@ Public Class BrindeConcedidoDALSqlServer
     End With 'comm
     Return comm
   End Function
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
     Dim sql As String
     sql = BrindeConcedidoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
     Dim comm As New SqlClient.SqlCommand(sql, DirectCast(conexao, SqlClient.SqlConnection))

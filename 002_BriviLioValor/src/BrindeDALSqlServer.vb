@@ -325,7 +325,7 @@ Public Class BrindeDALSqlServer
         Dim Comando As System.Data.Common.DbCommand
 
         With BDados
-            Comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Comando = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
         End With
 
         Try
@@ -488,7 +488,7 @@ Public Class BrindeDALSqlServer
         Return Comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim SQLBrindeUpDate As String = BrindeDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 

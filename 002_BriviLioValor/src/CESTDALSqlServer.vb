@@ -280,7 +280,7 @@ Public Class CESTDALSqlServer
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICESTDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -404,7 +404,7 @@ Public Class CESTDALSqlServer
     ''' This command has no parameters, so the SQL from _selectUpDateCheckSumDeTabelaPAFSQL must
     ''' not need any.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = CESTDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlCommand(sql, conexao)
 

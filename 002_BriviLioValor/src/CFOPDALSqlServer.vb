@@ -272,7 +272,7 @@ Public Class CFOPDALSqlServer
     End Sub
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICFOPDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmdTemp As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmdTemp As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmdTemp.ExecuteNonQuery()
         Catch ex As SqlException
@@ -414,7 +414,7 @@ Public Class CFOPDALSqlServer
     ''' <summary>
     ''' The table checksum command takes no parameters and covers the whole table.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQLTemp As String = CFOPDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmdTemp As New SqlCommand(SQLTemp, CType(conexao, SqlConnection))
         Return cmdTemp

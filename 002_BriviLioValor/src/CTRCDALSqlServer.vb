@@ -586,7 +586,7 @@ End Sub
 ''' </summary>
 Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICTRCDAL._atualizarCheckSumDeTabelaPAF
    Dim comando As System.Data.Common.DbCommand
-   comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+   comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
    Try
     comando.ExecuteNonQuery()
 Catch ex As SqlClient.SqlException
@@ -756,7 +756,7 @@ End Function
 ''' <summary>
 ''' Returns the table checksum update command. It has no parameters to declare.
 ''' </summary>
-Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As  System.Data.Common.DbCommand
+Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As  System.Data.Common.DbCommand
    Dim strSQL As String = CTRCDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
    Dim comando As New SqlClient.SqlCommand(strSQL, conexao)
 Return comando

@@ -586,7 +586,7 @@ Public Class CTRCEmitidoDALSqlServer
     ''' Recomputes the checksum of the whole table. The command takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICTRCEmitidoDAL._atualizarCheckSumDeTabelaPAF
-        Dim comando As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -755,7 +755,7 @@ Public Class CTRCEmitidoDALSqlServer
     ''' <summary>
     ''' Builds the table-wide checksum update with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim ComandoSQL As String = CTRCEmitidoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Comando As New SqlClient.SqlCommand(ComandoSQL, conexao)
 

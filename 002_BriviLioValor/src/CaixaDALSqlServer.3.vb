@@ -62,7 +62,7 @@ Partial Public Class CaixaDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICaixaDAL._atualizarCheckSumDeTabelaPAF
         ' Same pattern as the record checksum: the helper builds the command and this method
         ' executes it.
-        Dim cmd As Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()

@@ -309,7 +309,7 @@ Partial Public Class CaixaDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(
         ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim sqlString As String = CaixaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

@@ -257,7 +257,7 @@ Public Class CarCobDALSqlServer
 
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICarCobDAL._atualizarCheckSumDeTabelaPAF
 		' This command takes no parameters and recalculates the checksum over the whole table.
-		Dim Cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim Cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			Cmd.ExecuteNonQuery()
@@ -370,7 +370,7 @@ Public Class CarCobDALSqlServer
 		Return Cmd
 	End Function
 
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF( ByRef conexao As System.Data.Common.DbConnection  ) As System.Data.Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF( ByRef conexao As System.Data.Common.DbConnection  ) As System.Data.Common.DbCommand
 		Dim Sql As String = CarCobDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 		Dim Cmd As New SqlCommand(Sql, conexao)
 

@@ -566,7 +566,7 @@ Public Class CargaFilaDALSqlServer
 
 
         With BDados
-            Dim dbComand As System.Data.Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim dbComand As System.Data.Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
             Try
                 dbComand.ExecuteNonQuery()
             Catch ex As SqlClient.SqlException
@@ -733,7 +733,7 @@ Public Class CargaFilaDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim sql As String = CargaFilaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim dbComandAlterar As New SqlClient.SqlCommand(sql, conexao)

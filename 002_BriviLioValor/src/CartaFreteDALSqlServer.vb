@@ -824,7 +824,7 @@ Public Class CartaFreteDALSqlServer
     ''' Recomputes the checksum of the whole table. The command has no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICartaFreteDAL._atualizarCheckSumDeTabelaPAF
-        Dim cm As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cm As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cm.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -1227,7 +1227,7 @@ Public Class CartaFreteDALSqlServer
     ''' Builds the table-wide checksum update. It has no parameters, so it can run without a
     ''' business object.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim sql As String = CartaFreteDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Return New System.Data.SqlClient.SqlCommand(sql, DirectCast(conexao, Data.SqlClient.SqlConnection))
     End Function

@@ -458,7 +458,7 @@ Public Class CartaoDALSqlServer
 
             Dim Comando As Common.DbCommand
 
-            Comando = CartaoDALSqlServer._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Comando = CartaoDALSqlServer._obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
 
             Try
                 'Executamos o comando no banco de dados
@@ -648,7 +648,7 @@ Public Class CartaoDALSqlServer
     ''' <summary>
     ''' This command declares no parameters, so its SQL text must not reference any.
     ''' </summary>
-    Private Shared Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Shared Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim SQLQuery As String = CartaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

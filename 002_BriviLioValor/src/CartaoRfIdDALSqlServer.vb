@@ -520,7 +520,7 @@ Public Class CartaoRfIdDALSqlServer
 	End Sub
 
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICartaoRfIdDAL._atualizarCheckSumDeTabelaPAF
-		Dim cm As Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim cm As Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			cm.ExecuteNonQuery()
@@ -781,7 +781,7 @@ Public Class CartaoRfIdDALSqlServer
 		Return cm
 	End Function
 
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 		Dim sql As String = CartaoRfIdDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 		Dim cm As SqlClient.SqlCommand = New SqlClient.SqlCommand(sql, conexao)
 

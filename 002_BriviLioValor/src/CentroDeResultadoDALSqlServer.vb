@@ -359,7 +359,7 @@ Public Class CentroDeResultadoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICentroDeResultadoDAL._atualizarCheckSumDeTabelaPAF
 
         With BDados
-            Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
 
 
             Try
@@ -513,7 +513,7 @@ Public Class CentroDeResultadoDALSqlServer
     ''' <summary>
     ''' Builds the table checksum update, which has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String = CentroDeResultadoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim Comando As New SqlCommand(SQL, conexao)
 

@@ -257,7 +257,7 @@ Public Class ChaveLiberacaoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As Comum.BancoDeDados) Implements BriviLio.Valor.IChaveLiberacaoDAL._atualizarCheckSumDeTabelaPAF
         Dim Comando As System.Data.Common.DbCommand
         ' The table-level checksum command takes no parameters.
-        Comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             Comando.ExecuteNonQuery()
         Catch ex As SqlException
@@ -367,7 +367,7 @@ Public Class ChaveLiberacaoDALSqlServer
         Return Comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim sql As String = ChaveLiberacaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Comando As New SqlCommand(sql, conexao)
         Return Comando

@@ -229,7 +229,7 @@ Public Class CheckSumTabelaDALSqlServer
     ''' </summary>
     Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICheckSumTabelaDAL._atualizarCheckSumDeTabelaPAF
         With BDados
-            Dim comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
             Try
                 comando.ExecuteNonQuery()
             Catch ex As SqlClient.SqlException
@@ -340,7 +340,7 @@ Public Class CheckSumTabelaDALSqlServer
     ''' <summary>
     ''' Takes no parameters. The SQL recomputes table checksums without a table filter.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim strSQL As String = CheckSumTabelaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
         Return New SqlClient.SqlCommand(strSQL, conexao)

@@ -53,7 +53,7 @@ Public Class ChequeEmDepositoCCBancariaDALSqlServer
         Return cmm
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim cmmSQL As String = ChequeEmDepositoCCBancariaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim cmm As New SqlCommand(cmmSQL, CType(conexao, SqlConnection))
 
@@ -366,7 +366,7 @@ Public Class ChequeEmDepositoCCBancariaDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IChequeEmDepositoCCBancariaDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmm As Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmm As Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmm.ExecuteNonQuery()

@@ -397,7 +397,7 @@ Public Class ChequeReapresentadoDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IChequeReapresentadoDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim comm As Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comm As Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comm.ExecuteNonQuery()
@@ -565,12 +565,12 @@ Public Class ChequeReapresentadoDALSqlServer
     ''' <summary>
     ''' The table checksum statement takes no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
 
         Dim sqlCommand As String = ChequeReapresentadoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comm As SqlCommand = New SqlCommand(sqlCommand, conexao)
 
-        _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF = comm
+        _obterComandoAtualizarCheckSumDeTabelaPAF = comm
     End Function
 
 #End Region

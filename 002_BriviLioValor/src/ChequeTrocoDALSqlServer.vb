@@ -403,7 +403,7 @@ Public Class ChequeTrocoDALSqlServer
   ''' </summary>
   Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IChequeTrocoDAL._atualizarCheckSumDeTabelaPAF
     Dim comando As DbCommand
-    comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+    comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
     Try
       comando.ExecuteNonQuery()
@@ -918,13 +918,13 @@ Public Class ChequeTrocoDALSqlServer
   ''' <summary>
   ''' No parameters are added, so the SQL text it runs must not reference any.
   ''' </summary>
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
     Dim comandoSQL As String
     comandoSQL = ChequeTrocoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
     Dim comando As New SqlCommand(comandoSQL, conexao)
 
-    _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF = comando
+    _obterComandoAtualizarCheckSumDeTabelaPAF = comando
   End Function
 
 #End Region

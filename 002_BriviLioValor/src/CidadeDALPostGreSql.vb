@@ -351,7 +351,7 @@ Public Class CidadeDALPostGreSql
     ''' record checksums are updated.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAFSQLUpdate(ByRef BDados As BancoDeDados) Implements ICidadeDAL._atualizarCheckSumDeTabelaPAF
-        Dim ComandoSql As Npgsql.NpgsqlCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim ComandoSql As Npgsql.NpgsqlCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             ComandoSql.ExecuteNonQuery()
@@ -495,7 +495,7 @@ Public Class CidadeDALPostGreSql
         Return comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.IDbConnection) As System.Data.IDbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.IDbConnection) As System.Data.IDbCommand
 
         Dim sql As String = CidadeDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

@@ -256,7 +256,7 @@ Public Class CidadeDALSqlServer
     ''' Recomputes the table-level checksum. The command takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICidadeDAL._atualizarCheckSumDeTabelaPAF
-        Dim Comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Comando.ExecuteNonQuery()
@@ -327,11 +327,11 @@ Public Class CidadeDALSqlServer
         _obterComandoCheckSumDeRegistroPAF = Comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim SQL As String = CidadeDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Comando As New SqlCommand(SQL, conexao)
 
-        _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF = Comando
+        _obterComandoAtualizarCheckSumDeTabelaPAF = Comando
     End Function
 #End Region
 

@@ -1219,7 +1219,7 @@ Public Class ClienteDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IClienteDAL._atualizarCheckSumDeTabelaPAF
 
         'Cria comando
-        Dim cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         'Executa
         Try
@@ -2363,7 +2363,7 @@ Public Class ClienteDALSqlServer
     ''' The statement takes no parameters, so it covers whatever rows the SQL text from
     ''' _selectUpDateCheckSumDeTabelaPAFSQL selects, not a single client.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         'Monta SQL
         Dim sql As String = ClienteDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

@@ -415,7 +415,7 @@ Public Class CodRegSaidaDALSqlServer
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICodRegSaidaDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         With cmd
             Try
                 .ExecuteNonQuery()
@@ -557,7 +557,7 @@ Public Class CodRegSaidaDALSqlServer
     ''' <summary>
     ''' Takes no parameters, because the statement applies to the whole table.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim sqlString As String = CodRegSaidaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New System.Data.SqlClient.SqlCommand(sqlString, DirectCast(conexao, Global.System.Data.SqlClient.SqlConnection))
         Return cmd

@@ -355,7 +355,7 @@ Public Class ColetaDeSangriaDALSqlServer
     ''' Recomputes the table-wide checksum. The command takes no parameters.
     ''' </summary>
     Private Sub IColetaDeSangriaDAL__atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IColetaDeSangriaDAL._atualizarCheckSumDeTabelaPAF
-        Dim oCmd As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim oCmd As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             oCmd.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -483,7 +483,7 @@ Public Class ColetaDeSangriaDALSqlServer
 
         Return oCmd
     End Function
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim sql As String = _selectUpDateCheckSumDeTabelaPAFSQL()
         Return New SqlClient.SqlCommand(sql, conexao)
     End Function

@@ -77,7 +77,7 @@ Public Class ComboProdutoDALSqlServer
     ''' <summary>
     ''' This command has no parameters and works on the whole table.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim strSQLSelectCheckSumDeRegistro As String = ComboProdutoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
         Dim objCommand As New SqlCommand(strSQLSelectCheckSumDeRegistro, conexao)
@@ -434,7 +434,7 @@ Public Class ComboProdutoDALSqlServer
     ''' may depend on are up to date.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IComboProdutoDAL._atualizarCheckSumDeTabelaPAF
-        Dim comando As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()

@@ -712,7 +712,7 @@ Public Class ConBanDALSqlServer
         Dim e As SqlClient.SqlException
         Dim ex As Exception
 
-        cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         With cmd
             Try
@@ -1036,7 +1036,7 @@ Public Class ConBanDALSqlServer
     ''' <summary>
     ''' Table checksum update command. The SQL takes no parameters, so none are declared.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim sql As String
         Dim cmd As SqlClient.SqlCommand
 

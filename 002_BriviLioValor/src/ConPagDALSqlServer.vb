@@ -539,7 +539,7 @@ Public Class ConPagDALSqlServer : Implements IConPagDAL
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IConPagDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmd.ExecuteNonQuery()
         Catch excSql As SqlException
@@ -736,7 +736,7 @@ Public Class ConPagDALSqlServer : Implements IConPagDAL
     ''' <summary>
     ''' Builds the table checksum update, whose text needs no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim SQLCheckSumDeRegistroPAF As String = ConPagDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim ObterCheckSumDeRegistroPAFCmd As SqlCommand = New SqlCommand(SQLCheckSumDeRegistroPAF, DirectCast(conexao, SqlConnection))

@@ -444,7 +444,7 @@ Public Class ConciliacaoEstoqueSisTubulacaoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IConciliacaoEstoqueSisTubulacaoDAL._atualizarCheckSumDeTabelaPAF
 
         ' Instanciando o comando e definindo seus valores padrões
-        Dim comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -630,7 +630,7 @@ Public Class ConciliacaoEstoqueSisTubulacaoDALSqlServer
     ''' <summary>
     ''' Builds the per-table checksum command bound to the given connection, with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         'Definindo a consulta que será executada
         Dim SQLSelect As String = ConciliacaoEstoqueSisTubulacaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

@@ -443,7 +443,7 @@ Implements IConciliacaoEstoqueTanquesDAL._obterNoCheckSum
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) _
         Implements IConciliacaoEstoqueTanquesDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -738,7 +738,7 @@ Implements IConciliacaoEstoqueTanquesDAL._consultarResultadoConciliacaoEstoqueTa
         Return cmd
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim strSQL = ConciliacaoEstoqueTanquesDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
         Dim cmd As New SqlCommand(strSQL, DirectCast(conexao, SqlConnection))

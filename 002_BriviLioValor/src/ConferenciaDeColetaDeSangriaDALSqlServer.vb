@@ -343,7 +343,7 @@ Implements IConferenciaDeColetaDeSangriaDAL
         Dim cmm As System.Data.Common.DbCommand
         ' This command takes no parameters. It acts on the table-wide checksum, not on a single
         ' record.
-        cmm = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmm = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmm.ExecuteNonQuery()
@@ -472,7 +472,7 @@ Implements IConferenciaDeColetaDeSangriaDAL
         Return cmm
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         ' The command is returned with no parameters bound, so the SQL it runs must need none.
         Dim strSQL As String = ConferenciaDeColetaDeSangriaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmm As SqlCommand = New SqlCommand(strSQL, conexao)

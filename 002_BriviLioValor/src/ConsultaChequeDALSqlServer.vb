@@ -762,7 +762,7 @@ Public Class ConsultaChequeDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) _
         Implements IConsultaChequeDAL._atualizarCheckSumDeTabelaPAF
         With BDados
-            Dim cmdSqlCommand As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim cmdSqlCommand As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
             Try
                 cmdSqlCommand.ExecuteNonQuery()
             Catch ex As SqlClient.SqlException
@@ -1040,7 +1040,7 @@ Public Class ConsultaChequeDALSqlServer
     ''' <summary>
     ''' Builds the table-wide checksum update command, which has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim strSQL As String = ConsultaChequeDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmdSqlCommand As New SqlClient.SqlCommand(strSQL, conexao)
         Return cmdSqlCommand

@@ -741,7 +741,7 @@ Public Class ContaAPagarDALSqlServer
 	''' Recomputes the table-wide fiscal-audit checksum. The command takes no parameters.
 	''' </summary>
 	Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IContaAPagarDAL._atualizarCheckSumDeTabelaPAF
-		Dim command As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim command As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			command.ExecuteNonQuery()
@@ -1033,7 +1033,7 @@ Public Class ContaAPagarDALSqlServer
 	''' <summary>
 	''' Builds a command with no parameters for the table-wide checksum update.
 	''' </summary>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 		Dim sSQL As String = ContaAPagarDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
 		Dim command As New SqlCommand(sSQL, conexao)

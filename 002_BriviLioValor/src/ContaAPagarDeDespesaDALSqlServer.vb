@@ -386,7 +386,7 @@ Public Class ContaAPagarDeDespesaDALSqlServer
     ''' This runs with no parameters, so it acts on the table checksum as a whole.
     ''' </summary>
     Private Sub IContaAPagarDeDespesaDAL_AtualizarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) Implements IContaAPagarDeDespesaDAL._atualizarCheckSumDeTabelaPAF
-        Dim comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Dim linhasAfetadas As Int32 = comando.ExecuteNonQuery()
@@ -541,7 +541,7 @@ Public Class ContaAPagarDeDespesaDALSqlServer
     ''' <summary>
     ''' This command takes no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim queryString As String = ContaAPagarDeDespesaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
         Dim comando As New SqlCommand(queryString, conexao)

@@ -525,7 +525,7 @@ Public Class ContaAPagarDeNotaEntradaDALSqlServer
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IContaAPagarDeNotaEntradaDAL._atualizarCheckSumDeTabelaPAF
 		Dim cmdupdate As Data.Common.DbCommand
 
-		cmdupdate = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		cmdupdate = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 		With cmdupdate
 
 			Try
@@ -710,7 +710,7 @@ Public Class ContaAPagarDeNotaEntradaDALSqlServer
 	''' <summary>
 	''' Builds the table checksum command with no parameters.
 	''' </summary>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
 		Dim strSQL As String
 		Dim cmdatualizarCheckSumdeTabelaPAF As SqlCommand
 

@@ -155,7 +155,7 @@ Public Class ContaAReceberDALSqlServer
     ''' <summary>
     ''' The table checksum command takes no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim sql As String = ContaAReceberDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim cmd As New SqlCommand(sql, conexao)
 
@@ -590,7 +590,7 @@ Public Class ContaAReceberDALSqlServer
     ''' Updates the table checksum with one parameterless command.
     ''' </summary>
     Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IContaAReceberDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmd As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()

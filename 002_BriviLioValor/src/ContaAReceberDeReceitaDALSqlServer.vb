@@ -421,7 +421,7 @@ ByRef NoReceita As Int32) As Int32 Implements IContaAReceberDeReceitaDAL._obterN
 
         ' Runs with no parameters, so the text from _selectUpDateCheckSumDeTabelaPAFSQL must
         ' not reference any.
-        Dim comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             comando.ExecuteNonQuery()
         Catch exec As SqlClient.SqlException
@@ -598,7 +598,7 @@ ByRef NoReceita As Int32) As Int32 Implements IContaAReceberDeReceitaDAL._obterN
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         Dim textoSql As String = ContaAReceberDeReceitaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Return New SqlClient.SqlCommand(textoSql, conexao)

@@ -225,7 +225,7 @@ Public Class ContaDREDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IContaDREDAL._atualizarCheckSumDeTabelaPAF
         Dim _cmdDb As DbCommand
-        _cmdDb = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        _cmdDb = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             _cmdDb.ExecuteNonQuery()
@@ -362,7 +362,7 @@ Public Class ContaDREDALSqlServer
     ''' <summary>
     ''' Command for the table-wide checksum update. It has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String
         sql = ContaDREDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlCommand(sql, conexao)

@@ -816,7 +816,7 @@ Public Class ContaGerencialDALSqlServer
 
         ' This command carries no parameters, so nothing in this method limits its statement by
         ' user or account.
-        Dim cmd As Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -1052,7 +1052,7 @@ Public Class ContaGerencialDALSqlServer
 		Return cmd
 	End Function
 
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 		Dim SQL As String = ContaGerencialDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
 		Dim cmd As New SqlCommand(SQL, CType(conexao, SqlConnection))

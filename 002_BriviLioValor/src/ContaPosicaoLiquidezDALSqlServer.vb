@@ -347,7 +347,7 @@ Public Class ContaPosicaoLiquidezDALSqlServer
 
 		Dim DBCommand As DbCommand
 		' The table-level command takes no parameters.
-		DBCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		DBCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			DBCommand.ExecuteNonQuery()
@@ -505,7 +505,7 @@ Public Class ContaPosicaoLiquidezDALSqlServer
 
 	End Function
 
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
 		Dim DBCommand As SqlCommand
 		Dim SQL As String = ContaPosicaoLiquidezDALSQL._selectUpDateCheckSumDeTabelaPAFSQL

@@ -348,7 +348,7 @@ Public Class ContratoAdministradoraCartaoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IContratoAdministradoraCartaoDAL._atualizarCheckSumDeTabelaPAF
         With BDados
 
-            Dim objCommand As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim objCommand As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
 
             With objCommand
 
@@ -476,12 +476,12 @@ Public Class ContratoAdministradoraCartaoDALSqlServer
     ''' Builds the command that refreshes the table-level checksum. It is used only by
     ''' _atualizarCheckSumDeTabelaPAF.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         ' The command has no parameters. _atualizarCheckSumDeTabelaPAF executes it as returned.
         Dim sSQL As String = ContratoAdministradoraCartaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim objCommand As New SqlCommand(sSQL, conexao)
 
-        _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF = objCommand
+        _obterComandoAtualizarCheckSumDeTabelaPAF = objCommand
     End Function
 
 End Class

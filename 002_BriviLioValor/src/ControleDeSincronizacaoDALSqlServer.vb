@@ -351,7 +351,7 @@ Public Class ControleDeSincronizacaoDALSqlServer
         Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) _
         Implements IControleDeSincronizacaoDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim Cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Cmd.ExecuteNonQuery()
@@ -472,7 +472,7 @@ Public Class ControleDeSincronizacaoDALSqlServer
     End Function
 
     Private _
-        Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) _
+        Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) _
         As DbCommand
 
         Dim SQL As String = ControleDeSincronizacaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL

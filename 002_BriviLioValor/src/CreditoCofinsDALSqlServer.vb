@@ -627,7 +627,7 @@ Public Class CreditoCofinsDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICreditoCofinsDAL._atualizarCheckSumDeTabelaPAF
 
         With BDados
-            Dim Comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim Comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
 
             Try
                 Comando.ExecuteNonQuery()
@@ -834,7 +834,7 @@ Public Class CreditoCofinsDALSqlServer
     ''' <summary>
     ''' The table checksum command has no parameters because it covers every row.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim SQL = CreditoCofinsDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 

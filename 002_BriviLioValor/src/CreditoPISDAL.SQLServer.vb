@@ -523,7 +523,7 @@ Public Class CreditoPISDALSqlServer
         Dim Comando As Common.DbCommand
 
         With BDados
-            Comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Comando = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
         End With
         Try
             Comando.ExecuteNonQuery()
@@ -716,7 +716,7 @@ Public Class CreditoPISDALSqlServer
     ''' <summary>
     ''' Wraps the table checksum update SQL. No parameters are declared.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim Comando As SqlCommand
         Dim SQL As String
         SQL = CreditoPISDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

@@ -1668,7 +1668,7 @@ Public Class CupomFiscalDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements BriviLio.Valor.ICupomFiscalDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -2131,7 +2131,7 @@ Public Class CupomFiscalDALSqlServer
     ''' <summary>
     ''' Builds the table-level checksum command with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim sql As String = CupomFiscalDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New System.Data.SqlClient.SqlCommand(sql, conexao)
         Return cmd

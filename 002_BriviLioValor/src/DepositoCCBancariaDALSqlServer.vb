@@ -492,7 +492,7 @@ Public Class DepositoCCBancariaDALSqlServer
   ''' </summary>
   Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IDepositoCCBancariaDAL._atualizarCheckSumDeTabelaPAF
     ' define o objeto comando
-    Dim _alterarCmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+    Dim _alterarCmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
     Try
       ' executa a instrução Update
@@ -681,7 +681,7 @@ Public Class DepositoCCBancariaDALSqlServer
   ''' <summary>
   ''' Builds the table checksum command, which has no parameters.
   ''' </summary>
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
     'Instrução de alteração
     Dim _SQLStr As String = DepositoCCBancariaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

@@ -405,7 +405,7 @@ Public Class DescargaDALSqlServer
     ''' Recalculates the checksum over the whole table. It takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IDescargaDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmd As Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmd.ExecuteNonQuery()
         Catch ex As SqlException
@@ -626,7 +626,7 @@ Public Class DescargaDALSqlServer
     ''' <summary>
     ''' The table checksum command has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim sql As String = DescargaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
         Dim cmd As New SqlCommand(sql, conexao)

@@ -352,7 +352,7 @@ Public Class DescontinuidadeEncerranteBicoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IDescontinuidadeEncerranteBicoDAL._atualizarCheckSumDeTabelaPAF
         ' The table checksum command takes no parameters and works on the table as a whole, not on
         ' one record.
-        Dim ComandoSql As Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim ComandoSql As Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         With ComandoSql
             'Executando o comando
             Try
@@ -545,7 +545,7 @@ Public Class DescontinuidadeEncerranteBicoDALSqlServer
 
     ''' <param name="conexao">Conexão.</param>
     ''' <returns>Command.</returns>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         ' No parameters are declared, because the table checksum SQL uses none.
         Dim SQL As String = DescontinuidadeEncerranteBicoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim SQLCommand As New SqlClient.SqlCommand(SQL, DirectCast(conexao, SqlClient.SqlConnection))

@@ -559,7 +559,7 @@ Public Class DespesaDALSqlServer
     ''' parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IDespesaDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -720,7 +720,7 @@ Public Class DespesaDALSqlServer
 
         Return cmd
     End Function
-    Private Function _obterComandotualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim strSQL As String
 

@@ -323,7 +323,7 @@ Public Class DivergenciaCaixaDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IDivergenciaCaixaDAL._atualizarCheckSumDeTabelaPAF
 
         Dim CommandBase As System.Data.Common.DbCommand
-        CommandBase = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        CommandBase = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             CommandBase.ExecuteNonQuery()
         Catch ex As SqlException
@@ -456,7 +456,7 @@ Public Class DivergenciaCaixaDALSqlServer
         Return cmd
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As DbCommand
         Dim SQL As String = DivergenciaCaixaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim cmd As New SqlCommand(SQL, DirectCast(conexao, SqlConnection))
         Return cmd

@@ -940,7 +940,7 @@ Public Class ECFDALSqlServer
     ''' </summary>
     Private Sub IECFDAL_AtualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IECFDAL._atualizarCheckSumDeTabelaPAF
         With BDados
-            Dim Comando As DbCommand = ObterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim Comando As DbCommand = ObterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
             Try
                 Comando.ExecuteNonQuery()
             Catch ex As SqlException
@@ -1200,7 +1200,7 @@ Public Class ECFDALSqlServer
     ''' <summary>
     ''' The table-checksum command carries no parameters, so its text must not reference any.
     ''' </summary>
-    Private Function ObterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function ObterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim ComandoTexto As String = ECFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Comando As New SqlClient.SqlCommand(ComandoTexto, conexao)
 

@@ -510,7 +510,7 @@ Public Class ECFRegistro60AnaliticoDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IECFRegistro60AnaliticoDAL._atualizarCheckSumDeTabelaPAF
         With BDados
-            Dim Cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim Cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
             With Cmd
                 Try
                     .ExecuteNonQuery()
@@ -699,7 +699,7 @@ Public Class ECFRegistro60AnaliticoDALSqlServer
     ''' <summary>
     ''' Wraps the table checksum refresh SQL in a command with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sqlCmdSelectUpdateCheckSumDeTabela As String = ECFRegistro60AnaliticoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
         Dim cmd As New SQLClient.SqlCommand(sqlCmdSelectUpdateCheckSumDeTabela, conexao)

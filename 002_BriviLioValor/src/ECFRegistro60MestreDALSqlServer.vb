@@ -782,7 +782,7 @@ Public Class ECFRegistro60MestreDALSqlServer
 
         With BDados
 
-            cm = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            cm = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
 
         End With
         '
@@ -1082,7 +1082,7 @@ Public Class ECFRegistro60MestreDALSqlServer
     ''' <summary>
     ''' Builds the table checksum command, which has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         '
         '   Cria o comando para exercutar o checkSum da tabela

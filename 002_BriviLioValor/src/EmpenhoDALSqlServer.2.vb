@@ -115,7 +115,7 @@ Partial Public Class EmpenhoDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IEmpenhoDAL._atualizarCheckSumDeTabelaPAF
         With BDados
-            Dim Command As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim Command As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
 
             Try
                 Command.ExecuteNonQuery()
@@ -208,7 +208,7 @@ Partial Public Class EmpenhoDALSqlServer
     ''' <summary>
     ''' Takes no parameters; the update covers the whole table.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim _sql As String = EmpenhoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim SqlCommand As New SqlCommand(_sql, conexao)
         Return SqlCommand

@@ -254,7 +254,7 @@ Partial Public Class EmpresaUsuariaDALSqlServer
     ''' Builds the command for the table-level checksum SQL. Unlike the record version, it carries
     ''' no key parameter.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim SQL As String
 

@@ -154,7 +154,7 @@ Partial Public Class EmpresaUsuariaDALSqlServer : Implements IEmpresaUsuariaDAL
         Dim Comm As Common.DbCommand
         ' This command is prebuilt and takes no parameters. It recomputes the checksum for the
         ' whole table rather than for one company record.
-        Comm = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Comm = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Comm.ExecuteNonQuery()

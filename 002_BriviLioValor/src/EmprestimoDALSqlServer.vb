@@ -579,7 +579,7 @@ Public Class EmprestimoDALSqlServer
   ''' </summary>
   Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IEmprestimoDAL._atualizarCheckSumDeTabelaPAF
 
-    Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+    Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
     Try
       cmd.ExecuteNonQuery()
@@ -779,7 +779,7 @@ Public Class EmprestimoDALSqlServer
   ''' <summary>
   ''' Builds the table-checksum update command, which has no parameters to fill.
   ''' </summary>
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
     Dim strSQL As String = EmprestimoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
     Dim cmd As New SqlCommand(strSQL, DirectCast(conexao, System.Data.SqlClient.SqlConnection))

@@ -353,7 +353,7 @@ Public Class EstadoCivilDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IEstadoCivilDAL._atualizarCheckSumDeTabelaPAF
         
         ' This command has no parameters and acts on the whole table.
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             ' Executa consulta
@@ -526,7 +526,7 @@ Public Class EstadoCivilDALSqlServer
     ''' <summary>
     ''' Returns a command with no parameters for the table-level checksum update.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         ' SQL
         Dim sSQL As String = EstadoCivilDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

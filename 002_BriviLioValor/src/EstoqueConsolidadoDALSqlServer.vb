@@ -432,7 +432,7 @@ Public Class EstoqueConsolidadoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IEstoqueConsolidadoDAL._atualizarCheckSumDeTabelaPAF
 
         ' No parameters are bound, so nothing here limits the statement to a single record.
-        Dim COM As Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim COM As Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             COM.ExecuteNonQuery()
@@ -614,7 +614,7 @@ Public Class EstoqueConsolidadoDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As Data.Common.DbCommand
 
         Dim cmdSQL As String = EstoqueConsolidadoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         ' The command is returned with no parameters, and the caller executes it as is.

@@ -282,7 +282,7 @@ Public Class EstoqueFisicoCombustivelPAFDALSqlServer
     ''' This command has no parameters and works on the whole table.
     ''' </summary>
     Private Sub ReadIEstoqueFisicoCombustivelPAFDAL_AtualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IEstoqueFisicoCombustivelPAFDAL._atualizarCheckSumDeTabelaPAF
-        Dim objCMD As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim objCMD As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             objCMD.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -397,7 +397,7 @@ Public Class EstoqueFisicoCombustivelPAFDALSqlServer
         Return objCMD
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim objSQL As String = EstoqueFisicoCombustivelPAFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim objCMD As New SqlClient.SqlCommand(objSQL, conexao)
 

@@ -705,7 +705,7 @@ Public Class EstoqueLMCDALSqlServer
         Dim objComando As DbCommand
 
         'Atribuições
-        objComando = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        objComando = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
 
@@ -718,7 +718,7 @@ Public Class EstoqueLMCDALSqlServer
     End Sub
 
     'Metodos Privados
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As System.Data.Common.DbCommand
         'Declaração de Variáveis.
         Dim SQLUpdate As String
 

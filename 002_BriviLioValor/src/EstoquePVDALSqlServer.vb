@@ -536,7 +536,7 @@ Public Class EstoquePVDALSqlServer
     ''' covers the whole table.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IEstoquePVDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmdAtualizar As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmdAtualizar As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmdAtualizar.ExecuteNonQuery()
@@ -726,7 +726,7 @@ Public Class EstoquePVDALSqlServer
     ''' <summary>
     ''' Returns the table-checksum update command with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSQL As String = EstoquePVDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cm As SqlCommand
 

@@ -408,7 +408,7 @@ Public Class EstoqueSisTubulacaoDALSqlServer
 	Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IEstoqueSisTubulacaoDAL._atualizarCheckSumDeTabelaPAF
 		' The table-level command takes no parameters, so it covers the whole table rather
 		' than one row.
-		Dim Comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim Comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 		Try
 			Comando.ExecuteNonQuery()
 		Catch eSQL As SqlException
@@ -708,7 +708,7 @@ Public Class EstoqueSisTubulacaoDALSqlServer
 		Return Comando
 	End Function
 
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 		Dim ComandoSQL As String = EstoqueSisTubulacaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 		Dim Comando As New SqlCommand(ComandoSQL, conexao)
 		Return Comando

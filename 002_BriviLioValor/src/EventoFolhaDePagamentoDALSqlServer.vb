@@ -422,7 +422,7 @@ Public Class EventoFolhaDePagamentoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IEventoFolhaDePagamentoDAL._atualizarCheckSumDeTabelaPAF
 
         ' This command takes no parameters and recomputes the checksum for the whole table.
-        Dim cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -584,7 +584,7 @@ Public Class EventoFolhaDePagamentoDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim sqlCommand As String = EventoFolhaDePagamentoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlCommand(sqlCommand, CType(conexao, SqlConnection))

@@ -648,7 +648,7 @@ Public Class EventoFolhaDePagamentoFuncionarioDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IEventoFolhaDePagamentoFuncionarioDAL._atualizarCheckSumDeTabelaPAF
         'obter comando para a operação direta no banco
         With BDados
-            Dim comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim comando = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
             'tentar executar
             Try
                 comando.ExecuteNonQuery()
@@ -820,7 +820,7 @@ Public Class EventoFolhaDePagamentoFuncionarioDALSqlServer
     ''' <summary>
     ''' Builds the command for the table-wide checksum. It has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         'obter sql para o updat
         Dim sql = EventoFolhaDePagamentoFuncionarioDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         'obter um comando para processar a sql

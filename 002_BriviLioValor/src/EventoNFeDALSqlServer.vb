@@ -512,7 +512,7 @@ Public Class EventoNFeDALSqlServer
     ''' <remarks></remarks>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IEventoNFeDAL._atualizarCheckSumDeTabelaPAF
         'Instanciando o comando
-        Dim Cmd As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Cmd As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         'Tentando executar o comando
         Try
@@ -682,7 +682,7 @@ Public Class EventoNFeDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         Dim SQL As String = EventoNFeDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

@@ -306,7 +306,7 @@ Public Class FabricanteBombaDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IFabricanteBombaDAL._atualizarCheckSumDeTabelaPAF
         Dim comando As DbCommand
 
-        comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -440,7 +440,7 @@ Public Class FabricanteBombaDALSqlServer
 
         Return comando
     End Function
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim textoDoComando As String = FabricanteBombaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlCommand(textoDoComando, conexao)
         Return comando

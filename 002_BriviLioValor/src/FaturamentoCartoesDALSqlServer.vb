@@ -374,7 +374,7 @@ Implements IFaturamentoCartoesDAL
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IFaturamentoCartoesDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim comando As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -526,7 +526,7 @@ Implements IFaturamentoCartoesDAL
     ''' <summary>
     ''' Returns the whole-table checksum update with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim strSQL As String
         strSQL = FaturamentoCartoesDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Return New SqlCommand(strSQL, conexao)

@@ -550,7 +550,7 @@ Public Class FecDiarioDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IFecDiarioDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
 
@@ -692,7 +692,7 @@ Public Class FecDiarioDALSqlServer
         Return New SqlCommand(consulta, conexao)
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim consulta As String = FecDiarioDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Return New SqlCommand(consulta, conexao)
     End Function

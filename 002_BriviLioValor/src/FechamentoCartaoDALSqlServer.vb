@@ -322,7 +322,7 @@ Public Class FechamentoCartaoDALSqlServer
     Public Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IFechamentoCartaoDAL._atualizarCheckSumDeTabelaPAF
         Dim comando As DbCommand
         With BDados
-            comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            comando = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
         End With
         Try
             comando.ExecuteNonQuery()
@@ -839,7 +839,7 @@ Public Class FechamentoCartaoDALSqlServer
     ''' <summary>
     ''' Builds the table-level checksum command from its SQL text, with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim SQL As String = FechamentoCartaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim retorno As New SqlCommand(SQL, DirectCast(conexao, SqlConnection))
         Return retorno

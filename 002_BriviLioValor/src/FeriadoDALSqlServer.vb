@@ -283,7 +283,7 @@ Public Class FeriadoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IFeriadoDAL._atualizarCheckSumDeTabelaPAF
 
         ' This command takes no parameters and applies to the holiday table as a whole.
-        Dim sqlCmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim sqlCmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             sqlCmd.ExecuteNonQuery()
 
@@ -427,7 +427,7 @@ Public Class FeriadoDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim strSQL As String = FeriadoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

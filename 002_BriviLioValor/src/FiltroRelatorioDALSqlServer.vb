@@ -290,7 +290,7 @@ Public Class FiltroRelatorioDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IFiltroRelatorioDAL._atualizarCheckSumDeTabelaPAF
         Dim cmd As System.Data.Common.DbCommand
-        cmd = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -392,7 +392,7 @@ Public Class FiltroRelatorioDALSqlServer
         Return comm
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim SQL As String = FiltroRelatorioDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comm As New System.Data.SqlClient.SqlCommand(SQL, CType(conexao, SqlClient.SqlConnection))
 

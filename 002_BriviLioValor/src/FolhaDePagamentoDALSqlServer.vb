@@ -344,7 +344,7 @@ Public Class FolhaDePagamentoDALSqlServer
     ''' one row.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IFolhaDePagamentoDAL._atualizarCheckSumDeTabelaPAF
-        Dim comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -815,7 +815,7 @@ Public Class FolhaDePagamentoDALSqlServer
     ''' This builds the table-wide checksum update with no parameters. The name is kept as it is
     ''' referenced.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String
         SQL = FolhaDePagamentoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

@@ -451,7 +451,7 @@ Public Class FolhaDePagamentoFuncionarioDALSqlServer
     ''' after record-level changes are done.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IFolhaDePagamentoFuncionarioDAL._atualizarCheckSumDeTabelaPAF
-        Dim ComandoSQL As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim ComandoSQL As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             ComandoSQL.ExecuteNonQuery()
         Catch exSQL As SqlException
@@ -637,7 +637,7 @@ Public Class FolhaDePagamentoFuncionarioDALSqlServer
     ''' Builds the table-wide checksum update command. It declares no parameters, so the SQL
     ''' text must not refer to any.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim cmdTexto = FolhaDePagamentoFuncionarioDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim ComandoSQL As New SqlCommand(cmdTexto, DirectCast(conexao, SqlConnection))
         Return ComandoSQL

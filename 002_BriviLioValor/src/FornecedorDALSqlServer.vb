@@ -431,7 +431,7 @@ Public Class FornecedorDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IFornecedorDAL._atualizarCheckSumDeTabelaPAF
         Dim cmdUpDateCheckSumDeTabela As DbCommand
         ' The helper name is used exactly as declared in this class.
-        cmdUpDateCheckSumDeTabela = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmdUpDateCheckSumDeTabela = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmdUpDateCheckSumDeTabela.ExecuteNonQuery()
@@ -1181,7 +1181,7 @@ Public Class FornecedorDALSqlServer
     ''' <summary>
     ''' Builds the table checksum command, which takes no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim sqlComando As String = FornecedorDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim cmdUpDateCheckSumDeTabela As New SqlCommand(sqlComando, conexao)
 

@@ -87,7 +87,7 @@ Public Class FuncaoDALSqlServer
   ''' <summary>
   ''' The table-wide checksum command takes no parameters.
   ''' </summary>
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
     Dim cmm As Common.DbCommand
 
@@ -392,7 +392,7 @@ Public Class FuncaoDALSqlServer
   Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IFuncaoDAL._atualizarCheckSumDeTabelaPAF
 
     Dim cmm As Common.DbCommand
-    cmm = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+    cmm = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
     Try
       cmm.ExecuteNonQuery()

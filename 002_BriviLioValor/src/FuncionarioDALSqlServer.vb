@@ -955,7 +955,7 @@ Public Class FuncionarioDALSqlServer
 		Dim _Comando As System.Data.Common.DbCommand
 		' The command from this builder declares no parameters, so nothing is assigned before
 		' execution.
-		_Comando = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		_Comando = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		' Dispara o comando.
 		Try
@@ -1966,7 +1966,7 @@ Public Class FuncionarioDALSqlServer
 	''' Função que cria um Comando com a instrução de CheckSumPAF.
 	''' </summary>
 	''' <returns>Um Comando com a instrução de CheckSumPAF.</returns>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 		' Declara o comando com o seu comando.
 		Dim _Sql As String = FuncionarioDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 		' No parameters are added, so the text from _selectUpDateCheckSumDeTabelaPAFSQL must not

@@ -404,7 +404,7 @@ Public Class GradeComissaoDALSqlServer : Implements IGradeComissaoDAL
     ''' _selectUpDateCheckSumDeTabelaPAFSQL.
     ''' </summary>
     Private Sub IGradeComissaoDAL_atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IGradeComissaoDAL._atualizarCheckSumDeTabelaPAF
-        Dim sqlComando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim sqlComando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             sqlComando.ExecuteNonQuery()
@@ -563,7 +563,7 @@ Public Class GradeComissaoDALSqlServer : Implements IGradeComissaoDAL
     ''' <summary>
     ''' Returns the table checksum command with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSQL As String = GradeComissaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
         Dim sqlComando As New SqlClient.SqlCommand(strSQL, CType(conexao, SqlClient.SqlConnection))

@@ -266,7 +266,7 @@ Public Class GrauInstrucaoDALSqlServer
     ''' Recomputes the table-wide checksum. The command takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IGrauInstrucaoDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmdComando As DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmdComando As DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmdComando.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -396,7 +396,7 @@ Public Class GrauInstrucaoDALSqlServer
 #End Region
 
 #Region "Atualizar Check Sum de Tabela PAF"
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSqlComando As String = GrauInstrucaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Return New SqlClient.SqlCommand(strSqlComando, conexao)
     End Function

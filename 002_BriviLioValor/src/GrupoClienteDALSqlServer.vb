@@ -284,7 +284,7 @@ Public Class GrupoClienteDALSqlServer
     ''' Recomputes the table-level checksum. It takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IGrupoClienteDAL._atualizarCheckSumDeTabelaPAF
-        Dim CmdUpdate As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim CmdUpdate As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             CmdUpdate.ExecuteNonQuery()
@@ -422,7 +422,7 @@ Public Class GrupoClienteDALSqlServer
     ''' <summary>
     ''' Builds a command with no parameters for the table-level checksum update.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         Dim sql As String = GrupoClienteDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmdSelectUpDate As New SqlCommand(sql, CType(conexao, SqlConnection))

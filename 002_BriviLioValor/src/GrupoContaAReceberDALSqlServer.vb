@@ -296,7 +296,7 @@ End With
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IGrupoContaAReceberDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -422,7 +422,7 @@ Private Function _consultarComandoIncluir(ByRef conexao As Data.Common.DbConnect
     ''' <summary>
     ''' The command has no parameters, so its SQL text must need none.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         Dim cmd As Data.Common.DbCommand
         Dim SQL As String = GrupoContaAReceberDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         cmd = New SqlCommand(SQL, DirectCast(conexao, SqlConnection))

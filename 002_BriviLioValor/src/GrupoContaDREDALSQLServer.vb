@@ -314,7 +314,7 @@ Public Class GrupoContaDREDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IGrupoContaDREDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -439,7 +439,7 @@ Public Class GrupoContaDREDALSqlServer
     ''' <summary>
     ''' The table-level checksum command has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim SQL As String = GrupoContaDREDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Return New SqlCommand(SQL, conexao)

@@ -266,7 +266,7 @@ Public Class GrupoNBMDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) Implements IGrupoNBMDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim SqlCmmand As Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim SqlCmmand As Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             SqlCmmand.ExecuteNonQuery()
@@ -418,7 +418,7 @@ Public Class GrupoNBMDALSqlServer
     ''' This builds the command for the table-wide checksum update used by
     ''' _atualizarCheckSumDeTabelaPAF.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As Data.Common.DbCommand
 
         Dim sqlScript As String
 

@@ -248,7 +248,7 @@ Public Class GrupoTipoRecebimentoDALSqlServer
     ''' Recomputes the checksum of the whole table. The command takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IGrupoTipoRecebimentoDAL._atualizarCheckSumDeTabelaPAF
-        Dim Com As System.Data.Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Com As System.Data.Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             Com.ExecuteNonQuery()
         Catch ex As SqlException
@@ -363,7 +363,7 @@ Public Class GrupoTipoRecebimentoDALSqlServer
     ''' <summary>
     ''' Builds the command that rewrites the table checksum. It has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim SqlComandoString As String = GrupoTipoRecebimentoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Com As New SqlCommand(SqlComandoString, DirectCast(conexao, SqlConnection))

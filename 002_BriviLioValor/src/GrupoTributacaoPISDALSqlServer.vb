@@ -283,7 +283,7 @@ Public Class GrupoTributacaoPISDALSqlServer
 
         Dim cmd As System.Data.Common.DbCommand
         ' This command has no parameters and works over the whole table, not over a single group.
-        cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmd.ExecuteNonQuery()
         Catch ex As SqlException
@@ -407,7 +407,7 @@ Public Class GrupoTributacaoPISDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim sql As String = GrupoTributacaoPISDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlCommand(sql, conexao)

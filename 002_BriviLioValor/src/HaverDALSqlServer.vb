@@ -443,7 +443,7 @@ Public Class HaverDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IHaverDAL._atualizarCheckSumDeTabelaPAF
         With BDados
-            Dim command As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim command As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
 
             Try
                 command.ExecuteNonQuery()
@@ -638,7 +638,7 @@ Public Class HaverDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim strSQl As String = HaverDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim command As New SqlCommand(strSQl, DirectCast(conexao, SqlConnection))

@@ -502,7 +502,7 @@ Public Class HistoricoChequeTrocoDALSqlServer
   ''' </summary>
   Private Sub IHistoricoChequeTrocoDAL_atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IHistoricoChequeTrocoDAL._atualizarCheckSumDeTabelaPAF
       With BDados
-          Dim comm As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+          Dim comm As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
           Try
               comm.ExecuteNonQuery()
           Catch ex As SqlClient.SqlException
@@ -736,7 +736,7 @@ Public Class HistoricoChequeTrocoDALSqlServer
       Return cmd
   End Function
 
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
       Dim sql As String = HistoricoChequeTrocoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
       '** Acerto temporário de conexão 

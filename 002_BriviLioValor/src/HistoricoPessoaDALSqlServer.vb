@@ -487,7 +487,7 @@ Public Class HistoricoPessoaDALSqlServer
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IHistoricoPessoaDAL._atualizarCheckSumDeTabelaPAF
 		' The table checksum command also sends no parameters and affects whatever its SQL
 		' text selects.
-		Dim Comando As System.Data.Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim Comando As System.Data.Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 		Try
 			Comando.ExecuteNonQuery()
 		Catch e As SqlException
@@ -690,7 +690,7 @@ Public Class HistoricoPessoaDALSqlServer
 		Return Comando
 	End Function
 
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 		Dim SQL As String = HistoricoPessoaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 		Dim Comando As New SqlCommand(SQL, CType(conexao, SqlConnection))
 		Return Comando

@@ -261,7 +261,7 @@ Public Class HistoricoProdutoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IHistoricoProdutoDAL._atualizarCheckSumDeTabelaPAF
 
         Dim sqlComm As DbCommand
-        sqlComm = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        sqlComm = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             sqlComm.ExecuteNonQuery()
@@ -384,7 +384,7 @@ Public Class HistoricoProdutoDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim UpdateSql As String = HistoricoProdutoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim sqlComm As New SqlCommand(UpdateSql, conexao)

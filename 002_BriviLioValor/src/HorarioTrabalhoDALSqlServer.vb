@@ -361,7 +361,7 @@ Public Class HorarioTrabalhoDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IHorarioTrabalhoDAL._atualizarCheckSumDeTabelaPAF
         Dim myComando As System.Data.Common.DbCommand
-        myComando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        myComando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             myComando.ExecuteNonQuery()
         Catch myException As SqlException
@@ -502,7 +502,7 @@ Public Class HorarioTrabalhoDALSqlServer
     ''' <summary>
     ''' Builds the parameterless command for the table checksum update.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim myUpdateQuery As String = HorarioTrabalhoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim myComando As New SqlCommand(myUpdateQuery, conexao)
 

@@ -339,7 +339,7 @@ Public Class IdentificacaoDoClienteDALSqlServer
   ''' There are no parameters, so the command acts on the table as a whole.
   ''' </summary>
   Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IIdentificacaoDoClienteDAL._atualizarCheckSumDeTabelaPAF
-    Dim sqlCmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+    Dim sqlCmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
     Try
       sqlCmd.ExecuteNonQuery()
     Catch Ex As SqlException
@@ -466,7 +466,7 @@ Public Class IdentificacaoDoClienteDALSqlServer
     Return sqlCmd
   End Function
 
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
     Dim strSQL As String = IdentificacaoDoClienteDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
     Dim sqlCmd As New SqlCommand(strSQL, CType(conexao, SqlConnection))
     Return sqlCmd

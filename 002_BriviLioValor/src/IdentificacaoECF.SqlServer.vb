@@ -382,7 +382,7 @@ Public Class IdentificacaoECFDALSqlServer : Implements BriviLio.Valor.IIdentific
     ''' table checksum covers them.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IIdentificacaoECFDAL._atualizarCheckSumDeTabelaPAF
-        Dim comando As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -532,7 +532,7 @@ Public Class IdentificacaoECFDALSqlServer : Implements BriviLio.Valor.IIdentific
         Return comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim sql As String = IdentificacaoECFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlCommand(sql, CType(conexao, SqlConnection))
 

@@ -413,7 +413,7 @@ Public Class ImportacaoXMLDALSqlServer
     ''' This recomputes the checksum over the whole table, independent of any single record.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IImportacaoXMLDAL._atualizarCheckSumDeTabelaPAF
-        Dim comm As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comm As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             comm.ExecuteNonQuery()
 
@@ -545,7 +545,7 @@ Public Class ImportacaoXMLDALSqlServer
         Return comm
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = ImportacaoXMLDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comm As New SqlCommand(sql, conexao)
         Return comm

@@ -420,7 +420,7 @@ Public Class ImportacaoXMLItemDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IImportacaoXMLItemDAL._atualizarCheckSumDeTabelaPAF
         Dim Comando As DbCommand
         With BDados
-            Comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Comando = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
             Try
                 Comando.ExecuteNonQuery()
             Catch oExc As SqlException
@@ -565,7 +565,7 @@ Public Class ImportacaoXMLItemDALSqlServer
     ''' <summary>
     ''' Builds the table checksum update, which has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim vUpdateSQL As String = ImportacaoXMLItemDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim vUpDate As New SqlCommand(vUpdateSQL, conexao)
         Return vUpDate

@@ -328,7 +328,7 @@ Public Class ImpostoDALSqlServer
     ''' Recomputes the table-level checksum. The command takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IImpostoDAL._atualizarCheckSumDeTabelaPAF
-        Dim comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             comando.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -475,7 +475,7 @@ Public Class ImpostoDALSqlServer
         Return comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSelect As String = ImpostoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim comando As New SqlCommand(strSelect, conexao)
         Return comando

@@ -439,7 +439,7 @@ Public Class ImpostoIBPTDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IImpostoIBPTDAL._atualizarCheckSumDeTabelaPAF
         Dim cmd As DbCommand
-        cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmd.ExecuteNonQuery()
         Catch ex As SqlException
@@ -597,7 +597,7 @@ Public Class ImpostoIBPTDALSqlServer
     ''' <summary>
     ''' The table-wide checksum update takes no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = ImpostoIBPTDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim cmd As New SqlCommand(sql, conexao)
         Return cmd

@@ -385,7 +385,7 @@ Public Class InventarioDeEstoqueDALSqlServer
 	''' </summary>
 	Public Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IInventarioDeEstoqueDAL._atualizarCheckSumDeTabelaPAF
 			
-		Dim Comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim Comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 		
 
 		Try
@@ -529,7 +529,7 @@ Public Class InventarioDeEstoqueDALSqlServer
     ''' Builds the table-wide checksum update. It has no parameters because it covers the whole
     ''' table.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim SQL As String = InventarioDeEstoqueDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Comando As New SqlClient.SqlCommand(SQL, conexao)

@@ -359,7 +359,7 @@ Public Class ItemComboProdutoDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IItemComboProdutoDAL._atualizarCheckSumDeTabelaPAF
         Dim cmd As DbCommand
-        cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmd.ExecuteNonQuery()
         Catch sqlE As SqlClient.SqlException
@@ -506,7 +506,7 @@ Public Class ItemComboProdutoDALSqlServer
     ''' <summary>
     ''' Carries no parameters; the table checksum SQL must not reference any placeholder.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String
         Dim cmd As SqlClient.SqlCommand
         sql = ItemComboProdutoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

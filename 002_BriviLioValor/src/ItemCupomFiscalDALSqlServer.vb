@@ -437,7 +437,7 @@ Public Class ItemCupomFiscalDALSqlServer
 	''' table as a whole.
 	''' </summary>
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IItemCupomFiscalDAL._atualizarCheckSumDeTabelaPAF
-		Dim comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			comando.ExecuteNonQuery()
@@ -662,7 +662,7 @@ Public Class ItemCupomFiscalDALSqlServer
 	''' Returns a parameterless command for the table checksum update. The connection is passed
 	''' through as it is.
 	''' </summary>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 		Dim sql As String = ItemCupomFiscalDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 		Dim comando As New SqlCommand(sql, conexao)
 

@@ -401,7 +401,7 @@ Public Class ItemDespesaDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IItemDespesaDAL._atualizarCheckSumDeTabelaPAF
 
         With BDados
-            Dim command As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim command As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
             Try
                 command.ExecuteNonQuery()
             Catch sqlEx As SqlException
@@ -565,7 +565,7 @@ Public Class ItemDespesaDALSqlServer
     ''' <summary>
     ''' Table-wide checksum update. The SQL has no placeholders, so no parameters are added.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = ItemDespesaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim command As New SqlClient.SqlCommand(sql, conexao)
         Return command

@@ -525,7 +525,7 @@ Public Class ItemEmpenhoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IItemEmpenhoDAL._atualizarCheckSumDeTabelaPAF
 
         With BDados
-            Dim sqlComand As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim sqlComand As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
 
             Try
                 sqlComand.ExecuteNonQuery()
@@ -776,7 +776,7 @@ Public Class ItemEmpenhoDALSqlServer
     ''' <summary>
     ''' The table-level statement takes no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         Dim stringSQLUpdate As String = ItemEmpenhoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim sqlCommand As New SqlClient.SqlCommand(stringSQLUpdate, conexao)

@@ -1043,7 +1043,7 @@ Public Class ItemNotaEntradaDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IItemNotaEntradaDAL._atualizarCheckSumDeTabelaPAF
         Dim updatecommand As Common.DbCommand
 
-        updatecommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        updatecommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             updatecommand.ExecuteNonQuery()
@@ -1741,7 +1741,7 @@ Public Class ItemNotaEntradaDALSqlServer
     ''' <summary>
     ''' Builds the table-level checksum update with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         Dim updateCommand As String = ItemNotaEntradaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

@@ -1047,7 +1047,7 @@ Public Class ItemNotaSaidaDALSqlServer
         Dim cmd As DbCommand
 
         With BDados
-            cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
         End With
 
         Try
@@ -1293,7 +1293,7 @@ Public Class ItemNotaSaidaDALSqlServer
     ''' <summary>
     ''' The table checksum command has no parameters. Its SQL text is fixed.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim sql = ItemNotaSaidaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Return New SqlClient.SqlCommand(sql, conexao)

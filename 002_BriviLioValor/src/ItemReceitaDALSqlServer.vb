@@ -385,7 +385,7 @@ Public Class ItemReceitaDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IItemReceitaDAL._atualizarCheckSumDeTabelaPAF
         Const metodo As String = "_atualizarCheckSumDeTabelaPAF"
         ' The table checksum command takes no parameters.
-        Dim cmm As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmm As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmm.ExecuteNonQuery()
@@ -539,7 +539,7 @@ Public Class ItemReceitaDALSqlServer
         Return cmm
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim cmm As SqlCommand
         Dim comando As String
 

@@ -401,13 +401,13 @@ Public Class ItemTransfEmbalagemDALSqlServer
     ''' This command has no parameters, so the statement applies to the whole table.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IItemTransfEmbalagemDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmdObterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF As DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
-        With cmdObterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF
+        Dim cmdObterComandoAtualizarCheckSumDeTabelaPAF As DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
+        With cmdObterComandoAtualizarCheckSumDeTabelaPAF
 
                 Try
-                cmdObterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF.ExecuteNonQuery()
+                cmdObterComandoAtualizarCheckSumDeTabelaPAF.ExecuteNonQuery()
                 Catch ex As SqlException
-                Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdObterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF, ex), ex)
+                Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdObterComandoAtualizarCheckSumDeTabelaPAF, ex), ex)
                 Catch ex As Exception
                     Throw ex
                 End Try
@@ -551,7 +551,7 @@ Public Class ItemTransfEmbalagemDALSqlServer
 
         Return SQLCmd
     End Function
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String = ItemTransfEmbalagemDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim SQLCmd As New SqlCommand(SQL, CType(conexao, SqlConnection))
 

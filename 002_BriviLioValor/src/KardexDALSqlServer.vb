@@ -508,7 +508,7 @@ Public Class KardexDALSqlServer : Implements IKardexDAL
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IKardexDAL._atualizarCheckSumDeTabelaPAF
         ' The command takes no parameters; it recomputes the table-level checksum over the
         ' whole table.
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -1255,7 +1255,7 @@ Public Class KardexDALSqlServer : Implements IKardexDAL
     ''' Wraps _selectUpDateCheckSumDeTabelaPAFSQL with no parameters, so the statement must need
     ''' none.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim _SQL As String = KardexDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Return New SqlCommand(_SQL, conexao)
     End Function

@@ -349,7 +349,7 @@ Public Class LacreBombaDALSqlServer
     End Sub
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILacreBombaDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmd.ExecuteNonQuery()
         Catch ex As SqlException
@@ -469,7 +469,7 @@ Public Class LacreBombaDALSqlServer
         Return cmd
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = LacreBombaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlCommand(sql, conexao)
         Return cmd

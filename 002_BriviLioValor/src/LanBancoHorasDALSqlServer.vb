@@ -538,7 +538,7 @@ Public Class LanBancoHorasDALSqlServer
                     ) Implements BriviLio.Valor.ILanBancoHorasDAL._atualizarCheckSumDeTabelaPAF
         ' No parameters are sent, so the result depends only on the table's current contents.
         ' Run it after the rows it should cover have been written.
-        Dim comando As DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             comando.ExecuteNonQuery()
         Catch ex As SqlException
@@ -715,7 +715,7 @@ Public Class LanBancoHorasDALSqlServer
     ''' <summary>
     ''' A new parameterless command on every call, used only by _atualizarCheckSumDeTabelaPAF.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSQL As String = LanBancoHorasDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim comando As New SqlCommand(strSQL, conexao)
         Return comando

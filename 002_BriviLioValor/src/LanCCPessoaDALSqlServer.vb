@@ -257,7 +257,7 @@ Public Class LanCCPessoaDALSqlServer
   ''' This command takes no parameters, so it covers the whole table and not just one entry.
   ''' </summary>
   Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILanCCPessoaDAL._atualizarCheckSumDeTabelaPAF
-    Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAF(BDados.Conexao)
+    Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
     Try
       cmd.ExecuteNonQuery()
     Catch ex As SqlException
@@ -402,7 +402,7 @@ Public Class LanCCPessoaDALSqlServer
     Return cmd
   End Function
 
-  Private Function _obterComandotualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
     Dim comando As String = LanCCPessoaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
     Dim cmd As New SqlCommand(comando, conexao)
     Return cmd

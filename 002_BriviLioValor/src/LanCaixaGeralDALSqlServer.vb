@@ -485,7 +485,7 @@ Public Class LanCaixaGeralDALSqlServer
     ''' Recomputes the checksum for the whole table. This command takes no parameters.
     ''' </summary>
     Private Sub ILanCaixaGeralDAL_AtualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILanCaixaGeralDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -1130,7 +1130,7 @@ Public Class LanCaixaGeralDALSqlServer
     ''' <summary>
     ''' Command for recomputing the table checksum. It has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim strSQL As String = LanCaixaGeralDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlCommand(strSQL, conexao)

@@ -237,7 +237,7 @@ Public Class LanCcBancariaDALSqlServer
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILanCcBancariaDAL._atualizarCheckSumDeTabelaPAF
         Dim comando As DbCommand
-        comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -574,7 +574,7 @@ Public Class LanCcBancariaDALSqlServer
     ''' Retorna o comando para atualizar o a tabela de PAF
     ''' </summary>
     ''' <param name="conexao">A conexão a que o comando deve pertencer. </param>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSQL As String = LanCcBancariaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Return New SqlCommand(strSQL, conexao)
     End Function

@@ -571,7 +571,7 @@ Public Class LanContaGerencialConsolidadoDALSqlServer
 	''' Refreshes the table-wide checksum with a statement that takes no parameters.
 	''' </summary>
 	Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As Comum.BancoDeDados) Implements ILanContaGerencialConsolidadoDAL._atualizarCheckSumDeTabelaPAF
-		Dim alterarComando As System.Data.Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim alterarComando As System.Data.Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			alterarComando.ExecuteNonQuery()
@@ -741,7 +741,7 @@ Public Class LanContaGerencialConsolidadoDALSqlServer
 	''' <summary>
 	''' The table checksum statement takes no parameters, so the command is returned as built.
 	''' </summary>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 		Dim selectSQL As String = LanContaGerencialConsolidadoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 		Dim selectComando As New SqlCommand(selectSQL, CType(conexao, SqlConnection))
 		Return selectComando

@@ -133,7 +133,7 @@ Public Class LanContaGerencialDALSqlServer
 	''' <summary>
 	''' The table checksum statement takes no parameters.
 	''' </summary>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 		Dim sql As String = LanContaGerencialDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 		Return New SqlCommand(sql, conexao)
 	End Function
@@ -865,7 +865,7 @@ Public Class LanContaGerencialDALSqlServer
 	''' </summary>
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILanContaGerencialDAL._atualizarCheckSumDeTabelaPAF
 		With BDados
-			Dim cmd As Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+			Dim cmd As Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
 
 			Try
 				cmd.ExecuteNonQuery()

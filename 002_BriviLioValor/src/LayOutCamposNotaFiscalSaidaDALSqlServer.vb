@@ -364,7 +364,7 @@ Public Class LayOutCamposNotaFiscalSaidaDALSqlServer
 
         ' The SQL comes from _selectUpDateCheckSumDeTabelaPAFSQL; the helper's name is used as
         ' it stands.
-        Dim cmd As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmd.ExecuteNonQuery()
         Catch ex As SqlException
@@ -528,7 +528,7 @@ Public Class LayOutCamposNotaFiscalSaidaDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         Dim sql As String
         sql = LayOutCamposNotaFiscalSaidaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

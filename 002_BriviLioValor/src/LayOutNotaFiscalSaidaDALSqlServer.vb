@@ -295,7 +295,7 @@ Public Class LayOutNotaFiscalSaidaDALSqlServer
 #Region "Atualizar CheckSum de tbela PAF"
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILayOutNotaFiscalSaidaDAL._atualizarCheckSumDeTabelaPAF
         ' This command has no parameters and recomputes the checksum over the whole table.
-        Dim cmd As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -415,7 +415,7 @@ Public Class LayOutNotaFiscalSaidaDALSqlServer
     ''' <summary>
     ''' Returns the command that updates the table-level checksum.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As System.Data.Common.DbCommand
         Dim sql As String = LayOutNotaFiscalSaidaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlCommand(sql, DirectCast(conexao, SqlConnection))
         Return cmd

@@ -548,7 +548,7 @@ Public Class LayoutChequeDALSqlServer
     ''' </summary>
     Private Sub ILayoutChequeDAL_atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILayoutChequeDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim comando As DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         With comando
 
             Try
@@ -735,7 +735,7 @@ Public Class LayoutChequeDALSqlServer
     ''' <summary>
     ''' Builds the table checksum update command. It has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim _comandoSQL As String = LayoutChequeDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim _comando As New SqlCommand(_comandoSQL, CType(conexao, SqlConnection))
 

@@ -356,7 +356,7 @@ Public Class LembreteDALSqlServer
     ''' Takes no parameters. It acts on the table-level checksum rather than on a single row.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILembreteDAL._atualizarCheckSumDeTabelaPAF
-        Dim ComandoBD As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim ComandoBD As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         With ComandoBD
             Try
                 .ExecuteNonQuery()
@@ -503,7 +503,7 @@ Public Class LembreteDALSqlServer
     ''' <summary>
     ''' The table checksum statement needs no parameters, so the command is returned as built.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim storeProducedure As String = LembreteDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim dbComando As New SqlClient.SqlCommand(storeProducedure, conexao)
 

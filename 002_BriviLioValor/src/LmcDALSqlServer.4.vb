@@ -208,7 +208,7 @@ Partial Public Class LmcDALSqlServer
     ''' Recomputes the checksum over the whole book table. The command takes no parameters.
     ''' </summary>
     Private Sub ILmcDAL_atualizarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) Implements BriviLio.Valor.ILmcDAL._atualizarCheckSumDeTabelaPAF
-        Dim _DbCommand As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim _DbCommand As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         With _DbCommand
 
             Try

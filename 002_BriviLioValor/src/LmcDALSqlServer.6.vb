@@ -277,7 +277,7 @@ Partial Public Class LmcDALSqlServer
     ''' Builds the command that refreshes the checksum for the whole table. It adds no parameters,
     ''' so the SQL it runs must not contain any "@" placeholder, or execution fails.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         ' Unlike the per-entry checksum, this covers every row, so it should run after the entry
         ' changes it is meant to reflect have been saved.

@@ -263,7 +263,7 @@ Public Class LogDocumentoEmitidoECFDALSqlServer
     End Sub
 
     Private Sub AtualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILogDocumentoEmitidoECFDAL._atualizarCheckSumDeTabelaPAF
-        Dim Comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             Comando.ExecuteNonQuery()
         Catch ex As SqlException
@@ -375,7 +375,7 @@ Public Class LogDocumentoEmitidoECFDALSqlServer
         Return Comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String = LogDocumentoEmitidoECFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Comando As New SqlCommand(SQL, conexao)
         Return Comando

@@ -518,7 +518,7 @@ Public Class LogLiberacaoBicoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILogLiberacaoBicoDAL._atualizarCheckSumDeTabelaPAF
 
         ' The table checksum takes no parameters and covers the whole table.
-        Dim Cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
 
@@ -715,7 +715,7 @@ Public Class LogLiberacaoBicoDALSqlServer
     ''' <summary>
     ''' Returns a command with no parameters for the whole-table checksum update.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim sql As String = _selectUpDateCheckSumDeTabelaPAFSQL()
 

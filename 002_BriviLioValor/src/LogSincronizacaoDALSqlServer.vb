@@ -475,7 +475,7 @@ Public Class LogSincronizacaoDALSqlServer
     ''' </summary>
     Private Sub atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILogSincronizacaoDAL._atualizarCheckSumDeTabelaPAF
         Dim Cmd As System.Data.Common.DbCommand
-        Cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             Cmd.ExecuteNonQuery()
         Catch ex As SqlException
@@ -626,7 +626,7 @@ Public Class LogSincronizacaoDALSqlServer
     ''' <summary>
     ''' The table-wide checksum command takes no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim cSQL As String
         cSQL = LogSincronizacaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 

@@ -679,7 +679,7 @@ Public Class ManifestacaoNFeDALSqlServer
 
         Dim command As System.Data.Common.DbCommand
 
-        command = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        command = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             command.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -866,7 +866,7 @@ Public Class ManifestacaoNFeDALSqlServer
         Return command
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim strSQL As String = ManifestacaoNFeDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim command As New System.Data.SqlClient.SqlCommand(strSQL, conexao)
         Return command

@@ -1186,7 +1186,7 @@ Public Class MapaResumoECFDALSqlServer
     ''' that SQL selects.
     ''' </summary>
     Private Sub IMapaResumoECFDAL__atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IMapaResumoECFDAL._atualizarCheckSumDeTabelaPAF
-        Dim Comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             Comando.ExecuteNonQuery()
         Catch exp As SqlClient.SqlException
@@ -1497,7 +1497,7 @@ Public Class MapaResumoECFDALSqlServer
     ''' Builds the table-checksum command. It declares no parameters, so the SQL from
     ''' _selectUpDateCheckSumDeTabelaPAFSQL must not reference any.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim Consulta As String = MapaResumoECFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Comando As New SqlClient.SqlCommand(Consulta, conexao)
 

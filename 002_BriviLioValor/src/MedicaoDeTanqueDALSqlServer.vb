@@ -323,7 +323,7 @@ Public Class MedicaoDeTanqueDALSqlServer
 	''' </summary>
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IMedicaoDeTanqueDAL._atualizarCheckSumDeTabelaPAF
 		Dim cmdDados As DbCommand
-		cmdDados = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		cmdDados = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 
 		Try
@@ -500,7 +500,7 @@ Public Class MedicaoDeTanqueDALSqlServer
 	''' <summary>
 	''' Builds the parameterless table-checksum update used by _atualizarCheckSumDeTabelaPAF.
 	''' </summary>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 		Dim _SQL As String = String.Empty
 		Dim cmdDados As SqlClient.SqlCommand
 

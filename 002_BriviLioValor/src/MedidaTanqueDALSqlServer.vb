@@ -408,7 +408,7 @@ Public Class MedidaTanqueDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IMedidaTanqueDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim Cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Cmd.ExecuteNonQuery()
@@ -576,7 +576,7 @@ Public Class MedidaTanqueDALSqlServer
 
         Return Cmd
     End Function
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) _
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) _
         As System.Data.Common.DbCommand
 
         Dim SQL As String

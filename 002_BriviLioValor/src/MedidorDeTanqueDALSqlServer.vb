@@ -378,7 +378,7 @@ Public Class MedidorDeTanqueDALSqlServer
     ''' Recomputes the checksum of the whole table. It takes no parameters, so it covers every row.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements Global.BriviLio.Valor.IMedidorDeTanqueDAL._atualizarCheckSumDeTabelaPAF
-        Dim _cmdUpdate As DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim _cmdUpdate As DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             _cmdUpdate.ExecuteNonQuery()
@@ -581,7 +581,7 @@ Public Class MedidorDeTanqueDALSqlServer
         Return cmdSQL
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
 
         Dim strSql As String = MedidorDeTanqueDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

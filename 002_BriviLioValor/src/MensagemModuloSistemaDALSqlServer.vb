@@ -412,7 +412,7 @@ Public Class MensagemModuloSistemaDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IMensagemModuloSistemaDAL._atualizarCheckSumDeTabelaPAF
         Dim Comando As DbCommand
-        Comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Comando.ExecuteNonQuery()
@@ -589,7 +589,7 @@ Public Class MensagemModuloSistemaDALSqlServer
         Return Cmd
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String = MensagemModuloSistemaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Cmd As New SqlClient.SqlCommand(SQL, conexao)
         Return Cmd

@@ -330,7 +330,7 @@ Public Class ModeloBombaDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IModeloBombaDAL._atualizarCheckSumDeTabelaPAF
         ' Cria o comando de atualização do checksum passando a conexão
-        Dim cmd As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -508,13 +508,13 @@ Public Class ModeloBombaDALSqlServer
 
 #End Region
 
-#Region " _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF "
+#Region " _obterComandoAtualizarCheckSumDeTabelaPAF "
 
     ''' <summary>
     ''' Unlike the other builders this one declares no parameters, so
     ''' _selectUpDateCheckSumDeTabelaPAFSQL must take none.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim istrSQL As String = ModeloBombaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
         'cria um comando de update do checksum

@@ -283,7 +283,7 @@ Public Class ModeloECFDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IModeloECFDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim vComando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim vComando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             vComando.ExecuteNonQuery()
@@ -442,7 +442,7 @@ Public Class ModeloECFDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
 
         Dim vSQL As String
         vSQL = ModeloECFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

@@ -240,7 +240,7 @@ Public Class ModeloMedidorDeTanqueDALSqlServer
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IModeloMedidorDeTanqueDAL._atualizarCheckSumDeTabelaPAF
 		Dim _dbCommand As DbCommand
 		' This runs the table checksum update with no parameters.
-		_dbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		_dbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 		Try
 			_dbCommand.ExecuteNonQuery()
 		Catch exc As System.Data.SqlClient.SqlException
@@ -355,7 +355,7 @@ Public Class ModeloMedidorDeTanqueDALSqlServer
 		Return _dbCommand
 	End Function
 
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 		Dim _sql As String
 		_sql = ModeloMedidorDeTanqueDalSql._selectUpDateCheckSumDeTabelaPAFSQL
 		Dim _dbCommand As New SqlCommand(_sql, DirectCast(conexao, SqlConnection))

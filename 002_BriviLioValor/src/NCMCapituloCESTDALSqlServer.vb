@@ -289,7 +289,7 @@ Public Class NCMCapituloCESTDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INCMCapituloCESTDAL._atualizarCheckSumDeTabelaPAF
         ' Table-level checksum update. It takes no parameters and covers the whole table, so it is
         ' usually run after the row changes it has to reflect.
-        Dim comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -426,7 +426,7 @@ Public Class NCMCapituloCESTDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As Common.DbCommand
         Dim _stringSQL As String = NCMCapituloCESTDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlClient.SqlCommand(_stringSQL, CType(conexao, SqlClient.SqlConnection))
 

@@ -189,7 +189,7 @@ Public Class NCMCapituloDALSqlServer
         End Try
     End Sub
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INCMCapituloDAL._atualizarCheckSumDeTabelaPAF
-        Dim comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             ' The table checksum takes no parameters and covers the whole table, so it should run
             ' after the record changes it depends on.
@@ -270,7 +270,7 @@ Public Class NCMCapituloDALSqlServer
         comando.Parameters.Add("@Cd_NCMCapitulo", SqlDbType.Int, 10, "Cd_NCMCapitulo")
         Return comando
     End Function
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim comandoSql As String = NCMCapituloDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlClient.SqlCommand(comandoSql, conexao)
         Return comando

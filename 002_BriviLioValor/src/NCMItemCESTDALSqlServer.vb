@@ -361,7 +361,7 @@ Public Class NCMItemCESTDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INCMItemCESTDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmm As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmm As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmm.ExecuteNonQuery()
         Catch exc As SqlException
@@ -501,7 +501,7 @@ Public Class NCMItemCESTDALSqlServer
     ''' <summary>
     ''' Returns a command with no parameters, for the table-level checksum update.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim textoSQL As String = NCMItemCESTDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmm As New SqlCommand(textoSQL, CType(conexao, SqlConnection))
         Return cmm

@@ -445,7 +445,7 @@ Public Class NCMItemDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INCMItemDAL._atualizarCheckSumDeTabelaPAF
 
         Dim ComandoIncluir As DbCommand
-        ComandoIncluir = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        ComandoIncluir = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             ComandoIncluir.ExecuteNonQuery()
@@ -641,7 +641,7 @@ Public Class NCMItemDALSqlServer
     ''' <summary>
     ''' A command with no parameters for the table-wide checksum UPDATE.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim SqlUpDate As String
         SqlUpDate = NCMItemDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

@@ -383,7 +383,7 @@ Public Class NCMPosicaoCESTDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INCMPosicaoCESTDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim Atualizar As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Atualizar As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Atualizar.ExecuteNonQuery()
@@ -532,7 +532,7 @@ Public Class NCMPosicaoCESTDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim SQL As String = NCMPosicaoCESTDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmm As New sqlClient.SqlCommand(SQL, conexao)

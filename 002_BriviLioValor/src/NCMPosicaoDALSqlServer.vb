@@ -291,7 +291,7 @@ Public Class NCMPosicaoDALSqlServer
     ''' Recomputes the checksum for the whole table. The command takes no parameters.
     ''' </summary>
     Private Sub INCMPosicaoDAL__atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INCMPosicaoDAL._atualizarCheckSumDeTabelaPAF
-        Dim vCommand As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim vCommand As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             vCommand.ExecuteNonQuery()
         Catch ex As SqlException
@@ -427,7 +427,7 @@ Public Class NCMPosicaoDALSqlServer
     ''' Returns a command with no parameters, so the table-level checksum SQL must not contain
     ''' placeholders.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         Dim vSql As String
 
         vSql = NCMPosicaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

@@ -505,7 +505,7 @@ Public Class NCMSubItemCESTDALSqlServer
     ''' Recomputes the checksum of the whole table. The command takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INCMSubItemCESTDAL._atualizarCheckSumDeTabelaPAF
-        Dim sqlCommand As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim sqlCommand As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             sqlCommand.ExecuteNonQuery()
@@ -652,7 +652,7 @@ Public Class NCMSubItemCESTDALSqlServer
     ''' <summary>
     ''' Builds the table-wide checksum update with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim sql As String = NCMSubItemCESTDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim sqlCommand As New SqlCommand(sql, conexao)
 

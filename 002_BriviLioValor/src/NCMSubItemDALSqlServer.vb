@@ -525,7 +525,7 @@ Public Class NCMSubItemDALSqlServer
 	Private Sub INCMSubItemDAL__atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INCMSubItemDAL._atualizarCheckSumDeTabelaPAF
 
 		Dim comando As DbCommand
-		comando = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		comando = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			comando.ExecuteNonQuery()
@@ -700,7 +700,7 @@ Public Class NCMSubItemDALSqlServer
 
 	End Function
 
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
 		Dim sql As String = NCMSubItemDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 		Dim comando As New SqlClient.SqlCommand(sql, conexao)

@@ -386,7 +386,7 @@ Public Class NCMSubPosicaoCESTDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INCMSubPosicaoCESTDAL._atualizarCheckSumDeTabelaPAF
         Dim cmdNCMSubPosicaoCESTAtualizarCkSum As System.Data.Common.DbCommand
-        cmdNCMSubPosicaoCESTAtualizarCkSum = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmdNCMSubPosicaoCESTAtualizarCkSum = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmdNCMSubPosicaoCESTAtualizarCkSum.ExecuteNonQuery()
 
@@ -529,7 +529,7 @@ Public Class NCMSubPosicaoCESTDALSqlServer
     ''' <summary>
     ''' No parameters are declared, so the table checksum statement must not reference any.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim consultaSQL = NCMSubPosicaoCESTDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Return New SqlCommand(consultaSQL, conexao)

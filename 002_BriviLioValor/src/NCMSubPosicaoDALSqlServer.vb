@@ -419,7 +419,7 @@ Public Class NCMSubPosicaoDALSqlServer
 
         Dim cmd As DbCommand
         With BDados
-            cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
         End With
 
         Try
@@ -573,7 +573,7 @@ Public Class NCMSubPosicaoDALSqlServer
     ''' <summary>
     ''' Builds the parameterless command that recomputes the table checksum.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim COMANDO_SQL As String = NCMSubPosicaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

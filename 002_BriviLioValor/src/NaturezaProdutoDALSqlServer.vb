@@ -398,7 +398,7 @@ Public Class NaturezaProdutoDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INaturezaProdutoDAL._atualizarCheckSumDeTabelaPAF
         Dim UpDateCheckSum As DbCommand
-        UpDateCheckSum = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        UpDateCheckSum = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             UpDateCheckSum.ExecuteNonQuery()
@@ -726,7 +726,7 @@ Public Class NaturezaProdutoDALSqlServer
     ''' Builds the whole-table checksum update. It takes no parameters, so nothing needs filling
     ''' before it runs.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim sql As String
         Dim UpDateCheckSum As DbCommand

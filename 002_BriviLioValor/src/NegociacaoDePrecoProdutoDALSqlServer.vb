@@ -351,7 +351,7 @@ Public Class NegociacaoDePrecoProdutoDALSqlServer
 	End Sub
 
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INegociacaoDePrecoProdutoDAL._atualizarCheckSumDeTabelaPAF
-		Dim sqlComm As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim sqlComm As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 		Try
 			sqlComm.ExecuteNonQuery()
 		Catch ex As SqlException
@@ -458,7 +458,7 @@ Public Class NegociacaoDePrecoProdutoDALSqlServer
 		Return sqlComm
 	End Function
 
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 		Dim sqlComm As DbCommand
 
 		Return sqlComm

@@ -952,7 +952,7 @@ Partial Public Class NotaEntradaDALSqlServer
     Private Sub INotaEntradaDAL_atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INotaEntradaDAL._atualizarCheckSumDeTabelaPAF
         Dim cmd As Common.DbCommand
 
-        cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
 

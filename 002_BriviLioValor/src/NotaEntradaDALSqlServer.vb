@@ -178,9 +178,9 @@ Partial Public Class NotaEntradaDALSqlServer
     ''' Builds the table-wide checksum statement. It takes no parameters, so nothing needs assigning
     ''' before it runs.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As System.Data.Common.DbCommand
         Dim cmdSQL As String = NotaEntradaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF = New SqlClient.SqlCommand(cmdSQL, conexao)
+        _obterComandoAtualizarCheckSumDeTabelaPAF = New SqlClient.SqlCommand(cmdSQL, conexao)
 
     End Function
 #End Region

@@ -279,7 +279,7 @@ Implements INotaSaidaDAL
     ''' Builds the command that refreshes the checksum kept for the whole table. It takes no
     ''' parameters, so one execution covers the table rather than a single row.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim sql As String
         sql = NotaSaidaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

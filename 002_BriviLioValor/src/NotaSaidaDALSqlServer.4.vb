@@ -257,7 +257,7 @@ Partial Public Class NotaSaidaDALSqlServer
     ''' the command built for the current connection.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INotaSaidaDAL._atualizarCheckSumDeTabelaPAF
-        Dim oComando As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim oComando As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         With oComando
             Try
                 .ExecuteNonQuery()

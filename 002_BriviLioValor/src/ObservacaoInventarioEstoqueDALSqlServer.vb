@@ -385,7 +385,7 @@ Public Class ObservacaoInventarioEstoqueDALSqlServer
 
         Dim dqCM As DbCommand
 
-        dqCM = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        dqCM = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             dqCM.ExecuteNonQuery()
@@ -552,7 +552,7 @@ Public Class ObservacaoInventarioEstoqueDALSqlServer
     ''' <summary>
     ''' Builds the parameterless table checksum command used by _atualizarCheckSumDeTabelaPAF.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sSQL As String
         Dim dqCM As SqlCommand
 

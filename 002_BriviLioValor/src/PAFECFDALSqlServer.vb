@@ -302,7 +302,7 @@ Public Class PAFECFDALSqlServer
     ''' Recomputes the checksum over the whole table. It takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IPAFECFDAL._atualizarCheckSumDeTabelaPAF
-        Dim loCmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim loCmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             loCmd.ExecuteNonQuery()
@@ -434,7 +434,7 @@ Public Class PAFECFDALSqlServer
     ''' <summary>
     ''' Returns a command with no parameters for the table-wide checksum update.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim lsSql As String = PAFECFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim loCmd As New SqlCommand(lsSql, conexao)
 

@@ -431,7 +431,7 @@ Public Class PagamentoDALSqlServer
 		Dim cmd As DbCommand
 
 		' This recomputes the checksum over the whole table, so it runs without parameters.
-		cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			cmd.ExecuteNonQuery()
@@ -635,7 +635,7 @@ Public Class PagamentoDALSqlServer
 
 	End Function
 
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As System.Data.Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As System.Data.Common.DbCommand
 
 		Dim SQL As String = PagamentoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 		Dim cmd As New SqlCommand(SQL, conexao)

@@ -340,7 +340,7 @@ Public Class PagamentoDeDespesaDALSqlServer
     ''' Takes no keys and recomputes the checksum over the whole table.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IPagamentoDeDespesaDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmdSQL As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmdSQL As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmdSQL.ExecuteNonQuery()
         Catch sqlExcecao As SqlException
@@ -486,7 +486,7 @@ Public Class PagamentoDeDespesaDALSqlServer
     ''' <summary>
     ''' Has no parameters because the table checksum update covers every row.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String = PagamentoDeDespesaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmdSQL As New SqlClient.SqlCommand(SQL, conexao)
         Return cmdSQL

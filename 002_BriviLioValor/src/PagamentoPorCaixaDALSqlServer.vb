@@ -433,7 +433,7 @@ Public Class PagamentoPorCaixaDALSqlServer
 
         Dim Comando As DbCommand
 
-        Comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Comando.ExecuteNonQuery()
@@ -624,7 +624,7 @@ Public Class PagamentoPorCaixaDALSqlServer
     ''' <summary>
     ''' The whole-table checksum update has no parameters, so nothing is added to the command.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim strSQL As String = _selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Comando As New SqlCommand(strSQL, CType(conexao, SqlConnection))

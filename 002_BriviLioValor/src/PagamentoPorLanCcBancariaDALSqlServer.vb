@@ -306,7 +306,7 @@ Public Class PagamentoPorLanCcBancariaDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IPagamentoPorLanCcBancariaDAL._atualizarCheckSumDeTabelaPAF
         Dim cmd As DbCommand
 
-        cmd = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -531,7 +531,7 @@ Public Class PagamentoPorLanCcBancariaDALSqlServer
     ''' <summary>
     ''' The command has no parameters because the update covers the whole table.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim cmd As SqlCommand
         Dim SQL As String
         SQL = PagamentoPorLanCcBancariaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

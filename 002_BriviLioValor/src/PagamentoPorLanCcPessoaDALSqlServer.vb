@@ -102,8 +102,8 @@ Public Class PagamentoPorLanCcPessoaDALSqlServer
 
     End Function
 
-    '_obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF Soma de verificação
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    '_obterComandoAtualizarCheckSumDeTabelaPAF Soma de verificação
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim stSql As String = PagamentoPorLanCcPessoaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
@@ -611,7 +611,7 @@ Public Class PagamentoPorLanCcPessoaDALSqlServer
     ''' </summary>
     Public Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IPagamentoPorLanCcPessoaDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()

@@ -71,7 +71,7 @@ Public Class ParametroCurvaABCDALSqlServer
     ''' Builds the command that writes the checksum of the whole table. It takes no parameters,
     ''' so it always acts on the entire table.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String = ParametroCurvaABCDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Return New SqlCommand(SQL, conexao)
     End Function
@@ -511,7 +511,7 @@ Public Class ParametroCurvaABCDALSqlServer
     ''' <remarks></remarks>
     Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IParametroCurvaABCDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmdUpdate As DbCommand = _obterComandotualizarCheckSumDeTabelaPAF(BDados.Conexao)
+        Dim cmdUpdate As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             ' Recomputes and stores the table checksum. It takes no key, so it is not tied to
             ' any one record.

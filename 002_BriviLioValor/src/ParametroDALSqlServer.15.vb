@@ -400,7 +400,7 @@ Partial Public Class ParametroDALSqlServer : Implements IParametroDAL
     ''' Builds the table-level checksum command with no parameters. It works on the table as a whole
     ''' rather than on one row.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         Dim Sql As String = ParametroDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Return New SqlClient.SqlCommand(Sql, CType(conexao, SqlClient.SqlConnection))
     End Function

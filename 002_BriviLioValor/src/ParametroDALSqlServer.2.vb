@@ -137,7 +137,7 @@ Partial Public Class ParametroDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IParametroDAL._atualizarCheckSumDeTabelaPAF
         ' Rewrites the table-level checksum from the prebuilt command. Run it after any change
         ' to the protected rows, or the table check below will no longer return zero.
-        Dim Cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Cmd.ExecuteNonQuery()

@@ -406,7 +406,7 @@ Public Class ParametroLmcDALSqlServer
     ''' </summary>
     Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IParametroLmcDAL._atualizarCheckSumDeTabelaPAF
         Dim cmd As System.Data.Common.DbCommand
-        cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmd.ExecuteNonQuery()
 
@@ -561,7 +561,7 @@ Public Class ParametroLmcDALSqlServer
     ''' <summary>
     ''' Wraps the table checksum update SQL. It takes no parameters, so none are declared.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         Dim sql As String = ParametroLmcDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 

@@ -770,7 +770,7 @@ Public Class PerdaComunicacaoBicoDALSqlServer
     ''' <param name="conexao"></param>
     ''' <returns>DbCommand</returns>
     ''' <remarks>10/01/2009</remarks>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim stringSQL As String = AdministradoraCartaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim myCommand As New SqlClient.SqlCommand(stringSQL, conexao)
         Return myCommand

@@ -742,7 +742,7 @@ Public Class PessoaDALSqlServer : Implements IPessoaDAL
 		''' Takes no parameters; the command text alone decides what is updated.
 		''' </summary>
 		Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IPessoaDAL._atualizarCheckSumDeTabelaPAF
-			Dim _Cmd As Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+			Dim _Cmd As Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 			Try
 				_Cmd.ExecuteNonQuery()
@@ -911,7 +911,7 @@ Public Class PessoaDALSqlServer : Implements IPessoaDAL
 			Return _Cmd
 		End Function
 
-		Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+		Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
 			Dim _Sql As String = PessoaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 			Dim _Cmd As New SqlClient.SqlCommand(_Sql, CType(conexao, SqlClient.SqlConnection))
 

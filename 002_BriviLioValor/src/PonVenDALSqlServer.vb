@@ -388,7 +388,7 @@ Public Class PonVenDALSqlServer
         Dim cmmUpdate As Common.DbCommand
         ' Takes no parameters, so the checksum it updates covers the table as a whole rather than
         ' a single row.
-        cmmUpdate = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmmUpdate = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         ' Executa
         Try
             cmmUpdate.ExecuteNonQuery()
@@ -553,7 +553,7 @@ Public Class PonVenDALSqlServer
     ''' </summary>
     ''' <param name="conexao"></param>
     ''' <remarks></remarks>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim strSQL As String
         strSQL = PonVenDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmmSQL As New SqlClient.SqlCommand(strSQL, conexao)

@@ -554,7 +554,7 @@ Public Class PontoFuncionarioDALSqlServer
        Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IPontoFuncionarioDAL._atualizarCheckSumDeTabelaPAF
 
            Dim cmm As Data.Common.DbCommand
-           cmm = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+           cmm = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
            Try
                cmm.ExecuteNonQuery()
@@ -761,7 +761,7 @@ Public Class PontoFuncionarioDALSqlServer
        ''' Builds the table-checksum update with no parameters. The SQL text must therefore not
        ''' reference any.
        ''' </summary>
-       Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+       Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
 
            Dim strSql As String
            Dim cmm As SqlCommand

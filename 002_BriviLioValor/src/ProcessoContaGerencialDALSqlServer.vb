@@ -248,7 +248,7 @@ Public Class ProcessoContaGerencialDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IProcessoContaGerencialDAL._atualizarCheckSumDeTabelaPAF
         Dim cmmAtualizar As DbCommand
-        cmmAtualizar = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmmAtualizar = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmmAtualizar.ExecuteNonQuery()
         Catch ex As System.Data.SqlClient.SqlException
@@ -365,7 +365,7 @@ Public Class ProcessoContaGerencialDALSqlServer
     ''' Builds the table-checksum update command. No parameters are added because the statement
     ''' covers the whole table.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sqlAtualizar As String
         Dim cmmAtualizar As System.Data.SqlClient.SqlCommand
         sqlAtualizar = ProcessoContaGerencialDALSQL._selectUpDateCheckSumDeTabelaPAFSQL

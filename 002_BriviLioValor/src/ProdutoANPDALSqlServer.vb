@@ -454,7 +454,7 @@ Public Class ProdutoANPDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IProdutoANPDAL._atualizarCheckSumDeTabelaPAF
 
         ' The command has no parameters and acts on the whole table.
-        Dim cmd As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         ' executa o comando
         Try
@@ -680,14 +680,14 @@ Public Class ProdutoANPDALSqlServer
 
 #End Region
 
-#Region " _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF "
+#Region " _obterComandoAtualizarCheckSumDeTabelaPAF "
 
     ''' <summary>
     ''' Retorna um objeto Command que permitirá a alteração do Checksum a partir dos dados de produto de ANP na tabela
     ''' </summary>
     ''' <param name="conexao">Conexão com o banco de dados</param>
     ''' <returns>Objeto Command</returns>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         ' obtém comando sql update
         Dim sql As String = ProdutoANPDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

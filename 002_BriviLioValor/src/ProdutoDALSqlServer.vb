@@ -937,7 +937,7 @@ Public Class ProdutoDALSqlServer
             '
             ' -- Cria comando
             ' --
-            Dim comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
             '
             ' -- Executa comando
             ' --
@@ -1508,7 +1508,7 @@ Public Class ProdutoDALSqlServer
         Return comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         '
         ' -- Obtém SQL Update
         ' --

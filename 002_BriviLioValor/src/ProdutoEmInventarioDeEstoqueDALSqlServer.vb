@@ -85,7 +85,7 @@ Public Class ProdutoEmInventarioDeEstoqueDALSqlServer
     ''' <summary>
     ''' The table checksum command takes no parameters and acts on the whole table.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         Dim _cmd As Data.Common.DbCommand
         Dim _sql As String
         _sql = ProdutoEmInventarioDeEstoqueDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
@@ -478,7 +478,7 @@ Public Class ProdutoEmInventarioDeEstoqueDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IProdutoEmInventarioDeEstoqueDAL._atualizarCheckSumDeTabelaPAF
         Dim _cmd As System.Data.Common.DbCommand
-        _cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        _cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             _cmd.ExecuteNonQuery()

@@ -373,7 +373,7 @@ Public Class ProdutoFornecedorDALSqlServer
     ''' Recomputes the table-level checksum; the statement takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IProdutoFornecedorDAL._atualizarCheckSumDeTabelaPAF
-        Dim comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             comando.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -501,7 +501,7 @@ Public Class ProdutoFornecedorDALSqlServer
         Return comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim sql As String = ProdutoFornecedorDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlClient.SqlCommand(sql, conexao)
         Return comando

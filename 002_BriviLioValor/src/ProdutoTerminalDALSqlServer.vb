@@ -322,7 +322,7 @@ Public Class ProdutoTerminalDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IProdutoTerminalDAL._atualizarCheckSumDeTabelaPAF
         With BDados
-            Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
 
             Try
                 cmd.ExecuteNonQuery()
@@ -458,7 +458,7 @@ Public Class ProdutoTerminalDALSqlServer
     ''' <summary>
     ''' The name is used by _atualizarCheckSumDeTabelaPAF and must match that call.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = ProdutoTerminalDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim cmd As New SqlCommand(sql, conexao)
         Return cmd

@@ -422,7 +422,7 @@ Public Class ProdutoTransferenciaDALSqlServer
 	''' Recomputes the checksum of the whole table. The command takes no parameters.
 	''' </summary>
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As Comum.BancoDeDados) Implements IProdutoTransferenciaDAL._atualizarCheckSumDeTabelaPAF
-		Dim cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			cmd.ExecuteNonQuery()
@@ -593,7 +593,7 @@ Public Class ProdutoTransferenciaDALSqlServer
 	''' Contém o padrão para atualizão do checksum da tabela.
 	''' </summary>
 	''' <param name="conexao">Objeto de conexão com o banco de dados</param>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 		' No parameters are added, because the table checksum SQL takes none.
 		Dim sqlComando As String = ProdutoTransferenciaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 		Dim cmd As New SqlCommand(sqlComando, CType(conexao, SqlConnection))

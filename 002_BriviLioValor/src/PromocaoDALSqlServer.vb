@@ -503,7 +503,7 @@ Public Class PromocaoDALSqlServer
     End Sub
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IPromocaoDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -667,7 +667,7 @@ Public Class PromocaoDALSqlServer
     ''' Builds the whole-table checksum update. No parameters are declared, so the SQL it runs must
     ''' need none.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim query As String = _selectUpDateCheckSumDeTabelaPAFSQL()
 
         Return New SqlCommand(query, conexao)

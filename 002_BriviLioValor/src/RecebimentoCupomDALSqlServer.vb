@@ -421,7 +421,7 @@ Public Class RecebimentoCupomDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRecebimentoCupomDAL._atualizarCheckSumDeTabelaPAF
         Dim cmd As Common.DbCommand
-        cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -628,7 +628,7 @@ Public Class RecebimentoCupomDALSqlServer
     ''' <summary>
     ''' Builds the whole-table checksum command, which has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim select_ As String = RecebimentoCupomDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim cmd As New SqlCommand(select_, CType(conexao, SqlConnection))
 

@@ -886,7 +886,7 @@ Public Class RecebimentoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRecebimentoDAL._atualizarCheckSumDeTabelaPAF
         Dim _comando As Data.Common.DbCommand
         With BDados
-            _comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            _comando = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
         End With
 
         Try
@@ -1939,7 +1939,7 @@ Public Class RecebimentoDALSqlServer
     ''' The table checksum statement is built without parameters and is run as it stands by
     ''' _atualizarCheckSumDeTabelaPAF.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
 
         Dim _sql As String = RecebimentoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim _comando As New SqlClient.SqlCommand(_sql, conexao)

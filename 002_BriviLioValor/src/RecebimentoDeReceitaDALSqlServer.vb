@@ -250,7 +250,7 @@ Public Class RecebimentoDeReceitaDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRecebimentoDeReceitaDAL._atualizarCheckSumDeTabelaPAF
         ' This command takes no parameters, so it acts on the table as a whole rather than on one
         ' entry.
-        Dim CMD As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim CMD As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             CMD.ExecuteNonQuery()
         Catch ex As SqlException
@@ -365,7 +365,7 @@ Public Class RecebimentoDeReceitaDALSqlServer
         Return CMD
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim SQL As String = RecebimentoDeReceitaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim CMD As New SqlClient.SqlCommand(SQL, CType(conexao, SqlClient.SqlConnection))
         Return CMD

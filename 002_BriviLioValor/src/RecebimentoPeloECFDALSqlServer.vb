@@ -603,7 +603,7 @@ Public Class RecebimentoPeloECFDALSqlServer
     Private Overloads Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRecebimentoPeloECFDAL._atualizarCheckSumDeTabelaPAF
         '-- Crindo objeto de comando com a instrução SQL
         Dim cmd As DbCommand
-        cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         '-- Executar instrução SQL
         Try
@@ -830,7 +830,7 @@ Public Class RecebimentoPeloECFDALSqlServer
     ''' Builds the table-checksum command; no parameters are declared, since the statement covers
     ''' the whole table.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         '-- Definindo comando SQL a ser executado
         Dim comandoSQL As String = RecebimentoPeloECFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

@@ -333,7 +333,7 @@ Public Class RecebimentoPorCaixaDALSqlServer
     ''' it is meant to cover.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRecebimentoPorCaixaDAL._atualizarCheckSumDeTabelaPAF
-        Dim Comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             Comando.ExecuteNonQuery()
         Catch ex As Data.SqlClient.SqlException
@@ -459,7 +459,7 @@ Public Class RecebimentoPorCaixaDALSqlServer
     ''' <summary>
     ''' The command carries no parameters because it covers the whole table.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         Dim SQL As String = RecebimentoPorCaixaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Comando As New Data.SqlClient.SqlCommand(SQL, conexao)
 

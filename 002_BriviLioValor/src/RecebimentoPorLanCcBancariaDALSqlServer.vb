@@ -397,7 +397,7 @@ Public Class RecebimentoPorLanCcBancariaDALSqlServer
 #Region "[ AtualizarCheckSumDeTabelaPAF ]"
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRecebimentoPorLanCcBancariaDAL._atualizarCheckSumDeTabelaPAF
         ' Takes no parameters; the statement works on the table as a whole.
-        Dim cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -549,7 +549,7 @@ Public Class RecebimentoPorLanCcBancariaDALSqlServer
     ''' Returns a parameterless command for the table-level checksum update used by
     ''' _atualizarCheckSumDeTabelaPAF.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sSQL As String = RecebimentoPorLanCcBancariaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlCommand(sSQL, DirectCast(conexao, SqlConnection))
 

@@ -512,7 +512,7 @@ Public Class RecebimentoPorLanCcPessoaDALSqlServer
   ''' </summary>
   Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRecebimentoPorLanCcPessoaDAL._atualizarCheckSumDeTabelaPAF
     Dim _Comando As System.Data.Common.DbCommand
-    _Comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+    _Comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
     Try
       _Comando.ExecuteNonQuery()
@@ -695,7 +695,7 @@ Public Class RecebimentoPorLanCcPessoaDALSqlServer
   ''' <summary>
   ''' Creates the table-wide check-sum command, which has no parameters.
   ''' </summary>
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
     Dim _SQLComando As String = RecebimentoPorLanCcPessoaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
     Dim _comando As New SqlClient.SqlCommand(_SQLComando, CType(conexao, SqlClient.SqlConnection))
 

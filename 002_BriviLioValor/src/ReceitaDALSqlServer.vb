@@ -418,7 +418,7 @@ Public Class ReceitaDALSqlServer
     Sub AtualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IReceitaDAL._atualizarCheckSumDeTabelaPAF
         Dim Cmd As DbCommand
         ' No parameters are bound, so nothing here limits the statement to one user or one entry.
-        Cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Cmd.ExecuteNonQuery()
@@ -731,7 +731,7 @@ Public Class ReceitaDALSqlServer
         Return Cmd
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim CmdString As String
         CmdString = ReceitaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Cmd As New SqlCommand(CmdString, conexao)

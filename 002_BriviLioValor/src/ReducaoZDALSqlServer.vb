@@ -1552,7 +1552,7 @@ Public Class ReducaoZDALSqlServer
 
         Dim cmdUpdate As System.Data.Common.DbCommand
 
-        cmdUpdate = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmdUpdate = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmdUpdate.ExecuteNonQuery()
@@ -1972,7 +1972,7 @@ Public Class ReducaoZDALSqlServer
     ''' No parameters are declared. If _selectUpDateCheckSumDeTabelaPAFSQL referenced any variable,
     ''' SQL Server would reject the batch as undeclared.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection _
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection _
                                                         ) As System.Data.Common.DbCommand
         Dim strSQL As String
         Dim cmdUpdate As SqlCommand

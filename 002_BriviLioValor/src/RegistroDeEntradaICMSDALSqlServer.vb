@@ -842,7 +842,7 @@ Public Class RegistroDeEntradaICMSDALSqlServer
     Private Sub [_atualizarCheckSumDeTabelaPAF] _
                             (ByRef BDados As BancoDeDados) Implements IRegistroDeEntradaICMSDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAF(BDados.Conexao)
+        Dim comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Call comando.ExecuteNonQuery()
@@ -1202,7 +1202,7 @@ Public Class RegistroDeEntradaICMSDALSqlServer
     ''' <summary>
     ''' Prepares the table checksum update, which takes no parameters.
     ''' </summary>
-    Private Function [_obterComandotualizarCheckSumDeTabelaPAF] _
+    Private Function [_obterComandoAtualizarCheckSumDeTabelaPAF] _
                            (ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         Dim SQLSelect As String

@@ -448,7 +448,7 @@ Public Class RegistroDeSaidaICMSDALSqlServer
     ''' table.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRegistroDeSaidaICMSDAL._atualizarCheckSumDeTabelaPAF
-        Dim _comando As Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim _comando As Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             _comando.ExecuteNonQuery()
         Catch ex As Data.SqlClient.SqlException
@@ -621,7 +621,7 @@ Public Class RegistroDeSaidaICMSDALSqlServer
     ''' <summary>
     ''' Builds the command for the table checksum update, which has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         Dim consultaSQL As String = RegistroDeSaidaICMSDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim _comando As New Data.SqlClient.SqlCommand(consultaSQL, conexao)
         Return _comando

@@ -308,7 +308,7 @@ Public Class RegistroE2DALSqlServer
     End Sub
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRegistroE2DAL._atualizarCheckSumDeTabelaPAF
-        Dim cm As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cm As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 
         Try
@@ -417,7 +417,7 @@ Public Class RegistroE2DALSqlServer
         Return cm
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As DbCommand
         Dim Sql As String = RegistroE2DALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
         Dim cm As New SqlCommand(Sql, conexao)

@@ -259,7 +259,7 @@ Public Class RegistroE3DALSqlServer
     ''' </summary>
     ''' <param name="BDados">Estancia do Banco da Dados</param>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRegistroE3DAL._atualizarCheckSumDeTabelaPAF
-        Dim Comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Comando.ExecuteNonQuery()
@@ -369,7 +369,7 @@ Public Class RegistroE3DALSqlServer
         Return DBCom
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strFuncaoSQL = RegistroE3DALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
         Return New System.Data.SqlClient.SqlCommand(strFuncaoSQL, conexao)

@@ -247,7 +247,7 @@ Public Class RegistroExcluidoDALSqlServer
     Private Sub IRegistroExcluidoDAL_atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRegistroExcluidoDAL._atualizarCheckSumDeTabelaPAF
         Dim _cmmComando As DbCommand
         ' Builds the command that stores the table-level checksum.
-        _cmmComando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        _cmmComando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             _cmmComando.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -358,7 +358,7 @@ Public Class RegistroExcluidoDALSqlServer
     ''' <summary>
     ''' The command wraps _selectUpDateCheckSumDeTabelaPAFSQL with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim _strSQL As String = _
             RegistroExcluidoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim _cmmComando As New SqlClient.SqlCommand(_strSQL, DirectCast(conexao, SqlClient.SqlConnection))

@@ -227,7 +227,7 @@ Public Class RelFinanceiro1DALSqlServer
     ''' Runs the table checksum update statement, which takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRelFinanceiro1DAL._atualizarCheckSumDeTabelaPAF
-        Dim sqlComando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim sqlComando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             sqlComando.ExecuteNonQuery()
@@ -332,7 +332,7 @@ Public Class RelFinanceiro1DALSqlServer
         Return sqlComando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String = RelFinanceiro1DALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
         Dim sqlComando As New SqlCommand(SQL, CType(conexao, SqlConnection))

@@ -557,7 +557,7 @@ Public Class RelatorioDALSqlServer
     ''' every entry the SQL reaches.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRelatorioDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 
         Try
@@ -714,7 +714,7 @@ Public Class RelatorioDALSqlServer
     ''' <summary>
     ''' Builds the command for the table-wide checksum update. It has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim sql As String = RelatorioDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Return New SqlClient.SqlCommand(sql, conexao)
     End Function

@@ -324,7 +324,7 @@ Public Class ResgateDeChequeDALSqlServer
     ''' _validarCheckSumDeTabelaPAF compares against the current rows.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IResgateDeChequeDAL._atualizarCheckSumDeTabelaPAF
-        Dim comando As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAF(BDados.Conexao)
+        Dim comando As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             comando.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -489,7 +489,7 @@ Public Class ResgateDeChequeDALSqlServer
     ''' <summary>
     ''' No parameters are added, because the table checksum covers all rows.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = ResgateDeChequeDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlClient.SqlCommand(sql, DirectCast(conexao, System.Data.SqlClient.SqlConnection))
         Return cmd

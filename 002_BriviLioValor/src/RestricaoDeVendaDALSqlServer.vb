@@ -318,7 +318,7 @@ Public Class RestricaoDeVendaDALSqlServer
     End Sub
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRestricaoDeVendaDAL._atualizarCheckSumDeTabelaPAF
-        Dim Cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAF(BDados.Conexao)
+        Dim Cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             Cmd.ExecuteNonQuery()
         Catch ex As SqlException
@@ -457,7 +457,7 @@ Public Class RestricaoDeVendaDALSqlServer
         Return Cmd
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim Sql As String = RestricaoDeVendaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim Cmd As New SqlCommand(Sql, CType(conexao, SqlConnection))

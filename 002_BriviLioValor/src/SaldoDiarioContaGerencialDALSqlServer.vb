@@ -284,7 +284,7 @@ Public Class SaldoDiarioContaGerencialDALSqlServer
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ISaldoDiarioContaGerencialDAL._atualizarCheckSumDeTabelaPAF
         ' This command takes no parameters and covers the whole table, not one row.
-        Dim cmd As SqlCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As SqlCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -444,7 +444,7 @@ Public Class SaldoDiarioContaGerencialDALSqlServer
     ''' <summary>
     ''' This returns the table checksum update as a plain command with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim SQL As String = SaldoDiarioContaGerencialDALSql._selectUpDateCheckSumDeTabelaPAFSQL()
         Return New SqlCommand(SQL, conexao)
     End Function

@@ -472,7 +472,7 @@ Public Class SangriaNaoRegistradaDALSqlServer
     ''' </summary>
     Private Sub ISangriaNaoRegistradaDAL_atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ISangriaNaoRegistradaDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 
         Try
@@ -729,7 +729,7 @@ Public Class SangriaNaoRegistradaDALSqlServer
     ''' <summary>
     ''' Table-wide checksum command with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String
         SQL = SangriaNaoRegistradaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlCommand(SQL, CType(conexao, SqlConnection))

@@ -564,7 +564,7 @@ Public Class SaqueConBanDALSqlServer
     ''' Updates the table-level checksum. The command takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ISaqueConBanDAL._atualizarCheckSumDeTabelaPAF
-        Dim comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 
         Try
@@ -772,7 +772,7 @@ Public Class SaqueConBanDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         'Define a string de atualização do checksum da tabela no banco de dados
         Dim SQL As String = SaqueConBanDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

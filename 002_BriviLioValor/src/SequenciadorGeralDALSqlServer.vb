@@ -211,7 +211,7 @@ Public Class SequenciadorGeralDALSqlServer
 
   Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ISequenciadorGeralDAL._atualizarCheckSumDeTabelaPAF
     ' Refreshes the checksum of the whole table. The command takes no parameters.
-    Dim Cmd As Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+    Dim Cmd As Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
     Try
       Cmd.ExecuteNonQuery()
     Catch ex As SqlException
@@ -333,7 +333,7 @@ Public Class SequenciadorGeralDALSqlServer
     Return Cmd
   End Function
 
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
     Dim SQL As String
     SQL = SequenciadorGeralDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
     Return New SqlCommand(SQL, CType(conexao, SqlConnection))

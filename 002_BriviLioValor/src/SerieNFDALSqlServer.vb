@@ -425,7 +425,7 @@ Public Class SerieNFDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements _
         ISerieNFDAL._atualizarCheckSumDeTabelaPAF
-        Dim sqlComando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim sqlComando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             sqlComando.ExecuteNonQuery()
         Catch bdExcept As SqlException
@@ -599,7 +599,7 @@ Public Class SerieNFDALSqlServer
     ''' </summary>
     ''' <returns>Objeto SqlCommand</returns>
     ''' <remarks>Antes de executar, sera necessario popular os valores default no parameters.Item("@NmCampo").Value = 0</remarks>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         ' The table checksum command has no parameters, so it can be run as soon as it is
         ' returned.
         Dim sqlSelect As String = SerieNFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

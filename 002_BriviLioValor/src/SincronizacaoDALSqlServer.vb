@@ -385,7 +385,7 @@ Public Class SincronizacaoDALSqlServer
     ''' <summary>
     ''' This command takes no parameters. It refreshes the table-level checksum as a whole.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim commandText As String = SincronizacaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         
@@ -417,7 +417,7 @@ Public Class SincronizacaoDALSqlServer
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ISincronizacaoDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()

@@ -381,7 +381,7 @@ Public Class SisTubulacaoDALSqlServer : Implements BriviLio.Valor.ISisTubulacaoD
     ''' Recomputes the checksum covering the whole table. The command takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ISisTubulacaoDAL._atualizarCheckSumDeTabelaPAF
-        Dim sqlCmd As SqlClient.SqlCommand = DirectCast(_obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao), SqlClient.SqlCommand)
+        Dim sqlCmd As SqlClient.SqlCommand = DirectCast(_obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao), SqlClient.SqlCommand)
         Try
             sqlCmd.ExecuteNonQuery()
         Catch sqlEx As SqlException
@@ -604,7 +604,7 @@ Public Class SisTubulacaoDALSqlServer : Implements BriviLio.Valor.ISisTubulacaoD
         Return sqlCmd
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim comand As String = SisTubulacaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
         Return New SqlClient.SqlCommand(comand, DirectCast(conexao, SqlClient.SqlConnection))

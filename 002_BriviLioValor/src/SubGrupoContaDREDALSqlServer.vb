@@ -395,7 +395,7 @@ Public Class SubGrupoContaDREDALSqlServer
     ''' so run it after row changes and row checksum updates.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ISubGrupoContaDREDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmdExcuterUpDateCheckSum = _obterComandotualizarCheckSumDeTabelaPAF(BDados.Conexao)
+        Dim cmdExcuterUpDateCheckSum = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmdExcuterUpDateCheckSum.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -543,7 +543,7 @@ Public Class SubGrupoContaDREDALSqlServer
     '------------------------------------------------------------------------------------------------------------------------
     ' Método para consultar o Comando Select utilizado para atualizar o CheckSum de tabela
     '
-    Private Function _obterComandotualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         ' No parameters are declared, so the table checksum text must reference none.
         Dim sqlUpdatecheckSumDeTabela = SubGrupoContaDREDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmdUpdatecheckSumDeTabela As New SqlClient.SqlCommand(sqlUpdatecheckSumDeTabela, conexao)

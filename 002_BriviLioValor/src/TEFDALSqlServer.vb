@@ -554,7 +554,7 @@ Public Class TEFDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITEFDAL._atualizarCheckSumDeTabelaPAF
         ' This statement takes no parameters, so it works on the whole table rather than on one
         ' record.
-        Dim cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         With cmd
             Try
                 .ExecuteNonQuery()
@@ -753,7 +753,7 @@ Public Class TEFDALSqlServer
     ''' Returns the table checksum update command with no parameters. The statement text comes
     ''' entirely from TEFDALSQL.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As System.Data.Common.DbCommand
         ' Gerar SQL UPDATE
         Dim cSQLUpDate As String = TEFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

@@ -385,7 +385,7 @@ Public Class TanqueDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITanqueDAL._atualizarCheckSumDeTabelaPAF
         Dim cmd As System.Data.Common.DbCommand
-        cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         With cmd
             Try
                 .ExecuteNonQuery()
@@ -600,7 +600,7 @@ Public Class TanqueDALSqlServer
     ''' <summary>
     ''' The table-level checksum command has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As System.Data.Common.DbCommand
         Dim cmd As System.Data.Common.DbCommand
         Dim sSQL As String
         sSQL = TanqueDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

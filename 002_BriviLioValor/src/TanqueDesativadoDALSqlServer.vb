@@ -433,7 +433,7 @@ Public Class TanqueDesativadoDALSqlServer
   Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITanqueDesativadoDAL._atualizarCheckSumDeTabelaPAF
 
     Dim CMD As DbCommand
-    CMD = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+    CMD = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
     With CMD
       Try
         .ExecuteNonQuery()
@@ -624,13 +624,13 @@ Public Class TanqueDesativadoDALSqlServer
 #End Region
 
 
-#Region "_obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF"
+#Region "_obterComandoAtualizarCheckSumDeTabelaPAF"
 
   ''' <summary>
   ''' The table checksum update uses no parameters, so the command is returned exactly as it is
   ''' built.
   ''' </summary>
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
     Dim SQL As String
     Dim CMD As SqlCommand

@@ -337,7 +337,7 @@ Public Class TerminalDescargaDALSqlServer
 
   Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITerminalDescargaDAL._atualizarCheckSumDeTabelaPAF
     ' This command takes no parameters and acts on the table as a whole, not on one row.
-    Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+    Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
     Try
       cmd.ExecuteNonQuery()
@@ -472,7 +472,7 @@ Public Class TerminalDescargaDALSqlServer
     Return Cmd
   End Function
 
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
     Dim SQL As String = TerminalDescargaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
     Dim Cmd As New SqlClient.SqlCommand(SQL, conexao)
 

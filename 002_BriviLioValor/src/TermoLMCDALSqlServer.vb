@@ -503,7 +503,7 @@ ByRef TermoLMCBO As TermoLMCBO) Implements ITermoLMCDAL._atualizarCheckSumDeRegi
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITermoLMCDAL._atualizarCheckSumDeTabelaPAF
 
         ' The table-level command takes no parameters, so it is not tied to a single term.
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -712,7 +712,7 @@ ByRef TermoLMCBO As TermoLMCBO) As Boolean Implements ITermoLMCDAL._validarCheck
 #End Region
 #Region "Comando para Update de CheckSum de Uma tabela PAF"
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim strSQL As String = TermoLMCDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

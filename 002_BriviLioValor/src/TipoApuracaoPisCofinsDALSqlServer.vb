@@ -232,7 +232,7 @@ Public Class TipoApuracaoPisCofinsDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoApuracaoPisCofinsDAL._atualizarCheckSumDeTabelaPAF
         ' The command takes no parameters and works on the whole table. Run it after record
         ' changes so the table checksum reflects them.
-        Dim Cmd As Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Cmd As Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Cmd.ExecuteNonQuery()
@@ -345,7 +345,7 @@ Public Class TipoApuracaoPisCofinsDALSqlServer
         Return Cmd
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim SQL As String = TipoApuracaoPisCofinsDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Return New SqlClient.SqlCommand(SQL, CType(conexao, SqlConnection))
     End Function

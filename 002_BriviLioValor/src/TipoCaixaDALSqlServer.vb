@@ -279,7 +279,7 @@ Public Class TipoCaixaDALSqlServer
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoCaixaDAL._atualizarCheckSumDeTabelaPAF
         ' This command takes no parameters, so the whole statement comes from
         ' _selectUpDateCheckSumDeTabelaPAFSQL.
-        Dim comand As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAF(BDados.Conexao)
+        Dim comand As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 		
 		Try
 
@@ -402,7 +402,7 @@ Public Class TipoCaixaDALSqlServer
 
     End Function
 	
-	Private Function _obterComandotualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim sql As String = TipoCaixaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
 		Dim cmd As New SqlClient.SqlCommand(sql, conexao)

@@ -331,7 +331,7 @@ Public Class TipoCartaFreteDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoCartaFreteDAL._atualizarCheckSumDeTabelaPAF
         Dim Comando As DbCommand
         With BDados
-            Comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Comando = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
         End With
         Try
             Comando.ExecuteNonQuery()
@@ -452,7 +452,7 @@ Public Class TipoCartaFreteDALSqlServer
     ''' Builds the table checksum command. It takes no parameters, unlike the per-record checksum
     ''' command.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String = TipoCartaFreteDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlCommand(SQL, conexao)
         Return cmd

@@ -318,7 +318,7 @@ Public Class TipoCartaoClienteDALSqlServer
 
 		' No parameters are added, so this command works on the table as a whole rather than on
 		' one record.
-		Dim comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			comando.ExecuteNonQuery()
@@ -455,7 +455,7 @@ Public Class TipoCartaoClienteDALSqlServer
 #End Region
 
 #Region "CheckSumDeTabelaPAF"
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
 		Dim sql As String = TipoCartaoClienteDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 		Dim comando As New SqlCommand(sql, DirectCast(conexao, SqlConnection))

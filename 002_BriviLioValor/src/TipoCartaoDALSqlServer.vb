@@ -329,7 +329,7 @@ Public Class TipoCartaoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoCartaoDAL._atualizarCheckSumDeTabelaPAF
         Dim Comando As Data.Common.DbCommand
         With BDados
-            Comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Comando = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
         End With
 
         Try
@@ -450,7 +450,7 @@ Public Class TipoCartaoDALSqlServer
         Return comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         ' The table-level statement takes no parameters.
         Dim strSQL = TipoCartaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Return New SqlCommand(strSQL, conexao)

@@ -251,7 +251,7 @@ Public Class TipoContaAPagarDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoContaAPagarDAL._atualizarCheckSumDeTabelaPAF
         ' The whole-table checksum takes no parameters, so it covers every row at once.
-        Dim comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             comando.ExecuteNonQuery()
         Catch ex As SqlException
@@ -374,7 +374,7 @@ Public Class TipoContaAPagarDALSqlServer
     ''' <summary>
     ''' Normalmente o desenvolvedor implementa em seu sistema um mecanismo que verifica a integridade dos registros existentes. É uma proteção contra alteração direta de registro no banco de dados, ou até mesmo
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         ' No parameters are added; the statement must need none.
         Dim cmdTxt As String = TipoContaAPagarDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Return New SqlCommand(cmdTxt, conexao)

@@ -311,7 +311,7 @@ Public Class TipoContaAReceberDALSqlServer : Implements ITipoContaAReceberDAL
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoContaAReceberDAL._atualizarCheckSumDeTabelaPAF
 
         ' Recalculates the checksum over the whole table in a single statement.
-        Dim comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -501,7 +501,7 @@ Public Class TipoContaAReceberDALSqlServer : Implements ITipoContaAReceberDAL
     ''' <summary>
     ''' Criar comando para atualizar o check sum da tabela inteira
     ''' </summary>    
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
 
         ' This command takes no parameters and recalculates the checksum of the whole table.

@@ -327,7 +327,7 @@ Public Class TipoCorrecaoNotaSaidaDALSqlServer
     ''' Runs a table-wide checksum statement with no parameters, on the caller's connection.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As Comum.BancoDeDados) Implements ITipoCorrecaoNotaSaidaDAL._atualizarCheckSumDeTabelaPAF
-        Dim comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -457,7 +457,7 @@ Public Class TipoCorrecaoNotaSaidaDALSqlServer
     ''' <summary>
     ''' Builds the table checksum command, which has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String
         sql = TipoCorrecaoNotaSaidaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlCommand(sql, CType(conexao, SqlConnection))

@@ -312,7 +312,7 @@ Public Class TipoCtrcDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoCtrcDAL._atualizarCheckSumDeTabelaPAF
         With BDados
-            Dim sqlComando As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim sqlComando As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
             With sqlComando
                 Try
                     .ExecuteNonQuery()
@@ -435,7 +435,7 @@ Public Class TipoCtrcDALSqlServer
         comando.Parameters.Add("@Cd_TipoCtrc", SqlDbType.Int, 10, "Cd_TipoCtrc")
         Return comando
     End Function
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         ' Takes no parameters and acts on the whole table, not on a single record.
         Dim sSQL As String = TipoCtrcDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Return New SqlCommand(sSQL, conexao)

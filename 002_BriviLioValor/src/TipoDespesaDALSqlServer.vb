@@ -374,7 +374,7 @@ Public Class TipoDespesaDALSqlServer
     ''' Runs the table checksum update SQL, which takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoDespesaDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmdTipoDespesaDAL As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmdTipoDespesaDAL As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmdTipoDespesaDAL.ExecuteNonQuery()
@@ -520,7 +520,7 @@ Public Class TipoDespesaDALSqlServer
     ''' <summary>
     ''' Builds the parameterless table checksum update command.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = TipoDespesaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlClient.SqlCommand(sql, DirectCast(conexao, SqlClient.SqlConnection))
 

@@ -315,7 +315,7 @@ Public Class TipoDivergenciaCaixaDALSqlServer : Implements ITipoDivergenciaCaixa
     ''' Recomputes the checksum that covers the whole table. This command takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoDivergenciaCaixaDAL._atualizarCheckSumDeTabelaPAF
-        Dim dbComando As DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim dbComando As DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             dbComando.ExecuteNonQuery()
@@ -444,7 +444,7 @@ Public Class TipoDivergenciaCaixaDALSqlServer : Implements ITipoDivergenciaCaixa
         Return dbCommand
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSQL As String = TipoDivergenciaCaixaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Return New SqlCommand(strSQL, conexao)
     End Function

@@ -345,7 +345,7 @@ Public Class TipoDocumentoECFDALSqlServer
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoDocumentoECFDAL._atualizarCheckSumDeTabelaPAF
 
 		' Recomputes the checksum of the whole table. The command has no parameters.
-		Dim comand As SqlCommand = DirectCast(_obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao), SqlCommand)
+		Dim comand As SqlCommand = DirectCast(_obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao), SqlCommand)
 
 		Try
 			comand.ExecuteNonQuery()
@@ -517,7 +517,7 @@ Public Class TipoDocumentoECFDALSqlServer
 	''' </summary>
 	''' <param name="conexao">Conexão utilizada</param>
 	''' <returns>DbCommand com o comando de UpDate CheckSumDeRegistroPAF</returns>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
 		' Prepara o comando para efetuar o update
 		Dim stbSelect As String = TipoDocumentoECFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

@@ -248,7 +248,7 @@ Public Class TipoImpostoDALSqlServer : Implements ITipoImpostoDAL
    ''' </summary>
    Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoImpostoDAL._atualizarCheckSumDeTabelaPAF
 
-      Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+      Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 
       Try
@@ -378,7 +378,7 @@ Public Class TipoImpostoDALSqlServer : Implements ITipoImpostoDAL
    ''' <summary>
    ''' Builds the table checksum command, which takes no parameters.
    ''' </summary>
-   Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+   Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
       Dim sSQL As String = TipoImpostoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
       Dim cmd As New SqlCommand(sSQL, conexao)

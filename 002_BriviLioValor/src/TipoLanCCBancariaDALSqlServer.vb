@@ -468,7 +468,7 @@ Public Class TipoLanCCBancariaDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoLanCCBancariaDAL._atualizarCheckSumDeTabelaPAF
 
         With BDados
-            Dim mvarDBCommand As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim mvarDBCommand As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
 
             Try
                 mvarDBCommand.ExecuteNonQuery()
@@ -497,7 +497,7 @@ Public Class TipoLanCCBancariaDALSqlServer
         Return mvarSqlCommand
 
     End Function
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim mvarSQLUpdate As String
         mvarSQLUpdate = TipoLanCCBancariaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

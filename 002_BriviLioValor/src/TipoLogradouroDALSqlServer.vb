@@ -352,7 +352,7 @@ Public Class TipoLogradouroDALSqlServer
    Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoLogradouroDAL._atualizarCheckSumDeTabelaPAF
 
       Dim DbComando As Data.Common.DbCommand
-      DbComando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+      DbComando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
       Try
          DbComando.ExecuteNonQuery()
@@ -511,7 +511,7 @@ Public Class TipoLogradouroDALSqlServer
    ''' <summary>
    ''' Builds the table-wide checksum command on the given connection, with no parameters.
    ''' </summary>
-   Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection _
+   Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection _
                                                                               ) As Data.Common.DbCommand
 
       ' Pega o SQL Padrão

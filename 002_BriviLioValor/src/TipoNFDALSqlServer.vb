@@ -773,7 +773,7 @@ Public Class TipoNFDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoNFDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim dbCommand As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim dbCommand As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             dbCommand.ExecuteNonQuery()
@@ -1041,12 +1041,12 @@ Public Class TipoNFDALSqlServer
 
 #End Region
 
-#Region " _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF "
+#Region " _obterComandoAtualizarCheckSumDeTabelaPAF "
 
     ''' <summary>
     ''' Builds the command for the table checksum refresh, with no parameters added.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim strSql As String = TipoNFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 

@@ -355,7 +355,7 @@ Public Class TipoRecebimentoAceitoEmTipoVendaDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoRecebimentoAceitoEmTipoVendaDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim comando As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -507,7 +507,7 @@ Public Class TipoRecebimentoAceitoEmTipoVendaDALSqlServer
     ''' <summary>
     ''' Builds a command without parameters for the table checksum update.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim sql As String = TipoRecebimentoAceitoEmTipoVendaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 

@@ -834,7 +834,7 @@ Public Class TipoRecebimentoDALSqlServer
         End Try
     End Sub
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoRecebimentoDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmd.ExecuteNonQuery()
         Catch sqlex As SqlException
@@ -1355,7 +1355,7 @@ Public Class TipoRecebimentoDALSqlServer
     ''' <summary>
     ''' The table checksum command takes no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim stSQL As String
         stSQL = TipoRecebimentoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Return New SqlCommand(stSQL, DirectCast(conexao, SqlClient.SqlConnection))

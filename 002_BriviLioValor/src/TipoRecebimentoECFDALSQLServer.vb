@@ -274,7 +274,7 @@ Public Class TipoRecebimentoECFDALSqlServer
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoRecebimentoECFDAL._atualizarCheckSumDeTabelaPAF
         ' This command has no parameters and applies to the whole table, not to one record.
-        Dim Cmd As DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Cmd As DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             Cmd.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -412,7 +412,7 @@ Public Class TipoRecebimentoECFDALSqlServer
         Return command
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim SQL As String = TipoRecebimentoECFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim command As New SqlClient.SqlCommand(SQL, conexao)

@@ -391,7 +391,7 @@ Public Class TipoSaidaChequeDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoSaidaChequeDAL._atualizarCheckSumDeTabelaPAF
         Dim cmm As DbCommand
 
-        cmm = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmm = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         'Iniciar as operações de banco
         Try
@@ -557,7 +557,7 @@ Public Class TipoSaidaChequeDALSqlServer
     ''' <summary>
     ''' The table checksum UPDATE is built with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sqlUpDate As String
         Dim cmm As SqlCommand
 

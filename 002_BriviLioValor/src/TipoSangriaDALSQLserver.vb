@@ -414,7 +414,7 @@ Public Class TipoSangriaDALSqlServer
         With BDados
             ' This command takes no parameters. The table checksum is worked out entirely by the
             ' SQL text.
-            _comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            _comando = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
         End With
         Try
             _comando.ExecuteNonQuery()
@@ -540,7 +540,7 @@ Public Class TipoSangriaDALSqlServer
         End With
         Return comando
     End Function
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim STipoSangriaSQLText As String = TipoSangriaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlClient.SqlCommand(STipoSangriaSQLText, conexao)
         Return comando

@@ -369,7 +369,7 @@ Public Class TipoVendaDALSqlServer
     Private Sub ITipoVendaDAL_AtualizarCheckSumDeTabelaPAFImplementacao(ByRef BDados As BancoDeDados) Implements ITipoVendaDAL._atualizarCheckSumDeTabelaPAF
         Dim Cmd As Common.DbCommand
         With BDados
-            Cmd = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+            Cmd = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         End With
         Try
             Cmd.ExecuteNonQuery()
@@ -494,7 +494,7 @@ Public Class TipoVendaDALSqlServer
     ''' <summary>
     ''' This builds the command that updates the table checksum. It has no parameters to fill.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim SQL As String = TipoVendaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Cmd As New SqlCommand(SQL, CType(conexao, SqlConnection))
         Return Cmd

@@ -268,7 +268,7 @@ Public Class TituloEPatenteDALSqlServer
         Dim cmd As Common.DbCommand
         With BDados
             ' This command takes no parameters; it recomputes the checksum for the whole table.
-            cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
         End With
 
         Try
@@ -389,7 +389,7 @@ Public Class TituloEPatenteDALSqlServer
         Return Cmd
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim strSQLComando As String = TituloEPatenteDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Return New SqlClient.SqlCommand(strSQLComando, conexao)
     End Function

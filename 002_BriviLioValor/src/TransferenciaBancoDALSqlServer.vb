@@ -368,7 +368,7 @@ Public Class TransferenciaBancoDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITransferenciaBancoDAL._atualizarCheckSumDeTabelaPAF
         Dim comando As DbCommand
-        comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 
         Try
@@ -508,7 +508,7 @@ Public Class TransferenciaBancoDALSqlServer
         _obterComandoCheckSumDeRegistroPAF = comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String
 
         sql = TransferenciaBancoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
@@ -516,7 +516,7 @@ Public Class TransferenciaBancoDALSqlServer
         Dim comando As DbCommand
         comando = New SqlCommand(sql, conexao)
 
-        _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF = comando
+        _obterComandoAtualizarCheckSumDeTabelaPAF = comando
     End Function
 
 End Class

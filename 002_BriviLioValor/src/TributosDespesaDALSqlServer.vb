@@ -573,7 +573,7 @@ Public Class TributosDespesaDALSqlServer
         With BDados.Conexao
             Dim dbCmd As DbCommand
             ' cria o comando de atualização do checksum da tabela
-            dbCmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+            dbCmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
             Try
                 dbCmd.ExecuteNonQuery()
@@ -754,7 +754,7 @@ Public Class TributosDespesaDALSqlServer
 
         Return _cmd
     End Function
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim cmdSQL As String = TributosDespesaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
         Dim _cmd As New SqlClient.SqlCommand(cmdSQL, conexao)

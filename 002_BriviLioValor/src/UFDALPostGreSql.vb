@@ -364,7 +364,7 @@ Public Class UFDALPostGreSql
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IUFDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As NpgsqlCommand = CType(_obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao), NpgsqlCommand)
+        Dim cmd As NpgsqlCommand = CType(_obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao), NpgsqlCommand)
 
         Try
             cmd.ExecuteNonQuery()
@@ -515,7 +515,7 @@ Public Class UFDALPostGreSql
     ''' <summary>
     ''' Builds the table-checksum update command, which has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim strSQL As String = UFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 

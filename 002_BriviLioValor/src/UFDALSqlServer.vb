@@ -334,7 +334,7 @@ Public Class UFDALSqlServer
     Sub atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IUFDAL._atualizarCheckSumDeTabelaPAF
 
         Dim comandoSql As Data.Common.DbCommand
-        comandoSql = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        comandoSql = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comandoSql.ExecuteNonQuery()
@@ -473,7 +473,7 @@ Public Class UFDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
 
         Dim SQL As String
         SQL = UFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL

@@ -253,7 +253,7 @@ Public Class UnidadeDALSqlServer
     End Sub
 
     Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IUnidadeDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmd As DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -371,7 +371,7 @@ Public Class UnidadeDALSqlServer
     ''' <summary>
     ''' This command has no parameters, because it refreshes the checksum for the whole table.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim sqlParaEstaOperacao As String = UnidadeDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim cmd As New SqlCommand(sqlParaEstaOperacao, conexao)
         Return cmd

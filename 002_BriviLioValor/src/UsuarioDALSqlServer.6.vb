@@ -34,7 +34,7 @@ Partial Public Class UsuarioDALSqlServer
         Return comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String = UsuarioDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim comando As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand(SQL, conexao)
 

@@ -521,7 +521,7 @@ Public Class ValeDALSqlServer
     ''' Recomputes the table-level checksum. The command binds no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IValeDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmdAtualizar As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmdAtualizar As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         With cmdAtualizar
 
@@ -786,7 +786,7 @@ Public Class ValeDALSqlServer
     ''' <summary>
     ''' Builds the table-level checksum command, which binds no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim sql As String = ValeDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
         Dim cmdExcluir As New SqlCommand(sql, CType(conexao, SqlConnection))

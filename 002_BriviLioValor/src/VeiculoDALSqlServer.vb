@@ -498,7 +498,7 @@ Public Class VeiculoDALSqlServer
     ''' Recomputes the checksum for the whole table. The command has no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IVeiculoDAL._atualizarCheckSumDeTabelaPAF
-        Dim dbCommand As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim dbCommand As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             dbCommand.ExecuteNonQuery()
@@ -792,7 +792,7 @@ Public Class VeiculoDALSqlServer
     ''' <summary>
     ''' Builds the table-wide checksum update, which takes no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim strComando As String = VeiculoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlCommand(strComando, conexao)
 

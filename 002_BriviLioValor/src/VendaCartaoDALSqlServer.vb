@@ -377,7 +377,7 @@ Public Class VendaCartaoDALSqlServer
     End Sub
 
     Protected Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IVendaCartaoDAL._atualizarCheckSumDeTabelaPAF
-        Dim comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         With comando
             Try
                 .ExecuteNonQuery()
@@ -616,7 +616,7 @@ Public Class VendaCartaoDALSqlServer
         Return comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim comando As New SqlCommand("", conexao)
 
         Return comando

@@ -540,7 +540,7 @@ Public Class VendaCartaoPorCupomFiscalDALSqlServer
 	''' </summary>
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IVendaCartaoPorCupomFiscalDAL._atualizarCheckSumDeTabelaPAF
 		Dim cmd As Data.Common.DbCommand
-		cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 
 		Try
@@ -735,7 +735,7 @@ Public Class VendaCartaoPorCupomFiscalDALSqlServer
 	''' <summary>
 	''' The whole-table checksum update needs no parameters.
 	''' </summary>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
 		Dim Sql As String = VendaCartaoPorCupomFiscalDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 		Return New SqlCommand(Sql, conexao)
 	End Function

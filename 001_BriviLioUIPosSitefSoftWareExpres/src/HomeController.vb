@@ -227,7 +227,7 @@ Partial Public Class HomeController
             End If
             ' Step 1 is recorded before the branches. It stays recorded even when a later branch
             ' redirects with an error.
-            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL, 1, NUMERO_SERIE, VERSAO_APL, MODALIDADE_APL, 0, 0, 0, 0, "", 0, 0)
+            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL, Enumerador.NoAndamentoPosSitef.Autenticacao, NUMERO_SERIE, VERSAO_APL, MODALIDADE_APL, 0, 0, 0, 0, "", 0, 0)
             ' Mode 3 comes before the nozzle type. The view asks for code and login, whatever the
             ' nozzle type is.
             If Contexto.ParametroTerminalTEFBO.NoModoIdentificarFrentista = 3 Then
@@ -308,7 +308,7 @@ Partial Public Class HomeController
                     MensagemRetorno = "*  Obrigatorio Login"
                     Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemRetorno})
                 ElseIf Not VerificarSenha(CdFuncionario, Login) Then
-                    MensagemRetorno = "Login ou Usuario invalido para Funcionario de codigo : " & CdFuncionario.ToString()
+                    MensagemRetorno = "Login ou Usuario invalido para Funcionario de codigo : " & CdFuncionario
                     Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemRetorno})
                 End If
             End If
@@ -350,12 +350,12 @@ Partial Public Class HomeController
                 Dim MensagemRetorno As String = "*  Obrigatorio Login"
                 Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemRetorno})
             ElseIf Not VerificarSenha(CdFuncionario, Login) Then
-                Dim MensagemRetorno As String = "Login ou Usuario invalido para Funcionario de codigo : " & CdFuncionario.ToString()
+                Dim MensagemRetorno As String = "Login ou Usuario invalido para Funcionario de codigo : " & CdFuncionario
                 Return RedirectToAction("mensagem", New With {.DsMensagem = MensagemRetorno})
             End If
 
             ' Step 2 is written only after the password check passed.
-            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL, 2, "", "", "", CdFuncionario, 0, 0, 0, "", 0, 0)
+            IncluirOuAlterarTransacaoPosSitef(Contexto.CdPessoaUsuaria, TERMINAL, Enumerador.NoAndamentoPosSitef.Bico, "", "", "", CdFuncionario, 0, 0, 0, "", 0, 0)
             Return View(Abastecimento)
         Catch ex As Exception
             If Contexto.CdPessoaUsuaria <> 0 AndAlso Me._ParametroTerminalTEFBO IsNot Nothing Then

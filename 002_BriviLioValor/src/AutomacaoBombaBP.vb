@@ -982,7 +982,7 @@ Public Class AutomacaoBombaBP
                                         Throw New Exception("O Abastecimento do contador: " & .NoContador.ToString() & " , Bico :" & .CdBico & " , Quantidade: " & .QtLitros & " , Cartão: " & .DsIdentificadorCartao & " , EncerranteFechamento: " & .NoEncerranteFechamento & " não esta com caixa aberto")
                                     End If
                                 End If
-                                If _cartaoRfid().NoTipoIdentificacao = 3 Then
+                                If _cartaoRfid().NoTipoIdentificacao = Enumerador.NoTipoIdentificacaoRfid.Afericao Then
                                     Abastecimento.IcBaixado = True
                                     Abastecimento.IcAfericao = True
                                     Abastecimento.IcBaixaAutomatica = True
@@ -1117,12 +1117,12 @@ Public Class AutomacaoBombaBP
                     '19/02/2018
                     Dim DsNomeDoComputador As String = AutomacaoBombaBO._obterComputadorDaAutomacao(AutomacaoBombaBO)
                     If DsNomeDoComputador = String.Empty Then
-                        Throw New Exception("O nome do computador na tabela AutomacaoBomba esta vazio coloque o nome do computador que o GAB esta sendo executando que é " & My.Computer.Name.ToString())
+                        Throw New Exception("O nome do computador na tabela AutomacaoBomba esta vazio coloque o nome do computador que o GAB esta sendo executando que é " & My.Computer.Name)
                     Else
-                        If DsNomeDoComputador.ToUpper() = My.Computer.Name.ToString().ToUpper() Then
+                        If DsNomeDoComputador.ToUpper() = My.Computer.Name.ToUpper() Then
                             'ok
                         Else
-                            Throw New Exception("O nome do computador na tabela AutomacaoBomba é " & DsNomeDoComputador & " e o nome do computador que o GAB esta sendo executando  é " & My.Computer.Name.ToString() & " esta diferente")
+                            Throw New Exception("O nome do computador na tabela AutomacaoBomba é " & DsNomeDoComputador & " e o nome do computador que o GAB esta sendo executando  é " & My.Computer.Name & " esta diferente")
                         End If
                     End If
                     '22/12/2014
@@ -1346,7 +1346,7 @@ Public Class AutomacaoBombaBP
                     'Bloquear o bico
                     If Item.FlBloquearBico Then
                         '23/02/2018 Os planha encerrante modelo 3 ele gerar o bloqueio de acordo com as informação dela
-                        If AutomacaoBombaBO.CdModeloAutomacaoBombas = 3 OrElse AutomacaoBombaBO.CdModeloAutomacaoBombas = 7 OrElse AutomacaoBombaBO.CdModeloAutomacaoBombas = 8 Then
+                        If AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CBC06Identifid OrElse AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.FusionUsandoDLLComIdentifid OrElse AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.HorustechIdentifid Then
                             '23/02/2018 OS planha encerrante ele gera o bloqueio automaticamente junto com o amarzén
                         Else
                             If AutomacaoBombaBO.IcBloquearBicoQuandoFecharCaixa = True Then

@@ -21,7 +21,7 @@ Public Class AutomacaoCBC04
     Private DsUltimoStatus As String = "IIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIIII"
 
     Private _boAutomacaobombaBO As AutomacaoBombaBO
-    Private _noTipoPorta As Enumerador.TipoPortaAutomacao = 0
+    Private _noTipoPorta As Enumerador.TipoPortaAutomacao = Enumerador.TipoPortaAutomacao.NaoInformado
     Private _BDados As BancoDeDados
     Private _bicoBO As BicoBO
 
@@ -42,7 +42,7 @@ Public Class AutomacaoCBC04
         Get
 
             ' Resolved once and cached. A non-zero port number means serial, zero means network.
-            If (_noTipoPorta = 0) Then
+            If (_noTipoPorta = Enumerador.TipoPortaAutomacao.NaoInformado) Then
 
                 If (Me.AutomacaoBombaBO.NoPortaAutomacao <> 0) Then
                     _noTipoPorta = Enumerador.TipoPortaAutomacao.PortaSerial
@@ -168,7 +168,7 @@ Public Class AutomacaoCBC04
         Else
 
             ' Model 1 has no network path, so a network port type throws here.
-            If (Me.AutomacaoBombaBO.CdModeloAutomacaoBombas = 1) Then
+            If (Me.AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.CBC04) Then
                 Throw New Exception("O modelo de bomba CBC-04 não comunica pela rede")
             Else
                 Return Me.EnviarComandoSocket(DsComando)
@@ -261,7 +261,7 @@ Public Class AutomacaoCBC04
 
         'Checa integridade do Registro
         If (strDaAutomacao.Substring(47, 2) <> "00") Then
-            Throw New Exception("Status de integridade de memória de abastecimentos posição (47, 2) ,valor encontrado : " & strDaAutomacao.Substring(47, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New Exception("Status de integridade de memória de abastecimentos posição (47, 2) ,valor encontrado : " & strDaAutomacao.Substring(47, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         End If
 
 
@@ -274,7 +274,7 @@ Public Class AutomacaoCBC04
         End If
 
         'Origem do Registro Enviada pela Bomba
-        oAbastecimento.TpOrigemRegistro = 1
+        oAbastecimento.TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao
 
         'Obtem o valor total
         If (strDaAutomacao.Substring(18, 1) = "A") Then
@@ -325,7 +325,7 @@ Public Class AutomacaoCBC04
 
         ' Mode 1 trusts the reported volume and recomputes the total. Any other mode derives the
         ' volume as total ÷ price to 5 places, or 0 when there is no price.
-        If (Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = 1) Then
+        If (Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao) Then
 
             oAbastecimento.QtLitros = DcQtLitros
             oAbastecimento.VlTotal = Math.Round(DcQtLitros * oAbastecimento.VlPreco, 2)
@@ -426,25 +426,25 @@ Public Class AutomacaoCBC04
             If (strDaAutomacao.Substring(i, 1) <> DsUltimoStatus.Substring(i, 1)) Then
 
                 ' gravar status para os 4 bicos
-                DeEnderecoLogicoBico = Hex(i + 2).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(i + 2).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = strDaAutomacao.Substring(i, 1)
 
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(i + 66).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(i + 66).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = strDaAutomacao.Substring(i, 1)
 
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(i + 130).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(i + 130).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = strDaAutomacao.Substring(i, 1)
 
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(i + 194).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(i + 194).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = strDaAutomacao.Substring(i, 1)
 
@@ -492,21 +492,21 @@ Public Class AutomacaoCBC04
 
                 ' Neste caso retorna um conjunto de 3 bicos
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 64).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 64).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status como braking
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 128).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 128).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status como braking
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 192).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 192).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
@@ -520,21 +520,21 @@ Public Class AutomacaoCBC04
 
                 ' Neste caso retorna um conjunto de 3 bicos
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 64).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 64).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status como braking
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 64).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 64).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status como braking
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 128).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 128).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
@@ -548,21 +548,21 @@ Public Class AutomacaoCBC04
 
                 ' Neste caso retorna um conjunto de 3 bicos
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 128).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 128).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status como braking
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 64).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 64).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status como braking
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 64).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico + 64).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
@@ -574,21 +574,21 @@ Public Class AutomacaoCBC04
 
                 ' Neste caso retorna um conjunto de 3 bicos
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 192).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 192).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status B
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 128).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 128).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
                 ' Grava o status B
                 ResultadoAtualizarStatusBico.Add(ResultadoAtualizarStatusBicoStruct)
 
-                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 64).ToString.PadLeft(2, "0")
+                DeEnderecoLogicoBico = Hex(DsNumeroDoBico - 64).PadLeft(2, "0")
                 ResultadoAtualizarStatusBicoStruct.DeEnderecoLogicoBico = DeEnderecoLogicoBico
                 ResultadoAtualizarStatusBicoStruct.DeStatus = "B"
 
@@ -1519,23 +1519,23 @@ Public Class AutomacaoCBC04
                 ' A CdBico of 0 means no nozzle matches the logical address. The exception carries
                 ' the address, expected counter and raw record.
                 If AbastecimentoBO.CdBico = 0 Then
-                    Throw New Exception("Não foi possivel encontrar o bico com o numero logico : " & AbastecimentoBO.DeEnderecoLogicoBico.ToString & " , Contadodor : " & NrContadorEsperadoAutomacao.ToString & " , " & StrResultado.ToString)
+                    Throw New Exception("Não foi possivel encontrar o bico com o numero logico : " & AbastecimentoBO.DeEnderecoLogicoBico.ToString & " , Contadodor : " & NrContadorEsperadoAutomacao.ToString & " , " & StrResultado)
                 End If
 
                 ' Obtem o NoTanque
                 AbastecimentoBO.NoTanque = Me.BicoBO.ObterTanqueDoBico(BDados, AbastecimentoBO.CdPessoaUsuaria, AbastecimentoBO.CdBico)
 
                 If AbastecimentoBO.NoTanque = 0 Then
-                    Throw New Exception("Não foi possivel encontrar o tanque para o bico : " & AbastecimentoBO.CdBico.ToString & " , Contadodor : " & NrContadorEsperadoAutomacao.ToString & " , " & StrResultado.ToString)
+                    Throw New Exception("Não foi possivel encontrar o tanque para o bico : " & AbastecimentoBO.CdBico.ToString & " , Contadodor : " & NrContadorEsperadoAutomacao.ToString & " , " & StrResultado)
                 End If
 
                 ' Flag 2 marks a record obtained by the counter request, flag 1 a normal read.
                 If (BoReenviarComando) Then
                     ' Forçar a Iserção Manual de um Abastecimento
-                    AbastecimentoBO.FlTipoPedidoFeitoAutomacao = 2
+                    AbastecimentoBO.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoPorNumero
                 Else
                     ' Abastecimento Completado normalmente
-                    AbastecimentoBO.FlTipoPedidoFeitoAutomacao = 1
+                    AbastecimentoBO.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoOProximo
 
                 End If
 

@@ -302,7 +302,7 @@ Public Class AutomacaoCBC06
                             ' One Read fills a buffer of ReceiveBufferSize + 1 bytes, so unused
                             ' bytes stay zero until the trim at the end.
                             .ReadTimeout = Constante.TIMEOUTSOCKET
-                            .Read(inStream, 0, CInt(clientSocket.ReceiveBufferSize))
+                            .Read(inStream, 0, clientSocket.ReceiveBufferSize)
                             DsRetono = System.Text.Encoding.ASCII.GetString(inStream)
 
                         End If
@@ -382,7 +382,7 @@ Public Class AutomacaoCBC06
         End If
 
         If strDaAutomacao.Substring(47, 2) <> "00" Then
-            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (47, 2) ,valor encontrado : " & strDaAutomacao.Substring(47, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (47, 2) ,valor encontrado : " & strDaAutomacao.Substring(47, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         End If
 
         ChSumResult = CalcularCheck(strDaAutomacao, 1, 48)
@@ -451,7 +451,7 @@ Public Class AutomacaoCBC06
             'A flag é setada para 1 usar a a quantidade lida  na bomba e calcular o valor do abastecimento
             'Para fazer este calculo deve multiplicar a quantidade lida pela preço então arredondar para 2 casas 
             'decimas
-            If AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+            If AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 ' Mode 1 keeps the pump volume and rebuilds the amount. Example: 9.09 L at 5.499
                 ' gives 49.98591, rounded to 49.99.
                 .QtLitros = QtLitros
@@ -559,7 +559,7 @@ Public Class AutomacaoCBC06
         End If
 
         If strDaAutomacao.Substring(69, 2) <> "00" Then
-            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (69, 2) ,valor encontrado : " & strDaAutomacao.Substring(69, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (69, 2) ,valor encontrado : " & strDaAutomacao.Substring(69, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         End If
 
         ChSumResult = CalcularCheck(strDaAutomacao, 1, 70)
@@ -619,7 +619,7 @@ Public Class AutomacaoCBC06
             'A flag é setada para 1 usar a a quantidade lida  na bomba e calcular o valor do abastecimento
             'Para fazer este calculo deve multiplicar a quantidade lida pela preço então arredondar para 2 casas 
             'decimas
-            If AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+            If AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = QtLitros
                 'Quando estão em modo venda inteira os dados de quantidade cheio de zeros
                 .VlTotal = Math.Round(QtLitros * .VlPreco, 2)
@@ -705,7 +705,7 @@ Public Class AutomacaoCBC06
         End If
 
         If strDaAutomacao.Substring(70, 2) <> "00" Then
-            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (70, 2) ,valor encontrado : " & strDaAutomacao.Substring(70, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (70, 2) ,valor encontrado : " & strDaAutomacao.Substring(70, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         End If
 
         ChSumResult = CalcularCheck(strDaAutomacao, 1, 71)
@@ -765,7 +765,7 @@ Public Class AutomacaoCBC06
             'A flag é setada para 1 usar a a quantidade lida  na bomba e calcular o valor do abastecimento
             'Para fazer este calculo deve multiplicar a quantidade lida pela preço então arredondar para 2 casas 
             'decimas
-            If AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+            If AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = QtLitros
                 'Quando estão em modo venda inteira os dados de quantidade cheio de zeros
                 .VlTotal = Math.Round(QtLitros * .VlPreco, 2)
@@ -848,7 +848,7 @@ Public Class AutomacaoCBC06
         End If
 
         If strDaAutomacao.Substring(77, 2) <> "00" Then
-            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (77, 2) ,valor encontrado : " & strDaAutomacao.Substring(77, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (77, 2) ,valor encontrado : " & strDaAutomacao.Substring(77, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         End If
 
 
@@ -910,7 +910,7 @@ Public Class AutomacaoCBC06
             'A flag é setada para 1 usar a a quantidade lida  na bomba e calcular o valor do abastecimento
             'Para fazer este calculo deve multiplicar a quantidade lida pela preço então arredondar para 2 casas 
             'decimas
-            If AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+            If AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = QtLitros
                 'Quando estão em modo venda inteira os dados de quantidade cheio de zeros
                 .VlTotal = Math.Round(QtLitros * .VlPreco, 2)
@@ -999,19 +999,19 @@ Public Class AutomacaoCBC06
                 'bico de numero logico 68 (0x44) é a mesmo que o 26 (0x26) mas atraves de outro tanque
 
 
-                Result.DeEnderecoLogicoBico = Hex(I + 2).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(I + 2).PadLeft(2, "0")
                 Result.DeStatus = strDaAutomacao.Substring(I, 1)
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(I + 66).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(I + 66).PadLeft(2, "0")
                 Result.DeStatus = strDaAutomacao.Substring(I, 1)
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(I + 130).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(I + 130).PadLeft(2, "0")
                 Result.DeStatus = strDaAutomacao.Substring(I, 1)
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(I + 194).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(I + 194).PadLeft(2, "0")
                 Result.DeStatus = strDaAutomacao.Substring(I, 1)
                 ResultadoAtualizarStatusBico.Add(Result)
 
@@ -1050,58 +1050,58 @@ Public Class AutomacaoCBC06
             ' Example: "0A" (10) gives "4A", "8A" and "CA".
             If NoBico >= 4 And NoBico <= 35 Then
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico + &H40).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico + &H40).PadLeft(2, "0")
                 Result.DeStatus = "B"
 
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico + &H80).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico + &H80).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico + &HC0).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico + &HC0).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
             ElseIf NoBico >= 68 And NoBico <= 99 Then
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico - &H40).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico - &H40).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico + &H40).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico + &H40).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico + &H80).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico + &H80).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
             ElseIf NoBico >= 132 And NoBico <= 163 Then
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico - &H80).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico - &H80).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico - &H40).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico - &H40).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico + &H40).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico + &H40).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
             ElseIf NoBico >= 196 And NoBico <= 227 Then
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico - &HC0).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico - &HC0).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico - &H80).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico - &H80).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
-                Result.DeEnderecoLogicoBico = Hex(NoBico - &H40).ToString.PadLeft(2, "0")
+                Result.DeEnderecoLogicoBico = Hex(NoBico - &H40).PadLeft(2, "0")
                 Result.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(Result)
 
@@ -1506,7 +1506,7 @@ Public Class AutomacaoCBC06
         Else
 
             result.IcResultado = False
-            result.DsResultadoErro = "Não foi possivel bloquear o bico a messagem de retorno é :" & DsComandoRetorno.ToString
+            result.DsResultadoErro = "Não foi possivel bloquear o bico a messagem de retorno é :" & DsComandoRetorno
 
         End If
 
@@ -1949,7 +1949,7 @@ Public Class AutomacaoCBC06
 
             If BoAbastecimento.CdBico = Nothing Then
                 Throw New Exception("Não foi possivel encontrar o bico com o numero logico : " & BoAbastecimento.DeEnderecoLogicoBico.ToString & " , Contadodor : " & _
-                                     NoContadorSistema.ToString & " , " & strDaAutomacao.ToString)
+                                     NoContadorSistema.ToString & " , " & strDaAutomacao)
 
             End If
 
@@ -1960,13 +1960,13 @@ Public Class AutomacaoCBC06
             If BoAbastecimento.NoTanque = Nothing Then
 
                 Throw New Exception("Não foi possivel encontrar o tanque para o bico : " & BoAbastecimento.CdBico.ToString & _
-                                     " , Contadodor : " & NoContadorSistema.ToString & " , " & strDaAutomacao.ToString)
+                                     " , Contadodor : " & NoContadorSistema.ToString & " , " & strDaAutomacao)
             End If
 
             If FlSincronizou = True Then
-                BoAbastecimento.FlTipoPedidoFeitoAutomacao = 2
+                BoAbastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoPorNumero
             Else
-                BoAbastecimento.FlTipoPedidoFeitoAutomacao = 1
+                BoAbastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoOProximo
             End If
 
         End If

@@ -397,7 +397,7 @@ Public Class AutomacaoCESNAIdentifid
             Throw New FalhaComunicacaoAutomacaoException("A automação esta retornando a string vazia '(0)'")
 
         ElseIf strDaAutomacao.Substring(69, 2) <> "00" Then
-            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (69, 2) ,valor encontrado : " & strDaAutomacao.Substring(69, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (69, 2) ,valor encontrado : " & strDaAutomacao.Substring(69, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
 
         End If
 
@@ -411,7 +411,7 @@ Public Class AutomacaoCESNAIdentifid
         End If
 
         With AbastecimentoBO
-            .TpOrigemRegistro = 1 'Registro de Abastecimento / 1 - Obtido pelo Consolidador
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao 'Registro de Abastecimento / 1 - Obtido pelo Consolidador
 
             'Pega o valor em (A) (cedula) de 6 digitos com 2 decimais
             If strDaAutomacao.Substring(18, 1) = "A" Then
@@ -480,7 +480,7 @@ Public Class AutomacaoCESNAIdentifid
             End If
 
             'Verifica se o modo do bico é pra encontrar a Qtde ou o Valor do Abastecimento
-            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 ' Mode 1 trusts the controller's quantity and recomputes the amount from it.
                 ' Any other mode derives the quantity from the amount.
                 .QtLitros = NuLitros
@@ -584,7 +584,7 @@ Public Class AutomacaoCESNAIdentifid
             Throw New FalhaComunicacaoAutomacaoException("A automação esta retornando a string vazia '(0)'")
 
         ElseIf strDaAutomacao.Substring(70, 2) <> "00" Then
-            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (70, 2) ,valor encontrado : " & strDaAutomacao.Substring(70, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (70, 2) ,valor encontrado : " & strDaAutomacao.Substring(70, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
 
         End If
 
@@ -596,7 +596,7 @@ Public Class AutomacaoCESNAIdentifid
         End If
 
         With AbastecimentoBO
-            .TpOrigemRegistro = 1 'Registro de Abastecimento / 1 - Obtido pelo Consolidador
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao 'Registro de Abastecimento / 1 - Obtido pelo Consolidador
 
             'Pega o valor em (A) (cedula) de 6 digitos com 2 decimais
             If strDaAutomacao.Substring(19, 1) = "A" Then
@@ -657,7 +657,7 @@ Public Class AutomacaoCESNAIdentifid
             End If
 
             'Verifica se o modo do bico é pra encontrar a Qtde ou o Valor do Abastecimento
-            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = NuLitros
                 .VlTotal = Decimal.Round(NuLitros * .VlPreco, 2)
 
@@ -744,7 +744,7 @@ Public Class AutomacaoCESNAIdentifid
             Throw New FalhaComunicacaoAutomacaoException("A automação esta retornando a string vazia '(0)'")
 
         ElseIf strDaAutomacao.Substring(77, 2) <> "00" Then
-            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (77, 2) ,valor encontrado : " & strDaAutomacao.Substring(77, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New System.Exception("Status de integridade de memória de abastecimentos posição (77, 2) ,valor encontrado : " & strDaAutomacao.Substring(77, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
 
         End If
 
@@ -756,7 +756,7 @@ Public Class AutomacaoCESNAIdentifid
         End If
 
         With AbastecimentoBO
-            .TpOrigemRegistro = 1 'Registro de Abastecimento / 1 - Obtido pelo Consolidador
+            .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao 'Registro de Abastecimento / 1 - Obtido pelo Consolidador
 
             'Pega o valor em (A) (cedula) de 6 digitos com 2 decimais
             If strDaAutomacao.Substring(18, 1) = "A" Then
@@ -817,7 +817,7 @@ Public Class AutomacaoCESNAIdentifid
             End If
 
             'Verifica se o modo do bico é pra encontrar a Qtde ou o Valor do Abastecimento
-            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+            If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                 .QtLitros = NuLitros
                 .VlTotal = Decimal.Round(NuLitros * .VlPreco, 2)
 
@@ -949,21 +949,21 @@ Public Class AutomacaoCESNAIdentifid
 
                 ' Positions 2 to 13 give a single hex digit, so PadLeft keeps every address
                 ' two characters long.
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 2).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 2).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 66).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 66).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 130).ToString().PadLeft(2, "0") 'BALCÃO A
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 130).PadLeft(2, "0") 'BALCÃO A
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 194).ToString().PadLeft(2, "0") 'BALCÃO D
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 194).PadLeft(2, "0") 'BALCÃO D
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
@@ -1007,71 +1007,71 @@ Public Class AutomacaoCESNAIdentifid
 
             If byteValor >= 4 And byteValor <= 35 Then
                 '64+4=68
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 64).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 64).PadLeft(2, "0")
                 ' Addresses 04 to 23 hex mark the three addresses 64, 128 and 192 above them:
                 ' "04" gives "44", "84" and "C4". The received address itself is not added.
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '128+4=132
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 128).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 128).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '192+4=196
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 192).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 192).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
             ElseIf byteValor >= 68 And byteValor <= 99 Then
                 '68-4=64
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 64).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 64).PadLeft(2, "0")
                 ' Addresses 44 to 63 hex mark the address 64 below and those 64 and 128 above:
                 ' "44" gives "04", "84" and "C4".
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '68+64=132
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 64).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 64).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '68+128=196
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 128).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 128).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
             ElseIf byteValor >= 132 And byteValor <= 163 Then
                 '128-64=64
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 128).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 128).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '132-128=68
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 64).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 64).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '132+64=196
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 64).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor + 64).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
             ElseIf byteValor >= 196 And byteValor <= 227 Then
                 '196-192=4
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 192).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 192).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '196-128=68
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 128).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 128).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
                 '196-64=132
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 64).ToString().PadLeft(2, "0")
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(byteValor - 64).PadLeft(2, "0")
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
             End If
@@ -2230,13 +2230,13 @@ Public Class AutomacaoCESNAIdentifid
             AbastecimentoBO.CdBico = Me.BicoBO.ObterBicoPorEnderecoLogico(BDados, AbastecimentoBO.CdPessoaUsuaria, AbastecimentoBO.DeEnderecoLogicoBico)
 
             If AbastecimentoBO.CdBico = Nothing Then
-                Throw New System.Exception("Não foi possivel encontrar o bico com o numero logico : " & AbastecimentoBO.DeEnderecoLogicoBico.ToString & " , Contadodor : " & NoProximoContador.ToString & " , " & strRetorno.ToString)
+                Throw New System.Exception("Não foi possivel encontrar o bico com o numero logico : " & AbastecimentoBO.DeEnderecoLogicoBico.ToString & " , Contadodor : " & NoProximoContador.ToString & " , " & strRetorno)
             End If
 
             AbastecimentoBO.NoTanque = Me.BicoBO.ObterTanqueDoBico(BDados, AbastecimentoBO.CdPessoaUsuaria, AbastecimentoBO.CdBico)
 
             If AbastecimentoBO.NoTanque = Nothing Then
-                Throw New System.Exception("Não foi possivel encontrar o tanque para o bico : " & AbastecimentoBO.CdBico.ToString & " , Contadodor : " & NoProximoContador.ToString & " , " & strRetorno.ToString)
+                Throw New System.Exception("Não foi possivel encontrar o tanque para o bico : " & AbastecimentoBO.CdBico.ToString & " , Contadodor : " & NoProximoContador.ToString & " , " & strRetorno)
 
             End If
 

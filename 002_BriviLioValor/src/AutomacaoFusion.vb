@@ -609,7 +609,7 @@ Public Class AutomacaoFusion
 
                     .CdPessoaUsuaria = CdPessoaUsuaria
 
-                    .TpOrigemRegistro = 1
+                    .TpOrigemRegistro = Enumerador.TpOrigemRegistro.Automacao
 
                     .NoContador = Venda.GetSaleID()
 
@@ -681,7 +681,7 @@ Public Class AutomacaoFusion
 
                     .CdAbastecimento = 0
 
-                    .FlTipoPedidoFeitoAutomacao = 1
+                    .FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoOProximo
 
                     .NoTipoVencimento = 0
 
@@ -711,7 +711,7 @@ Public Class AutomacaoFusion
 
                     ' Only automation model 7 reads the attendant tag from the payment info. The
                     ' tag stays empty for every other model.
-                    If AutomacaoBombaBO.CdModeloAutomacaoBombas = 7 Then
+                    If AutomacaoBombaBO.CdModeloAutomacaoBombas = Enumerador.ModeloAutomacaoBombas.FusionUsandoDLLComIdentifid Then
 
                         Dim DsRetornoDaInformacaoDoPagamento As String = Venda.GetPaymentInfo()
 

@@ -774,23 +774,23 @@ Public Class AutomacaoHorustechIdentifid
 
             If str.Substring(i, 1) <> strUltimo.Substring(i, 1) Then
 
-                obj.DeEnderecoLogicoBico = Hex((i + 1)).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex((i + 1)).PadLeft(2, "0")
                 obj.DeStatus = str.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex((i + 2)).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex((i + 2)).PadLeft(2, "0")
                 obj.DeStatus = str.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex((i + 66)).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex((i + 66)).PadLeft(2, "0")
                 obj.DeStatus = str.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex((i + 130)).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex((i + 130)).PadLeft(2, "0")
                 obj.DeStatus = str.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex((i + 194)).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex((i + 194)).PadLeft(2, "0")
                 obj.DeStatus = str.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(obj)
 
@@ -821,44 +821,44 @@ Public Class AutomacaoHorustechIdentifid
 
             If codigo >= 4 And codigo <= 35 Then
 
-                obj.DeEnderecoLogicoBico = Hex(codigo + 64).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo + 64).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo + 128).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo + 128).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo + 192).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo + 192).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
             ElseIf codigo >= 68 And codigo <= 99 Then
 
 
-                obj.DeEnderecoLogicoBico = Hex(codigo - 64).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo - 64).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo + 64).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo + 64).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo + 128).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo + 128).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
             ElseIf codigo >= 132 And codigo <= 163 Then
 
-                obj.DeEnderecoLogicoBico = Hex(codigo - 128).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo - 128).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo - 64).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo - 64).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo + 64).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo + 64).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
@@ -866,15 +866,15 @@ Public Class AutomacaoHorustechIdentifid
             ElseIf codigo >= 196 And codigo <= 227 Then
 
 
-                obj.DeEnderecoLogicoBico = Hex(codigo - 192).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo - 192).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo - 128).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo - 128).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
-                obj.DeEnderecoLogicoBico = Hex(codigo - 64).ToString().PadLeft(2, "0")
+                obj.DeEnderecoLogicoBico = Hex(codigo - 64).PadLeft(2, "0")
                 obj.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(obj)
 
@@ -1184,7 +1184,7 @@ Public Class AutomacaoHorustechIdentifid
             'não houve uma resposta da automação
 
             Resultado.IcResultado = False
-            Resultado.DsResultadoErro = "Erro ao autorizar abastecimento do bico " & DsRetorno.ToString()
+            Resultado.DsResultadoErro = "Erro ao autorizar abastecimento do bico " & DsRetorno
         End If
 
         Return Resultado
@@ -1231,7 +1231,7 @@ Public Class AutomacaoHorustechIdentifid
         Else
             'A automação esta retornando uma string que não fo possível identificar
             Resultado.IcResultado = False
-            Resultado.DsResultadoErro = "Erro ao autorizar o abastecimento do bico " & DsRetorno.ToString()
+            Resultado.DsResultadoErro = "Erro ao autorizar o abastecimento do bico " & DsRetorno
         End If
 
         Return Resultado
@@ -1282,7 +1282,7 @@ Public Class AutomacaoHorustechIdentifid
         Else
             'A automação esta retornando uma string que não foi possível identificar
             Resultado.IcResultado = False
-            Resultado.DsResultadoErro = "Erro ao bloquear o bico " & DsRetorno.ToString()
+            Resultado.DsResultadoErro = "Erro ao bloquear o bico " & DsRetorno
         End If
 
         Return Resultado
@@ -1326,7 +1326,7 @@ Public Class AutomacaoHorustechIdentifid
             'A automação esta retornando uma string que não fo possível identificar
 
             Resultado.IcResultado = False
-            Resultado.DsResultadoErro = "Erro ao parar o bico " & DsRetorno.ToString()
+            Resultado.DsResultadoErro = "Erro ao parar o bico " & DsRetorno
         End If
 
         Return Resultado
@@ -1377,7 +1377,7 @@ Public Class AutomacaoHorustechIdentifid
             'não houve uma resposta da automação
 
             Resultado.IcResultado = False
-            Resultado.DsResultadoErro = "Erro ao liberar o bico " & DsRetorno.ToString()
+            Resultado.DsResultadoErro = "Erro ao liberar o bico " & DsRetorno
         End If
 
         Return Resultado
@@ -1428,7 +1428,7 @@ Public Class AutomacaoHorustechIdentifid
             'A automação esta retornando uma string que não foi possível identificar
 
             Resultado.IcResultado = False
-            Resultado.DsResultadoErro = "Erro ao habilita sensor de identificação " & DsRetorno.ToString()
+            Resultado.DsResultadoErro = "Erro ao habilita sensor de identificação " & DsRetorno
         End If
 
         Return Resultado
@@ -1478,7 +1478,7 @@ Public Class AutomacaoHorustechIdentifid
             'não houve uma resposta da automação
 
             Resultado.IcResultado = False
-            Resultado.DsResultadoErro = "Erro ao desabilitar sensor de identificação " & DsRetorno.ToString()
+            Resultado.DsResultadoErro = "Erro ao desabilitar sensor de identificação " & DsRetorno
         End If
 
         Return Resultado
@@ -2063,21 +2063,21 @@ Public Class AutomacaoHorustechIdentifid
             abastecimento.CdBico = BicoBO().ObterBicoPorEnderecoLogico(BDados, abastecimento.CdPessoaUsuaria, abastecimento.DeEnderecoLogicoBico)
 
             If abastecimento.CdBico = Nothing Then
-                Throw New Exception("Não foi possivel encontrar o bico com o numero logico : " & abastecimento.DeEnderecoLogicoBico.ToString() & " , Contadodor : " & NoProximoAutomacaoDoFluxo.ToString() & " , " & DsRetorno.ToString())
+                Throw New Exception("Não foi possivel encontrar o bico com o numero logico : " & abastecimento.DeEnderecoLogicoBico.ToString() & " , Contadodor : " & NoProximoAutomacaoDoFluxo.ToString() & " , " & DsRetorno)
             End If
 
             abastecimento.NoTanque = BicoBO().ObterTanqueDoBico(BDados, abastecimento.CdPessoaUsuaria, abastecimento.CdBico)
 
             If abastecimento.NoTanque = Nothing Then
-                Throw New Exception("Não foi possivel encontrar o tanque para o bico : " & abastecimento.CdBico.ToString() & " , Contadodor : " & NoProximoAutomacaoDoFluxo.ToString() & " , " & DsRetorno.ToString())
+                Throw New Exception("Não foi possivel encontrar o tanque para o bico : " & abastecimento.CdBico.ToString() & " , Contadodor : " & NoProximoAutomacaoDoFluxo.ToString() & " , " & DsRetorno)
             End If
 
             ' The value 2 marks a fueling fetched by the explicit "08" request; 1 marks one read
             ' directly from the "02" reply.
             If icPedidoArtificial Then
-                abastecimento.FlTipoPedidoFeitoAutomacao = 2
+                abastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoPorNumero
             Else
-                abastecimento.FlTipoPedidoFeitoAutomacao = 1
+                abastecimento.FlTipoPedidoFeitoAutomacao = Enumerador.FlTipoPedidoFeitoAutomacao.FoiPedidoOProximo
             End If
 
         End If

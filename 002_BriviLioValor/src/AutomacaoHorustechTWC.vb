@@ -237,7 +237,7 @@ Public Class AutomacaoHorustechTWC
                         serverStream.ReadTimeout = Constante.TIMEOUTSOCKET
                         ' One Read returns only what has arrived so far. A reply split across
                         ' packets is cut at that point.
-                        serverStream.Read(RetornoEmBytes, 0, CInt(clientSocket.ReceiveBufferSize))
+                        serverStream.Read(RetornoEmBytes, 0, clientSocket.ReceiveBufferSize)
                         DsRetorno = Encoding.ASCII.GetString(RetornoEmBytes)
                     End If
                 Else
@@ -296,7 +296,7 @@ Public Class AutomacaoHorustechTWC
         ' Status "00" is required before the checksum is checked. Any other value raises and
         ' no record is returned.
         If strDaAutomacao.Substring(118, 2) <> "00" Then
-            Throw New Exception("Status de integridade de memória de abastecimentos posição (118, 2) ,valor encontrado : " & strDaAutomacao.Substring(118, 2).ToString & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
+            Throw New Exception("Status de integridade de memória de abastecimentos posição (118, 2) ,valor encontrado : " & strDaAutomacao.Substring(118, 2) & " e o valor esperado é : '00' ,string de retorno :" & strDaAutomacao)
         Else
             ' The checksum covers indexes 1 to 119, which is everything between "(" and the
             ' checksum itself.
@@ -357,7 +357,7 @@ Public Class AutomacaoHorustechTWC
                     ' In mode 1 the reported volume is trusted and the total is recomputed
                     ' from it. In any other mode the litres come from total / price. Example:
                     ' 123.45 / 4.599 gives about 26.84279.
-                    If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = 1 Then
+                    If Me.AutomacaoBombaBO.NoModoEncontrarQuantidade = Enumerador.ModoEncontrarQuantidade.QuantidadeRecebidaAutomacao Then
                         .QtLitros = VlPreco1
                         .VlTotal = Math.Round((VlPreco1 * .VlPreco), 2)
                     Else
@@ -419,21 +419,21 @@ Public Class AutomacaoHorustechTWC
         ' four groups that are 0x40 apart.
         For i = 2 To 33
             If strDaAutomacao.Substring(i, 1) <> DsUltimoStatus.Substring(i, 1) Then
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 2).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 2).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 66).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 66).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 130).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 130).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 194).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(i + 194).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = strDaAutomacao.Substring(i, 1)
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
@@ -467,59 +467,59 @@ Public Class AutomacaoHorustechTWC
             ' The four bands, 04-23, 44-63, 84-A3 and C4-E3, match the groups used in
             ' ConverterStringStatusEmObjeto. Addresses outside them are ignored.
             If NoBico >= 4 And NoBico <= 35 Then
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 64).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 64).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 128).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 128).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 192).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 192).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
             ElseIf NoBico >= 68 And NoBico <= 99 Then
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 64).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 64).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 64).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 64).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 128).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 128).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
             ElseIf NoBico >= 132 And NoBico <= 163 Then
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 128).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 128).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 64).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 64).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 64).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico + 64).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
             ElseIf NoBico >= 196 And NoBico <= 227 Then
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 192).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 192).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 128).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 128).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
 
-                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 64).ToString.PadLeft(2, CChar("0"))
+                objResultadoAtualizarStatusBico.DeEnderecoLogicoBico = Hex(NoBico - 64).PadLeft(2, CChar("0"))
                 objResultadoAtualizarStatusBico.DeStatus = "B"
                 ResultadoAtualizarStatusBico.Add(objResultadoAtualizarStatusBico)
             End If
@@ -773,7 +773,7 @@ Public Class AutomacaoHorustechTWC
             End If
         Else
             BloquearBico.IcResultado = False
-            BloquearBico.DsResultadoErro = "Não foi possivel bloquear o bico a messagem de retorno é :" & DsRetorno.ToString
+            BloquearBico.DsResultadoErro = "Não foi possivel bloquear o bico a messagem de retorno é :" & DsRetorno
         End If
 
     End Function
@@ -1049,11 +1049,11 @@ Public Class AutomacaoHorustechTWC
         DsComando &= "?F"
         ' NoTipoIdentificacao 1 sends "27" and 2 sends "04". Any other value throws instead of
         ' returning -1.
-        If CartaoRFId.NoTipoIdentificacao = 1 Then
+        If CartaoRFId.NoTipoIdentificacao = Enumerador.NoTipoIdentificacaoRfid.Frentista Then
 
             DsComando &= "27"
 
-        ElseIf CartaoRFId.NoTipoIdentificacao = 2 Then
+        ElseIf CartaoRFId.NoTipoIdentificacao = Enumerador.NoTipoIdentificacaoRfid.ClienteFidelidade Then
 
             DsComando &= "04"
         Else
@@ -1377,18 +1377,18 @@ Public Class AutomacaoHorustechTWC
             AbastecimentoBO.CdPessoaUsuaria = CdPessoaUsuaria
             AbastecimentoBO.CdBico = BicoBO.ObterBicoPorEnderecoLogico(BDados, AbastecimentoBO.CdPessoaUsuaria, AbastecimentoBO.DeEnderecoLogicoBico)
             If AbastecimentoBO.CdBico = Nothing Then
-                Throw New Exception("Não foi possivel encontrar o bico com o numero logico : " & AbastecimentoBO.DeEnderecoLogicoBico.ToString & " , Contadodor : " & NoContador.ToString & " , " & DsRetorno.ToString)
+                Throw New Exception("Não foi possivel encontrar o bico com o numero logico : " & AbastecimentoBO.DeEnderecoLogicoBico.ToString & " , Contadodor : " & NoContador.ToString & " , " & DsRetorno)
             End If
             AbastecimentoBO.NoTanque = BicoBO.ObterTanqueDoBico(BDados, AbastecimentoBO.CdPessoaUsuaria, AbastecimentoBO.CdBico)
             If AbastecimentoBO.NoTanque = Nothing Then
-                Throw New Exception("Não foi possivel encontrar o tanque para o bico : " & AbastecimentoBO.CdBico.ToString & " , Contadodor : " & NoContador.ToString & " , " & DsRetorno.ToString)
+                Throw New Exception("Não foi possivel encontrar o tanque para o bico : " & AbastecimentoBO.CdBico.ToString & " , Contadodor : " & NoContador.ToString & " , " & DsRetorno)
             End If
             ' All zeros and all "F" in the client RFID field both mean no loyalty client is
             ' linked.
             If AbastecimentoBO.DsIdentificadorRfidCliente <> "0000000000000000" AndAlso AbastecimentoBO.DsIdentificadorRfidCliente <> "FFFFFFFFFFFFFFFF" Then
                 AbastecimentoBO.CdClienteFidelidade = ClienteFidelidadeBO._obterClienteFidelidade(BDados, AbastecimentoBO.DsIdentificadorRfidCliente)
                 If AbastecimentoBO.CdClienteFidelidade = Nothing Then
-                    Throw New Exception("Não foi possivel encontrar o clienteFidelidade :" & AbastecimentoBO.DsIdentificadorRfidCliente.ToString & " , Contadodor : " & NoContador.ToString & " , " & DsRetorno.ToString)
+                    Throw New Exception("Não foi possivel encontrar o clienteFidelidade :" & AbastecimentoBO.DsIdentificadorRfidCliente.ToString & " , Contadodor : " & NoContador.ToString & " , " & DsRetorno)
                 End If
             End If
             ' Records obtained through the "&LC" request are tagged differently from the

@@ -54,8 +54,7 @@ Public Class BairroDALSqlServer
             End If
 
             Try
-                Dim dr As SqlDataReader = cmd.ExecuteReader()
-                Return dr
+                Return cmd.ExecuteReader()
             Catch ex As SqlException
                 ' SQL errors are wrapped in ExecuteSqlException, with a message merged from the
                 ' command and the error. The original exception is kept as the inner exception.
@@ -80,8 +79,7 @@ Public Class BairroDALSqlServer
             End If
 
             Try
-                Dim dr As SqlDataReader = cmd.ExecuteReader()
-                Return dr
+                Return cmd.ExecuteReader()
             Catch ex As SqlException
                 Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
             Catch ex As Exception
@@ -302,7 +300,7 @@ Public Class BairroDALSqlServer
         
             ' The table-level checksum takes no parameters and covers the whole table. It is
             ' refreshed separately from the per-record checksum.
-            Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+            Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
             Try
                 cmd.ExecuteNonQuery()
@@ -424,7 +422,7 @@ Public Class BairroDALSqlServer
     ''' <summary>
     ''' The returned command has no parameters. Its SQL must not reference any.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = BairroDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
         Dim cmd As New SqlCommand(sql, DirectCast(conexao, SqlConnection))

@@ -38,8 +38,7 @@ Public Class BancoDALSqlServer
             ' The reader is returned open and is not closed here, so the caller must close it.
             ' While it is open, the connection cannot run another command unless multiple active
             ' result sets are enabled.
-            Dim _dataReader As SqlDataReader = _comando.ExecuteReader()
-            Return _dataReader
+            Return _comando.ExecuteReader()
 
         Catch excecao As SqlException
             ' SQL errors are rethrown as ExecuteSqlException, with the original SqlException kept
@@ -67,8 +66,7 @@ Public Class BancoDALSqlServer
         End If
 
         Try
-            Dim _dataReader As SqlDataReader = _comando.ExecuteReader()
-            Return _dataReader
+            Return _comando.ExecuteReader()
 
         Catch excecao As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(_comando, excecao), excecao)
@@ -294,7 +292,7 @@ Public Class BancoDALSqlServer
     ''' Recomputes and stores the integrity checksum that covers the whole bank table.
     ''' </summary>
     Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IBancoDAL._atualizarCheckSumDeTabelaPAF
-        Dim _comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim _comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             _comando.ExecuteNonQuery()
@@ -405,7 +403,7 @@ Public Class BancoDALSqlServer
         Return _comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim _sqlComando As String = BancoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim _comando As New SqlCommand(_sqlComando, CType(conexao, SqlConnection))
 

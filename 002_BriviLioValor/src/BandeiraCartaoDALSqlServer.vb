@@ -60,8 +60,7 @@ Public Class BandeiraCartaoDALSqlServer : Implements IBandeiraCartaoDAL
         End If
 
         Try
-            Dim Dr As SqlDataReader = Cmd.ExecuteReader()
-            Return Dr
+            Return Cmd.ExecuteReader()
         Catch eSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, eSql), eSql)
         Catch ex As Exception
@@ -94,8 +93,7 @@ Public Class BandeiraCartaoDALSqlServer : Implements IBandeiraCartaoDAL
         End If
 
         Try
-            Dim Dr As SqlDataReader = Cmd.ExecuteReader()
-            Return Dr
+            Return Cmd.ExecuteReader()
         Catch eSql As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, eSql), eSql)
         Catch ex As Exception
@@ -428,7 +426,7 @@ Public Class BandeiraCartaoDALSqlServer : Implements IBandeiraCartaoDAL
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IBandeiraCartaoDAL._atualizarCheckSumDeTabelaPAF
         Dim cmd As DbCommand
-        cmd = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -646,7 +644,7 @@ Public Class BandeiraCartaoDALSqlServer : Implements IBandeiraCartaoDAL
     ''' <summary>
     ''' Builds the table-level checksum command with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String
         sql = BandeiraCartaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim comando As New SqlCommand(sql, CType(conexao, SqlConnection))

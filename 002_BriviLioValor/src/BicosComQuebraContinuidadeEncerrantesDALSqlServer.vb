@@ -16,8 +16,7 @@ Public Class BicosComQuebraContinuidadeEncerrantesDALSqlServer
     Try
       ' The reader is returned open and the caller must close it. Until then it holds
       ' BDados.Conexao, so without MARS no other command can run on that connection.
-      Dim Dr As SqlClient.SqlDataReader = Comando.ExecuteReader()
-      Return Dr
+      Return Comando.ExecuteReader()
 
     Catch ex As SqlClient.SqlException
       ' The SqlException is wrapped in ExecuteSqlException, with the text from
@@ -37,8 +36,7 @@ Public Class BicosComQuebraContinuidadeEncerrantesDALSqlServer
     Dim Comando = New SqlClient.SqlCommand(SQL, BDados.Conexao)
 
     Try
-      Dim Dr As SqlClient.SqlDataReader = Comando.ExecuteReader()
-      Return Dr
+      Return Comando.ExecuteReader()
 
     Catch ex As SqlClient.SqlException
       Throw New ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(Comando, ex), ex)
@@ -253,9 +251,7 @@ Public Class BicosComQuebraContinuidadeEncerrantesDALSqlServer
 		Dim Comando As New SqlClient.SqlCommand(SQL, BDados.Conexao)
 
 		Try
-			Dim Dr As SqlClient.SqlDataReader = Comando.ExecuteReader()
-
-			Return Dr
+			Return Comando.ExecuteReader()
 
 		Catch ex As SqlClient.SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comando, ex), ex)
@@ -355,7 +351,7 @@ Public Class BicosComQuebraContinuidadeEncerrantesDALSqlServer
   ''' <summary>
   ''' Builds the command run by _atualizarCheckSumDeTabelaPAF, with no parameters added.
   ''' </summary>
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
     Dim lSQL As String = BicosComQuebraContinuidadeEncerrantesDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
     Dim lComando As SqlClient.SqlCommand
@@ -382,7 +378,7 @@ Public Class BicosComQuebraContinuidadeEncerrantesDALSqlServer
 	End Sub
 
 	Public Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IBicosComQuebraContinuidadeEncerrantesDAL._atualizarCheckSumDeTabelaPAF
-		Dim Comando As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim Comando As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			Comando.ExecuteNonQuery()
@@ -446,9 +442,7 @@ Public Class BicosComQuebraContinuidadeEncerrantesDALSqlServer
 		End If
 
 		Try
-			Dim Dr As SqlClient.SqlDataReader = Comando.ExecuteReader()
-
-			Return Dr
+			Return Comando.ExecuteReader()
 
 		Catch ex As SqlClient.SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comando, ex), ex)

@@ -36,8 +36,7 @@ Public Class CESTDALSqlServer
         End If
 
         Try
-            Dim resultado As SqlDataReader = comando.ExecuteReader()
-            Return resultado
+            Return comando.ExecuteReader()
         Catch nex As SqlException
             ' Wrapping the error keeps the failing command text and its parameters with the
             ' SqlException, which stays as the inner exception.
@@ -64,8 +63,7 @@ Public Class CESTDALSqlServer
         End If
 
         Try
-            Dim resultado As SqlDataReader = comando.ExecuteReader()
-            Return resultado
+            Return comando.ExecuteReader()
         Catch nex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, nex), nex)
         Catch ex As Exception
@@ -214,8 +212,7 @@ Public Class CESTDALSqlServer
         Try
             ' When the query returns no row, CType turns Nothing into 0, so the caller gets 0
             ' rather than an exception.
-            Dim id As Integer = CType(comando.ExecuteScalar(), Integer)
-            Return id
+            Return CType(comando.ExecuteScalar(), Integer)
         Catch nex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, nex), nex)
         Catch ex As Exception
@@ -249,7 +246,7 @@ Public Class CESTDALSqlServer
                 resultado = CInt(comando.ExecuteScalar())
             End If
 
-            Return CInt(resultado)
+            Return resultado
 
         Catch nex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, nex), nex)
@@ -283,7 +280,7 @@ Public Class CESTDALSqlServer
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICESTDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -407,7 +404,7 @@ Public Class CESTDALSqlServer
     ''' This command has no parameters, so the SQL from _selectUpDateCheckSumDeTabelaPAFSQL must
     ''' not need any.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = CESTDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlCommand(sql, conexao)
 

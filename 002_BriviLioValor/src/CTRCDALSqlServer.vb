@@ -103,8 +103,7 @@ Function _consultar(ByRef BDados As BancoDeDados,Optional CdFornecedor As Intege
    End If
    ' The reader is returned still open. Closing it here would leave the caller nothing to read.
    Try
-       Dim dr As SqlClient.SqlDataReader = comando.ExecuteReader
-       Return dr
+       Return comando.ExecuteReader
    Catch ex As SqlClient.SqlException
        ' SQL errors are wrapped with the command, and the original exception is kept as the inner
        ' exception.
@@ -148,8 +147,7 @@ Function _obter(ByRef BDados As BancoDeDados,ByRef CdFornecedor As Integer,ByRef
        End With
    End If
    Try
-       Dim dr As SqlClient.SqlDataReader = comando.ExecuteReader
-       Return dr
+       Return comando.ExecuteReader
    Catch ex As SqlClient.SqlException
        Throw  New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex) , ex)
    Catch ex As Exception
@@ -588,7 +586,7 @@ End Sub
 ''' </summary>
 Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICTRCDAL._atualizarCheckSumDeTabelaPAF
    Dim comando As System.Data.Common.DbCommand
-   comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+   comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
    Try
     comando.ExecuteNonQuery()
 Catch ex As SqlClient.SqlException
@@ -758,7 +756,7 @@ End Function
 ''' <summary>
 ''' Returns the table checksum update command. It has no parameters to declare.
 ''' </summary>
-Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As  System.Data.Common.DbCommand
+Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As  System.Data.Common.DbCommand
    Dim strSQL As String = CTRCDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
    Dim comando As New SqlClient.SqlCommand(strSQL, conexao)
 Return comando

@@ -127,8 +127,7 @@ Public Class CartaFreteDALSqlServer
             ' The open reader is returned to the caller, who owns it and must close it. While
             ' it is open, the same connection cannot run another command unless multiple
             ' active result sets are enabled.
-            Dim reader As SqlClient.SqlDataReader = comando.ExecuteReader()
-            Return reader
+            Return comando.ExecuteReader()
         Catch ex As SqlClient.SqlException
             ' The wrapper carries the command text merged with the parameter values, so a
             ' failing statement can be read with its inputs. Any other exception is rethrown
@@ -161,8 +160,7 @@ Public Class CartaFreteDALSqlServer
         End If
 
         Try
-            Dim reader As SqlClient.SqlDataReader = comando.ExecuteReader()
-            Return reader
+            Return comando.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -826,7 +824,7 @@ Public Class CartaFreteDALSqlServer
     ''' Recomputes the checksum of the whole table. The command has no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ICartaFreteDAL._atualizarCheckSumDeTabelaPAF
-        Dim cm As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cm As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cm.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -1014,8 +1012,7 @@ Public Class CartaFreteDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlClient.SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -1039,8 +1036,7 @@ Public Class CartaFreteDALSqlServer
         Dim comando As SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand(sql, DirectCast(BDados.Conexao, Data.SqlClient.SqlConnection))
 
         Try
-            Dim leitor As SqlClient.SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -1231,10 +1227,9 @@ Public Class CartaFreteDALSqlServer
     ''' Builds the table-wide checksum update. It has no parameters, so it can run without a
     ''' business object.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim sql As String = CartaFreteDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim comando As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand(sql, DirectCast(conexao, Data.SqlClient.SqlConnection))
-        Return comando
+        Return New System.Data.SqlClient.SqlCommand(sql, DirectCast(conexao, Data.SqlClient.SqlConnection))
     End Function
 
 #End Region

@@ -53,7 +53,7 @@ Public Class ChequeEmDepositoCCBancariaDALSqlServer
         Return cmm
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim cmmSQL As String = ChequeEmDepositoCCBancariaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim cmm As New SqlCommand(cmmSQL, CType(conexao, SqlConnection))
 
@@ -93,8 +93,7 @@ Public Class ChequeEmDepositoCCBancariaDALSqlServer
             ' The reader is returned open and the caller owns it. Without multiple active
             ' result sets, the connection cannot run another command until the reader is
             ' closed.
-            Dim Drd As SqlClient.SqlDataReader = cmm.ExecuteReader()
-            Return Drd
+            Return cmm.ExecuteReader()
         Catch ex As SqlException
             ' The SqlException is wrapped in ExecuteSqlException with text built from the
             ' command and the error, and the original is kept as the inner exception.
@@ -127,8 +126,7 @@ Public Class ChequeEmDepositoCCBancariaDALSqlServer
         End If
 
         Try
-            Dim Drd As SqlClient.SqlDataReader = cmm.ExecuteReader()
-            Return Drd
+            Return cmm.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmm, ex), ex)
         Catch ex As Exception
@@ -368,7 +366,7 @@ Public Class ChequeEmDepositoCCBancariaDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IChequeEmDepositoCCBancariaDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmm As Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmm As Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmm.ExecuteNonQuery()

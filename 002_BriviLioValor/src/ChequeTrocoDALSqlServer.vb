@@ -64,8 +64,7 @@ Public Class ChequeTrocoDALSqlServer
       ' The reader is returned open and the caller owns it. It has to be closed before another
       ' command runs on the same connection, unless that connection allows multiple active result
       ' sets.
-      Dim leitor As SqlDataReader = comando.ExecuteReader()
-      Return leitor
+      Return comando.ExecuteReader()
     Catch ex As SqlException
       ' SQL errors are rethrown as ExecuteSqlException, built from the command and the original
       ' exception, which stays as InnerException. Any other exception propagates.
@@ -96,8 +95,7 @@ Public Class ChequeTrocoDALSqlServer
     End If
 
     Try
-      Dim leitor As SqlDataReader = comando.ExecuteReader()
-      Return leitor
+      Return comando.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
     Catch ex As Exception
@@ -405,7 +403,7 @@ Public Class ChequeTrocoDALSqlServer
   ''' </summary>
   Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IChequeTrocoDAL._atualizarCheckSumDeTabelaPAF
     Dim comando As DbCommand
-    comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+    comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
     Try
       comando.ExecuteNonQuery()
@@ -497,8 +495,7 @@ Public Class ChequeTrocoDALSqlServer
     End If
 
     Try
-      Dim leitor As SqlDataReader = comando.ExecuteReader()
-      Return leitor
+      Return comando.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
     Catch ex As Exception
@@ -524,8 +521,7 @@ Public Class ChequeTrocoDALSqlServer
     End If
 
     Try
-      Dim leitor As SqlDataReader = comando.ExecuteReader()
-      Return leitor
+      Return comando.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
     Catch ex As Exception
@@ -782,8 +778,7 @@ Public Class ChequeTrocoDALSqlServer
     End With
 
     Try
-      Dim leitor As SqlDataReader = comando.ExecuteReader()
-      Return leitor
+      Return comando.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
     Catch ex As Exception
@@ -808,8 +803,7 @@ Public Class ChequeTrocoDALSqlServer
     End With
 
     Try
-      Dim leitor As SqlDataReader = comando.ExecuteReader()
-      Return leitor
+      Return comando.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
     Catch ex As Exception
@@ -831,8 +825,7 @@ Public Class ChequeTrocoDALSqlServer
     End With
 
     Try
-      Dim leitor As SqlDataReader = comando.ExecuteReader()
-      Return leitor
+      Return comando.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
     Catch ex As Exception
@@ -925,13 +918,13 @@ Public Class ChequeTrocoDALSqlServer
   ''' <summary>
   ''' No parameters are added, so the SQL text it runs must not reference any.
   ''' </summary>
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
     Dim comandoSQL As String
     comandoSQL = ChequeTrocoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
     Dim comando As New SqlCommand(comandoSQL, conexao)
 
-    _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF = comando
+    _obterComandoAtualizarCheckSumDeTabelaPAF = comando
   End Function
 
 #End Region

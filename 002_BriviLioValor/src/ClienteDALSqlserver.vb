@@ -1159,7 +1159,7 @@ Public Class ClienteDALSqlServer
         Dim sql As String = ClienteDALSQL.SelectCarCobDoclienteSQL()
 
         'Cria comando
-        Dim cmd As New SqlCommand(CType(sql, String), CType(BDados.Conexao, SqlClient.SqlConnection))
+        Dim cmd As New SqlCommand(sql, CType(BDados.Conexao, SqlClient.SqlConnection))
 
         'Passando parâmetro
         If CType(CdFuncionario, Double) <> Nothing Then
@@ -1219,7 +1219,7 @@ Public Class ClienteDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IClienteDAL._atualizarCheckSumDeTabelaPAF
 
         'Cria comando
-        Dim cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         'Executa
         Try
@@ -1273,7 +1273,7 @@ Public Class ClienteDALSqlServer
         Dim sql As String = ClienteDALSQL._selectValidarCheckSumDeRegistroPAFSQL()
 
         'Cria comando
-        Dim cmd As New SqlCommand(CType(sql, String), CType(BDados.Conexao, SqlClient.SqlConnection))
+        Dim cmd As New SqlCommand(sql, CType(BDados.Conexao, SqlClient.SqlConnection))
 
         Dim validado As Boolean
 
@@ -1442,7 +1442,7 @@ Public Class ClienteDALSqlServer
         Dim sql As String = ClienteDALSQL._alterarCreditoDoClienteSQL(CdPessoaUsuaria, CdCliente, NoSituacaoCredito, VlLimite)
 
         'Cria comando
-        Dim cmd As New SqlCommand(CType(sql, String), CType(BDados.Conexao, SqlClient.SqlConnection))
+        Dim cmd As New SqlCommand(sql, CType(BDados.Conexao, SqlClient.SqlConnection))
 
         'Passando parâmetro
         If CdPessoaUsuaria <> Nothing Then
@@ -1508,7 +1508,7 @@ Public Class ClienteDALSqlServer
         Dim sql As String = ClienteDALSQL._VerificarSeClientePodeReceberBrindeSQL()
 
         'Cria comando
-        Dim cmd As New SqlCommand(CType(sql, String), CType(BDados.Conexao, SqlClient.SqlConnection))
+        Dim cmd As New SqlCommand(sql, CType(BDados.Conexao, SqlClient.SqlConnection))
 
         'Passando parâmetro
         With cmd
@@ -2363,7 +2363,7 @@ Public Class ClienteDALSqlServer
     ''' The statement takes no parameters, so it covers whatever rows the SQL text from
     ''' _selectUpDateCheckSumDeTabelaPAFSQL selects, not a single client.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         'Monta SQL
         Dim sql As String = ClienteDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

@@ -40,8 +40,7 @@ Public Class ConPagDALSqlServer : Implements IConPagDAL
             ' The reader is returned still open, and the caller owns it. It has to be closed
             ' before this connection can run another command, since a SqlConnection without MARS
             ' allows only one open reader.
-            Dim DReader As SqlDataReader = SQLCmdSelect.ExecuteReader()
-            Return DReader
+            Return SQLCmdSelect.ExecuteReader()
         Catch excSql As SqlException
             ' A SqlException is rethrown as ExecuteSqlException, built with the command and
             ' keeping the original as its inner exception. Every other exception goes back to the
@@ -71,8 +70,7 @@ Public Class ConPagDALSqlServer : Implements IConPagDAL
              SQLCmdSelect.Parameters("@CdPessoaUsuaria").Value = CdPessoaUsuaria
         End If
         Try
-            Dim DReader As SqlDataReader = SQLCmdSelect.ExecuteReader()
-            Return DReader
+            Return SQLCmdSelect.ExecuteReader()
         Catch excSql As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(SQLCmdSelect, excSql), excSql)
         Catch exc As Exception
@@ -541,7 +539,7 @@ Public Class ConPagDALSqlServer : Implements IConPagDAL
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IConPagDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmd.ExecuteNonQuery()
         Catch excSql As SqlException
@@ -738,7 +736,7 @@ Public Class ConPagDALSqlServer : Implements IConPagDAL
     ''' <summary>
     ''' Builds the table checksum update, whose text needs no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim SQLCheckSumDeRegistroPAF As String = ConPagDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim ObterCheckSumDeRegistroPAFCmd As SqlCommand = New SqlCommand(SQLCheckSumDeRegistroPAF, DirectCast(conexao, SqlConnection))

@@ -1131,15 +1131,13 @@ Public Class ConsultaChequeBP
     Private Function _clienteBP() As ClienteBP
         ' Built on this BP's BancoDeDados, so the customer lookup uses the connection the
         ' caller already opened. IncluirConsultaCheque opens it before the checks run.
-        Dim clienteBP As ClienteBP = New ClienteBP(Me.BDados, Me.usuarioVO)
-        Return clienteBP
+        Return New ClienteBP(Me.BDados, Me.usuarioVO)
     End Function
 
     Private Function _recebimentoBP() As RecebimentoBP
         ' Same shared connection as _clienteBP, so the accumulated total is read on the
         ' connection already opened by the caller.
-        Dim recebimentoBP As RecebimentoBP = New RecebimentoBP(Me.BDados, Me.usuarioVO)
-        Return recebimentoBP
+        Return New RecebimentoBP(Me.BDados, Me.usuarioVO)
     End Function
 
     ''' <summary>
@@ -1331,7 +1329,7 @@ Public Class ConsultaChequeBP
                     icChequeliberado = False
                     Return mensagem
                 End If
-            ElseIf ClienteBO.NoSituacaoCredito <> 2 Then
+            ElseIf ClienteBO.NoSituacaoCredito <> Enumerador.SituacaoCredito.Liberado Then
                 mensagem = "CLIENTE NÃO ESTÁ COM CRÉDITO LIBERADO"
                 icChequeliberado = False
                 Return mensagem
@@ -1415,7 +1413,7 @@ Public Class ConsultaChequeBP
         If ClienteBO IsNot Nothing Then
             ' Unlike the issuer check, there is no company setting for status 1 here: anything
             ' other than 2 is refused.
-            If ClienteBO.NoSituacaoCredito <> 2 Then
+            If ClienteBO.NoSituacaoCredito <> Enumerador.SituacaoCredito.Liberado Then
                 mensagem = "CLIENTE NÃO ESTÁ COM CRÉDITO LIBERADO"
                 icChequeliberado = False
                 Return mensagem

@@ -155,7 +155,7 @@ Public Class ContaAReceberDALSqlServer
     ''' <summary>
     ''' The table checksum command takes no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim sql As String = ContaAReceberDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim cmd As New SqlCommand(sql, conexao)
 
@@ -254,8 +254,7 @@ Public Class ContaAReceberDALSqlServer
         Try
             ' The reader is returned open on the caller's connection. The caller owns it and must
             ' close it; closing the reader does not close the connection.
-            Dim reader As SqlDataReader = cmd.ExecuteReader()
-            Return reader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -285,8 +284,7 @@ Public Class ContaAReceberDALSqlServer
             End With
         End If
         Try
-            Dim reader As SqlDataReader = cmd.ExecuteReader()
-            Return reader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -592,7 +590,7 @@ Public Class ContaAReceberDALSqlServer
     ''' Updates the table checksum with one parameterless command.
     ''' </summary>
     Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IContaAReceberDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmd As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -671,8 +669,7 @@ Public Class ContaAReceberDALSqlServer
         End If
 
         Try
-            Dim reader As SqlDataReader = cmd.ExecuteReader()
-            Return reader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception

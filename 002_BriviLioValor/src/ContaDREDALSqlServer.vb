@@ -28,8 +28,7 @@ Public Class ContaDREDALSqlServer
         If CdPessoaUsuaria <> 0 Then comando.Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int).Value = CdPessoaUsuaria
 
         Try
-            Dim reader As SqlDataReader = comando.ExecuteReader()
-            Return reader
+            Return comando.ExecuteReader()
         Catch __ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, __ex), __ex)
         Catch ex As Exception
@@ -49,8 +48,7 @@ Public Class ContaDREDALSqlServer
         If CdPessoaUsuaria <> 0 Then comando.Parameters.Add("@CdPessoaUsuaria", SqlDbType.Int).Value = CdPessoaUsuaria
 
         Try
-            Dim reader As SqlDataReader = comando.ExecuteReader()
-            Return reader
+            Return comando.ExecuteReader()
         Catch __ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, __ex), __ex)
         Catch ex As Exception
@@ -167,8 +165,7 @@ Public Class ContaDREDALSqlServer
         Dim __sql As String = ContaDREDALSQL._consultarSQLSelectIdentificador()
         Dim comando As New SqlCommand(__sql, BDados.Conexao)
         Try
-            Dim identificador As Integer = comando.ExecuteScalar
-            Return identificador
+            Return comando.ExecuteScalar
         Catch __ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, __ex), __ex)
         Catch ex As Exception
@@ -228,7 +225,7 @@ Public Class ContaDREDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IContaDREDAL._atualizarCheckSumDeTabelaPAF
         Dim _cmdDb As DbCommand
-        _cmdDb = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        _cmdDb = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             _cmdDb.ExecuteNonQuery()
@@ -365,7 +362,7 @@ Public Class ContaDREDALSqlServer
     ''' <summary>
     ''' Command for the table-wide checksum update. It has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String
         sql = ContaDREDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlCommand(sql, conexao)

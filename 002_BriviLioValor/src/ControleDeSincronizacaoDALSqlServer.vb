@@ -351,7 +351,7 @@ Public Class ControleDeSincronizacaoDALSqlServer
         Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) _
         Implements IControleDeSincronizacaoDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim Cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Cmd.ExecuteNonQuery()
@@ -467,19 +467,17 @@ Public Class ControleDeSincronizacaoDALSqlServer
 
         Dim SQL As String = ControleDeSincronizacaoDALSQL._selectUpDateCheckSumDeRegistroPAFSQL
 
-        Dim Cmd As SqlCommand = New SqlCommand(SQL, conexao)
-        Return Cmd
+        Return New SqlCommand(SQL, conexao)
 
     End Function
 
     Private _
-        Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) _
+        Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) _
         As DbCommand
 
         Dim SQL As String = ControleDeSincronizacaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
-        Dim Cmd As SqlCommand = New SqlCommand(SQL, conexao)
-        Return Cmd
+        Return New SqlCommand(SQL, conexao)
     End Function
 
 #End Region

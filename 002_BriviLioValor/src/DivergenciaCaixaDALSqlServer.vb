@@ -36,8 +36,7 @@ Public Class DivergenciaCaixaDALSqlServer
         ' The caller owns the open reader and must close it. Until then it occupies the connection
         ' for other commands.
         Try
-            Dim reader As SqlDataReader = cmd.ExecuteReader()
-            Return reader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             ' SQL errors are rethrown as ExecuteSqlException, built from the command and the
             ' SqlException, which is passed along as well.
@@ -70,8 +69,7 @@ Public Class DivergenciaCaixaDALSqlServer
             End With
         End If
         Try
-            Dim reader As SqlDataReader = cmd.ExecuteReader()
-            Return reader
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -325,7 +323,7 @@ Public Class DivergenciaCaixaDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IDivergenciaCaixaDAL._atualizarCheckSumDeTabelaPAF
 
         Dim CommandBase As System.Data.Common.DbCommand
-        CommandBase = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        CommandBase = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             CommandBase.ExecuteNonQuery()
         Catch ex As SqlException
@@ -458,7 +456,7 @@ Public Class DivergenciaCaixaDALSqlServer
         Return cmd
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As DbCommand
         Dim SQL As String = DivergenciaCaixaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim cmd As New SqlCommand(SQL, DirectCast(conexao, SqlConnection))
         Return cmd

@@ -52,8 +52,7 @@ Public Class ECFDALSqlServer
         ' and the error, keeping the SqlException as the inner exception. Every method in this
         ' class handles errors the same way.
         Try
-            Dim leitor As SqlDataReader = Comando.ExecuteReader()
-            Return leitor
+            Return Comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
@@ -85,8 +84,7 @@ Public Class ECFDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlDataReader = Comando.ExecuteReader()
-            Return leitor
+            Return Comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
@@ -859,8 +857,7 @@ Public Class ECFDALSqlServer
         Try
             ' When the query returns no row, Nothing converts to 0, so the caller gets 0 rather
             ' than an exception.
-            Dim leitor As Integer = Comando.ExecuteScalar()
-            Return leitor
+            Return Comando.ExecuteScalar()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Comando, ex), ex)
         Catch ex As Exception
@@ -943,7 +940,7 @@ Public Class ECFDALSqlServer
     ''' </summary>
     Private Sub IECFDAL_AtualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IECFDAL._atualizarCheckSumDeTabelaPAF
         With BDados
-            Dim Comando As DbCommand = ObterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            Dim Comando As DbCommand = ObterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
             Try
                 Comando.ExecuteNonQuery()
             Catch ex As SqlException
@@ -1203,7 +1200,7 @@ Public Class ECFDALSqlServer
     ''' <summary>
     ''' The table-checksum command carries no parameters, so its text must not reference any.
     ''' </summary>
-    Private Function ObterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function ObterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim ComandoTexto As String = ECFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Comando As New SqlClient.SqlCommand(ComandoTexto, conexao)
 

@@ -46,9 +46,7 @@ Public Class EstoqueFisicoCombustivelPAFDALSqlServer
         Try
             ' The reader is returned open and the caller must close it. Without MARS, the
             ' connection cannot run another command until then.
-            Dim objDtr As SqlClient.SqlDataReader = objCMD.ExecuteReader()
-
-            Return objDtr
+            Return objCMD.ExecuteReader()
         Catch ex As SqlClient.SqlException
             ' The wrapper keeps the SqlException as its inner exception and adds a message built
             ' from the command and the exception.
@@ -86,9 +84,7 @@ Public Class EstoqueFisicoCombustivelPAFDALSqlServer
         End If
 
         Try
-            Dim objDtr As SqlClient.SqlDataReader = objCMD.ExecuteReader()
-
-            Return objDtr
+            Return objCMD.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(objCMD, ex), ex)
 
@@ -286,7 +282,7 @@ Public Class EstoqueFisicoCombustivelPAFDALSqlServer
     ''' This command has no parameters and works on the whole table.
     ''' </summary>
     Private Sub ReadIEstoqueFisicoCombustivelPAFDAL_AtualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IEstoqueFisicoCombustivelPAFDAL._atualizarCheckSumDeTabelaPAF
-        Dim objCMD As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim objCMD As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             objCMD.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -401,7 +397,7 @@ Public Class EstoqueFisicoCombustivelPAFDALSqlServer
         Return objCMD
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim objSQL As String = EstoqueFisicoCombustivelPAFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim objCMD As New SqlClient.SqlCommand(objSQL, conexao)
 

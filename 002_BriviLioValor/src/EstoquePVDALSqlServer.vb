@@ -70,9 +70,7 @@ Public Class EstoquePVDALSqlServer
         Try
             ' The open reader is returned to the caller, who must close it. Neither the reader
             ' nor the command is disposed here, and the connection belongs to BDados.
-            Dim drDados As SqlDataReader = cmdSQL.ExecuteReader
-
-            Return drDados
+            Return cmdSQL.ExecuteReader
         Catch myex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdSQL, myex), myex)
         Catch ex As System.Exception
@@ -124,9 +122,7 @@ Public Class EstoquePVDALSqlServer
         End If
 
         Try
-            Dim drDados As SqlDataReader = cmdSQL.ExecuteReader
-
-            Return drDados
+            Return cmdSQL.ExecuteReader
         Catch myex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdSQL, myex), myex)
         Catch ex As System.Exception
@@ -424,9 +420,7 @@ Public Class EstoquePVDALSqlServer
 
         Try
             ' CInt of an empty result (Nothing) yields 0.
-            Dim liRetorno As Integer = CInt(cmdSQL.ExecuteScalar)
-
-            Return liRetorno
+            Return CInt(cmdSQL.ExecuteScalar)
         Catch myex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdSQL, myex), myex)
         Catch ex As System.Exception
@@ -542,7 +536,7 @@ Public Class EstoquePVDALSqlServer
     ''' covers the whole table.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IEstoquePVDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmdAtualizar As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmdAtualizar As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmdAtualizar.ExecuteNonQuery()
@@ -732,7 +726,7 @@ Public Class EstoquePVDALSqlServer
     ''' <summary>
     ''' Returns the table-checksum update command with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSQL As String = EstoquePVDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cm As SqlCommand
 

@@ -37,8 +37,7 @@ Implements IFaturamentoCartoesDAL
         End If
 
         Try
-            Dim dr As SqlDataReader = comando.ExecuteReader()
-            Return dr
+            Return comando.ExecuteReader()
 
         Catch ex As SqlException
             ' The SqlException is wrapped with the failing command and kept as the inner
@@ -80,8 +79,7 @@ Implements IFaturamentoCartoesDAL
         End If
 
         Try
-            Dim dr As SqlDataReader = comando.ExecuteReader()
-            Return dr
+            Return comando.ExecuteReader()
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
@@ -376,7 +374,7 @@ Implements IFaturamentoCartoesDAL
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IFaturamentoCartoesDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim comando As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -528,11 +526,10 @@ Implements IFaturamentoCartoesDAL
     ''' <summary>
     ''' Returns the whole-table checksum update with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim strSQL As String
         strSQL = FaturamentoCartoesDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim comando As SqlCommand = New SqlCommand(strSQL, conexao)
-        Return comando
+        Return New SqlCommand(strSQL, conexao)
     End Function
 #End Region
 

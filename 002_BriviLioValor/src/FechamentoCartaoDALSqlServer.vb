@@ -51,8 +51,7 @@ Public Class FechamentoCartaoDALSqlServer
             ' The reader is returned open on BDados.Conexao and the caller must close it. With
             ' SqlClient the same connection cannot run another command while the reader stays
             ' open, unless multiple active result sets are enabled.
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             ' A SqlException is wrapped in ExecuteSqlException with a text built from the
             ' command and the error, keeping the original as the inner exception; any other
@@ -83,8 +82,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -324,7 +322,7 @@ Public Class FechamentoCartaoDALSqlServer
     Public Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IFechamentoCartaoDAL._atualizarCheckSumDeTabelaPAF
         Dim comando As DbCommand
         With BDados
-            comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            comando = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
         End With
         Try
             comando.ExecuteNonQuery()
@@ -383,8 +381,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -410,8 +407,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -440,8 +436,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -463,8 +458,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -488,8 +482,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -517,8 +510,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -558,8 +550,7 @@ Public Class FechamentoCartaoDALSqlServer
         End If
 
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -644,8 +635,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -790,8 +780,7 @@ Public Class FechamentoCartaoDALSqlServer
             End With
         End If
         Try
-            Dim reader = comando.ExecuteReader
-            Return reader
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -850,7 +839,7 @@ Public Class FechamentoCartaoDALSqlServer
     ''' <summary>
     ''' Builds the table-level checksum command from its SQL text, with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim SQL As String = FechamentoCartaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim retorno As New SqlCommand(SQL, DirectCast(conexao, SqlConnection))
         Return retorno

@@ -30,8 +30,7 @@ Public Class FeriadoDALSqlServer
         Try
             ' The caller owns the returned reader and must close it. Until then, the connection
             ' cannot run another command unless multiple active result sets are enabled.
-            Dim rs As SqlDataReader = sqlCmd.ExecuteReader()
-            Return rs
+            Return sqlCmd.ExecuteReader()
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(sqlCmd, ex), ex)
@@ -58,8 +57,7 @@ Public Class FeriadoDALSqlServer
         End With
 
         Try
-            Dim rs As SqlDataReader = sqlCmd.ExecuteReader()
-            Return rs
+            Return sqlCmd.ExecuteReader()
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(sqlCmd, ex), ex)
@@ -285,7 +283,7 @@ Public Class FeriadoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IFeriadoDAL._atualizarCheckSumDeTabelaPAF
 
         ' This command takes no parameters and applies to the holiday table as a whole.
-        Dim sqlCmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim sqlCmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             sqlCmd.ExecuteNonQuery()
 
@@ -429,13 +427,11 @@ Public Class FeriadoDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim strSQL As String = FeriadoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
-        Dim sqlComCon As SqlCommand = New SqlCommand(strSQL, conexao)
-
-        Return sqlComCon
+        Return New SqlCommand(strSQL, conexao)
 
     End Function
 

@@ -73,8 +73,7 @@ Public Class FolhaDePagamentoFuncionarioDALSqlServer
             ' The reader is returned open and the caller owns it. It must be closed before
             ' another command runs on the same connection, unless that connection allows
             ' multiple active result sets.
-            Dim drDados As SqlDataReader = ComandoSQL.ExecuteReader
-            Return drDados
+            Return ComandoSQL.ExecuteReader
         Catch exSQL As SqlException
             ' SQL errors are wrapped in ExecuteSqlException with a message merged from the
             ' command and the error, and the original is kept as the inner exception.
@@ -110,8 +109,7 @@ Public Class FolhaDePagamentoFuncionarioDALSqlServer
             End With
         End If
         Try
-            Dim drDados As SqlDataReader = ComandoSQL.ExecuteReader
-            Return drDados
+            Return ComandoSQL.ExecuteReader
         Catch exSQL As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(ComandoSQL, exSQL), exSQL)
         Catch ex As Exception
@@ -453,7 +451,7 @@ Public Class FolhaDePagamentoFuncionarioDALSqlServer
     ''' after record-level changes are done.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IFolhaDePagamentoFuncionarioDAL._atualizarCheckSumDeTabelaPAF
-        Dim ComandoSQL As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim ComandoSQL As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             ComandoSQL.ExecuteNonQuery()
         Catch exSQL As SqlException
@@ -639,7 +637,7 @@ Public Class FolhaDePagamentoFuncionarioDALSqlServer
     ''' Builds the table-wide checksum update command. It declares no parameters, so the SQL
     ''' text must not refer to any.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim cmdTexto = FolhaDePagamentoFuncionarioDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim ComandoSQL As New SqlCommand(cmdTexto, DirectCast(conexao, SqlConnection))
         Return ComandoSQL

@@ -33,8 +33,7 @@ Public Class GrauInstrucaoDALSqlServer
             ' The open reader is handed to the caller, who must close it. While it stays open,
             ' the connection cannot run another command unless the connection string enables
             ' multiple active result sets.
-            Dim drGrauInstrucao As SqlClient.SqlDataReader = cmdSelect.ExecuteReader
-            Return drGrauInstrucao
+            Return cmdSelect.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmdSelect, ex), ex)
         Catch ex As Exception
@@ -58,8 +57,7 @@ Public Class GrauInstrucaoDALSqlServer
             End With
         End If
         Try
-            Dim drGrauInstrucao As SqlClient.SqlDataReader = cmdSelect.ExecuteReader
-            Return drGrauInstrucao
+            Return cmdSelect.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmdSelect, ex), ex)
         Catch ex As Exception
@@ -268,7 +266,7 @@ Public Class GrauInstrucaoDALSqlServer
     ''' Recomputes the table-wide checksum. The command takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IGrauInstrucaoDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmdComando As DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmdComando As DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmdComando.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -398,10 +396,9 @@ Public Class GrauInstrucaoDALSqlServer
 #End Region
 
 #Region "Atualizar Check Sum de Tabela PAF"
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSqlComando As String = GrauInstrucaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim cmdComando As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSqlComando, conexao)
-        Return cmdComando
+        Return New SqlClient.SqlCommand(strSqlComando, conexao)
     End Function
 #End Region
 

@@ -29,8 +29,7 @@ Public Class GrupoNBMDALSqlServer
             End With
         End If
         Try
-            Dim dtrGrupoNBM As SqlDataReader = cmdGrupoNBM.ExecuteReader()
-            Return dtrGrupoNBM
+            Return cmdGrupoNBM.ExecuteReader()
         Catch Excecao As SqlException
             Throw New ExecuteSqlException(CType(cmdGrupoNBM, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
@@ -53,8 +52,7 @@ Public Class GrupoNBMDALSqlServer
             End With
         End If
         Try
-            Dim dtrGrupoNBM As SqlDataReader = cmdGrupoNBM.ExecuteReader()
-            Return dtrGrupoNBM
+            Return cmdGrupoNBM.ExecuteReader()
         Catch Excecao As SqlException
             Throw New ExecuteSqlException(CType(cmdGrupoNBM, DbCommand).MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
@@ -95,7 +93,7 @@ Public Class GrupoNBMDALSqlServer
             GrupoNBMCommand.ExecuteNonQuery()
 
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(GrupoNBMCommand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(GrupoNBMCommand.MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -128,7 +126,7 @@ Public Class GrupoNBMDALSqlServer
             GrupoNBMCommand.ExecuteNonQuery()
 
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(GrupoNBMCommand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(GrupoNBMCommand.MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -144,7 +142,7 @@ Public Class GrupoNBMDALSqlServer
         Try
             GrupoNBMMCommand.ExecuteNonQuery()
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(GrupoNBMMCommand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(GrupoNBMMCommand.MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -257,7 +255,7 @@ Public Class GrupoNBMDALSqlServer
         Try
             SqlCmmand.ExecuteNonQuery()
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(SqlCmmand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(SqlCmmand.MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -268,12 +266,12 @@ Public Class GrupoNBMDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BriviLio.Valor.Comum.BancoDeDados) Implements IGrupoNBMDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim SqlCmmand As Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim SqlCmmand As Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             SqlCmmand.ExecuteNonQuery()
         Catch Excecao As SqlException
-            Throw New ExecuteSqlException(CType(SqlCmmand, DbCommand).MergeSqlEParametro(Excecao), Excecao)
+            Throw New ExecuteSqlException(SqlCmmand.MergeSqlEParametro(Excecao), Excecao)
         Catch ex As Exception
             Throw ex
         End Try
@@ -420,7 +418,7 @@ Public Class GrupoNBMDALSqlServer
     ''' This builds the command for the table-wide checksum update used by
     ''' _atualizarCheckSumDeTabelaPAF.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As Data.Common.DbCommand
 
         Dim sqlScript As String
 

@@ -39,8 +39,7 @@ Public Class GrupoProdutoDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             ' The SqlException is wrapped with the command text and parameters merged in, and the
             ' original is kept as the inner exception.
@@ -68,8 +67,7 @@ Public Class GrupoProdutoDALSqlServer
 		End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch excecao As Exception
@@ -299,7 +297,7 @@ Public Class GrupoProdutoDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IGrupoProdutoDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -419,12 +417,10 @@ Public Class GrupoProdutoDALSqlServer
         Return cmd
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim sql As String = GrupoProdutoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim cmd As SqlCommand = New SqlCommand(sql, conexao)
-
-        Return cmd
+        Return New SqlCommand(sql, conexao)
     End Function
 
 

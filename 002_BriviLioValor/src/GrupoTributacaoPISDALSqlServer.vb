@@ -30,8 +30,7 @@ Public Class GrupoTributacaoPISDALSqlServer
             ' The reader is returned still open and the caller owns it. The connection stays busy
             ' until the caller closes it, so close it before issuing another command on the same
             ' connection.
-            Dim ds As SqlDataReader = comando.ExecuteReader
-            Return ds
+            Return comando.ExecuteReader
         Catch ex As SqlException
             ' SQL Server errors are wrapped together with the command text and parameter values.
             ' Any other exception propagates unchanged.
@@ -56,8 +55,7 @@ Public Class GrupoTributacaoPISDALSqlServer
         End If
 
         Try
-            Dim ds As SqlDataReader = comando.ExecuteReader
-            Return ds
+            Return comando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -285,7 +283,7 @@ Public Class GrupoTributacaoPISDALSqlServer
 
         Dim cmd As System.Data.Common.DbCommand
         ' This command has no parameters and works over the whole table, not over a single group.
-        cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmd.ExecuteNonQuery()
         Catch ex As SqlException
@@ -409,7 +407,7 @@ Public Class GrupoTributacaoPISDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim sql As String = GrupoTributacaoPISDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlCommand(sql, conexao)

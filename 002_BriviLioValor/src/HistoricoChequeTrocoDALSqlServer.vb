@@ -87,9 +87,7 @@ Public Class HistoricoChequeTrocoDALSqlServer
     Try
       ' The open reader goes back to the caller, who owns it and must close it. Until it is
       ' closed, this connection cannot run another command unless MARS is enabled.
-      Dim dr As SqlClient.SqlDataReader = comm.ExecuteReader
-
-      Return dr
+      Return comm.ExecuteReader
 
     Catch ex As SqlClient.SqlException
       ' SQL errors are rethrown as ExecuteSqlException, with a message built from the command
@@ -138,9 +136,7 @@ Public Class HistoricoChequeTrocoDALSqlServer
     End If
 
     Try
-      Dim dr As SqlClient.SqlDataReader = comm.ExecuteReader
-
-      Return dr
+      Return comm.ExecuteReader
 
     Catch ex As SqlClient.SqlException
       Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(comm, ex), ex)
@@ -506,7 +502,7 @@ Public Class HistoricoChequeTrocoDALSqlServer
   ''' </summary>
   Private Sub IHistoricoChequeTrocoDAL_atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IHistoricoChequeTrocoDAL._atualizarCheckSumDeTabelaPAF
       With BDados
-          Dim comm As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+          Dim comm As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
           Try
               comm.ExecuteNonQuery()
           Catch ex As SqlClient.SqlException
@@ -628,9 +624,7 @@ Public Class HistoricoChequeTrocoDALSqlServer
       End If
 
       Try
-          Dim dr As SqlClient.SqlDataReader = comm.ExecuteReader
-
-          Return dr
+          Return comm.ExecuteReader
 
       Catch ex As SqlClient.SqlException
           Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(comm, ex), ex)
@@ -742,13 +736,11 @@ Public Class HistoricoChequeTrocoDALSqlServer
       Return cmd
   End Function
 
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
       Dim sql As String = HistoricoChequeTrocoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
       '** Acerto temporário de conexão 
-      Dim cmd As SQLClient.sqlCommand = New SQLClient.sqlCommand(sql, conexao)
-
-      Return cmd
+      Return New SQLClient.sqlCommand(sql, conexao)
 
   End Function
 

@@ -44,10 +44,9 @@ Public Class IdentificacaoDoClienteDALSqlServer
       End With
     End If
     Try
-      Dim sqlRegistro As SqlDataReader = sqlComando.ExecuteReader()
       ' The reader stays open on the shared connection and the caller must close it. Without MARS,
       ' no other command can run on that connection until then.
-      Return sqlRegistro
+      Return sqlComando.ExecuteReader()
     Catch Ex As SqlException
       ' The message merges the command's parameters with the SQL error, and the original exception
       ' is kept as the inner exception.
@@ -88,8 +87,7 @@ Public Class IdentificacaoDoClienteDALSqlServer
       End With
     End If
     Try
-      Dim sqlRegistro As SqlDataReader = sqlComando.ExecuteReader()
-      Return sqlRegistro
+      Return sqlComando.ExecuteReader()
     Catch Ex As SqlException
       Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(sqlComando, Ex), Ex)
     Catch Ex As Exception
@@ -341,7 +339,7 @@ Public Class IdentificacaoDoClienteDALSqlServer
   ''' There are no parameters, so the command acts on the table as a whole.
   ''' </summary>
   Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IIdentificacaoDoClienteDAL._atualizarCheckSumDeTabelaPAF
-    Dim sqlCmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+    Dim sqlCmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
     Try
       sqlCmd.ExecuteNonQuery()
     Catch Ex As SqlException
@@ -468,7 +466,7 @@ Public Class IdentificacaoDoClienteDALSqlServer
     Return sqlCmd
   End Function
 
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
     Dim strSQL As String = IdentificacaoDoClienteDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
     Dim sqlCmd As New SqlCommand(strSQL, CType(conexao, SqlConnection))
     Return sqlCmd

@@ -72,8 +72,7 @@ Public Class ImportacaoXMLDALSqlServer
         Try
             ' The caller owns the open reader and must close it. The connection cannot run another
             ' command until it is closed, unless multiple active result sets are enabled.
-            Dim DR As SqlDataReader = comm.ExecuteReader
-            Return DR
+            Return comm.ExecuteReader
 
         Catch SqlErr As SqlException
             ' SqlException is wrapped with the command text and parameter values, so the failing
@@ -106,8 +105,7 @@ Public Class ImportacaoXMLDALSqlServer
         End If
 
         Try
-            Dim DR As SqlDataReader = comm.ExecuteReader
-            Return DR
+            Return comm.ExecuteReader
 
         Catch SqlErr As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comm, SqlErr), SqlErr)
@@ -329,8 +327,7 @@ Public Class ImportacaoXMLDALSqlServer
         Try
             ' The result is converted to Integer, so the query must return a number even for an
             ' empty table, because DBNull cannot be converted.
-            Dim valor As Integer = comm.ExecuteScalar()
-            Return valor
+            Return comm.ExecuteScalar()
 
         Catch SqlErr As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comm, SqlErr), SqlErr)
@@ -416,7 +413,7 @@ Public Class ImportacaoXMLDALSqlServer
     ''' This recomputes the checksum over the whole table, independent of any single record.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IImportacaoXMLDAL._atualizarCheckSumDeTabelaPAF
-        Dim comm As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comm As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             comm.ExecuteNonQuery()
 
@@ -548,7 +545,7 @@ Public Class ImportacaoXMLDALSqlServer
         Return comm
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = ImportacaoXMLDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comm As New SqlCommand(sql, conexao)
         Return comm

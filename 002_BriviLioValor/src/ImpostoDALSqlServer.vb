@@ -35,8 +35,7 @@ Public Class ImpostoDALSqlServer
             ' The reader is returned still open, and the caller owns it. It must be closed before
             ' another command runs on this connection, unless the connection allows multiple
             ' active result sets.
-            Dim Dr As SqlDataReader = comando.ExecuteReader
-            Return Dr
+            Return comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             ' The SQL error is wrapped with the command text and parameter values merged into the
             ' message. The original exception is kept as the inner exception.
@@ -69,8 +68,7 @@ Public Class ImpostoDALSqlServer
             End With
         End If
         Try
-            Dim Dr As SqlDataReader = comando.ExecuteReader
-            Return Dr
+            Return comando.ExecuteReader
         Catch ex As SqlClient.SqlException
             Throw (New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, ex), ex))
         Catch ex As Exception
@@ -330,7 +328,7 @@ Public Class ImpostoDALSqlServer
     ''' Recomputes the table-level checksum. The command takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IImpostoDAL._atualizarCheckSumDeTabelaPAF
-        Dim comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             comando.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -477,7 +475,7 @@ Public Class ImpostoDALSqlServer
         Return comando
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSelect As String = ImpostoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim comando As New SqlCommand(strSelect, conexao)
         Return comando

@@ -53,8 +53,7 @@ Public Class InventarioDeEstoqueDALSqlServer
 		Try
 			' The caller owns the open reader and must close it. Until then the connection stays
 			' busy with it.
-			Dim Reader As SqlClient.SqlDataReader = Comando.ExecuteReader()
-			Return Reader
+			Return Comando.ExecuteReader()
 		Catch ex As System.Data.SqlClient.SqlException
 			' A SQL failure is rethrown with the SQL text and parameter values merged in, so the
 			' message shows what was sent.
@@ -85,8 +84,7 @@ Public Class InventarioDeEstoqueDALSqlServer
 		End If
 
 		Try
-			Dim Reader As SqlClient.SqlDataReader = Comando.ExecuteReader()
-			Return Reader
+			Return Comando.ExecuteReader()
 		Catch ex As System.Data.SqlClient.SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Comando,ex),ex)
 		Catch ex As Exception
@@ -387,7 +385,7 @@ Public Class InventarioDeEstoqueDALSqlServer
 	''' </summary>
 	Public Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IInventarioDeEstoqueDAL._atualizarCheckSumDeTabelaPAF
 			
-		Dim Comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim Comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 		
 
 		Try
@@ -531,7 +529,7 @@ Public Class InventarioDeEstoqueDALSqlServer
     ''' Builds the table-wide checksum update. It has no parameters because it covers the whole
     ''' table.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim SQL As String = InventarioDeEstoqueDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim Comando As New SqlClient.SqlCommand(SQL, conexao)

@@ -65,8 +65,7 @@ Public Class ItemCupomFiscalDALSqlServer
 			' The reader is returned open and the command is not disposed. The caller owns the
 			' reader and must close it before running another command on the same connection,
 			' unless that connection allows multiple active result sets.
-			Dim leitor As SqlDataReader = comando.ExecuteReader()
-			Return leitor
+			Return comando.ExecuteReader()
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
 		Catch ex As Exception
@@ -121,8 +120,7 @@ Public Class ItemCupomFiscalDALSqlServer
 		End If
 
 		Try
-			Dim leitor As SqlDataReader = comando.ExecuteReader()
-			Return leitor
+			Return comando.ExecuteReader()
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
 		Catch ex As Exception
@@ -439,7 +437,7 @@ Public Class ItemCupomFiscalDALSqlServer
 	''' table as a whole.
 	''' </summary>
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IItemCupomFiscalDAL._atualizarCheckSumDeTabelaPAF
-		Dim comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			comando.ExecuteNonQuery()
@@ -664,7 +662,7 @@ Public Class ItemCupomFiscalDALSqlServer
 	''' Returns a parameterless command for the table checksum update. The connection is passed
 	''' through as it is.
 	''' </summary>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 		Dim sql As String = ItemCupomFiscalDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 		Dim comando As New SqlCommand(sql, conexao)
 

@@ -38,8 +38,7 @@ Public Class ItemTransfEmbalagemDALSqlServer
         End If
 
         Try
-            Dim DRItemTransfEmbalagem As SqlDataReader = SQLCmd.ExecuteReader()
-            Return DRItemTransfEmbalagem
+            Return SQLCmd.ExecuteReader()
         Catch ex As SqlException
             ' Wraps the SQL error with command details from ParaString.MergeSqlEParametro and
             ' keeps the original as the inner exception.
@@ -75,8 +74,7 @@ Public Class ItemTransfEmbalagemDALSqlServer
         End If
 
         Try
-            Dim DRItemTransfEmbalagem As SqlDataReader = SQLCmd.ExecuteReader()
-            Return DRItemTransfEmbalagem
+            Return SQLCmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(SQLCmd, ex), ex)
         Catch ex As Exception
@@ -315,8 +313,7 @@ Public Class ItemTransfEmbalagemDALSqlServer
         Dim SQLCmd As New SqlCommand(SQL, CType(BDados.Conexao, SqlConnection))
         Try
             ' The scalar is converted to Integer implicitly by VB.
-            Dim MAXIdentificador As Integer = SQLCmd.ExecuteScalar()
-            Return MAXIdentificador
+            Return SQLCmd.ExecuteScalar()
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(SQLCmd, ex), ex)
@@ -404,13 +401,13 @@ Public Class ItemTransfEmbalagemDALSqlServer
     ''' This command has no parameters, so the statement applies to the whole table.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IItemTransfEmbalagemDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmdObterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF As DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
-        With cmdObterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF
+        Dim cmdObterComandoAtualizarCheckSumDeTabelaPAF As DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
+        With cmdObterComandoAtualizarCheckSumDeTabelaPAF
 
                 Try
-                cmdObterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF.ExecuteNonQuery()
+                cmdObterComandoAtualizarCheckSumDeTabelaPAF.ExecuteNonQuery()
                 Catch ex As SqlException
-                Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdObterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF, ex), ex)
+                Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdObterComandoAtualizarCheckSumDeTabelaPAF, ex), ex)
                 Catch ex As Exception
                     Throw ex
                 End Try
@@ -554,7 +551,7 @@ Public Class ItemTransfEmbalagemDALSqlServer
 
         Return SQLCmd
     End Function
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String = ItemTransfEmbalagemDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim SQLCmd As New SqlCommand(SQL, CType(conexao, SqlConnection))
 

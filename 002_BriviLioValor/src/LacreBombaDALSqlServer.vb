@@ -48,8 +48,7 @@ Public Class LacreBombaDALSqlServer
             ' The reader is returned open. The caller owns it and must close it before running
             ' another command on the same connection, unless multiple active result sets are
             ' enabled.
-            Dim drConsulta As SqlDataReader = cmd.ExecuteReader()
-            Return drConsulta
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -87,8 +86,7 @@ Public Class LacreBombaDALSqlServer
         End If
         Try
             ' Returned open, with the same ownership as in _consultar.
-            Dim drObter As SqlDataReader = cmd.ExecuteReader()
-            Return drObter
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -351,7 +349,7 @@ Public Class LacreBombaDALSqlServer
     End Sub
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILacreBombaDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmd.ExecuteNonQuery()
         Catch ex As SqlException
@@ -471,7 +469,7 @@ Public Class LacreBombaDALSqlServer
         Return cmd
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = LacreBombaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlCommand(sql, conexao)
         Return cmd

@@ -401,8 +401,7 @@ Public Class LanCaixaGeralDALSqlServer
         Dim cmd As New SqlCommand(strSQL, BDados.Conexao)
 
         Try
-            Dim intReader As Integer = cmd.ExecuteScalar
-            Return intReader
+            Return CInt(cmd.ExecuteScalar)
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -486,7 +485,7 @@ Public Class LanCaixaGeralDALSqlServer
     ''' Recomputes the checksum for the whole table. This command takes no parameters.
     ''' </summary>
     Private Sub ILanCaixaGeralDAL_AtualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILanCaixaGeralDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -870,8 +869,7 @@ Public Class LanCaixaGeralDALSqlServer
         End If
 
         Try
-            Dim dtrReader As SqlDataReader = cmd.ExecuteReader
-            Return dtrReader
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -907,8 +905,7 @@ Public Class LanCaixaGeralDALSqlServer
         End If
 
         Try
-            Dim dtrReader As SqlDataReader = cmd.ExecuteReader
-            Return dtrReader
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -939,8 +936,7 @@ Public Class LanCaixaGeralDALSqlServer
         End If
 
         Try
-            Dim dtrReader As SqlDataReader = cmd.ExecuteReader
-            Return dtrReader
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -986,8 +982,7 @@ Public Class LanCaixaGeralDALSqlServer
         Dim cmd As New SqlCommand(strSQL, BDados.Conexao)
 
         Try
-            Dim dtrReader As SqlDataReader = cmd.ExecuteReader
-            Return dtrReader
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -1123,8 +1118,8 @@ Public Class LanCaixaGeralDALSqlServer
     ''' </summary>
     Private Function _obterComandoCheckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
 
-        Dim strSKL As String = LanCaixaGeralDALSQL._selectUpDateCheckSumDeRegistroPAFSQL()
-        Dim cmd As New SqlCommand(strSKL, conexao)
+        Dim strSQL As String = LanCaixaGeralDALSQL._selectUpDateCheckSumDeRegistroPAFSQL()
+        Dim cmd As New SqlCommand(strSQL, conexao)
 
         cmd.Parameters.Add("@Cd_PessoaUsuaria", SqlDbType.Int, 10, "Cd_PessoaUsuaria")
         cmd.Parameters.Add("@No_LancamentoCaixaGeral", SqlDbType.Int, 10, "No_LancamentoCaixaGeral")
@@ -1135,10 +1130,10 @@ Public Class LanCaixaGeralDALSqlServer
     ''' <summary>
     ''' Command for recomputing the table checksum. It has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
-        Dim strSKL As String = LanCaixaGeralDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim cmd As New SqlCommand(strSKL, conexao)
+        Dim strSQL As String = LanCaixaGeralDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
+        Dim cmd As New SqlCommand(strSQL, conexao)
 
         Return cmd
     End Function

@@ -32,8 +32,7 @@ Public Class LanCcBancariaDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -59,8 +58,7 @@ Public Class LanCcBancariaDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -239,7 +237,7 @@ Public Class LanCcBancariaDALSqlServer
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILanCcBancariaDAL._atualizarCheckSumDeTabelaPAF
         Dim comando As DbCommand
-        comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        comando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -306,8 +304,7 @@ Public Class LanCcBancariaDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -333,8 +330,7 @@ Public Class LanCcBancariaDALSqlServer
         End If
 
         Try
-            Dim leitor As SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -430,8 +426,7 @@ Public Class LanCcBancariaDALSqlServer
         End With
 
         Try
-            Dim leitor As SqlDataReader = comando.ExecuteReader()
-            Return leitor
+            Return comando.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(comando, ex), ex)
         Catch ex As Exception
@@ -579,11 +574,9 @@ Public Class LanCcBancariaDALSqlServer
     ''' Retorna o comando para atualizar o a tabela de PAF
     ''' </summary>
     ''' <param name="conexao">A conexão a que o comando deve pertencer. </param>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSQL As String = LanCcBancariaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim comando As SqlCommand = New SqlCommand(strSQL, conexao)
-
-        Return comando
+        Return New SqlCommand(strSQL, conexao)
     End Function
 
 #End Region

@@ -63,8 +63,7 @@ Public Class LanContaGerencialConsolidadoDALSqlServer
 		End If
 
 		Try
-			Dim consultarDataReader As SqlDataReader = consultarComando.ExecuteReader()
-			Return consultarDataReader
+			Return consultarComando.ExecuteReader()
 		Catch erroSql As SqlException
 			' The SqlException is wrapped in an ExecuteSqlException whose message
 			' MergeSqlEParametro builds from the command and the error. The original exception
@@ -117,8 +116,7 @@ Public Class LanContaGerencialConsolidadoDALSqlServer
 		End If
 
 		Try
-			Dim consultarDataReader As SqlDataReader = consultarComando.ExecuteReader()
-			Return consultarDataReader
+			Return consultarComando.ExecuteReader()
 		Catch erroSql As SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(consultarComando, erroSql), erroSql)
 		Catch ex As Exception
@@ -573,7 +571,7 @@ Public Class LanContaGerencialConsolidadoDALSqlServer
 	''' Refreshes the table-wide checksum with a statement that takes no parameters.
 	''' </summary>
 	Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As Comum.BancoDeDados) Implements ILanContaGerencialConsolidadoDAL._atualizarCheckSumDeTabelaPAF
-		Dim alterarComando As System.Data.Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim alterarComando As System.Data.Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			alterarComando.ExecuteNonQuery()
@@ -743,7 +741,7 @@ Public Class LanContaGerencialConsolidadoDALSqlServer
 	''' <summary>
 	''' The table checksum statement takes no parameters, so the command is returned as built.
 	''' </summary>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 		Dim selectSQL As String = LanContaGerencialConsolidadoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 		Dim selectComando As New SqlCommand(selectSQL, CType(conexao, SqlConnection))
 		Return selectComando

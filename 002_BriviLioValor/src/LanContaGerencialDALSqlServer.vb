@@ -133,11 +133,9 @@ Public Class LanContaGerencialDALSqlServer
 	''' <summary>
 	''' The table checksum statement takes no parameters.
 	''' </summary>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 		Dim sql As String = LanContaGerencialDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-		Dim cmd = New SqlCommand(sql, conexao)
-
-		Return cmd
+		Return New SqlCommand(sql, conexao)
 	End Function
 
 	''' <summary>
@@ -867,7 +865,7 @@ Public Class LanContaGerencialDALSqlServer
 	''' </summary>
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILanContaGerencialDAL._atualizarCheckSumDeTabelaPAF
 		With BDados
-			Dim cmd As Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+			Dim cmd As Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
 
 			Try
 				cmd.ExecuteNonQuery()

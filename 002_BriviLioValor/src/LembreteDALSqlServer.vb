@@ -33,8 +33,7 @@ Public Class LembreteDALSqlServer
         Try
             ' The open reader is handed to the caller, who owns it and must close it. Until then,
             ' the connection cannot run another command unless MARS is enabled.
-            Dim reader As SqlClient.SqlDataReader = dbComando.ExecuteReader
-            Return reader
+            Return dbComando.ExecuteReader
         Catch exc As SqlClient.SqlException
             ' SQL errors are wrapped in ExecuteSqlException, and the SqlException is kept as the
             ' inner exception.
@@ -66,8 +65,7 @@ Public Class LembreteDALSqlServer
             End With
         End If
         Try
-            Dim reader As SqlClient.SqlDataReader = dbComando.ExecuteReader
-            Return reader
+            Return dbComando.ExecuteReader
         Catch exc As SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(dbComando, exc), exc)
         Catch ex As Exception
@@ -358,7 +356,7 @@ Public Class LembreteDALSqlServer
     ''' Takes no parameters. It acts on the table-level checksum rather than on a single row.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILembreteDAL._atualizarCheckSumDeTabelaPAF
-        Dim ComandoBD As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim ComandoBD As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         With ComandoBD
             Try
                 .ExecuteNonQuery()
@@ -505,7 +503,7 @@ Public Class LembreteDALSqlServer
     ''' <summary>
     ''' The table checksum statement needs no parameters, so the command is returned as built.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim storeProducedure As String = LembreteDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
         Dim dbComando As New SqlClient.SqlCommand(storeProducedure, conexao)
 

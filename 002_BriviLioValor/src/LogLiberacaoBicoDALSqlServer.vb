@@ -43,8 +43,7 @@ Public Class LogLiberacaoBicoDALSqlServer
 
             ' The open reader is returned to the caller, who must close it. A SqlConnection
             ' without MARS accepts no other command while it is open.
-            Dim reader As SqlDataReader = cmd.ExecuteReader
-            Return reader
+            Return cmd.ExecuteReader
 
         Catch ex As SqlException
             ' The SqlException is wrapped in ExecuteSqlException built from the failing command,
@@ -82,8 +81,7 @@ Public Class LogLiberacaoBicoDALSqlServer
 
         Try
 
-            Dim reader As SqlDataReader = cmd.ExecuteReader
-            Return reader
+            Return cmd.ExecuteReader
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
@@ -520,7 +518,7 @@ Public Class LogLiberacaoBicoDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ILogLiberacaoBicoDAL._atualizarCheckSumDeTabelaPAF
 
         ' The table checksum takes no parameters and covers the whole table.
-        Dim Cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
 
@@ -717,7 +715,7 @@ Public Class LogLiberacaoBicoDALSqlServer
     ''' <summary>
     ''' Returns a command with no parameters for the whole-table checksum update.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim sql As String = _selectUpDateCheckSumDeTabelaPAFSQL()
 

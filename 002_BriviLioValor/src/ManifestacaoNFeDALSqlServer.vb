@@ -592,8 +592,7 @@ Public Class ManifestacaoNFeDALSqlServer
         End If
 
         Try
-            Dim reader As Integer = command.ExecuteScalar
-            Return reader
+            Return CInt(command.ExecuteScalar)
         Catch ex As SqlClient.SqlException
             Throw New Valor.ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(command, ex), ex)
         Catch ex As Exception
@@ -617,8 +616,7 @@ Public Class ManifestacaoNFeDALSqlServer
         End If
 
         Try
-            Dim reader As Integer = command.ExecuteScalar
-            Return reader
+            Return CInt(command.ExecuteScalar)
         Catch ex As SqlClient.SqlException
             Throw New Valor.ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(command, ex), ex)
         Catch ex As Exception
@@ -633,8 +631,7 @@ Public Class ManifestacaoNFeDALSqlServer
         Dim strSQL As String = ManifestacaoNFeDALSQL.ObterMenorNsuParaSavalNoBancoSQL
         Dim command As New System.Data.SqlClient.SqlCommand(strSQL, BDados.Conexao)
         Try
-            Dim reader As Integer = command.ExecuteScalar
-            Return reader
+            Return CInt(command.ExecuteScalar)
         Catch ex As SqlClient.SqlException
             Throw New Valor.ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(command, ex), ex)
         Catch ex As Exception
@@ -682,7 +679,7 @@ Public Class ManifestacaoNFeDALSqlServer
 
         Dim command As System.Data.Common.DbCommand
 
-        command = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        command = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             command.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -869,7 +866,7 @@ Public Class ManifestacaoNFeDALSqlServer
         Return command
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim strSQL As String = ManifestacaoNFeDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim command As New System.Data.SqlClient.SqlCommand(strSQL, conexao)
         Return command

@@ -44,9 +44,7 @@ Public Class MedidorDeTanqueDALSqlServer
             ' The reader is returned open and is not closed here. The caller owns it and must
             ' close it before running another command on the same connection, unless that
             ' connection allows multiple active result sets.
-            Dim resultSelect As SqlDataReader = cmdSQL.ExecuteReader()
-
-            Return resultSelect
+            Return cmdSQL.ExecuteReader()
 
         Catch e As SqlException
             ' The SqlException is kept as the inner exception of ExecuteSqlException, and the
@@ -86,9 +84,7 @@ Public Class MedidorDeTanqueDALSqlServer
 
         '3) Executar o Command
         Try
-            Dim resultSelect As SqlDataReader = cmdSQL.ExecuteReader()
-
-            Return resultSelect
+            Return cmdSQL.ExecuteReader()
 
         Catch e As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmdSQL, e), e)
@@ -382,7 +378,7 @@ Public Class MedidorDeTanqueDALSqlServer
     ''' Recomputes the checksum of the whole table. It takes no parameters, so it covers every row.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements Global.BriviLio.Valor.IMedidorDeTanqueDAL._atualizarCheckSumDeTabelaPAF
-        Dim _cmdUpdate As DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim _cmdUpdate As DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             _cmdUpdate.ExecuteNonQuery()
@@ -585,7 +581,7 @@ Public Class MedidorDeTanqueDALSqlServer
         Return cmdSQL
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
 
         Dim strSql As String = MedidorDeTanqueDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

@@ -36,8 +36,7 @@ Public Class ModeloECFDALSqlServer
         End If
 
         Try
-            Dim vDR As SqlDataReader = vComando.ExecuteReader
-            Return vDR
+            Return vComando.ExecuteReader
         Catch ex As SqlException
             ' SQL errors are wrapped together with the command's parameters so the failing
             ' values are kept in the message.
@@ -67,8 +66,7 @@ Public Class ModeloECFDALSqlServer
         End If
 
         Try
-            Dim vDR As SqlDataReader = vComando.ExecuteReader
-            Return vDR
+            Return vComando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(vComando, ex), ex)
         Catch ex As Exception
@@ -285,7 +283,7 @@ Public Class ModeloECFDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IModeloECFDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim vComando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim vComando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             vComando.ExecuteNonQuery()
@@ -444,7 +442,7 @@ Public Class ModeloECFDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
 
         Dim vSQL As String
         vSQL = ModeloECFDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()

@@ -39,8 +39,7 @@ Public Class NCMCapituloCESTDALSqlServer
         Try
             ' The open reader is returned to the caller, who must close it. Until then it holds
             ' the connection, and other commands on that connection wait on it.
-            Dim drNCMCapituloCEST As SqlDataReader = comando.ExecuteReader()
-            Return drNCMCapituloCEST
+            Return comando.ExecuteReader()
         Catch excecao As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, excecao), excecao)
         Catch excecao As Exception
@@ -68,8 +67,7 @@ Public Class NCMCapituloCESTDALSqlServer
 
 
         Try
-            Dim drNCMCapituloCEST As SqlDataReader = comando.ExecuteReader()
-            Return drNCMCapituloCEST
+            Return comando.ExecuteReader()
         Catch excecao As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(comando, excecao), excecao)
         Catch excecao As Exception
@@ -291,7 +289,7 @@ Public Class NCMCapituloCESTDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INCMCapituloCESTDAL._atualizarCheckSumDeTabelaPAF
         ' Table-level checksum update. It takes no parameters and covers the whole table, so it is
         ' usually run after the row changes it has to reflect.
-        Dim comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             comando.ExecuteNonQuery()
@@ -428,7 +426,7 @@ Public Class NCMCapituloCESTDALSqlServer
 
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As Common.DbCommand
         Dim _stringSQL As String = NCMCapituloCESTDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlClient.SqlCommand(_stringSQL, CType(conexao, SqlClient.SqlConnection))
 

@@ -65,8 +65,7 @@ Public Class NCMItemCESTDALSqlServer
             ' The open reader is returned to the caller, who must close it. While it is open, the
             ' connection cannot run another command unless multiple active result sets are
             ' enabled.
-            Dim rdr As SqlDataReader = cmm.ExecuteReader
-            Return rdr
+            Return cmm.ExecuteReader
         Catch exc As SqlException
             ' Wraps the error with the command text and parameter values merged into the message,
             ' and keeps the original SqlException as the inner exception.
@@ -121,8 +120,7 @@ Public Class NCMItemCESTDALSqlServer
         End If
 
         Try
-            Dim rdr As SqlDataReader = cmm.ExecuteReader
-            Return rdr
+            Return cmm.ExecuteReader
         Catch exc As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmm, exc), exc)
         Catch excG As Exception
@@ -267,8 +265,7 @@ Public Class NCMItemCESTDALSqlServer
         Dim cmm As New SqlCommand(textoSQL, CType(BDados.Conexao, SqlConnection))
 
         Try
-            Dim ret As Integer = CType(cmm.ExecuteScalar, Integer)
-            Return ret
+            Return CType(cmm.ExecuteScalar, Integer)
         Catch exc As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmm, exc), exc)
         Catch excG As Exception
@@ -364,7 +361,7 @@ Public Class NCMItemCESTDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INCMItemCESTDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmm As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmm As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmm.ExecuteNonQuery()
         Catch exc As SqlException
@@ -504,7 +501,7 @@ Public Class NCMItemCESTDALSqlServer
     ''' <summary>
     ''' Returns a command with no parameters, for the table-level checksum update.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim textoSQL As String = NCMItemCESTDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmm As New SqlCommand(textoSQL, CType(conexao, SqlConnection))
         Return cmm

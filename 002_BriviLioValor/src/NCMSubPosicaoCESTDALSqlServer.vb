@@ -45,10 +45,7 @@ Public Class NCMSubPosicaoCESTDALSqlServer
             ' The reader is returned still open on the caller's connection. The caller must
             ' close it before running another command on that connection, unless multiple
             ' active result sets are enabled.
-            Dim MyReader As SqlDataReader = cmdSQLServer.ExecuteReader()
-
-
-            Return MyReader
+            Return cmdSQLServer.ExecuteReader()
         Catch ex As SqlException
 
             ' SQL errors are wrapped in a message built from the command and the error, with
@@ -87,10 +84,7 @@ Public Class NCMSubPosicaoCESTDALSqlServer
             End With
         End If
         Try
-            Dim MyReader As SqlDataReader = cmdSQLServer.ExecuteReader()
-
-
-            Return MyReader
+            Return cmdSQLServer.ExecuteReader()
         Catch ex As SqlException
 
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmdSQLServer, ex), ex)
@@ -392,7 +386,7 @@ Public Class NCMSubPosicaoCESTDALSqlServer
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INCMSubPosicaoCESTDAL._atualizarCheckSumDeTabelaPAF
         Dim cmdNCMSubPosicaoCESTAtualizarCkSum As System.Data.Common.DbCommand
-        cmdNCMSubPosicaoCESTAtualizarCkSum = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmdNCMSubPosicaoCESTAtualizarCkSum = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmdNCMSubPosicaoCESTAtualizarCkSum.ExecuteNonQuery()
 
@@ -535,12 +529,10 @@ Public Class NCMSubPosicaoCESTDALSqlServer
     ''' <summary>
     ''' No parameters are declared, so the table checksum statement must not reference any.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
 
         Dim consultaSQL = NCMSubPosicaoCESTDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim cmdAtualizar As SqlCommand = New SqlCommand(consultaSQL, conexao)
-
-        Return cmdAtualizar
+        Return New SqlCommand(consultaSQL, conexao)
     End Function
 
 End Class

@@ -53,8 +53,7 @@ Public Class NegociacaoDePrecoProdutoDALSqlServer
 		End If
 
 		Try
-			Dim dr As SqlDataReader = sqlComm.ExecuteReader()
-			Return dr
+			Return sqlComm.ExecuteReader()
 		Catch ex As SqlException
 			' SQL errors are wrapped in ExecuteSqlException with a message built from the
 			' command and the original exception, which stays as the inner exception. Other
@@ -93,8 +92,7 @@ Public Class NegociacaoDePrecoProdutoDALSqlServer
 		End If
 
 		Try
-			Dim dr As SqlDataReader = sqlComm.ExecuteReader()
-			Return dr
+			Return sqlComm.ExecuteReader()
 		Catch ex As SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(sqlComm, ex), ex)
 		Catch ex As Exception
@@ -353,7 +351,7 @@ Public Class NegociacaoDePrecoProdutoDALSqlServer
 	End Sub
 
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements INegociacaoDePrecoProdutoDAL._atualizarCheckSumDeTabelaPAF
-		Dim sqlComm As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim sqlComm As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 		Try
 			sqlComm.ExecuteNonQuery()
 		Catch ex As SqlException
@@ -460,7 +458,7 @@ Public Class NegociacaoDePrecoProdutoDALSqlServer
 		Return sqlComm
 	End Function
 
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 		Dim sqlComm As DbCommand
 
 		Return sqlComm

@@ -83,7 +83,7 @@ Partial Public Class NotaSaidaBO
             _ufCliente = _cidadeCliente._obterUF(False)
             If _ufCliente Is Nothing Then Throw New Exception("Não foi possivel obter a UF na Nota de Saida")
             UfDest = _pessoaCliente.DsSiglaUF
-        ElseIf CdTipoNF <> 104 AndAlso CdPessoa = 0 Then
+        ElseIf CdTipoNF <> Comum.Enumerador.TipoNF.NFCeEmissaoPropria AndAlso CdPessoa = 0 Then
             Throw New Exception("É obrigatório informar o destinatario")
         End If
 
@@ -341,9 +341,9 @@ Partial Public Class NotaSaidaBO
         NFCapa.EmissorInscricaoEstadual = _pessoaUsuaria.CdIEstRg.Replace(".", "").Replace("-", "")
         ' Tax option 2 or 3 maps to regime 3 and option 1 maps to regime 1; any other value
         ' throws.
-        If Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = 2 OrElse Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = 3 Then
+        If Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = Comum.Enumerador.NoOpcaoTributacaoReceitaFederal.SimplesNacionalExcesso OrElse Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = Comum.Enumerador.NoOpcaoTributacaoReceitaFederal.Normal Then
             NFCapa.EmissorRegimeTributario = 3
-        ElseIf Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = 1 Then
+        ElseIf Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal = Comum.Enumerador.NoOpcaoTributacaoReceitaFederal.SimplesNacional Then
             NFCapa.EmissorRegimeTributario = 1
         Else
             Throw New Exception("A tributaçao que está na tabela EmpresaUsuaria no campo OpcaoTributacaoReceitaFederal é :" & Contexto.EmpresaUsuariaBO.NoOpcaoTributacaoReceitaFederal.ToString() & " esse número e invalido.")
@@ -569,7 +569,7 @@ Partial Public Class NotaSaidaBO
                 If Not cEANANP = 0 Then
                     If cEANANP.ToString.Length = 9 Then
 
-                        .cProdANP = CType(cEANANP, Integer)
+                        .cProdANP = cEANANP
 
                         .descANP = item.ObterProdutoBO(False).NmProdutoANP
 
@@ -761,7 +761,7 @@ Partial Public Class NotaSaidaBO
             ' An installment is generated only for tipo 103 with a non-zero total. nDup is the
             ' receivable code when present, otherwise the note number; operation 92 sends no due
             ' date.
-            If Me.VlTotal <> 0 AndAlso Me.CdTipoNF = 103 Then    'Gera duplicata quando há valor e o tipo da nota é 103
+            If Me.VlTotal <> 0 AndAlso Me.CdTipoNF = Comum.Enumerador.TipoNF.NFeEmissaoPropria Then    'Gera duplicata quando há valor e o tipo da nota é 103
                 NFCapa.Fatura = New Model.NFCobranca
 
                 NFCapa.Fatura.Duplicatas = New List(Of Model.dup)

@@ -57,8 +57,7 @@ Public Class PagamentoDeContaDALSqlServer
         Try
             ' The open reader goes back to the caller, who must close it. Until then the
             ' connection cannot run another command unless MARS is enabled.
-            Dim resultReader As SqlDataReader = cmd.ExecuteReader
-            Return resultReader
+            Return cmd.ExecuteReader
         Catch ti As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ti), ti)
         Catch ex As Exception
@@ -96,8 +95,7 @@ Public Class PagamentoDeContaDALSqlServer
         End If
 
         Try
-            Dim resultReader As SqlDataReader = cmd.ExecuteReader
-            Return resultReader
+            Return cmd.ExecuteReader
         Catch ti As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ti), ti)
         Catch ex As Exception
@@ -383,7 +381,7 @@ Public Class PagamentoDeContaDALSqlServer
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) _
             Implements IPagamentoDeContaDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -515,8 +513,7 @@ Public Class PagamentoDeContaDALSqlServer
         End If
 
         Try
-            Dim resultReader As SqlDataReader = cmd.ExecuteReader
-            Return resultReader
+            Return cmd.ExecuteReader
         Catch ti As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ti), ti)
         Catch ex As Exception
@@ -589,7 +586,7 @@ Public Class PagamentoDeContaDALSqlServer
     ''' Builds the table checksum command with no parameters. _atualizarCheckSumDeTabelaPAF runs it
     ''' as is.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = PagamentoDeContaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlCommand(sql, CType(conexao, SqlConnection))
         Return cmd

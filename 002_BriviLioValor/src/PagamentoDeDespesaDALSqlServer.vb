@@ -42,8 +42,7 @@ Public Class PagamentoDeDespesaDALSqlServer
         ' The open reader is returned to the caller, who must close it. Until then the connection
         ' stays busy for other commands unless it allows multiple active result sets.
         Try
-            Dim drdPadrao As SqlDataReader = cmdSQL.ExecuteReader
-            Return drdPadrao
+            Return cmdSQL.ExecuteReader
         Catch sqlExcecao As SqlException
             ' The wrapped exception message combines the SQL text and the parameter values, and
             ' the original SqlException is kept as the inner exception.
@@ -83,8 +82,7 @@ Public Class PagamentoDeDespesaDALSqlServer
         End If
 
         Try
-            Dim drdPadrao As SqlDataReader = cmdSQL.ExecuteReader
-            Return drdPadrao
+            Return cmdSQL.ExecuteReader
         Catch sqlExcecao As SqlException
             Throw New ExecuteSqlException(Comum.Conversor.ParaString.MergeSqlEParametro(cmdSQL, sqlExcecao), sqlExcecao)
         Catch excecao As Exception
@@ -342,7 +340,7 @@ Public Class PagamentoDeDespesaDALSqlServer
     ''' Takes no keys and recomputes the checksum over the whole table.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IPagamentoDeDespesaDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmdSQL As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmdSQL As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmdSQL.ExecuteNonQuery()
         Catch sqlExcecao As SqlException
@@ -488,7 +486,7 @@ Public Class PagamentoDeDespesaDALSqlServer
     ''' <summary>
     ''' Has no parameters because the table checksum update covers every row.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String = PagamentoDeDespesaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmdSQL As New SqlClient.SqlCommand(SQL, conexao)
         Return cmdSQL

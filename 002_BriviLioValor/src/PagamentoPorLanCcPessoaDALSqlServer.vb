@@ -102,14 +102,13 @@ Public Class PagamentoPorLanCcPessoaDALSqlServer
 
     End Function
 
-    '_obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF Soma de verificação
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    '_obterComandoAtualizarCheckSumDeTabelaPAF Soma de verificação
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim stSql As String = PagamentoPorLanCcPessoaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
 
-        Dim cmd As DbCommand = New SqlCommand(stSql, conexao)
 
-        Return cmd
+        Return New SqlCommand(stSql, conexao)
 
     End Function
 
@@ -178,8 +177,7 @@ Public Class PagamentoPorLanCcPessoaDALSqlServer
         ' SQL errors are wrapped in ExecuteSqlException with a message built from the command
         ' and the error; the original exception is kept as the inner exception.
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch bde As SqlClient.SqlException
             Throw New ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(cmd, bde), bde)
         Catch ex As Exception
@@ -239,8 +237,7 @@ Public Class PagamentoPorLanCcPessoaDALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch bde As SqlClient.SqlException
             Throw New ExecuteSqlException(BriviLio.Valor.Comum.Conversor.ParaString.MergeSqlEParametro(cmd, bde), bde)
         Catch ex As Exception
@@ -614,7 +611,7 @@ Public Class PagamentoPorLanCcPessoaDALSqlServer
     ''' </summary>
     Public Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IPagamentoPorLanCcPessoaDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()

@@ -378,9 +378,8 @@ Partial Public Class ParametroDALSqlServer : Implements IParametroDAL
     ''' </summary>
     Private Function _consultarComandoExcluir(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         Dim Sql As String = ParametroDALSQL._consultarSQLDelete()
-        Dim Cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(Sql, CType(conexao, SqlClient.SqlConnection))
 
-        Return Cmd
+        Return New SqlClient.SqlCommand(Sql, CType(conexao, SqlClient.SqlConnection))
     End Function
 
     ''' <summary>
@@ -401,10 +400,9 @@ Partial Public Class ParametroDALSqlServer : Implements IParametroDAL
     ''' Builds the table-level checksum command with no parameters. It works on the table as a whole
     ''' rather than on one row.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         Dim Sql As String = ParametroDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim Cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(Sql, CType(conexao, SqlClient.SqlConnection))
-        Return Cmd
+        Return New SqlClient.SqlCommand(Sql, CType(conexao, SqlClient.SqlConnection))
     End Function
 
 End Class

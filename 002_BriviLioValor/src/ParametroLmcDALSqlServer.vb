@@ -46,9 +46,8 @@ Public Class ParametroLmcDALSqlServer
             ' The reader is returned open. The caller owns it and must close it. Until then
             ' the connection is busy, and other commands on it fail unless the connection
             ' allows multiple active result sets.
-            Dim dr As Data.SqlClient.SqlDataReader = cmd.ExecuteReader
 
-            Return dr
+            Return cmd.ExecuteReader
 
         Catch ex As SqlException
             ' SQL errors are wrapped in ExecuteSqlException, and the original is kept as the
@@ -89,9 +88,8 @@ Public Class ParametroLmcDALSqlServer
 
         Try
 
-            Dim dr As Data.SqlClient.SqlDataReader = cmd.ExecuteReader
 
-            Return dr
+            Return cmd.ExecuteReader
 
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, ex), ex)
@@ -408,7 +406,7 @@ Public Class ParametroLmcDALSqlServer
     ''' </summary>
     Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IParametroLmcDAL._atualizarCheckSumDeTabelaPAF
         Dim cmd As System.Data.Common.DbCommand
-        cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmd.ExecuteNonQuery()
 
@@ -563,12 +561,11 @@ Public Class ParametroLmcDALSqlServer
     ''' <summary>
     ''' Wraps the table checksum update SQL. It takes no parameters, so none are declared.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 
         Dim sql As String = ParametroLmcDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim cmd As Data.Common.DbCommand = New SqlClient.SqlCommand(sql, conexao)
 
-        Return cmd
+        Return New SqlClient.SqlCommand(sql, conexao)
 
     End Function
 

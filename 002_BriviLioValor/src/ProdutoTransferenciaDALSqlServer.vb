@@ -48,8 +48,7 @@ Public Class ProdutoTransferenciaDALSqlServer
 		Try
 			' The open reader is returned to the caller, who must close it before running
 			' another command on this connection. The connection must stay open until then.
-			Dim retorno As SqlDataReader = cmd.ExecuteReader()
-			Return retorno
+			Return cmd.ExecuteReader()
 		Catch excecaoSQL As SqlException
 			' SQL errors are rethrown with the command text and parameter values merged into
 			' the message, and the original exception is kept as the inner one.
@@ -92,8 +91,7 @@ Public Class ProdutoTransferenciaDALSqlServer
 		End If
 
 		Try
-			Dim retorno As SqlDataReader = cmd.ExecuteReader()
-			Return retorno
+			Return cmd.ExecuteReader()
 		Catch excecaoSQL As SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, excecaoSQL), excecaoSQL)
 		Catch excecao As Exception
@@ -320,8 +318,7 @@ Public Class ProdutoTransferenciaDALSqlServer
 
 		Dim cmd As New SqlCommand(sqlComando, CType(BDados.Conexao, SqlConnection))
 		Try
-			Dim retorno As Integer = CInt(cmd.ExecuteScalar())
-			Return retorno
+			Return CInt(cmd.ExecuteScalar())
 		Catch excecao As SqlException
 			Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, excecao), excecao)
 		Catch excecao As Exception
@@ -425,7 +422,7 @@ Public Class ProdutoTransferenciaDALSqlServer
 	''' Recomputes the checksum of the whole table. The command takes no parameters.
 	''' </summary>
 	Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As Comum.BancoDeDados) Implements IProdutoTransferenciaDAL._atualizarCheckSumDeTabelaPAF
-		Dim cmd = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+		Dim cmd = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 		Try
 			cmd.ExecuteNonQuery()
@@ -452,7 +449,7 @@ Public Class ProdutoTransferenciaDALSqlServer
 		Try
 			' True only when the validation query returns 0. Any other count leaves the result
 			' False.
-			If cmd.ExecuteScalar = CInt(0) Then
+			If cmd.ExecuteScalar = 0 Then
 				ret = True
 			End If
 			Return ret
@@ -501,7 +498,7 @@ Public Class ProdutoTransferenciaDALSqlServer
 
 		Try
 			' As with the table check, True only when the scalar equals 0.
-			If cmd.ExecuteScalar = CInt(0) Then
+			If cmd.ExecuteScalar = 0 Then
 				ret = True
 			End If
 			Return ret
@@ -596,7 +593,7 @@ Public Class ProdutoTransferenciaDALSqlServer
 	''' Contém o padrão para atualizão do checksum da tabela.
 	''' </summary>
 	''' <param name="conexao">Objeto de conexão com o banco de dados</param>
-	Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+	Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
 		' No parameters are added, because the table checksum SQL takes none.
 		Dim sqlComando As String = ProdutoTransferenciaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 		Dim cmd As New SqlCommand(sqlComando, CType(conexao, SqlConnection))

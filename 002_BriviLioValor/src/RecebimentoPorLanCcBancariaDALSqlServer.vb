@@ -57,9 +57,8 @@ Public Class RecebimentoPorLanCcBancariaDALSqlServer
         Try
             ' The open reader is returned to the caller, who must close it before the
             ' connection can run another command.
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
 
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             ' Wraps the SQL error with the command text and parameter values so the failing
             ' statement can be traced.
@@ -112,9 +111,8 @@ Public Class RecebimentoPorLanCcBancariaDALSqlServer
 
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
 
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -399,7 +397,7 @@ Public Class RecebimentoPorLanCcBancariaDALSqlServer
 #Region "[ AtualizarCheckSumDeTabelaPAF ]"
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRecebimentoPorLanCcBancariaDAL._atualizarCheckSumDeTabelaPAF
         ' Takes no parameters; the statement works on the table as a whole.
-        Dim cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -551,7 +549,7 @@ Public Class RecebimentoPorLanCcBancariaDALSqlServer
     ''' Returns a parameterless command for the table-level checksum update used by
     ''' _atualizarCheckSumDeTabelaPAF.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sSQL As String = RecebimentoPorLanCcBancariaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlCommand(sSQL, DirectCast(conexao, SqlConnection))
 

@@ -77,8 +77,7 @@ Public Class RegistroDeSaidaICMSDALSqlServer
             ' The reader is returned open, and the caller owns it and must close it. Until it is
             ' closed, the connection cannot run another command unless multiple active result sets
             ' are enabled.
-            Dim _leitor As Data.SqlClient.SqlDataReader = _comando.ExecuteReader()
-            Return _leitor
+            Return _comando.ExecuteReader()
         Catch ex As Data.SqlClient.SqlException
             ' SQL failures are rewrapped with the command text and parameter values merged into
             ' the message, and the original is kept as the inner exception. Other exceptions are
@@ -145,8 +144,7 @@ Public Class RegistroDeSaidaICMSDALSqlServer
             End With
         End If
         Try
-            Dim _leitor As Data.SqlClient.SqlDataReader = _comando.ExecuteReader()
-            Return _leitor
+            Return _comando.ExecuteReader()
         Catch ex As Data.SqlClient.SqlException
             Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(_comando, ex), ex)
         Catch ex As Exception
@@ -450,7 +448,7 @@ Public Class RegistroDeSaidaICMSDALSqlServer
     ''' table.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRegistroDeSaidaICMSDAL._atualizarCheckSumDeTabelaPAF
-        Dim _comando As Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim _comando As Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             _comando.ExecuteNonQuery()
         Catch ex As Data.SqlClient.SqlException
@@ -623,7 +621,7 @@ Public Class RegistroDeSaidaICMSDALSqlServer
     ''' <summary>
     ''' Builds the command for the table checksum update, which has no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Data.Common.DbConnection) As Data.Common.DbCommand
         Dim consultaSQL As String = RegistroDeSaidaICMSDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim _comando As New Data.SqlClient.SqlCommand(consultaSQL, conexao)
         Return _comando

@@ -26,8 +26,7 @@ Public Class RegistroE3DALSqlServer
         End If
 
         Try
-            Dim dr As SqlDataReader = DbCom.ExecuteReader()
-            Return dr
+            Return DbCom.ExecuteReader()
         Catch sqlE As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(DbCom, sqlE), sqlE)
         Catch E As Exception
@@ -62,8 +61,7 @@ Public Class RegistroE3DALSqlServer
 
 
         Try
-            Dim dr As SqlDataReader = DbCom.ExecuteReader()
-            Return dr
+            Return DbCom.ExecuteReader()
         Catch sqlE As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(DbCom, sqlE), sqlE)
         Catch E As Exception
@@ -261,7 +259,7 @@ Public Class RegistroE3DALSqlServer
     ''' </summary>
     ''' <param name="BDados">Estancia do Banco da Dados</param>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRegistroE3DAL._atualizarCheckSumDeTabelaPAF
-        Dim Comando As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim Comando As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             Comando.ExecuteNonQuery()
@@ -371,11 +369,10 @@ Public Class RegistroE3DALSqlServer
         Return DBCom
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strFuncaoSQL = RegistroE3DALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim DBCom As SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand(strFuncaoSQL, conexao)
 
-        Return DBCom
+        Return New System.Data.SqlClient.SqlCommand(strFuncaoSQL, conexao)
     End Function
 
 End Class

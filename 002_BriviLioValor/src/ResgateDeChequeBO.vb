@@ -523,7 +523,7 @@ Public Class ResgateDeChequeBO
         If Me.NoEdicaoObjeto = Enumerador.TipoEdicao.Alteracao Then
             Dim numeroCheckSum As Integer = DalResgateDeCheque._obterNoCheckSum(BDados, Me.CdResgateDeCheque, Me.CdPessoaUsuaria)
 
-            If CInt(numeroCheckSum) <> CInt(Me.NoCheckSum) Then
+            If numeroCheckSum <> Me.NoCheckSum Then
                 lstErros.Add(New ExceptionValidacaoVO("CdResgateDeCheque", "Esta alteração não é permitido pois o registro esta desatualizado 'Obtenha uma nova pesquisa antes de alteralo'"))
                 existeErro = True
             End If
@@ -589,7 +589,7 @@ Public Class ResgateDeChequeBO
             .CdConta = Me.CdCMC7Rec.Substring(24, 7)
             .NmIdDocumento = Me.CdCMC7Rec.Substring(12, 6)
             .DtEmissao = Me.DtRecebimento
-            .NoSituacaoPagamento = 1
+            .NoSituacaoPagamento = Enumerador.SituacaoPagamento.Pendente
             .DtVencimento = Me.DtRecebimento
             .QtDiasPro = 0
             .DtVencPro = Me.DtRecebimento

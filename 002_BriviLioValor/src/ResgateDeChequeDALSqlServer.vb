@@ -59,8 +59,7 @@ Public Class ResgateDeChequeDALSqlServer
             ' The reader is returned open, and the caller must close it. While it is open, no
             ' other command can run on this connection unless the connection allows multiple
             ' active result sets.
-            Dim dr As System.Data.SqlClient.SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlClient.SqlException
             ' The SqlException is wrapped together with the command's parameters, and the original
             ' is kept as the inner exception.
@@ -89,8 +88,7 @@ Public Class ResgateDeChequeDALSqlServer
 
         ' Consulta
         Try
-            Dim dr As System.Data.SqlClient.SqlDataReader = cmd.ExecuteReader()
-            Return dr
+            Return cmd.ExecuteReader()
         Catch ex As SqlClient.SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmd, ex), ex)
         Catch ex As Exception
@@ -326,7 +324,7 @@ Public Class ResgateDeChequeDALSqlServer
     ''' _validarCheckSumDeTabelaPAF compares against the current rows.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IResgateDeChequeDAL._atualizarCheckSumDeTabelaPAF
-        Dim comando As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAF(BDados.Conexao)
+        Dim comando As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             comando.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
@@ -491,7 +489,7 @@ Public Class ResgateDeChequeDALSqlServer
     ''' <summary>
     ''' No parameters are added, because the table checksum covers all rows.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim sql As String = ResgateDeChequeDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlClient.SqlCommand(sql, DirectCast(conexao, System.Data.SqlClient.SqlConnection))
         Return cmd

@@ -52,8 +52,7 @@ Public Class RespBicoDALSqlServer : Implements IRespBicoDAL
             ' The reader is left open on BDados.Conexao and the caller must close it. Until
             ' then the connection cannot run another command unless multiple active result
             ' sets are enabled.
-            Dim dataReader As SqlDataReader = cmd.ExecuteReader
-            Return dataReader
+            Return cmd.ExecuteReader
         Catch sqlErr As SqlException
             ' Only SqlException is wrapped, with the command and the error passed to
             ' MergeSqlEParametro. Any other exception is rethrown.
@@ -102,8 +101,7 @@ Public Class RespBicoDALSqlServer : Implements IRespBicoDAL
         End If
 
         Try
-            Dim dataReader As SqlDataReader = cmd.ExecuteReader
-            Return dataReader
+            Return cmd.ExecuteReader
         Catch sqlErr As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(cmd, sqlErr), sqlErr)
         Catch ex As Exception
@@ -456,7 +454,7 @@ Public Class RespBicoDALSqlServer : Implements IRespBicoDAL
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements IRespBicoDAL._atualizarCheckSumDeTabelaPAF
 
 
-        Dim cmd As Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -682,7 +680,7 @@ Public Class RespBicoDALSqlServer : Implements IRespBicoDAL
     ''' <summary>
     ''' Builds the table checksum command, which takes no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim sql As String = RespBicoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlCommand(sql, conexao)
         Return cmd

@@ -88,8 +88,7 @@ Public Class SangriaNaoRegistradaDALSqlServer
             End With
         End If
         Try
-            Dim dr As SqlDataReader = sqlCmd.ExecuteReader()
-            Return dr
+            Return sqlCmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(sqlCmd, ex), ex)
         Catch ex As Exception
@@ -122,8 +121,7 @@ Public Class SangriaNaoRegistradaDALSqlServer
             End With
         End If
         Try
-            Dim dr As SqlDataReader = sqlCmd.ExecuteReader()
-            Return dr
+            Return sqlCmd.ExecuteReader()
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(sqlCmd, ex), ex)
         Catch ex As Exception
@@ -474,7 +472,7 @@ Public Class SangriaNaoRegistradaDALSqlServer
     ''' </summary>
     Private Sub ISangriaNaoRegistradaDAL_atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ISangriaNaoRegistradaDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
 
         Try
@@ -731,7 +729,7 @@ Public Class SangriaNaoRegistradaDALSqlServer
     ''' <summary>
     ''' Table-wide checksum command with no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim SQL As String
         SQL = SangriaNaoRegistradaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim cmd As New SqlCommand(SQL, CType(conexao, SqlConnection))

@@ -32,8 +32,7 @@ Public Class SequenciadorGeralDALSqlServer
     End If
 
     Try
-      Dim Reader As SqlDataReader = Cmd.ExecuteReader()
-      Return Reader
+      Return Cmd.ExecuteReader()
     Catch ex As SqlException
       ' Wraps the SQL error in ExecuteSqlException with the command text and parameter values
       ' merged into the message.
@@ -58,8 +57,7 @@ Public Class SequenciadorGeralDALSqlServer
     End If
 
     Try
-      Dim Reader As SqlDataReader = Cmd.ExecuteReader()
-      Return Reader
+      Return Cmd.ExecuteReader()
     Catch ex As SqlException
       Throw New ExecuteSqlException(Conversor.ParaString.MergeSqlEParametro(Cmd, ex), ex)
     Catch ex As System.Exception
@@ -213,7 +211,7 @@ Public Class SequenciadorGeralDALSqlServer
 
   Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ISequenciadorGeralDAL._atualizarCheckSumDeTabelaPAF
     ' Refreshes the checksum of the whole table. The command takes no parameters.
-    Dim Cmd As Common.DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+    Dim Cmd As Common.DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
     Try
       Cmd.ExecuteNonQuery()
     Catch ex As SqlException
@@ -335,11 +333,10 @@ Public Class SequenciadorGeralDALSqlServer
     Return Cmd
   End Function
 
-  Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+  Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
     Dim SQL As String
     SQL = SequenciadorGeralDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-    Dim Cmd As SqlCommand = New SqlCommand(SQL, CType(conexao, SqlConnection))
-    Return Cmd
+    Return New SqlCommand(SQL, CType(conexao, SqlConnection))
   End Function
 
 #End Region

@@ -70,8 +70,7 @@ Public Class SincronizacaoDALSqlServer
             Try
                 ' The open reader is handed to the caller, who must close it. Without MARS the
                 ' connection cannot run another command while the reader stays open.
-                Dim reader As SqlDataReader = cmd.ExecuteReader
-                Return reader
+                Return cmd.ExecuteReader
             Catch e as SqlException
                 ' The original SqlException becomes the inner exception of the wrapper, so its
                 ' number and message stay reachable.
@@ -96,8 +95,7 @@ Public Class SincronizacaoDALSqlServer
                                      End If                        
                             
             Try
-                Dim reader As SqlDataReader = cmd.ExecuteReader
-                Return reader
+                Return cmd.ExecuteReader
             Catch e as SqlException
                 Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd , e) , e)
             Catch ex As Exception
@@ -387,13 +385,11 @@ Public Class SincronizacaoDALSqlServer
     ''' <summary>
     ''' This command takes no parameters. It refreshes the table-level checksum as a whole.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim commandText As String = SincronizacaoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         
-        Dim cmd As SqlCommand = New SqlCommand(commandText, conexao)
-                
-        Return cmd
+        Return New SqlCommand(commandText, conexao)
 
     End Function
 
@@ -421,7 +417,7 @@ Public Class SincronizacaoDALSqlServer
 
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ISincronizacaoDAL._atualizarCheckSumDeTabelaPAF
 
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()

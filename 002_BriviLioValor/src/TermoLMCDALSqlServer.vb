@@ -39,8 +39,7 @@ Public Class TermoLMCDALSqlServer
         Try
             ' The open reader is handed to the caller, who must close it. Until then the
             ' connection stays busy with this reader.
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(cmd.MergeSqlEParametro(ex), ex)
         Catch ex As Exception
@@ -76,8 +75,7 @@ ByRef DsTermo As String) As DbDataReader Implements ITermoLMCDAL._obter
         End If
 
         Try
-            Dim dr As SqlDataReader = cmd.ExecuteReader
-            Return dr
+            Return cmd.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(cmd.MergeSqlEParametro(ex), ex)
         Catch ex As Exception
@@ -505,7 +503,7 @@ ByRef TermoLMCBO As TermoLMCBO) Implements ITermoLMCDAL._atualizarCheckSumDeRegi
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITermoLMCDAL._atualizarCheckSumDeTabelaPAF
 
         ' The table-level command takes no parameters, so it is not tied to a single term.
-        Dim cmd As DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             cmd.ExecuteNonQuery()
@@ -714,14 +712,11 @@ ByRef TermoLMCBO As TermoLMCBO) As Boolean Implements ITermoLMCDAL._validarCheck
 #End Region
 #Region "Comando para Update de CheckSum de Uma tabela PAF"
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
 
         Dim strSQL As String = TermoLMCDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
 
-        Dim cmd As DbCommand = New SqlCommand(strSQL, conexao)
-
-
-        Return cmd
+        Return New SqlCommand(strSQL, conexao)
 
     End Function
 

@@ -53,8 +53,7 @@ Public Class TipoDivergenciaCaixaDALSqlServer : Implements ITipoDivergenciaCaixa
         Try
             ' The reader is returned open and the caller owns it. It must be closed before the
             ' same connection runs another command.
-            Dim rst As SqlDataReader = dbComando.ExecuteReader
-            Return rst
+            Return dbComando.ExecuteReader
         Catch ex As SqlException
             ' SQL errors are wrapped with text built from the command and the error, so the
             ' failing statement can be traced. The original exception is kept as the inner
@@ -82,8 +81,7 @@ Public Class TipoDivergenciaCaixaDALSqlServer : Implements ITipoDivergenciaCaixa
         End If
 
         Try
-            Dim rst As SqlDataReader = dbComando.ExecuteReader
-            Return rst
+            Return dbComando.ExecuteReader
         Catch ex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(dbComando, ex), ex)
         Catch ex As Exception
@@ -317,7 +315,7 @@ Public Class TipoDivergenciaCaixaDALSqlServer : Implements ITipoDivergenciaCaixa
     ''' Recomputes the checksum that covers the whole table. This command takes no parameters.
     ''' </summary>
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoDivergenciaCaixaDAL._atualizarCheckSumDeTabelaPAF
-        Dim dbComando As DbCommand = Me._obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim dbComando As DbCommand = Me._obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
         Try
             dbComando.ExecuteNonQuery()
@@ -446,10 +444,9 @@ Public Class TipoDivergenciaCaixaDALSqlServer : Implements ITipoDivergenciaCaixa
         Return dbCommand
     End Function
 
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As DbConnection) As DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As DbConnection) As DbCommand
         Dim strSQL As String = TipoDivergenciaCaixaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
-        Dim dbCommand As DbCommand = New SqlCommand(strSQL, conexao)
-        Return dbCommand
+        Return New SqlCommand(strSQL, conexao)
     End Function
 
 #End Region

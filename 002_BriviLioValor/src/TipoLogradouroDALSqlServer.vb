@@ -306,7 +306,7 @@ Public Class TipoLogradouroDALSqlServer
          If IsDBNull(DbComando.ExecuteScalar) Then
             Return (0)
          Else
-            Return DirectCast(CInt(DbComando.ExecuteScalar), Integer)
+            Return CInt(DbComando.ExecuteScalar)
          End If
 
       Catch ex As SqlException
@@ -352,7 +352,7 @@ Public Class TipoLogradouroDALSqlServer
    Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoLogradouroDAL._atualizarCheckSumDeTabelaPAF
 
       Dim DbComando As Data.Common.DbCommand
-      DbComando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+      DbComando = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
 
       Try
          DbComando.ExecuteNonQuery()
@@ -511,7 +511,7 @@ Public Class TipoLogradouroDALSqlServer
    ''' <summary>
    ''' Builds the table-wide checksum command on the given connection, with no parameters.
    ''' </summary>
-   Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection _
+   Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection _
                                                                               ) As Data.Common.DbCommand
 
       ' Pega o SQL Padrão

@@ -130,8 +130,7 @@ Public Class TipoRecebimentoDALSqlServer
         Try
             ' The reader is returned open and must be closed by the caller. SqlClient allows only
             ' one open reader per connection unless multiple active result sets are enabled.
-            Dim rd As SqlDataReader = cmd.ExecuteReader
-            Return rd
+            Return cmd.ExecuteReader
         Catch sqlex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlex), sqlex)
         Catch ex As Exception
@@ -163,8 +162,7 @@ Public Class TipoRecebimentoDALSqlServer
         End If
 
         Try
-            Dim rd As SqlDataReader = cmd.ExecuteReader
-            Return rd
+            Return cmd.ExecuteReader
         Catch sqlex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlex), sqlex)
         Catch ex As Exception
@@ -836,7 +834,7 @@ Public Class TipoRecebimentoDALSqlServer
         End Try
     End Sub
     Private Sub _atualizarCheckSumDeTabelaPAF(ByRef BDados As BancoDeDados) Implements ITipoRecebimentoDAL._atualizarCheckSumDeTabelaPAF
-        Dim cmd As System.Data.Common.DbCommand = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(BDados.Conexao)
+        Dim cmd As System.Data.Common.DbCommand = _obterComandoAtualizarCheckSumDeTabelaPAF(BDados.Conexao)
         Try
             cmd.ExecuteNonQuery()
         Catch sqlex As SqlException
@@ -929,8 +927,7 @@ Public Class TipoRecebimentoDALSqlServer
         End If
 
         Try
-            Dim rd As SqlDataReader = cmd.ExecuteReader
-            Return rd
+            Return cmd.ExecuteReader
         Catch sqlex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlex), sqlex)
         Catch ex As Exception
@@ -961,8 +958,7 @@ Public Class TipoRecebimentoDALSqlServer
         End If
 
         Try
-            Dim rd As SqlDataReader = cmd.ExecuteReader
-            Return rd
+            Return cmd.ExecuteReader
         Catch sqlex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlex), sqlex)
         Catch ex As Exception
@@ -982,8 +978,7 @@ Public Class TipoRecebimentoDALSqlServer
         End If
 
         Try
-            Dim rd As SqlDataReader = cmd.ExecuteReader
-            Return rd
+            Return cmd.ExecuteReader
         Catch sqlex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlex), sqlex)
         Catch ex As Exception
@@ -1186,8 +1181,7 @@ Public Class TipoRecebimentoDALSqlServer
         End If
 
         Try
-            Dim rd As SqlDataReader = cmd.ExecuteReader
-            Return rd
+            Return cmd.ExecuteReader
         Catch sqlex As SqlException
             Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(cmd, sqlex), sqlex)
         Catch ex As Exception
@@ -1361,11 +1355,10 @@ Public Class TipoRecebimentoDALSqlServer
     ''' <summary>
     ''' The table checksum command takes no parameters.
     ''' </summary>
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As System.Data.Common.DbConnection) As System.Data.Common.DbCommand
         Dim stSQL As String
         stSQL = TipoRecebimentoDALSQL._selectUpDateCheckSumDeTabelaPAFSQL
-        Dim cmd As System.Data.Common.DbCommand = New SqlCommand(stSQL, DirectCast(conexao, SqlClient.SqlConnection))
-        Return cmd
+        Return New SqlCommand(stSQL, DirectCast(conexao, SqlClient.SqlConnection))
     End Function
 
 

@@ -56,8 +56,7 @@ Public Class TipoSangriaDALSqlServer
             ' The reader is returned still open on BDados.Conexao. The caller owns it and must
             ' close it before running another command on that connection, unless that connection
             ' allows multiple active result sets.
-            Dim TipoSangriaDataReader As SqlDataReader = comando.ExecuteReader
-            Return TipoSangriaDataReader
+            Return comando.ExecuteReader
         Catch exc As SqlException
             ' The SqlException is wrapped so that the message also carries the command's parameter
             ' values. The original exception is kept as the inner exception.
@@ -86,8 +85,7 @@ Public Class TipoSangriaDALSqlServer
             End With
         End If
         Try
-            Dim TipoSangriaDataReader As SqlDataReader = comando.ExecuteReader
-            Return TipoSangriaDataReader
+            Return comando.ExecuteReader
         Catch exc As SqlException
             Throw New ExecuteSqlException(MergeSqlEParametro(comando, exc), exc)
         Catch exc As Exception
@@ -416,7 +414,7 @@ Public Class TipoSangriaDALSqlServer
         With BDados
             ' This command takes no parameters. The table checksum is worked out entirely by the
             ' SQL text.
-            _comando = _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(.Conexao)
+            _comando = _obterComandoAtualizarCheckSumDeTabelaPAF(.Conexao)
         End With
         Try
             _comando.ExecuteNonQuery()
@@ -542,7 +540,7 @@ Public Class TipoSangriaDALSqlServer
         End With
         Return comando
     End Function
-    Private Function _obterComandotualizarCheckSumDeTabelaPAFckSumDeRegistroPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
+    Private Function _obterComandoAtualizarCheckSumDeTabelaPAF(ByRef conexao As Common.DbConnection) As Common.DbCommand
         Dim STipoSangriaSQLText As String = TipoSangriaDALSQL._selectUpDateCheckSumDeTabelaPAFSQL()
         Dim comando As New SqlClient.SqlCommand(STipoSangriaSQLText, conexao)
         Return comando

@@ -87,8 +87,7 @@ Public Class ComprovanteDeVendaEDIDALSqlServer
 		' The reader is returned still open and holds the connection until it is closed. The
 		' caller owns closing it.
 		Try
-			Dim folha As SqlDataReader = Cmd.ExecuteReader
-			Return folha
+			Return Cmd.ExecuteReader
 		Catch sqle As SqlClient.SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, sqle), sqle)
 		Catch ex As Exception
@@ -108,8 +107,7 @@ Public Class ComprovanteDeVendaEDIDALSqlServer
 		Dim Cmd As New SqlClient.SqlCommand(SQL, BDados.Conexao)
 
 		Try
-			Dim folha As SqlDataReader = Cmd.ExecuteReader
-			Return folha
+			Return Cmd.ExecuteReader
 		Catch sqle As SqlClient.SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, sqle), sqle)
 		Catch ex As Exception
@@ -414,11 +412,11 @@ Public Class ComprovanteDeVendaEDIDALSqlServer
 		Dim Cmd As New SqlClient.SqlCommand(SQL, BDados.Conexao)
 
 		Try
-			Dim folha As String = CType(Cmd.ExecuteScalar, String)
+			Dim resultado As String = CType(Cmd.ExecuteScalar, String)
 
 			' With no rows, ExecuteScalar gives Nothing. In Visual Basic, Nothing compares equal
 			' to String.Empty, so an empty result also returns False.
-			If folha <> String.Empty Then Return True
+			If resultado <> String.Empty Then Return True
 
 			Return False
 		Catch sqle As SqlClient.SqlException
@@ -441,8 +439,7 @@ Public Class ComprovanteDeVendaEDIDALSqlServer
 		Dim Cmd As New SqlClient.SqlCommand(SQL, BDados.Conexao)
 
 		Try
-			Dim folha As Integer = CType(Cmd.ExecuteScalar, Int32)
-			Return folha
+			Return CType(Cmd.ExecuteScalar, Int32)
 		Catch sqle As SqlClient.SqlException
 			Throw New ExecuteSqlException(ParaString.MergeSqlEParametro(Cmd, sqle), sqle)
 		Catch ex As Exception
@@ -462,10 +459,10 @@ Public Class ComprovanteDeVendaEDIDALSqlServer
 		Dim Cmd As New SqlClient.SqlCommand(SQL, BDados.Conexao)
 
 		Try
-			Dim folha As Object = CType(Cmd.ExecuteScalar, Object)
+			Dim resultado As Object = CType(Cmd.ExecuteScalar, Object)
 
 			' The first execution only decides between NULL and a value.
-			If IsDBNull(folha) Then Return 0
+			If IsDBNull(resultado) Then Return 0
 
 			' The query runs a second time here, and the value returned comes from this run, not
 			' the first.

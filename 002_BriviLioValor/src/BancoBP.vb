@@ -417,13 +417,13 @@ Public Class BancoBP
 
         Select Case dsMetodo
             Case "Consultar" ' Seleção
-                Resultado = True
+                Resultado = Usuario.FlcBancosC = "1"
             Case "Incluir" ' Inserção
-                Resultado = True
+                Resultado = Usuario.FlCBancosI = "1"
             Case "Alterar" ' Alteração
-                Resultado = True
+                Resultado = Usuario.FlCBancosA = "1"
             Case "Excluir" ' Remoção
-                Resultado = True
+                Resultado = Usuario.FlcBancosE = "1"
             Case "Impremir" ' Impremir
                 Resultado = True
             Case Else

@@ -485,13 +485,13 @@ Public Class CarCobBP
 
         Select Case dsMetodo
             Case "Consultar"
-                Retorno = True
+                Retorno = usuario.FlcCarCobC = "1"
             Case "Incluir"
-                Retorno = True
+                Retorno = usuario.FlcCarCobI = "1"
             Case "Alterar"
-                Retorno = True
+                Retorno = usuario.FlcCarCobA = "1"
             Case "Excluir"
-                Retorno = True
+                Retorno = usuario.FlcCarCobE = "1"
             Case "Impremir"
                 Retorno = True
             Case Else

@@ -441,10 +441,10 @@ Public Class CartaoBP
         Dim UsuarioBO As UsuarioBO = Contexto._obterUsuario(usuarioVO, BDados)
 
         Select Case dsMetodo
-            Case "Consultar" : Return True
-            Case "Incluir" : Return True
-            Case "Alterar" : Return True
-            Case "Excluir" : Return True
+            Case "Consultar" : Return UsuarioBO.FlCCartaoC = "1"
+            Case "Incluir" : Return UsuarioBO.FlCCartaoI = "1"
+            Case "Alterar" : Return UsuarioBO.FlCCartaoA = "1"
+            Case "Excluir" : Return UsuarioBO.FlCCartaoE = "1"
             Case "Impremir" : Return True
             Case Else : Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo + " procure o suporte técnico"))
         End Select

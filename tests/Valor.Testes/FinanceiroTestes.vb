@@ -8,7 +8,8 @@ Imports Xunit
 ''' bill from the general cash and bringing the card receivables up to date; statement
 ''' lines booked as deposits and expenses, and the cash flow of reconciled bank entries;
 ''' credits and payroll entries found by receipt, card contracts deleted as a list, an expense's bank
-''' account, commitments with a text identifier and their items, a TEF import with nothing new.
+''' account, commitments with a text identifier and their items, a TEF import with nothing new;
+''' the user's flags on banks, wallets and cards.
 ''' </summary>
 <Collection("Banco")>
 Public Class FinanceiroTestes
@@ -468,6 +469,17 @@ Public Class FinanceiroTestes
         BP.Excluir(BP.Obter(1, 6701))
 
         Assert.Equal(0, CInt(Consultar("SELECT COUNT(*) FROM VendaCartao WHERE Cd_PessoaUsuaria = 1 AND Cd_VendaCartao = 6701")))
+    End Sub
+
+    ''' <summary>
+    ''' The bank, collection-wallet and card records ask for the user's own flags (FlcBancos_C,
+    ''' FlcCarCob_C, FlCCartao_C): the fixture's user, who may only look products up, is refused.
+    ''' </summary>
+    <Fact>
+    Public Sub CadastrosDeBancoCarteiraECartaoPedemAFlagDoUsuario()
+        Assert.Throws(Of ErroGenericoException)(Function() New BancoBP(Enumerador.ModuloSistema.Magis, BancoFixture.Usuario()).Consultar())
+        Assert.Throws(Of ErroGenericoException)(Function() New CarCobBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario()).Consultar())
+        Assert.Throws(Of ErroGenericoException)(Function() New CartaoBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario()).Consultar())
     End Sub
 
 End Class

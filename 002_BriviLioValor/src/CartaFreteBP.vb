@@ -760,7 +760,7 @@ Public Class CartaFreteBP
             If Not _acessoPermitido("Consultar") Then
                 Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
-            _Dr = _objDAL._consultarCartaFreteAFaturar(Me.BDados, CdPessoaUsuaria, CdCliente, DtInicial, DtFinal, NoCartaFrete)
+            _Dr = _objDAL._consultarCartaFreteAFaturar(Me.BDados, CdPessoaUsuaria, CdCliente, DtInicial.GetValueOrDefault(), DtFinal.GetValueOrDefault(), NoCartaFrete)
             While _Dr.Read()
                 Dim A As New CartaFreteBO(Me.BDados)
                 With A

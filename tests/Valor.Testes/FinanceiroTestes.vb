@@ -9,7 +9,7 @@ Imports Xunit
 ''' lines booked as deposits and expenses, and the cash flow of reconciled bank entries;
 ''' credits and payroll entries found by receipt, card contracts deleted as a list, an expense's bank
 ''' account, commitments with a text identifier and their items, a TEF import with nothing new;
-''' the user's flags on banks, wallets and cards.
+''' the user's flags on banks, wallets and cards, and freight letters to bill.
 ''' </summary>
 <Collection("Banco")>
 Public Class FinanceiroTestes
@@ -480,6 +480,25 @@ Public Class FinanceiroTestes
         Assert.Throws(Of ErroGenericoException)(Function() New BancoBP(Enumerador.ModuloSistema.Magis, BancoFixture.Usuario()).Consultar())
         Assert.Throws(Of ErroGenericoException)(Function() New CarCobBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario()).Consultar())
         Assert.Throws(Of ErroGenericoException)(Function() New CartaoBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario()).Consultar())
+    End Sub
+
+    ''' <summary>
+    ''' Freight letter 6801, received and not billed, is offered for billing when no date range
+    ''' is given (ConsultarCartaFreteAFaturar with both dates Nothing).
+    ''' </summary>
+    <Fact>
+    Public Sub CartaFreteAFaturarSemPeriodoListaACarta()
+        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa) VALUES (6801, 'CLIENTE FRETE 6801')")
+        Banco.Executar("INSERT INTO TipoCartaFrete (Cd_TipoCartaFrete, Nm_TipoCartaFrete) VALUES (6801, 'FRETE 6801')")
+        Banco.Executar("INSERT INTO Caixa (Cd_Caixa, Cd_Funcionario, Cd_PessoaUsuaria, Dt_Abertura, No_Sequencial) VALUES (6801, 6801, 1, '2024-05-10', 1)")
+        Banco.Executar("INSERT INTO CartaFrete (Cd_PessoaUsuaria, Cd_SequencialCartaFrete, Cd_Cliente, Cd_TipoCartaFrete, Cd_Caixa, Ds_CartaFrete, No_SituacaoCartaFrete, Dt_Inclusao, Vl_CartaFrete) " &
+                       "VALUES (1, 6801, 6801, 6801, 6801, '6801', 2, '2024-05-10', 900)")
+        Banco.Executar("INSERT INTO Recebimento (Cd_PessoaUsuaria, No_Recebimento, Cd_SequencialCartaFrete, Vl_Recebimento) VALUES (1, 6801, 6801, 900)")
+        Dim BP As New CartaFreteBP(Enumerador.ModuloSistema.ValorWindowns, BancoFixture.Usuario())
+
+        Dim Carta As CartaFreteBO = BP.ConsultarCartaFreteAFaturar(1, 6801, Nothing, Nothing, 0).Single()
+
+        Assert.Equal(900D, Carta.VlCartaFrete)
     End Sub
 
 End Class

@@ -297,7 +297,7 @@ Public Class BombaBP
             If Me._acessoPermitido("Excluir") = False Then
                 Throw New ErroGenericoException("Usuário não tem permissão para excluir")
             End If
-            Me.BDados.AbrirConexao()
+            Me.BDados.FecharConexao()
             Using ts As New Transactions.TransactionScope(Transactions.TransactionScopeOption.RequiresNew)
                 Me.BDados.AbrirConexao()
                 For Each objBombaBO In BombaBO

@@ -103,4 +103,25 @@ Public Class BicoBPTestes
         Assert.Equal(CdGerado, Assert.Single(BP.Consultar(DsIdentificacaoCartaoCliente:="VEICULO3611")).CdDesbloqueioBico)
     End Sub
 
+    ''' <summary>
+    ''' Pump 6801 deleted as a list (BombaBP.Excluir) is gone, and the call leaves the connection
+    ''' closed, as it found it.
+    ''' </summary>
+    <Fact>
+    Public Sub ExcluirListaDeBombasFechaAConexao()
+        Banco.Executar("INSERT INTO Bomba (Cd_Bomba, Cd_PessoaUsuaria, Ds_SerieBomba) VALUES (6801, 1, 'B6801')")
+        Dim BP As New BombaBP(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario())
+        Dim Bomba As BombaBO = BP.Novo()
+        Bomba.CdBomba = 6801
+        Bomba.CdPessoaUsuaria = 1
+
+        BP.Excluir(New List(Of BombaBO) From {Bomba})
+
+        Assert.Equal(Data.ConnectionState.Closed, BP.BDados.Conexao.State)
+        Using cnn As New Data.SqlClient.SqlConnection("Data Source=127.0.0.1," & Banco.Porta & ";Initial Catalog=BriviLio;User ID=sa;Password=x;Pooling=false")
+            cnn.Open()
+            Assert.Equal(0, CInt(New Data.SqlClient.SqlCommand("SELECT COUNT(*) FROM Bomba WHERE Cd_Bomba = 6801", cnn).ExecuteScalar()))
+        End Using
+    End Sub
+
 End Class

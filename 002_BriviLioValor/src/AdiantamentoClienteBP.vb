@@ -121,6 +121,7 @@ Public Class AdiantamentoClienteBP
                     If drAdiantamentoCliente("Cd_CGCCpf1") IsNot DBNull.Value Then .CdCgcCpfAvalista = CStr(drAdiantamentoCliente("Cd_CGCCpf1")) Else .CdCgcCpfAvalista = String.Empty
                     If drAdiantamentoCliente("Dt_Lancamento") IsNot DBNull.Value Then .DtLancamento = CDate(drAdiantamentoCliente("Dt_Lancamento")) Else .DtLancamento = Nothing
                     If drAdiantamentoCliente("Cd_Caixa") IsNot DBNull.Value Then .CdCaixa = CInt(drAdiantamentoCliente("Cd_Caixa")) Else .CdCaixa = 0
+                    If drAdiantamentoCliente("No_CheckSum") IsNot DBNull.Value Then .NoCheckSum = CInt(drAdiantamentoCliente("No_CheckSum")) Else .NoCheckSum = 0
                 End With
                 lista.Add(oAdiantamentoCliente)
             End While

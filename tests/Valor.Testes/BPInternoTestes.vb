@@ -11,7 +11,7 @@ Imports Xunit
 ''' public constructor serves that module, which FabricaDeDados maps to ValorWindows, the database
 ''' of the fixture. A customer advance recorded from its public start, with the company loaded
 ''' and under pt-BR as the program runs, is listed back with the credit (Haver) it gave the
-''' customer, paid out in the receipt type the inner BP found.
+''' customer, paid out in the receipt type the inner BP found; edited from that list, it is saved.
 ''' </summary>
 <Collection("Banco")>
 Public Class BPInternoTestes
@@ -42,6 +42,7 @@ Public Class BPInternoTestes
                 .VlAdiantamento = 350.25D
                 .DtAdiantamentoCliente = Date.Today
                 .NmIdDocumentoRec = "ADT 2700"
+                .CdCaixa = 1
             End With
 
             Dim CdHaver As Integer = BP.IncluirAdiantamentoCliente(Adiantamento)
@@ -50,6 +51,10 @@ Public Class BPInternoTestes
             Assert.Equal("CLIENTE ADIANTADO", Listado.NmPessoa)
             Assert.Equal(350.25D, Listado.VlAdiantamento)
             Assert.Equal(CdHaver, Listado.CdHaver)
+            Listado.NoEdicaoObjeto = Enumerador.TipoEdicao.Alterar
+            Listado.VlAdiantamento = 400D
+            BP.Alterar(Listado)
+            Assert.Equal(400D, BP.Consultar(CdCliente:=2700, CdPessoaUsuaria:=1).Single().VlAdiantamento)
             Using cnn As New SqlConnection("Data Source=127.0.0.1," & Banco.Porta & ";Initial Catalog=BriviLio;User ID=sa;Password=x;Pooling=false")
                 cnn.Open()
                 Dim Haver As SqlDataReader = New SqlCommand("SELECT h.Vl_Haver, r.Cd_TipoRecebimento, r.Vl_Recebimento FROM Haver h JOIN Recebimento r ON r.Cd_PessoaUsuaria = h.Cd_PessoaUsuaria AND r.No_Recebimento = h.No_RecebimentoEmitido WHERE h.Cd_PessoaUsuaria = 1 AND h.Cd_Haver = " & CdHaver, cnn).ExecuteReader()

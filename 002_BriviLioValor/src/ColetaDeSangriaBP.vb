@@ -646,7 +646,8 @@ Public Class ColetaDeSangriaBP
         Return New FechamentoDiarioBP(BDados, usuarioVO)
     End Function
     ''' <summary>
-    ''' Every listed operation name returns True. Any other name throws instead of returning
+    ''' Each listed operation name returns whether the user's flag for it (FlMColetaDeSangria_C,
+    ''' _I, _A, _E) is "1"; Imprimir returns True. Any other name throws instead of returning
     ''' False, so a misspelled name fails loudly. Callers open BDados before calling, since the
     ''' user is looked up through it.
     ''' </summary>
@@ -658,13 +659,13 @@ Public Class ColetaDeSangriaBP
 
         Select Case dsMetodo
             Case "Consultar"
-                permitido = True
+                permitido = UsuarioBP.FlMColetaDeSangriaC = "1"
             Case "Incluir"
-                permitido = True
+                permitido = UsuarioBP.FlMColetaDeSangriaI = "1"
             Case "Alterar"
-                permitido = True
+                permitido = UsuarioBP.FlMColetaDeSangriaA = "1"
             Case "Excluir"
-                permitido = True
+                permitido = UsuarioBP.FlMColetaDeSangriaE = "1"
             Case "Imprimir"
                 permitido = True
             Case Else

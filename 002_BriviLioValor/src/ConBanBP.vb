@@ -720,13 +720,13 @@ ConBanBO)
     UsuarioBO = Contexto._obterUsuario(usuarioVO, BDados)
     Select Case dsMetodo
       Case "Consultar"
-        bAcessoPermitido = True
+        bAcessoPermitido = UsuarioBO.FlCConBanC = "1"
       Case "Incluir"
-        bAcessoPermitido = True
+        bAcessoPermitido = UsuarioBO.FlCConBanI = "1"
       Case "Alterar"
-        bAcessoPermitido = True
+        bAcessoPermitido = UsuarioBO.FlCConBanA = "1"
       Case "Excluir"
-        bAcessoPermitido = True
+        bAcessoPermitido = UsuarioBO.FlCConBanE = "1"
       Case "Impremir"
         bAcessoPermitido = True
       Case Else

@@ -964,13 +964,13 @@ Public Class ConPagBP
         Dim UsuarioBO As UsuarioBO = Contexto._obterUsuario(usuarioVO, BDados)
         Select Case dsMetodo
             Case "Consultar"
-                Return (True)
+                Return (UsuarioBO.FlMConPagC = "1")
             Case "Incluir"
-                Return (True)
+                Return (UsuarioBO.FlMConPagI = "1")
             Case "Alterar"
-                Return (True)
+                Return (UsuarioBO.FlMConPagA = "1")
             Case "Excluir"
-                Return (True)
+                Return (UsuarioBO.FlMConPagE = "1")
             Case "Impremir"
                 Return (True)
             Case Else

@@ -603,13 +603,13 @@ Public Class ConferenciaDeColetaDeSangriaBP
 
         Select Case dsMetodo
             Case "Consultar"
-                res = True
+                res = _UsuarioBO.FlMConferenciaDeColetaDeSangriaC = "1"
             Case "Incluir"
-                res = True
+                res = _UsuarioBO.FlMConferenciaDeColetaDeSangriaI = "1"
             Case "Alterar"
-                res = True
+                res = _UsuarioBO.FlMConferenciaDeColetaDeSangriaA = "1"
             Case "Excluir"
-                res = True
+                res = _UsuarioBO.FlMConferenciaDeColetaDeSangriaE = "1"
             Case "Imprimir"
                 res = True
             Case Else

@@ -57,6 +57,9 @@ Public Class BackOfficeTestes
     Public Sub SalvarArquivoOFXGravaOsLancamentos()
         Banco.Executar("INSERT INTO Banco (Cd_Banco, Nm_Banco) VALUES (1, 'BANCO DO BRASIL')")
         Banco.Executar("INSERT INTO ConBan (Cd_PessoaUsuaria, Cd_Banco, Cd_Agencia, Cd_Conta) VALUES (1, 1, 1234, 123456)")
+        ' The tests' user may look bank accounts up (read again from its row).
+        Banco.Executar("UPDATE Usuario SET FlCConBan_C = '1' WHERE Cd_PessoaUsuaria = 1 AND Cd_Usuario = 1")
+        Contexto.UsuarioBO = Nothing
         Dim Conta As String = "<BANKACCTFROM>" & vbLf & "<BANKID>001" & vbLf & "<ACCTID>12345-6" & vbLf & "<ACCTTYPE>CHECKING" & vbLf & "</BANKACCTFROM>" & vbLf
         Dim Sgml As String = Path.Combine(Banco.Pasta, "extrato.ofx")
         File.WriteAllText(Sgml, "OFXHEADER:100" & vbLf & "DATA:OFXSGML" & vbLf & "VERSION:102" & vbLf & "SECURITY:NONE" & vbLf & "ENCODING:USASCII" & vbLf &

@@ -483,6 +483,20 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
+    ''' Bank accounts, payment terms, withdrawal collections and their checks ask for the user's
+    ''' own flags too (FlCConBan_C, FlMConPag_C, FlMColetaDeSangria_C, FlMConferenciaDeColetaDeSangria_C).
+    ''' </summary>
+    <Fact>
+    Public Sub ContasPrazosEColetasDeSangriaPedemAFlagDoUsuario()
+        Banco.Executar("UPDATE Usuario SET FlCConBan_C = NULL WHERE Cd_PessoaUsuaria = 1 AND Cd_Usuario = 1")
+        Contexto.UsuarioBO = Nothing
+        Assert.Throws(Of ErroGenericoException)(Function() New ConBanBP(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario()).Consultar())
+        Assert.Throws(Of ErroGenericoException)(Function() New ConPagBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario()).Consultar())
+        Assert.Throws(Of ErroGenericoException)(Function() New ColetaDeSangriaBP(Enumerador.ModuloSistema.Vendas, BancoFixture.Usuario()).Consultar())
+        Assert.Throws(Of ErroGenericoException)(Function() New ConferenciaDeColetaDeSangriaBP(Enumerador.ModuloSistema.Posto, BancoFixture.Usuario()).Consultar())
+    End Sub
+
+    ''' <summary>
     ''' Freight letter 6801, received and not billed, is offered for billing when no date range
     ''' is given (ConsultarCartaFreteAFaturar with both dates Nothing).
     ''' </summary>

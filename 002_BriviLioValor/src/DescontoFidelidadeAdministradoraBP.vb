@@ -128,8 +128,7 @@ Public Class DescontoFidelidadeAdministradoraBP
                 With obj
                     ' The same column mapping appears in Obter, _consultar and _obter, so a
                     ' new column must be added to all four.
-                    ' ConsultarDescontoFidelidadeAdministradoraEmAndamento has its own copy
-                    ' that leaves out No_CheckSum.
+                    ' ConsultarDescontoFidelidadeAdministradoraEmAndamento has its own copy.
                     If oReader("Cd_DescontoFidelidadeAdministradora") IsNot DBNull.Value Then
                         .CdDescontoFidelidadeAdministradora = oReader("Cd_DescontoFidelidadeAdministradora")
                     Else
@@ -1301,6 +1300,12 @@ Public Class DescontoFidelidadeAdministradoraBP
                         .DsIdentificacaoVendaConfirmacao = oReader("Ds_IdentificacaoVendaConfirmacao")
                     Else
                         .DsIdentificacaoVendaConfirmacao = String.Empty
+                    End If
+
+                    If oReader("No_CheckSum") IsNot DBNull.Value Then
+                        .NoCheckSum = oReader("No_CheckSum")
+                    Else
+                        .NoCheckSum = 0
                     End If
                 End With
                 oDescontoFidelidadeAdministradoraBO.Add(obj)

@@ -737,13 +737,13 @@ Public Class DespesaBP
         Dim UsuarioBO As UsuarioBO = Contexto._obterUsuario(Me.usuarioVO, Me.BDados)
         Select Case dsMetodo
             Case "Consultar"
-                retorno = True
+                retorno = (UsuarioBO.FlMDespesasC = "1")
             Case "Incluir"
-                retorno = True
+                retorno = (UsuarioBO.FlMDespesasI = "1")
             Case "Alterar"
-                retorno = True
+                retorno = (UsuarioBO.FlMDespesasA = "1")
             Case "Excluir"
-                retorno = True
+                retorno = (UsuarioBO.FlMDespesasE = "1")
             Case "Impremir"
                 retorno = True
             Case Else
@@ -1398,8 +1398,8 @@ Public Class DespesaBP
                     Else
                         .DsContaAPagar = String.Empty
                     End If
-                    If ((drContaAPagar("DsSituacao") Is DBNull.Value) = False) Then
-                        .DsSituacao = drContaAPagar("DsSituacao")
+                    If ((drContaAPagar("Ds_Situacao") Is DBNull.Value) = False) Then
+                        .DsSituacao = drContaAPagar("Ds_Situacao")
                     Else
                         .DsSituacao = String.Empty
                     End If
@@ -1441,7 +1441,7 @@ Public Class DespesaBP
                 Throw New ErroGenericoException("Usuário não tem permissão para consultar")
             End If
 
-            drContaAPagar = ContaAPagarDAO._consultar(Me.BDados, CdPessoaUsuaria, NoContasAPagar, 0, Nothing, Nothing, Nothing, Nothing, "", 0, 0, 0, "")
+            drContaAPagar = ContaAPagarDAO._consultar(Me.BDados, CdPessoaUsuaria:=CdPessoaUsuaria, NoContasAPagar:=NoContasAPagar)
 
             Do While drContaAPagar.Read
                 ContaAPagarBO = New ContaAPagarBO(Me.BDados)
@@ -1506,8 +1506,8 @@ Public Class DespesaBP
                     Else
                         .NoContasAPagar = 0
                     End If
-                    If ((drContaAPagar("No_Despesa") Is DBNull.Value) = False) Then
-                        .NoSeqDespesa = drContaAPagar("No_Despesa")
+                    If ((drContaAPagar("No_SeqDespesa") Is DBNull.Value) = False) Then
+                        .NoSeqDespesa = drContaAPagar("No_SeqDespesa")
                     Else
                         .NoSeqDespesa = 0
                     End If
@@ -1566,8 +1566,8 @@ Public Class DespesaBP
                     Else
                         .DsContaAPagar = String.Empty
                     End If
-                    If ((drContaAPagar("DsSituacao") Is DBNull.Value) = False) Then
-                        .DsSituacao = drContaAPagar("DsSituacao")
+                    If ((drContaAPagar("Ds_Situacao") Is DBNull.Value) = False) Then
+                        .DsSituacao = drContaAPagar("Ds_Situacao")
                     Else
                         .DsSituacao = String.Empty
                     End If

@@ -8,7 +8,8 @@ Imports Xunit
 ''' bill from the general cash and bringing the card receivables up to date; statement
 ''' lines booked as deposits and expenses, and the cash flow of reconciled bank entries;
 ''' credits and payroll entries found by receipt, card contracts deleted as a list, an expense's bank
-''' account, commitments with a text identifier and their items, a TEF import with nothing new;
+''' account and bill, commitments with a text identifier and their items, a TEF import with nothing new,
+''' a loyalty discount in progress saved from its list;
 ''' the user's flags on banks, wallets and cards, and freight letters to bill.
 ''' </summary>
 <Collection("Banco")>
@@ -182,9 +183,29 @@ Public Class FinanceiroTestes
     Public Sub ObterContaBancariaDaDespesaPorBancoEAgencia()
         Banco.Executar("INSERT INTO Banco (Cd_Banco, Nm_Banco) VALUES (3086, 'BANCO 3086')")
         Banco.Executar("INSERT INTO ConBan (Cd_PessoaUsuaria, Cd_Banco, Cd_Agencia, Cd_Conta, Nm_Correntista) VALUES (1, 3086, 3087, 3086, 'POSTO 3086')")
+        ' The tests' user may look expenses up (read again from its row).
+        Banco.Executar("UPDATE Usuario SET FlMDespesas_C = '1' WHERE Cd_PessoaUsuaria = 1 AND Cd_Usuario = 1")
+        Contexto.UsuarioBO = Nothing
         Dim BP As New DespesaBP(Enumerador.ModuloSistema.Gestao, BancoFixture.Usuario())
 
         Assert.Equal("POSTO 3086", BP.ObterConBan(1, 3086, 3087, 3086)?.NmCorrentista)
+    End Sub
+
+    ''' <summary>
+    ''' Bill 3110 of expense 3111 is found by company and number, alone with its situation and as a list.
+    ''' </summary>
+    <Fact>
+    Public Sub ContaAPagarDaDespesaPorEmpresaENumero()
+        Banco.Executar("INSERT INTO Pessoa (Cd_Pessoa, Nm_Pessoa, No_TipoPessoa) VALUES (3110, 'FORNECEDOR 3110', 2)")
+        Banco.Executar("INSERT INTO TipoContaAPagar (Cd_TipoContaAPagar, Ds_ContaAPagar) VALUES (3110, 'DESPESA')")
+        Banco.Executar("INSERT INTO ContaAPagar (Cd_PessoaUsuaria, No_ContasAPagar, Cd_Pessoa, Cd_TipoContaAPagar, Cd_FPag, No_Situacao, Vl_Debito) VALUES (1, 3110, 3110, 3110, 1, 1, 80)")
+        Banco.Executar("INSERT INTO ContaAPagarDeDespesa (Cd_PessoaUsuaria, No_ContasAPagar, No_Despesa) VALUES (1, 3110, 3111)")
+        Banco.Executar("UPDATE Usuario SET FlMDespesas_C = '1' WHERE Cd_PessoaUsuaria = 1 AND Cd_Usuario = 1")
+        Contexto.UsuarioBO = Nothing
+        Dim BP As New DespesaBP(Enumerador.ModuloSistema.Gestao, BancoFixture.Usuario())
+
+        Assert.Equal("PENDENTE", BP.ObterContaAPagar(1, 3110).DsSituacao)
+        Assert.Equal(3111, BP.ConsultarContaAPagar(1, 3110).Single().NoSeqDespesa)
     End Sub
 
     ''' <summary>
@@ -272,6 +293,23 @@ Public Class FinanceiroTestes
         Assert.Equal("ABC1234", Lancamento.CdVeiculo)
         Assert.Equal(3094, Lancamento.CdClienteFidelidade)
         Assert.Equal("CLIENTE FIEL 3094", Lancamento.NmClienteFidelidade)
+    End Sub
+
+    ''' <summary>
+    ''' Authorised discount 3112, listed among those in progress for its program, is confirmed from that list.
+    ''' </summary>
+    <Fact>
+    Public Sub DescontoEmAndamentoConfirmadoDaLista()
+        Banco.Executar("INSERT INTO DescontoFidelidadeAdministradora (Cd_PessoaUsuaria, Cd_DescontoFidelidadeAdministradora, Cd_ProgramaFidelidadeAdministradora, No_Status, Ds_IdentificacaoVenda, Vl_Compra, Vl_Desconto) " &
+                       "VALUES (1, 3112, 3112, 3, 'VENDA 3112', 100, 5)")
+        Dim BP As New DescontoFidelidadeAdministradoraBP(Enumerador.ModuloSistema.Administrador, BancoFixture.Usuario())
+        Dim Desconto As DescontoFidelidadeAdministradoraBO = BP.ConsultarDescontoFidelidadeAdministradoraEmAndamento(1, 3112, 0, 0, 0).Single()
+
+        Desconto.NoEdicaoObjeto = Enumerador.TipoEdicao.Alterar
+        Desconto.NoStatus = 5
+        BP.Alterar(Desconto)
+
+        Assert.Equal(5, CInt(Consultar("SELECT No_Status FROM DescontoFidelidadeAdministradora WHERE Cd_PessoaUsuaria = 1 AND Cd_DescontoFidelidadeAdministradora = 3112")))
     End Sub
 
     ''' <summary>
@@ -483,17 +521,18 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Bank accounts, payment terms, withdrawal collections and their checks ask for the user's
-    ''' own flags too (FlCConBan_C, FlMConPag_C, FlMColetaDeSangria_C, FlMConferenciaDeColetaDeSangria_C).
+    ''' Bank accounts, payment terms, withdrawal collections, their checks and expenses ask for the user's
+    ''' own flags too (FlCConBan_C, FlMConPag_C, FlMColetaDeSangria_C, FlMConferenciaDeColetaDeSangria_C, FlMDespesas_C).
     ''' </summary>
     <Fact>
-    Public Sub ContasPrazosEColetasDeSangriaPedemAFlagDoUsuario()
-        Banco.Executar("UPDATE Usuario SET FlCConBan_C = NULL WHERE Cd_PessoaUsuaria = 1 AND Cd_Usuario = 1")
+    Public Sub ContasPrazosColetasDeSangriaEDespesasPedemAFlagDoUsuario()
+        Banco.Executar("UPDATE Usuario SET FlCConBan_C = NULL, FlMDespesas_C = NULL WHERE Cd_PessoaUsuaria = 1 AND Cd_Usuario = 1")
         Contexto.UsuarioBO = Nothing
         Assert.Throws(Of ErroGenericoException)(Function() New ConBanBP(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario()).Consultar())
         Assert.Throws(Of ErroGenericoException)(Function() New ConPagBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario()).Consultar())
         Assert.Throws(Of ErroGenericoException)(Function() New ColetaDeSangriaBP(Enumerador.ModuloSistema.Vendas, BancoFixture.Usuario()).Consultar())
         Assert.Throws(Of ErroGenericoException)(Function() New ConferenciaDeColetaDeSangriaBP(Enumerador.ModuloSistema.Posto, BancoFixture.Usuario()).Consultar())
+        Assert.Throws(Of ErroGenericoException)(Function() New DespesaBP(Enumerador.ModuloSistema.Gestao, BancoFixture.Usuario()).Consultar())
     End Sub
 
     ''' <summary>

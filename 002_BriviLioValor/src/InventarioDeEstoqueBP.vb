@@ -582,10 +582,10 @@ Public Class InventarioDeEstoqueBP
         Dim UsuarioBO = Contexto._obterUsuario(usuarioVO, BDados)
 
         Select Case dsMetodo
-            Case "Consultar" : Permitido = True
-            Case "Incluir" : Permitido = True
-            Case "Alterar" : Permitido = True
-            Case "Excluir" : Permitido = True
+            Case "Consultar" : Permitido = (UsuarioBO.FlMInventarioDeEstoqueC = "1")
+            Case "Incluir" : Permitido = (UsuarioBO.FlMInventarioDeEstoqueI = "1")
+            Case "Alterar" : Permitido = (UsuarioBO.FlMInventarioDeEstoqueA = "1")
+            Case "Excluir" : Permitido = (UsuarioBO.FlMInventarioDeEstoqueE = "1")
             Case "Imprimir" : Permitido = True
             Case Else
                 Throw New ErroGenericoException(String.Format("O usuário não tem permissão para modulo  : {0}", dsMetodo & " procure o suporte técnico"))

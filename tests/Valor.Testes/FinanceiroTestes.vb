@@ -521,18 +521,19 @@ Public Class FinanceiroTestes
     End Sub
 
     ''' <summary>
-    ''' Bank accounts, payment terms, withdrawal collections, their checks and expenses ask for the user's
-    ''' own flags too (FlCConBan_C, FlMConPag_C, FlMColetaDeSangria_C, FlMConferenciaDeColetaDeSangria_C, FlMDespesas_C).
+    ''' Bank accounts, payment terms, withdrawal collections, their checks, expenses and stock counts ask for the user's
+    ''' own flags too (FlCConBan_C, FlMConPag_C, FlMColetaDeSangria_C, FlMConferenciaDeColetaDeSangria_C, FlMDespesas_C, FlMInventarioDeEstoque_C).
     ''' </summary>
     <Fact>
-    Public Sub ContasPrazosColetasDeSangriaEDespesasPedemAFlagDoUsuario()
-        Banco.Executar("UPDATE Usuario SET FlCConBan_C = NULL, FlMDespesas_C = NULL WHERE Cd_PessoaUsuaria = 1 AND Cd_Usuario = 1")
+    Public Sub ContasPrazosColetasDeSangriaDespesasEInventariosPedemAFlagDoUsuario()
+        Banco.Executar("UPDATE Usuario SET FlCConBan_C = NULL, FlMDespesas_C = NULL, FlMInventarioDeEstoque_C = NULL WHERE Cd_PessoaUsuaria = 1 AND Cd_Usuario = 1")
         Contexto.UsuarioBO = Nothing
         Assert.Throws(Of ErroGenericoException)(Function() New ConBanBP(Enumerador.ModuloSistema.Valor, BancoFixture.Usuario()).Consultar())
         Assert.Throws(Of ErroGenericoException)(Function() New ConPagBP(Enumerador.ModuloSistema.Financeiro, BancoFixture.Usuario()).Consultar())
         Assert.Throws(Of ErroGenericoException)(Function() New ColetaDeSangriaBP(Enumerador.ModuloSistema.Vendas, BancoFixture.Usuario()).Consultar())
         Assert.Throws(Of ErroGenericoException)(Function() New ConferenciaDeColetaDeSangriaBP(Enumerador.ModuloSistema.Posto, BancoFixture.Usuario()).Consultar())
         Assert.Throws(Of ErroGenericoException)(Function() New DespesaBP(Enumerador.ModuloSistema.Gestao, BancoFixture.Usuario()).Consultar())
+        Assert.Throws(Of ErroGenericoException)(Function() New InventarioDeEstoqueBP(Enumerador.ModuloSistema.PontoDeVenda, BancoFixture.Usuario()).Consultar())
     End Sub
 
     ''' <summary>
